@@ -1,0 +1,20 @@
+Namespace AdvancedLookupTransform
+    ''' <summary>
+    ''' Shared names for the lookup transform. UI_TYPE_NAME is an assembly-qualified type name, so
+    ''' its version and public key token must match the UI assembly exactly.
+    ''' </summary>
+    Public Class Constants
+        Public Const UI_TYPE_NAME As String = "ZENMEFEN.TaskFactory.AdvancedLookupTransform.UI.AdvancedLookupTransformUI,ZENMEFEN.TaskFactory100.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39"
+        Public Const ICON_FILE As String = "ZENMEFEN.TaskFactory.AdvancedLookup.ico"
+
+        Public Const CONNECTION_MANAGER_NAME As String = "AdvancedCacheConnectionManager"
+        Public Const OUTPUT_CACHE_COLUMN_NAME As String = "CacheColumnName"
+        Public Const INPUT_PARAMETER_MAPPING_NAME As String = "InputParameterName"
+        Public Const PROPERTY_CONNECTION_NAME As String = "CacheConnection"
+
+        Public Const ADD_NEW_OUTPUT As String = "Add New Output"
+        Public Const IGNORE_OUTPUT As String = "Ignore Output"
+        Public Const IGNORE As String = "<ignore>"
+
+    End Class
+End Namespace

@@ -1,0 +1,8 @@
+Namespace AdvancedLookupTransform
+    ''' <summary>
+    ''' Declares no members.
+    ''' </summary>
+    Public Class CustomProperties
+
+    End Class
+End Namespace

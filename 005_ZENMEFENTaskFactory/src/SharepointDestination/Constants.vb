@@ -1,0 +1,9 @@
+Namespace SharepointDestination
+Public Class Constants
+    Public Const ICON_FILE As String = "ZENMEFEN.TaskFactory.sharepoint_destination.ico"
+    ''' <summary>
+    ''' Assembly-qualified name; version and key token must match the UI assembly exactly.
+    ''' </summary>
+    Public Const UI_TYPE_NAME As String = "ZENMEFEN.TaskFactory.SharepointDestination.UI.SharepointDestinationUI,ZENMEFEN.TaskFactory100.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39"
+End Class
+End Namespace

@@ -1,0 +1,31 @@
+Namespace DataValidationTransform
+Public Class Constants
+    ''' <summary>
+    ''' Assembly-qualified name, so the version and public key token must match the deployed UI
+    ''' assembly exactly, or the editor type cannot be resolved.
+    ''' </summary>
+    Public Const UI_TYPE_NAME As String = "ZENMEFEN.TaskFactory.DataValidationTransform.UI.DataValidationUI,ZENMEFEN.TaskFactory120.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39"
+    Public Const ICON_FILE As String = "ZENMEFEN.TaskFactory.DataValidation.ico"
+
+	''' <summary>
+	''' These strings act as property keys; changing one means values stored under the old key are
+	''' no longer found.
+	''' </summary>
+	Public Const PROPERTY_COLUMN_MAPPINGS As String = "COLUMN_MAPPINGS"
+	Public Const PROPERTY_EXPRESSION_IGNORECASE As String = "EXPRESSION_IGNORE_CASE"
+	Public Const PROPERTY_EXPRESSION_IGNOREWHITESPACE As String = "EXPRESSION_IGNORE_WHITESPACE"
+	Public Const PROPERTY_EXPRESSION_MULTILINE As String = "EXPRESSION_MULTILINE"
+	Public Const PROPERTY_EXPRESSION_SINGLELINE As String = "EXPRESSION_SINGLELINE"
+	Public Const PROPERTY_EXPRESSION_CULTURE_INVARIANT As String = "EXPRESSION_CULTURE_INVARIANT"
+
+	Public Const PROPERTY_COLUMN_REGEX As String = "RegEx"
+	Public Const PROPERTY_COLUMN_REGEXNAME As String = "RegExName"
+	Public Const PROPERTY_COLUMN_REGEXID As String = "RegExID"
+	Public Const PROPERTY_COLUMN_OUTPUTID As String = "ValidatorColumnOutputID"
+	Public Const PROPERTY_COLUMN_INPUTCOLUMNLINEAGEID As String = "InputColumnLineageID"
+
+	Public Const PROPERTY_CUSTOM_EXPRESSIONS As String = "CustomExpressions"
+
+
+End Class
+End Namespace

@@ -1,0 +1,15 @@
+Imports Microsoft.SqlServer.Dts.Runtime
+
+Namespace DeleteBatch
+Public Class Constants
+    Public Const OUTPUT_COLUMN_IGNORE As String = "<ignore>"
+    Public Const OLEDB_STRING As String = "OleDb"
+    Public Const PROPERTY_COLUMN_DESTINATIONCOLUMN As String = "DestinationColumn"
+    Public Const ICON_FILE As String = "ZENMEFEN.TaskFactory.DeleteBatch.ico"
+    ''' <summary>
+    ''' Must match the UI assembly's exact name, version and public key token, or the editor fails
+    ''' to load.
+    ''' </summary>
+    Public Const UI_TYPE_NAME As String = "ZENMEFEN.TaskFactory.DeleteBatch.UI.DeleteBatchUI,ZENMEFEN.TaskFactory120.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39"
+End Class
+End Namespace

@@ -1,0 +1,33 @@
+using System;
+
+namespace Garvibex.SchemaEngine.Attributes
+{
+
+    /// <summary>
+    /// Type name for an enum member, read back by GetLevel1Type; members without it give an empty
+    /// string.
+    /// </summary>
+    [AttributeUsage(AttributeTargets.All)]
+    public sealed class Level1TypeAttribute : System.ComponentModel.DescriptionAttribute
+    {
+        //
+        // Constructors
+        //
+        public Level1TypeAttribute([System.ComponentModel.Localizable(false)] string typeName)
+            : base(typeName)
+        {
+        }
+
+        //
+        // Properties
+        //
+        public string TypeName
+        {
+            get
+            {
+                // Stored as the Description text, so both properties return the same string.
+                return base.Description;
+            }
+        }
+    }
+}

@@ -1,0 +1,3 @@
+namespace Garvibex.SchemaEngine.SchemaElements.Concrete
+{
+}

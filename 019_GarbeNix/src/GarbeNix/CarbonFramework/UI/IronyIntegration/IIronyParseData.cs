@@ -1,0 +1,17 @@
+using ActiproSoftware.Text.Parsing;
+using GarbeNix.Common.Irony.Parsing.Parser;
+
+namespace GarbeNix.CarbonFramework.UI.IronyIntegration
+{
+    /// <summary>
+    /// Parse result that exposes the parse tree along with the parse errors.
+    /// </summary>
+    public interface IIronyParseData : IParseData, IParseErrorProvider
+    {
+        /// <summary>
+        /// Gets the syntax tree root.
+        /// </summary>
+        ParseTree ParseTree { get; }
+
+    }
+}

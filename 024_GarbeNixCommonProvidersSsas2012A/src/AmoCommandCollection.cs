@@ -1,0 +1,184 @@
+using System;
+using System.Collections.Generic;
+using System.CodeDom.Compiler;
+using System.ComponentModel.Composition;
+using System.Globalization;
+using System.Linq;
+using Microsoft.AnalysisServices;
+using GarbeNix.CarbonFramework;
+using GarbeNix.CarbonFramework.Providers;
+
+namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
+{
+	///<summary>
+	///This class was the contractItem
+	///</summary>
+	[GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]
+	public class AmoCommandCollection: AmoExtractBase
+	{
+		/// <summary>
+		/// Reads the component information into the object tree
+		/// </summary>
+		/// <param name="originalObject">The object being read from</param>
+		/// <param name="carbonObject">The tree being read in to</param>
+		/// <param name="filterProvider">The current filter entity provider</param>
+		/// <param name="reporter">The progress reporter</param>
+		/// <param name="referenceResolver">The current reference resolver</param>
+		/// <param name="itemIndex">The index within the snapshot</param>
+		/// <param name="itemsCount">The total count of all items in the snapshot</param>
+		public static ICarbonObject Read(
+			CommandCollection originalObject,
+			ICarbonObject carbonObject,
+			IFilterProvider filterProvider,
+			IProgressReporter reporter,
+			IReferenceResolver referenceResolver,
+			int itemIndex,
+			int itemsCount)
+		{
+			if(carbonObject == null)
+			{
+				throw new ArgumentNullException("carbonObject");
+			}
+
+			ProviderExtractBase.Logger.Info
+				(
+				string.Format
+				(
+				CultureInfo.CurrentCulture,
+				"Began Processing Object {0}.{1} : CommandCollection",
+				carbonObject.Parent == null
+				? string.Empty
+				: carbonObject.Parent.ObjectName,
+				carbonObject.ObjectName
+				)
+				);
+			Extract(() => ReadCount(originalObject, carbonObject, filterProvider));
+			Extract(() => ReadItem(originalObject, carbonObject, filterProvider, reporter, referenceResolver));
+			ProviderExtractBase.Logger.Info
+				(
+				string.Format
+				(
+				CultureInfo.CurrentCulture,
+				"Finished Processing Object {0}",
+				carbonObject.ObjectName)
+				);
+			return carbonObject;
+		}
+
+		/// <summary>
+		/// Reads the Count value
+		/// </summary>
+		/// <param name="originalObject">The original SSAS Object</param>
+		/// <param name="carbonObject">The carbon object being populated</param>
+		/// <param name="filterProvider">The current filter provider</param>
+		private static void ReadCount(
+			CommandCollection originalObject, 
+			ICarbonObject carbonObject,
+			IFilterProvider filterProvider)
+		{
+			CreateProperty<int>
+				(
+				carbonObject,
+				"Count",
+				() => originalObject.Count,
+				filterProvider
+				);
+		}
+
+		/// <summary>
+		/// Reads the Item value
+		/// </summary>
+		/// <param name="originalObject">The original SSAS Object</param>
+		/// <param name="carbonObject">The carbon object being populated</param>
+		/// <param name="filterProvider">The current filter provider</param>
+		/// <param name="reporter">The current progress reporter</param>
+		/// <param name="referenceResolver">The current reference resolver</param>
+		private static void ReadItem(
+			CommandCollection originalObject, 
+			ICarbonObject carbonObject,
+			IFilterProvider filterProvider,
+			IProgressReporter reporter,
+			IReferenceResolver referenceResolver)
+		{
+			var ItemIndex = 0;
+			CreateCollection<Command>
+				(
+				originalObject,
+				carbonObject,
+				AmoCommand.Read,
+				item => CreateLabel("Item", ref ItemIndex),
+				filterProvider,
+				reporter,
+				referenceResolver
+				);
+		}
+
+		/// <summary>
+		/// Reads the dynamic object nodes for the dynamic object tree
+		/// </summary>
+		/// <param name="originalObject">The object being read from</param>
+		/// <param name="parent">The dynamic parent being read in to</param>
+		/// <param name="excludedTypeNames">The names of types to be excluded</param>
+		/// <returns>A collection of dynamic carbon object nodes to be added as children of the parent dynamic object node</returns>
+		public static IEnumerable<DynamicCarbonObjectNode> ReadDynamicNodes
+			(
+			CommandCollection originalObject,
+			DynamicCarbonObjectNode parent,
+			ISet<string> excludedTypeNames)
+		{
+			const bool CollectionEnabled = true;
+			var nodes = new List<DynamicCarbonObjectNode>();
+			ProviderExtractBase.Logger.Info
+				(
+				string.Format
+				(
+				CultureInfo.CurrentCulture,
+				"Began reading dynamic children for object {0} : CommandCollection",
+				parent.ObjectName
+				)
+				);
+			if(!CollectionEnabled)
+			{
+				return nodes;
+			}
+
+			Extract(() => BrowseItem(originalObject, parent, excludedTypeNames, nodes));
+			ProviderExtractBase.Logger.Info
+				(
+				string.Format
+				(
+				CultureInfo.CurrentCulture,
+				"Finished loading from dynamic object {0}",
+				parent.ObjectName
+				)
+				);
+
+			return nodes;
+		}
+
+		/// <summary>
+		/// Reads the Item value of dynamic object type
+		/// </summary>
+		/// <param name="originalObject">The original SSAS Object</param>
+		/// <param name="parent">The dynamic carbon parent being constructed</param>
+		/// <param name="excludedTypeNames">The names of types on the tree to be excluded</param>
+		/// <param name="nodes">The dynamic nodes that have been built thus far</param>
+		private static void BrowseItem(
+			CommandCollection originalObject,
+			DynamicCarbonObjectNode parent,
+			ISet<string> excludedTypeNames,
+			IList<DynamicCarbonObjectNode> nodes)
+		{
+			var ItemIndex = 0;
+			AddDynamicCollectionNodes<Command>
+				(
+				originalObject,
+				parent,
+				nodes,
+				item => CreateLabel("Item", ref ItemIndex),
+				excludedTypeNames,
+				AmoCommand.ReadDynamicNodes
+				);
+		}
+	}
+}

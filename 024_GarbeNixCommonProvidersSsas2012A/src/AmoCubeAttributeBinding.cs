@@ -1,0 +1,83 @@
+namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
+{
+    #region Using Directives
+
+    using System;
+    using System.Collections.Generic;
+    using System.Diagnostics.CodeAnalysis;
+    using System.Globalization;
+    using System.Linq;
+    using Microsoft.AnalysisServices;
+    using GarbeNix.CarbonFramework;
+    using GarbeNix.CarbonFramework.Providers;
+    using GarbeNix.Common.Providers.Ssas;
+    using GarbeNix.UI.Extended.Design.EntityDesigner.Attributes;
+
+    #endregion
+
+    [System.CodeDom.Compiler.GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]
+    public class AmoCubeAttributeBinding : AmoExtractBase
+    {
+        public static ICarbonObject Read(Microsoft.AnalysisServices.CubeAttributeBinding originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount)
+        {
+            if (carbonObject == null)
+            {
+                throw new ArgumentNullException("carbonObject");
+            }
+            Logger.Info(String.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : CubeAttributeBinding", carbonObject.Parent == null ? String.Empty : carbonObject.Parent.ObjectName, carbonObject.ObjectName));
+            Extract(() => ReadAttributeID(originalObject, carbonObject, filterProvider));
+            Extract(() => ReadCubeDimensionID(originalObject, carbonObject, filterProvider));
+            Extract(() => ReadCubeID(originalObject, carbonObject, filterProvider));
+            Extract(() => ReadOrdinal(originalObject, carbonObject, filterProvider));
+            Extract(() => ReadType(originalObject, carbonObject, filterProvider));
+
+            Logger.Info(String.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", carbonObject.ObjectName));
+            return carbonObject;
+        }
+
+        private static void ReadAttributeID(Microsoft.AnalysisServices.CubeAttributeBinding originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider)
+        {
+            CreateProperty<string>(carbonObject, "AttributeID", () => originalObject.AttributeID,
+                filterProvider);
+        }
+
+        private static void ReadCubeDimensionID(Microsoft.AnalysisServices.CubeAttributeBinding originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider)
+        {
+            CreateProperty<string>(carbonObject, "CubeDimensionID", () => originalObject.CubeDimensionID,
+                filterProvider);
+        }
+
+        private static void ReadCubeID(Microsoft.AnalysisServices.CubeAttributeBinding originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider)
+        {
+            CreateProperty<string>(carbonObject, "CubeID", () => originalObject.CubeID,
+                filterProvider);
+        }
+
+        private static void ReadOrdinal(Microsoft.AnalysisServices.CubeAttributeBinding originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider)
+        {
+            CreateProperty<Int32>(carbonObject, "Ordinal", () => originalObject.Ordinal,
+                filterProvider);
+        }
+
+        private static void ReadType(Microsoft.AnalysisServices.CubeAttributeBinding originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider)
+        {
+            CreateProperty<AttributeBindingType>(carbonObject, "Type", () => originalObject.Type,
+                filterProvider);
+        }
+
+        public static IEnumerable<DynamicCarbonObjectNode> ReadDynamicNodes(Microsoft.AnalysisServices.CubeAttributeBinding originalObject, DynamicCarbonObjectNode parent, ISet<String> excludedTypeNames)
+        {
+            Boolean shouldContinue = true;
+            var dynamicNodes = new List<DynamicCarbonObjectNode>();
+
+            Logger.Info(String.Format(CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : CubeAttributeBinding", parent.ObjectName));
+            if (!shouldContinue)
+            {
+                return dynamicNodes;
+            }
+
+            Logger.Info(String.Format(CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", parent.ObjectName));
+            return dynamicNodes;
+        }
+    }
+}

@@ -1,0 +1,77 @@
+namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
+{
+    using System;
+    using System.CodeDom.Compiler;
+    using System.Collections.Generic;
+    using System.Globalization;
+    using Microsoft.AnalysisServices;
+    using GarbeNix.CarbonFramework;
+    using GarbeNix.CarbonFramework.Providers;
+
+    [GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]
+    public class AmoProactiveCachingTablesBinding : AmoExtractBase
+    {
+        /// <summary>
+        /// Extracts and converts a AMO ProactiveCachingTablesBinding to a carbonobject
+        /// </summary>
+        /// <param name="originalObject">Original object</param>
+        /// <param name="carbonObject">Carbon object</param>
+        /// <param name="filterProvider">Filter provider</param>
+        /// <param name="reporter">Reporter</param>
+        /// <param name="referenceResolver">Reference Resolver</param>
+        /// <param name="itemIndex">Item index</param>
+        /// <param name="itemsCount">Item count</param>
+        /// <returns>The extracted and converted carbonobject</returns>
+        public static ICarbonObject Read(ProactiveCachingTablesBinding originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount)
+        {
+            if (carbonObject == null)
+            {
+                throw new ArgumentNullException("carbonObject");
+            }
+
+            Logger.Info(String.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : ProactiveCachingTablesBinding", carbonObject.Parent == null ? String.Empty : carbonObject.Parent.ObjectName, carbonObject.ObjectName));
+
+            Extract(() => { ReadNotificationTechnique(originalObject, carbonObject, filterProvider); });
+            Extract(() => { ReadTableNotifications(originalObject, carbonObject, filterProvider, reporter, referenceResolver); });
+
+            Logger.Info(String.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", carbonObject.ObjectName));
+
+            return carbonObject;
+        }
+
+        private static void ReadNotificationTechnique(ProactiveCachingTablesBinding originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider)
+        {
+            CreateProperty(carbonObject, "NotificationTechnique", () => originalObject.NotificationTechnique, filterProvider);
+        }
+
+        private static void ReadTableNotifications(ProactiveCachingTablesBinding originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver)
+        {
+            CreateObject(carbonObject, "TableNotifications", () => originalObject.TableNotifications, AmoTableNotificationCollection.Read, filterProvider, reporter, referenceResolver);
+        }
+
+        /// <summary>
+        /// Reads all the children via reflection
+        /// </summary>
+        /// <param name="originalObject">The original object</param>
+        /// <param name="parent">The parent object</param>
+        /// <param name="excludedTypeNames">A list of excluded types to ignore</param>
+        /// <returns>A list of children</returns>
+        public static IEnumerable<DynamicCarbonObjectNode> ReadDynamicNodes(ProactiveCachingTablesBinding originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames)
+        {
+            var nodes = new List<DynamicCarbonObjectNode>();
+
+            Logger.Info(String.Format(CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : ProactiveCachingTablesBinding", parent.ObjectName));
+
+            Extract(() => { BrowseTableNotifications(originalObject, parent, excludedTypeNames, nodes); });
+
+            Logger.Info(String.Format(CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", parent.ObjectName));
+
+            return nodes;
+        }
+
+        private static void BrowseTableNotifications(ProactiveCachingTablesBinding originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames, IList<DynamicCarbonObjectNode> nodes)
+        {
+            AddDynamicNode<TableNotificationCollection>(parent, nodes, "TableNotifications", () => originalObject.TableNotifications, excludedTypeNames, AmoTableNotificationCollection.ReadDynamicNodes);
+        }
+    }
+}

@@ -1,0 +1,95 @@
+using GarbeNix.CarbonFramework;
+using GarbeNix.CarbonFramework.Providers;
+using GarbeNix.CarbonFramework.Providers.Impl;
+using GarbeNix.CarbonFramework.PW.DynamicObjects;
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Globalization;
+using System.Linq;
+using Microsoft.AnalysisServices;
+
+namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
+{
+
+    /// <summary>
+    /// Generated data reader implementation.
+    /// </summary>
+
+    [System.CodeDom.Compiler.GeneratedCodeAttribute("GarbeNix.CodeGen", "1.0.0.0")]
+    public class AmoTabularBinding : AmoExtractBase
+    {
+
+        static void PostProcessCarbonObject(ref TabularBinding originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, ref IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount)
+        {
+            var originalDsvTableBinding = originalObject as DsvTableBinding;
+            if (originalDsvTableBinding != null)
+            {
+                AmoDsvTableBinding.Read(originalDsvTableBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);
+                return;
+            }
+            var originalQueryBinding = originalObject as QueryBinding;
+            if (originalQueryBinding != null)
+            {
+                AmoQueryBinding.Read(originalQueryBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);
+                return;
+            }
+            var originalTableBinding = originalObject as TableBinding;
+            if (originalTableBinding != null)
+            {
+                AmoTableBinding.Read(originalTableBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);
+                return;
+            }
+        }
+
+        /// <summary>
+        /// Static method to extract carbon data from SSAS2012.Microsoft.AnalysisServices.TabularBinding
+        /// This method extracts data for all properties marked as ReadOnly="False" and not filtered via a property expression .
+        /// </summary>
+        /// <param name="originalObject">The original SSAS object from which the data is extracted.</param>
+        /// <param name="carbonObject">The carbon object in which the data will be stored.</param>
+        /// <param name="filterProvider">The filter provider.</param>
+        /// <param name="reporter">The progress reporter provider.</param>
+        /// <param name="referenceResolver">The reference resolver provider.</param>
+        /// <param name="itemIndex">Index of the item in the collection of items.</param>
+        /// <param name="itemsCount">The number of items in the items collection.</param>
+        /// <exception cref="System.ArgumentNullException">carbonObject is null.</exception>
+        public static ICarbonObject Read(TabularBinding originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount)
+        {
+            if (carbonObject == null)
+            {
+                throw new ArgumentNullException("carbonObject");
+            }
+
+            ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : TabularBinding", carbonObject.Parent == null ? string.Empty : ((ICarbonObjectNameTree)carbonObject.Parent).ObjectName, ((ICarbonObjectNameTree)carbonObject).ObjectName));
+
+            PostProcessCarbonObject(ref originalObject, carbonObject, filterProvider, ref reporter, referenceResolver, itemIndex, itemsCount);
+
+            ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", ((ICarbonObjectNameTree)carbonObject).ObjectName));
+
+            return carbonObject;
+        }
+
+
+
+        /// <summary>
+        /// Static method to extract dynamic nodes from SSAS2012.Microsoft.AnalysisServices.TabularBinding
+        /// This method extracts nodes for all properties marked as ReadOnly="False" and not filtered via a property expression.
+        /// </summary>
+        /// <param name="originalObject">The original SSAS object from which the data is extracted.</param>
+        /// <param name="parent">The parent node into which the dynamic nodes will be added.</param>
+        /// <param name="excludedTypeNames">The excluded type names which are handled by other providers.</param>
+        public static IEnumerable<DynamicCarbonObjectNode> ReadDynamicNodes(TabularBinding originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames)
+        {
+            bool process = true;
+            List<DynamicCarbonObjectNode> nodes = new List<DynamicCarbonObjectNode>();
+
+            ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : TabularBinding", parent.ObjectName));
+
+            if (!process) return nodes;
+            ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", parent.ObjectName));
+            return nodes;
+        }
+
+    }
+}// end of GarbeNix.Common.Providers.Ssas2012.AmoExtract

@@ -1,0 +1,52 @@
+using System;
+using System.Text;
+using System.CodeDom;
+using System.CodeDom.Compiler;
+using System.Collections.Generic;
+using System.Data.SqlClient;
+using System.Globalization;
+using System.Linq;
+using System.Security;
+using Microsoft.AnalysisServices.Core;
+using GarbeNix.CarbonFramework;
+using GarbeNix.CarbonFramework.Providers;
+using GarbeNix.Common.Providers.ProviderExtensions;
+using GarbeNix.Common.Providers.Ssas;
+using GarbeNix.Common.Providers.Ssas.AmoExtract;
+using GarbeNix.Common.Sql;
+
+namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
+{
+	[GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]
+	
+	public class AmoEncoderFallback: AmoExtractBase {
+		public static ICarbonObject Read(System.Text.EncoderFallback originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount) {
+			if(carbonObject == null) {
+				throw new ArgumentNullException("carbonObject");
+			}
+			ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : EncoderFallback", carbonObject.Parent == null ? string.Empty : carbonObject.Parent.ObjectName, carbonObject.ObjectName));
+			
+			Extract(()=>ReadMaxCharCount(originalObject, carbonObject, filterProvider));
+			
+			ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", carbonObject.ObjectName));
+			return carbonObject;
+		}
+		
+		private static void ReadMaxCharCount(System.Text.EncoderFallback originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider) {
+			ProviderExtractBase.CreateProperty(carbonObject, "MaxCharCount", () => originalObject.MaxCharCount, filterProvider);
+		}
+
+		public static IEnumerable<DynamicCarbonObjectNode> ReadDynamicNodes(System.Text.EncoderFallback originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames) {
+			bool skip_all_the_methods = false;
+			List<DynamicCarbonObjectNode> nodes = new List<DynamicCarbonObjectNode>();
+			ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : EncoderFallback", parent.ObjectName));
+			if (skip_all_the_methods) {
+				return nodes;
+			}			
+			
+			ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", parent.ObjectName));
+			return nodes;
+		}
+		
+	}
+}

@@ -1,0 +1,115 @@
+namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
+{
+	using System;
+	using System.Collections;
+	using System.Collections.Generic;
+	using System.Globalization;
+	using System.Linq;
+	using GarbeNix.CarbonFramework;
+	using GarbeNix.CarbonFramework.Providers;
+	
+	/// <summary>
+	/// This class provides the methods to read from an instance of <see cref="Microsoft.AnalysisServices.Tabular.CultureAnnotationCollection" />.
+	/// </summary>
+	[System.CodeDom.Compiler.GeneratedCodeAttribute("GarbeNix.CodeGen", "1.0.0.0")]
+	public class AmoTabularCultureAnnotationCollection : AmoExtractBase
+	{		
+		/// <summary>
+		/// Reads the information from <see cref="Microsoft.AnalysisServices.Tabular.CultureAnnotationCollection" />.
+		/// </summary>
+		/// <param name="originalObject">The original object to read.</param>
+		/// <param name="carbonObject">The carbon object that we are building on.</param>
+		/// <param name="filterProvider">The optional usage filters.</param>
+		/// <param name="reporter">An optional progress reporter.</param>
+		/// <param name="referenceResolver">An optional reference resolver.</param>
+		/// <param name="itemIndex">The 1-based index number of the item being extracted from a collection.</param>
+		/// <param name="itemsCount">The total number of items in the collection being extracted.</param>
+		/// <returns>The carbon object recieved as a parameter.</returns>
+		public static ICarbonObject Read(Microsoft.AnalysisServices.Tabular.CultureAnnotationCollection originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount)
+		{
+			if (carbonObject == null) { throw new ArgumentNullException("carbonObject"); }
+			Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : TabularCultureAnnotationCollection", carbonObject.Parent == null ? string.Empty : carbonObject.Parent.ObjectName, carbonObject.ObjectName));			
+			
+			Extract(() => { ReadCount(originalObject, carbonObject, filterProvider); });
+			Extract(() => { ReadIsReadOnly(originalObject, carbonObject, filterProvider); });
+			Extract(() => { ReadItem(originalObject, carbonObject, filterProvider, reporter, referenceResolver); });
+
+			
+			Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", carbonObject.ObjectName));
+			
+			return carbonObject;
+		}
+
+		/// <summary>
+		/// Read the value of the Count property of a <see cref="Microsoft.AnalysisServices.Tabular.CultureAnnotationCollection" />, create a carbon property with the same name and data type, assign it the same value as the amo object's property and add it to the carbon parent. 
+		/// </summary>
+		/// <param name="originalObject">The original object whose property is read.</param>
+		/// <param name="carbonObject">The carbon object that we are building on.</param>
+		/// <param name="filterProvider">The optional usage filters.</param>
+		private static void ReadCount(Microsoft.AnalysisServices.Tabular.CultureAnnotationCollection originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider)
+		{			
+			CreateProperty<Int32>(carbonObject, "Count", () => originalObject.Count, filterProvider);
+		}
+
+		/// <summary>
+		/// Read the value of the IsReadOnly property of a <see cref="Microsoft.AnalysisServices.Tabular.CultureAnnotationCollection" />, create a carbon property with the same name and data type, assign it the same value as the amo object's property and add it to the carbon parent. 
+		/// </summary>
+		/// <param name="originalObject">The original object whose property is read.</param>
+		/// <param name="carbonObject">The carbon object that we are building on.</param>
+		/// <param name="filterProvider">The optional usage filters.</param>
+		private static void ReadIsReadOnly(Microsoft.AnalysisServices.Tabular.CultureAnnotationCollection originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider)
+		{			
+			CreateProperty<Boolean>(carbonObject, "IsReadOnly", () => originalObject.IsReadOnly, filterProvider);
+		}
+
+		/// <summary>
+		/// Read the value of the Item property of a <see cref="Microsoft.AnalysisServices.Tabular.CultureAnnotationCollection" />, create a carbon collection with the same name and load it with the carbon objects corresponding to the amo items. 
+		/// </summary>
+		/// <param name="originalObject">The original object whose property is read.</param>
+		/// <param name="carbonObject">The carbon object that we are building on.</param>
+		/// <param name="filterProvider">The optional usage filters.</param>
+		/// <param name="reporter">An optional progress reporter.</param>
+		/// <param name="referenceResolver">An optional reference resolver.</param>
+		private static void ReadItem(Microsoft.AnalysisServices.Tabular.CultureAnnotationCollection originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver)
+		{			
+			CreateCollection<Microsoft.AnalysisServices.Tabular.Annotation>(originalObject, carbonObject, AmoTabularAnnotation.Read, item => item.Name, filterProvider, reporter, referenceResolver);
+		}
+		
+		
+		/// <summary>
+		/// Read the dynamic information from an instance of <see cref="Microsoft.AnalysisServices.Tabular.CultureAnnotationCollection" />.
+		/// </summary>
+		/// <param name="originalObject">The original object to read.</param>
+		/// <param name="parent">The dynamic node being built upon.</param>
+		/// <param name="excludedTypeNames">The names of the types to exclude from collecting child nodes.</param>
+		/// <returns>The dynamic collection being built.</returns>
+		public static IEnumerable<DynamicCarbonObjectNode> ReadDynamicNodes(Microsoft.AnalysisServices.Tabular.CultureAnnotationCollection originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames)
+		{
+			var extractAllProperties = true;			
+			var nodes = new List<DynamicCarbonObjectNode>();
+			
+			Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : TabularCultureAnnotationCollection", parent.ObjectName));
+			
+			if (!extractAllProperties) { return nodes; }
+
+			Extract(() => { BrowseItem(originalObject, parent, excludedTypeNames, nodes); });
+			
+			Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", parent.ObjectName));
+
+			return nodes;
+		}
+		
+		/// <summary>
+		/// Assign the value of <see cref="Microsoft.AnalysisServices.Tabular.CultureAnnotationCollection.Item" /> to a <see cref="DynamicCarbonObjectNode" />.
+		/// </summary>
+		/// <param name="originalObject">The original object from which to copy the value.</param>
+		/// <param name="parent">The dynamic node being built upon.</param>
+		/// <param name="excludedTypeNames">The names of the types to exclude from collecting child nodes.</param>
+		/// <param name="nodes">The collection being populated to which the new node is added.</param>
+		private static void BrowseItem(Microsoft.AnalysisServices.Tabular.CultureAnnotationCollection originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames, IList<DynamicCarbonObjectNode> nodes)
+		{
+			AddDynamicCollectionNodes(originalObject, parent, nodes, item => item.Name, excludedTypeNames, AmoTabularAnnotation.ReadDynamicNodes);
+		}
+		
+	}
+}

@@ -1,0 +1,186 @@
+#region Directives
+using System.Collections.Generic;
+using System.Diagnostics.CodeAnalysis;
+
+using DataProvider = GarbeNix.CarbonFramework.Providers;
+
+#endregion
+
+namespace GarbeNix.Common.Providers.Ssrs
+{
+    /// <summary>
+    /// Provides the list of types that are excluded when creating
+    /// report layout skeletons.
+    /// </summary>
+    public static class BrowseSkeletonTypeExclusionListProvider
+    {
+        #region Public Methods
+        /// <summary>
+        /// Kept as a method rather than a property because every call builds and returns a new
+        /// list. A property that allocates 130-odd objects on each read would hide that cost.
+        /// Callers may add, remove or reorder entries in the list they receive without affecting
+        /// any other caller or any later call, because no instance is cached or shared. Code
+        /// analysis flags CA1024 for a parameterless Get method, and the suppression records that
+        /// this rule does not fit here.
+        /// </summary>
+        [SuppressMessage(
+            "Microsoft.Design",
+            "CA1024:UsePropertiesWhereAppropriate",
+            Justification = "Not appropriate here.")]
+        public static IList<DataProvider.TypeDescriptor> GetTypes()
+        {
+            return new List<DataProvider.TypeDescriptor>()
+            {
+                new DataProvider.TypeDescriptor("Action", "Microsoft.ReportingServices.RdlObjectModel.Action"),
+                new DataProvider.TypeDescriptor("ActionInfo", "Microsoft.ReportingServices.RdlObjectModel.ActionInfo"),
+                new DataProvider.TypeDescriptor("AltReportItem", "Microsoft.ReportingServices.RdlObjectModel.AltReportItem"),
+                new DataProvider.TypeDescriptor("BackFrame", "Microsoft.ReportingServices.RdlObjectModel.BackFrame"),
+                new DataProvider.TypeDescriptor("BackgroundImage", "Microsoft.ReportingServices.RdlObjectModel.BackgroundImage"),
+                new DataProvider.TypeDescriptor("Border", "Microsoft.ReportingServices.RdlObjectModel.Border"),
+                new DataProvider.TypeDescriptor("CachedCredentials", "Microsoft.ReportDesigner.Data.CachedCredentials"),
+                new DataProvider.TypeDescriptor("ChartAlignType", "Microsoft.ReportingServices.RdlObjectModel.ChartAlignType"),
+                new DataProvider.TypeDescriptor("ChartArea", "Microsoft.ReportingServices.RdlObjectModel.ChartArea"),
+                new DataProvider.TypeDescriptor("ChartAxis", "Microsoft.ReportingServices.RdlObjectModel.ChartAxis"),
+                new DataProvider.TypeDescriptor("ChartAxisScaleBreak", "Microsoft.ReportingServices.RdlObjectModel.ChartAxisScaleBreak"),
+                new DataProvider.TypeDescriptor("ChartAxisTitle", "Microsoft.ReportingServices.RdlObjectModel.ChartAxisTitle"),
+                new DataProvider.TypeDescriptor("ChartBorderSkin", "Microsoft.ReportingServices.RdlObjectModel.ChartBorderSkin"),
+                new DataProvider.TypeDescriptor("ChartCategoryHierarchy", "Microsoft.ReportingServices.RdlObjectModel.ChartCategoryHierarchy"),
+                new DataProvider.TypeDescriptor("ChartData", "Microsoft.ReportingServices.RdlObjectModel.ChartData"),
+                new DataProvider.TypeDescriptor("ChartDataLabel", "Microsoft.ReportingServices.RdlObjectModel.ChartDataLabel"),
+                new DataProvider.TypeDescriptor("ChartDataPoint", "Microsoft.ReportingServices.RdlObjectModel.ChartDataPoint"),
+                new DataProvider.TypeDescriptor("ChartDataPointValues", "Microsoft.ReportingServices.RdlObjectModel.ChartDataPointValues"),
+                new DataProvider.TypeDescriptor("ChartDerivedSeries", "Microsoft.ReportingServices.RdlObjectModel.ChartDerivedSeries"),
+                new DataProvider.TypeDescriptor("ChartElementPosition", "Microsoft.ReportingServices.RdlObjectModel.ChartElementPosition"),
+                new DataProvider.TypeDescriptor("ChartEmptyPoints", "Microsoft.ReportingServices.RdlObjectModel.ChartEmptyPoints"),
+                new DataProvider.TypeDescriptor("ChartFormulaParameter", "Microsoft.ReportingServices.RdlObjectModel.ChartFormulaParameter"),
+                new DataProvider.TypeDescriptor("ChartGridLines", "Microsoft.ReportingServices.RdlObjectModel.ChartGridLines"),
+                new DataProvider.TypeDescriptor("ChartItemInLegend", "Microsoft.ReportingServices.RdlObjectModel.ChartItemInLegend"),
+                new DataProvider.TypeDescriptor("ChartLegend", "Microsoft.ReportingServices.RdlObjectModel.ChartLegend"),
+                new DataProvider.TypeDescriptor("ChartLegendColumn", "Microsoft.ReportingServices.RdlObjectModel.ChartLegendColumn"),
+                new DataProvider.TypeDescriptor("ChartLegendTitle", "Microsoft.ReportingServices.RdlObjectModel.ChartLegendTitle"),
+                new DataProvider.TypeDescriptor("ChartMarker", "Microsoft.ReportingServices.RdlObjectModel.ChartMarker"),
+                new DataProvider.TypeDescriptor("ChartMember", "Microsoft.ReportingServices.RdlObjectModel.ChartMember"),
+                new DataProvider.TypeDescriptor("ChartNoMoveDirections", "Microsoft.ReportingServices.RdlObjectModel.ChartNoMoveDirections"),
+                new DataProvider.TypeDescriptor("ChartSeries", "Microsoft.ReportingServices.RdlObjectModel.ChartSeries"),
+                new DataProvider.TypeDescriptor("ChartSeriesHierarchy", "Microsoft.ReportingServices.RdlObjectModel.ChartSeriesHierarchy"),
+                new DataProvider.TypeDescriptor("ChartSmartLabel", "Microsoft.ReportingServices.RdlObjectModel.ChartSmartLabel"),
+                new DataProvider.TypeDescriptor("ChartStripLine", "Microsoft.ReportingServices.RdlObjectModel.ChartStripLine"),
+                new DataProvider.TypeDescriptor("ChartThreeDProperties", "Microsoft.ReportingServices.RdlObjectModel.ChartThreeDProperties"),
+                new DataProvider.TypeDescriptor("ChartTickMarks", "Microsoft.ReportingServices.RdlObjectModel.ChartTickMarks"),
+                new DataProvider.TypeDescriptor("ChartTitle", "Microsoft.ReportingServices.RdlObjectModel.ChartTitle"),
+                new DataProvider.TypeDescriptor("ConnectionProperties", "Microsoft.ReportingServices.RdlObjectModel.ConnectionProperties"),
+                new DataProvider.TypeDescriptor("CustomData", "Microsoft.ReportingServices.RdlObjectModel.CustomData"),
+                new DataProvider.TypeDescriptor("CustomLabel", "Microsoft.ReportingServices.RdlObjectModel.CustomLabel"),
+                new DataProvider.TypeDescriptor("CustomProperty", "Microsoft.ReportingServices.RdlObjectModel.CustomProperty"),
+                new DataProvider.TypeDescriptor("CustomReportItem", "Microsoft.ReportingServices.RdlObjectModel.CustomReportItem"),
+                new DataProvider.TypeDescriptor("GaugeImage", "Microsoft.ReportingServices.RdlObjectModel.GaugeImage"),
+                new DataProvider.TypeDescriptor("GaugeInputValue", "Microsoft.ReportingServices.RdlObjectModel.GaugeInputValue"),
+                new DataProvider.TypeDescriptor("GaugeLabel", "Microsoft.ReportingServices.RdlObjectModel.GaugeLabel"),
+                new DataProvider.TypeDescriptor("GaugeMember", "Microsoft.ReportingServices.RdlObjectModel.GaugeMember"),
+                new DataProvider.TypeDescriptor("GaugePointer", "Microsoft.ReportingServices.RdlObjectModel.GaugePointer"),
+                new DataProvider.TypeDescriptor("GaugeScale", "Microsoft.ReportingServices.RdlObjectModel.GaugeScale"),
+                new DataProvider.TypeDescriptor("GaugeTickMarks", "Microsoft.ReportingServices.RdlObjectModel.GaugeTickMarks"),
+                new DataProvider.TypeDescriptor("IEnumerable_OfGroup", "System.Collections.Generic.IEnumerable`1[[Microsoft.ReportingServices.RdlObjectModel.Group, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IEnumerable_OfTablixMember", "System.Collections.Generic.IEnumerable`1[[Microsoft.ReportingServices.RdlObjectModel.TablixMember, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfAction", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.Action, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfChartArea", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ChartArea, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfChartAxis", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ChartAxis, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfChartDataPoint", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ChartDataPoint, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfChartDerivedSeries", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ChartDerivedSeries, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfChartFormulaParameter", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ChartFormulaParameter, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfChartLegend", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ChartLegend, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfChartLegendColumn", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ChartLegendColumn, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfChartMember", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ChartMember, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfChartSeries", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ChartSeries, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfChartStripLine", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ChartStripLine, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfChartTitle", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ChartTitle, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfClass", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.Class, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfCustomLabel", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.CustomLabel, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfCustomProperty", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.CustomProperty, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfEmbeddedImage", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.EmbeddedImage, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfField", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.Field, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfFilter", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.Filter, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfGaugeImage", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.GaugeImage, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfGaugeLabel", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.GaugeLabel, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfGaugePointer", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.GaugePointer, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfGaugeScale", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.GaugeScale, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfIList_OfIList_OfDataValue", "System.Collections.Generic.IList`1[[System.Collections.Generic.IList`1[[System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.DataValue, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]], mscorlib, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089]], mscorlib, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089]]"),
+                new DataProvider.TypeDescriptor("IList_OfIndicatorState", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.IndicatorState, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfLinearGauge", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.LinearGauge, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfMapDataRegion", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.MapDataRegion, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfMapLayer", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.MapLayer, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfMapLegend", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.MapLegend, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfMapTitle", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.MapTitle, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfNullable_OfReportExpression", "System.Collections.Generic.IList`1[[System.Nullable`1[[Microsoft.ReportingServices.RdlObjectModel.ReportExpression, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]], mscorlib, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089]]"),
+                new DataProvider.TypeDescriptor("IList_OfNumericIndicator", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.NumericIndicator, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfNumericIndicatorRange", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.NumericIndicatorRange, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfParagraph", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.Paragraph, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfParameter", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.Parameter, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfParameterValue", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ParameterValue, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfQueryParameter", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.QueryParameter, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfRadialGauge", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.RadialGauge, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfReportExpression", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ReportExpression, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfReportExpression_OfReportColor", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ReportExpression`1[[Microsoft.ReportingServices.RdlObjectModel.ReportColor, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]], Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfReportParameter", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ReportParameter, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfScaleRange", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.ScaleRange, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfSortExpression", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.SortExpression, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfStateIndicator", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.StateIndicator, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfString", "System.Collections.Generic.IList`1[[System.String, mscorlib, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089]]"),
+                new DataProvider.TypeDescriptor("IList_OfTablixCell", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.TablixCell, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfTablixColumn", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.TablixColumn, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfTablixMember", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.TablixMember, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfTablixRow", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.TablixRow, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfTextRun", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.TextRun, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("IList_OfVariable", "System.Collections.Generic.IList`1[[Microsoft.ReportingServices.RdlObjectModel.Variable, Microsoft.ReportingServices.Designer.Controls, Version=11.0.0.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91]]"),
+                new DataProvider.TypeDescriptor("ImageFormat", "System.Drawing.Imaging.ImageFormat"),
+                new DataProvider.TypeDescriptor("IndicatorImage", "Microsoft.ReportingServices.RdlObjectModel.IndicatorImage"),
+                new DataProvider.TypeDescriptor("IndicatorState", "Microsoft.ReportingServices.RdlObjectModel.IndicatorState"),
+                new DataProvider.TypeDescriptor("MapBorderSkin", "Microsoft.ReportingServices.RdlObjectModel.MapBorderSkin"),
+                new DataProvider.TypeDescriptor("MapColorScale", "Microsoft.ReportingServices.RdlObjectModel.MapColorScale"),
+                new DataProvider.TypeDescriptor("MapColorScaleTitle", "Microsoft.ReportingServices.RdlObjectModel.MapColorScaleTitle"),
+                new DataProvider.TypeDescriptor("MapDataRegion", "Microsoft.ReportingServices.RdlObjectModel.MapDataRegion"),
+                new DataProvider.TypeDescriptor("MapDistanceScale", "Microsoft.ReportingServices.RdlObjectModel.MapDistanceScale"),
+                new DataProvider.TypeDescriptor("MapGridLines", "Microsoft.ReportingServices.RdlObjectModel.MapGridLines"),
+                new DataProvider.TypeDescriptor("MapLayer", "Microsoft.ReportingServices.RdlObjectModel.MapLayer"),
+                new DataProvider.TypeDescriptor("MapLegend", "Microsoft.ReportingServices.RdlObjectModel.MapLegend"),
+                new DataProvider.TypeDescriptor("MapLegendTitle", "Microsoft.ReportingServices.RdlObjectModel.MapLegendTitle"),
+                new DataProvider.TypeDescriptor("MapLimits", "Microsoft.ReportingServices.RdlObjectModel.MapLimits"),
+                new DataProvider.TypeDescriptor("MapLocation", "Microsoft.ReportingServices.RdlObjectModel.MapLocation"),
+                new DataProvider.TypeDescriptor("MapMember", "Microsoft.ReportingServices.RdlObjectModel.MapMember"),
+                new DataProvider.TypeDescriptor("MapSize", "Microsoft.ReportingServices.RdlObjectModel.MapSize"),
+                new DataProvider.TypeDescriptor("MapTitle", "Microsoft.ReportingServices.RdlObjectModel.MapTitle"),
+                new DataProvider.TypeDescriptor("MapView", "Microsoft.ReportingServices.RdlObjectModel.MapView"),
+                new DataProvider.TypeDescriptor("MapViewport", "Microsoft.ReportingServices.RdlObjectModel.MapViewport"),
+                new DataProvider.TypeDescriptor("NumberFormatInfo", "System.Globalization.NumberFormatInfo"),
+                new DataProvider.TypeDescriptor("NumericIndicatorRange", "Microsoft.ReportingServices.RdlObjectModel.NumericIndicatorRange"),
+                new DataProvider.TypeDescriptor("PageBreak", "Microsoft.ReportingServices.RdlObjectModel.PageBreak"),
+                new DataProvider.TypeDescriptor("PageBreakProperties", "Microsoft.ReportDesigner.PageBreakProperties"),
+                new DataProvider.TypeDescriptor("PageSection", "Microsoft.ReportingServices.RdlObjectModel.PageSection"),
+                new DataProvider.TypeDescriptor("Parameter", "Microsoft.ReportingServices.RdlObjectModel.Parameter"),
+                new DataProvider.TypeDescriptor("ParameterValue", "Microsoft.ReportingServices.RdlObjectModel.ParameterValue"),
+                new DataProvider.TypeDescriptor("Query", "Microsoft.ReportingServices.RdlObjectModel.Query"),
+                new DataProvider.TypeDescriptor("ScaleLabels", "Microsoft.ReportingServices.RdlObjectModel.ScaleLabels"),
+                new DataProvider.TypeDescriptor("ScalePin", "Microsoft.ReportingServices.RdlObjectModel.ScalePin"),
+                new DataProvider.TypeDescriptor("ScaleRange", "Microsoft.ReportingServices.RdlObjectModel.ScaleRange"),
+                new DataProvider.TypeDescriptor("SortExpression", "Microsoft.ReportingServices.RdlObjectModel.SortExpression"),
+                new DataProvider.TypeDescriptor("StateIndicator", "Microsoft.ReportingServices.RdlObjectModel.StateIndicator"),
+                new DataProvider.TypeDescriptor("Style", "Microsoft.ReportingServices.RdlObjectModel.Style"),
+                new DataProvider.TypeDescriptor("TablixBody", "Microsoft.ReportingServices.RdlObjectModel.TablixBody"),
+                new DataProvider.TypeDescriptor("TablixCell", "Microsoft.ReportingServices.RdlObjectModel.TablixCell"),
+                new DataProvider.TypeDescriptor("TablixColumn", "Microsoft.ReportingServices.RdlObjectModel.TablixColumn"),
+                new DataProvider.TypeDescriptor("TablixCorner", "Microsoft.ReportingServices.RdlObjectModel.TablixCorner"),
+                new DataProvider.TypeDescriptor("TablixHeader", "Microsoft.ReportingServices.RdlObjectModel.TablixHeader"),
+                new DataProvider.TypeDescriptor("TablixHierarchy", "Microsoft.ReportingServices.RdlObjectModel.TablixHierarchy"),
+                new DataProvider.TypeDescriptor("TablixMember", "Microsoft.ReportingServices.RdlObjectModel.TablixMember"),
+                new DataProvider.TypeDescriptor("TablixRow", "Microsoft.ReportingServices.RdlObjectModel.TablixRow"),
+                new DataProvider.TypeDescriptor("TextInfo", "System.Globalization.TextInfo"),
+                new DataProvider.TypeDescriptor("TextRun", "Microsoft.ReportingServices.RdlObjectModel.TextRun"),
+                new DataProvider.TypeDescriptor("TickMarkImage", "Microsoft.ReportingServices.RdlObjectModel.TickMarkImage"),
+                new DataProvider.TypeDescriptor("TickMarkStyle", "Microsoft.ReportingServices.RdlObjectModel.TickMarkStyle"),
+                new DataProvider.TypeDescriptor("Visibility", "Microsoft.ReportingServices.RdlObjectModel.Visibility"),
+                new DataProvider.TypeDescriptor("XElement", "System.Xml.Linq.XElement"),
+            };
+        }
+        #endregion
+    }
+}

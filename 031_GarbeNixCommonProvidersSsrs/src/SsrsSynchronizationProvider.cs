@@ -1,0 +1,11 @@
+namespace GarbeNix.Common.Providers.Ssrs
+{
+	using GarbeNix.CarbonFramework;
+
+	/// <summary>
+	/// SSRS synchronization provider.
+	/// </summary>
+	internal class SsrsSynchronizationProvider : ISynchronizationProvider
+	{
+	}
+}

@@ -1,0 +1,319 @@
+using System;
+using System.ComponentModel;
+using System.ComponentModel.Composition;
+using System.ComponentModel.DataAnnotations;
+using System.Globalization;
+using System.Xml.Linq;
+using GarbeNix.Common.Helper;
+using GarbeNix.DataGeneration.Contracts;
+using GarbeNix.DataGeneration.Properties;
+
+namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
+{
+    /// <summary>
+    ///     Holds the user settings for generating nullable char values.
+    /// </summary>
+    [Export(typeof (IDataGeneratorOutputSettings))]
+    public class NullableCharSettings : NullableRangeBaseSettings<char?>
+    {
+        private readonly Guid _id = new Guid(SettingsId);
+        private char? _maxValue;
+        private char? _minValue;
+
+        /// <summary>
+        ///     Specifies the settings ID of this class.
+        /// </summary>
+        public const string SettingsId = "0F899629-67D5-413B-8823-03948A40A2A1";
+
+        /// <summary>
+        ///     Initializes a new instance of <see cref="NullableCharSettings" /> class.
+        /// </summary>
+        public NullableCharSettings()
+        {
+            // The default range spans every UTF-16 code unit, including ones the generator later
+            // rejects.
+            _maxValue = char.MaxValue;
+            _minValue = char.MinValue;
+        }
+
+        /// <summary>
+        ///     Indicates whether this instance can generate explicit values.
+        /// </summary>
+        /// <returns>
+        ///     True if this settings class can use explicit values. False, otherwise.
+        /// </returns>
+        [Browsable(false)]
+        public override bool CanGenerateExplicitValues
+        {
+            get { return true; }
+        }
+
+        /// <summary>
+        ///     Indicates whether this instance can generate random values.
+        /// </summary>
+        /// <returns>
+        ///     True if this settings class can generate random values; false, otherwise.
+        /// </returns>
+        [Browsable(false)]
+        public override bool CanGenerateRandomValues
+        {
+            get { return true; }
+        }
+
+        /// <summary>
+        ///     Indicates whether this instance can generate sequential values.
+        /// </summary>
+        /// <returns>
+        ///     True if this settings class can generate sequential values. False, otherwise.
+        /// </returns>
+        [Browsable(false)]
+        public override bool CanGenerateSequentialValues
+        {
+            get { return true; }
+        }
+
+        /// <summary>
+        ///     Stores the unique ID associated with this type of output settings.
+        /// </summary>
+        [Browsable(false)]
+        public override Guid Id
+        {
+            get { return _id; }
+        }
+
+        /// <summary>
+        ///     Gets or sets the maximum value to generate.
+        /// </summary>
+        [Display(ResourceType = typeof (Strings), Name = "MaximumValue")]
+        public override char? MaxValue
+        {
+            get { return _maxValue; }
+            set
+            {
+                // Nullable chars are compared through int? so two nulls are equal and a null never
+                // equals a value.
+                if ((int?)value == (int?)_maxValue)
+                {
+                    return;
+                }
+
+                _maxValue = value;
+
+                ValidateValues();
+                RaisePropertyChanged(null);
+            }
+        }
+
+        /// <summary>
+        ///     Gets or sets the minimum value to generate.
+        /// </summary>
+        [Display(ResourceType = typeof (Strings), Name = "MinimumValue")]
+        public override char? MinValue
+        {
+            get { return _minValue; }
+            set
+            {
+                if ((int?) value == (int?) _minValue)
+                {
+                    return;
+                }
+
+                _minValue = value;
+
+                ValidateValues();
+
+                RaisePropertyChanged(null);
+            }
+        }
+
+        /// <summary>
+        ///     Copies this <see cref="NullableCharSettings" /> instance.
+        /// </summary>
+        /// <returns>
+        ///     A new instance of <see cref="NullableCharSettings" /> with all of the values set from this instance.
+        /// </returns>
+        public override object Clone()
+        {
+            // MaxValue is set before MinValue, each setter validating, matching the order in the
+            // byte settings.
+            return new NullableCharSettings
+            {
+                ExplicitValue = ExplicitValue,
+                IsIncludeNullValues = IsIncludeNullValues,
+                IsUseExplicitValue = IsUseExplicitValue,
+                MaxValue = MaxValue,
+                MinValue = MinValue,
+            };
+        }
+
+        /// <summary>
+        ///     Applies the state of this instance from the provided <paramref name="element" />.
+        /// </summary>
+        /// <param name="element">
+        ///     The object containing the stored values to use to populate the data in this instance.
+        /// </param>
+        public override void FromXElement(XElement element)
+        {
+            // Check arguments
+            if (element == null)
+            {
+                throw new ArgumentNullException("element");
+            }
+
+            if (element.Name.LocalName != "NullableCharSettings")
+            {
+                throw new ArgumentException(
+                    string.Format(CultureInfo.CurrentCulture,
+                        Strings.The_ID_of_the_output_settings_didn_t_match_this_generator_s_ID_XXX, "NullableCharSettings"),
+                    "element");
+            }
+
+            // Check ID
+            var parsedId = Guid.Empty;
+            element.ParseChildAttribute("Id", XAttributeParsers.Guid(x => parsedId = x));
+
+            if (parsedId != Id)
+            {
+                throw new ArgumentException(
+                    string.Format(CultureInfo.CurrentCulture,
+                        Strings.The_ID_of_the_output_settings_didn_t_match_this_generator_s_ID_XXX, GetType().Name),
+                    "element");
+            }
+
+            // Load values
+            element.ParseChildAttribute("IsIncludeNullValues", XAttributeParsers.Boolean(x => IsIncludeNullValues = x));
+            element.ParseChildAttribute("IsUseExplicitValue", XAttributeParsers.Boolean(x => IsUseExplicitValue = x));
+            
+            var explicitValue = element.Element("ExplicitValue");
+            var explicitValueTemp = char.MinValue;
+            // char.TryParse accepts only a single-character string; longer text leaves
+            // ExplicitValue unchanged.
+            if ((explicitValue != null) && !string.IsNullOrWhiteSpace(explicitValue.Value) && char.TryParse(explicitValue.Value, out explicitValueTemp))
+            {
+                ExplicitValue = explicitValueTemp;
+            }
+
+            var maxValue = element.Element("MaxValue");
+            // An empty MaxValue element, written for a null bound, is skipped, so the current
+            // value stays.
+            var maxValueTemp = MaxValue ?? char.MaxValue;
+            if ((maxValue != null) && !string.IsNullOrWhiteSpace(maxValue.Value) && char.TryParse(maxValue.Value, out maxValueTemp))
+            {
+                MaxValue = maxValueTemp;
+            }
+
+            var minValue = element.Element("MinValue");
+            var minValueTemp = MinValue ?? char.MinValue;
+            // Whitespace-only text is skipped by the IsNullOrWhiteSpace check, so a bound that is
+            // a space is saved but never restored.
+            if ((minValue != null) && !string.IsNullOrWhiteSpace(minValue.Value) && char.TryParse(minValue.Value, out minValueTemp))
+            {
+                MinValue = minValueTemp;
+            }
+        }
+
+        /// <summary>
+        ///     Applies the <see cref="IDataGenerationColumn" /> constraints to this instance.
+        /// </summary>
+        /// <param name="column">
+        ///     The <see cref="IDataGenerationColumn" /> instance that was generated from the schema.
+        /// </param>
+        public override void ApplyConstraintsFrom(IDataGenerationColumn column)
+        {
+            // Check arguments
+            if (column == null)
+            {
+                throw new ArgumentNullException("column");
+            }
+
+            IsIncludeNullValues = column.IsNullable;
+
+            if (!column.IsLimitedValues)
+            {
+                return;
+            }
+
+            // A numeric limit above 65535 wraps when cast to char.
+            var minValue = (char) column.NumericMinLimit;
+            var maxValue = (char) column.NumericMaxLimit;
+
+            // Lifted comparison with a null MinValue is false, so a null bound is left null.
+            if (minValue > MinValue)
+            {
+                MinValue = minValue;
+            }
+
+            if (maxValue < MaxValue)
+            {
+                MaxValue = maxValue;
+            }
+        }
+
+        /// <summary>
+        ///     Generates data based on the settings provided to this instance.
+        /// </summary>
+        /// <returns>
+        ///     A new instance of <see cref="char" /> containing the output value
+        ///     generated from these settings.
+        /// </returns>
+        public override char? GenerateTypeOutput()
+        {
+            if (IsUseExplicitValue)
+            {
+                return ExplicitValue;
+            }
+
+            // Produce a value
+            // Deal with the case where the min and max are the same
+            if (((int?) MinValue) == ((int?) MaxValue))
+            {
+                // Returning early also avoids Random.Next with equal bounds, which would always
+                // give that one value anyway.
+                return MinValue;
+            }
+
+            // define constants
+            // max value is char.MaxValue
+            // that is the upper limit
+            const char upperLimit = char.MaxValue;
+
+            // min value is char.MinValue
+            const char lowerLimit = char.MinValue;
+
+            UnicodeCategory charCategory;
+            char charValue;
+            do
+            {
+                // The upper bound is excluded, so MaxValue itself is never generated; a range
+                // holding only rejected categories makes this loop never end.
+                charValue = (char) Random.Next(MinValue ?? lowerLimit, MaxValue ?? upperLimit);
+                // Unassigned, private-use, surrogate, control and format characters are redrawn so
+                // the output is a printable single code unit.
+                charCategory = char.GetUnicodeCategory(charValue);
+            } while ((charCategory == UnicodeCategory.OtherNotAssigned) ||
+                     (charCategory == UnicodeCategory.PrivateUse) ||
+                     (charCategory == UnicodeCategory.Surrogate) ||
+                     (charCategory == UnicodeCategory.Control) ||
+                     (charCategory == UnicodeCategory.Format));
+            return charValue;
+        }
+
+        /// <summary>
+        ///     Produces an XML element that holds the state of this instance.
+        /// </summary>
+        /// <returns>
+        ///     An instance of <see cref="XElement" /> representing the state of this instance.
+        /// </returns>
+        public override XElement ToXElement()
+        {
+            return new XElement("NullableCharSettings",
+                Id.ToXAttribute("Id"),
+                IsIncludeNullValues.ToXAttribute("IsIncludeNullValues"),
+                IsUseExplicitValue.ToXAttribute("IsUseExplicitValue"),
+                new XElement("ExplicitValue", ExplicitValue.HasValue ? ExplicitValue.Value.ToString(CultureInfo.InvariantCulture) : string.Empty),
+                new XElement("MaxValue", MaxValue.HasValue ? char.ToString(MaxValue.Value) : string.Empty),
+                new XElement("MinValue", MinValue.HasValue ? char.ToString(MinValue.Value) : string.Empty)
+                );
+        }
+    }
+}

@@ -1,0 +1,257 @@
+namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
+{
+    #region Using Directives
+
+    using System;
+    using System.ComponentModel;
+    using System.ComponentModel.Composition;
+    using System.ComponentModel.DataAnnotations;
+    using System.Globalization;
+    using System.Xml.Linq;
+    using Common.Helper;
+    using Contracts;
+    using DataGeneration.Properties;
+
+    #endregion
+
+    /// <summary>
+    /// Settings for a nullable int column, exported through MEF so the generator can discover it as
+    /// an output settings type.
+    /// </summary>
+    [Export(typeof (IDataGeneratorOutputSettings))]
+    public class NullableIntSettings : NullableRangeBaseSettings<int?>
+    {
+        /// <summary>
+        /// The Id written to XML and checked again on load; changing it makes saved settings fail
+        /// to load.
+        /// </summary>
+        public const string SettingsId = "1558AE71-64DB-47C5-B5F0-C23EF04BB4EC";
+        private readonly Guid _id = new Guid(SettingsId);
+        private int? _maxValue;
+        private int? _minValue;
+
+        /// <summary>
+        /// Defaults give the range 0 to int.MaxValue, so freshly created settings never produce
+        /// negative numbers.
+        /// </summary>
+        public NullableIntSettings()
+        {
+            _maxValue = int.MaxValue;
+            _minValue = 0;
+        }
+
+        [Browsable(false)]
+        public override bool CanGenerateExplicitValues
+        {
+            get { return true; }
+        }
+
+        [Browsable(false)]
+        public override bool CanGenerateRandomValues
+        {
+            get { return true; }
+        }
+
+        [Browsable(false)]
+        public override bool CanGenerateSequentialValues
+        {
+            get { return true; }
+        }
+
+        [Browsable(false)]
+        public override Guid Id
+        {
+            get { return _id; }
+        }
+
+        [Display(ResourceType = typeof (Strings), Name = "MaximumValue")]
+        public override int? MaxValue
+        {
+            get { return _maxValue; }
+            set
+            {
+                // Unchanged values return early, so no revalidation and no change notification
+                // happen.
+                if (value.Equals(_maxValue))
+                    return;
+
+                _maxValue = value;
+
+                ValidateValues();
+
+                // A null name notifies every property, because a new maximum can change the error
+                // state of both bounds.
+                RaisePropertyChanged(null);
+            }
+        }
+
+        [Display(ResourceType = typeof (Strings), Name = "MinimumValue")]
+        public override int? MinValue
+        {
+            get { return _minValue; }
+            set
+            {
+                if (Equals(value, _minValue))
+                    return;
+
+                _minValue = value;
+
+                ValidateValues();
+
+                // Raises change for all properties because the minimum's errors depend on the
+                // maximum too.
+                RaisePropertyChanged(null);
+            }
+        }
+
+        /// <summary>
+        /// Bounds are set through the properties, so each copy revalidates as it is built.
+        /// </summary>
+        public override object Clone()
+        {
+            return new NullableIntSettings
+                {
+                           ExplicitValue = ExplicitValue,
+                           IsIncludeNullValues = IsIncludeNullValues,
+                           IsUseExplicitValue = IsUseExplicitValue,
+                           MaxValue = MaxValue,
+                           MinValue = MinValue,
+                };
+        }
+
+        /// <summary>
+        /// Restores settings written by ToXElement; the element name and the Id attribute must both
+        /// match, or an ArgumentException is thrown.
+        /// </summary>
+        public override void FromXElement(XElement element)
+        {
+            if (element == null)
+                throw new ArgumentNullException("element");
+
+            if (element.Name.LocalName == null || element.Name.LocalName != "NullableIntSettings")
+                throw new ArgumentException(
+                    string.Format(CultureInfo.CurrentCulture,
+                                  Strings.The_ID_of_the_output_settings_didn_t_match_this_generator_s_ID_XXX,
+                                  "NullableIntSettings"), "element");
+
+            // A missing Id attribute leaves Guid.Empty, which fails the check below.
+            var parsedId = Guid.Empty;
+            element.ParseChildAttribute("Id", XAttributeParsers.Guid(x => parsedId = x));
+
+            if (parsedId != Id)
+                throw new ArgumentException(
+                    string.Format(CultureInfo.CurrentCulture,
+                                  Strings.The_ID_of_the_output_settings_didn_t_match_this_generator_s_ID_XXX,
+                                  GetType().Name), "element");
+
+            element.ParseChildAttribute("IsIncludeNullValues", XAttributeParsers.Boolean(x => IsIncludeNullValues = x));
+            element.ParseChildAttribute("IsUseExplicitValue", XAttributeParsers.Boolean(x => IsUseExplicitValue = x));
+
+            var explicitValue = element.Element("ExplicitValue");
+            int value;
+
+            // An empty or unparsable ExplicitValue leaves the current value unchanged, so a saved
+            // null never clears an existing one.
+            if (explicitValue != null && !string.IsNullOrWhiteSpace(explicitValue.Value) &&
+                int.TryParse(explicitValue.Value, out value))
+                ExplicitValue = value;
+
+            var maxValue = element.Element("MaxValue");
+            // The fallback is overwritten by TryParse and only used when parsing succeeds; an
+            // empty element keeps the current MaxValue.
+            var maxTarget = MaxValue ?? int.MaxValue;
+
+            if ((maxValue != null && !string.IsNullOrWhiteSpace(maxValue.Value)) &&
+                int.TryParse(maxValue.Value, out maxTarget))
+                MaxValue = maxTarget;
+
+            var minValue = element.Element("MinValue");
+            var minTarget = MinValue ?? int.MinValue;
+
+            if ((minValue != null && !string.IsNullOrWhiteSpace(minValue.Value)) &&
+                int.TryParse(minValue.Value, out minTarget))
+                MinValue = minTarget;
+        }
+
+        /// <summary>
+        /// Narrows the range to the column's limits and never widens it. The bounds only move
+        /// inward: for example 0..int.MaxValue on a column limited to -10..100 becomes 0..100.
+        /// </summary>
+        public override void ApplyConstraintsFrom(IDataGenerationColumn column)
+        {
+            if (column == null)
+                throw new ArgumentNullException("column");
+
+            // Null generation follows the column's nullability even when the column has no value
+            // limits.
+            IsIncludeNullValues = column.IsNullable;
+
+            if (column.IsLimitedValues == false)
+                return;
+
+            // The limits are converted to int with an explicit cast, in unchecked context.
+            var min = (int) column.NumericMinLimit;
+            var max = (int) column.NumericMaxLimit;
+
+            // When MinValue is null the comparison is false, so a null bound stays null.
+            if (min > MinValue)
+                MinValue = min;
+
+            if (max < MaxValue)
+                MaxValue = max;
+        }
+
+        public override int? GenerateTypeOutput()
+        {
+            if (IsUseExplicitValue)
+                return ExplicitValue;
+
+            // A null bound means the type's full range.
+            int mainMaxValue = MaxValue ?? int.MaxValue;
+            int mainMinValue = MinValue ?? int.MinValue;
+            int calcMaxValue;
+            int calcMinValue;
+
+            if (DataGenerationColumn == null || !DataGenerationColumn.IsLimitedValues)
+            {
+                calcMaxValue = mainMaxValue;
+                calcMinValue = mainMinValue;
+            }
+            else
+            {
+                // The column limits are applied again here because the settings may have been
+                // edited after ApplyConstraintsFrom.
+                calcMaxValue = mainMaxValue > DataGenerationColumn.NumericMaxLimit
+                        ? (int) DataGenerationColumn.NumericMaxLimit
+                        : mainMaxValue;
+                calcMinValue = mainMinValue < DataGenerationColumn.NumericMinLimit
+                        ? (int) DataGenerationColumn.NumericMinLimit
+                        : mainMinValue;
+            }
+
+            // With Random.Next the upper bound is exclusive, so calcMaxValue itself is never
+            // returned, and calcMinValue must not exceed calcMaxValue.
+            return Random.Next(calcMinValue, calcMaxValue);
+        }
+
+        /// <summary>
+        /// Writes null values as empty elements, which FromXElement skips when it reads them back;
+        /// numbers use the invariant culture so any locale can load them.
+        /// </summary>
+        public override XElement ToXElement()
+        {
+            return new XElement("NullableIntSettings"
+                                , Id.ToXAttribute("Id")
+                                , IsIncludeNullValues.ToXAttribute("IsIncludeNullValues")
+                                , IsUseExplicitValue.ToXAttribute("IsUseExplicitValue")
+                                , new XElement("ExplicitValue",
+                                               ExplicitValue == null
+                                                       ? string.Empty
+                                                       : ExplicitValue.Value.ToString(CultureInfo.InvariantCulture))
+                                , new XElement("MaxValue",
+                                               MaxValue == null ? string.Empty : MaxValue.Value.ToString(CultureInfo.InvariantCulture))
+                                , new XElement("MinValue",
+                                               MinValue == null ? string.Empty : MinValue.Value.ToString(CultureInfo.InvariantCulture)));
+        }
+    }
+}

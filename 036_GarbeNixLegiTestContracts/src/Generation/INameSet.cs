@@ -1,0 +1,7 @@
+namespace GarbeNix.LegiTest.Contracts.Generation
+{
+	public interface INameSet
+	{
+		string GetUniqueName(string name);
+	}
+}

@@ -1,0 +1,62 @@
+using System;
+using System.Diagnostics.CodeAnalysis;
+using System.Globalization;
+using System.Windows.Controls;
+using GarbeNix.LegiTest.Core.Assets;
+
+namespace GarbeNix.LegiTest.Core.AssetGatherers
+{
+    /// <summary>
+    /// Interaction logic for RestProxyControl.xaml
+    /// </summary>
+    public partial class RestProxyControl : UserControl
+    {
+        RestConnectionAsset _asset;
+
+        /// <summary>
+        /// Creates a new RestProxyControl.
+        /// </summary>
+        public RestProxyControl()
+        {
+            InitializeComponent();
+        }
+
+        /// <summary>
+        /// Gets the REST connection asset updated with the entered proxy settings,
+        /// or sets the asset whose proxy settings are shown. A null value is ignored.
+        /// </summary>
+        [SuppressMessage("Microsoft.Globalization", "CA1305:SpecifyIFormatProvider", MessageId = "System.Convert.ToInt32(System.String)")]
+        public RestConnectionAsset Asset
+        {
+            get
+            {
+                // The getter writes the entered values back into the stored asset each time it is
+                // read, so reading it mutates the asset and needs a prior set.
+                _asset.ProxyDomain = ProxyDomainTextBox.Text;
+                _asset.ProxyUserName = ProxyUserNameTextBox.Text;
+                _asset.ProxyPassword = ProxyPasswordTextBox.Password;
+                // The port text is parsed with Convert.ToInt32; non-numeric text throws
+                // FormatException and a value outside the Int32 range throws OverflowException.
+                // "8080" becomes 8080.
+                _asset.ProxyPort = Convert.ToInt32(ProxyPortTextBox.Text);
+                _asset.ProxyHost = ProxyHostTextBox.Text;
+                return _asset;
+            }
+            set
+            {
+                // A null value is ignored, keeping the previous asset and the shown fields.
+                if (value == null)
+                    return;
+
+                _asset = value;
+                ProxyDomainTextBox.Text = _asset.ProxyDomain;
+                ProxyUserNameTextBox.Text = _asset.ProxyUserName;
+                ProxyPasswordTextBox.Password = _asset.ProxyPassword;
+                // Written with the invariant culture so the value parsed back in the getter
+                // matches, e.g. 8080 shows as "8080".
+                ProxyPortTextBox.Text = _asset.ProxyPort.ToString(CultureInfo.InvariantCulture);
+                ProxyHostTextBox.Text = _asset.ProxyHost;
+            }
+        }
+    }
+}

@@ -1,0 +1,13 @@
+using ActiproSoftware.Text.Parsing;
+using GarbeNix.Common.Irony.Parsing.Parser;
+
+namespace GarbeNix.LegiTest.Core.IronyIntegration
+{
+    /// <summary>
+    /// Parse data that also exposes the Irony parse tree.
+    /// </summary>
+    public interface IIronyParseData : IParseData, IParseErrorProvider
+    {
+        ParseTree ParseTree { get; }
+    }
+}

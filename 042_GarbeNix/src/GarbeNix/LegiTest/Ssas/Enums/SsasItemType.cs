@@ -1,0 +1,14 @@
+namespace GarbeNix.LegiTest.Ssas.Enums
+{
+    /// <summary>
+    /// IntermediateNode has no icon in SsasItemIconConverter.
+    /// </summary>
+    public enum SsasItemType
+    {
+        Cube,
+        Database,
+        Dimension,
+        IntermediateNode,
+        Table,
+    }
+}

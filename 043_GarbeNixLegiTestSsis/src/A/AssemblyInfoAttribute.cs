@@ -1,0 +1,7 @@
+using System;
+
+namespace A {
+    class AssemblyInfoAttribute : Attribute {
+        public AssemblyInfoAttribute(String str) {}
+    }
+}

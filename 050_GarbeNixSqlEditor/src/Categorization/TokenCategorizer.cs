@@ -1,0 +1,83 @@
+using System;
+using System.Collections.Generic;
+using GarbeNix.Common.Sql.Parsing;
+using ActiproSoftware.Text.Lexing;
+
+namespace GarbeNix.SqlEditor.Categorization {
+  /// <summary>
+  /// A wrapper for some fundamental token categorization tasks using the new parser/scanner.
+  /// </summary>
+  internal static class TokenCategorizer {
+    /// <summary>
+    /// Each array is indexed by the numeric token id, so each must be longer than the largest id it
+    /// is looked up with.
+    /// </summary>
+    private static readonly bool[] ReservedWords;
+    private static readonly bool[] AutoScopeDisallowed;
+    private static readonly bool[] AutoUppercaseWords;
+
+    private static void Set(IList<bool> array, params SqlTokenId[] tokenIds) {
+      // The cast through byte truncates the id to 0–255; any index of 31 or more throws
+      // IndexOutOfRangeException.
+      foreach (var t in tokenIds) array[(int)(byte)t] = true;
+    }
+
+    [System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Performance", "CA1810:InitializeReferenceTypeStaticFieldsInline", Justification = "Much clearer")]
+    static TokenCategorizer() {
+      // All three tables hold 31 entries, so they cover token ids 0 to 30 only.
+      ReservedWords = new bool[31];
+      AutoScopeDisallowed = new bool[31];
+      AutoUppercaseWords = new bool[31];
+
+      // Create, Alter, Database, Use and From are the only tokens that count as reserved here;
+      // this set is separate from the word list in ReservedWordIdentifier.
+      Set(ReservedWords,
+        SqlTokenId.Create,
+        SqlTokenId.Alter,
+        SqlTokenId.Database,
+        SqlTokenId.Use,
+        SqlTokenId.From);
+
+      // Flags, unlike the other two tables, are inverted by IsAutoScopingAllowed, so every token
+      // not named here allows auto-scoping.
+      Set(AutoScopeDisallowed,
+        SqlTokenId.Trigger,
+        SqlTokenId.View,
+        SqlTokenId.Procedure,
+        SqlTokenId.Proc,
+        SqlTokenId.Function);
+
+      Set(AutoUppercaseWords,
+        SqlTokenId.Create,
+        SqlTokenId.Database,
+        SqlTokenId.Use,
+        SqlTokenId.From,
+        SqlTokenId.Alter,
+        SqlTokenId.Dot,
+        SqlTokenId.Comma,
+        SqlTokenId.Period,
+        SqlTokenId.Slash,
+        SqlTokenId.Backslash,
+        SqlTokenId.Where,
+        SqlTokenId.Dollar,
+        SqlTokenId.Select,
+        SqlTokenId.Exec);
+    }
+
+    public static bool IsReservedWord(this IToken token) {
+      if (token == null) throw new ArgumentNullException("token");
+      // token.Id indexes the array directly, so an id of 31 or more throws
+      // IndexOutOfRangeException instead of returning false.
+      return ReservedWords[token.Id];
+    }
+
+    public static bool IsAutoUppercaseWord(this IToken token) {
+      if (token == null) throw new ArgumentNullException("token");
+      return AutoUppercaseWords[token.Id];
+    }
+    public static bool IsAutoScopingAllowed(this IToken token) {
+      if (token == null) throw new ArgumentNullException("token");
+      return !AutoScopeDisallowed[token.Id];
+    }
+  }
+}

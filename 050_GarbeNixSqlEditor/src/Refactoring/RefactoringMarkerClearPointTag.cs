@@ -1,0 +1,9 @@
+namespace GarbeNix.SqlEditor.Refactoring
+{
+    /// <summary>
+    /// Has no members; only its type is used, as a marker.
+    /// </summary>
+    internal class RefactoringMarkerClearPointTag
+    {
+    }
+}

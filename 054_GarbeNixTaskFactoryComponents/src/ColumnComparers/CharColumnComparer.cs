@@ -1,0 +1,34 @@
+using System;
+
+namespace GarbeNix.TaskFactory.Components.ColumnComparers
+{
+    /// <summary>
+    /// Compares values of type CHAR
+    /// </summary>
+    public class CharColumnComparer : NativeTypeColumnComparer
+    {
+        /// <summary>
+        /// Initializes a new instance of the CharColumnComparer class.
+        /// </summary>
+        /// <param name="sourceFieldIndex">The index of the source field.</param>
+        /// <param name="targetFieldIndex">The index of the target field.</param>
+        /// <param name="typeName"> The name of this data type.</param>
+        public CharColumnComparer(int sourceFieldIndex, int targetFieldIndex, string typeName)
+            : base(sourceFieldIndex, targetFieldIndex, typeName) { }
+
+        /// <summary>
+        /// Internally performs a native comparison between the two typed values.
+        /// </summary>
+        /// <param name="sourceValue"></param>
+        /// <param name="targetValue"></param>
+        /// <returns>-1 if sourceValue is less than targetValue
+        /// 0 if sourceValue is equal to targetValue
+        /// 1 if sourceValue is greater than targetValue.</returns>
+        protected override int CompareInternal(object sourceValue, object targetValue)
+        {
+            // Compares UTF-16 code unit values, with no culture or case rules: 'Z' sorts before
+            // 'a'.
+            return ((char)sourceValue).CompareTo((char)targetValue);
+        }
+    }
+}

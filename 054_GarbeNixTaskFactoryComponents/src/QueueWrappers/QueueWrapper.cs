@@ -1,0 +1,40 @@
+using System.Collections.Generic;
+using System.Data;
+using GarbeNix.TaskFactory.Components.ColumnComparers;
+
+namespace GarbeNix.TaskFactory.Components.QueueWrappers
+{
+    /// <summary>
+    /// Staging wrapper for one table of a hierarchical DataSet: rows move through separate staging,
+    /// rows and ready-to-send queues, and keys and level flags describe where the table sits.
+    /// </summary>
+    internal class QueueWrapper
+    {
+        private readonly ConcurrentQueueWrapper<DataRow> _rowsQueue = new ConcurrentQueueWrapper<DataRow>();
+
+        public ConcurrentQueueWrapper<DataRow> StagingQueue { get { return _stagingQueue; } }
+        
+    
+        public ConcurrentQueueWrapper<DataRow> RowsQueue { get { return _rowsQueue; } }
+        public string Name { get; private set; }
+        public ConcurrentQueueWrapper<DataRow> ReadyToSendQueue { get { return _readyToSendQueue; } }
+        public DataTable TableDefinition { get; private set; }
+        public List<InputKey> Keys { get; set; }
+        public bool IsLeafLevel { get; set; }
+        public bool IsEof  { get; set; }
+
+        public QueueWrapper(DataTable tableDefintion)
+        {
+            TableDefinition = tableDefintion;
+            Name = tableDefintion.TableName;
+        }
+        /// <summary>
+        /// A table with no parent relation is treated as the top of the hierarchy.
+        /// </summary>
+        public bool IsTopLevel { get { return TableDefinition.ParentRelations.Count == 0; } }
+
+        readonly ConcurrentQueueWrapper<DataRow> _readyToSendQueue = new ConcurrentQueueWrapper<DataRow>();
+        private readonly ConcurrentQueueWrapper<DataRow> _stagingQueue = new ConcurrentQueueWrapper<DataRow>();
+        
+    }
+}

@@ -1,0 +1,158 @@
+using System;
+using System.Collections.Generic;
+using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
+using GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers;
+
+namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData.Configuration
+{
+    ///<summary>
+    ///</summary>
+    public class XmlUnpackerConfiguration : IUnpackerConfiguration
+    {
+        private readonly IDTSComponentMetaData100 _metadata;
+        private readonly IDTSBufferManager100 _bufferManager;
+        /// <summary>
+        /// The unpacked columns live on the second output, so the metadata must always have at
+        /// least two outputs or the constructor throws.
+        /// </summary>
+        private const int UnpackedOutputIndex = 1;
+        private Dictionary<string, string> _xpathQueries;
+        private readonly Dictionary<int, int> _inputColumnsIncluded = new Dictionary<int, int>();
+        private Dictionary<string, int> _bufferIndexes;
+
+        private readonly IDTSOutput100 _output;
+        private readonly IDTSInput100 _input;
+
+        public XmlUnpackerConfiguration(IDTSComponentMetaData100 metadata, IDTSBufferManager100 bufferManager)
+        {
+            if (metadata == null)
+            {
+                throw new ArgumentNullException("metadata");
+            }
+
+            _metadata = metadata;
+            _bufferManager = bufferManager;
+
+            //unpacked output
+            _output = _metadata.OutputCollection[UnpackedOutputIndex];
+            _input = _metadata.InputCollection[0];
+        }
+
+        ///<summary>
+        ///Gets a list of buffer indexes from the elements of the input data that were not used by the unpacker
+        ///</summary>
+        ///<returns>List</returns>
+        public Dictionary<string, int> GetBufferIndexes()
+        {
+            BuildColumnIndexes();
+            return _bufferIndexes;
+        }
+
+        public Dictionary<int, int> GetIncludedInputIndexes()
+        {
+            BuildColumnIndexes();
+
+            return _inputColumnsIncluded;
+        }
+
+        ///<summary>
+        /// Gets the instance of the unpacker
+        ///</summary>
+        ///<returns></returns>
+        public IUnpacker GetUnpacker()
+        {
+            BuildColumnIndexes();
+
+            var rootXpathQuery = MetadataHelpers.GetCustomPropertyValueInCollection(_output.CustomPropertyCollection,
+                                                                                    "Root XPath Query", String.Empty);
+            // Namespaces are stored as one serialized list in a single string property.
+            var namespaces = MetadataHelpers.GetCustomPropertyValueInCollection(_output.CustomPropertyCollection,
+                                                                                   "Xml Namespaces", String.Empty);
+            // With no namespaces the two-argument constructor is used, which skips namespace
+            // handling entirely.
+            if (!string.IsNullOrEmpty(namespaces))
+            {
+                var namespacesList = ListToXmlSerializer.DeserializeListObject<XmlNamespace>(namespaces);
+                return new XmlUnpacker(_xpathQueries, rootXpathQuery, namespacesList);
+            }
+
+            return new XmlUnpacker(_xpathQueries, rootXpathQuery);
+        }
+
+        private void BuildColumnIndexes()
+        {
+            // Built once per instance; _xpathQueries being non-null marks the maps as built.
+            if (_xpathQueries != null) return;
+
+            _xpathQueries = new Dictionary<string, string>();
+            _bufferIndexes = new Dictionary<string, int>();
+
+            foreach (IDTSOutputColumn100 column in _output.OutputColumnCollection)
+            {
+                var customProperty = MetadataHelpers.GetCustomPropertyInCollection(column.CustomPropertyCollection,
+                                                                                   "Element XPath Query");
+
+                if (MetadataHelpers.DoesPropertyHaveValue(customProperty))
+                {
+                    // Keyed by column name, so two output columns with the same name would make
+                    // Add throw.
+                    _xpathQueries.Add(column.Name, customProperty.Value.ToString());
+                    _bufferIndexes.Add(column.Name, _bufferManager.FindColumnByLineageID(_output.Buffer, column.LineageID));
+                }
+                else
+                {
+                    var inputColumn = MetadataHelpers.GetCustomPropertyInCollection(column.CustomPropertyCollection, "Input Column Lineage Id");
+
+                    if (MetadataHelpers.DoesPropertyHaveValue(inputColumn))
+                    {
+                        // The lineage id property may carry a leading "#", which is stripped
+                        // before parsing; a column with neither property is ignored.
+                        _inputColumnsIncluded.Add(_bufferManager.FindColumnByLineageID(_output.Buffer, column.LineageID), _bufferManager.FindColumnByLineageID(_input.Buffer, Convert.ToInt32(inputColumn.Value.ToString().Replace("#", String.Empty))));
+                    }
+                }
+            }
+        }
+
+        public string Validate()
+        {
+            var errorMessage = String.Empty;
+
+            var outputCollection = _metadata.OutputCollection[UnpackedOutputIndex];
+
+            var rootXpathQuery = MetadataHelpers.GetCustomPropertyInCollection(outputCollection.CustomPropertyCollection, "Root XPath Query");
+
+            // The root query is required here even though GetUnpacker falls back to an empty
+            // string when it is missing.
+            if (!MetadataHelpers.DoesPropertyHaveValue(rootXpathQuery))
+            {
+                errorMessage += "Root XPath Query cannot be empty.\n";
+            }
+
+            var hasPath = false;
+
+            foreach (IDTSOutputColumn100 column in outputCollection.OutputColumnCollection)
+            {
+                var keyPath = MetadataHelpers.GetCustomPropertyInCollection(column.CustomPropertyCollection, "Element XPath Query");
+
+                if (!MetadataHelpers.DoesPropertyHaveValue(keyPath))
+                {
+                    continue;
+                }
+
+                hasPath = true;
+                break;
+            }
+
+            if (!hasPath)
+            {
+                // One column with an element query is enough; the others may be pass-through
+                // columns.
+                errorMessage += "You must have one output column with a defined xpath query on the Unpacked Data Output.\n";
+            }
+
+            // An empty string means the configuration is valid; messages are appended so all
+            // problems show together.
+            return errorMessage;
+        }
+    }
+}

@@ -1,0 +1,21 @@
+namespace InputCaching
+{
+    /// <summary>
+    /// Plain holder for one column mapping; no validation, every string may be null.
+    /// </summary>
+    internal class ValueBinding
+    {
+        /// <summary>
+        /// Literal means Mapping holds a value; Reference means it names another column.
+        /// </summary>
+        public enum MappingKind { Literal, Reference };
+
+        public string Mapping { get; set; }
+        public MappingKind MappingType { get; set; }
+        public string DefaultValue { get; set; }
+
+        public string UseValue { get; set; }
+
+        public string FixedValue { get; set; }
+    }
+}

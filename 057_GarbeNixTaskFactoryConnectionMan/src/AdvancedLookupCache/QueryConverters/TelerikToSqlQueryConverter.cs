@@ -1,0 +1,94 @@
+using System;
+using System.Linq;
+using System.Text.RegularExpressions;
+
+namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.QueryConverters
+{
+    /// <summary>
+    /// Turns serialised grid filter text back into SQL condition text by replacing operator names.
+    /// </summary>
+    public class TelerikToSqlQueryConverter : IQueryConverter
+    {
+        public string ConvertToSqlQuery(string data)
+        {
+            // Replace simple operators
+            data = ReplaceSimpleOperators(data);
+
+            // REplace complex operator
+            data = ReplaceComplexOperators(data);
+
+            return data;
+        }
+
+        private string ReplaceSimpleOperators(string data)
+        {
+            // The longer names are replaced first, because "IsEqualTo" is inside "IsNotEqualTo"
+            // and "IsLessThan" is inside "IsLessThanOrEqualTo".
+            return data.Replace("IsNotEqualTo", " <> ")
+                .Replace("IsEqualTo", " = ")
+                .Replace("IsLessThanOrEqualTo", " <= ")
+                .Replace("IsLessThan", " < ")
+                .Replace("IsGreaterThanOrEqualTo", " >= ")
+                .Replace("IsGreaterThan", " > ");
+        }
+
+        private string ReplaceComplexOperators(string data)
+        {
+            // Matches the operator name, one space and the value up to the next ')'. For example,
+            // "Name StartsWith ab)" becomes "Name  LIKE 'ab%')".
+            const string pattern = @"{0}\s(.+?)(?=\))";
+
+            // The method returns after the first operator name found in this order, so only that
+            // operator is rewritten.
+            if (data.Contains("StartsWith"))
+            {
+                var reg = string.Format(pattern, "StartsWith");
+                return Regex.Replace(data, reg, " LIKE '$1%'");
+            }
+
+            if (data.Contains("EndsWith"))
+            {
+                var reg = string.Format(pattern, "EndsWith");
+                return Regex.Replace(data, reg, " LIKE '%$1'");
+            }
+
+            if (data.Contains("Contains"))
+            {
+                var reg = string.Format(pattern, "Contains");
+                return Regex.Replace(data, reg, " LIKE '%$1%'");
+            }
+
+            if (data.Contains("DoesNotContain"))
+            {
+                var reg = string.Format(pattern, "DoesNotContain");
+                return Regex.Replace(data, reg, " NOT LIKE '%$1%'");
+            }
+
+            if (data.Contains("IsEmpty"))
+            {
+                var reg = string.Format(pattern, "IsEmpty");
+                return Regex.Replace(data, reg, " = ''");
+            }
+
+            if (data.Contains("IsNotEmpty"))
+            {
+                var reg = string.Format(pattern, "IsNotEmpty");
+                return Regex.Replace(data, reg, " <> ''");
+            }
+
+            if (data.Contains("IsNull"))
+            {
+                var reg = string.Format(pattern, "IsNull");
+                return Regex.Replace(data, reg, " Is Null");
+            }
+
+            if (data.Contains("IsNotNull"))
+            {
+                var reg = string.Format(pattern, "IsNotNull");
+                return Regex.Replace(data, reg, " Is Not Null");
+            }
+
+            return data;
+        }
+    }
+}

@@ -1,0 +1,29 @@
+using System.Xml.Serialization;
+
+namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2
+{
+    /// <summary>
+    /// OAuth 2 provider settings as plain text values; nothing here checks URLs or methods, so
+    /// callers must handle empty or null values.
+    /// </summary>
+    public class OAuthConfiguration
+    {
+        public string Name { get; set; }
+        public string AuthorizationRequestUrl { get; set; }
+        public string AuthorizationRequestMethod { get; set; }
+        public string AuthorizationReturnUrl { get; set; }
+        public string GrantCodeQueryStringParameter { get; set; }
+        public string AccessTokenRequestUrl { get; set; }
+        public string AccessTokenRequestMethod { get; set; }
+        public string AccessTokenValidationRequestUrl { get; set; }
+        public string AccessTokenRequestUrlQueryParameters { get; set; }
+        public string AccessTokenJsonToken { get; set; }
+        public string AccessTokenExpiresInJsonToken { get; set; }
+        public string AccessTokenExpiresInMode { get; set; }
+        public bool IsBearerToken { get; set; }
+        public string RefreshTokenRequestUrl { get; set; }
+        public string RefreshTokenRequestUrlQueryParameters { get; set; }
+        public string RefreshTokenJsonPath { get; set; }
+        public string RefreshTokenRequestMethod { get; set; }
+    }
+}

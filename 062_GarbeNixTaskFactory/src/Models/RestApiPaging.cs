@@ -1,0 +1,49 @@
+using System.Threading.Tasks;
+
+namespace GarbeNix.TaskFactory.Models
+{
+    /// <summary>
+    /// Paging settings for an endpoint. Every value starts null or false until set.
+    /// </summary>
+    public class RestApiPaging
+    {
+        private string _pagingToken;
+        /// <summary>
+        /// Holds a string value, not a flag, despite the field name.
+        /// </summary>
+        private string _isFinished;
+        private string _pagingQueryStringValue;
+        private bool _isPagingTokenUrl;
+
+        public RestApiPaging()
+        {
+        }
+
+        public string PagingToken 
+        { 
+            get { return this._pagingToken;  }
+            set { this._pagingToken = value; }
+        }
+
+        public string IsFinishedPagingValue 
+        { 
+            get { return this._isFinished;  }
+            set { this._isFinished = value; }
+        }
+
+        public string PagingQueryStringValue 
+        { 
+            get { return this._pagingQueryStringValue;  }
+            set { this._pagingQueryStringValue = value; }
+        }
+
+        /// <summary>
+        /// Distinguishes a paging token that is a URL from one that is a value.
+        /// </summary>
+        public bool IsPagingTokenUrl 
+        { 
+            get { return this._isPagingTokenUrl;  } 
+            set { this._isPagingTokenUrl = value; }
+        }
+    }
+}

@@ -1,0 +1,13 @@
+using System.Data.SqlClient;
+using GarbeNix.Common.Models.Connections;
+
+namespace GarbeNix.UI.Sql.TreeView.NodeInterfaces
+{
+    /// <summary>
+    /// Lets a tree node report its connection details as a string.
+    /// </summary>
+    public interface IConnectionDetailsNode
+    {
+        string NodeConnectionDetails { get; }
+    }
+}

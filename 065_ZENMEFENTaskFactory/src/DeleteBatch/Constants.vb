@@ -1,0 +1,18 @@
+Namespace DeleteBatch
+''' <summary>
+''' Shared strings. The editor type name must match the UI assembly's exact name, version and public
+''' key token.
+''' </summary>
+Public Class Constants
+    'Common
+    Public Const OUTPUT_COLUMN_IGNORE As String = "<ignore>"
+    Public Const OLEDB_STRING As String = "OleDb"
+    Public Const PROPERTY_COLUMN_DESTINATIONCOLUMN As String = "DestinationColumn"
+
+    'Icons
+    Public Const ICON_FILE As String = "ZENMEFEN.TaskFactory.DeleteBatch.ico"
+
+    'UI
+    Public Const UI_TYPE_NAME As String = "ZENMEFEN.TaskFactory.DeleteBatch.UI.DeleteBatchUI,ZENMEFEN.TaskFactory140.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39"
+End Class
+End Namespace

@@ -1,0 +1,4 @@
+Namespace EmailConnectionManager
+
+
+End Namespace

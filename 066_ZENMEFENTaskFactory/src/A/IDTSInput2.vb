@@ -1,0 +1,36 @@
+Imports ZENMEFEN.TaskFactory
+Namespace Global.A
+''' <summary>
+''' A ColumnBase that can also carry a lineage ID and a pipeline custom property collection.
+''' </summary>
+Friend Class IDTSInput2
+    Inherits ZENMEFEN.TaskFactory.ColumnBase
+
+    Public IDTSCustomPropertyCollection100 As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSCustomPropertyCollection100
+    Public ComponentID As Integer
+    Public lineageID As Integer
+    Public Name As String
+    Public value As Object
+
+    ''' <summary>
+    ''' Every field stays at its default value: 0 or Nothing.
+    ''' </summary>
+    Public Sub New()
+
+    End Sub
+
+    Public Sub New(ByVal inputName As String, ByVal inputDataType As Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType, ByVal inputLength As Integer, ByVal inputPrecision As Integer, ByVal inputScale As Integer, ByVal inputCodePage As Integer)
+        MyBase.New(inputName, inputDataType, inputLength, inputPrecision, inputScale, inputCodePage)
+    End Sub
+
+    ''' <summary>
+    ''' This is the only constructor that sets lineageID and IDTSCustomPropertyCollection100. No
+    ''' constructor sets ComponentID, Name or value.
+    ''' </summary>
+    Public Sub New(ByVal inputName As String, ByVal inputDataType As Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType, ByVal inputLength As Integer, ByVal inputPrecision As Integer, ByVal inputScale As Integer, ByVal inputCodePage As Integer, ByVal id As Integer, ByVal ipcp As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSCustomPropertyCollection100)
+        MyBase.New(inputName, inputDataType, inputLength, inputPrecision, inputScale, inputCodePage)
+        Me.lineageID = id
+        Me.IDTSCustomPropertyCollection100 = ipcp
+    End Sub
+End Class
+End Namespace

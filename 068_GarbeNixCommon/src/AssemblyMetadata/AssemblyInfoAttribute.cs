@@ -1,0 +1,13 @@
+using System;
+
+[assembly: AssemblyMetadata.AssemblyInfo("Season")]
+
+namespace AssemblyMetadata
+{
+	internal class AssemblyInfoAttribute : Attribute
+	{
+		public AssemblyInfoAttribute(string str)
+		{
+		}
+	}
+}

@@ -1,0 +1,48 @@
+using System;
+using System.ComponentModel;
+using System.IO;
+using System.Security.Cryptography;
+using System.Text;
+
+namespace GarbeNix.Common.Helper {
+
+	[Localizable(false)]
+	public static class StreamEncrypt {
+
+		public static Stream Decrypt( Stream decodableStream ) {
+			var data = Encoding.ASCII.GetBytes( "XsdkjCZ0!slsldit3kJSDsRID" );
+			var salt = Encoding.ASCII.GetBytes( "rpXzlJKJFn8IiBUx" );
+			const String password = @"sldk`1`1SJSDZXJZsltlsksdis!)(!@#_(S0S2!)(|SSl";
+			const int iterations = 2;
+			const int keySizeInBytes = 32;
+
+			using( var keyBytesGenerator = new Rfc2898DeriveBytes( password, salt, iterations ) ) {
+				var keyBytes = keyBytesGenerator.GetBytes( keySizeInBytes );
+				using( var crypto = new AesCryptoServiceProvider() ) {
+					crypto.Mode = CipherMode.CBC;
+					var decryptor = crypto.CreateDecryptor( keyBytes, data );
+
+					return new CryptoStream( decodableStream, decryptor, CryptoStreamMode.Read );
+				}
+			}
+		}
+
+		public static Stream Encrypt( Stream encodableStream ) {
+			var data = Encoding.ASCII.GetBytes( "XsdkjCZ0!slsldit3kJSDsRID" );
+			var salt = Encoding.ASCII.GetBytes( "rpXzlJKJFn8IiBUx" );
+			const String password = @"sldk`1`1SJSDZXJZsltlsksdis!)(!@#_(S0S2!)(|SSl";
+			const int iterations = 2;
+			const int keySizeInBytes = 32;
+
+			using( var keyBytesGenerator = new Rfc2898DeriveBytes( password, salt, iterations ) ) {
+				var keyBytes = keyBytesGenerator.GetBytes( keySizeInBytes );
+				using( var crypto = new AesCryptoServiceProvider() ) {
+					crypto.Mode = CipherMode.CBC;
+					var encryptor = crypto.CreateEncryptor( keyBytes, data );
+
+					return new CryptoStream( encodableStream, encryptor, CryptoStreamMode.Write );
+				}
+			}
+		}
+	}
+}

@@ -1,0 +1,29 @@
+namespace GarbeNix.Common.Providers.SsrsProviderShell.Models {
+    using System;
+    using System.Collections;
+    using System.Collections.Generic;
+    using System.Xml.Serialization;
+    using System.Globalization;
+    
+    
+    using Microsoft.ReportingServices.RdlObjectModel;
+    using Microsoft.ReportingServices.QueryDesigners;
+    using Microsoft.ReportingServices.Designer.Controls;
+    using System.Windows.Forms;
+
+    using GarbeNix.CarbonFramework;
+    using GarbeNix.CarbonFramework.Providers;
+    using GarbeNix.Common.Providers.Ssrs;
+
+    [System.CodeDom.Compiler.GeneratedCodeAttribute("GarbeNix.CodeGen", "1.0.0.0")]
+    public class RdlomChartData : RdlomExtractBase {
+        
+        public static ICarbonObject Read(ChartData originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount) {
+            Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : ChartData", carbonObject.Parent == null ? string.Empty : carbonObject.Parent.ObjectName, carbonObject.ObjectName));
+            CreateObject<IList<ChartDerivedSeries>>(carbonObject, "ChartDerivedSeriesCollection", () => originalObject.ChartDerivedSeriesCollection, RdlomIList_OfChartDerivedSeries.Read, filterProvider, reporter, referenceResolver);
+            CreateObject<IList<ChartSeries>>(carbonObject, "ChartSeriesCollection", () => originalObject.ChartSeriesCollection, RdlomIList_OfChartSeries.Read, filterProvider, reporter, referenceResolver);
+            Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", carbonObject.ObjectName));
+            return carbonObject;
+        }
+    }
+}

@@ -1,0 +1,31 @@
+namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
+{
+    using System;
+    using System.Globalization;
+    using CarbonObjects = GarbeNix.CarbonFramework.Providers.CarbonObjects;
+    using GarbeNix.CarbonFramework;
+    using GarbeNix.CarbonFramework.Providers;
+    using GarbeNix.CarbonFramework.Providers.CarbonObjects;
+    using ProviderExtractBase = GarbeNix.CarbonFramework.Providers.ProviderExtractBase;
+    using ReportProcessingException = GarbeNix.CarbonFramework.Providers.ReportProcessingException;
+    using CGU = GarbeNix.Common.Providers.Ssrs.RdlomMain;
+    using System.Drawing.Imaging;
+
+    [System.CodeDom.Compiler.GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]
+    public class RdlomColorPalette : GarbeNix.Common.Providers.Ssrs.RdlomExtractBase
+    {
+        public static GarbeNix.CarbonFramework.ICarbonObject Read(System.Drawing.Imaging.ColorPalette originalObject, GarbeNix.CarbonFramework.ICarbonObject carbonObject, GarbeNix.CarbonFramework.IFilterProvider filterProvider, GarbeNix.CarbonFramework.Providers.IProgressReporter reporter, GarbeNix.CarbonFramework.Providers.IReferenceResolver referenceResolver, int itemIndex, int itemsCount)
+        {
+            ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : ColorPalette", carbonObject.Parent == null ? string.Empty : carbonObject.Parent.ObjectName, carbonObject.ObjectName));
+    
+            
+            ProviderExtractBase.CreateProperty<Int32>(carbonObject, "Flags", () =>
+            {
+                return originalObject.Flags;
+            }, filterProvider);
+            
+            ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", carbonObject.ObjectName));
+            return carbonObject;
+        }
+    }
+}

@@ -1,0 +1,24 @@
+using System;
+using System.Collections.Generic;
+using System.Data.Odbc;
+using Microsoft.ReportingServices.RdlObjectModel;
+using System.Collections;
+using GarbeNix.CarbonFramework;
+using GarbeNix.CarbonFramework.Analyzers;
+using GarbeNix.CarbonFramework.Providers;
+using GarbeNix.Common.Providers.Ssrs;
+using System.CodeDom.Compiler;
+
+namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
+{
+    [GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]
+    public class RdlomIEnumerable_OfTablixMember : RdlomExtractBase
+    {
+        public static ICarbonObject Read(IEnumerable<TablixMember> originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount)
+        {
+            ProviderExtractBase.Logger.Info(String.Format(System.Globalization.CultureInfo.CurrentCulture,"Began Processing Object {0}.{1} : IEnumerable_OfTablixMember", carbonObject.Parent == null ? String.Empty : ((ICarbonObjectNameTree)carbonObject.Parent).ObjectName, ((ICarbonObjectNameTree)carbonObject).ObjectName));
+            ProviderExtractBase.Logger.Info(String.Format(System.Globalization.CultureInfo.CurrentCulture,"Finished Processing Object {0}", ((ICarbonObjectNameTree)carbonObject).ObjectName));
+            return carbonObject;
+        }
+    }
+}

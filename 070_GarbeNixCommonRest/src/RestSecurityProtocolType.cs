@@ -1,0 +1,15 @@
+namespace GarbeNix.Common.Rest
+{
+    /// <summary>
+    /// Values are the numeric protocol flags used by the framework's security protocol setting, so
+    /// they can be cast directly.
+    /// </summary>
+    public enum RestSecurityProtocolType
+    {
+        Default = 0,
+        Ssl3 = 48,
+        Tls = 192,
+        Tls11 = 768,
+        Tls12 = 3072,
+    }
+}

@@ -1,0 +1,48 @@
+using System;
+using System.Runtime.Serialization;
+
+namespace GarbeNix.Common.Sql.Exceptions
+{
+	/// <summary>
+	/// This exception is thrown when SSIS is not found on your machine.
+	/// </summary>
+	[Serializable]
+	public class SsisNotFoundException : Exception
+	{
+		/// <summary>
+		/// Initializes a new instance of the <see cref="SsisNotFoundException"/> class.
+		/// </summary>
+		public SsisNotFoundException() : base()
+		{
+		}
+
+		/// <summary>
+		/// Initializes a new instance of the <see cref="SsisNotFoundException"/> class.
+		/// </summary>
+		/// <param name="message">The message that describes the error.</param>
+		public SsisNotFoundException(string message)
+			: base(message)
+		{
+		}
+
+		/// <summary>
+		/// Initializes a new instance of the <see cref="SsisNotFoundException"/> class.
+		/// </summary>
+		/// <param name="message">The message that describes the error.</param>
+		/// <param name="innerException">The exception that is the cause of the current exception, or a null reference if no inner exception is specified.</param>
+		public SsisNotFoundException(string message, Exception innerException)
+			: base(message, innerException)
+		{
+		}
+
+		/// <summary>
+		/// Initializes a new instance of the <see cref="SsisNotFoundException"/> class.
+		/// </summary>
+		/// <param name="info">The information.</param>
+		/// <param name="context">The context.</param>
+		protected SsisNotFoundException(SerializationInfo info, StreamingContext context)
+			: base(info, context)
+		{
+		}
+	}
+}

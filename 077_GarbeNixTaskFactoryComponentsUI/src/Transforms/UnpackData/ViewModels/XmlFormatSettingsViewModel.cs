@@ -1,0 +1,326 @@
+using System.Collections.ObjectModel;
+using System.Linq;
+using GalaSoft.MvvmLight;
+using GalaSoft.MvvmLight.Command;
+using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
+using Microsoft.SqlServer.Dts.Runtime.Wrapper;
+using GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers;
+using GarbeNix.TaskFactory.Components.UI.TFControls.ViewModels;
+using GarbeNix.TaskFactory.Models;
+using DataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType;
+
+namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
+{
+    using System;
+    using System.Collections.Generic;
+    using System.ComponentModel;
+    using System.Diagnostics.CodeAnalysis;
+    using System.Globalization;
+    using System.Windows.Forms;
+    using GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers.JsonUnpacker;
+
+    /// <summary>
+    /// View model behind the XML settings screen; it edits the root XPath query, the namespaces and
+    /// the output columns of output index 1, and writes them only on Save.
+    /// </summary>
+    public class XmlFormatSettingsViewModel : TfViewModelBase, IFormatSettings
+    {
+        private readonly IDTSComponentMetaData100 _metaData;
+        private readonly ITfDialogService _dialogService;
+        private readonly IDTSOutput100 _unpackedOutput;
+        private ObservableCollection<OutputColumn> _outputColumns;
+        private List<OutputColumn> _removedColumns;
+        private string _rootXPathQuery = string.Empty;
+        private List<ListItem> _dataTypes;
+
+        public XmlFormatSettingsViewModel(IDTSComponentMetaData100 metaData, ITfDialogService dialogService)
+        {
+            _metaData = metaData;
+            _dialogService = dialogService;
+            // Index 1 assumes the component already has at least two outputs; a smaller collection
+            // makes this indexer throw.
+            _unpackedOutput = _metaData.OutputCollection[1];
+            _removedColumns = new List<OutputColumn>();
+            _rootXPathQuery = MetadataHelpers.GetCustomPropertyValueInCollection(
+                _unpackedOutput.CustomPropertyCollection, "Root XPath Query", "");
+
+            // Namespaces are stored as one serialized string; an empty or missing value yields an
+            // empty list instead of being deserialized.
+            var namespaces = MetadataHelpers.GetCustomPropertyValueInCollection(
+                _unpackedOutput.CustomPropertyCollection, "Xml Namespaces", string.Empty);
+            ObservableCollection<XmlNamespace> nslist;
+            if (!string.IsNullOrEmpty(namespaces))
+            {
+                nslist =
+                    new ObservableCollection<XmlNamespace>(
+                        ListToXmlSerializer.DeserializeListObject<XmlNamespace>(namespaces));
+            }
+            else
+            {
+                nslist =
+                    new ObservableCollection<XmlNamespace>();
+            }
+
+            XmlNamespacesViewModel = new XmlNamespacesControlViewModel(dialogService, nslist);
+            AddOutputCommand = new RelayCommand(AddOutput);
+            RemoveOutputCommand = new RelayCommand<OutputColumn>(RemoveOutput);
+        }
+
+        public XmlNamespacesControlViewModel XmlNamespacesViewModel { get; private set; }
+
+        public Dictionary<string, object> Settings
+        {
+            get
+            {
+                return new Dictionary<string, object>
+                {
+                    {"RootXPathQuery", RootXPathQuery},
+                    {"Namespaces", XmlNamespacesViewModel.Namespaces.ToList()}
+                };
+            }
+        }
+
+        public RelayCommand AddOutputCommand { get; private set; }
+
+        public RelayCommand<OutputColumn> RemoveOutputCommand { get; private set; }
+
+        [SuppressMessage("Microsoft.Usage", "CA2241:ProvideCorrectArgumentsToFormattingMethods")]
+        private void AddOutput()
+        {
+            // Relies on UnpackedOutputColumns having been read first, since _outputColumns stays
+            // null until that getter runs.
+            _outputColumns.Add(
+                new OutputColumn
+                {
+                    ColumnMetadata = string.Empty,
+                    LineageID = 0,
+                    DataType = DataType.DT_WSTR,
+                    Length = 0,
+                    Scale = 0,
+                    Precision = 0,
+                    Name = "NewColumn"
+                });
+
+            RaisePropertyChanged(() => UnpackedOutputColumns);
+        }
+
+        [SuppressMessage("Reliability", "CA2000: Dispose objects before losing scope")]
+        private void RemoveOutput(OutputColumn output)
+        {
+            try
+            {
+                // The removal is only staged; the metadata column is deleted by SaveOutputColumns
+                // when Save runs.
+                var result = _dialogService.ShowMessage(
+                    "Are you sure you want to delete this output?", "Delete Output?",
+                    MessageBoxButtons.YesNo);
+
+                if (result != DialogResult.Yes)
+                {
+                    return;
+                }
+
+                _removedColumns.Add(output);
+                _outputColumns.Remove(output);
+                RaisePropertyChanged(() => UnpackedOutputColumns);
+            }
+            catch (Exception x)
+            {
+                _dialogService.ShowErrorMessage(x.Message, "Error occurred removing output");
+            }
+        }
+
+        public string Validate()
+        {
+            var message = string.Empty;
+            // Unlike the JSON screen, an empty root query is an error here.
+            if (string.IsNullOrEmpty(_rootXPathQuery))
+            {
+                message += "You must define a root xpath query.\n";
+            }
+
+            foreach (var col in UnpackedOutputColumns)
+            {
+                // ColumnMetadata is dereferenced, so a null value throws here rather than being
+                // reported.
+                if (string.IsNullOrEmpty(col.ColumnMetadata.ToString()))
+                {
+                    message += string.Format(CultureInfo.InvariantCulture,
+                        "You must define an xpath query for {0}.\n", col.Name);
+                }
+
+                message += ValidateForDatatype(col);
+            }
+
+            return message;
+        }
+
+        public void Save()
+        {
+            // These two names survive the cleanup below; every other output property is removed
+            // before they are rewritten.
+            var propertyNames = new[] {"Root XPath Query", "Xml Namespaces"};
+
+            //remove old props
+            foreach (var prop in _unpackedOutput.CustomPropertyCollection.OfType<IDTSCustomProperty100>().Where(
+                x => propertyNames.All(y => y != x.Name)))
+            {
+                _unpackedOutput.CustomPropertyCollection.RemoveObjectByID(prop.ID);
+            }
+
+            MetadataHelpers.CreateCustomPropertyInCollection(_unpackedOutput.CustomPropertyCollection,
+                "Root XPath Query", "Root XPath Query", _rootXPathQuery, string.Empty).Value = _rootXPathQuery;
+
+            // The namespaces are written back in the same serialized form the constructor reads.
+            MetadataHelpers.CreateCustomPropertyInCollection(_unpackedOutput.CustomPropertyCollection,
+                "Xml Namespaces", "Xml Namespaces", string.Empty, string.Empty)
+                .Value =
+                ListToXmlSerializer.SerializeListObject(XmlNamespacesViewModel.Namespaces.ToList());
+
+            SaveOutputColumns();
+        }
+
+        private void SaveOutputColumns()
+        {
+            //remove deleted cols
+            foreach (var col in _removedColumns.Where(x => x.LineageID > 0))
+            {
+                IDTSOutputColumn100 outputColumn = null;
+
+                // A staged column that is no longer in the collection makes this lookup fail and
+                // stops the save partway.
+                outputColumn = _unpackedOutput.OutputColumnCollection.GetOutputColumnByLineageID(col.LineageID);
+
+                _unpackedOutput.OutputColumnCollection.RemoveObjectByID(outputColumn.ID);
+            }
+
+            //add newly created columns
+            foreach (var col in UnpackedOutputColumns)
+            {
+                IDTSOutputColumn100 outputColumn = null;
+
+                // A failed lookup, such as LineageID 0 for a new column, is swallowed so the
+                // column is created below.
+                try
+                {
+                    outputColumn = _unpackedOutput.OutputColumnCollection.GetOutputColumnByLineageID(col.LineageID);
+                }
+                catch
+                {
+                }
+
+                if (outputColumn == null)
+                {
+                    outputColumn = _unpackedOutput.OutputColumnCollection.New();
+                }
+
+                outputColumn.Name = col.Name;
+                // Only DT_STR takes a code page; here 1252 is always used for it, and every other
+                // type gets 0.
+                var CodePage = col.DataType == DataType.DT_STR ? 1252 : 0;
+                outputColumn.SetDataTypeProperties(col.DataType, col.Length, col.Precision, col.Scale,
+                    CodePage);
+
+                // All column properties are replaced, so the element query is the only custom
+                // property left on the column.
+                outputColumn.CustomPropertyCollection.RemoveAll();
+
+                var t = outputColumn.CustomPropertyCollection.New();
+                t.Name = "Element XPath Query";
+                t.Value = col.ColumnMetadata.ToString();
+            }
+        }
+
+        public string RootXPathQuery
+        {
+            get { return _rootXPathQuery; }
+            set
+            {
+                _rootXPathQuery = value;
+                RaisePropertyChanged(() => RootXPathQuery);
+            }
+        }
+
+        /// <summary>
+        /// Built once from metadata and cached; edits stay in memory until Save.
+        /// </summary>
+        public ObservableCollection<OutputColumn> UnpackedOutputColumns
+        {
+            get
+            {
+                if (_outputColumns != null)
+                {
+                    return _outputColumns;
+                }
+
+                _outputColumns = new ObservableCollection<OutputColumn>();
+                foreach (IDTSOutputColumn100 outputColumn in _unpackedOutput.OutputColumnCollection)
+                {
+                    var SelectedIndex = MetadataHelpers.GetCustomPropertyValueInCollection(
+                        outputColumn.CustomPropertyCollection, "Element XPath Query", string.Empty);
+
+                    // Columns carrying an input column lineage id are passthrough columns and are
+                    // hidden from editing.
+                    var Changeable =
+                        MetadataHelpers.GetCustomPropertyValueInCollection(outputColumn.CustomPropertyCollection,
+                            "Input Column Lineage Id", string.Empty) == string.Empty;
+
+                    if (!Changeable)
+                    {
+                        continue;
+                    }
+
+                    _outputColumns.Add(new OutputColumn
+                    {
+                        ColumnMetadata = SelectedIndex,
+                        LineageID = outputColumn.LineageID,
+                        DataType = outputColumn.DataType,
+                        Scale = outputColumn.Scale,
+                        Precision = outputColumn.Precision,
+                        Length = outputColumn.Length,
+                        Name = outputColumn.Name
+                    });
+                }
+
+                return _outputColumns;
+            }
+        }
+
+        public List<ListItem> DataTypes
+        {
+            get
+            {
+                if (_dataTypes != null)
+                {
+                    return _dataTypes;
+                }
+
+                // Shows an enum member's Description text when it has one, and the member name
+                // otherwise.
+                var type = typeof(DataType);
+                var result = new List<ListItem>();
+
+                foreach (var value in Enum.GetValues(type))
+                {
+                    var memInfo = value.GetType().GetField(value.ToString());
+                    var attributes = (DescriptionAttribute[]) memInfo.GetCustomAttributes(
+                        typeof(DescriptionAttribute), false);
+                    var shortname = string.Empty;
+                    if (attributes.Length > 0)
+                    {
+                        shortname = attributes[0].Description;
+                    }
+                    else
+                    {
+                        shortname = Enum.GetName(type, value);
+                    }
+
+                    result.Add(new ListItem {Value = value, Text = shortname});
+                }
+
+                _dataTypes = result;
+                return _dataTypes;
+            }
+        }
+    }
+}

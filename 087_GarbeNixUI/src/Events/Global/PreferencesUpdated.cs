@@ -1,0 +1,12 @@
+namespace GarbeNix.UI.Events.Global
+{
+    /// <summary>
+    /// Carries no data; its type alone is the signal.
+    /// </summary>
+    public class PreferencesUpdated
+    {
+        public PreferencesUpdated()
+        {
+        }
+    }
+}

@@ -1,0 +1,9 @@
+namespace GarbeNix.UI.Events {
+	/// <summary>
+	/// Direction of a wizard page change.
+	/// </summary>
+	public enum WizardPageChangeDirection {
+		Forward = 0,
+		Backward = 1
+    }
+}

@@ -1,0 +1,11 @@
+namespace GarbeNix.UI.Lists
+{
+	/// <summary>
+	/// Whether column headers are shown.
+	/// </summary>
+	public enum ColumnHeadersStyle
+	{
+		Default = 0,
+		Invisible = 1
+	}
+}

@@ -1,0 +1,11 @@
+namespace GarbeNix.UI.ToolTip
+{
+    internal enum ToolTipTextType
+    {
+        /// <summary>
+        /// Whether tooltip text is plain or markup.
+        /// </summary>
+        Text,
+        Markup
+    }
+}

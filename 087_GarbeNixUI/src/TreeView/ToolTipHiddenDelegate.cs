@@ -1,0 +1,7 @@
+namespace GarbeNix.UI.TreeView
+{
+	/// <summary>
+	/// Raised once a tooltip has been hidden.
+	/// </summary>
+	public delegate void ToolTipHiddenDelegate();
+}

@@ -1,0 +1,60 @@
+namespace GarbeNix.UI.Extensibility.Reporting
+{
+    using System;
+    using System.Xml.Linq;
+
+    using GarbeNix.Common.Helper;
+
+    /// <summary>
+    /// Tracks one run at a time. A new RegisterStart replaces any start that has not been ended.
+    /// </summary>
+    public class SingleInstanceUsageCatalog : UsageCatalog
+    {
+        #region Fields
+        private DateTime? _startTime;
+        #endregion
+
+        #region Methods
+        public void RegisterEnd()
+        {
+            // _startTime is not cleared here, so each further call again adds the time since that
+            // same start.
+            if (_startTime != null)
+            {
+                ApplyRuntime((DateTime.UtcNow - _startTime.Value).TotalSeconds);
+            }
+        }
+
+        public void RegisterStart()
+        {
+            _startTime = DateTime.UtcNow;
+        }
+        #endregion
+
+        protected override XElement GetRunData()
+        {
+            if (_startTime == null)
+            {
+                return null;
+            }
+
+            // Saved so that an open run survives a save and load.
+            return new XElement("RunData", _startTime.Value.ToXAttribute("startTime"));
+        }
+
+        protected override void ParseRunData(XElement element)
+        {
+            if (element == null)
+            {
+                return;
+            }
+
+            var startTime = DateTime.MinValue;
+            // If the attribute does not parse, any current start time is kept.
+            if (element.ParseChildAttribute("startTime", XAttributeParsers.DateTime(x => startTime = x)))
+            {
+                _startTime = startTime;
+            }
+        }
+    }
+}

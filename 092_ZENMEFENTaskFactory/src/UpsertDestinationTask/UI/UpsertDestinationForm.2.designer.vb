@@ -1,0 +1,6 @@
+Namespace UpsertDestinationTask.UI
+Partial Class UpsertDestinationForm
+    Inherits MappedColumnsBaseForm
+
+End Class
+End Namespace
