@@ -111,7 +111,7 @@ namespace GarbeNix.Common.AddressVerification
         /// </summary>
         public VerficationResult VerifyAddress(string firmName, string address, string address2, string city, string state, string zip)
         {
-            var inquiry = _pInvoke.CreateLookup(firmName, address, address2, city, state, zip);
+            var inquiry = _pInvoke.CreateLookup(zip, address, city, state, address2, firmName);
             var returnCode = inquiry.AssignmentRetCode;
             if (returnCode == 22)
             {
