@@ -8,7 +8,7 @@ Partial Public Class AsmGen
     ''' values are stored by their position in UsedColumns. Nothing entries and variable columns
     ''' leave their slot empty but still use an index, so positions stay aligned.
     ''' </summary>
-    Public Shared Function GetTestParameters(ByVal expressionInfo As ExpressionFieldInfo, Optional ByRef mArrVars As Hashtable = Nothing, Optional ByRef retBuffer() As Object = Nothing) As Object
+    Public Shared Function GetTestParameters(ByVal expressionInfo As ExpressionFieldInfo, Optional ByRef mArrVars As Hashtable = Nothing, Optional ByRef retBuffer() As Object = Nothing) As Object()
 
         ' A table passed in is reused, and values for existing keys are overwritten.
         If (mArrVars Is Nothing) Then mArrVars = New Hashtable

@@ -14,11 +14,17 @@ Public Module Enums
            SQL2012 = 2012
            SQL2014 = 2014
            SQL2016 = 2016
+           SQL2017 = 2017
+           ' The names the SSIS parts use for the same versions.
+           SQL_2005 = SQL2005
+           SQL_2008 = SQL2008
+           SQL_2012 = SQL2012
 	End Enum
 
 	Public Enum enumLanguage
            CS = 0
            VB = 1
+           CSharp = CS
 	End Enum
 
        Public Enum enumOperator
@@ -42,6 +48,16 @@ Public Module Enums
            ISExpression = 2
            VBNet = 3
            CSharp = 4
+           ''' <summary>
+           ''' The names the SSIS parts pass: the expression a user writes is PowerCenter-style
+           ''' (PowerCenter, Friendly, SQL), and the SSIS side is the VB.NET code that AsmGen compiles.
+           ''' </summary>
+           PowerCenter = PCExpression
+           ifPowerCenter = PCExpression
+           Friendly = PCExpression
+           SQL = PCExpression
+           SSIS = VBNet
+           ifSSIS = VBNet
        End Enum
 
 	''' <summary>
@@ -92,6 +108,7 @@ Public Module Enums
            ' spaces
            whitespace
            comment
+           align_left
 	End Enum
 
        ''' <summary>

@@ -24,7 +24,7 @@ Public Class ExpressionAssert
     ''' </summary>
     Public Function Assert(ByVal resultVal As Object) As Boolean
         Select Case ExpressionAssertAction
-            Case ZENMEFEN.ExpressionEngine.ExpressionAssertAction.AssertEqual
+            Case ZENMEFEN.ExpressionEngine.ExpressionAssertAction.Equal
                 AssertEqual(resultVal)
             Case Else
                 Throw New Exception("Assert Action " & ExpressionAssertAction.ToString & " is not implemented")
