@@ -44,7 +44,7 @@ Public Class EdtFtpNetProSftp
 
         Dim returnError As String = String.Empty
 
-        If Me.ConnectionType = ZENMEFEN.TaskFactory.SFTP.ConnectionType.Not_Selected Then
+        If Me.ConnectionType = ZENMEFEN.TaskFactory.SFTP.ConnectionType.None Then
             returnError &= "Connection type is not set" & Environment.NewLine
         End If
 
