@@ -33,7 +33,7 @@ namespace GarbeNix.Common
                 throw new DirectoryNotFoundException(
                         string.Format(
                             CultureInfo.CurrentCulture,
-                            Messages.DirectoryNotFoundWithFullPath,
+                            Resources.DirectoryNotFoundWithFullPath,
                             parentFolderInfo.FullName));
             }
 
@@ -114,7 +114,7 @@ namespace GarbeNix.Common
                     string.Format(
                         CultureInfo.CurrentCulture,
                         "{0} ({1})",
-                        (!string.IsNullOrEmpty(driveInfo.VolumeLabel)) ? driveInfo.VolumeLabel : Messages.LocalDisk,
+                        (!string.IsNullOrEmpty(driveInfo.VolumeLabel)) ? driveInfo.VolumeLabel : Resources.LocalDisk,
                         driveInfo.Name),
                     driveInfo.TotalSize,
                     FileSystemObjectType.Drive,

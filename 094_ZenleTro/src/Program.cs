@@ -1,4 +1,4 @@
-using NDesk.Options;
+using Mono.Options;
 using GarbeNix.Common.SoftSecure;
 using GarbeNix.Common.SoftSecure.Client;
 using GarbeNix.Common.Wrappers;

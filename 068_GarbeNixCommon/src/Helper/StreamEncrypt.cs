@@ -20,6 +20,8 @@ namespace GarbeNix.Common.Helper {
 				var keyBytes = keyBytesGenerator.GetBytes( keySizeInBytes );
 				using( var crypto = new AesCryptoServiceProvider() ) {
 					crypto.Mode = CipherMode.CBC;
+					// AES takes a one-block IV: the first 16 bytes of the IV text.
+					Array.Resize( ref data, crypto.BlockSize / 8 );
 					var decryptor = crypto.CreateDecryptor( keyBytes, data );
 
 					return new CryptoStream( decodableStream, decryptor, CryptoStreamMode.Read );
@@ -38,6 +40,8 @@ namespace GarbeNix.Common.Helper {
 				var keyBytes = keyBytesGenerator.GetBytes( keySizeInBytes );
 				using( var crypto = new AesCryptoServiceProvider() ) {
 					crypto.Mode = CipherMode.CBC;
+					// AES takes a one-block IV: the first 16 bytes of the IV text.
+					Array.Resize( ref data, crypto.BlockSize / 8 );
 					var encryptor = crypto.CreateEncryptor( keyBytes, data );
 
 					return new CryptoStream( encodableStream, encryptor, CryptoStreamMode.Write );

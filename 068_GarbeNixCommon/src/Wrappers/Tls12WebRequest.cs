@@ -9,6 +9,7 @@ namespace GarbeNix.Common.Wrappers
 	using System.Runtime.Serialization;
 	using System.Text.RegularExpressions;
 	using System.Threading;
+	using GarbeNix.Common.Helper;
 
 	/// <summary>
 	/// Wraps IPWorksSSL to perform web requests. This class has been modeled closely to WebRequest.
@@ -191,8 +192,8 @@ namespace GarbeNix.Common.Wrappers
 		/// </value>
 		public AuthorizationScheme AuthScheme
 		{
-			get { return this.client.AuthScheme; }
-			set { this.client.AuthScheme = value; }
+			get { return (AuthorizationScheme)this.client.AuthScheme; }
+			set { this.client.AuthScheme = (nsoftware.IPWorksSSL.HttpsAuthSchemes)value; }
 		}
 
 		/// <summary>
@@ -910,7 +911,7 @@ namespace GarbeNix.Common.Wrappers
 			var creds = (NetworkCredential)webProxy.Credentials;
 			var proxy = new nsoftware.IPWorksSSL.Proxy
 			{
-				AuthScheme = this.ProxyAuthenticationScheme,
+				AuthScheme = (nsoftware.IPWorksSSL.HttpsAuthSchemes)this.ProxyAuthenticationScheme,
 				User = GetFullyQualifiedUserName(creds),
 				Password = creds.Password,
 				Server = webProxy.Address.Host,

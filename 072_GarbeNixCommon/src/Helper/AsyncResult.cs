@@ -36,6 +36,13 @@ namespace GarbeNix.Common.Helper {
 		/// Helper method for waiting for the asynchronous operation to complete so we can return the final result.
 		/// </summary>
 		/// <returns> The result of the method's execution using BeginInvoke.</returns>
+		/// <summary>
+		/// Waits for completion and returns the result, throwing a stored exception instead.
+		/// </summary>
+		public T Result {
+			get { return EndInvoke(); }
+		}
+
 		public new T EndInvoke() {
 			// Blocks until completion and throws a stored exception before any result is returned.
 			base.EndInvoke();

@@ -1,6 +1,5 @@
 using System.Diagnostics.CodeAnalysis;
 using System.Security;
-using GarbeNix.Common.Security;
 using GarbeNix.Common.Serialization;
 
 namespace GarbeNix.Common.Options

@@ -3,7 +3,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Linq;
 using System.Xml.Linq;
-using GarbeNix.Common.Diagnostics;
 using GarbeNix.Common.Helper;
 using GarbeNix.Common.Serialization;
 

@@ -4,9 +4,7 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Security;
 using GarbeNix.Common.Collections.Generic;
-using GarbeNix.Common.Security;
 using GarbeNix.Common.Serialization;
-using GarbeNix.Common.Utility;
 
 namespace GarbeNix.Common.Options
 {

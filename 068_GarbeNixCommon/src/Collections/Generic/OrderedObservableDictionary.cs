@@ -962,12 +962,12 @@ namespace GarbeNix.Common.Collections.Generic
         {
             // This enumerator is used by the non-generic interfaces, which expect
             // IDictionaryEnumerator entries. The generic GetEnumerator returns the pairs directly.
-            return new IOrderedDictionaryEnumerator<TKey, TValue>(this);
+            return new DictionaryEnumerator<TKey, TValue>(this);
         }
 
         IDictionaryEnumerator IDictionary.GetEnumerator()
         {
-            return new IOrderedDictionaryEnumerator<TKey, TValue>(this);
+            return new DictionaryEnumerator<TKey, TValue>(this);
         }
 
         void IOrderedDictionary.Insert(int index, object key, object value)

@@ -453,6 +453,15 @@ namespace GarbeNix.Common.SoftSecure.Client
         }
 
         /// <summary>
+        /// Throws a license exception if no application code is licensed, for the schema compare
+        /// engine that every product shares; trials count unless allowTrialMode is false.
+        /// </summary>
+        public static void ThrowIfNoApplicationCodeLicensed(bool schemaCompare, bool allowTrialMode = true)
+        {
+            ThrowIfNoApplicationCodeLicensed(allowTrialMode);
+        }
+
+        /// <summary>
         /// Throws a license exception if none of the application codes are licensed.
         /// </summary>
         public static void ThrowIfNoApplicationCodeLicensed(bool allowTrialMode, params string[] applicationCodes)
@@ -634,6 +643,15 @@ namespace GarbeNix.Common.SoftSecure.Client
 
                 this.LoadLicenses();
             }
+        }
+
+        /// <summary>
+        /// Retrieves the license detail block for the application code that is valid for the given version
+        /// today: one allowing a higher version, or with maintenance running to now or later.
+        /// </summary>
+        public LicenseDetails GetLicense(string appCode, FileVersion version)
+        {
+            return this.GetLicense(appCode, version, DateTime.Now);
         }
 
         /// <summary>

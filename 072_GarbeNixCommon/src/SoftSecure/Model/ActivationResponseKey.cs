@@ -2,7 +2,6 @@ using System;
 using System.Globalization;
 using System.Xml.Linq;
 using GarbeNix.Common.Helper;
-using GarbeNix.Common.Resources;
 using GarbeNix.Common.Serialization;
 
 namespace GarbeNix.Common.SoftSecure.Model
@@ -31,7 +30,7 @@ namespace GarbeNix.Common.SoftSecure.Model
       {
         if (!MaintenanceExpiry.HasValue)
           return string.Empty;
-        return string.Format(CultureInfo.CurrentCulture, Resource.ActivationResponseKey_MaintenanceExpiryText__Maintenance_expires__0_d__, MaintenanceExpiry.Value);
+        return string.Format(CultureInfo.CurrentCulture, Resources.ActivationResponseKey_MaintenanceExpiryText__Maintenance_expires__0_d__, MaintenanceExpiry.Value);
       }
     }
 

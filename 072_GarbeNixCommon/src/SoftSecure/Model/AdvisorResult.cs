@@ -8,6 +8,8 @@ namespace GarbeNix.Common.SoftSecure.Model
 		Success,
 		Unknown,
 		GeneralFailure,
-		ServiceUnavailable
+		ServiceUnavailable,
+		UnableToConnect,
+		AccountOverLimit
 	}
 }
