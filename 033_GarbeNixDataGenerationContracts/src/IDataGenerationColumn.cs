@@ -1,7 +1,6 @@
 using System;
 using System.ComponentModel;
 using System.Xml.Linq;
-using GarbeNix.Common.Logging;
 using GarbeNix.Common.Messages;
 using GarbeNix.Common.Serialization;
 

@@ -1,6 +1,5 @@
 using System.Xml.Linq;
 using GarbeNix.Common.Serialization;
-using GarbeNix.Common.Logging;
 using GarbeNix.Common.Messages;
 
 namespace GarbeNix.DataGeneration.Contracts

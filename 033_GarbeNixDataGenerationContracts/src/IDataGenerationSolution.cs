@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
 using GarbeNix.Common.Serialization;
-using GarbeNix.Common.Logging;
 using GarbeNix.Common.Messages;
 using GarbeNix.Common.Parameterization;
 

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Collections.ObjectModel;
 using System.Xml.Linq;
-using GarbeNix.Common.Logging;
 using GarbeNix.Common.Messages;
 using GarbeNix.Common.Serialization;
 

@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using System.Diagnostics.CodeAnalysis;
 using GarbeNix.Common.Serialization;
-using GarbeNix.Common.Logging;
 using GarbeNix.Common.Messages;
 
 namespace GarbeNix.DataGeneration.Contracts

@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using GarbeNix.Common.Serialization;
 using System.Xml.Serialization;
-using GarbeNix.Common.Logging;
 using GarbeNix.Common.Messages;
 
 namespace GarbeNix.DataGeneration.Contracts
