@@ -15,5 +15,7 @@ namespace GarbeNix.Common.Messages
         Stop = 4,
         Success = 5,
         Progress = 6,
+        Information = Info,
+        Debug = 7,
     }
 }

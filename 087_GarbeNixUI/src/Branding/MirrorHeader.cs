@@ -123,7 +123,7 @@ namespace GarbeNix.UI.Branding
                         var relativeSize = new SizeF(iconSize, iconSize);
                         var relativeLocation = new PointF(iconOffset, (int)(Height * -0.15f));
                         // Paint the workbench icon
-                        WorkbenchIcon.Draw(g, relativeSize, relativeLocation);
+                        WorkbenchIcon.Draw(g, relativeSize, relativeLocation, 255, null);
 
                         // A copy is needed because the flipped source must not change while g is
                         // still drawing onto the original bitmap.

@@ -19,6 +19,7 @@ namespace GarbeNix.UI.CommandLinks
         [SuppressMessage("Microsoft.Design", "CA1008:EnumsShouldHaveZeroValue", Justification = "The name normal more correctly represents the zero value.")]
         protected enum ActiveStates
         {
+            None = 0,
             Normal = 0,
             Hot = 1,
             MousePressed = 2,
@@ -28,6 +29,10 @@ namespace GarbeNix.UI.CommandLinks
             Disabled = 32,
             ButtonHot = 64,
             ButtonPressed = 128,
+            MouseDown = 256,
+            MouseUp = 512,
+            MousePressedOutside = 1024,
+            ButtonPressedOutside = 2048,
             /// <summary>
             /// Combined mask, value 14. Test it with a bitwise AND against zero, not with
             /// HaveActiveState.

@@ -1060,7 +1060,7 @@ namespace GarbeNix.UI.CommandLinks
                 // Review normal glyph.
                 if (this._glyph == null)
                 {
-                    this._InternalGlyph = Win32.CommandLinks.GlyphList._16_x_16_x_16m___arrow_right_n;
+                    this._InternalGlyph = Properties.ImageResources._16_x_16_x_16m___arrow_right_n;
                     useInternalFallbackImage = true;
                 }
                 else
@@ -1069,7 +1069,7 @@ namespace GarbeNix.UI.CommandLinks
                 }
 
                 // Review hot glyph.
-                this._InternalHotGlyph = this._hotGlyph ?? Win32.CommandLinks.GlyphList._16_x_16_x_16m___arrow_right_h;
+                this._InternalHotGlyph = this._hotGlyph ?? Properties.ImageResources._16_x_16_x_16m___arrow_right_h;
 
                 // Only a user glyph with no hot glyph set gets derived states. The glyph as given
                 // becomes the hot one, and a desaturated copy becomes the normal one.

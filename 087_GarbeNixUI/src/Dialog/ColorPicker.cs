@@ -3,7 +3,6 @@ using System.Drawing;
 using System.Globalization;
 using System.Windows.Forms;
 using GarbeNix.UI.CommandLinks;
-using GarbeNix.UI.Comp;
 using GarbeNix.UI.DisplayElements;
 using GarbeNix.UI.Helper;
 using GarbeNix.UI.Properties;
@@ -303,7 +302,7 @@ namespace GarbeNix.UI.Dialog
             cancelBtn.FocusRectForced = false;
             cancelBtn.FocusRectInhibited = false;
             cancelBtn.ForceDesaturatedGlyph = false;
-            cancelBtn.Glyph = Assets.Cancel32;
+            cancelBtn.Glyph = Resources.Cancel32;
             cancelBtn.GlyphOffset = new Point(0, 0);
             cancelBtn.HotGlyph = null;
             cancelBtn.Location = new Point(176, 282);
@@ -324,7 +323,7 @@ namespace GarbeNix.UI.Dialog
             okBtn.FocusRectForced = false;
             okBtn.FocusRectInhibited = false;
             okBtn.ForceDesaturatedGlyph = false;
-            okBtn.Glyph = Assets.OK32;
+            okBtn.Glyph = Resources.OK32;
             okBtn.GlyphOffset = new Point(0, 0);
             okBtn.HotGlyph = null;
             okBtn.Location = new Point(63, 282);

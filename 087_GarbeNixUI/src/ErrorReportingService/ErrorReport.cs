@@ -25,7 +25,7 @@ namespace GarbeNix.UI.ErrorReportingService {
 
         /// <remarks/>
         public ErrorReport() {
-            this.Url = "https://service.example/ErrorReport.asmx";
+            this.Url = global::GarbeNix.UI.Properties.Settings.Default.GarbeNix_UI_ErrorReportingService_ErrorReport;
             if ((this.IsLocalFileSystemWebService(this.Url) == true)) {
                 this.UseDefaultCredentials = true;
                 this.useDefaultCredentialsSetExplicitly = false;

@@ -23,7 +23,7 @@ namespace GarbeNix.UI.FeatureUsageReportingService
 
         /// <remarks/>
         public FeatureUsage() {
-            this.Url = "https://service.example/Workbench/FeatureUsage.asmx";
+            this.Url = global::GarbeNix.UI.Properties.Settings.Default.GarbeNix_UI_FeatureUsageReportingService_FeatureUsage;
             if ((this.IsLocalFileSystemWebService(this.Url) == true)) {
                 this.UseDefaultCredentials = true;
                 this.useDefaultCredentialsSetExplicitly = false;

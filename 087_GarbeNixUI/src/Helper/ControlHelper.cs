@@ -262,7 +262,10 @@ namespace GarbeNix.UI.Helper
 
             // Reading Handle creates the handle if it does not exist yet. Calls must be paired
             // with SuspendDrawing, or the control stays frozen.
-            NativeMethods.SendMessage(target.Handle, WmSetRedraw, 1, 0);
+            if (NativeMethods.IsAvailable)
+            {
+                NativeMethods.SendMessage(target.Handle, WmSetRedraw, 1, 0);
+            }
 
             if (redraw)
             {
@@ -289,7 +292,10 @@ namespace GarbeNix.UI.Helper
 
             // While redraw is off, the window ignores paint requests until ResumeDrawing is
             // called.
-            NativeMethods.SendMessage(target.Handle, WmSetRedraw, 0, 0);
+            if (NativeMethods.IsAvailable)
+            {
+                NativeMethods.SendMessage(target.Handle, WmSetRedraw, 0, 0);
+            }
         }
 
         /// <summary>

@@ -152,7 +152,7 @@ namespace GarbeNix.UI.Helper
         /// <returns>the translation.</returns>
         [System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Naming", "CA1726:UsePreferredTerms", MessageId = "Flags", Justification = "The name of the type being converted to includes the term.")]
         [System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Naming", "CA2204:Literals should be spelled correctly", MessageId = "ContentAlignment", Justification = "Spelling is correct.")]
-        public static TextFormatFlags FormatFlagsFromAlignment(ContentAlignment alignment)
+        public static TextFormatFlags FormatFlagsFromAlignment(this ContentAlignment alignment)
         {
             // Maps each of the nine ContentAlignment values to TextFormatFlags. Top and Left are
             // the default, so they add no flags.
@@ -236,7 +236,7 @@ namespace GarbeNix.UI.Helper
         /// <param name="border">If true, the drawn rectangle will have a border drawn for it.</param>
         /// <exception cref="ArgumentNullException">If <paramref name="graphics"/> is null.</exception>
         public static void RenderRoundedRect(
-            Graphics graphics,
+            this Graphics graphics,
             RectangleF rect,
             Pen pen,
             Brush brush,
@@ -261,7 +261,7 @@ namespace GarbeNix.UI.Helper
         /// <param name="cornerSize">Size of the corners to round.</param>
         /// <exception cref="ArgumentNullException">If <paramref name="graphics"/> is null.</exception>
         public static void RenderRoundedRect(
-            Graphics graphics,
+            this Graphics graphics,
             RectangleF rect,
             Pen pen,
             Brush brush,
@@ -288,7 +288,7 @@ namespace GarbeNix.UI.Helper
         /// <exception cref="ArgumentNullException">If <paramref name="graphics"/> is null.</exception>
         /// <exception cref="ArgumentNullException">If <paramref name="graphics"/> is null.</exception>
         public static void RenderRoundedRect(
-            Graphics graphics,
+            this Graphics graphics,
             RectangleF rect,
             Pen pen,
             Brush brush,
@@ -389,7 +389,7 @@ namespace GarbeNix.UI.Helper
         /// <param name="border">If true, the drawn rectangle will have a border drawn for it.</param>
         /// <exception cref="ArgumentNullException">If <paramref name="graphics"/> is null.</exception>
         public static void RenderRoundedRect(
-            Graphics graphics,
+            this Graphics graphics,
             Rectangle rect,
             Pen pen,
             Brush brush,
@@ -413,7 +413,7 @@ namespace GarbeNix.UI.Helper
         /// <param name="cornerSize">Size of the corners to round.</param>
         /// <exception cref="ArgumentNullException">If <paramref name="graphics"/> is null.</exception>
         public static void RenderRoundedRect(
-            Graphics graphics,
+            this Graphics graphics,
             Rectangle rect,
             Pen pen,
             Brush brush,
@@ -439,7 +439,7 @@ namespace GarbeNix.UI.Helper
         /// <exception cref="ArgumentNullException">If <paramref name="graphics"/> is null.</exception>
         /// <exception cref="ArgumentNullException">If <paramref name="graphics"/> is null.</exception>
         public static void RenderRoundedRect(
-            Graphics graphics,
+            this Graphics graphics,
             Rectangle rect,
             Pen pen,
             Brush brush,

@@ -144,32 +144,32 @@ namespace GarbeNix.UI.Helper
                 case StatusMessageType.Information:
                 case StatusMessageType.Debug:
                     {
-                        return Resources.Info16;
+                        return Properties.MetroImages.Info16;
                     }
 
                 case StatusMessageType.Warning:
                     {
-                        return Resources.Warning16;
+                        return Properties.MetroImages.Warning16;
                     }
 
                 case StatusMessageType.Error:
                     {
-                        return Resources.Error16;
+                        return Properties.MetroImages.Error16;
                     }
 
                 case StatusMessageType.Start:
                     {
-                        return Resources.Start16;
+                        return Properties.MetroImages.Start16;
                     }
 
                 case StatusMessageType.Stop:
                     {
-                        return Resources.Stop16;
+                        return Properties.MetroImages.Stop16;
                     }
 
                 case StatusMessageType.Success:
                     {
-                        return Resources.Success16;
+                        return Properties.MetroImages.Success16;
                     }
 
                 // An unlisted type gives no image, and the status-bar element built from it then
@@ -223,17 +223,17 @@ namespace GarbeNix.UI.Helper
 
                 case StatusMessageType.Start:
                     {
-                        return Resources.Start32;
+                        return Properties.MetroImages.Start32;
                     }
 
                 case StatusMessageType.Stop:
                     {
-                        return Resources.Stop32;
+                        return Properties.MetroImages.Stop32;
                     }
 
                 case StatusMessageType.Success:
                     {
-                        return Resources.Success32;
+                        return Properties.MetroImages.Success32;
                     }
 
                 // As with the small icon, an unlisted type gives null instead of throwing.

@@ -491,7 +491,7 @@ namespace GarbeNix.UI.Input
                                 {
                                     if (!Enabled)
                                     {
-                                        tickImage = tickImage.GenerateDisabledImage();
+                                        tickImage = (Bitmap)tickImage.GenerateDisabledImage();
                                     }
 
                                     bitmapGraphics.DrawImage(tickImage, 0, 0, tickImage.Width, tickImage.Height);

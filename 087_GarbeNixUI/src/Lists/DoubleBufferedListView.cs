@@ -19,7 +19,10 @@ namespace GarbeNix.UI.Lists
 		protected override void OnHandleCreated(EventArgs e)
 		{
 			base.OnHandleCreated(e);
-			SetExStyles();
+			if (Helper.NativeMethods.IsAvailable)
+			{
+				SetExStyles();
+			}
 		}
 
 		[SuppressMessage("Microsoft.Usage", "CA1806:DoNotIgnoreMethodResults", MessageId = "GarbeNix.UI.Helper.NativeMethods.SendMessage(System.IntPtr,System.Int32,System.IntPtr,System.IntPtr)", Justification = "No sensible alternative action available.")]

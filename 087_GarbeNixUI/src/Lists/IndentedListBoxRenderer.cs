@@ -74,7 +74,7 @@ namespace GarbeNix.UI.Lists
                     {
                         // The arrow sits just left of the indented text, 2 pixels clear of it, and
                         // is only drawn for indented items.
-                        Bitmap arrow = BitmapLibrary.IndentArrow;
+                        Bitmap arrow = Properties.Resources.IndentArrow;
                         graphics.DrawImage(arrow,
                                            new Rectangle(xOffset - (arrow.Width + 2), BorderPadding + 1, arrow.Width,
                                                          arrow.Height));

@@ -406,12 +406,12 @@ public class ListViewXColumn
 		{
 			if (ListView.SortOrder == SortOrder.Ascending)
 			{
-				sortImage = Properties.Resources._16x11_sort_asc;
+				sortImage = Properties.ImageResources._16x11_sort_asc;
 			}
 
 			if (ListView.SortOrder == SortOrder.Descending)
 			{
-				sortImage = Properties.Resources._16x11_sort_desc;
+				sortImage = Properties.ImageResources._16x11_sort_desc;
 			}
 
 			if (sortImage != null)

@@ -41,17 +41,17 @@ namespace GarbeNix.UI.Lists
       this.MouseLocation = Point.Empty;
       this.CurrentHotTrackItem = -1;
 
-      this.CircleBlueClose = Resources.CircleBlueClose;
-      this.CircleBlueTick = Resources.CircleBlueTick;
-      this.CircleTealRight = Resources.CircleTealRight;
-      this.CircleTealDown = Resources.CircleTealDown;
-      this.CircleGreenTick = Resources.CircleGreenTick;
-      this.CircleGreenDown = Resources.CircleGreenDown;
-      this.CircleGreenRight = Resources.CircleGreenRight;
-      this.YellowCross = Resources.YellowCross;
-      this.YellowTick = Resources.YellowTick;
-      this.TickImage = Resources.SexyTickSmall;
-      this.CircleRedClose = Resources.CircleRedClose;
+      this.CircleBlueClose = LegacyResources.CircleBlueClose;
+      this.CircleBlueTick = LegacyResources.CircleBlueTick;
+      this.CircleTealRight = LegacyResources.CircleTealRight;
+      this.CircleTealDown = LegacyResources.CircleTealDown;
+      this.CircleGreenTick = LegacyResources.CircleGreenTick;
+      this.CircleGreenDown = LegacyResources.CircleGreenDown;
+      this.CircleGreenRight = LegacyResources.CircleGreenRight;
+      this.YellowCross = LegacyResources.YellowCross;
+      this.YellowTick = LegacyResources.YellowTick;
+      this.TickImage = LegacyResources.SexyTickSmall;
+      this.CircleRedClose = LegacyResources.CircleRedClose;
 
       this.FontItemText = new Font(
         "Segoe UI",

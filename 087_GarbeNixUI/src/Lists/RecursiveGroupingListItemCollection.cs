@@ -102,6 +102,17 @@ namespace GarbeNix.UI.Lists
 		}
 
 		/// <summary>
+		/// A copy of the selected indexes, safe to walk while the selection changes.
+		/// </summary>
+		internal IList<int> SelectedIndicesSnapshot
+		{
+			get
+			{
+				return new List<int>(this._selectedIndexes.Keys);
+			}
+		}
+
+		/// <summary>
 		/// Recounts the visible rows on every read. The flat list is rebuilt only when the count
 		/// changes, so a reorder that keeps the same count leaves the old order in place.
 		/// </summary>

@@ -37,10 +37,10 @@ namespace NotebookDesigners
         /// <param name="text">The tooltip content.</param>
         /// <param name="markupLabel">The label used to measure markup content.</param>
         /// <returns>The properties of the tooltip window defining size, and shape.</returns>
-        public static ToolTipLayoutResult CalculateLayout(
+        public static ToolTipWindowLayout CalculateLayout(
             Graphics g,
             Font font,
-            ToolTipContent text,
+            ToolTipRequest text,
             ActiproSoftware.MarkupLabel.MarkupLabel markupLabel)
         {
             // we need to know how much space the internals need
@@ -119,7 +119,7 @@ namespace NotebookDesigners
             // The content rectangle is offset by both the image/margin padding and the anchor
             // space. For example, with a left image 32 wide and a pointer below, it starts at
             // (52,10).
-            return new ToolTipLayoutResult(
+            return new ToolTipWindowLayout(
                 new Rectangle(
                     displayPoint,
                     windowSize),

@@ -241,20 +241,20 @@ namespace GarbeNix.UI.PagedContainers
 			this._startPage = -1;
 			this._textColor = Color.White;
 
-			this._downButton = new InertButton(A.Glyphs.Down16, A.Glyphs.Down16Hot);
+			this._downButton = new InertButton(MetroImages.Down16, MetroImages.Down16Hot);
 			this._downButton.Click += OnDownButton;
 			this._downButton.Size = new Size(16, 16);
 			Controls.Add(this._downButton);
 
-			AddContextMenuItem(this._fileBasedTabContextMenu, Strings.Global_Save, A.Actions.Save16, delegate(T tabPage) { this.TabSaveRequested.Raise(this, new TabEventArgs<T>(tabPage)); });
-			AddContextMenuItem(this._fileBasedTabContextMenu, Strings.Global_Close, A.Glyphs.Close16Hot, this.CloseMenuItemClick);
+			AddContextMenuItem(this._fileBasedTabContextMenu, Strings.Global_Save, Resources.Save16, delegate(T tabPage) { this.TabSaveRequested.Raise(this, new TabEventArgs<T>(tabPage)); });
+			AddContextMenuItem(this._fileBasedTabContextMenu, Strings.Global_Close, MetroImages.Close16Hot, this.CloseMenuItemClick);
 			AddContextMenuItem(this._fileBasedTabContextMenu, Strings.Global_CloseAll, null, delegate(T _) { this.CloseAll(); });
 			AddContextMenuItem(this._fileBasedTabContextMenu, Strings.TabControl_CloseAllButThis, null, this.CloseAllButThis);
 			this._fileBasedTabContextMenu.Items.Add(new ToolStripSeparator());
-			this._fileBasedTabContextMenuCopyFullPath = AddContextMenuItem(this._fileBasedTabContextMenu, Strings.TabControl_CopyFullPath, A.Actions.Copy16, CopyFullPath);
-			this._fileBasedTabContextMenuOpenContainingFolder = AddContextMenuItem(this._fileBasedTabContextMenu, Strings.TabControl_OpenContainingFolder, A.Actions.Folder, OpenContainingFolder);
+			this._fileBasedTabContextMenuCopyFullPath = AddContextMenuItem(this._fileBasedTabContextMenu, Strings.TabControl_CopyFullPath, Resources.Copy16, CopyFullPath);
+			this._fileBasedTabContextMenuOpenContainingFolder = AddContextMenuItem(this._fileBasedTabContextMenu, Strings.TabControl_OpenContainingFolder, Resources.Folder, OpenContainingFolder);
 
-			AddContextMenuItem(this._nonFileBasedTabContextMenu, Strings.Global_Close, A.Glyphs.Close16Hot, this.CloseMenuItemClick);
+			AddContextMenuItem(this._nonFileBasedTabContextMenu, Strings.Global_Close, MetroImages.Close16Hot, this.CloseMenuItemClick);
 			AddContextMenuItem(this._nonFileBasedTabContextMenu, Strings.Global_CloseAll, null, delegate(T _) { this.CloseAll(); });
 			AddContextMenuItem(this._nonFileBasedTabContextMenu, Strings.TabControl_CloseAllButThis, null, this.CloseAllButThis);
 
@@ -1191,7 +1191,7 @@ namespace GarbeNix.UI.PagedContainers
 		/// <param name="page"></param>
 		protected virtual void HandleShowingTabPage(T page)
 		{
-			this.SuspendDrawing(page);
+			page.SuspendDrawing();
 			page.PerformLayout();
 			page.Show();
 
@@ -1204,7 +1204,7 @@ namespace GarbeNix.UI.PagedContainers
 				page.Focus();
 			}
 
-			this.ResumeDrawing(page, true);
+			page.ResumeDrawing(true);
 		}
 
 		protected virtual bool HideTabsCalculation()

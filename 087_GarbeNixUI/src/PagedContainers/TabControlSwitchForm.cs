@@ -72,7 +72,7 @@ namespace GarbeNix.UI.PagedContainers
             {
                 // Image indices match page indices. A page with no image gets a blank placeholder
                 // so the two lists stay aligned.
-                listViewImageList.Images.Add(_pageStack[i].Image ?? Resources.Blank);
+                listViewImageList.Images.Add(_pageStack[i].Image ?? Properties.Resources.Blank);
                 var item = new ListViewXItem();
 
                 var subItem = new ListViewXTextSubItem(_pageStack[i].DisplayTitle);

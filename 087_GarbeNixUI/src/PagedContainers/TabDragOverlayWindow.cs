@@ -63,7 +63,7 @@ namespace GarbeNix.UI.PagedContainers
             Width = tabRect.Width + 1 + pad;
             Height = tabRect.Height + 1;
 
-            Path = TabControlCore<T>.GetTabPath(_tabRect);
+            Path = TabControlCore<T>.CreateTabPolygon(_tabRect);
 
             StartPosition = FormStartPosition.Manual;
 

@@ -39,7 +39,7 @@ namespace GarbeNix.UI.Panels
 
             // The border is drawn on the window DC rather than e.Graphics, so it covers the full
             // Width by Height including the non-client edge, not just the client area.
-            if (BorderStyle == BorderStyle.FixedSingle)
+            if (BorderStyle == BorderStyle.FixedSingle && NativeMethods.IsAvailable)
             {
                 // Every DC obtained here is paired with the ReleaseDC call below, and the Graphics
                 // is disposed before the DC is released.

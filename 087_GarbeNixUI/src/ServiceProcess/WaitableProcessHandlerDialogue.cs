@@ -268,7 +268,7 @@ namespace GarbeNix.UI.ServiceProcess
             _cancelButton.FocusRectInhibited = false;
             _cancelButton.Font = new Font("Segoe UI", 9F);
             _cancelButton.ForceDesaturatedGlyph = false;
-            _cancelButton.Glyph = global::Resources.Glyphs.Cancel32;
+            _cancelButton.Glyph = Properties.Resources.Cancel32;
             _cancelButton.GlyphOffset = new Point(0, 0);
             _cancelButton.HotGlyph = null;
             _cancelButton.Location = new Point(395, 18);

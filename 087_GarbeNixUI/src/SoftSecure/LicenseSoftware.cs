@@ -315,21 +315,21 @@ namespace GarbeNix.UI.SoftSecure {
                 ClientLicenseManager.Instance.RefreshLicense();
             } else {
                 switch (response.Result) {
-                    case GarbeNix.Common.SoftSecure.Model.ActivationResult.Invalid:
-                        // For Invalid and unknown results, an entry shaped like a serial number
+                    case GarbeNix.Common.SoftSecure.Model.ActivationResult.KeyNotFound:
+                        // For KeyNotFound and unknown results, an entry shaped like a serial number
                         // gets the upgrade message instead of the generic one.
                         _activationFailedErrorMessageLabel.Text = Regex.IsMatch(_actKeyEdit.Text.Trim(), SerialNumberRegex) ? Properties.Strings.LicenseSoftware_The_serial_number_you_have_entered_is_not_able_to_be_upgraded_at_this_time__Please_contact_GarbeNix_to_receive_an_upgraded_activation_key_ : Properties.Strings.LicenseSoftwareFrm_The_activation_key_you_ve_entered_is_not_valid_;
                         break;
-                    case GarbeNix.Common.SoftSecure.Model.ActivationResult.Illegitimate:
+                    case GarbeNix.Common.SoftSecure.Model.ActivationResult.BundleDoesNotIncludeActivatingApp:
                         _activationFailedErrorMessageLabel.Text = Properties.Strings.LicenseSoftwareFrm_The_specified_activation_key_is_not_for_this_application_;
                         break;
-                    case GarbeNix.Common.SoftSecure.Model.ActivationResult.InUse:
+                    case GarbeNix.Common.SoftSecure.Model.ActivationResult.NoLicensesLeft:
                         _activationFailedErrorMessageLabel.Text = Properties.Strings.LicenseSoftwareFrm_There_are_no_licences_left_to_activate_this_application_;
                         break;
-                    case GarbeNix.Common.SoftSecure.Model.ActivationResult.Expired:
+                    case GarbeNix.Common.SoftSecure.Model.ActivationResult.LicenseExpired:
                         _activationFailedErrorMessageLabel.Text = Properties.Strings.LicenseSoftwareFrm_The_licence_has_expired_;
                         break;
-                    case GarbeNix.Common.SoftSecure.Model.ActivationResult.ServerFailed:
+                    case GarbeNix.Common.SoftSecure.Model.ActivationResult.ServiceUnavailable:
                         _activationFailedErrorMessageLabel.Text = Properties.Strings.LicenseSoftwareFrm_The_activation_service_is_currently_unavailable__Please_try_again_later_;
                         break;
 

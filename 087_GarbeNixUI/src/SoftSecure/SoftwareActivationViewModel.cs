@@ -65,7 +65,7 @@ namespace GarbeNix.UI.SoftSecure {
 
         public ObservableCollection<string> LicensedApplications { get; } = new ObservableCollection<string>();
 
-        public bool UserBasedActivationEnabled { get; } = AccountSettings.UserBasedActivationEnabled;
+        public bool UserBasedActivationEnabled { get; } = PwAccountStore.UserBasedActivationEnabled;
 
         public SoftwareActivationViewModel(string requestedApplicationCode, IDispatcher dispatcher, IDialogProvider dialogProvider,
             IClientLicenseManager clientLicenseManager, IActivationHandler activationHandler,ITokenProvider tokenProvider) {
@@ -102,8 +102,8 @@ namespace GarbeNix.UI.SoftSecure {
             // A name saved by an earlier activation wins over the machine name.
             _environmentIdentifier = string.IsNullOrEmpty(savedName) ? Environment.MachineName : savedName;
             _activationButtonCaption = Strings.LicenseSoftwareFrm_OK;
-            _userName = AccountSettings.UserName;
-            _password = AccountSettings.Password;
+            _userName = PwAccountStore.UserName;
+            _password = PwAccountStore.Password;
 
             _nextButtonCaptions[SoftwareActivationPage.ChooseMethod] = Strings.LicenseSoftwareFrm_OK;
             _nextButtonCaptions[SoftwareActivationPage.EnterActivationKey] = Strings.LicenseSoftware_Activate;
@@ -548,7 +548,7 @@ namespace GarbeNix.UI.SoftSecure {
                 // failure page.
                 _clientLicenseManager.RefreshLicense();
             }
-            else if(response.Result == ActivationResult.AmbiguousActivation) {
+            else if(response.Result == ActivationResult.ChoiceAvailable) {
                 KeyChoices.Clear();
                 // Choices are sorted by bundle name. ActivateChosenLicense later sends the chosen
                 // key through the normal key path.
@@ -557,23 +557,23 @@ namespace GarbeNix.UI.SoftSecure {
             }
             else {
                 switch(response.Result) {
-                case ActivationResult.UpgradeNotPermitted:
+                case ActivationResult.KeyNotFound:
                     // A key in the legacy serial format gets the serial-number message. Any other
                     // key gets the generic text.
                     LicensingErrorDescription = Regex.IsMatch(ActivationKey.Trim(), LegacyKeyPattern)
                         ? Strings.LicenseSoftware_The_serial_number_you_have_entered_is_not_able_to_be_upgraded_at_this_time__Please_contact_GarbeNix_to_receive_an_upgraded_activation_key_
                         : Strings.LicenseSoftwareFrm_The_activation_key_you_ve_entered_is_not_valid_;
                     break;
-                case ActivationResult.KeyNotApplicable:
+                case ActivationResult.BundleDoesNotIncludeActivatingApp:
                     LicensingErrorDescription = Strings.LicenseSoftwareFrm_The_specified_activation_key_is_not_for_this_application_;
                     break;
-                case ActivationResult.NoAvailableLicense:
+                case ActivationResult.NoLicensesLeft:
                     LicensingErrorDescription = Strings.LicenseSoftwareFrm_There_are_no_licences_left_to_activate_this_application_;
                     break;
-                case ActivationResult.KeyExpired:
+                case ActivationResult.LicenseExpired:
                     LicensingErrorDescription = Strings.LicenseSoftwareFrm_The_licence_has_expired_;
                     break;
-                case ActivationResult.ActivationServiceUnavailable:
+                case ActivationResult.ServiceUnavailable:
                     LicensingErrorDescription = Strings.LicenseSoftwareFrm_The_activation_service_is_currently_unavailable__Please_try_again_later_;
                     break;
                 default:
@@ -643,8 +643,8 @@ namespace GarbeNix.UI.SoftSecure {
             // Credentials are stored only when the box is ticked. Otherwise any values saved
             // earlier stay as they were.
             if(SaveAccountDetails) {
-                AccountSettings.UserName = UserName;
-                AccountSettings.Password = Password;
+                PwAccountStore.UserName = UserName;
+                PwAccountStore.Password = Password;
             }
            
             PersistedEnvironmentName.Name = EnvironmentIdentifier;

@@ -422,12 +422,6 @@ namespace GarbeNix.UI.SoftSecure
       foreach (var item in update.UpdateItems)
       {
         UpdateType updateType = item.UType;
-        // Workaround fixes have no category of their own and are listed and counted together with
-        // bug fixes.
-        if (updateType == UpdateType.WorkaroundFixed)
-        {
-          updateType = UpdateType.BugFixed;
-        }
 
         List<UpdateItem> categoryList;
         if (updateCategories.TryGetValue(updateType, out categoryList))
@@ -457,7 +451,7 @@ namespace GarbeNix.UI.SoftSecure
         // miscellaneous category.
         switch (pair.Key)
         {
-          case UpdateType.BugFixed:
+          case UpdateType.Fix:
             categoryBugFixed = currentCatTreeNode = new TreeNode(string.Format(CultureInfo.CurrentCulture, Strings.UpgradeAdvisorForm_Bugs_Fixed_0_, typeCount), 0, 0);
             break;
 
@@ -465,11 +459,11 @@ namespace GarbeNix.UI.SoftSecure
             categoryMisc = currentCatTreeNode = new TreeNode(string.Format(CultureInfo.CurrentCulture, Strings.UpgradeAdvisorForm_Miscellaneous_Changes_0_, typeCount), 1, 1);
             break;
 
-          case UpdateType.FeatureMinor:
+          case UpdateType.MinorFeature:
             categoryMinorFeatures = currentCatTreeNode = new TreeNode(string.Format(CultureInfo.CurrentCulture, Strings.UpgradeAdvisorForm_Minor_Features_0_, typeCount), 2, 2);
             break;
 
-          case UpdateType.FeatureMajor:
+          case UpdateType.MajorFeature:
             categoryMajorFeatures = currentCatTreeNode = new TreeNode(string.Format(CultureInfo.CurrentCulture, Strings.UpgradeAdvisorForm_Major_Features_0_, typeCount), 3, 3);
             break;
         }

@@ -77,7 +77,7 @@ namespace GarbeNix.UI.ToolTip
 
         #region CreateLayout
 
-        public static ToolTipWindowLayout CreateLayout(Graphics g, Font f, ToolTipParameters parameters, MarkupLabel markupLabel)
+        public static ToolTipWindowLayout CreateLayout(Graphics g, Font f, ToolTipRequest parameters, MarkupLabel markupLabel)
         {
             Padding internalPadding = GetInternalPadding(parameters.ContentImage);
             Size textSize = GetTextSize(parameters.Content, parameters.DisableWordWrap, g, f, internalPadding);

@@ -3,6 +3,7 @@ using System.Diagnostics.CodeAnalysis;
 using System.Windows.Forms;
 using GarbeNix.UI.Events;
 using NotebookDesigners;
+using GarbeNix.UI.Helper;
 using Point = System.Drawing.Point;
 using Color = System.Drawing.Color;
 using SystemColors = System.Drawing.SystemColors;

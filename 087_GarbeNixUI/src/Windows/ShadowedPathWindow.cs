@@ -5,6 +5,7 @@ using System.Drawing.Drawing2D;
 using System.Drawing.Imaging;
 using System.Windows.Forms;
 using NotebookDesigners;
+using GarbeNix.UI.Helper;
 
 namespace GarbeNix.UI.Windows
 {

@@ -503,7 +503,7 @@ namespace GarbeNix.UI.Wizard
         {
             get
             {
-                var size = ButtonImages._17_x_17_x_16m___expand_left.Size;
+                var size = Properties.ImageResources._17_x_17_x_16m___expand_left.Size;
                 size.Width += _extraButtonsPadding.Vertical;
                 size.Height += _extraButtonsPadding.Horizontal;
                 return size;
@@ -1250,8 +1250,8 @@ namespace GarbeNix.UI.Wizard
         {
             var changeModeBtn = ChangeModeButtonRect;
             var image = _minimumMode
-            	? ButtonImages._17_x_17_x_16m___expand_right
-            	: ButtonImages._17_x_17_x_16m___expand_left;
+            	? Properties.ImageResources._17_x_17_x_16m___expand_right
+            	: Properties.ImageResources._17_x_17_x_16m___expand_left;
             var placementRectangle = changeModeBtn.ApplyPadding(_extraButtonsPadding);
 
             graphics.DrawImageUnscaled(image, placementRectangle);

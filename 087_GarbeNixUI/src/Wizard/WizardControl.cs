@@ -312,6 +312,16 @@ namespace GarbeNix.UI.Wizard
         }
 
         /// <summary>
+        /// Set by <see cref="Helper.GlassHelper.ExtendGlass"/> when the form's frame is extended
+        /// behind the chunky tabs; GlassForm is that form.
+        /// </summary>
+        [Browsable(false)]
+        public bool GlassMode { get; set; }
+
+        [Browsable(false)]
+        public Form GlassForm { get; set; }
+
+        /// <summary>
         /// The width of the chunky tabs
         /// </summary>
         [Category("Chunky tabs")]
@@ -876,7 +886,7 @@ finally
 
 
                 // determine direction
-                WizardPageChangeDirection direction = (currIndex > newIndex) ? WizardPageChangeDirection.Backwards : WizardPageChangeDirection.Forwards;
+                WizardPageChangeDirection direction = (currIndex > newIndex) ? WizardPageChangeDirection.Backward : WizardPageChangeDirection.Forward;
 
                 // The start page lets a handler tell a multi-step jump from a single step, since
                 // CurrentPage changes at every step of the walk.

@@ -7,7 +7,7 @@ namespace GarbeNix.UI.TreeView.Managed
 
     using GarbeNix.Common.Collections.Generic;
     using GarbeNix.Common.Events;
-    using GarbeNix.Common.Helper.EventHandlerExtensions;
+    using static GarbeNix.Common.Helper.EventHandlerExtensions;
 
     /// <summary>
     /// Model tree node collection

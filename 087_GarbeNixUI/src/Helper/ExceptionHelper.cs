@@ -1,0 +1,28 @@
+using System;
+using System.Text;
+
+namespace GarbeNix.Common.Helper
+{
+    /// <summary>
+    /// The messages of an exception and of each inner exception, one a line. Internal here, so
+    /// that it does not clash with GarbeNix.Common should Common come to declare it.
+    /// </summary>
+    internal static class ExceptionHelper
+    {
+        public static string GetUnwoundMessages(this Exception exception)
+        {
+            var builder = new StringBuilder();
+            for (Exception current = exception; current != null; current = current.InnerException)
+            {
+                if (builder.Length > 0)
+                {
+                    builder.AppendLine();
+                }
+
+                builder.Append(current.Message);
+            }
+
+            return builder.ToString();
+        }
+    }
+}
