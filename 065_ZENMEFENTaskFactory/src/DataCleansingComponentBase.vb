@@ -1302,7 +1302,7 @@ Public Class DataCleansingComponentBase
 
         If m_CurrentColumn.IsValueCached Then
             Select Case m_CurrentColumn.DataType
-                Case DataTypeEnum.WideText, DataTypeEnum.BlobText 'Blob...arg!
+                Case DataTypeEnum.DT_NTEXT, DataTypeEnum.DT_TEXT 'Blob...arg!
                     ' Wide and blob text is turned into bytes with Encoding.Default, the machine's
                     ' ANSI code page. Characters outside that code page are not kept exactly as
                     ' they were.

@@ -204,7 +204,7 @@ Public Class DynamicFlowHelper
             Throw New ArgumentException("The dynamicFlow can have one and only one Placeholder Source component.", "dynamicFlow")
         End If
 
-        For Each placeholderSource In placeholderSources
+        For Each placeholderSource As IDTSComponentMetaData100 In placeholderSources
             ' The checks above guarantee exactly one item, so this runs once.
             dynamicFlowOutput = placeholderSource.OutputCollection(0)
         Next

@@ -116,7 +116,7 @@ Public Class EmailColumnFilter
 
         Dim findResult As Boolean = False
 
-        For Each filter In filters
+        For Each filter As String In filters
             Select Case FilterType
                 Case "Contains"
                     If value.ToLower().Contains(filter.ToLower()) Then findResult = True

@@ -62,9 +62,10 @@ Public Class Enums
 #Region "Email"
 
     ''' <summary>
-    ''' There is no member for 0, so a field left at its default matches none of these members.
+    ''' Undefined (0) is the value of a field left at its default: no account type chosen.
     ''' </summary>
     Public Enum MailAccountTypeEnum
+        Undefined = 0
 
         ''' <summary>
         ''' Pop3 Account Type
@@ -164,6 +165,7 @@ Public Class Enums
 #Region "Compression"
 
     Public Enum CompressionTypeEnum
+        None = 0
         Zip = 1
         GZip = 2
         Bz2 = 3
@@ -183,6 +185,7 @@ Public Class Enums
     End Enum
 
     Public Enum CompressionTaskActionEnum
+        None = 0
         Compress = 1
         Decompress = 2
     End Enum
@@ -192,10 +195,11 @@ Public Class Enums
 #Region "SFTP"
 
     ''' <summary>
-    ''' The members are grouped by kind, not by value, and the values cover 1 to 12 with no gaps.
-    ''' Add a new action with the next free number rather than by its position in the list.
+    ''' The members are grouped by kind, not by value; NotSet (0) means no action chosen, and the
+    ''' actions cover 1 to 12 with no gaps. Add a new action with the next free number.
     ''' </summary>
     Public Enum TaskActionEnum
+        NotSet = 0
         Upload_file_to_server = 1
         Upload_directory_to_server = 6
         Download_file_from_server = 2
@@ -434,6 +438,8 @@ Public Class Enums
         <Description("Redirect Row to Error Output")> Redirect_Row_to_Error_Output = 2
         <Description("Output Truncated Data (Only For String Datatypes)")> Output_Truncated_Data = 3
         <Description("Fail Component")> Fail_Component = 4
+        <Description("Use the error disposition set on each column")> Use_ErrorRowDispositionSetting_OnProperty = 5
+        <Description("Use the truncation disposition set on each column")> Use_TruncationRowDispositionSetting_OnProperty = 6
     End Enum
 
     <Serializable()>

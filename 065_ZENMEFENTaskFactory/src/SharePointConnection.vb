@@ -278,7 +278,7 @@ Public Class SharePointConnection
         ' GetUserRealm reports how the user's domain signs in. "Federated" means the password
         ' has to go to the domain's own STS, found through MEXURL. Any other value sends the
         ' user name and password straight to extSTS.srf.
-        Dim loginXml As XmlDocument = SharedMethods.GetSoapResponseXml(String.Format("https://login.microsoftonline.com/GetUserRealm.srf?login={0}&xml=1", Security.SecurityElement.Escape(ServerUserName)), Nothing, Nothing)
+        Dim loginXml As XmlDocument = SharedMethods.GetSoapResponseXml(String.Format("https://login.microsoftonline.com/GetUserRealm.srf?login={0}&xml=1", System.Security.SecurityElement.Escape(ServerUserName)), Nothing, Nothing)
 
         If loginXml.DocumentElement.SelectSingleNode("NameSpaceType").InnerText = "Federated" Then
             Dim _mexURL As String = loginXml.DocumentElement.SelectSingleNode("MEXURL").InnerText
@@ -318,7 +318,7 @@ Public Class SharePointConnection
 						</t:RequestSecurityToken>
 					</s:Body>
 				</s:Envelope>
-				", ServerUserName, Security.SecurityElement.Escape(ServerPassword), ServerURL)
+				", ServerUserName, System.Security.SecurityElement.Escape(ServerPassword), ServerURL)
 
             ' The format labels such as {0:user} are ignored for string arguments and act as
             ' plain {0}. Because the template passes through String.Format, any literal brace
@@ -373,7 +373,7 @@ Public Class SharePointConnection
 					<o:Username>{0:user}</o:Username>
 					<o:Password>{1:pwd}</o:Password>
 				</o:UsernameToken>
-			", Security.SecurityElement.Escape(ServerUserName), Security.SecurityElement.Escape(ServerPassword))
+			", System.Security.SecurityElement.Escape(ServerUserName), System.Security.SecurityElement.Escape(ServerPassword))
         Dim sTSlogin As String = String.Format("
 				<s:Envelope xmlns:s=""http://www.w3.org/2003/05/soap-envelope""
 				  xmlns:a=""http://www.w3.org/2005/08/addressing""
@@ -485,7 +485,7 @@ Public Class SharePointConnection
             ' deployment type.
             If String.IsNullOrEmpty(_serverUserName) Then
                 SetDefaultWinAuthLoginForServices()
-            ElseIf DeploymentType = Enums.SharepointDeploymentType.OnPremise Then
+            ElseIf DeploymentType = Enums.SharepointDeploymentType.Premise Then
                 SetBasicAuthLoginForServices()
 
             ElseIf DeploymentType = Enums.SharepointDeploymentType.Online Then

@@ -700,7 +700,7 @@ Partial Public Class SharedMethods
 
         For Each cm As ColumnMapping In columnMappings
             'Escape "&" and other special characters and append the mapping XML to the total XML
-            sbFieldMapping.AppendFormat(MAPPING_XML_TEMPLATE, Security.SecurityElement.Escape(cm.InputColumn), Security.SecurityElement.Escape(cm.DestinationColumn), cm.IsKey, cm.IsDestinationIdentity)
+            sbFieldMapping.AppendFormat(MAPPING_XML_TEMPLATE, System.Security.SecurityElement.Escape(cm.InputColumn), System.Security.SecurityElement.Escape(cm.DestinationColumn), cm.IsKey, cm.IsDestinationIdentity)
         Next
 
         If sbFieldMapping.Length > 0 Then
@@ -1474,5 +1474,23 @@ Partial Public Class SharedMethods
             val = cmd.ExecuteNonQuery()
         End If
         Return val
+    End Function
+    ''' <summary>
+    ''' The database connection behind a connection manager: what an ADO.NET (or SQLMOBILE) manager
+    ''' acquires, or the OLE DB connection that any other database manager opens for its schema.
+    ''' Returns Nothing for a manager that holds no database connection.
+    ''' </summary>
+    Public Shared Function GetConnectionFromConnectionManager(manager As ConnectionManager) As DbConnection
+        If manager Is Nothing Then
+            Return Nothing
+        End If
+        If manager.CreationName.Contains("ADO") OrElse manager.CreationName.Equals("SQLMOBILE", StringComparison.Ordinal) Then
+            Return TryCast(manager.AcquireConnection(Nothing), DbConnection)
+        End If
+        Dim parameters As IDTSConnectionManagerDatabaseParameters100 = TryCast(manager.InnerObject, IDTSConnectionManagerDatabaseParameters100)
+        If parameters Is Nothing Then
+            Return Nothing
+        End If
+        Return TryCast(parameters.GetConnectionForSchema(), OleDbConnection)
     End Function
 End Class

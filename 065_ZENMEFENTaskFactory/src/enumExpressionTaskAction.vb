@@ -9,4 +9,5 @@ Public Enum enumExpressionTaskAction
     ReplacePlaceholder
     ExecuteFunction
     SetConnectionProperty
+    SetVariableProperty
 End Enum

@@ -11,5 +11,10 @@ namespace GarbeNix.Common.Rest
         Tls = 192,
         Tls11 = 768,
         Tls12 = 3072,
+
+        // Other names callers use for the same settings.
+        SystemDefault = Default,
+        DefaultToTls12IfDotNetIsBefore45 = Default,
+        ForceTls12 = Tls12,
     }
 }

@@ -211,7 +211,7 @@ Namespace SalesForceSource
 
             If String.IsNullOrEmpty(ComponentMetaData.CustomPropertyCollection("QueryStatement").Value.ToString()) Then
                 ErrorSupport.FireErrorWithArgs(-1073548540, False, "QueryStatement was not specified")
-                Return DTSValidationStatus.VS_ERROR
+                Return DTSValidationStatus.VS_ISBROKEN
             End If
 
             If ComponentMetaData.OutputCollection(0).ExternalMetadataColumnCollection.Count = 0 Then
@@ -947,7 +947,7 @@ Namespace SalesForceSource
             Dim scale As Integer = Nothing
             Dim codepage As Integer = Nothing
 
-            GetDtsTypeFromField(field.Value, dtsType, len, precision, scale, codepage)
+            GetMetaDataFromField(field.Value, dtsType, len, precision, scale, codepage)
 
 
             Dim externalCol As IDTSExternalMetadataColumn100
@@ -1129,7 +1129,7 @@ Namespace SalesForceSource
         Private Function GetSoapTypeFromEnum(ByVal type As String) As sforce.soapType
             Dim fi As soapType = sforce.soapType.xsdstring
             Dim fcType As Type = GetType(sforce.soapType)
-            For Each val In [Enum].GetValues(fcType)
+            For Each val As Object In [Enum].GetValues(fcType)
                 Dim attr As XmlEnumAttribute = DirectCast((fcType.GetField(val.ToString())).GetCustomAttributes(GetType(XmlEnumAttribute), True)(0), XmlEnumAttribute)
                 If attr.Name.Equals(type, StringComparison.OrdinalIgnoreCase) Then
                     fi = DirectCast(val, soapType)

@@ -1,7 +1,7 @@
 Imports ZENMEFEN.TaskFactory
 Namespace Global.A
 Class OfflineRowsDataReader
-    Inherits c7091c6f255d6ac80e0099d75571ce60a
+    Inherits SqlPipelineBufferBulkCopyReader
 
     Private offlineRows() As DataRow
     ''' <summary>
@@ -16,7 +16,7 @@ Class OfflineRowsDataReader
         offlineRows = rows
         ' Resetting before the write call lets a new batch start again at its first row.
         currentOfflineRowIndex = -1
-        c5c36b06766f4e7fc6ad26ef0eaf9e0e4.WriteToServer(rows)
+        SqlBulkCopy.WriteToServer(rows)
     End Sub
 
 
@@ -47,11 +47,11 @@ Class OfflineRowsDataReader
         Return returnValue
     End Function
     Public Overrides Function GetString(ByVal i As Integer) As String
-        ce6b835fb3edd5423dde63cec526394e0(i)
+        ThrowOnBadColumnIndex(i)
         Dim value As String
-        Dim colIndex As Integer = c2195842a1caa68155a8c589bbe2d7d2b(i)
+        Dim colIndex As Integer = ColumnPositions(i)
 
-        If cb50b3b9e5ccf3ce3c1537bdb3d0bfad7(i) Is GetType(String) Then
+        If ColumnTypes(i) Is GetType(String) Then
             value = Convert.ToString(offlineRows(currentOfflineRowIndex)(colIndex))
         Else
             value = Convert.ToString(GetValueSpecial(colIndex))
@@ -59,18 +59,18 @@ Class OfflineRowsDataReader
         Return value
     End Function
     Public Overrides Function GetValue(ByVal i As Integer) As Object
-        ce6b835fb3edd5423dde63cec526394e0(i)
-        Dim colIndex As Integer = c2195842a1caa68155a8c589bbe2d7d2b(i)
+        ThrowOnBadColumnIndex(i)
+        Dim colIndex As Integer = ColumnPositions(i)
         Return GetValueSpecial(colIndex)
     End Function
     Public Overrides Function GetValues(ByVal values() As Object) As Integer
         Dim length As Integer = values.Length
         ' Fills at most this many slots and returns the count filled.
-        If length > c17995b22905d36685765790a76356954 Then
-            length = c17995b22905d36685765790a76356954
+        If length > ColumnCount Then
+            length = ColumnCount
         End If
         For i As Integer = 0 To length - 1 Step 1
-            Dim colIndex As Integer = c2195842a1caa68155a8c589bbe2d7d2b(i)
+            Dim colIndex As Integer = ColumnPositions(i)
             values(i) = GetValueSpecial(colIndex)
         Next
         Return length

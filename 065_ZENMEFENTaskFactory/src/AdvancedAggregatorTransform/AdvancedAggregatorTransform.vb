@@ -77,9 +77,9 @@ Namespace AdvancedAggregatorTransform
             End If
 
             Dim errorText As String = String.Empty
-            ' Skipped when wildcards are in use; otherwise a failed check fires error code 8 with
+            ' Skipped when IsSortedInput is set; otherwise a failed check fires error code 8 with
             ' the text the check filled in and marks the component broken.
-            If (Me.IsWildCards = False AndAlso ValidateForSortedInputs(Me.ExpressionMode, errorText, Me.ExpressionColumns, Me.ComponentMetaData) = False) Then
+            If (Me.GetIsSortedInput() = False AndAlso ValidateForSortedInputs(Me.ExpressionMode, errorText, Me.ExpressionColumns, Me.ComponentMetaData) = False) Then
                 ComponentMetaData.FireError(8, ComponentMetaData.Name, errorText, "", 0, False)
                 Return DTSValidationStatus.VS_ISBROKEN
             End If

@@ -34,7 +34,7 @@ Namespace AdvancedExecutePackageTask
         Private _packagePassword As String = String.Empty
         Private _connectionManager As String = String.Empty
         Private _catalogEnvironment As String = String.Empty
-        Private _catalogExecutionMode As ZENMEFEN.TaskFactory.AdvancedExecutePackageTask.Enums.SsisCatalogExecutionMode
+        Private _catalogExecutionMode As Enums.SsisCatalogExecutionMode
         Private _runIn32BitMode As Boolean
 #End Region
 
@@ -127,11 +127,11 @@ Namespace AdvancedExecutePackageTask
         End Property
 
         <TaskProperty()> _
-        Public Property CatalogExecutionMode() As ZENMEFEN.TaskFactory.AdvancedExecutePackageTask.Enums.SsisCatalogExecutionMode
+        Public Property CatalogExecutionMode() As Enums.SsisCatalogExecutionMode
             Get
                 Return _catalogExecutionMode
             End Get
-            Set(ByVal value As ZENMEFEN.TaskFactory.AdvancedExecutePackageTask.Enums.SsisCatalogExecutionMode)
+            Set(ByVal value As Enums.SsisCatalogExecutionMode)
                 _catalogExecutionMode = value
             End Set
         End Property
@@ -155,7 +155,7 @@ Namespace AdvancedExecutePackageTask
         ''' "Finance", project "Loads" and package "Daily.dtsx". The first part is never used,
         ''' because the catalog is always "SSISDB".
         ''' </summary>
-        Private Function GetPackageInfo(ByVal connections As Connections) As PackageInfo
+        Private Function GetPackageInfo(ByVal connections As Connections) As Microsoft.SqlServer.Management.IntegrationServices.PackageInfo
             Dim name = PackagePath.Trim()
             If name.StartsWith("\") Then
                 name = PackagePath.Substring(1)
@@ -211,8 +211,8 @@ Namespace AdvancedExecutePackageTask
         Private Function ExecuteCatalogPackage(connections As Connections, variableDispenser As VariableDispenser, componentEvents As IDTSComponentEvents, selectedEnvironment As EnvironmentInfo) As DTSExecResult
             Dim execResult As DTSExecResult
             Try
-                Dim catalogPackage As PackageInfo = GetPackageInfo(connections)
-                Dim executionParameters As Collection(Of PackageInfo.ExecutionValueParameterSet) = CreateExecutionParameters(variableDispenser, selectedEnvironment)
+                Dim catalogPackage As Microsoft.SqlServer.Management.IntegrationServices.PackageInfo = GetPackageInfo(connections)
+                Dim executionParameters As Collection(Of Microsoft.SqlServer.Management.IntegrationServices.PackageInfo.ExecutionValueParameterSet) = CreateExecutionParameters(variableDispenser, selectedEnvironment)
                 Dim environmentReference As EnvironmentReference = GetEnvironmentReference(catalogPackage, CatalogEnvironment)
                 Dim executionId As Long = catalogPackage.Execute(RunIn32BitMode, environmentReference, executionParameters)
                 Dim ssisCatalog As Catalog = GetIntegrationServices(connections).Catalogs("SSISDB")
@@ -256,7 +256,7 @@ Namespace AdvancedExecutePackageTask
         ''' case the folder is taken from the second segment of PackagePath. Nothing is returned
         ''' when no environment is set.
         ''' </summary>
-        Private Function GetEnvironmentReference(catalogPackage As PackageInfo, environmentName As String) As EnvironmentReference
+        Private Function GetEnvironmentReference(catalogPackage As Microsoft.SqlServer.Management.IntegrationServices.PackageInfo, environmentName As String) As EnvironmentReference
             Dim reference As EnvironmentReference
             If catalogPackage Is Nothing OrElse String.IsNullOrEmpty(environmentName) Then
                 reference = Nothing
@@ -298,8 +298,8 @@ Namespace AdvancedExecutePackageTask
         ''' Only Write and Read_And_Write variable mappings become server parameters. Server runs
         ''' never read values back, because Execute returns before RetrieveVariableMappings.
         ''' </summary>
-        Private Function CreateExecutionParameters(variableDispenser As VariableDispenser, selectedEnvironment As EnvironmentInfo) As Collection(Of PackageInfo.ExecutionValueParameterSet)
-            Dim executionParameters As New Collection(Of PackageInfo.ExecutionValueParameterSet)
+        Private Function CreateExecutionParameters(variableDispenser As VariableDispenser, selectedEnvironment As EnvironmentInfo) As Collection(Of Microsoft.SqlServer.Management.IntegrationServices.PackageInfo.ExecutionValueParameterSet)
+            Dim executionParameters As New Collection(Of Microsoft.SqlServer.Management.IntegrationServices.PackageInfo.ExecutionValueParameterSet)
 
             For Each m As MappingCollection.mappingRecord In Mappings
                 If String.Compare(m.MappingType, "Variable", StringComparison.Ordinal) = 0 Then
@@ -307,7 +307,7 @@ Namespace AdvancedExecutePackageTask
                     Dim sourceObject As String = m.SourceObject
 
                     If m.MappingDirection = Enums.AdvancedPackageMappingDirection.Read_And_Write_Variable_From_Child_Package OrElse m.MappingDirection = Enums.AdvancedPackageMappingDirection.Write_Variable_To_Child_Package Then
-                        Dim parameterSet As New PackageInfo.ExecutionValueParameterSet()
+                        Dim parameterSet As New Microsoft.SqlServer.Management.IntegrationServices.PackageInfo.ExecutionValueParameterSet()
                         ' The target's prefix selects the object type: "$Package::" gives 30 and
                         ' "$Project::" gives 20. The prefix is removed so only the bare name is
                         ' sent. A target with neither prefix keeps the default ObjectType.
@@ -333,7 +333,7 @@ Namespace AdvancedExecutePackageTask
         ''' 110 raises a warning and 120 or 130 raise an error. Any other value, including Nothing,
         ''' raises information, because a comparison with a null Short? is not True.
         ''' </summary>
-        Private Sub ReportOperationMessages(catalogPackage As PackageInfo, execution As ExecutionOperation, ssisCatalog As Catalog, processedMessageIds As List(Of Long), componentEvents As IDTSComponentEvents)
+        Private Sub ReportOperationMessages(catalogPackage As Microsoft.SqlServer.Management.IntegrationServices.PackageInfo, execution As ExecutionOperation, ssisCatalog As Catalog, processedMessageIds As List(Of Long), componentEvents As IDTSComponentEvents)
             Dim operations = From op In ssisCatalog.Operations Where op.Id = execution.Id Select op
 
             For Each currentOperation As Operation In operations

@@ -256,7 +256,7 @@ Namespace CompressionTask
 
                     Dim connectionUsageType As DTSFileConnectionUsageType = GetFileUsageType(_source)
                     If Not connectionUsageType = DTSFileConnectionUsageType.CreateFile AndAlso _
-                       Not connectionUsageType = DTSFileConnectionUsageType.ExistingFile Then
+                       Not connectionUsageType = DTSFileConnectionUsageType.FileExists Then
 
                         componentEvents.FireError(0, "Validate", "GZip, Bz2 and Z file types can only be used with file manager that have a usage type of Create File or Existing File. Directories cannot be used.", String.Empty, 0)
                         Return DTSExecResult.Failure
@@ -269,7 +269,7 @@ Namespace CompressionTask
 
                     Dim connectionUsageType As DTSFileConnectionUsageType = GetFileUsageType(_source)
                     If Not connectionUsageType = DTSFileConnectionUsageType.CreateFile AndAlso _
-                       Not connectionUsageType = DTSFileConnectionUsageType.ExistingFile Then
+                       Not connectionUsageType = DTSFileConnectionUsageType.FileExists Then
 
                         componentEvents.FireError(0, "validate", "gzip, bz2 and z file types can only be used with file manager that have a usage type of create file or existing file. directories cannot be used.", String.Empty, 0)
                         Return DTSExecResult.Failure
@@ -285,7 +285,7 @@ Namespace CompressionTask
 
                     Dim connectionUsageType As DTSFileConnectionUsageType = GetFileUsageType(_destination)
                     If connectionUsageType = DTSFileConnectionUsageType.CreateFile OrElse _
-                       connectionUsageType = DTSFileConnectionUsageType.ExistingFile Then
+                       connectionUsageType = DTSFileConnectionUsageType.FileExists Then
 
                     Else
                         componentEvents.FireError(0, "validate", "the destination connection manager must have a usage type of create file or existing file. directories cannot be used for the destination.", String.Empty, 0)
@@ -301,7 +301,7 @@ Namespace CompressionTask
                     If _compressionType = Enums.CompressionTypeEnum.Zip Then
                         Dim connectionUsageType As DTSFileConnectionUsageType = GetFileUsageType(_destination)
                         If connectionUsageType = DTSFileConnectionUsageType.CreateFolder OrElse _
-                           connectionUsageType = DTSFileConnectionUsageType.ExistingFolder Then
+                           connectionUsageType = DTSFileConnectionUsageType.FolderExists Then
 
                         Else
                             componentEvents.FireError(0, "validate", "the destination connection manager must have a usage type of create folder or existing folder.", String.Empty, 0)
@@ -311,7 +311,7 @@ Namespace CompressionTask
                         ' Bz2 and Z extract to a single file.
                         Dim connectionUsageType As DTSFileConnectionUsageType = GetFileUsageType(_destination)
                         If connectionUsageType = DTSFileConnectionUsageType.CreateFile OrElse _
-                           connectionUsageType = DTSFileConnectionUsageType.ExistingFile Then
+                           connectionUsageType = DTSFileConnectionUsageType.FileExists Then
                             'pass
                         Else
                             componentEvents.FireError(0, "validate", "the destination connection manager must have a usage type of create file or existing file for bz2 and z compression.", String.Empty, 0)

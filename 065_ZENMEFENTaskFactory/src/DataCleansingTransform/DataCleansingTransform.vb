@@ -91,7 +91,7 @@ Partial Public Class DataCleansingTransform
                     ' leaves BufferColumnIndex and Cache unset.
                     Dim l_Col As Integer = BufferManager.FindColumnByLineageID(bufferID, inputColumn.LineageID)
                     l_dccolum.BufferColumnIndex = l_Col
-                    If dcAction <> Enums.DataCleansingActionEnum.None Then
+                    If dcAction <> Enums.DataCleansingActionEnum.NoAction Then
                         If l_dccolum.ActionParameters IsNot Nothing Then
                             If l_dccolum.ActionParameters.Count > 0 Then
                                 ' The cache is created only for columns with at least one

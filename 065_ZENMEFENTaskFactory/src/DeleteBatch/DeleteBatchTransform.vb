@@ -399,7 +399,7 @@ Namespace DeleteBatch
             Dim input As IDTSInput100 = ComponentMetaData.InputCollection(0)
 
             'New Columns
-            Dim SchemaColumns As List(Of String) = (From c In destinationSchemaTable Select c.Item("ColumnName").ToString()).ToList()
+            Dim SchemaColumns As List(Of String) = (From c In destinationSchemaTable Select ColumnName = c.Item("ColumnName").ToString()).ToList()
 
             For Each col As String In SchemaColumns
                 Dim exists As Boolean = False

@@ -19,7 +19,7 @@ Namespace ErrorOutputDescription
     Public Class ErrorOutputDescription
         Inherits BasePipelineComponent
 
-        Dim columnInfos() As ColumnInfo
+        Dim columnInfos() As Global.ZENMEFEN.TaskFactory.ErrorOutputDescription.ColumnInfo
         Dim _virtualInputColumns As VirtualInputColumns
         ''' <summary>
         ''' One slot per input, indexed by input position, holding -1 where the column wasn't found.
@@ -599,7 +599,7 @@ Namespace ErrorOutputDescription
 
                 For x As Integer = 0 To infoTemp.Length - 2
                     Dim singlevalue As String() = infoTemp(x).Split(":")
-                    columnInfos(x) = New ColumnInfo()
+                    columnInfos(x) = New Global.ZENMEFEN.TaskFactory.ErrorOutputDescription.ColumnInfo()
 
                     ' The lineage ID carries a '#' because the property has ContainsID set, and
                     ' the '#' is stripped before parsing. An entry with fewer than four fields, or

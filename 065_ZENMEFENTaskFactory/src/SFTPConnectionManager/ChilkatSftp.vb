@@ -124,7 +124,7 @@ Namespace SFTPConnectionManager
                 Throw New SftpConnectionFailedException(String.Format(CultureInfo.InvariantCulture, "Could not connect to {0} on port {1}. Error was '{2}", Host, Port, _sftp.LastErrorText))
             End If
 
-            If AuthenticationMode = SFTPAuthenticationMode.Password Then
+            If AuthenticationMode = SFTPAuthenticationMode.ByPassword Then
                 If Not _sftp.AuthenticatePw(Username, Password) Then
                     Throw New SftpConnectionFailedException(String.Format(CultureInfo.InvariantCulture, "Could not authenticate user {0}", Username))
                 End If
@@ -222,7 +222,7 @@ Namespace SFTPConnectionManager
             End If
         End Sub
 
-        Public Sub DownloadRemoteFile(ByVal localFile As String, ByVal remoteFile As String)
+        Public Sub DownloadRemoteFile(ByVal localFile As String, ByVal remoteFile As String) Implements ISftpConnection.DownloadRemoteFile
             EnsureConnected()
             Dim hFile As String = _sftp.OpenFile(remoteFile, "readOnly", "openExisting")
             If hFile Is Nothing Then

@@ -55,7 +55,7 @@ Public Class SFTPConnection
     Private Sub SetupConnectionObject(ByVal connType As Enums.ConnectionTypeEnum)
         If connType = Enums.ConnectionTypeEnum.SFTP__SSH_FTP Then
             mConnection = New ChilkatSftp()
-            mConnection.ConnectionType = ZENMEFEN.TaskFactory.SFTP.ConnectionType.SFTP
+            mConnection.ConnectionType = ZENMEFEN.TaskFactory.SFTP.ConnectionType.SFTP__SSH_FTP
         Else
             mConnection = New ZENMEFEN.TaskFactory.SFTP.EdtFtpNetProSftp()
             mConnection.ConnectionType = connType

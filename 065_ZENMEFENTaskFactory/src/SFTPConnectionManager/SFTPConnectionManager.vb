@@ -199,14 +199,14 @@ Namespace SFTPConnectionManager
                 If Me.m_connection IsNot Nothing Then
                     If Me.m_connection.IsConnected Then
                         ' ReuseConnection is switched off while Disconnect runs. The Finally puts
-                        ' the saved value back even if Disconnect throws, unless the connection
-                        ' reports ForceDisconnected.
+                        ' the saved value back even if Disconnect throws, unless Disconnect
+                        ' dropped the backend (IsNull).
                         Dim reuseConnection As Boolean = Me.m_connection.ReuseConnection
                         Me.m_connection.ReuseConnection = False
                         Try
                             m_connection.Disconnect()
                         Finally
-                            If Not Me.m_connection.ForceDisconnected Then
+                            If Not Me.m_connection.IsNull Then
                                 Me.m_connection.ReuseConnection = reuseConnection
                             End If
                         End Try

@@ -931,7 +931,7 @@ Namespace SFTPTask
                                                ftpClient As SFTPConnectionManager.SFTPConnection)
             'Recurse
             Dim dirs As String() = IO.Directory.GetDirectories(localPath)
-            For Each dir In dirs
+            For Each dir As String In dirs
                 Dim directoryName As String
                 directoryName = dir.Substring(dir.LastIndexOf("\", StringComparison.Ordinal) + 1)
                 If Not String.IsNullOrEmpty(remoteUploadPath) Then

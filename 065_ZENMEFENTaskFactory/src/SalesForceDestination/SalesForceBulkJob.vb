@@ -24,7 +24,7 @@ Namespace SalesForceDestination
 
             ' RegisterPrefix is process-wide, so every later https WebRequest.Create in this
             ' process goes through Tls12WebRequestCreate.
-            If Not GarbeNix.Common.SharedMethods.IsNet45Installed Then
+            If Not SharedMethods.IsNet45Installed Then
                 WebRequest.RegisterPrefix("https://", New Tls12WebRequestCreate())
             End If
 

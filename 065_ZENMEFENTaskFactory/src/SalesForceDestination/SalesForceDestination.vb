@@ -306,7 +306,7 @@ Public Class SalesForceDestination
             Dim sfPrecision As Integer = 0
             Dim sfScale As Integer = 0
             Dim sfCodePage As Integer = 0
-            SalesForceConnectionManager.SalesForceConnection.GetBufferTypeFromAPIType(field, sfType, sfLength, sfPrecision, sfScale, sfCodePage)
+            SalesForceConnectionManager.SalesForceConnection.GetMetaDataFromField(field, sfType, sfLength, sfPrecision, sfScale, sfCodePage)
 
             Dim input = SalesForceInput.ExternalMetadataColumnCollection.[New]()
             input.Name = field.name

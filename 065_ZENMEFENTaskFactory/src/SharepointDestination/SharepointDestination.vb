@@ -610,7 +610,7 @@ Public Class SharepointDestination
             Dim precision = 0
             Dim scale = 0
             Dim codepage = 0
-            SharePointConnection.ApplyColumnTypeProperties(colEl, colDataType, length, precision, scale, codepage)
+            SharePointConnection.GetFieldDataType(colEl, colDataType, length, precision, scale, codepage)
 
             Dim newCol As IDTSExternalMetadataColumn100 = ippc.ExternalMetadataColumnCollection.[New]()
             newCol.Name = outName

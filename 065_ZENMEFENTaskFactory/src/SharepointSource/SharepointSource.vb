@@ -204,7 +204,7 @@ Namespace SharepointSource
             Dim scale As Integer = 0
             Dim codepage As Integer = 0
 
-            SharePointConnection.GetDataType(xmlcolumn, dataTypeValue, length, precision, scale, codepage)
+            SharePointConnection.GetFieldDataType(xmlcolumn, dataTypeValue, length, precision, scale, codepage)
             ' The metadata column is created before it is named, so its own ID exists and is
             ' excluded by HasColumnName.
             Dim metadataColumn As IDTSExternalMetadataColumn100 = output.ExternalMetadataColumnCollection.New()

@@ -785,7 +785,7 @@ Namespace UpsertDestinationTask
 
         ' Custom temp table problems are warnings only. They show up as failures only when the
         ' component runs.
-        If String.IsNullOrEmpty(tt.GetTempTableNameFromCustomTempTableDefinition(customTempTableScript)) Then
+        If String.IsNullOrEmpty(tt.GetTableFromScript(customTempTableScript)) Then
           'can't determine a temp table name
           Me.ComponentMetaData.FireWarning(9, Me.ComponentMetaData.Name, "Could not determine temp table name from the script. Please verify the name of the table exists in the script.", "", 0)
         End If

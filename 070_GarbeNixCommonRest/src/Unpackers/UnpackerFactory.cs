@@ -3,8 +3,8 @@ namespace GarbeNix.Common.Rest.Unpackers
     public static class UnpackerFactory
     {
         /// <summary>
-        /// Json, Xml and any unlisted value all return a JsonUnpacker; only String gets its own
-        /// unpacker.
+        /// Xml gets the XmlUnpacker and String the StringUnpacker; Json and any unlisted value
+        /// return a JsonUnpacker.
         /// </summary>
         public static IUnpacker GetUnpacker(ApiReturnFormat format)
         {
@@ -15,7 +15,7 @@ namespace GarbeNix.Common.Rest.Unpackers
                 case ApiReturnFormat.String:
                     return new StringUnpacker();
                 case ApiReturnFormat.Xml:
-                    return new JsonUnpacker();
+                    return new XmlUnpacker();
                 default:
                     return new JsonUnpacker();
             }

@@ -13,6 +13,6 @@ namespace BatchRunner
         /// <summary>
         ///     Renders the given rows into a single string.
         /// </summary>
-        string Render(string[][] rows, string[] columnNames, int[] columnWidths, bool[] rightAligned, int rowCount);
+        string Format(string[][] rows, string[] columnNames, int[] columnWidths, bool[] rightAligned, int rowCount);
     }
 }

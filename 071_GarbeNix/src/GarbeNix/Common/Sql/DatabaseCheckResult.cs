@@ -1,6 +1,6 @@
 namespace GarbeNix.Common.Sql
 {
-    using Enums;
+    using GarbeNix.Common.Enums;
 
     /// <summary>
     /// Immutable outcome of a database check. It is built only through the factory methods, so each

@@ -17,13 +17,14 @@ namespace GarbeNix.Common.Sql
     using Exceptions;
     using FileTypes;
     using Helper;
+    using GarbeNix.Common.Helper;
     using Interface;
     using Models;
 
     using GarbeNix.Common.Enums;
     using GarbeNix.Common.Wrappers;
 
-    using PW.Common;
+    using ZENMEFEN.Common;
 
     /// <summary>
     /// Helper methods for working with packages.

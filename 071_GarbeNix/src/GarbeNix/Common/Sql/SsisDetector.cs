@@ -157,7 +157,7 @@ namespace GarbeNix.Common.Sql
                     {
                         // Controls is looked up by strong name only, without a file fallback, and
                         // must exist before the DataWarehouse check runs.
-                        isSsisDesignerInstalled = AssemblyHelper.DoesAssemblyExist("Microsoft.DataTransformationServices.Controls, Version=11.0.0.0" + PublicKey) &&
+                        isSsisDesignerInstalled = AssemblyHelper.DoesAssemblyExist("Microsoft.DataTransformationServices.Controls, Version=11.0.0.0" + PublicKey, false) &&
                                                   CheckAssembly(sql2012InstallationDir, "Microsoft.DataWarehouse, Version=11.0.0.0" + PublicKey, @"Microsoft SQL Server\110\Tools\Binn\ManagementStudio\Microsoft.DataWarehouse.DLL");
                     }
 
@@ -186,7 +186,7 @@ namespace GarbeNix.Common.Sql
 
                     if (isCheckForSsisDesigner)
                     {
-                        isSsisDesignerInstalled = AssemblyHelper.DoesAssemblyExist("Microsoft.DataTransformationServices.Controls, Version=12.0.0.0" + PublicKey) &&
+                        isSsisDesignerInstalled = AssemblyHelper.DoesAssemblyExist("Microsoft.DataTransformationServices.Controls, Version=12.0.0.0" + PublicKey, false) &&
                                                   CheckAssembly(sql2014InstallationDir, "Microsoft.DataWarehouse, Version=12.0.0.0" + PublicKey, @"Microsoft SQL Server\120\Tools\Binn\ManagementStudio\Microsoft.DataWarehouse.DLL");
                     }
 
@@ -215,7 +215,7 @@ namespace GarbeNix.Common.Sql
 
                     if (isCheckForSsisDesigner)
                     {
-                        isSsisDesignerInstalled = AssemblyHelper.DoesAssemblyExist("Microsoft.DataTransformationServices.Controls, Version=13.0.0.0" + PublicKey) &&
+                        isSsisDesignerInstalled = AssemblyHelper.DoesAssemblyExist("Microsoft.DataTransformationServices.Controls, Version=13.0.0.0" + PublicKey, false) &&
                                                   CheckAssembly(sql2016InstallationDir, "Microsoft.DataWarehouse, Version=13.0.0.0" + PublicKey, @"Microsoft SQL Server\130\Tools\Binn\ManagementStudio\Microsoft.DataWarehouse.DLL");
                     }
 
@@ -244,7 +244,7 @@ namespace GarbeNix.Common.Sql
 
                     if (isCheckForSsisDesigner)
                     {
-                        isSsisDesignerInstalled = AssemblyHelper.DoesAssemblyExist("Microsoft.DataTransformationServices.Controls, Version=13.0.0.0" + PublicKey) &&
+                        isSsisDesignerInstalled = AssemblyHelper.DoesAssemblyExist("Microsoft.DataTransformationServices.Controls, Version=13.0.0.0" + PublicKey, false) &&
                                                   CheckAssembly(sql2017InstallationDir, "Microsoft.DataWarehouse, Version=13.0.0.0" + PublicKey, @"Microsoft SQL Server\130\Tools\Binn\ManagementStudio\Microsoft.DataWarehouse.DLL");
                     }
 
@@ -262,7 +262,7 @@ namespace GarbeNix.Common.Sql
         /// </summary>
         private static bool CheckAssembly(string sql2012InstallationDir, string firstLocation, string secondLocation)
         {
-            if (AssemblyHelper.DoesAssemblyExist(firstLocation))
+            if (AssemblyHelper.DoesAssemblyExist(firstLocation, false))
             {
                 return true;
             }
@@ -275,17 +275,17 @@ namespace GarbeNix.Common.Sql
         {
             // Same order as the inline cases: ManagedDTS, optional DTSRuntimeWrap, script task,
             // optional designer, then client tools.
-            if (!AssemblyHelper.DoesAssemblyExist(managedDtsAssembly))
+            if (!AssemblyHelper.DoesAssemblyExist(managedDtsAssembly, false))
             {
                 return false;
             }
 
-            if (checkForDtsRuntimeWrap && !AssemblyHelper.DoesAssemblyExist(runtimeWrapperAssembly))
+            if (checkForDtsRuntimeWrap && !AssemblyHelper.DoesAssemblyExist(runtimeWrapperAssembly, false))
             {
                 return false;
             }
 
-            isSpecifiedSsisInstalled = AssemblyHelper.DoesAssemblyExist(scriptTaskAssembly);
+            isSpecifiedSsisInstalled = AssemblyHelper.DoesAssemblyExist(scriptTaskAssembly, false);
 
             if (!isSpecifiedSsisInstalled)
             {
@@ -294,13 +294,13 @@ namespace GarbeNix.Common.Sql
 
             if (isCheckForSsisDesigner)
             {
-                isSsisDesignerInstalled = AssemblyHelper.DoesAssemblyExist(dataTransformationServicesControlAssembly) &&
-                                            AssemblyHelper.DoesAssemblyExist(dataWarehouseAssembly);
+                isSsisDesignerInstalled = AssemblyHelper.DoesAssemblyExist(dataTransformationServicesControlAssembly, false) &&
+                                            AssemblyHelper.DoesAssemblyExist(dataWarehouseAssembly, false);
             }
 
             // Client tools are always probed after the script task so the out value is filled even
             // when not required.
-            isClientToolsInstalled = AssemblyHelper.DoesAssemblyExist(dtsAssembly);
+            isClientToolsInstalled = AssemblyHelper.DoesAssemblyExist(dtsAssembly, false);
 
             // Missing client tools fail the check only when the caller requires them, after the
             // designer value has been set.

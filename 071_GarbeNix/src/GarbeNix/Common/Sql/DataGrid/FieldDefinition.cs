@@ -45,7 +45,7 @@ namespace GarbeNix.Common.Sql.DataGrid
             }
         }
 
-        public string PrivateNullFieldName
+        public string NullFieldName
         {
             get
             {

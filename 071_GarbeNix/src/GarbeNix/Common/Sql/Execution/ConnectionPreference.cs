@@ -14,7 +14,7 @@ namespace GarbeNix.Common.Sql.Execution
         /// <summary>
         /// The SQL connection is opened before any actions occur utilizing the SQL connection.
         /// </summary>
-        Early,
+        Preconnect,
 
         /// <summary>
         /// The SQL connection is opened prior to right before the connection is used for the first time.

@@ -5,7 +5,7 @@ namespace GarbeNix.Common.Sql.Execution
     using System.IO;
     using System.Linq;
     using System.Xml.Linq;
-    using Helper;
+    using GarbeNix.Common.Helper;
     using Serialization;
 
     /// <summary>

@@ -85,7 +85,7 @@ namespace GarbeNix.Common.Sql.Grouping
 
             using (var fs = new FileStream(fileName, FileMode.Open, FileAccess.Read))
             {
-                using (var rs = fs.Decrypt())
+                using (var rs = StreamEncrypt.Decrypt(fs))
                 {
                     var list = new GroupingDatabaseList();
                     // Loading fills the collections, so Modified is cleared afterwards and the
@@ -109,7 +109,7 @@ namespace GarbeNix.Common.Sql.Grouping
 
             foreach (var x in GroupEntries.SelectMany(x => x.Registrations))
             {
-                if (!untestedOnly || ConnectivityChecker.Instance.ConnectivityStatus(x) == ConnectivityStatus.Untested)
+                if (!untestedOnly || ConnectivityChecker.Instance.ConnectivityStatus(x) == ConnectivityTestStatus.None)
                 {
                     // Linear scan per item, so cost grows with the square of the registration
                     // count.
@@ -306,9 +306,9 @@ namespace GarbeNix.Common.Sql.Grouping
             // FileMode.Create truncates an existing file before the encrypted content is written.
             using (var fs = new FileStream(fileName, FileMode.Create, FileAccess.Write))
             {
-                using (var s = fs.Encrypt())
+                using (var s = StreamEncrypt.Encrypt(fs))
                 {
-                    SaveContentTo(s, true);
+                    this.SaveContentTo(s, true);
                 }
             }
 

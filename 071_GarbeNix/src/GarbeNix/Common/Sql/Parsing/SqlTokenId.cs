@@ -76,8 +76,36 @@ namespace GarbeNix.Common.Sql.Parsing
         WhiteSpace,
 
         /// <summary>
-        /// This is the last member, so its value, 31, equals the number of members before it.
+        /// This follows the last kind, so its value, 31, equals the number of kinds before it.
         /// </summary>
-        Maximum
+        Maximum,
+
+        // The names below are the ones SqlWordIdentifier stores; each shares the value of the
+        // kind it stands for, so Maximum still counts the distinct kinds.
+
+        /// <summary>
+        /// A keyword of the language: the same kind as <see cref="ReservedWord"/>.
+        /// </summary>
+        Keyword = ReservedWord,
+
+        /// <summary>
+        /// A built-in function: the same kind as <see cref="Function"/>.
+        /// </summary>
+        SystemFunction = Function,
+
+        /// <summary>
+        /// A built-in function that identifies a database object: the same kind as <see cref="Function"/>.
+        /// </summary>
+        SystemObject = Function,
+
+        /// <summary>
+        /// ROLLBACK, which starts a keyword group: the same kind as <see cref="Rollback"/>.
+        /// </summary>
+        KeywordGroupStart = Rollback,
+
+        /// <summary>
+        /// TRAN and TRANSACTION, which end a keyword group: the same kind as <see cref="Transaction"/>.
+        /// </summary>
+        KeywordGroupEnd = Transaction
     }
 }

@@ -26,7 +26,7 @@ namespace GarbeNix.Common.Sql.RowStoreGrid
         private const int SerializationVersion = 1;
         private readonly List<GridSortKey> _sortOrder = new List<GridSortKey>();
         private readonly List<ITypeHandler> _typeHandlers = new List<ITypeHandler>();
-        private readonly RowStoreBase _gridRows;
+        private readonly IGridRowStore _gridRows;
 
         private bool _disposed;
 

@@ -3,7 +3,7 @@ namespace GarbeNix.Common.Sql.TabularData
     using System;
     using System.Runtime.Serialization;
     using System.Xml.Linq;
-    using Helper;
+    using GarbeNix.Common.Helper;
 
     /// <summary>
     /// Tabular Data Resource.

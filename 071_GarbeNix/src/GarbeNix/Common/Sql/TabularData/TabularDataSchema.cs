@@ -5,7 +5,7 @@ namespace GarbeNix.Common.Sql.TabularData
     using System.Diagnostics.CodeAnalysis;
     using System.Runtime.Serialization;
     using System.Xml.Linq;
-    using Helper;
+    using GarbeNix.Common.Helper;
 
     /// <summary>
     /// Tabular Data Schema.
