@@ -37,7 +37,17 @@ namespace GarbeNix.Common.Enums
         SsisCatalogProject,
         SsisCatalogFile,
         SsisProject,
-        SsisSolution
+        SsisSolution,
+        CatalogPackage,
+        CatalogPackageGroup,
+        CatalogProject,
+        Directory,
+        SqlServer,
+        SsisPackageInCatalog,
+        SsisPackageInFolder,
+        SsisProjectInCatalog,
+        SsisProjectInLegacyFileDeployment,
+        SsisProjectInPackageDeployment
     }
 
     public enum PackageLocation
@@ -49,7 +59,10 @@ namespace GarbeNix.Common.Enums
         SqlServer,
         SqlPackageStore,
         SqlPackageCatalog,
-		CompiledProject
+		CompiledProject,
+        File,
+        SsisCatalog,
+        SsisServer
     }
 
     public enum AlsavioLicenseType
@@ -80,7 +93,15 @@ namespace GarbeNix.Common.Enums
         Sql2012 = 2012,
         Sql2014 = 2014,
         Sql2016 = 2016,
-        SqlAzure = 10000
+        SqlAzure = 10000,
+        Encrypted,
+        Sql2017 = 2017,
+        Ssis2000 = Sql2000,
+        Ssis2005 = Sql2005,
+        Ssis2008 = Sql2008,
+        Ssis2012 = Sql2012,
+        Ssis2014 = Sql2014,
+        Ssis2016 = Sql2016
     }
 
 	/// <summary>
