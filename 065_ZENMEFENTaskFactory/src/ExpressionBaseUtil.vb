@@ -466,7 +466,7 @@ Public Module ExpressionBaseUtil
             For Each cmgr As ConnectionManager In conns
                 ' Every connection gets lineage -1 hint -3 with length 4000, precision 19 and
                 ' scale 4, in constructor order.
-                pc = New ExpressionFieldInfo(cmgr.Name, -3, ZENMEFEN.ExpressionEngine.Enums.SSISDataType.DT_DATASOURCEBASED, 4000, 19, 4, "")
+                pc = New ExpressionFieldInfo(cmgr.Name, -3, ZENMEFEN.ExpressionEngine.Enums.SSISDataType.DT_WSTR, 4000, 19, 4, "")
                 inputConns.Add(pc)
             Next
         End If

@@ -13,7 +13,7 @@ Namespace AdvancedLookupTransform
     ''' AdvancedLookupTransform
     ''' </summary>
     <ComponentModel.EditorBrowsable(ComponentModel.EditorBrowsableState.Never)>
-    <DtsPipelineComponent(DisplayName:="TF Advanced Lookup Transform", Description:="", UITypeName:="ZENMEFEN.TaskFactory.AdvancedLookupTransform.UI.AdvancedLookupTransformUI,ZENMEFEN.TaskFactory100.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39", IconResource:="ZENMEFEN.TaskFactory.AdvancedLookup.ico", ComponentType:=ComponentType.Transform)>
+    <DtsPipelineComponent(DisplayName:="TF Advanced Lookup Transform", Description:="", UITypeName:="ZENMEFEN.TaskFactory.AdvancedLookupTransform.UI.AdvancedLookupTransformUI,ZENMEFEN.TaskFactory140.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39", IconResource:="ZENMEFEN.TaskFactory.AdvancedLookup.ico", ComponentType:=ComponentType.Transform)>
     Public Class AdvancedLookupTransform
         Inherits BasePipelineComponent
 

@@ -12,7 +12,7 @@ Namespace PlaceholderSource
   , IconResource:="ZENMEFEN.TaskFactory.DummySource.ico" _
   , CurrentVersion:=2 _
   , ComponentType:=ComponentType.Transform _
-  , UITypeName:="ZENMEFEN.TaskFactory.PlaceholderSource.UI.PlaceholderSourceUI,ZENMEFEN.TaskFactory100.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39")> _
+  , UITypeName:="ZENMEFEN.TaskFactory.PlaceholderSource.UI.PlaceholderSourceUI,ZENMEFEN.TaskFactory140.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39")> _
 Public Class PlaceholderSource
     Inherits BasePipelineComponent
 #Region " Member Variables "

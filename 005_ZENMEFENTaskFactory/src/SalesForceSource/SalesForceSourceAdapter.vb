@@ -15,7 +15,7 @@ Imports sforce = ZENMEFEN.TaskFactory.SalesForce.Service
 
 Namespace SalesForceSource
 
-    <DtsPipelineComponent(DisplayName:="TF SalesForce Source", Description:="Retrieves data from SalesForce.com objects", IconResource:="ZENMEFEN.TaskFactory.salesforcesource.ico", CurrentVersion:=6, UITypeName:="ZENMEFEN.TaskFactory.SalesForceSource.UI.SalesForceSourceUI,ZENMEFEN.TaskFactory100.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39", ComponentType:=ComponentType.SourceAdapter)> _
+    <DtsPipelineComponent(DisplayName:="TF SalesForce Source", Description:="Retrieves data from SalesForce.com objects", IconResource:="ZENMEFEN.TaskFactory.salesforcesource.ico", CurrentVersion:=6, UITypeName:="ZENMEFEN.TaskFactory.SalesForceSource.UI.SalesForceSourceUI,ZENMEFEN.TaskFactory140.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39", ComponentType:=ComponentType.SourceAdapter)> _
     Public Class SalesForceSourceAdapter
         Inherits BasePipelineComponent
         Private _mService As SforceService
