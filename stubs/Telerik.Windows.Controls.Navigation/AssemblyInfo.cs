@@ -1,0 +1,13 @@
+// Stand-in for Telerik.Windows.Controls.Navigation (Telerik UI for WPF): maps the Telerik XAML namespace to the stand-in's CLR namespaces.
+using System.Windows.Markup;
+
+[assembly: XmlnsDefinition("http://schemas.telerik.com/2008/xaml/presentation", "Telerik.Windows.Controls")]
+[assembly: XmlnsDefinition("http://schemas.telerik.com/2008/xaml/presentation", "Telerik.Windows.Controls.Navigation")]
+
+namespace Telerik.Windows.Controls.Navigation
+{
+    // The namespace is named by callers' using directives; nothing in it is called.
+    internal static class NamespaceAnchor
+    {
+    }
+}
