@@ -83,6 +83,12 @@ namespace Chilkat
 
         public int GetImapUid() => (int)_uid;
 
+        /// <summary>The POP3 unique id of the message (empty for IMAP messages).</summary>
+        public string Uidl { get; internal set; } = string.Empty;
+
+        /// <summary>The message's POP3 sequence index (0-based) in the session that fetched it.</summary>
+        internal int Pop3Index { get; set; } = -1;
+
         public string GetPlainTextBody() => _message.TextBody;
 
         public string GetHtmlBody() => _message.HtmlBody;

@@ -106,7 +106,7 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper.InMemory
         public int SpecialFlags { get; set; }
         public DTSRowDisposition ErrorRowDisposition { get; set; }
         public DTSRowDisposition TruncationRowDisposition { get; set; }
-        public int ErrorOrTruncationOperation { get; set; }
+        public string ErrorOrTruncationOperation { get; set; }
         public int ExternalMetadataColumnID { get; set; }
         public int MappedColumnID { get; set; }
         public IDTSCustomPropertyCollection100 CustomPropertyCollection { get; } = new CustomPropertyCollection();
@@ -117,7 +117,7 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper.InMemory
     {
         public readonly Output Owner;
         public OutputColumn(Output owner) { Owner = owner; LineageID = ID; }
-        public int LineageID { get; }
+        public int LineageID { get; set; }
         public DataType DataType { get; private set; } = DataType.DT_WSTR;
         public int Length { get; private set; }
         public int Precision { get; private set; }
@@ -198,6 +198,12 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper.InMemory
         IDTSVirtualInputColumn100 IDTSVirtualInputColumnCollection100.this[object index] => this[index];
         public IDTSVirtualInputColumn100 GetVirtualInputColumnByLineageID(int lLineageID) =>
             List.FirstOrDefault(c => c.LineageID == lLineageID) ?? throw new COMException("No virtual column with lineage ID " + lLineageID + ".", Ids.DTS_E_ELEMENTNOTFOUND);
+
+        /// <summary>The column of that name; an empty component name matches any upstream component.</summary>
+        public IDTSVirtualInputColumn100 GetVirtualInputColumnByName(string bstrComponentName, string bstrColumnName) =>
+            List.FirstOrDefault(c => string.Equals(c.Name, bstrColumnName, StringComparison.OrdinalIgnoreCase)
+                                     && (string.IsNullOrEmpty(bstrComponentName) || string.Equals(c.UpstreamComponentName, bstrComponentName, StringComparison.OrdinalIgnoreCase)))
+            ?? throw new COMException("No virtual column named \"" + bstrColumnName + "\".", Ids.DTS_E_ELEMENTNOTFOUND);
     }
 
     internal class VirtualInput : IDTSVirtualInput100
@@ -240,6 +246,12 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper.InMemory
         public IDTSInputColumn100 New() => Add(new InputColumn(_owner));
         public IDTSInputColumn100 GetInputColumnByLineageID(int lLineageID) =>
             List.FirstOrDefault(c => c.LineageID == lLineageID) ?? throw new COMException("No input column with lineage ID " + lLineageID + ".", Ids.DTS_E_ELEMENTNOTFOUND);
+
+        /// <summary>The column of that name; an empty component name matches any upstream component.</summary>
+        public IDTSInputColumn100 GetInputColumnByName(string bstrComponentName, string bstrColumnName) =>
+            List.FirstOrDefault(c => string.Equals(c.Name, bstrColumnName, StringComparison.OrdinalIgnoreCase)
+                                     && (string.IsNullOrEmpty(bstrComponentName) || string.Equals(c.UpstreamComponentName, bstrComponentName, StringComparison.OrdinalIgnoreCase)))
+            ?? throw new COMException("No input column named \"" + bstrColumnName + "\".", Ids.DTS_E_ELEMENTNOTFOUND);
     }
 
     internal class OutputColumnCollection : Items<IDTSOutputColumn100>, IDTSOutputColumnCollection100
@@ -278,7 +290,7 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper.InMemory
         public int SourceLocale => Upstream?.Owner.LocaleID ?? Owner.LocaleID;
         public DTSRowDisposition ErrorRowDisposition { get; set; }
         public DTSRowDisposition TruncationRowDisposition { get; set; }
-        public int ErrorOrTruncationOperation { get; set; }
+        public string ErrorOrTruncationOperation { get; set; }
         public string IdentificationString => Owner.Name + ".Inputs[" + Name + "]";
         public IDTSComponentMetaData100 Component => Owner;
         public readonly InputColumnCollection Columns;
@@ -312,7 +324,7 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper.InMemory
         public bool DeleteOutputOnPathDetached { get; set; }
         public DTSRowDisposition ErrorRowDisposition { get; set; }
         public DTSRowDisposition TruncationRowDisposition { get; set; }
-        public int ErrorOrTruncationOperation { get; set; }
+        public string ErrorOrTruncationOperation { get; set; }
         public string IdentificationString => Owner.Name + ".Outputs[" + Name + "]";
         public IDTSComponentMetaData100 Component => Owner;
         public readonly OutputColumnCollection Columns;
@@ -439,6 +451,9 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper.InMemory
         }
 
         internal CManagedComponentWrapperClass Wrapper => _wrapper;
+
+        /// <summary>Asks the component itself (instantiated on demand) to validate this metadata.</summary>
+        public DTSValidationStatus Validate() => Instantiate().Validate();
 
         private static Type FindType(string name)
         {

@@ -9,7 +9,7 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper
 {
     public enum DTSValidationStatus { VS_ISVALID = 0, VS_ISBROKEN = 1, VS_NEEDSNEWMETADATA = 2, VS_ISCORRUPT = 3 }
     public enum DTSUsageType { UT_READONLY = 0, UT_READWRITE = 1, UT_IGNORED = 2 }
-    public enum DTSRowDisposition { RD_NotUsed = 0, RD_IgnoreFailure = 1, RD_RedirectRow = 2, RD_FailComponent = 3 }
+    public enum DTSRowDisposition { RD_NotUsed = 0, RD_NotSet = RD_NotUsed, RD_IgnoreFailure = 1, RD_RedirectRow = 2, RD_FailComponent = 3 }
     public enum DTSInsertPlacement { IP_BEFORE = 0, IP_AFTER = 1 }
     public enum DTSCustomPropertyExpressionType { CPET_NONE = 0, CPET_NOTIFY = 1 }
     public enum DTSObjectType { }
@@ -78,7 +78,7 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper
         int SpecialFlags { get; set; }
         DTSRowDisposition ErrorRowDisposition { get; set; }
         DTSRowDisposition TruncationRowDisposition { get; set; }
-        int ErrorOrTruncationOperation { get; set; }
+        string ErrorOrTruncationOperation { get; set; }
         string IdentificationString { get; }
         int ExternalMetadataColumnID { get; set; }
         IDTSCustomPropertyCollection100 CustomPropertyCollection { get; }
@@ -86,7 +86,8 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper
 
     public interface IDTSInputColumn100 : IDTSColumnBase100
     {
-        DTSUsageType UsageType { get; }
+        new int LineageID { get; set; }
+        DTSUsageType UsageType { get; set; }
         string UpstreamComponentName { get; }
         int MappedColumnID { get; set; }
         bool IsValid { get; }
@@ -94,6 +95,7 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper
 
     public interface IDTSOutputColumn100 : IDTSColumnBase100
     {
+        new int LineageID { get; set; }
         int MappedColumnID { get; set; }
         void SetDataTypeProperties(DataType eDataType, int lLength, int lPrecision, int lScale, int lCodePage);
     }
@@ -141,6 +143,7 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper
         IDTSInputColumn100 GetObjectByID(int lID);
         IDTSInputColumn100 FindObjectByID(int lID);
         IDTSInputColumn100 GetInputColumnByLineageID(int lLineageID);
+        IDTSInputColumn100 GetInputColumnByName(string bstrComponentName, string bstrColumnName);
         int GetObjectIndexByID(int lID);
         void RemoveObjectByID(int lID);
         void RemoveObjectByIndex(object index);
@@ -184,6 +187,7 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper
         IDTSVirtualInputColumn100 GetObjectByID(int lID);
         IDTSVirtualInputColumn100 FindObjectByID(int lID);
         IDTSVirtualInputColumn100 GetVirtualInputColumnByLineageID(int lLineageID);
+        IDTSVirtualInputColumn100 GetVirtualInputColumnByName(string bstrComponentName, string bstrColumnName);
         int GetObjectIndexByID(int lID);
     }
 
@@ -209,7 +213,7 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper
         int SourceLocale { get; }
         DTSRowDisposition ErrorRowDisposition { get; set; }
         DTSRowDisposition TruncationRowDisposition { get; set; }
-        int ErrorOrTruncationOperation { get; set; }
+        string ErrorOrTruncationOperation { get; set; }
         string IdentificationString { get; }
         IDTSComponentMetaData100 Component { get; }
         IDTSInputColumnCollection100 InputColumnCollection { get; }
@@ -234,7 +238,7 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper
         bool DeleteOutputOnPathDetached { get; set; }
         DTSRowDisposition ErrorRowDisposition { get; set; }
         DTSRowDisposition TruncationRowDisposition { get; set; }
-        int ErrorOrTruncationOperation { get; set; }
+        string ErrorOrTruncationOperation { get; set; }
         string IdentificationString { get; }
         IDTSComponentMetaData100 Component { get; }
         IDTSOutputColumnCollection100 OutputColumnCollection { get; }
@@ -379,6 +383,7 @@ namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper
         IDTSCustomPropertyCollection100 CustomPropertyCollection { get; }
         IDTSRuntimeConnectionCollection100 RuntimeConnectionCollection { get; }
         CManagedComponentWrapper Instantiate();
+        DTSValidationStatus Validate();
         void RemoveInvalidInputColumns();
         string GetErrorDescription(int hrError);
         void FireError(int errorCode, string subComponent, string description, string helpFile, int helpContext, out bool pbCancel);

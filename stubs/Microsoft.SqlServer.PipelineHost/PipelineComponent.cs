@@ -162,8 +162,8 @@ namespace Microsoft.SqlServer.Dts.Pipeline
 
         public virtual string DescribeRedirectedErrorCode(int iErrorCode) => ComponentMetaData.GetErrorDescription(iErrorCode);
 
-        /// <summary>Finds the error output: its ID and its index in the output collection.</summary>
-        public void GetErrorOutputInfo(ref int errorOutputID, ref int errorOutputIndex)
+        /// <summary>Finds the error output: its ID and its index in the output collection; false when there is none.</summary>
+        public bool GetErrorOutputInfo(ref int errorOutputID, ref int errorOutputIndex)
         {
             for (int i = 0; i < ComponentMetaData.OutputCollection.Count; i++)
             {
@@ -171,9 +171,19 @@ namespace Microsoft.SqlServer.Dts.Pipeline
                 if (!output.IsErrorOut) continue;
                 errorOutputID = output.ID;
                 errorOutputIndex = i;
-                return;
+                return true;
             }
-            throw new PipelineComponentHResultException("The component has no error output.", unchecked((int)0xC0047072));
+            return false;
+        }
+
+        /// <summary>Adds an error output, synchronous with the given input (0: none) and in the given exclusion group.</summary>
+        public void AddErrorOutput(string errorOutputName, int inputID, int exclusionGroup)
+        {
+            var output = ComponentMetaData.OutputCollection.New();
+            output.Name = errorOutputName;
+            output.IsErrorOut = true;
+            output.SynchronousInputID = inputID;
+            output.ExclusionGroup = exclusionGroup;
         }
 
         // Run time.
