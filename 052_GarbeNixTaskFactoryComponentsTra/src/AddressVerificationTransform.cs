@@ -16,6 +16,7 @@ using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 using Microsoft.Win32;
 using GarbeNix.Common.AddressVerification;
+using Zip4Wrapper = GarbeNix.Common.AddressVerification.Zip4Wrapper;
 using GarbeNix.TaskFactory.Components;
 
 #endregion

@@ -625,5 +625,10 @@ namespace GarbeNix.TaskFactory
             // here rather than mapping to a default.
             throw new UnexpectedColumnTypeException("Unexpected column type: " + type);
         }
+
+        public static String GetVersionNumber()
+        {
+            return "120";
+        }
     }
 }

@@ -95,7 +95,7 @@ namespace GarbeNix.TaskFactory.Models
                 }
 
                 ApiReturnFormat returnFormat = ApiReturnFormat.Json;
-                WebRequestMethod httpMethod = WebRequestMethod.GET;
+                WebRequestMethod httpMethod = WebRequestMethod.Get;
 
                 if (returnTypeAtt != null)
                 {

@@ -12,8 +12,6 @@ using System.Xml.XPath;
 
 using GarbeNix.Common;
 using GarbeNix.Common.Rest;
-using GarbeNix.TaskFactory.Common;
-using GarbeNix.TaskFactory.Models.Auth;
 
 namespace GarbeNix.TaskFactory.Models
 {
@@ -143,7 +141,7 @@ namespace GarbeNix.TaskFactory.Models
                 // These are the defaults when the attributes are absent: a String return format
                 // and a GET request.
                 var output = ApiReturnFormat.String;
-                var httpMethod = WebRequestMethod.GET;
+                var httpMethod = WebRequestMethod.Get;
                 if (xattribute5 != null)
                 {
                     // Enum.Parse is case-sensitive and throws ArgumentException for an unknown

@@ -1,0 +1,39 @@
+using System.ComponentModel;
+using System.Xml;
+using GarbeNix.TaskFactory.FileGateway;
+using Xunit;
+
+namespace GarbeNix.TaskFactory.Tests
+{
+    public class PropertyPersisterTests
+    {
+        public class TaskSettings
+        {
+            [TaskProperty(PersistAs = "Server")]
+            public string ServerName { get; set; }
+
+            [TaskProperty]
+            public ValidationMode Mode { get; set; }
+
+            [TaskProperty, PasswordPropertyText]
+            public string Password { get; set; }
+        }
+
+        [Fact]
+        public void SaveToXmlAndLoadFromXml_RoundTripIncludingTheSensitivePassword()
+        {
+            var doc = new XmlDocument();
+            var saved = new TaskSettings { ServerName = "srv", Mode = ValidationMode.CleanFile, Password = " p w " };
+
+            var element = PropertyPersister.SaveToXML(saved, doc);
+            var loaded = new TaskSettings();
+            PropertyPersister.LoadFromXML(loaded, element, null);
+
+            Assert.Equal("srv", element.GetAttribute("Server"));
+            Assert.Null(element.Attributes["Password"]);
+            Assert.Equal("srv", loaded.ServerName);
+            Assert.Equal(saved.Mode, loaded.Mode);
+            Assert.Equal(" p w ", loaded.Password);
+        }
+    }
+}
