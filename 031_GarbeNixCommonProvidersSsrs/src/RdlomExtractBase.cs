@@ -5,7 +5,7 @@ namespace GarbeNix.Common.Providers.Ssrs
     /// <summary>
     /// Abstract extract base object for RDLOM objects.
     /// </summary>
-    public abstract class RdlomExtractBase : ProviderExtractBase
+    public abstract partial class RdlomExtractBase : ProviderExtractBase
     {
         /// <summary>
         /// Base constructor.

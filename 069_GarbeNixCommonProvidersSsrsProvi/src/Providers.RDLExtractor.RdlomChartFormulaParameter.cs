@@ -6,11 +6,8 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
     using Microsoft.SqlServer.Server;
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;
-    using GarbeNix.Common.Interfaces.Providers;
     using GarbeNix.Common.Providers.Ssrs;
-    using ProviderManager = GarbeNix.CarbonFramework.Providers.ProviderManager;
     using ReportItem=Microsoft.ReportingServices.RdlObjectModel.ReportItem;
-    using ReportItems=Microsoft.ReportingServices.RdlObjectModel.ReportItems;
     using Microsoft.ReportingServices.RdlObjectModel;
     
     

@@ -14,7 +14,6 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
     using Microsoft.ReportingServices.RdlObjectModel;
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;
-    using GarbeNix.Common.CarbonObject.Models;
     using GarbeNix.Common.Providers.Ssrs;
 
     [System.CodeDom.Compiler.GeneratedCodeAttribute("GarbeNix.CodeGen", "1.0.0.0")]

@@ -13,7 +13,6 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
     using Microsoft.ReportDesigner.Data;
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;
-    using GarbeNix.Common.CarbonObject.Models;
     using GarbeNix.Common.Providers.Ssrs;
 
     [System.CodeDom.Compiler.GeneratedCodeAttribute("GarbeNix.CodeGen", "1.0.0.0")]

@@ -4,9 +4,6 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models {
     using GarbeNix.Common.Providers.Ssrs;
     using System.Globalization;
     using Microsoft.ReportingServices.RdlObjectModel;
-    using Microsoft.SqlServer.ReportDesigner;
-    using Microsoft.SqlServer.ReportDesigner.Model;
-    using Microsoft.SqlServer.ReportingServices;
 
     [System.CodeDom.Compiler.GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]
     public class RdlomChart : RdlomExtractBase {

@@ -7,9 +7,6 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models {
     
     
     using Microsoft.ReportingServices.RdlObjectModel;
-    using Microsoft.ReportingServices.QueryDesigners;
-    using Microsoft.ReportingServices.Designer.Controls;
-    using System.Windows.Forms;
 
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;

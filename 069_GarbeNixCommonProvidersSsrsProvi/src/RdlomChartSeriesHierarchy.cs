@@ -3,10 +3,6 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
     using Microsoft.ReportingServices.RdlObjectModel;
     using GarbeNix.CarbonFramework;
     using GarbeNix.Common.Providers.Ssrs;
-    using GarbeNix.Common.Providers.SsrsProviderShell.Expressions;
-    using GarbeNix.Common.Providers.SsrsProviderShell.Forms.SettingsControls;
-    using GarbeNix.Common.Providers.SsrsProviderShell.ObjectModel;
-    using GarbeNix.UI.Xml;
     using System;
     using System.CodeDom.Compiler;
     using System.Collections.Generic;

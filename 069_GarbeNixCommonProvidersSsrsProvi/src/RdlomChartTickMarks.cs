@@ -2,13 +2,9 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
 {
     using System;
     using System.Globalization;
-    using CarbonObjects = GarbeNix.CarbonFramework.Providers.CarbonObjects;
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;
-    using GarbeNix.CarbonFramework.Providers.CarbonObjects;
     using ProviderExtractBase = GarbeNix.CarbonFramework.Providers.ProviderExtractBase;
-    using ReportProcessingException = GarbeNix.CarbonFramework.Providers.ReportProcessingException;
-    using CGU = GarbeNix.Common.Providers.Ssrs.RdlomMain;
     using Microsoft.ReportingServices.RdlObjectModel;
 
     [System.CodeDom.Compiler.GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]

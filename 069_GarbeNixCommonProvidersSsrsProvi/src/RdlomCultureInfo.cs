@@ -12,13 +12,7 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
     using GarbeNix.Common.Providers;
     using GarbeNix.Common.Providers.Ssrs;
     using GarbeNix.CarbonFramework;
-    using GarbeNix.CarbonFramework.Collections;
-    using GarbeNix.CarbonFramework.Composer;
-    using GarbeNix.CarbonFramework.Expressions;
-    using GarbeNix.CarbonFramework.Utility;
     using GarbeNix.CarbonFramework.Providers;
-    using GarbeNix.CarbonFramework.Security;
-    using GarbeNix.CarbonFramework.Utility.Parsing;
     using MASTER = GarbeNix.Common.Providers.Ssrs;
 
     /// <summary>

@@ -9,10 +9,7 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
     
     using log4net;
     
-    using Microsoft.ReportingServices.QueryDesigners;
-    using Microsoft.ReportingServices.ReportProcessing;
     using Microsoft.ReportingServices.RdlObjectModel;
-    using Microsoft.ReportingServices.Designer.Controls;
     
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;

@@ -4,7 +4,6 @@ using System.Data.Odbc;
 using Microsoft.ReportingServices.RdlObjectModel;
 using System.Collections;
 using GarbeNix.CarbonFramework;
-using GarbeNix.CarbonFramework.Analyzers;
 using GarbeNix.CarbonFramework.Providers;
 using GarbeNix.Common.Providers.Ssrs;
 using System.CodeDom.Compiler;

@@ -6,7 +6,6 @@ using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
 using GarbeNix.Common.Providers.Ssrs;
 using Microsoft.ReportingServices.RdlObjectModel;
-using Microsoft.ReportingServices.QueryDesigners;
 
 namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
 {

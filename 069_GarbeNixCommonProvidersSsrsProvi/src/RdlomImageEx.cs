@@ -31,16 +31,16 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
         public static ICarbonObject Read(System.Drawing.Image originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount)
         {
             Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : Image", carbonObject.Parent == null ? string.Empty : carbonObject.Parent.ObjectName, carbonObject.ObjectName));
-            CreateProperty(carbonObject, name: "Flags", getValue: () => { return originalObject.Flags; }, filterProvider: filterProvider);
-            CreateProperty(carbonObject, name: "Height", getValue: () => { return originalObject.Height; }, filterProvider: filterProvider);
-            CreateProperty(carbonObject, name: "HorizontalResolution", getValue: () => { return (float)originalObject.HorizontalResolution; }, filterProvider: filterProvider);
-            CreateObject(carbonObject, name: "Palette", getValue: () => { return originalObject.Palette; }, extractor: RdlomColorPalette.Read, filterProvider: filterProvider, reporter: reporter, referenceResolver: referenceResolver);
-            CreateProperty(carbonObject, name: "PhysicalDimension", getValue: () => { return originalObject.PhysicalDimension; }, filterProvider: filterProvider);
-            CreateProperty(carbonObject, name: "PixelFormat", getValue: () => { return (PixelFormat)originalObject.PixelFormat; }, filterProvider: filterProvider);
-            CreateObject(carbonObject, name: "RawFormat", getValue: () => { return originalObject.RawFormat; }, extractor: RdlomImageFormat.Read, filterProvider: filterProvider, reporter: reporter, referenceResolver: referenceResolver);
-            CreateProperty(carbonObject, name: "Size", getValue: () => { return originalObject.Size; }, filterProvider: filterProvider);
-            CreateProperty(carbonObject, name: "VerticalResolution", getValue: () => { return (float)originalObject.VerticalResolution; }, filterProvider: filterProvider);
-            CreateProperty(carbonObject, name: "Width", getValue: () => { return originalObject.Width; }, filterProvider: filterProvider);
+            CreateProperty(carbonObject, propertyKey: "Flags", propertyGetter: () => { return originalObject.Flags; }, filterProvider: filterProvider);
+            CreateProperty(carbonObject, propertyKey: "Height", propertyGetter: () => { return originalObject.Height; }, filterProvider: filterProvider);
+            CreateProperty(carbonObject, propertyKey: "HorizontalResolution", propertyGetter: () => { return (float)originalObject.HorizontalResolution; }, filterProvider: filterProvider);
+            CreateObject(carbonObject, objectName: "Palette", value: () => { return originalObject.Palette; }, converter: RdlomColorPalette.Read, filterProvider: filterProvider, reporter: reporter, referenceResolver: referenceResolver);
+            CreateProperty(carbonObject, propertyKey: "PhysicalDimension", propertyGetter: () => { return originalObject.PhysicalDimension; }, filterProvider: filterProvider);
+            CreateProperty(carbonObject, propertyKey: "PixelFormat", propertyGetter: () => { return (PixelFormat)originalObject.PixelFormat; }, filterProvider: filterProvider);
+            CreateObject(carbonObject, objectName: "RawFormat", value: () => { return originalObject.RawFormat; }, converter: RdlomImageFormat.Read, filterProvider: filterProvider, reporter: reporter, referenceResolver: referenceResolver);
+            CreateProperty(carbonObject, propertyKey: "Size", propertyGetter: () => { return originalObject.Size; }, filterProvider: filterProvider);
+            CreateProperty(carbonObject, propertyKey: "VerticalResolution", propertyGetter: () => { return (float)originalObject.VerticalResolution; }, filterProvider: filterProvider);
+            CreateProperty(carbonObject, propertyKey: "Width", propertyGetter: () => { return originalObject.Width; }, filterProvider: filterProvider);
 
             PostProcessCarbonObject(ref originalObject, carbonObject, filterProvider, ref reporter, referenceResolver, itemIndex, itemsCount);
             Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", carbonObject.ObjectName));
@@ -55,7 +55,7 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
         public static ICarbonObject Read(System.Drawing.Imaging.ImageFormat originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount)
         {
             Logger.Info(string.Format(CultureInfo.CurrentCulture,"Began Processing Object {0}.{1} : ImageFormat", carbonObject.Parent == null ? string.Empty : carbonObject.Parent.ObjectName, carbonObject.ObjectName));
-            CreateProperty(carbonObject, name: "Guid", getValue: () => { return originalObject.Guid; }, filterProvider: filterProvider);
+            CreateProperty(carbonObject, propertyKey: "Guid", propertyGetter: () => { return originalObject.Guid; }, filterProvider: filterProvider);
             Logger.Info(string.Format(CultureInfo.CurrentCulture,"Finished Processing Object {0}", carbonObject.ObjectName));
             return carbonObject;
         }

@@ -6,16 +6,11 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
     using System.Diagnostics.CodeAnalysis;
     using System.Globalization;
     using GarbeNix.CarbonFramework;
-    using GarbeNix.CarbonFramework.Extensions;
-    using GarbeNix.CarbonFramework.MetaObject;
     using GarbeNix.CarbonFramework.Providers;
-    using GarbeNix.CarbonFramework.Providers.CarbonXmlProvider;
     using GarbeNix.Common;
     using GarbeNix.Common.Providers.Ssrs;
     using GarbeNix.Common.Providers.SsrsProviderShell;
     using GarbeNix.Common.Providers.SsrsProviderShell.Models;
-    using GarbeNix.Common.Providers.SsrsProviderShell.Objects;
-    using GarbeNix.Common.Providers.SsrsProviderShell.Resources;
     using CodeGen = System.CodeDom.Compiler.GeneratedCodeAttribute;
     
     

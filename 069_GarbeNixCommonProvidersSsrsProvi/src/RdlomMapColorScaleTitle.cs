@@ -7,7 +7,6 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;
     using GarbeNix.Common.Providers.Ssrs;
-    using ListChangedEventHandler = GarbeNix.CarbonFramework.Providers.ListChangedEventHandler;
 
     [GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]
     public class RdlomMapColorScaleTitle : RdlomExtractBase

@@ -3,7 +3,6 @@ using System;
 using System.Globalization;
 
 using Microsoft.ReportingServices.RdlObjectModel;
-using Microsoft.ReportingServices.DataVisualization.Rendering.SpatialProcessing;
 using log4net;
 using GarbeNix.Common.Providers.Ssrs;
 using GarbeNix.Common.Providers.SsrsProviderShell;

@@ -8,7 +8,6 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;
     using GarbeNix.Common.Providers.Ssrs;
-    using GarbeNix.UI.DynamicControls;
 
     [GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]
     public class RdlomParagraph

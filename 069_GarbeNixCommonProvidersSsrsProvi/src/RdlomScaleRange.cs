@@ -1,10 +1,8 @@
 using System;
 using System.Globalization;
 using System.Resources;
-using System.Windows.Forms;
 using Microsoft.ReportingServices.RdlObjectModel;
 using GarbeNix.CarbonFramework;
-using GarbeNix.CarbonFramework.SsrsRdl;
 using GarbeNix.Common;
 using GarbeNix.Common.Providers;
 using GarbeNix.Common.Providers.Ssrs;

@@ -2,7 +2,6 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
 {
     using System;
 	using GarbeNix.CarbonFramework;
-    using GarbeNix.CarbonFramework.Exceptions;
     using GarbeNix.CarbonFramework.Providers;				
 	using GarbeNix.Common.Providers.Ssrs;
 	using System.Drawing;

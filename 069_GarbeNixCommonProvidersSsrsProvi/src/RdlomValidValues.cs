@@ -4,7 +4,6 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
 {
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;    
-    using GarbeNix.CarbonFramework.Validation;
     using GarbeNix.Common.Providers.Ssrs;
     using OriginalObject = Microsoft.ReportingServices.RdlObjectModel.ValidValues;
     using System;
@@ -34,20 +33,20 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
 
             // handle object properties
             ProviderExtractBase.CreateObject(
-                   carbonObject: carbonObject, 
+                   parent: carbonObject, 
                    objectName: "DataSetReference", 
-                   objectFunc: () => originalObject.DataSetReference, 
-                   create: RdlomDataSetReference.Read, 
+                   value: () => originalObject.DataSetReference, 
+                   converter: RdlomDataSetReference.Read, 
                    filterProvider: filterProvider, 
                    reporter: reporter, 
                    referenceResolver: referenceResolver);
 
             // handle list properties
             ProviderExtractBase.CreateObject(
-                   carbonObject: carbonObject, 
+                   parent: carbonObject, 
                    objectName: "ParameterValues", 
-                   objectFunc: () => originalObject.ParameterValues, 
-                   create: RdlomIList_OfParameterValue.Read, 
+                   value: () => originalObject.ParameterValues, 
+                   converter: RdlomIList_OfParameterValue.Read, 
                    filterProvider: filterProvider, 
                    reporter: reporter, 
                    referenceResolver: referenceResolver);
@@ -55,8 +54,8 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
             // handle RdlObjectModel.ReportExpression properties
             ProviderExtractBase.CreateProperty(
                     carbonObject: carbonObject, 
-                    propertyName: "ValidationExpression", 
-                    propertyFunc: () => originalObject.ValidationExpression, 
+                    propertyKey: "ValidationExpression", 
+                    propertyGetter: () => originalObject.ValidationExpression, 
                     filterProvider: filterProvider);
             
             ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", carbonObject.ObjectName));

@@ -4,7 +4,6 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
 {
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;    
-    using GarbeNix.CarbonFramework.Validation;
     using GarbeNix.Common.Providers.Ssrs;
     using OriginalObject = Microsoft.ReportingServices.RdlObjectModel.Variable;
     using System;
@@ -35,21 +34,21 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
             // handle string properties
             ProviderExtractBase.CreateProperty(
                     carbonObject: carbonObject, 
-                    propertyName: "Name", 
-                    propertyFunc: () => originalObject.Name, 
+                    propertyKey: "Name", 
+                    propertyGetter: () => originalObject.Name, 
                     filterProvider: filterProvider);
             
             ProviderExtractBase.CreateProperty(
                     carbonObject: carbonObject, 
-                    propertyName: "Value", 
-                    propertyFunc: () => originalObject.Value, 
+                    propertyKey: "Value", 
+                    propertyGetter: () => originalObject.Value, 
                     filterProvider: filterProvider);
 
             // handle value type properties
             ProviderExtractBase.CreateProperty(
                     carbonObject: carbonObject, 
-                    propertyName: "Writable", 
-                    propertyFunc: () => originalObject.Writable, 
+                    propertyKey: "Writable", 
+                    propertyGetter: () => originalObject.Writable, 
                     filterProvider: filterProvider);
             
             ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", carbonObject.ObjectName));

@@ -4,7 +4,6 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
 {
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;    
-    using GarbeNix.CarbonFramework.Validation;
     using GarbeNix.Common.Providers.Ssrs;
     using OriginalObject = Microsoft.ReportingServices.RdlObjectModel.Visibility;
     using System;
@@ -35,15 +34,15 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
             // handle RdlObjectModel.ReportExpression properties
             ProviderExtractBase.CreateProperty(
                     carbonObject: carbonObject, 
-                    propertyName: "Hidden", 
-                    propertyFunc: () => originalObject.Hidden, 
+                    propertyKey: "Hidden", 
+                    propertyGetter: () => originalObject.Hidden, 
                     filterProvider: filterProvider);
             
             // handle string properties
             ProviderExtractBase.CreateProperty(
                     carbonObject: carbonObject, 
-                    propertyName: "ToggleItem", 
-                    propertyFunc: () => originalObject.ToggleItem, 
+                    propertyKey: "ToggleItem", 
+                    propertyGetter: () => originalObject.ToggleItem, 
                     filterProvider: filterProvider);
             
             ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", carbonObject.ObjectName));

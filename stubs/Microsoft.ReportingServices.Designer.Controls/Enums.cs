@@ -906,9 +906,9 @@ namespace Microsoft.ReportingServices.RdlObjectModel
 
     public enum UsedInQueryTypes
     {
+        Auto,
         False,
-        True,
-        Auto
+        True
     }
 
     public enum VerticalAlignments

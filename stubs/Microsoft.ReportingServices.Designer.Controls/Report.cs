@@ -67,7 +67,7 @@ namespace Microsoft.ReportingServices.RdlObjectModel
     {
         public virtual IEnumerable<ReportItem> ContainedReportItems
         {
-            get { return Enumerable.Empty<ReportItem>(); }
+            get { return new List<ReportItem>(); }
         }
     }
 
@@ -75,7 +75,7 @@ namespace Microsoft.ReportingServices.RdlObjectModel
     {
         public override IEnumerable<ReportItem> ContainedReportItems
         {
-            get { return ReportItems ?? Enumerable.Empty<ReportItem>(); }
+            get { return (ReportItems ?? Enumerable.Empty<ReportItem>()).ToList(); }
         }
     }
 
@@ -83,7 +83,7 @@ namespace Microsoft.ReportingServices.RdlObjectModel
     {
         public virtual IEnumerable<Group> AllGroups
         {
-            get { return Enumerable.Empty<Group>(); }
+            get { return new List<Group>(); }
         }
     }
 
@@ -92,12 +92,12 @@ namespace Microsoft.ReportingServices.RdlObjectModel
         /// <summary>The row and column members, at every level, that have a group.</summary>
         public IEnumerable<TablixMember> AllDynamicMembers
         {
-            get { return AllMembers.Where(x => x.Group != null); }
+            get { return AllMembers.Where(x => x.Group != null).ToList(); }
         }
 
         public override IEnumerable<Group> AllGroups
         {
-            get { return AllDynamicMembers.Select(x => x.Group); }
+            get { return AllDynamicMembers.Select(x => x.Group).ToList(); }
         }
 
         /// <summary>The items in the body's cells and in the member headers.</summary>
@@ -109,7 +109,7 @@ namespace Microsoft.ReportingServices.RdlObjectModel
                     ? Enumerable.Empty<CellContents>()
                     : TablixBody.TablixRows.Where(r => r.TablixCells != null).SelectMany(r => r.TablixCells).Where(c => c != null).Select(c => c.CellContents);
                 var headers = AllMembers.Where(x => x.TablixHeader != null).Select(x => x.TablixHeader.CellContents);
-                return cells.Concat(headers).Where(c => c != null && c.ReportItem != null).Select(c => c.ReportItem);
+                return cells.Concat(headers).Where(c => c != null && c.ReportItem != null).Select(c => c.ReportItem).ToList();
             }
         }
 
@@ -144,7 +144,7 @@ namespace Microsoft.ReportingServices.RdlObjectModel
             {
                 var members = Flatten(ChartCategoryHierarchy == null ? null : ChartCategoryHierarchy.ChartMembers)
                     .Concat(Flatten(ChartSeriesHierarchy == null ? null : ChartSeriesHierarchy.ChartMembers));
-                return members.Where(x => x.Group != null).Select(x => x.Group);
+                return members.Where(x => x.Group != null).Select(x => x.Group).ToList();
             }
         }
 
@@ -160,13 +160,16 @@ namespace Microsoft.ReportingServices.RdlObjectModel
         {
             get
             {
+                var groups = new List<Group>();
                 for (var member = GaugeMember; member != null; member = member.ChildGaugeMember)
                 {
                     if (member.Group != null)
                     {
-                        yield return member.Group;
+                        groups.Add(member.Group);
                     }
                 }
+
+                return groups;
             }
         }
     }
@@ -179,7 +182,7 @@ namespace Microsoft.ReportingServices.RdlObjectModel
             {
                 return Flatten(DataColumnHierarchy == null ? null : DataColumnHierarchy.DataMembers)
                     .Concat(Flatten(DataRowHierarchy == null ? null : DataRowHierarchy.DataMembers))
-                    .Where(x => x.Group != null).Select(x => x.Group);
+                    .Where(x => x.Group != null).Select(x => x.Group).ToList();
             }
         }
 

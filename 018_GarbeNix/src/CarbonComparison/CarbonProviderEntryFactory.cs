@@ -22,6 +22,31 @@ namespace CarbonComparison
       get { return base.Entries; }
     }
 
+    /// <summary>
+    /// The folder searched for provider assemblies; CarbonProviderSetManager sets it.
+    /// </summary>
+    public new string CustomSearchPath
+    {
+      get { return base.CustomSearchPath; }
+      set { base.CustomSearchPath = value; }
+    }
+
+    /// <summary>
+    /// Adds an entry to the composed ones.
+    /// </summary>
+    public void AddEntry(ICarbonProviderEntry entry)
+    {
+      ComposeFrom(base.Entries.Concat(new[] { entry }));
+    }
+
+    /// <summary>
+    /// Uses the given entries instead of searching the folder.
+    /// </summary>
+    public new void ComposeFrom(IEnumerable<ICarbonProviderEntry> entries)
+    {
+      base.ComposeFrom(entries);
+    }
+
     public ICarbonProviderSet CreateProviderSetById
       (Guid providerUniqueId,
       GarbeNix.Common.Options.IOptionGroup creationProperties)

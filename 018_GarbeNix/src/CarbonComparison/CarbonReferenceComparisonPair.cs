@@ -29,7 +29,7 @@ namespace CarbonComparison
       if (leftReference == null && rightReference == null)
         throw new InvalidOperationException
           ("leftReference and rightReference cannot both be null.");
-      // Equality of the two references alone decides Identical versus Changed, through the
+      // Equality of the two references alone decides Equal versus NotEqual, through the
       // reference's own Equals.
       RightReference = rightReference;
       LeftReference = leftReference;
@@ -39,7 +39,7 @@ namespace CarbonComparison
       else if (rightReference == null)
         State = PairState.LeftOnly;
       else State = leftReference.Equals(rightReference)
-        ? PairState.Identical : PairState.Changed;
+        ? PairState.Equal : PairState.NotEqual;
     }
 
     /// <summary>

@@ -57,7 +57,7 @@ namespace CarbonComparison
 			// from which side is missing.
 			if (leftObject == null)
 			{
-				State = PairState.LeftItemMissingOrCreated;
+				State = PairState.RightOnly;
 				// ExclusiveState keeps the state of this object alone. State may later become
 				// NotEqual through Add when a child differs.
 				ExclusiveState = State;
@@ -66,7 +66,7 @@ namespace CarbonComparison
 
 			if (rightObject == null)
 			{
-				State = PairState.RightItemMissingOrDeleted;
+				State = PairState.LeftOnly;
 				ExclusiveState = State;
 				return;
 			}

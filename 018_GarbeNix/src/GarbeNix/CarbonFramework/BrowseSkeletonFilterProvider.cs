@@ -6,8 +6,6 @@ namespace GarbeNix.CarbonFramework
 
     using CarbonComparison;
 
-    using GarbeNix.Common.Diagnostics;
-    using GarbeNix.Common.Enumeration;
     using GarbeNix.Common.Helper;
     using GarbeNix.Common.Serialization;
 

@@ -5,9 +5,6 @@ namespace GarbeNix.CarbonFramework
     using CarbonComparison;
 
     using GarbeNix.Common.Collections.Generic;
-    using GarbeNix.Common.Diagnostics;
-    using GarbeNix.Common.Diagnostics.Logging;
-    using GarbeNix.Common.Logging;
 
     /// <summary>
     /// Class CarbonBrowseObject

@@ -1,6 +1,5 @@
 using System.Diagnostics.CodeAnalysis;
-using GarbeNix.Common.Irony.Parsing.Grammar;
-using GarbeNix.Common.Irony.Parsing.Terminals;
+using Irony.Parsing;
 using GarbeNix.Common.SoftSecure.Client;
 
 namespace GarbeNix.CarbonFramework.ExpressionEval

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
-using GarbeNix.Common.Irony.Parsing.Parser;
+using Irony.Parsing;
 
 namespace GarbeNix.CarbonFramework.ExpressionEval
 {

@@ -1,4 +1,4 @@
-using GarbeNix.Common.Irony.Parsing.Data;
+using Irony.Parsing;
 
 namespace GarbeNix.CarbonFramework.ExpressionEval
 {

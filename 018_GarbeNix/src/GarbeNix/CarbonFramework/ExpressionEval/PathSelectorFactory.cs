@@ -6,7 +6,7 @@ namespace GarbeNix.CarbonFramework.ExpressionEval
     using System.Diagnostics.CodeAnalysis;
     using System.Linq;
     using System.Text.RegularExpressions;
-    using GarbeNix.Common.Irony.Parsing.Parser;
+    using Irony.Parsing;
 
     /// <summary>
     /// Builds a reusable selector from a path string. The parse happens once, and every call to the

@@ -33,7 +33,7 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell
             var report = Report.Load(fileName);
             // The root is a fixed "Wrapper" node tagged with the SSRS provider id. The report node
             // is its only child.
-            var carbonObject = new CarbonObjectRoot("Wrapper", "Wrapper", SsrsCarbonProviderEntry.UniqueId);
+            var carbonObject = new CarbonObjectRoot("Wrapper", "Wrapper", WellKnownRegister.Providers.Ssrs.UniqueId);
             // The node name comes from the caller's argument, not from the file.
             var reportCarbonObject = new CarbonObject(reportName, report.GetType());
 

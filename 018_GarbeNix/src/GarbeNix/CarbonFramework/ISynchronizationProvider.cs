@@ -1,0 +1,9 @@
+namespace GarbeNix.CarbonFramework
+{
+    /// <summary>
+    /// Synchronizes changes between two trees; a provider set carries one for its source.
+    /// </summary>
+    public interface ISynchronizationProvider
+    {
+    }
+}
