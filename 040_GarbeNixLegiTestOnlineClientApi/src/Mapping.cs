@@ -60,9 +60,6 @@ namespace GarbeNix.LegiTest.Online.ClientApi
 
             this.CreateMap<AnnotationTypeResponseModel, TestAnnotationTypeModel>();
 
-            this.CreateMap<AssertResponseModel, TestAssertModel>()
-                .Map(x => x.Name, x => x.AssertName);
-
             // The flags and Status are ignored so configuration validation passes, and they stay
             // at their defaults after mapping. TestObject gets only its name and unique id.
             this.CreateMap<TestObjectRunExtendedResponseModel, TestObjectTreeItemModel>()
@@ -146,7 +143,7 @@ namespace GarbeNix.LegiTest.Online.ClientApi
         public static TestObjectRecordModel Map(TestObjectRunsPostResponseModel source)
         {
             // Built directly from RunId and ObjectId, without AutoMapper.
-            return new TestObjectRecordModel(source.RunId, source.ObjectId);
+            return new TestObjectRecordModel(source.RunId, source.ObjectId, Contracts.Core.TestObjectStatus.Unknown);
         }
 
         public static TestExceptionRequestModel Map(TestExceptionModel source)

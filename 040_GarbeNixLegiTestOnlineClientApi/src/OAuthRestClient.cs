@@ -4,6 +4,7 @@ using System.Linq;
 using System.Net;
 using IdentityModel.Client;
 using Microsoft.IdentityModel.Protocols;
+using Microsoft.IdentityModel.Protocols.OpenIdConnect;
 using Newtonsoft.Json;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.HostIntegration;
@@ -28,7 +29,7 @@ namespace GarbeNix.LegiTest.Online.ClientApi
             if (entry == null) return;
 
             var oidcSettings = OidcSettingsFactory.Create();
-            var tokenClient = new TokenClient((new ConfigurationManager<OpenIdConnectConfiguration>(oidcSettings.Authority + "/.well-known/openid-configuration")).GetConfigurationAsync().Result.TokenEndpoint, oidcSettings.ClientId, oidcSettings.ClientSecret);
+            var tokenClient = new TokenClient(new System.Net.Http.HttpClient(), new TokenClientOptions { Address = (new ConfigurationManager<OpenIdConnectConfiguration>(oidcSettings.Authority + "/.well-known/openid-configuration", new OpenIdConnectConfigurationRetriever())).GetConfigurationAsync().Result.TokenEndpoint, ClientId = oidcSettings.ClientId, ClientSecret = oidcSettings.ClientSecret });
             var token = tokenClient.RequestRefreshTokenAsync(entry.RefreshToken).Result;
 
             if (token.IsError) return;

@@ -1,4 +1,5 @@
 using GarbeNix.LegiTest.Contracts.Core;
+using GarbeNix.LegiTest.HostIntegration;
 
 namespace GarbeNix.LegiTest.TestResults.ClientApi
 {

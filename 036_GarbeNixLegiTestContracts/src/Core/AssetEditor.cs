@@ -4,6 +4,7 @@ using System.Diagnostics.CodeAnalysis;
 using GarbeNix.UI.Helper;
 using GarbeNix.Common.Helper;
 using GarbeNix.Common.Wrappers;
+using ValidationResult = GarbeNix.Common.Wrappers.ValidationResult;
 
 namespace GarbeNix.LegiTest.Contracts.Core
 {

@@ -12,6 +12,12 @@ namespace GarbeNix.LegiTest.Contracts.Core
 		Inconclusive,
 		Skipped,
 		Untested,
-		Suppressed
+		Suppressed,
+
+		// Names the state tracker, the results clients and the coverage calculation use for the same states.
+		NotDefined = Unknown,
+		InProgress = Running,
+		Passed = Completed,
+		NotStarted = Untested
 	}
 }

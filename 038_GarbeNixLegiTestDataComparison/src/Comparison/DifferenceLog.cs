@@ -55,10 +55,10 @@ namespace GarbeNix.LegiTest.DataComparison.Comparison
             this.DifferentRows = differentRows;
             this.LeftOnlyRows = leftOnlyRows;
             this.RightOnlyRows = rightOnlyRows;
-            // Everything whose result is not WithinTolerance counts as out of tolerance. The count
+            // Every NotEqual result counts as out of tolerance, as in DifferenceLogger. The count
             // is worked out from the stored results rather than read from the file, so it always
             // matches AggregationResults.
-            this.AggregatesOutOfTolerance = AggregationResults.Count(x => x.Result != AggregationValueComparisonResult.WithinTolerance);
+            this.AggregatesOutOfTolerance = AggregationResults.Count(x => x.Result == ValueComparisonResult.NotEqual);
         }
 
         /// <summary>

@@ -39,7 +39,7 @@ namespace GarbeNix.LegiTest.DataComparison.Helper
                 case ValueComparisonType.WithinPercentageTolerance:
                     return new XElement(
                         SettingsElementName,
-                        new XAttribute("percentTolerance", comparerData)).ToString();
+                        new XAttribute("percentageTolerance", comparerData)).ToString();
             }
 
             return string.Empty;

@@ -135,7 +135,7 @@ namespace GarbeNix.LegiTest.TestResults.Models.Helper
             {
                 try
                 {
-                    foreach (ICarbonObject coverableItem in target.FindObjectsByPath(testCoverablePath))
+                    foreach (ICarbonObject coverableItem in ObjectPathResolver.FindObjectsByPath(target, testCoverablePath))
                     {
                         // Matches outside the target's subtree are ignored so they cannot inflate
                         // the totals.

@@ -72,7 +72,7 @@ namespace GarbeNix.LegiTest.TestResults.Models.Models
         /// </summary>
         public static byte[] CompressArray(byte[] array)
         {
-            byte[] converted = Encoding.UTF8.GetBytes(array.CompressToBase64String());
+            byte[] converted = Encoding.UTF8.GetBytes(ArrayCompression.CompressToBase64String(array));
 
             return converted;
         }
@@ -83,7 +83,7 @@ namespace GarbeNix.LegiTest.TestResults.Models.Models
         /// </summary>
         public static byte[] DecompressArray(byte[] compressedBytes)
         {
-            var returnArray = Encoding.UTF8.GetString(compressedBytes).DecompressFromBase64String();
+            var returnArray = ArrayCompression.DecompressFromBase64String(Encoding.UTF8.GetString(compressedBytes));
 
             return returnArray;
         }

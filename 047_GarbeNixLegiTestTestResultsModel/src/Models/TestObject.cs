@@ -4,7 +4,7 @@ using GarbeNix.LegiTest.TestResults.Models.Interfaces;
 
 namespace GarbeNix.LegiTest.TestResults.Models.Models
 {
-    public class TestObject : ITestObject
+    public class TestObject : Interfaces.ITestObject
     {
         public virtual long Id { get; set; }
 
