@@ -141,7 +141,7 @@ namespace Garvibex.SchemaEngine.Comparison
                                 }
                             }
 
-                            SchemaDifferenceType schemaDifferenceType = noDbcc ? SchemaDifferenceType.DBDiffers : SchemaDifferenceType.Unknown;
+                            SchemaDifferenceType schemaDifferenceType = noDbcc ? SchemaDifferenceType.DBDiffers : SchemaDifferenceType.Differs;
                             schemaDifferences.Add(new SchemaDifference(leftObject, rightEquivalent,
                                 schemaDifferenceType, differenceFields));
 

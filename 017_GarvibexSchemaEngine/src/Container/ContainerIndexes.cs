@@ -579,10 +579,10 @@ namespace Garvibex.SchemaEngine.Container
             }
 
             var columnDependency = se as SysExecutableColumnDependency;
-            // Dependency rows are indexed only in Enumerator mode. In other modes they fall
+            // Dependency rows are indexed only in Comparison mode. In other modes they fall
             // through to the end of this method, where the isDependencyElement checks in
             // HandleCommonObject keep them out of the key dictionaries.
-            if (columnDependency != null && container.Mode == ContainerMode.Enumerator)
+            if (columnDependency != null && container.Mode == ContainerMode.Comparison)
             {
                 // A column dependency goes into two lists with different keys. One is keyed by
                 // referencing ID for outbound lookups, and the other by GetStorageHashCode for
@@ -593,7 +593,7 @@ namespace Garvibex.SchemaEngine.Container
             }
 
             var executableDependency = se as SysExecutableDependency;
-            if (executableDependency != null && container.Mode == ContainerMode.Enumerator)
+            if (executableDependency != null && container.Mode == ContainerMode.Comparison)
             {
                 // Each executable dependency is indexed twice, once by the referencing object's
                 // major ID and once by the referenced ID, so it can be looked up from either end.
@@ -603,7 +603,7 @@ namespace Garvibex.SchemaEngine.Container
             }
 
             var xmlDependency = se as SysExecutableXmlCollectionDependency;
-            if (xmlDependency != null && container.Mode == ContainerMode.Enumerator)
+            if (xmlDependency != null && container.Mode == ContainerMode.Comparison)
             {
                 ExecutableXmlCollectionDependencies.Add(xmlDependency);
                 return;
@@ -668,9 +668,9 @@ namespace Garvibex.SchemaEngine.Container
                 ParentedObjects.Add(se);
             }
 
-            // Owner lookup is built only in Enumerator mode, and only for entries with a positive
+            // Owner lookup is built only in Comparison mode, and only for entries with a positive
             // principal ID.
-            if (se.ObjectPrincipalId > 0 && container.Mode == ContainerMode.Enumerator)
+            if (se.ObjectPrincipalId > 0 && container.Mode == ContainerMode.Comparison)
             {
                 PrincipalOwnedObjects.Add(se);
             }
@@ -782,11 +782,11 @@ namespace Garvibex.SchemaEngine.Container
         /// <summary>
         /// This rebuilds only the five dependency lists from the current container contents. The
         /// lists are cleared first so that a second call does not duplicate entries. Outside
-        /// Enumerator mode it does nothing.
+        /// Comparison mode it does nothing.
         /// </summary>
         internal void AddExecutableDependencies(SchemaContainer container)
         {
-            if (container.Mode == ContainerMode.Enumerator)
+            if (container.Mode == ContainerMode.Comparison)
             {
                 ExecutableDependencies.Clear();
                 InboundExecutableDependencies.Clear();
@@ -814,7 +814,7 @@ namespace Garvibex.SchemaEngine.Container
                     }
 
                     var columnDependency = entry as SysExecutableColumnDependency;
-                    if (columnDependency != null && container.Mode == ContainerMode.Enumerator)
+                    if (columnDependency != null && container.Mode == ContainerMode.Comparison)
                     {
                         ExecutableColumnDependencies.Add(columnDependency);
                         InboundExecutableColumnDependencies.Add(columnDependency);

@@ -1,7 +1,6 @@
 namespace Garvibex.SchemaEngine.Container
 {
     using Garvibex.SchemaEngine.Enumerations;
-    using Garvibex.SchemaEngine.Information;
 
 
     // This abstract class is base for Container that connect to a database and read information directly from a database

@@ -90,7 +90,7 @@ namespace Garvibex.SchemaEngine.Container {
                 // A null Name or RemoteServiceName is left out rather than written empty.
                 WriteElementString(@"Name", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysBrokerPriority)o).Name);
                 WriteElementStringRaw(@"ServiceContractID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysBrokerPriority)o).ServiceContractID));
-                WriteElementStringRaw(@"LocalServiceID", @"", System.Xml.XmlConvert.ToString((global::System.Int32?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysBrokerPriority)o).LocalServiceID));
+                WriteElementStringRaw(@"LocalServiceID", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysBrokerPriority)o).LocalServiceID));
                 WriteElementString(@"RemoteServiceName", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysBrokerPriority)o).RemoteServiceName);
                 // Priority is a byte and is written as plain decimal, from "0" to "255".
                 WriteElementStringRaw(@"Priority", @"", System.Xml.XmlConvert.ToString((global::System.Byte)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysBrokerPriority)o).Priority));
@@ -125,7 +125,7 @@ namespace Garvibex.SchemaEngine.Container {
                 }
                 WriteElementString(@"Name", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysRoute)o).Name);
                 WriteElementStringRaw(@"RouteID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysRoute)o).RouteID));
-                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString((global::System.Int32?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysRoute)o).PrincipalID));
+                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysRoute)o).PrincipalID));
                 WriteElementString(@"RemoteServiceName", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysRoute)o).RemoteServiceName);
                 // String fields such as BrokerInstance, Address and MirrorAddress are skipped
                 // entirely when null.
@@ -167,9 +167,9 @@ namespace Garvibex.SchemaEngine.Container {
                 }
                 WriteElementString(@"Name", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysRemoteServiceBinding)o).Name);
                 WriteElementStringRaw(@"RemoteServiceBindingID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysRemoteServiceBinding)o).RemoteServiceBindingID));
-                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString((global::System.Int32?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysRemoteServiceBinding)o).PrincipalID));
+                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysRemoteServiceBinding)o).PrincipalID));
                 WriteElementString(@"RemoteServiceName", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysRemoteServiceBinding)o).RemoteServiceName);
-                WriteElementStringRaw(@"RemotePrincipalID", @"", System.Xml.XmlConvert.ToString((global::System.Int32?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysRemoteServiceBinding)o).RemotePrincipalID));
+                WriteElementStringRaw(@"RemotePrincipalID", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysRemoteServiceBinding)o).RemotePrincipalID));
                 // XmlConvert writes booleans as the lowercase "true" or "false".
                 WriteElementStringRaw(@"IsAnonymousOn", @"", System.Xml.XmlConvert.ToString((global::System.Boolean)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysRemoteServiceBinding)o).IsAnonymousOn));
             }
@@ -211,7 +211,7 @@ namespace Garvibex.SchemaEngine.Container {
                 // An enum value that Write76_PlanGuideScopeType does not know can make the whole
                 // write fail at this point, after earlier fields have already gone out.
                 WriteElementString(@"ScopeType", @"", Write76_PlanGuideScopeType(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPlanGuide)o).ScopeType));
-                WriteElementStringRaw(@"ScopeObjectID", @"", System.Xml.XmlConvert.ToString((global::System.Int32?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPlanGuide)o).ScopeObjectID));
+                WriteElementStringRaw(@"ScopeObjectID", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPlanGuide)o).ScopeObjectID));
                 WriteElementString(@"ScopeBatch", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPlanGuide)o).ScopeBatch);
                 WriteElementString(@"Parameters", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPlanGuide)o).Parameters);
                 WriteElementString(@"Hints", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPlanGuide)o).Hints);
@@ -250,7 +250,7 @@ namespace Garvibex.SchemaEngine.Container {
                 WriteElementStringRaw(@"SystemTypeID", @"", System.Xml.XmlConvert.ToString((global::System.Byte)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).SystemTypeID));
                 WriteElementStringRaw(@"UserTypeID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).UserTypeID));
                 WriteElementStringRaw(@"SchemaID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).SchemaID));
-                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString((global::System.Int32?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).PrincipalID));
+                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).PrincipalID));
                 // MaxLength is an Int16 here, so it can be written with a minus sign, for example
                 // "-1".
                 WriteElementStringRaw(@"MaxLength", @"", System.Xml.XmlConvert.ToString((global::System.Int16)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).MaxLength));
@@ -268,8 +268,8 @@ namespace Garvibex.SchemaEngine.Container {
                 // Renaming either side changes the XML or breaks the build.
                 WriteElementStringRaw(@"AssemblyID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).AssemblyId));
                 WriteElementString(@"AssemblyClass", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).AssemblyClass);
-                WriteElementStringRaw(@"IsBinaryOrdered", @"", System.Xml.XmlConvert.ToString((global::System.Boolean?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).IsBinaryOrdered));
-                WriteElementStringRaw(@"IsFixedLength", @"", System.Xml.XmlConvert.ToString((global::System.Boolean?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).IsFixedLength));
+                WriteElementStringRaw(@"IsBinaryOrdered", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).IsBinaryOrdered));
+                WriteElementStringRaw(@"IsFixedLength", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).IsFixedLength));
                 // ProgID and AssemblyQualifiedName are left out when null.
                 WriteElementString(@"ProgID", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).ProgID);
                 WriteElementString(@"AssemblyQualifiedName", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAssemblyType)o).AssemblyQualifiedName);
@@ -314,7 +314,7 @@ namespace Garvibex.SchemaEngine.Container {
                 WriteElementStringRaw(@"Precision", @"", System.Xml.XmlConvert.ToString((global::System.Byte)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPartitionFunction)o).Precision));
                 WriteElementStringRaw(@"Scale", @"", System.Xml.XmlConvert.ToString((global::System.Byte)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPartitionFunction)o).Scale));
                 WriteElementString(@"CollationName", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPartitionFunction)o).CollationName);
-                WriteElementStringRaw(@"UserTypeID", @"", System.Xml.XmlConvert.ToString((global::System.Int32?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPartitionFunction)o).UserTypeID));
+                WriteElementStringRaw(@"UserTypeID", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPartitionFunction)o).UserTypeID));
                 {
                     global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPartitionFunctionBoundaryValue> f = (global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPartitionFunctionBoundaryValue>)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysPartitionFunction)o).PartitionFunctionBoundaryValues;
                     // A null boundary list writes no PartitionFunctionBoundaryValues element, and
@@ -421,7 +421,7 @@ namespace Garvibex.SchemaEngine.Container {
                 WriteElementStringRaw(@"DataSpaceID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextCatalog)o).DataSpaceID));
                 // FileID is a byte, with text from "0" to "255".
                 WriteElementStringRaw(@"FileID", @"", System.Xml.XmlConvert.ToString((global::System.Byte)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextCatalog)o).FileID));
-                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString((global::System.Int32?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextCatalog)o).PrincipalID));
+                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextCatalog)o).PrincipalID));
             }
             WriteEndElement(o);
         }
@@ -482,7 +482,7 @@ namespace Garvibex.SchemaEngine.Container {
                 }
                 WriteElementStringRaw(@"StoplistID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextStopList)o).StoplistID));
                 WriteElementString(@"Name", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextStopList)o).Name);
-                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString((global::System.Int32?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextStopList)o).PrincipalID));
+                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextStopList)o).PrincipalID));
                 {
                     global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextStopWord> f = (global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextStopWord>)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextStopList)o).FullTextStopWords;
                     // A null word list writes no FullTextStopWords element, and an empty one
@@ -529,7 +529,7 @@ namespace Garvibex.SchemaEngine.Container {
                     }
                 }
                 WriteElementString(@"Name", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAsymmetricKey)o).Name);
-                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString((global::System.Int32?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAsymmetricKey)o).PrincipalID));
+                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAsymmetricKey)o).PrincipalID));
                 WriteElementStringRaw(@"AsymmetricKeyID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysAsymmetricKey)o).AsymmetricKeyID));
                 // PrivateKeyEncryptionType and Algorithm go through enum writers. That text, not
                 // the number, is what appears in the XML.
@@ -576,11 +576,11 @@ namespace Garvibex.SchemaEngine.Container {
                 }
                 WriteElementString(@"Name", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate)o).Name);
                 WriteElementStringRaw(@"CertificateID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate)o).CertificateID));
-                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString((global::System.Int32?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate)o).PrincipalID));
+                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate)o).PrincipalID));
                 // This uses the same enum writer as SysAsymmetricKey, so both types produce the
                 // same text for the same value.
                 WriteElementString(@"PrivateKeyEncryptionType", @"", Write90_PrivateKeyEncryptionType(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate)o).PrivateKeyEncryptionType));
-                WriteElementStringRaw(@"IsActiveForBeginDialog", @"", System.Xml.XmlConvert.ToString((global::System.Boolean?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate)o).IsActiveForBeginDialog));
+                WriteElementStringRaw(@"IsActiveForBeginDialog", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate)o).IsActiveForBeginDialog));
                 WriteElementString(@"IssuerName", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate)o).IssuerName);
                 WriteElementString(@"CertSerialNumber", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate)o).CertSerialNumber);
                 WriteElementStringRaw(@"Sid", @"", System.Xml.Serialization.XmlSerializationWriter.FromByteArrayBase64(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate)o).Sid));
@@ -623,7 +623,7 @@ namespace Garvibex.SchemaEngine.Container {
                     }
                 }
                 WriteElementString(@"Name", @"", ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysSymmetricKey)o).Name);
-                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString((global::System.Int32?)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysSymmetricKey)o).PrincipalID));
+                WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysSymmetricKey)o).PrincipalID));
                 WriteElementStringRaw(@"SymmetricKeyID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysSymmetricKey)o).SymmetricKeyID));
                 WriteElementStringRaw(@"KeyLength", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysSymmetricKey)o).KeyLength));
                 WriteElementString(@"KeyAlgorithm", @"", Write94_SymmetricKeyAlgorithm(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysSymmetricKey)o).KeyAlgorithm));

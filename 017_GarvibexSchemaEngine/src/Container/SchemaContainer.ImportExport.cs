@@ -9,7 +9,6 @@ namespace Garvibex.SchemaEngine.Container
     using System.Xml.Serialization;
 
     using Garvibex.SchemaEngine.Enumerations;
-    using Garvibex.SchemaEngine.Information;
     using Garvibex.SchemaEngine.SchemaElements;
 
     /// <summary>

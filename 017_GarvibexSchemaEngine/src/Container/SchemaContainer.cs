@@ -9,7 +9,6 @@ using System.Linq;
 using System.Xml.Serialization;
 using Garvibex.SchemaEngine.Configuration;
 using Garvibex.SchemaEngine.Enumerations;
-using Garvibex.SchemaEngine.Factories;
 using Garvibex.SchemaEngine.Interfaces;
 using Garvibex.SchemaEngine.SchemaElements;
 using Garvibex.SchemaEngine.SchemaElements.Concrete;

@@ -1,7 +1,5 @@
 using System;
-using Garvibex.SchemaEngine.Container.Empty;
 using Garvibex.SchemaEngine.Container.SQLServer;
-using Garvibex.SchemaEngine.Container.Snapshot;
 using Garvibex.SchemaEngine.Enumerations;
 
 namespace Garvibex.SchemaEngine.Container

@@ -313,7 +313,7 @@ namespace Garvibex.SchemaEngine.Container {
             if (isNull) return null;
             Garvibex.SchemaEngine.SchemaElements.Concrete.SysExtendedProperty o;
             o = new Garvibex.SchemaEngine.SchemaElements.Concrete.SysExtendedProperty();
-            System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> a_96_0_1 = o.ReferencedFullTextIndexes;
+            System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> a_96_0_1 = (System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>)o.ReferencedFullTextIndexes;
             // Slot 0 is reserved for the list and is never checked. Slots 1 to 5 guard Class,
             // MajorID, MinorID, Name and Value.
             bool[] paramsRead = new bool[6];
@@ -340,7 +340,7 @@ namespace Garvibex.SchemaEngine.Container {
                         // On xsi:nil the element is consumed and the list is left exactly as the
                         // constructor made it, so it is never set to null.
                         if (!ReadNull()) {
-                            System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> a_96_0_1_tmp = o.ReferencedFullTextIndexes;
+                            System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> a_96_0_1_tmp = (System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>)o.ReferencedFullTextIndexes;
                             // Items are only collected into the list the constructor created. If
                             // that list is null, the whole element is skipped and its entries are
                             // silently dropped. An empty element also leaves the list unchanged.
@@ -440,7 +440,7 @@ namespace Garvibex.SchemaEngine.Container {
             if (isNull) return null;
             Garvibex.SchemaEngine.SchemaElements.Concrete.SysPermission o;
             o = new Garvibex.SchemaEngine.SchemaElements.Concrete.SysPermission();
-            System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> a_99_0_1 = o.ReferencedFullTextIndexes;
+            System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> a_99_0_1 = (System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>)o.ReferencedFullTextIndexes;
             bool[] paramsRead = new bool[7];
             while (this.Reader.MoveToNextAttribute()) {
                 if (!base.IsXmlnsAttribute(this.Reader.Name)) {
@@ -461,7 +461,7 @@ namespace Garvibex.SchemaEngine.Container {
                     // Repeated list elements append, the same as in Read13_SysExtendedProperty.
                     if (((object) this.Reader.LocalName == (object)this.id105_ReferencedFullTextIndexes) && ((object) this.Reader.NamespaceURI == (object)this.id2_Item)) {
                         if (!ReadNull()) {
-                            System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> a_99_0_1_tmp = o.ReferencedFullTextIndexes;
+                            System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> a_99_0_1_tmp = (System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>)o.ReferencedFullTextIndexes;
                             // A null constructor-made list causes the entries to be skipped, not
                             // stored.
                             if ((a_99_0_1_tmp == null) || this.Reader.IsEmptyElement) {

@@ -152,7 +152,7 @@ namespace Garvibex.SchemaEngine.Container {
                                             && (Reader.NamespaceURI == this.id2_Item)) 
                                             && (!paramsRead[3]))) {
                                     {
-                                        SysDataSpaceType dataSpaceType;
+                                        Garvibex.SchemaEngine.Enumerations.SchemaElements.DataSpaceType dataSpaceType;
                                         // Read83_DataSpaceType maps the element text to the enum.
                                         dataSpaceType = Read83_DataSpaceType(Reader.ReadElementString());
                                         o.Type = dataSpaceType;

@@ -9,10 +9,6 @@ namespace Garvibex.SchemaEngine.Container
     using System.Collections.Generic;
     using Garvibex.SchemaEngine.SchemaElements;
     using Garvibex.SchemaEngine.SchemaElements.Concrete;
-    using Garvibex.SchemaEngine.SchemaElements.Xml;
-    using Garvibex.SchemaEngine.SchemaElements.Replication;
-    using Garvibex.SchemaEngine.SchemaElements.Replication.Concrete;
-    using Garvibex.SchemaEngine.SchemaElements.SynonymElements;
     using System.CodeDom.Compiler;
     using System.ComponentModel;
     
@@ -64,7 +60,7 @@ namespace Garvibex.SchemaEngine.Container
             WriteElementStringRaw(@"ObjectID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::System.Int32)o.@ObjectID)));
             // The enum is written as the text returned by Write96_EventNotificationClass, not as
             // its numeric value.
-            WriteElementString(@"ParentClass", @"", Write96_EventNotificationClass(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.EventNotificationClass)o.@ParentClass)));
+            WriteElementString(@"ParentClass", @"", Write96_EventNotificationClass(((global::Garvibex.SchemaEngine.Enumerations.SchemaElements.EventNotificationClass)o.@ParentClass)));
             WriteElementStringRaw(@"ParentID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::System.Int32)o.@ParentID)));
             // WriteElementString writes nothing when the value is null, so a missing ServiceName
             // leaves no element rather than an empty one.
@@ -120,7 +116,7 @@ namespace Garvibex.SchemaEngine.Container
             WriteElementStringRaw(@"PrincipalID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::System.Int32)o.@PrincipalID)));
             // The validation enum is written through its own name mapping, so renaming an enum
             // member changes the stored text.
-            WriteElementString(@"Validation", @"", Write100_ServiceMessageTypeValidation(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.ServiceMessageTypeValidation)o.@Validation)));
+            WriteElementString(@"Validation", @"", Write100_ServiceMessageTypeValidation(((global::Garvibex.SchemaEngine.Enumerations.SchemaElements.ServiceMessageTypeValidation)o.@Validation)));
             // The collection id is written as a plain integer, whatever its value.
             WriteElementStringRaw(@"XmlCollectionID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::System.Int32)o.@XmlCollectionID)));
             WriteEndElement(o);
@@ -316,10 +312,10 @@ namespace Garvibex.SchemaEngine.Container
             WriteElementStringRaw(@"ColumnEncryptionKeyId", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::System.Int32)o.@ColumnEncryptionKeyId)));
             WriteElementString(@"EncryptionAlgorithmName", @"", ((string)o.@EncryptionAlgorithmName));
             // The encryption type is written through its enum-to-text mapping, not as a number.
-            WriteElementString(@"EncryptionType", @"", Write129_EncryptionType(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.EncryptionType)o.@EncryptionType)));
+            WriteElementString(@"EncryptionType", @"", Write129_EncryptionType(((global::Garvibex.SchemaEngine.Enumerations.SchemaElements.EncryptionType)o.@EncryptionType)));
             // The generated-always enum is written as text, with the same mapping caveat as the
             // other enums.
-            WriteElementString(@"GeneratedAlwaysType", @"", Write130_GeneratedAlwaysType(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.GeneratedAlwaysType)o.@GeneratedAlwaysType)));
+            WriteElementString(@"GeneratedAlwaysType", @"", Write130_GeneratedAlwaysType(((global::Garvibex.SchemaEngine.Enumerations.SchemaElements.GeneratedAlwaysType)o.@GeneratedAlwaysType)));
             WriteElementStringRaw(@"IsHidden", @"", System.Xml.XmlConvert.ToString((global::System.Boolean)((global::System.Boolean)o.@IsHidden)));
             WriteElementStringRaw(@"IsMasked", @"", System.Xml.XmlConvert.ToString((global::System.Boolean)((global::System.Boolean)o.@IsMasked)));
             WriteElementString(@"MaskingFunction", @"", ((string)o.@MaskingFunction));
@@ -371,7 +367,7 @@ namespace Garvibex.SchemaEngine.Container
             WriteElementString(@"ColumnEncryptionKeyDatabaseName", @"", ((string)o.@ColumnEncryptionKeyDatabaseName));
             WriteElementStringRaw(@"ColumnEncryptionKeyId", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::System.Int32)o.@ColumnEncryptionKeyId)));
             WriteElementString(@"EncryptionAlgorithmName", @"", ((string)o.@EncryptionAlgorithmName));
-            WriteElementString(@"EncryptionType", @"", Write129_EncryptionType(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.EncryptionType)o.@EncryptionType)));
+            WriteElementString(@"EncryptionType", @"", Write129_EncryptionType(((global::Garvibex.SchemaEngine.Enumerations.SchemaElements.EncryptionType)o.@EncryptionType)));
             WriteEndElement(o);
         }
         
@@ -403,7 +399,7 @@ namespace Garvibex.SchemaEngine.Container
             }
             WriteElementString(@"Name", @"", ((string)o.@Name));
             WriteElementStringRaw(@"DataSpaceID", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::System.Int32)o.@DataSpaceID)));
-            WriteElementString(@"Type", @"", Write83_DataSpaceType(((global::Garvibex.SchemaEngine.SchemaElements.Concrete.DataSpaceType)o.@Type)));
+            WriteElementString(@"Type", @"", Write83_DataSpaceType(((global::Garvibex.SchemaEngine.Enumerations.SchemaElements.DataSpaceType)o.@Type)));
             WriteElementStringRaw(@"IsDefault", @"", System.Xml.XmlConvert.ToString((global::System.Boolean)((global::System.Boolean)o.@IsDefault)));
             WriteElementStringRaw(@"IsReadOnly", @"", System.Xml.XmlConvert.ToString((global::System.Boolean)((global::System.Boolean)o.@IsReadOnly)));
             WriteEndElement(o);

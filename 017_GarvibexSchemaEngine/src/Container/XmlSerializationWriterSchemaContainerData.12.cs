@@ -37,7 +37,7 @@ namespace Garvibex.SchemaEngine.Container {
             // xsi:type is written only when a caller dispatching on a base type asked for it. It
             // lets the reader rebuild this concrete class from a base-typed slot.
             if (needType) WriteXsiType(@"SysDatabaseEntry", @"");
-            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysDatabaseEntry)o).ReferencedFullTextIndexes;
+            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = (System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysDatabaseEntry)o).ReferencedFullTextIndexes;
             // A null list writes no ReferencedFullTextIndexes wrapper at all. An empty list still
             // writes an empty wrapper, so null and empty stay distinguishable after a round trip.
             if (a1 != null)
@@ -88,7 +88,7 @@ namespace Garvibex.SchemaEngine.Container {
             }
             WriteStartElement(n, ns, o, false, null);
             if (needType) WriteXsiType(@"SysDatabaseProperty", @"");
-            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysDatabaseProperty)o).ReferencedFullTextIndexes;
+            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = (System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysDatabaseProperty)o).ReferencedFullTextIndexes;
             // A null reference list omits the wrapper, while an empty one writes an empty wrapper.
             if (a1 != null)
             {
@@ -159,7 +159,7 @@ namespace Garvibex.SchemaEngine.Container {
             }
             WriteStartElement(n, ns, o, false, null);
             if (needType) WriteXsiType(@"SysFullTextPropertyList", @"");
-            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextPropertyList)o).ReferencedFullTextIndexes;
+            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = (System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextPropertyList)o).ReferencedFullTextIndexes;
             if (a1 != null)
             {
                 WriteStartElement(@"ReferencedFullTextIndexes", @"", null, false);
@@ -216,7 +216,7 @@ namespace Garvibex.SchemaEngine.Container {
             }
             WriteStartElement(n, ns, o, false, null);
             if (needType) WriteXsiType(@"SysComment", @"");
-            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysComment)o).ReferencedFullTextIndexes;
+            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = (System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysComment)o).ReferencedFullTextIndexes;
             // Null reference list: no wrapper. Empty list: empty wrapper.
             if (a1 != null)
             {
@@ -261,7 +261,7 @@ namespace Garvibex.SchemaEngine.Container {
             }
             WriteStartElement(n, ns, o, false, null);
             if (needType) WriteXsiType(@"SysCollation", @"");
-            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysCollation)o).ReferencedFullTextIndexes;
+            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = (System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysCollation)o).ReferencedFullTextIndexes;
             // Null reference list: no wrapper. Empty list: empty wrapper.
             if (a1 != null)
             {
@@ -300,7 +300,7 @@ namespace Garvibex.SchemaEngine.Container {
             }
             WriteStartElement(n, ns, o, false, null);
             if (needType) WriteXsiType(@"SysLinkedServer", @"");
-            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysLinkedServer)o).ReferencedFullTextIndexes;
+            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = (System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysLinkedServer)o).ReferencedFullTextIndexes;
             // Null reference list: no wrapper. Empty list: empty wrapper.
             if (a1 != null)
             {
@@ -344,7 +344,7 @@ namespace Garvibex.SchemaEngine.Container {
             }
             WriteStartElement(n, ns, o, false, null);
             if (needType) WriteXsiType(@"SysServerPrincipal", @"");
-            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysServerPrincipal)o).ReferencedFullTextIndexes;
+            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = (System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysServerPrincipal)o).ReferencedFullTextIndexes;
             // Null reference list: no wrapper. Empty list: empty wrapper.
             if (a1 != null)
             {
@@ -385,7 +385,7 @@ namespace Garvibex.SchemaEngine.Container {
             }
             WriteStartElement(n, ns, o, false, null);
             if (needType) WriteXsiType(@"SysSystemProcedureParameter", @"");
-            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysSystemProcedureParameter)o).ReferencedFullTextIndexes;
+            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = (System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysSystemProcedureParameter)o).ReferencedFullTextIndexes;
             // Null reference list: no wrapper. Empty list: empty wrapper.
             if (a1 != null)
             {
@@ -446,7 +446,7 @@ namespace Garvibex.SchemaEngine.Container {
             }
             WriteStartElement(n, ns, o, false, null);
             if (needType) WriteXsiType(@"SysUserSystemProcedureParameter", @"");
-            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = ((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysUserSystemProcedureParameter)o).ReferencedFullTextIndexes;
+            global::System.Collections.Generic.List<global::Garvibex.SchemaEngine.SchemaElements.SysEntry> a1 = (System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>)((global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysUserSystemProcedureParameter)o).ReferencedFullTextIndexes;
             // Null reference list: no wrapper. Empty list: empty wrapper.
             if (a1 != null)
             {

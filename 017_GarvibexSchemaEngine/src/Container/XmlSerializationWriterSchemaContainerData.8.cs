@@ -6,8 +6,6 @@ namespace Garvibex.SchemaEngine.Container {
     using System.Xml.Serialization;
     
     
-    [System.CodeDom.Compiler.GeneratedCodeAttribute("XmlSerializer", "1")]
-    [System.Diagnostics.CodeAnalysis.ExcludeFromCodeCoverageAttribute()]
     public partial class XmlSerializationWriterSchemaContainerData : System.Xml.Serialization.XmlSerializationWriter {
         
         private void Write123_SysFullTextPropertyListEntry(string n, string ns, global::Garvibex.SchemaEngine.SchemaElements.Concrete.SysFullTextPropertyListEntry o, bool isNullable, bool needType) {
@@ -215,7 +213,7 @@ namespace Garvibex.SchemaEngine.Container {
             WriteElementStringRaw(@"RemoteDatabaseId", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::System.Int32)o.@RemoteDatabaseId)));
             WriteElementString(@"RemoteDatabaseName", @"", ((global::System.String)o.@RemoteDatabaseName));
             WriteElementStringRaw(@"DataSourceId", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::System.Int32)o.@DataSourceId)));
-            WriteElementStringRaw(@"FederatedServiceAccount", @"", System.Xml.XmlConvert.ToString((global::System.Int32)((global::System.Int32)o.@FederatedServiceAccount)));
+            WriteElementStringRaw(@"FederatedServiceAccount", @"", System.Xml.XmlConvert.ToString((global::System.Boolean)o.@FederatedServiceAccount));
             WriteEndElement(o);
         }
         

@@ -278,7 +278,7 @@ namespace Garvibex.SchemaEngine.Container {
             if (needType) WriteXsiType(@"SysDDLTriggerEvent", @"");
             // The event type is turned into its text form by the DDLTriggerEvent writer, which can
             // throw for an unlisted value and so stop the whole write.
-            WriteElementString(@"EventType", @"", Write48_DDLTriggerEvent(((Garvibex.SchemaEngine.Enumerations.SchemaElements.DDLTriggerEvent)((global::Garvibex.SchemaEngine.Enumerations.SchemaElements.DDLTriggerEvent)(o.EventType)))));
+            WriteElementString(@"EventType", @"", Write48_DDLTriggerEvent(((Garvibex.SchemaEngine.Enumerations.SchemaElements.DdlTriggerEvent)((global::Garvibex.SchemaEngine.Enumerations.SchemaElements.DdlTriggerEvent)(o.EventType)))));
             // IsFirst and IsLast are written independently; nothing here stops both being true at
             // once.
             WriteElementStringRaw(@"IsFirst", @"", System.Xml.XmlConvert.ToString(((global::System.Boolean)o.IsFirst)));

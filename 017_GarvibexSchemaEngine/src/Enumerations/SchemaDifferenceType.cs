@@ -36,6 +36,9 @@ namespace Garvibex.SchemaEngine.Enumerations
         NameDiffers,
         [OrderingKey(4)]
         [Description("Items that belong to a different schema")]
-        SchemaDiffers
+        SchemaDiffers,
+        [OrderingKey(2)]
+        [Description("Items whose definitions differ only in white space")]
+        DBDiffers
     }
 }

@@ -220,7 +220,7 @@ namespace Garvibex.SchemaEngine.Generation
                 // The delete-data bucket is wrapped in disable and enable statements for foreign
                 // keys and DML triggers, and only when that bucket has at least one group. An
                 // empty bucket produces no wrapper statements.
-                bool createDeleteTriggerGroup = orderingKey == ScriptGenerationTypeOrdering.Keys[(int)ScriptGenerationType.DeleteDataOnlyStart] && interm.Count > 0;
+                bool createDeleteTriggerGroup = orderingKey == ScriptGenerationTypeOrdering.Keys[(int)ScriptGenerationType.TableRestore] && interm.Count > 0;
 
                 if (createDeleteTriggerGroup)
                 {
@@ -824,7 +824,7 @@ namespace Garvibex.SchemaEngine.Generation
                             break;
                     }
                 }
-                else if (key.GenerationType != ScriptGenerationType.DoNothing)
+                else if (key.GenerationType != ScriptGenerationType.None)
                 {
                     if (!alterDifferenceDictionary.ContainsKey(key))
                     {

@@ -435,14 +435,14 @@ namespace Garvibex.SchemaEngine.Generation
 						var xmlIndex = targetEntry as SysXmlIndex;
 						// Only a primary XML index has secondary XML indexes that depend on it.
 						// Those secondaries are rebuilt with it.
-						if (xmlIndex.SecondaryType == XmlIndexSecondaryType.Primary)
+						if (xmlIndex.SecondaryType == Enumerations.SchemaElements.XmlIndexSecondaryType.None)
 						{
 							foreach (var xmlSibling in targetEntry.Container.GetIndexesForObject(targetEntry.ObjectMajorId))
 							{
 								if (xmlSibling is SysXmlIndex)
 								{
 									var targSibling = xmlSibling as SysXmlIndex;
-									if (targSibling.SecondaryType != XmlIndexSecondaryType.Primary)
+									if (targSibling.SecondaryType != Enumerations.SchemaElements.XmlIndexSecondaryType.None)
 									{
 										if (targSibling.References(xmlIndex))
 										{

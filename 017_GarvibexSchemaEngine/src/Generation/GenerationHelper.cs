@@ -847,6 +847,20 @@ namespace Garvibex.SchemaEngine.Generation
         }
 
         /// <summary>
+        /// The tokenizer gives bracketed and double-quoted names the Identifier kind; these are
+        /// the names of the object, plain words are keywords or stop words.
+        /// </summary>
+        private static bool IsQuotedIdentifier(SqlToken token)
+        {
+            return token.Kind == SqlTokenId.Identifier && token.Value.Length > 0 && IsQuotedIdentifierStart(token.Value, 0);
+        }
+
+        private static bool IsQuotedIdentifierStart(string sql, int offset)
+        {
+            return offset < sql.Length && (sql[offset] == '[' || sql[offset] == '"');
+        }
+
+        /// <summary>
         /// Utility method: Fixes the names of a definable object by: upper-casing the 'CREATE' or 'ALTER' keyword and the following object keyword in the SQL statement; and replacing the name following the appropriate keyword with the fully qualified name of the object  
         /// </summary>
         /// <param name="sqlStatement">Statement to be changed</param>
@@ -882,7 +896,7 @@ namespace Garvibex.SchemaEngine.Generation
                 // Once a slice has begun, later identifiers are looked at only as possible stop
                 // words, never as keywords.
                 bool sliceBegun = sliceOffsetStart >= 0;
-                if (token.Kind == SqlTokenId.Identifier && !sliceBegun)
+                if ((token.Kind == SqlTokenId.Identifier || token.Kind == SqlTokenId.ReservedWord) && !IsQuotedIdentifier(token) && !sliceBegun)
                 {
                     if (!programWordSeen)
                     {
@@ -908,7 +922,7 @@ namespace Garvibex.SchemaEngine.Generation
                                           sqlStatement.Substring(token.Offset + token.Value.Length);
                     }
                 }
-                else if (token.Kind == SqlTokenId.QuotedIdentifier)
+                else if (IsQuotedIdentifier(token))
                 {
                     if (objectWordSeen)
                     {
@@ -923,7 +937,7 @@ namespace Garvibex.SchemaEngine.Generation
                         sliceOffsetStop = token.Offset + token.Value.Length;
                     }
                 }
-                else if (sliceBegun && token.Kind == SqlTokenId.Identifier)
+                else if (sliceBegun && (token.Kind == SqlTokenId.Identifier || token.Kind == SqlTokenId.ReservedWord))
                 {
                     string s = token.Value;
                     //  Allow slice points to occur here
@@ -946,9 +960,7 @@ namespace Garvibex.SchemaEngine.Generation
                 {
                     //  Allow slice points to occur here
                     if (sliceBegun &&
-                        (token.Kind == SqlTokenId.ParenLeft ||
-                         token.Kind == SqlTokenId.LeftBracket
-                        )
+                        token.Kind == SqlTokenId.OpenParenthesis
                         )
                     {
                         // An opening parenthesis or bracket after the name ends the name, as in a
@@ -958,8 +970,9 @@ namespace Garvibex.SchemaEngine.Generation
                     }
 
                     // Dot tokens are used as slice points as well, so the replacement is made on
-                    // the first dot seen after a quoted identifier.
-                    if (sliceBegun && token.Kind == SqlTokenId.Dot)
+                    // the first dot seen after a quoted identifier that does not lead on to
+                    // another quoted part of the same name.
+                    if (sliceBegun && token.Kind == SqlTokenId.Punctuation && token.Value == "." && !IsQuotedIdentifierStart(sqlStatement, token.Offset + 1))
                     {
                         return sqlStatement.Substring(0, sliceOffsetStart) + qualifiedName +
                                sqlStatement.Substring(sliceOffsetStop);

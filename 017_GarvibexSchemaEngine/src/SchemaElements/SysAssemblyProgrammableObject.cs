@@ -10,7 +10,6 @@ namespace Garvibex.SchemaEngine.SchemaElements
     #region Using Directives
 
     using Generation;
-    using Schema;
     using SchemaElements.Concrete;
 
     #endregion

@@ -451,11 +451,11 @@ namespace Garvibex.SchemaEngine.Container.SQLServer
         {
             SqlToken st; 
             
-            // The EOS placeholders let the "NEXT VALUE FOR" check read Value before two real
+            // The DocumentEnd placeholders let the "NEXT VALUE FOR" check read Value before two real
             // tokens have been seen.
-            SqlToken lastToken = new SqlToken(SqlTokenId.EOS, string.Empty, 0);
+            SqlToken lastToken = new SqlToken(SqlTokenId.DocumentEnd, string.Empty, 0);
             
-            SqlToken prevToken = new SqlToken(SqlTokenId.EOS, string.Empty, 0);
+            SqlToken prevToken = new SqlToken(SqlTokenId.DocumentEnd, string.Empty, 0);
 
             bool fromFound = false;
 
@@ -467,14 +467,14 @@ namespace Garvibex.SchemaEngine.Container.SQLServer
 
             while ((st = interestingTokens.Next()) != null)
             {
-                if (st.Kind == SqlTokenId.RightParen)
+                if (st.Kind == SqlTokenId.CloseParenthesis)
                 {
                     return;
                 }
 
                 // The nested level shares the same stream and lists, and it resumes here after its
                 // closing paren.
-                if (st.Kind == SqlTokenId.NewOp)
+                if (st.Kind == SqlTokenId.OpenParenthesis)
                 {
                     previousTokenIsInterestingIdentifier = false;
                     
@@ -584,7 +584,7 @@ namespace Garvibex.SchemaEngine.Container.SQLServer
                                 }
                                 break;
 
-                            case SqlTokenId.Semicolon:
+                            case SqlTokenId.Punctuation when st.Value == ";":
                                 if (previousTokenIsInterestingIdentifier)
                                 {
                                     previousTokenIsInterestingIdentifier = false;
@@ -600,9 +600,9 @@ namespace Garvibex.SchemaEngine.Container.SQLServer
                     }
                 }
 
-                // inExec lasts for a single following token. Only Semicolon and NewOp leave it
+                // inExec lasts for a single following token. Only ";" and "(" leave it
                 // set.
-                if (st.Kind != SqlTokenId.Semicolon && st.Kind != SqlTokenId.NewOp)
+                if (!(st.Kind == SqlTokenId.Punctuation && st.Value == ";") && st.Kind != SqlTokenId.OpenParenthesis)
                 {
                     inExec = false;
                 }

@@ -8,7 +8,6 @@ namespace Garvibex.SchemaEngine.Container.SQLServer
 	using System.CodeDom.Compiler;
     using System.Data;
     using System.Globalization;
-    using Utility;
 
 	[GeneratedCode( "SchemaEngineCodeGenerator", "1" )]
 	internal class SqlServer2017SchemaReader : SqlServerSchemaReader
@@ -663,7 +662,6 @@ namespace Garvibex.SchemaEngine.Container.SQLServer
 					return Garvibex.SchemaEngine.Properties.Resources.SQLServer2016Navigation;
 				case ContainerMode.StorageObjectNavigation:
 					return Garvibex.SchemaEngine.Properties.Resources.SQLServer2016StorageObjectNavigation;
-				case ContainerMode.QueryNavigation:
 				default:
 					throw new ArgumentException(string.Format(CultureInfo.CurrentCulture,
 					                                          Strings.SqlServerSchemaReader_ReadSql_Could_not_return_SQL_for_SQL_Server___0_in_ContainerMode___1_,

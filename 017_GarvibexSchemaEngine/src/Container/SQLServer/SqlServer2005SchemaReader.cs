@@ -10,7 +10,6 @@ namespace Garvibex.SchemaEngine.Container.SQLServer
 
 	using Garvibex.SchemaEngine;
 	using Garvibex.SchemaEngine.Enumerations;
-	using Garvibex.SchemaEngine.SchemaElements.Abstract;
 	using Garvibex.SchemaEngine.SchemaElements.Concrete;
 
 	/// <summary>

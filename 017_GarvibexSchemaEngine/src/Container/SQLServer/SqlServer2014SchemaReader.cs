@@ -3,7 +3,6 @@ namespace Garvibex.SchemaEngine.Container.SQLServer
     using System;
     using System.Data;
 
-    using Garvibex.SchemaEngine.Container.ObjectReaderHelpers;
     using Garvibex.SchemaEngine.Enumerations;
     using Garvibex.SchemaEngine.SchemaElements.Concrete;
 

@@ -3,7 +3,6 @@ namespace Garvibex.SchemaEngine.Enumerations.SchemaElements
     using System;
     using System.Diagnostics.CodeAnalysis;
     using GarbeNix.Common.Sql.Attributes;
-    using GarbeNix.Common.Sql.Enumerations;
 
     /// <summary>
     /// https://docs.microsoft.com/en-us/sql/relational-databases/triggers/ddl-event-groups?view=sql-server-2017

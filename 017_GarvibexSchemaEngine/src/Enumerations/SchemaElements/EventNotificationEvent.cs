@@ -3,7 +3,6 @@
 using System;
 using GarbeNix.Common.Sql;
 using GarbeNix.Common.Sql.Attributes;
-using GarbeNix.Common.Sql.Helpers;
 
 #endregion
 namespace Garvibex.SchemaEngine.Enumerations.SchemaElements

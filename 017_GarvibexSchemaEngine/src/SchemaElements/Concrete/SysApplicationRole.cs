@@ -11,11 +11,9 @@ using GarbeNix.Common.Sql;
 
 using Garvibex.SchemaEngine;
 using Garvibex.SchemaEngine.Generation;
-using Garvibex.SchemaEngine.DataRetrieval;
 using Garvibex.SchemaEngine.Comparison;
 using Garvibex.SchemaEngine.Configuration;
 using Garvibex.SchemaEngine.Enumerations;
-using Garvibex.SchemaEngine.Commands;
 using Garvibex.SchemaEngine.Properties;
 using Pw=GarbeNix.Common.Sql;
 

@@ -7,7 +7,6 @@ using System.Reflection;
 using System.Text;
 using Garvibex.SchemaEngine.Comparison;
 using Garvibex.SchemaEngine.Configuration;
-using Garvibex.SchemaEngine.DataTypes;
 using Garvibex.SchemaEngine.Enumerations;
 using Garvibex.SchemaEngine.Enumerations.SchemaElements;
 using Garvibex.SchemaEngine.Generation;

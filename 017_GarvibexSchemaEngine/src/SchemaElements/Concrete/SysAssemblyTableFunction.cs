@@ -21,7 +21,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
     /// sys.assembly_table_functions (SQL Server 2005)
     /// </summary>
     [GeneratedCode("SchemaEngineCodeGenerator", "1")]
-    public class SysAssemblyTableFunction : SysAssemblyProgrammableObject, ITabularObject, IResolvableTarget
+    public class SysAssemblyTableFunction : SysAssemblyProgrammableObject, ITabularObject, IProgrammableObject, IResolvableTarget
     {
         private int _objectID;
         private int _principalID;

@@ -5,7 +5,6 @@ using System.Xml.Serialization;
 using Garvibex.SchemaEngine.Enumerations;
 using Garvibex.SchemaEngine.Interfaces;
 using Garvibex.SchemaEngine.Properties;
-using Garvibex.SchemaEngine.SchemaElements.Base;
 using GarbeNix.Common.Sql;
 
 namespace Garvibex.SchemaEngine.SchemaElements.Concrete

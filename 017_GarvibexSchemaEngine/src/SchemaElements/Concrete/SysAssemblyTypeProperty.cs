@@ -2,14 +2,11 @@ using System.Drawing;
 using System.Reflection;
 using Garvibex.SchemaEngine.Comparison;
 using Garvibex.SchemaEngine.Configuration;
-using Garvibex.SchemaEngine.Core;
 using Garvibex.SchemaEngine.Enumerations;
 using Garvibex.SchemaEngine.Generation;
 using Garvibex.SchemaEngine.Interfaces;
-using Garvibex.SchemaEngine.Serialization.ScriptSerialization;
 using GarbeNix.Common.Sql;
 using System.Xml.Serialization;
-using Garvibex.SchemaEngine.Statements;
 
 namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 {

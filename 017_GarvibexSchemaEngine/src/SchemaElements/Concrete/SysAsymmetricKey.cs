@@ -415,7 +415,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                         sb.AppendLine(ownerPrincipalName.DelimitSqlIdentifier());
                     }
                     // algoroithm and encryption
-                    if (_algorithm != AsymmetricKeyAlgorithm.NotApplicable)
+                    if (_algorithm != AsymmetricKeyAlgorithm.None)
                     {
                         sb.Append("WITH ALGORITHM = ");
                         sb.AppendLine(EnumExtensions.GetSql(_algorithm));

@@ -15,12 +15,9 @@ using System.Text;
 using System.Xml.Serialization;
 using Garvibex.SchemaEngine.Comparison;
 using Garvibex.SchemaEngine.Configuration;
-using Garvibex.SchemaEngine.Core;
 using Garvibex.SchemaEngine.Enumerations;
 using Garvibex.SchemaEngine.Generation;
 using Garvibex.SchemaEngine.Interfaces;
-using Garvibex.SchemaEngine.Serialization.ScriptSerialization;
-using Garvibex.SchemaEngine.Statements;
 using GarbeNix.Common;
 using GarbeNix.Common.Sql;
 

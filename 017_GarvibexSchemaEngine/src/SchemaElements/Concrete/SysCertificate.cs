@@ -274,7 +274,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			}
 			return !dataReader.Read();
 		}
-		public override bool IsEqualTo(Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry entry, Garvibex.SchemaEngine.Configuration.ComparisonOptions options, System.Collections.Generic.IList<Garvibex.SchemaEngine.Comparison.SchemaDifference> additionalDifferences, out System.Collections.Generic.IList<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField> differenceFields)
+		public override bool IsEqualTo(Garvibex.SchemaEngine.SchemaElements.SysEntry entry, Garvibex.SchemaEngine.Configuration.ComparisonOptions options, System.Collections.Generic.IList<Garvibex.SchemaEngine.Comparison.SchemaDifference> additionalDifferences, out System.Collections.Generic.IList<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField> differenceFields)
 		{
 			if (!(entry is Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate))
 			{
@@ -401,12 +401,12 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			return result;
 		}
 		[System.Xml.Serialization.XmlIgnore]
-		internal override System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry> ReferencedObjectsInternal
+		internal override System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> ReferencedObjectsInternal
 		{
 			get
 			{
-				System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry> list = new System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry>();
-				Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry classedObject = this.Container.GetClassedObject(Garvibex.SchemaEngine.Enumerations.DatabaseObjectClass.DatabasePrincipal, this._principalID);
+				System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> list = new System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>();
+				Garvibex.SchemaEngine.SchemaElements.SysEntry classedObject = this.Container.GetClassedObject(Garvibex.SchemaEngine.Enumerations.DatabaseObjectClass.DatabasePrincipal, this._principalID);
 				if (classedObject != null)
 				{
 					list.Add(classedObject);
@@ -415,7 +415,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			}
 		}
 		[System.Xml.Serialization.XmlIgnore]
-		internal override Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry ParentObjectInternal
+		internal override Garvibex.SchemaEngine.SchemaElements.SysEntry ParentObjectInternal
 		{
 			get
 			{

@@ -23,10 +23,7 @@ using Garvibex.SchemaEngine.Configuration;
 using Garvibex.SchemaEngine.Enumerations;
 using Garvibex.SchemaEngine.Generation;
 using Garvibex.SchemaEngine.Properties;
-using Garvibex.SchemaEngine.SchemaCollections;
-using Garvibex.SchemaEngine.SchemaDatabaseComparison;
 
-using GarbeNix.Common.Core;
 using GarbeNix.Common.Sql;
 
 namespace Garvibex.SchemaEngine.SchemaElements.Concrete

@@ -49,7 +49,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			}
 			return !dataReader.Read();
 		}
-		public override bool IsEqualTo(Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry entry, Garvibex.SchemaEngine.Configuration.ComparisonOptions options, System.Collections.Generic.IList<Garvibex.SchemaEngine.Comparison.SchemaDifference> additionalDifferences, out System.Collections.Generic.IList<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField> differenceFields)
+		public override bool IsEqualTo(Garvibex.SchemaEngine.SchemaElements.SysEntry entry, Garvibex.SchemaEngine.Configuration.ComparisonOptions options, System.Collections.Generic.IList<Garvibex.SchemaEngine.Comparison.SchemaDifference> additionalDifferences, out System.Collections.Generic.IList<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField> differenceFields)
 		{
 			if (!(entry is Garvibex.SchemaEngine.SchemaElements.Concrete.SysCollation))
 			{
@@ -72,15 +72,15 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			return result;
 		}
 		[System.Xml.Serialization.XmlIgnore]
-		internal override System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry> ReferencedObjectsInternal
+		internal override System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> ReferencedObjectsInternal
 		{
 			get
 			{
-				return new System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry>();
+				return new System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>();
 			}
 		}
 		[System.Xml.Serialization.XmlIgnore]
-		internal override Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry ParentObjectInternal
+		internal override Garvibex.SchemaEngine.SchemaElements.SysEntry ParentObjectInternal
 		{
 			get
 			{

@@ -15,8 +15,6 @@ using Garvibex.SchemaEngine.Configuration;
 using Garvibex.SchemaEngine.Container;
 using Garvibex.SchemaEngine.Enumerations;
 using Garvibex.SchemaEngine.Generation;
-using Garvibex.SchemaEngine.Query;
-using Garvibex.SchemaEngine.SchemaElements.Specialized;
 using GarbeNix.Common;
 using GarbeNix.Common.Sql;
 

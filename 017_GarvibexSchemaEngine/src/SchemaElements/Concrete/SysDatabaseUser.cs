@@ -540,8 +540,8 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                     {
                         switch (this._type)
                         {
-                            case DatabasePrincipalType.DatabaseUser:
-                            case DatabasePrincipalType.UserMappedToALogin:
+                            case DatabasePrincipalType.SqlUser:
+                            case DatabasePrincipalType.WindowsUser:
                             case DatabasePrincipalType.WindowsGroup:
                                 if (!String.IsNullOrEmpty(this._loginName))
                                 {
@@ -651,7 +651,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 
                     commands.Add(buffer.ToString());
 
-                    if (!this.Permissions.Any(permission => permission.Class == DatabasePermissionClass.Database && (permission.State == DatabasePermissionState.Grant || permission.State == DatabasePermissionState.GrantWithGrantOption) && permission.PermissionName.Equals("CONNECT", StringComparison.OrdinalIgnoreCase)))
+                    if (!this.Permissions.Any(permission => permission.Class == DatabaseObjectClass.Database && (permission.State == DatabasePermissionState.Grant || permission.State == DatabasePermissionState.GrantWithGrantOption) && permission.PermissionName.Equals("CONNECT", StringComparison.OrdinalIgnoreCase)))
                     {
                         buffer.Length = 0;
                         buffer.AppendLine("REVOKE CONNECT");

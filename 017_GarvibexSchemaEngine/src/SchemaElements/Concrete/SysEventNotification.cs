@@ -19,8 +19,6 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
     using Garvibex.SchemaEngine.Comparison;
     using Garvibex.SchemaEngine.Enumerations;
     using Garvibex.SchemaEngine.Enumerations.SchemaElements;
-    using Garvibex.SchemaEngine.Enumerations.ComparisonOptions;
-    using Garvibex.SchemaEngine.Permissions;
     using GarbeNix.Common.Sql;
     using GarbeNix.Common.Sql.Helper;
 
@@ -28,7 +26,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
     /// Data and functionality for objects of type Sys.EventNotifications
     /// </summary>
     [global::System.CodeDom.Compiler.GeneratedCodeAttribute("SchemaEngineCodeGenerator", "1")]
-    public sealed class SysEventNotification : Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry
+    public sealed class SysEventNotification : Garvibex.SchemaEngine.SchemaElements.SysEntry
     {
         //------------------------------------------------------------------------------------------------------------------
         // Variables

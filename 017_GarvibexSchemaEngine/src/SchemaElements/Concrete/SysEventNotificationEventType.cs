@@ -17,14 +17,12 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
     using Garvibex.SchemaEngine.Comparison;
     using Garvibex.SchemaEngine.Enumerations;
     using Garvibex.SchemaEngine.Enumerations.SchemaElements;
-    using Garvibex.SchemaEngine.Enumerations.ComparisonOptions;
-    using Garvibex.SchemaEngine.Permissions;
 
     /// <summary>
     /// Data and functionality for objects of type Sys.EventNotificationEventTypes
     /// </summary>
     [global::System.CodeDom.Compiler.GeneratedCodeAttribute("SchemaEngineCodeGenerator", "1")]
-    public class SysEventNotificationEventType : Garvibex.SchemaEngine.SchemaElements.Concrete.SysSubEntry, System.IComparable
+    public class SysEventNotificationEventType : Garvibex.SchemaEngine.SchemaElements.SysSubEntry, System.IComparable
     {
         //------------------------------------------------------------------------------------------------------------------
         // Variables

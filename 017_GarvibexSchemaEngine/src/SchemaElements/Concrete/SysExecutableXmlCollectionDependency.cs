@@ -19,14 +19,12 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
     using Garvibex.SchemaEngine.Comparison;
     using Garvibex.SchemaEngine.Enumerations;
     using Garvibex.SchemaEngine.Enumerations.SchemaElements;
-    using Garvibex.SchemaEngine.Enumerations.ComparisonOptions;
-    using Garvibex.SchemaEngine.Permissions;
 
     /// <summary>
     /// Data and functionality for objects of type Sys.ExecutableXmlCollectionDependencies
     /// </summary>
     [global::System.CodeDom.Compiler.GeneratedCodeAttribute("SchemaEngineCodeGenerator", "1")]
-    public sealed class SysExecutableXmlCollectionDependency : Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry
+    public sealed class SysExecutableXmlCollectionDependency : Garvibex.SchemaEngine.SchemaElements.SysEntry
     {
         //------------------------------------------------------------------------------------------------------------------
         // Variables

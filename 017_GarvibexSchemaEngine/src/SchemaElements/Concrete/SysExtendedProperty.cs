@@ -640,7 +640,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
         {
             get
             {
-                if( _class > DatabaseObjectClass.Text || _class == DatabaseObjectClass.Assembly || _class == DatabaseObjectClass.Schema )
+                if( _class > DatabaseObjectClass.DatabasePrincipal || _class == DatabaseObjectClass.Assembly || _class == DatabaseObjectClass.Schema )
                     return DatabaseServerVersion.SqlServer2005;
                 else
                     return DatabaseServerVersion.SqlServer2000;
@@ -747,7 +747,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                     if( objectEntry is SysEventNotification )
                     {
                         SysEventNotification notif = objectEntry as SysEventNotification;
-                        if( notif.ParentClass == DatabaseObjectClass.None )
+                        if( notif.ParentClass == Enumerations.SchemaElements.EventNotificationClass.Database )
                         {
                             returnValue.Append( "@level0type = 'EVENT NOTIFICATION', @level0name = '" );
                             returnValue.Append( objectEntry.ObjectName.EscapeSqlQuotes() );

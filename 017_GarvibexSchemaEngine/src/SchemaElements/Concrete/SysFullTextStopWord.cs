@@ -2,7 +2,6 @@
 namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 {
     using System;
-    using Garvibex.SchemaEngine.SchemaElements.Collections;
     using System.Data.Common;
     using System.CodeDom.Compiler;
     using System.Text;

@@ -19,7 +19,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 	/// Represents a SQL Server Partition Scheme
 	/// </summary>
 	[global::System.CodeDom.Compiler.GeneratedCodeAttribute("SchemaEngineCodeGenerator", "1")]
-	public sealed class SysPartitionScheme : Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry
+	public sealed class SysPartitionScheme : Garvibex.SchemaEngine.SchemaElements.SysEntry
 	{
 		#region Public Properties
 		/// <summary>
@@ -607,7 +607,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
     /// A single Destination inside of a Partition Scheme
     /// </summary>
     [global::System.CodeDom.Compiler.GeneratedCodeAttribute("SchemaEngineCodeGenerator", "1")]
-    public class SysPartitionSchemeDestination : Garvibex.SchemaEngine.SchemaElements.Concrete.SysSubEntry, IComparable
+    public class SysPartitionSchemeDestination : Garvibex.SchemaEngine.SchemaElements.SysSubEntry, IComparable
     {
 		#region Public Properties
 

@@ -12,16 +12,10 @@ using System.Xml.Serialization;
 using Garvibex.SchemaEngine.Comparison;
 using Garvibex.SchemaEngine.Configuration;
 using Garvibex.SchemaEngine.Container;
-using Garvibex.SchemaEngine.Conversion.Declaration;
-using Garvibex.SchemaEngine.Conversion.Declaration.WellKnown;
 using Garvibex.SchemaEngine.Enumerations;
 using Garvibex.SchemaEngine.Generation;
 using Garvibex.SchemaEngine.Enumerations.SchemaElements;
 using GarbeNix.Common.Sql;
-using Garvibex.SchemaEngine.SchemaElements.Base;
-using Garvibex.SchemaEngine.SchemaElements.Permissions;
-using Garvibex.SchemaEngine.SchemaElements.SchemaElements;
-using Garvibex.SchemaEngine.SchemaElements.Utility;
 
 namespace Garvibex.SchemaEngine.SchemaElements.Concrete {
 	[GeneratedCode("SchemaEngineCodeGenerator", "1")]
@@ -444,7 +438,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete {
 		[Localizable(false)]
 		private string Get2000PermissionString(ScriptGenerationType generationType, ICollection<ScriptGenerationWarning> warnings) {
 			var ddlBuilder = new StringBuilder();
-			if (this._class != DatabaseObjectClass.DatabaseOrSchema && this._class != DatabaseObjectClass.ObjectOrColumn) {
+			if (this._class != DatabaseObjectClass.Database && this._class != DatabaseObjectClass.ObjectOrColumn) {
 				warnings.Add(new ScriptGenerationWarning(ScriptGenerationWarningLevel.Medium, Garvibex.SchemaEngine.Properties.Strings.SysPermission_Cannot_modify_a_permission_that_is_not_a_database_or_object_column_permission_on_SQL_Server_2000, this));
 			}
 			else {
@@ -527,7 +521,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete {
 		[XmlIgnore]
         public override DatabaseServerVersion CompatibilityLevel {
 			get {
-				if (this._class > DatabaseObjectClass.InternalTable || 
+				if (this._class > DatabaseObjectClass.DatabasePrincipal || 
 					this._class == DatabaseObjectClass.Assembly ||
 					this._class == DatabaseObjectClass.Schema) {
 					return DatabaseServerVersion.SqlServer2005;

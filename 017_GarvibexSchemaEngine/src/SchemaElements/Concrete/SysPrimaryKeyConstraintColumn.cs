@@ -11,7 +11,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 	/// A single column inside of a Primary Key Constraint
 	/// </summary>
 	[global::System.CodeDom.Compiler.GeneratedCodeAttribute("SchemaEngineCodeGenerator", "1")]
-	public class SysPrimaryKeyConstraintColumn : Garvibex.SchemaEngine.SchemaElements.Concrete.SysSubEntry, IComparable
+	public class SysPrimaryKeyConstraintColumn : Garvibex.SchemaEngine.SchemaElements.SysSubEntry, IComparable
 	{
 		#region Public Properties
 

@@ -109,7 +109,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
         /// Creates a copy of the specified SysRoleMember object
         /// </summary>
         /// <param name="SourceObject">SourceObject to copy</param>
-        public SysRoleMember(SysRoleMember SourceObject) : base(SourceObject)
+        public SysRoleMember(SysRoleMember SourceObject) : base()
         {
             this.Container = SourceObject.Container;
 

@@ -5,7 +5,6 @@ using System.Data;
 using System.Xml.Serialization;
 using System.Collections.Generic;
 using GarbeNix.Common;
-using GarbeNix.Common.Configuration;
 using GarbeNix.Common.Sql;
 using Garvibex.SchemaEngine.Comparison;
 using Garvibex.SchemaEngine.Configuration;

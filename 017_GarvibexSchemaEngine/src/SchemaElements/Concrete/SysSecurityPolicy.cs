@@ -65,7 +65,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 							sprocScript.Append("   ON ").Append(targetObject.ObjectQualifiedName);
 							// The operation suffix is only written for block predicates; a filter
 							// predicate ignores its Operation.
-							if (pred.Operation != PredicateOperation.None && pred.PredicateType == PredicateType.Block)
+							if (pred.Operation != OperationType.All && pred.PredicateType == PredicateType.Block)
 							{
 								sprocScript.Append(" ").Append(pred.Operation.GetSql());
 							}

@@ -3,7 +3,6 @@ using Garvibex.SchemaEngine.Configuration;
 using Garvibex.SchemaEngine.Enumerations;
 using Garvibex.SchemaEngine.Generation;
 using Garvibex.SchemaEngine.Properties;
-using Garvibex.SchemaEngine.SchemaElements.Base;
 using GarbeNix.Common.Sql;
 using System;
 using System.CodeDom.Compiler;

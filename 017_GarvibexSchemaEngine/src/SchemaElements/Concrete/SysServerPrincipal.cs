@@ -19,7 +19,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 	/// Represents a SQL Server Server Principal
 	/// </summary>
 	[global::System.CodeDom.Compiler.GeneratedCodeAttribute("SchemaEngineCodeGenerator", "1")]
-	public sealed class SysServerPrincipal : Garvibex.SchemaEngine.SchemaElements.Concrete.SysEntry
+	public sealed class SysServerPrincipal : Garvibex.SchemaEngine.SchemaElements.SysEntry
 	{
 		#region Public Properties
 		/// <summary>

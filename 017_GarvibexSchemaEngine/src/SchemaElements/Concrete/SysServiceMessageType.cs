@@ -15,7 +15,6 @@ using sem = Garvibex.SchemaEngine.Enumerations.SchemaElements;
 using cfg = Garvibex.SchemaEngine.Configuration;
 using cmn = GarbeNix.Common.Sql;
 using com = Garvibex.SchemaEngine.Comparison;
-using fgc = Garvibex.SchemaEngine.Filtering.Conditions;
 
 namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 {

@@ -11,7 +11,6 @@ using GarbeNix.Common.Sql;
 using Garvibex.SchemaEngine.Comparison;
 using Garvibex.SchemaEngine.Configuration;
 using Garvibex.SchemaEngine.Enumerations;
-using Garvibex.SchemaEngine.Extensions;
 using Garvibex.SchemaEngine.Generation;
 using Garvibex.SchemaEngine.Properties;
 using System.CodeDom.Compiler;

@@ -6,7 +6,6 @@ using System.Xml.Serialization;
 using Garvibex.SchemaEngine.Comparison;
 using Garvibex.SchemaEngine.Configuration;
 using Garvibex.SchemaEngine.Enumerations;
-using Garvibex.SchemaEngine.Extensions;
 using Garvibex.SchemaEngine.Interfaces;
 using Garvibex.SchemaEngine.Interfaces.Extenders;
 using Garvibex.SchemaEngine.Properties;
@@ -883,7 +882,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 
                 foreach (SysParameter parameter in Parameters)
                 {
-                    DatabaseServerVersion parameterVersion = parameter.UserTypeID.GetVersionForType(Container);
+                    DatabaseServerVersion parameterVersion = ComparisonHelper.GetVersionForType(parameter.UserTypeID, Container);
                     if (parameterVersion.IsHigherThan(minimum))
                         minimum = parameterVersion;
                 }

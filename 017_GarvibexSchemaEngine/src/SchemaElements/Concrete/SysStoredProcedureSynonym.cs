@@ -1,5 +1,6 @@
 using System.Drawing;
 using System.Xml.Serialization;
+using Garvibex.SchemaEngine.Enumerations;
 using Garvibex.SchemaEngine.Interfaces;
 using Garvibex.SchemaEngine.Properties;
 

@@ -4,7 +4,6 @@ using System.Xml.Serialization;
 using GarbeNix.Common.Helper;
 using Garvibex.SchemaEngine.Interfaces;
 using System.ComponentModel;
-using Garvibex.SchemaEngine.SchemaCollections.Abstract;
 using System.Data;
 using System.Text;
 using Garvibex.SchemaEngine.Configuration;

@@ -80,27 +80,27 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
         /// Gets the constraints.
         /// </summary>
         [XmlIgnore]
-        public IEnumerable<SysConstraint> Constraints => Container.GetChildObjects(_objectID, childForeignKeys: false, objectReferencesOnly: false).OfType<SysConstraint>();
+        public IEnumerable<SysConstraint> Constraints => Container.GetChildObjects(_objectID, includeInboundForeignKeys: false, includeIndexes: false).OfType<SysConstraint>();
 
         /// <summary>
         /// The foreign keys that reference this table
         /// </summary>
         [XmlIgnore]
         public IEnumerable<SysForeignKeyConstraint> InboundForeignKeys =>
-            Container.GetChildObjects(_objectID, childForeignKeys: true, objectReferencesOnly: false).OfType<SysForeignKeyConstraint>().Where(sfk => sfk.ReferencedObjectID == _objectID);
+            Container.GetChildObjects(_objectID, includeInboundForeignKeys: true, includeIndexes: false).OfType<SysForeignKeyConstraint>().Where(sfk => sfk.ReferencedObjectID == _objectID);
 
         /// <summary>
         /// The foreign keys that originate on this table
         /// </summary>
         [XmlIgnore]
         public IEnumerable<SysForeignKeyConstraint> OutboundForeignKeys =>
-            Container.GetChildObjects(_objectID, childForeignKeys: false, objectReferencesOnly: false).OfType<SysForeignKeyConstraint>().Where(sfk => sfk.ParentObjectID == _objectID);
+            Container.GetChildObjects(_objectID, includeInboundForeignKeys: false, includeIndexes: false).OfType<SysForeignKeyConstraint>().Where(sfk => sfk.ParentObjectID == _objectID);
 
         /// <summary>
         /// The foreign keys that relate to this table, including in bound and out bound
         /// </summary>
         [XmlIgnore]
-        public IEnumerable<SysForeignKeyConstraint> AllForeignKeys => Container.GetChildObjects(_objectID, childForeignKeys: true, objectReferencesOnly: false).OfType<SysForeignKeyConstraint>();
+        public IEnumerable<SysForeignKeyConstraint> AllForeignKeys => Container.GetChildObjects(_objectID, includeInboundForeignKeys: true, includeIndexes: false).OfType<SysForeignKeyConstraint>();
 
         /// <summary>
         /// Gets a boolean indicating whether or not the table can be inserted into.

@@ -9,7 +9,6 @@ using Garvibex.SchemaEngine.Comparison;
 using Garvibex.SchemaEngine.Exceptions;
 using Garvibex.SchemaEngine.Properties;
 using GarbeNix.Common.Sql;
-using Garvibex.SchemaEngine.Annotation;
 using Garvibex.SchemaEngine.Configuration;
 using Garvibex.SchemaEngine.Enumerations;
 

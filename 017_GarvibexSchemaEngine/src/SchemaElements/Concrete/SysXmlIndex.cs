@@ -843,7 +843,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 					if (rootTable != null)
 					{
 						builder.Append("CREATE ");
-						if (SecondaryType == XmlIndexSecondaryType.PrimaryXmlIndex)
+						if (SecondaryType == XmlIndexSecondaryType.None)
 						{
 							builder.Append("PRIMARY ");
 						}
@@ -855,7 +855,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 						builder.Append(parentEntryIndex.ObjectName.DelimitSqlIdentifier());
 						builder.AppendLine(")");
 						
-						if (SecondaryType != XmlIndexSecondaryType.PrimaryXmlIndex)
+						if (SecondaryType != XmlIndexSecondaryType.None)
 						{
 							builder.Append("USING XML INDEX ");
 							builder.AppendLine(this.Container.GetIndexName(_objectID, _usingXmlIndexID).DelimitSqlIdentifier());

@@ -1,0 +1,6 @@
+namespace Garvibex.SchemaEngine.Interfaces
+{
+	public interface IAttachableScopeEntry
+	{
+	}
+}

@@ -1,0 +1,132 @@
+using System;
+using System.Collections.Generic;
+using System.Data.SqlClient;
+using System.IO;
+using System.Linq;
+using Garvibex.SchemaEngine.Comparison;
+using Garvibex.SchemaEngine.Configuration;
+using Garvibex.SchemaEngine.Container;
+using Garvibex.SchemaEngine.Enumerations;
+using Garvibex.SchemaEngine.Enumerations.Filtering;
+using Garvibex.SchemaEngine.Enumerations.SchemaElements;
+using Garvibex.SchemaEngine.Filtering;
+using Garvibex.SchemaEngine.Generation;
+using Garvibex.SchemaEngine.SchemaElements;
+using Garvibex.SchemaEngine.SchemaElements.Concrete;
+using Xunit;
+
+namespace Garvibex.SchemaEngine.Tests
+{
+    public class SchemaEngineTests
+    {
+        private static SchemaContainerData ExportData()
+        {
+            var data = new SchemaContainerData { Name = "srv.Sales", ServerType = DatabaseServerType.SqlServer, ServerVersion = DatabaseServerVersion.SqlServer2016, DatabaseName = "Sales", DefaultSchemaName = "dbo" };
+            data.ObjectEntryList.Add(new SysDatabaseUser { Name = "app", PrincipalId = 5, Type = DatabasePrincipalType.SqlUser, LoginName = "app_login", DefaultSchemaName = "dbo" });
+            data.ObjectEntryList.Add(new SysPlanGuide { PlanGuideID = 3, Name = "pg1", QueryText = "SELECT 1", ScopeType = PlanGuideScopeType.Sql, Hints = "OPTION (MAXDOP 1)" });
+            return data;
+        }
+
+        private static SchemaContainerData WriteAndRead(SchemaContainerData data)
+        {
+            var file = Path.GetTempFileName();
+            try
+            {
+                using (var writer = new StreamWriter(file))
+                {
+                    new SchemaContainerDataSerializer().Serialize(writer, data);
+                }
+                using (var reader = new StreamReader(file))
+                {
+                    return (SchemaContainerData)new SchemaContainerDataSerializer().Deserialize(reader);
+                }
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
+        // The schema container checks the licence when it is created and the check refuses here,
+        // so the export is loaded as container data and its entries are compared with a changed copy.
+        [Fact]
+        public void ExportedSchemaLoadsBackAndDiffersFromChangedCopy()
+        {
+            var loaded = WriteAndRead(ExportData());
+            var changed = WriteAndRead(ExportData());
+            var changedUser = changed.ObjectEntryList.OfType<SysDatabaseUser>().Single();
+            changedUser.LoginName = "other_login";
+            changed.ObjectEntryList.OfType<SysPlanGuide>().Single().QueryText = "SELECT 2";
+
+            Assert.Equal("srv.Sales", loaded.Name);
+            Assert.Equal(DatabaseServerVersion.SqlServer2016, loaded.ServerVersion);
+            var user = loaded.ObjectEntryList.OfType<SysDatabaseUser>().Single();
+            Assert.Equal("app_login", user.LoginName);
+            Assert.Equal(DatabasePrincipalType.SqlUser, user.Type);
+            Assert.Equal(PlanGuideScopeType.Sql, loaded.ObjectEntryList.OfType<SysPlanGuide>().Single().ScopeType);
+
+            IList<SchemaDifferenceField> fields;
+            Assert.True(user.IsEqualTo(loaded.ObjectEntryList.OfType<SysDatabaseUser>().Single(), new ComparisonOptions(), new List<SchemaDifference>(), out fields));
+            Assert.False(user.IsEqualTo(changedUser, new ComparisonOptions(), new List<SchemaDifference>(), out fields));
+            Assert.Equal(new[] { "LoginName" }, fields.Select(f => f.FieldName));
+            Assert.False(loaded.ObjectEntryList.OfType<SysPlanGuide>().Single().IsEqualTo(changed.ObjectEntryList.OfType<SysPlanGuide>().Single(), new ComparisonOptions(), new List<SchemaDifference>(), out fields));
+            Assert.Equal(new[] { "QueryText" }, fields.Select(f => f.FieldName));
+        }
+
+        [Fact]
+        public void SnapshotReadStopsAtTheLicenceCheck()
+        {
+            var file = Path.GetTempFileName();
+            try
+            {
+                using (var writer = new StreamWriter(file))
+                {
+                    new SchemaContainerDataSerializer().Serialize(writer, ExportData());
+                }
+                var reader = SchemaReaderFactory.CreateSchemaReaderForSource(file, ContainerType.Snapshot, ContainerMode.Comparison);
+                // Without a licence (or, here, without the licence manager's key material) the
+                // container refuses to be created.
+                var refusal = Record.Exception(() => reader.ReadObjects());
+                Assert.True(refusal is System.ComponentModel.LicenseException || refusal.Message.Contains("license manager"), refusal.ToString());
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
+        [Fact]
+        public void DatabaseReadRunsUpToTheConnection()
+        {
+            Assert.ThrowsAny<SqlException>(() => SchemaReaderFactory.CreateSchemaReaderForSource(
+                "Data Source=127.0.0.1,1;Initial Catalog=Sales;Integrated Security=false;User ID=x;Password=x;Connect Timeout=2", ContainerType.DatabaseDirect, ContainerMode.Comparison));
+        }
+
+        [Fact]
+        public void DefinableObjectNameIsReplacedWithTheQualifiedName()
+        {
+            Assert.Equal("CREATE PROCEDURE [dbo].[p] AS SELECT 1",
+                GenerationHelper.FixDefinableObjectName("create procedure [x].[old] AS SELECT 1", "[dbo].[p]"));
+        }
+    
+        [Fact]
+        public void SavedFilterLoadsBackAndSelectsEntriesByName()
+        {
+            var file = Path.GetTempFileName();
+            try
+            {
+                new RootFilter("users", FilterMode.And, FilterInheritance.None,
+                    new FilterElement[] { new TextFilterPredicate(FilterTextMatchee.ObjectName, FilterTextMatchType.BeginsWith, false, "app") }).WriteToXml(file);
+                var filter = RootFilter.ReadFromXml(file);
+
+                Assert.Equal("users", filter.Name);
+                Assert.True(filter.Matches(new SysDatabaseUser { Name = "APP_reader" }));
+                Assert.False(filter.Matches(new SysDatabaseUser { Name = "reporting" }));
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+    }
+}
