@@ -22,8 +22,10 @@ namespace Telerik.WinControls.UI
     }
     public delegate void StateChangedEventHandler(object sender, StateChangedEventArgs args);
 
-    public class RadButton : Button
+    public class RadButton : Button, ISupportInitialize
     {
+        void ISupportInitialize.BeginInit() { }
+        void ISupportInitialize.EndInit() { }
         public RadButton() { UseVisualStyleBackColor = true; }
         public RootRadElement RootElement { get; } = new RootRadElement();
         public string ThemeName { get; set; }
@@ -31,16 +33,20 @@ namespace Telerik.WinControls.UI
         public bool DisplayStyleImageOnly { get; set; }
     }
 
-    public class RadLabel : Label
+    public class RadLabel : Label, ISupportInitialize
     {
+        void ISupportInitialize.BeginInit() { }
+        void ISupportInitialize.EndInit() { }
         public RadLabel() { AutoSize = true; }
         public RootRadElement RootElement { get; } = new RootRadElement();
         public string ThemeName { get; set; }
         public ContentAlignment TextAlignment { get => TextAlign; set => TextAlign = value; }
     }
 
-    public class RadCheckBox : CheckBox
+    public class RadCheckBox : CheckBox, ISupportInitialize
     {
+        void ISupportInitialize.BeginInit() { }
+        void ISupportInitialize.EndInit() { }
         public RadCheckBox() { UseVisualStyleBackColor = true; }
         public RootRadElement RootElement { get; } = new RootRadElement();
         public string ThemeName { get; set; }
@@ -54,15 +60,19 @@ namespace Telerik.WinControls.UI
         protected override void OnCheckStateChanged(EventArgs e) { base.OnCheckStateChanged(e); ToggleStateChanged?.Invoke(this, new StateChangedEventArgs(ToggleState)); }
     }
 
-    public class RadTextBox : TextBox
+    public class RadTextBox : TextBox, ISupportInitialize
     {
+        void ISupportInitialize.BeginInit() { }
+        void ISupportInitialize.EndInit() { }
         public RootRadElement RootElement { get; } = new RootRadElement();
         public string ThemeName { get; set; }
         public string NullText { get; set; }
     }
 
-    public class RadDateTimePicker : DateTimePicker
+    public class RadDateTimePicker : DateTimePicker, ISupportInitialize
     {
+        void ISupportInitialize.BeginInit() { }
+        void ISupportInitialize.EndInit() { }
         public RootRadElement RootElement { get; } = new RootRadElement();
         public string ThemeName { get; set; }
         public DateTime? NullableValue { get => Checked || !ShowCheckBox ? Value : (DateTime?)null; set { if (value.HasValue) { Value = value.Value; Checked = true; } else if (ShowCheckBox) Checked = false; } }
@@ -71,14 +81,18 @@ namespace Telerik.WinControls.UI
         public DateTime NullDate { get; set; } = DateTimePicker.MinimumDateTime;
     }
 
-    public class RadPanel : Panel
+    public class RadPanel : Panel, ISupportInitialize
     {
+        void ISupportInitialize.BeginInit() { }
+        void ISupportInitialize.EndInit() { }
         public RootRadElement RootElement { get; } = new RootRadElement();
         public string ThemeName { get; set; }
     }
 
-    public class RadProgressBar : ProgressBar
+    public class RadProgressBar : ProgressBar, ISupportInitialize
     {
+        void ISupportInitialize.BeginInit() { }
+        void ISupportInitialize.EndInit() { }
         public RootRadElement RootElement { get; } = new RootRadElement();
         public string ThemeName { get; set; }
         /// <summary>The progress value (the stock Value).</summary>
@@ -108,9 +122,18 @@ namespace Telerik.WinControls.UI
         public override string ToString() => Text;
     }
 
-    public class RadDropDownList : ComboBox
+    public class RadDropDownList : ComboBox, ISupportInitialize
     {
-        public RadDropDownList() { base.DropDownStyle = ComboBoxStyle.DropDown; }
+        void ISupportInitialize.BeginInit() { }
+        void ISupportInitialize.EndInit() { }
+        public RadDropDownList()
+        {
+            base.DropDownStyle = ComboBoxStyle.DropDown;
+            Items.Changed += (s, e) => { base.Items.Clear(); base.Items.AddRange(Items.Cast<object>().ToArray()); };
+        }
+
+        /// <summary>The list's items; the stock combo box shows them.</summary>
+        public new RadListDataItemCollection Items { get; } = new RadListDataItemCollection();
         public RootRadElement RootElement { get; } = new RootRadElement();
         public string ThemeName { get; set; }
         public string NullText { get; set; }
@@ -237,9 +260,12 @@ namespace Telerik.WinControls.UI
     }
     public delegate void RadTreeViewEventHandler(object sender, RadTreeViewEventArgs e);
 
-    public class RadTreeView : TreeView
+    public class RadTreeView : TreeView, ISupportInitialize
     {
+        void ISupportInitialize.BeginInit() { }
+        void ISupportInitialize.EndInit() { }
         private readonly ImageList _images = new ImageList { ColorDepth = ColorDepth.Depth32Bit };
+        private readonly Dictionary<Image, int> _imageIndexes = new Dictionary<Image, int>();
 
         public RadTreeView()
         {
@@ -268,8 +294,8 @@ namespace Telerik.WinControls.UI
         internal void ApplyImage(RadTreeNode node)
         {
             if (node.Image == null) { node.ImageIndex = node.SelectedImageIndex = -1; return; }
-            int index = _images.Images.IndexOf(node.Image);
-            if (index < 0) { _images.Images.Add(node.Image); index = _images.Images.Count - 1; }
+            // Mono's ImageList cannot look an image up, so the indexes are kept here.
+            if (!_imageIndexes.TryGetValue(node.Image, out int index)) { _images.Images.Add(node.Image); index = _images.Images.Count - 1; _imageIndexes[node.Image] = index; }
             node.ImageIndex = node.SelectedImageIndex = index;
         }
 

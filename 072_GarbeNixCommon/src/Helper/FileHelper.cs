@@ -10,7 +10,7 @@ namespace GarbeNix.Common.Helper
     public static class FileHelper
     {
         /// <summary>Creates the folder that is to hold the file, when it does not exist yet.</summary>
-        public static void EnsureDirectoryExistsForFile(string fileName)
+        public static void EnsureDirectoryExistsForFile(this string fileName)
         {
             if (string.IsNullOrEmpty(fileName))
             {

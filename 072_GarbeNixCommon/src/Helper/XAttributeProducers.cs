@@ -37,9 +37,8 @@ namespace GarbeNix.Common.Helper
 
 		public static XAttribute ToXAttribute(this DateTime value, string elementName)
 		{
-			// "O" keeps the DateTime kind and offset, so the round-trip pattern in the parser can
-			// read it again.
-			return new XAttribute(elementName, value.ToString("O", CultureInfo.InvariantCulture));
+			// UTC in the pattern XAttributeParsers.DateTime reads back (a local time is converted).
+			return new XAttribute(elementName, (value.Kind == DateTimeKind.Local ? value.ToUniversalTime() : value).ToString("yyyy-MM-dd HH:mm:ss.ffffff", CultureInfo.InvariantCulture));
 		}
 
 		public static XAttribute ToXAttribute(this int value, string elementName)

@@ -17,5 +17,12 @@ namespace GarbeNix.Common.Messages
         Progress = 6,
         Information = Info,
         Debug = 7,
+        None = 8,
+        Failure = 9,
+        Risk = 10,
+        Retry = 11,
+        Critical = 12,
+        CompleteProgress = 13,
+        InformationSummary = 14,
     }
 }

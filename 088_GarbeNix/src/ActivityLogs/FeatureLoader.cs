@@ -110,7 +110,7 @@ namespace ActivityLogs
 			{
 				logger.Info("Composition cache is up to date");
 				providedFeatures = new List<IFeature>(ecc.Features);
-				infoProviders = new List<ILicenseInfoProvider>(ecc.LicenseProviders);
+				infoProviders = new List<ILicenseInfoProvider>(ecc.LicenseInfoProviders);
 
                 // Licence providers are registered on both paths, so callers can rely on the
                 // registry being seeded once this method returns.

@@ -409,7 +409,7 @@ namespace GarbeNix.UI.Activities
             activitiesList.SelectedItem = null;
             activitiesList.Size = new Size(457, 349);
             activitiesList.TabIndex = 0;
-            activitiesList.TooltipAnchorType = GarbeNix.UI.ToolTip.ToolTipWindowAnchorType.Bottom;
+            activitiesList.TooltipAnchorType = GarbeNix.UI.ToolTip.ToolTipWindowAnchorType.BottomTopCentered;
             activitiesList.SelectedIndexChanged += ActivitiesListSelectedIndexChanged;
             activitiesList.DoubleClick += OpenActivityButtonClick;
             // 
@@ -497,7 +497,7 @@ namespace GarbeNix.UI.Activities
             searchResultList.SelectedItem = null;
             searchResultList.Size = new Size(457, 349);
             searchResultList.TabIndex = 3;
-            searchResultList.TooltipAnchorType = GarbeNix.UI.ToolTip.ToolTipWindowAnchorType.Bottom;
+            searchResultList.TooltipAnchorType = GarbeNix.UI.ToolTip.ToolTipWindowAnchorType.BottomTopCentered;
             searchResultList.SelectedIndexChanged += SearchResultListSelectedIndexChanged;
             searchResultList.DoubleClick += OpenSearchItemButtonClick;
             // 

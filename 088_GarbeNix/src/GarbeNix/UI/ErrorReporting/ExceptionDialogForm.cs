@@ -401,7 +401,7 @@ namespace GarbeNix.UI.ErrorReporting
       this.exceptionList.SelectedItem = null;
       this.exceptionList.Size = new System.Drawing.Size(454, 229);
       this.exceptionList.TabIndex = 0;
-      this.exceptionList.TooltipAnchorType = GarbeNix.UI.ToolTip.ToolTipWindowAnchorType.Mouse;
+      this.exceptionList.TooltipAnchorType = GarbeNix.UI.ToolTip.ToolTipWindowAnchorType.BottomTopCentered;
       // 
       // mirrorHeader
       // 

@@ -8,7 +8,7 @@ namespace GarbeNix.UI.Extensibility {
    /// <summary>
    /// A class representing a collection of user actions.
    /// </summary>
-   public class UserActionCategory : IUserActionCategory {
+   public class UserActionCategory : IUserActionCategory, IEnumerable<IUserAction> {
 
       private readonly List<IUserAction> _items;
 

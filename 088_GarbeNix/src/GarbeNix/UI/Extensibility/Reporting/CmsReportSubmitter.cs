@@ -34,7 +34,7 @@ namespace GarbeNix.UI.Extensibility.Reporting {
             var node      = reportDoc.ReadNode(report.ToXElement(false).CreateReader());
 
             // Create our reporting proxy and submit the report.
-            using (var proxy = new FeatureUsage()) {
+            using (var proxy = new FeatureUsageReportingService.FeatureUsage()) {
                // A node that is not an element becomes null through the as cast and is still sent.
                return proxy.SubmitUsageReport(node as XmlElement);
             }

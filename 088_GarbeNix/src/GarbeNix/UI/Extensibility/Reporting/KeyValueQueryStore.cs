@@ -56,6 +56,12 @@ namespace GarbeNix.UI.Extensibility.Reporting
             this.valueReader = valueReader;
         }
 
+        /// <summary>For values kept as text: each value is written as the text of a "Value" element.</summary>
+        public KeyValueQueryStore(Func<TKey, string> keyWriter, Func<string, TKey> keyReader, Func<TValue, string> valueWriter, Func<string, TValue> valueReader)
+            : this(keyWriter, keyReader, x => new XElement("Value", valueWriter(x)), x => valueReader(x.Value))
+        {
+        }
+
         #endregion
 
         #region Public Methods

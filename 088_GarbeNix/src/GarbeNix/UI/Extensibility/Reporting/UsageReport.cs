@@ -6,6 +6,7 @@ using System.Xml.Linq;
 using GarbeNix.Common.Helper;
 using GarbeNix.Common.Serialization;
 using GarbeNix.UI.Helper;
+using AppResources = ActivityLogs;
 
 namespace GarbeNix.UI.Extensibility.Reporting
 {
