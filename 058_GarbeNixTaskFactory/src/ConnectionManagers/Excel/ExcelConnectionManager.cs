@@ -4,7 +4,6 @@ using System.Xml;
 
 using Microsoft.SqlServer.Dts.Runtime;
 
-using GarbeNix.TaskFactory.UI.Excel;
 
 namespace GarbeNix.TaskFactory.ConnectionManagers.Excel
 {
@@ -155,7 +154,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Excel
         {
             get
             {
-                return this.PropertyPersister.PersistObjectToConnectionString(this).ToString();
+                return PropertyPersister.PersistObjectToConnectionString(this).ToString();
             }
             set
             {
@@ -182,7 +181,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Excel
                     return;
                 }
 
-                FilePath = this.PropertyPersister.GetValueFromConnectionString(connectString, "FilePath", string.Empty);
+                FilePath = PropertyPersister.GetValueFromConnectionString(connectString, "FilePath", string.Empty);
             }
             catch (Exception ex)
             {

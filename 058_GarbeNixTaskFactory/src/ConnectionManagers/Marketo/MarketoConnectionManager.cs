@@ -4,7 +4,6 @@ using System.Net;
 using System.Xml;
 using Microsoft.SqlServer.Dts.Runtime;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
-using GarbeNix.TaskFactory.Marketo.ConnectionManagerUI;
 
 namespace GarbeNix.TaskFactory.ConnectionManagers.Marketo
 {

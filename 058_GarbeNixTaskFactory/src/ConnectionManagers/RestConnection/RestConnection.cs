@@ -47,7 +47,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             var url = RestAuthenticationUrl
                 .Replace("{UserName}", Uri.EscapeDataString(userName ?? string.Empty))
                 .Replace("{Password}", Uri.EscapeDataString(password ?? string.Empty));
-            var authenticationResults = base.GetApiWebRequestString(
+            var authenticationResults = GetApiWebRequestString(
                 Enums.WebRequestMethod.Post, url, null, null);
 
             if (!string.IsNullOrEmpty(authenticationResults))
@@ -141,6 +141,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             return url + allParamsAsString;
         }
 
+        /// <summary>
+        /// Sends a request with the connection managers' method enum (same values as the Common.Rest one).
+        /// </summary>
+        protected string GetApiWebRequestString(Enums.WebRequestMethod method, string url, string postData, string contentType)
+        {
+            return base.GetApiWebRequestString((WebRequestMethod)method, url, postData, contentType);
+        }
+
         #endregion
         #region overrides
         /// <summary>
@@ -185,7 +193,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             var requestMethod = httpMethod;
             // A null URL or parameter list is rejected above, so the builder always gets both.
             var urlWithParameters = BuildUrlWithParameterQueryString(url, parameters);
-            var results = base.GetApiWebRequestString(requestMethod, urlWithParameters, postData, contentType);
+            var results = GetApiWebRequestString(requestMethod, urlWithParameters, postData, contentType);
             return results;
         }
 

@@ -88,7 +88,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             }
             var _requestMethod = requestMethod;
             var urlWithParameters = BuildUrlWithParameterQueryString(url, parameters);
-            return base.GetApiWebRequestString(_requestMethod, urlWithParameters, postData, contentType);
+            return base.GetApiWebRequestString((WebRequestMethod)_requestMethod, urlWithParameters, postData, contentType);
         }
         /// <summary>
         /// Stores the refresh settings on the connection before requesting a token, so later calls
@@ -102,7 +102,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             RefreshTokenAccessJsonPath = accessTokenJsonPath;
             RefreshTokenRequestParameters = refreshTokenRequestParameters;
             RefreshToken = refreshToken;
-            RefreshTokenHttpRequestMethod = httpMethod;
+            RefreshTokenHttpRequestMethod = (WebRequestMethod)httpMethod;
             return GetRefreshAccessToken();
         }
 
@@ -112,12 +112,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
         {
             get
             {
-                var format = base.ApiReturnFormat;
+                var format = (Enums.ApiReturnFormat)base.ApiReturnFormat;
                 return format;
             }
             set
             {
-                base.ApiReturnFormat = value;
+                base.ApiReturnFormat = (ApiReturnFormat)value;
             }
         }
         public IList<Header> Headers

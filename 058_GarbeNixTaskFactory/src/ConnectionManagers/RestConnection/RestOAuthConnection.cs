@@ -75,7 +75,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             if (parameters == null)
                 throw new ArgumentNullException("parameters");
 
-            return this.GetApiWebRequestString(requestMethod, GetParameterString(url, parameters), postData, contentType);
+            return this.GetApiWebRequestString((WebRequestMethod)requestMethod, GetParameterString(url, parameters), postData, contentType);
         }
 
         public Enums.ApiReturnFormat ApiReturnFormat

@@ -28,7 +28,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager
         /// </summary>
         private const string PasswordProperty = "Password";
         private const string ProxyProperty = "ProxyProperty";
-        private Common.Wrappers.AuthorizationScheme proxyAuthorizationScheme;
+        private GarbeNix.Common.Wrappers.AuthorizationScheme proxyAuthorizationScheme;
         private string userName = string.Empty;
         private string restAuthenticationUrl = "";
         private string proxyHost = string.Empty;
@@ -116,7 +116,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager
         }
 
         [TaskProperty()]
-        public Common.Wrappers.AuthorizationScheme ProxyAuthorizationScheme
+        public GarbeNix.Common.Wrappers.AuthorizationScheme ProxyAuthorizationScheme
         {
             get { return this.proxyAuthorizationScheme; }
             set { this.proxyAuthorizationScheme = value; }
@@ -321,7 +321,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager
                     this.ProxyPort = Convert.ToInt32(PropertyPersister.GetValueFromConnectionString(connString, "ProxyPort", ""));
                     this.ProxyUserName = PropertyPersister.GetValueFromConnectionString(connString, "ProxyUserName", "");
                     this.ProxyPassword = PropertyPersister.GetValueFromConnectionString(connString, "ProxyPassword", "");
-                    this.ProxyAuthorizationScheme = (Common.Wrappers.AuthorizationScheme)PropertyPersister.GetValueFromConnectionString(connString, "ProxyAuthorizationScheme", 0);
+                    this.ProxyAuthorizationScheme = (GarbeNix.Common.Wrappers.AuthorizationScheme)PropertyPersister.GetValueFromConnectionString(connString, "ProxyAuthorizationScheme", 0);
                     this.SkipAuthentication = Convert.ToBoolean(PropertyPersister.GetValueFromConnectionString(connString, "SkipAuthentication", false));
                     this.SuccessfulAuthenticationToken = PropertyPersister.GetValueFromConnectionString(connString, "SuccessfulAuthenticationToken", "");
                     this.UseBase64AuthenticationHeader = PropertyPersister.GetValueFromConnectionString(connString, "UseBase64AuthenticationHeader", false);
@@ -346,14 +346,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager
         /// </summary>
         public IList<Models.IRestApiEndPoint> GetEndpoints()
         {
-            var endpoints = new List<Models.IRestApiEndPoint>();
+            IList<Models.IRestApiEndPoint> endpoints = new List<Models.IRestApiEndPoint>();
 
             if (string.IsNullOrEmpty(ConfigurationFilePath) || !System.IO.File.Exists(ConfigurationFilePath))
             {
                 return endpoints;
             }
 
-            var configLoader = Models.RestConnectionConfigurationLoaderFactory.GetLoader(Models.RestConnectionType.Json);
+            var configLoader = Models.RestConnectionConfigurationLoaderFactory.GetLoader(Models.RestConnectionType.Basic);
 
             var config = configLoader.LoadConfiguration(ConfigurationFilePath);
 

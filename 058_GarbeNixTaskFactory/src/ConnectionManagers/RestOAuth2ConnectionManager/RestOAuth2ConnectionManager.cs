@@ -2,9 +2,6 @@ using Newtonsoft.Json;
 using GarbeNix.Common.Rest;
 using GarbeNix.Common.Wrappers;
 using GarbeNix.TaskFactory.ConnectionManagers.RestConnection;
-using GarbeNix.TaskFactory.ConnectionManagers.UI.Common;
-using GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2;
-using GarbeNix.TaskFactory.ConnectionManagers.UI.Utility;
 using GarbeNix.TaskFactory.Models;
 using Microsoft.SqlServer.Dts.Runtime;
 using System;
@@ -250,7 +247,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuth2ConnectionManager
                 // since the last call take effect.
                 _RestOAuth2Connection = new RestOAuth2Connection
                 {
-                    Headers = Headers?.Select((h) => new RestRequestHeader(h.Name, h.Value)).ToList() ?? null,
+                    Headers = Headers?.Select((h) => new Header(h.Name, h.Value)).ToList() ?? null,
                     ApiReturnFormat = ApiReturnFormat,
                 };
 
@@ -296,7 +293,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuth2ConnectionManager
                         // the request headers. The normal headers are put back once the new token
                         // is obtained. If the refresh call throws, the connection object is
                         // discarded, so the swapped headers never reach a caller.
-                        _RestOAuth2Connection.Headers = RefreshTokenHeaders?.Select(h => new RestRequestHeader(h.Name, h.Value)).ToList() ?? null;
+                        _RestOAuth2Connection.Headers = RefreshTokenHeaders?.Select(h => new Header(h.Name, h.Value)).ToList() ?? null;
 
                         string refreshPath = string.Empty;
                         if (!string.IsNullOrEmpty(AccessTokenJsonPath))
@@ -331,7 +328,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuth2ConnectionManager
                             ((OAuth2RestConnection)_RestOAuth2Connection).AccessToken = accessToken;
                         }
 
-                        _RestOAuth2Connection.Headers = Headers?.Select(h => new RestRequestHeader(h.Name, h.Value)).ToList() ?? null;
+                        _RestOAuth2Connection.Headers = Headers?.Select(h => new Header(h.Name, h.Value)).ToList() ?? null;
                     }
                     catch (WebException ex)
                     {
@@ -450,7 +447,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuth2ConnectionManager
             {
                 return endpoints;
             }
-            var loader = RestConnectionConfigurationLoaderFactory.GetLoader(RestConnectionType.RestOAuth2ConnectionManager);
+            var loader = RestConnectionConfigurationLoaderFactory.GetLoader(RestConnectionType.OAuth2);
             return loader.LoadConfiguration(ConfigurationFilePath).EndPoints;
         }
     }

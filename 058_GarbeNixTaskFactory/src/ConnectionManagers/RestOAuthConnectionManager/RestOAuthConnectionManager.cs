@@ -290,7 +290,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuthConnectionManager
                 _restConnection = new GarbeNix.TaskFactory.ConnectionManagers.RestConnection.RestOAuthConnection();
                 // The null-conditional operators leave Headers on the connection null when this
                 // manager's header list is null.
-                _restConnection.Headers = Headers?.Select(n => new RestRequestHeader(n.Name, n.Value))?.ToList();
+                _restConnection.Headers = Headers?.Select(n => new Header(n.Name, n.Value))?.ToList();
                 //configure our proxy if the host is not empty
                 if (!String.IsNullOrEmpty(ProxyHost))
                 {
@@ -387,7 +387,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuthConnectionManager
                 return ret;
             if (!File.Exists(ConfigurationFilePath))
                 return ret;
-            var loader = RestConnectionConfigurationLoaderFactory.GetLoader(RestConnectionType.OAuth);
+            var loader = RestConnectionConfigurationLoaderFactory.GetLoader(RestConnectionType.OAuth1);
             return loader.LoadConfiguration(ConfigurationFilePath).EndPoints;
         }
     }

@@ -31,7 +31,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
             Premise = 0,
             Online = 1,
             [Description("Claims Based Authentication")]
-            ClaimsBasedAuthentication = 2
+            ClaimsBasedAuthentication = 2,
+            Unknown = -1
         }
 
         public const string OverwriteFileCheckIn = "2";

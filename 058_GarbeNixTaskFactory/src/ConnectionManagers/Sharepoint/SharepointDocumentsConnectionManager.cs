@@ -71,13 +71,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
             if (!string.IsNullOrEmpty(_sharepointPassword))
             {
                 System.Xml.XmlNode sharepointPassNode = docElem.AppendChild(
-                    Sharepoint.PropertyPersister.CreateSensitiveElement(doc, "Sharepoint_Password", this._sharepointPassword));
+                    PropertyPersister.CreateSensitiveElement(doc, "Sharepoint_Password", this._sharepointPassword));
             }
 
             if (!string.IsNullOrEmpty(_proxyPassword))
             {
                 System.Xml.XmlNode proxyPassNode = docElem.AppendChild(
-                    Sharepoint.PropertyPersister.CreateSensitiveElement(doc, "Proxy_Password", this._proxyPassword));
+                    PropertyPersister.CreateSensitiveElement(doc, "Proxy_Password", this._proxyPassword));
             }
         }
 
@@ -134,7 +134,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
             {
                 // The getter rebuilds the string from the current properties on each read, so it
                 // can differ from the value last assigned.
-                return Sharepoint.PropertyPersister.PersistObjectToConnectionString(this).ToString();
+                return PropertyPersister.PersistObjectToConnectionString(this).ToString();
             }
             set
             {
