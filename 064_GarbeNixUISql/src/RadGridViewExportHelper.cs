@@ -99,7 +99,7 @@ namespace GarbeNix.UI.Sql
 
             // A cancelled dialog or a blank chosen name both lead to a null return, so callers
             // must check for null before using the path.
-            if (FileHandler.GetSaveFileName(out exportFileName, defaultExtension, exportFilter, exportTitle, string.IsNullOrWhiteSpace(defaultFileName) ? "Export 1" + defaultExtension : defaultFileName) && !string.IsNullOrWhiteSpace(exportFileName))
+            if (FileHandler.GetSaveFileName(out exportFileName, defaultExtension, exportFilter, exportTitle, string.IsNullOrWhiteSpace(defaultFileName) ? "Export 1" + defaultExtension : defaultFileName, null, null) && !string.IsNullOrWhiteSpace(exportFileName))
             {
                 // FileMode.Create truncates an existing file with the same name, so an earlier
                 // export there is overwritten.

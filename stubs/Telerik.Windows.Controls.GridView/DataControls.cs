@@ -172,6 +172,13 @@ namespace Telerik.Windows.Controls.GridView
             }), System.Windows.Threading.DispatcherPriority.Loaded);
         }
 
+        /// <summary>Adds the given items to the selection.</summary>
+        public void Select(System.Collections.IEnumerable items)
+        {
+            if (items == null) return;
+            foreach (var item in items.Cast<object>().ToList()) if (!SelectedItems.Contains(item)) SelectedItems.Add(item);
+        }
+
         /// <summary>Removes the given items from the selection.</summary>
         public void Unselect(System.Collections.IEnumerable items)
         {

@@ -209,7 +209,7 @@ namespace GarbeNix.UI.Sql.Controls
 
                 var result = ConnectivityTester.TestConnection(ConnectionString);
 
-                if (result.Status == ConnectivityTestStatus.ChangePasswordRequired)
+                if (result.Status == ConnectivityTestStatus.PasswordChangeRequired)
                 {
                     // The dialog gets the current connection string. If the user cancels, the
                     // result stays ChangePasswordRequired and the property reports a failed test.
@@ -227,7 +227,7 @@ namespace GarbeNix.UI.Sql.Controls
 
                 LastTestErrorMessage = result.ErrorMessage;
 
-                if (result.Status == ConnectivityTestStatus.Success)
+                if (result.Status == ConnectivityTestStatus.ConnectedOk)
                 {
                     databaseCombo.Items.Clear();
                     result.FoundDatabaseNames.Each(x => databaseCombo.Items.Add(x));
@@ -315,7 +315,7 @@ namespace GarbeNix.UI.Sql.Controls
                 connectivityResult = ConnectivityTester.TestConnection(connectionString.ConnectionString);
                 result = connectivityResult.Status;
 
-                if (result == ConnectivityTestStatus.Success)
+                if (result == ConnectivityTestStatus.ConnectedOk)
                 {
                     break;
                 }
@@ -323,7 +323,7 @@ namespace GarbeNix.UI.Sql.Controls
 
             // The error text falls back to a resource string only when no test result was
             // produced.
-            if (result != ConnectivityTestStatus.Success)
+            if (result != ConnectivityTestStatus.ConnectedOk)
             {
                 if (IsShowConnectionErrorsOnDatabasesComboBoxOpen)
                 {
@@ -715,7 +715,7 @@ namespace GarbeNix.UI.Sql.Controls
             sqlServerLabel.TabIndex = 0;
             sqlServerLabel.TabStop = false;
             sqlServerLabel.Text = Strings.Global_SqlServer;
-            sqlServerLabel.UILabelType = DisplayElements.UILabelType.Label;
+            sqlServerLabel.UILabelType = DisplayElements.UILabelType.Normal;
             // 
             // findLocalServersButton
             // 
@@ -836,7 +836,7 @@ namespace GarbeNix.UI.Sql.Controls
             userNameLabel.TabIndex = 6;
             userNameLabel.TabStop = false;
             userNameLabel.Text = Strings.Global_UserName;
-            userNameLabel.UILabelType = DisplayElements.UILabelType.Label;
+            userNameLabel.UILabelType = DisplayElements.UILabelType.Normal;
             userNameLabel.Visible = false;
             // 
             // passwordLabel
@@ -854,7 +854,7 @@ namespace GarbeNix.UI.Sql.Controls
             passwordLabel.TabIndex = 8;
             passwordLabel.TabStop = false;
             passwordLabel.Text = Strings.Global_Password;
-            passwordLabel.UILabelType = DisplayElements.UILabelType.Label;
+            passwordLabel.UILabelType = DisplayElements.UILabelType.Normal;
             passwordLabel.Visible = false;
             // 
             // passwordTextBox
@@ -884,7 +884,7 @@ namespace GarbeNix.UI.Sql.Controls
             databaseLabel.TabIndex = 10;
             databaseLabel.TabStop = false;
             databaseLabel.Text = Strings.Global_Database;
-            databaseLabel.UILabelType = DisplayElements.UILabelType.Label;
+            databaseLabel.UILabelType = DisplayElements.UILabelType.Normal;
             // 
             // databaseCombo
             // 

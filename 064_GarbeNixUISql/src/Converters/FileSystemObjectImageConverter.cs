@@ -38,18 +38,18 @@ namespace GarbeNix.UI.Sql.Converters
                 case FileSystemObjectType.SsisCatalogFolder:
                     return ResourceImageHelper.GetImageSource("FolderOpen_24x24.png");
                 case FileSystemObjectType.File:
-                case FileSystemObjectType.SsisCatalogPackage:
+                case FileSystemObjectType.SsisCatalogFile:
                     // Files and catalog packages leave the switch to be matched on their extension
                     // below.
                     break;
-                case FileSystemObjectType.SqlProject:
+                case FileSystemObjectType.SsisProject:
                 case FileSystemObjectType.SsisCatalogProject:
                     return ResourceImageHelper.GetImageSource("Project_24x24.png");
-                case FileSystemObjectType.Server:
+                case FileSystemObjectType.SqlServerInstance:
                     return ResourceImageHelper.GetImageSource("Database_24x24.png");
                 case FileSystemObjectType.SsisCatalog:
                     return ResourceImageHelper.GetImageSource("Catalog_24x24.png");
-                case FileSystemObjectType.VisualStudioProject:
+                case FileSystemObjectType.SsisSolution:
                     return ResourceImageHelper.GetImageSource("VisualStudio_24x24.png");
                 case FileSystemObjectType.Drive:
                     return ResourceImageHelper.GetImageSource("Drive_24x24.png");

@@ -39,9 +39,9 @@ namespace GarbeNix.UI.Sql.Converters
                 // column is collapsed for them.
                 switch (fsObject.SsisLocationType)
                 {
-                    case FileSystemObjectType.Server:
+                    case FileSystemObjectType.SqlServerInstance:
                     case FileSystemObjectType.Folder:
-                    case FileSystemObjectType.SqlDirectory:
+                    case FileSystemObjectType.SsisCatalogFolder:
                     case FileSystemObjectType.SsisCatalog:
                         return Visibility.Collapsed;
                 }

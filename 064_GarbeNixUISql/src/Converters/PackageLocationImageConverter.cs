@@ -22,16 +22,16 @@ namespace GarbeNix.UI.Sql.Converters
 
             switch ((PackageLocation)value)
             {
-                case PackageLocation.Local:
+                case PackageLocation.FileSystem:
                     return ResourceImageHelper.GetImageSource("Computer_White_48x48.png");
-                case PackageLocation.LocalProject:
-                case PackageLocation.LocalLegacyProject:
+                case PackageLocation.SsisProject:
+                case PackageLocation.CompiledProject:
                     return ResourceImageHelper.GetImageSource("Project_White_48x48.png");
-                case PackageLocation.LocalSession:
+                case PackageLocation.SsisSolution:
                     return ResourceImageHelper.GetImageSource("VisualStudio_White_48x48.png");
-                case PackageLocation.Sql:
+                case PackageLocation.SqlServer:
                     return ResourceImageHelper.GetImageSource("Database_White_48x48.png");
-                case PackageLocation.FileSystemOrUri:
+                case PackageLocation.SsisServer:
                     return ResourceImageHelper.GetImageSource("Server_White_48x48.png");
                 case PackageLocation.SsisCatalog:
                     return ResourceImageHelper.GetImageSource("Catalog_White_48x48.png");

@@ -30,19 +30,19 @@ namespace GarbeNix.UI.Sql.Converters
             {
                 case SqlServerVersion.UnknownDueToPasswordEncryption:
                     return Properties.Strings.UnknownDueToPasswordEncryption;
-                case SqlServerVersion.SqlServer2000:
+                case SqlServerVersion.Sql2000:
                     return Properties.Strings.Ssis2000;
-                case SqlServerVersion.SqlServer2005:
+                case SqlServerVersion.Sql2005:
                     return Properties.Strings.Ssis2005;
-                case SqlServerVersion.SqlServer2008:
+                case SqlServerVersion.Sql2008:
                     return Properties.Strings.Ssis2008;
-                case SqlServerVersion.SqlServer2012:
+                case SqlServerVersion.Sql2012:
                     return Properties.Strings.Ssis2012;
-                case SqlServerVersion.SqlServer2014:
+                case SqlServerVersion.Sql2014:
                     return Properties.Strings.Ssis2014;
-                case SqlServerVersion.SqlServer2016:
+                case SqlServerVersion.Sql2016:
                     return Properties.Strings.Ssis2016;
-                case SqlServerVersion.SqlServer2017:
+                case SqlServerVersion.Sql2017:
                     return Properties.Strings.Ssis2017;
                 // A member without a case here shows its enum name rather than a localized label,
                 // so each version that needs a label must have its own case.

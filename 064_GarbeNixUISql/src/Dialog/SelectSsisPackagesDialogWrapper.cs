@@ -81,8 +81,8 @@ namespace GarbeNix.UI.Sql.Dialog
             {
                 return new[]
                            {
-                               PackageLocation.Catalog, PackageLocation.File, PackageLocation.Msdb,
-                               PackageLocation.SsisPackageStore, PackageLocation.SsisstorePath
+                               PackageLocation.SsisCatalog, PackageLocation.File, PackageLocation.SqlServer,
+                               PackageLocation.SsisServer, PackageLocation.SsisSolution
                            };
             }
         }
@@ -116,14 +116,14 @@ namespace GarbeNix.UI.Sql.Dialog
             dialog.Closing += DialogOnClosing;
 
             var allowedPackageLocations = _allowedPackageLocations.ToList();
-            // FtpPackageShare is only prepended when the caller gave no locations and at least one
+            // CompiledProject is only prepended when the caller gave no locations and at least one
             // allowed version is Sql2012 or later.
             var packageLocations = allowedPackageLocations.Any() ? allowedPackageLocations : AllPackageLocations.ToList();
             if (!allowedPackageLocations.Any())
             {
                 if (_allowedVersions.Any(x => (int)x >= (int)SqlServerVersion.Sql2012))
                 {
-                    packageLocations.Insert(0, PackageLocation.FtpPackageShare);
+                    packageLocations.Insert(0, PackageLocation.CompiledProject);
                 }
             }
 
@@ -147,7 +147,7 @@ namespace GarbeNix.UI.Sql.Dialog
             // With hierarchical selection, only the topmost selected items are kept, so a package
             // is not handled twice under a selected ancestor.
             var selectedItems = isHierarchicalSelectionAllowed
-                                    ? _selectedItems.GetAncestorsOnly().ToList()
+                                    ? FileSystemHelper.GetAncestorsOnly(_selectedItems).ToList()
                                     : _selectedItems;
 
             selectedItems.Each(x => PackageHelper.LoadChildren(x, catalogWrapper, x.SqlServerVersion));
@@ -159,7 +159,7 @@ namespace GarbeNix.UI.Sql.Dialog
             }
 
             //group packages by the SQL package version
-            var selectedPackagesGroups = selectedItems.Where(x => x.SqlServerVersion != SqlServerVersion.None).GroupBy(x => x.SqlServerVersion);
+            var selectedPackagesGroups = selectedItems.Where(x => x.SqlServerVersion != SqlServerVersion.Unknown).GroupBy(x => x.SqlServerVersion);
             var packagesRequiringPasswords = new List<FileSystemObject>();
             foreach (var packageGroup in selectedPackagesGroups)
             {
@@ -218,11 +218,11 @@ namespace GarbeNix.UI.Sql.Dialog
         {
             switch (fileSystemObject.SsisLocationType)
             {
-                case FileSystemObjectType.Catalog:
+                case FileSystemObjectType.SsisCatalog:
                 case FileSystemObjectType.Folder:
                 case FileSystemObjectType.File:
-                case FileSystemObjectType.FileSystem:
-                case FileSystemObjectType.ProjectDeployment:
+                case FileSystemObjectType.SsisSolution:
+                case FileSystemObjectType.SsisProject:
                     return fileSystemObject.Children.SelectMany(GetPackagesFromParent);
                 default:
                     return new[] { fileSystemObject };
@@ -302,7 +302,7 @@ namespace GarbeNix.UI.Sql.Dialog
             var existingItems = new Dictionary<string, SqlServerVersion>();
             // Saves versions keyed by FullPath before the list is cleared, so items posted again
             // keep any version set earlier instead of falling back to the default.
-            _selectedItems.Where(x => x.SqlServerVersion != SqlServerVersion.None).Each(x => { existingItems[x.FullPath] = x.SqlServerVersion; });
+            _selectedItems.Where(x => x.SqlServerVersion != SqlServerVersion.Unknown).Each(x => { existingItems[x.FullPath] = x.SqlServerVersion; });
             //the collection is reused only clear the data
             _selectedItems.Clear();
             if (selectedItemsPostedMessage == null || selectedItemsPostedMessage.SelectedItems == null)
@@ -312,7 +312,7 @@ namespace GarbeNix.UI.Sql.Dialog
 
             // New items with version None get the highest allowed version, or None when no
             // versions are allowed.
-            var defaultVersion = _allowedVersions == null || !_allowedVersions.Any() ? SqlServerVersion.None : _allowedVersions.OrderByDescending(x => (int)x).First();
+            var defaultVersion = _allowedVersions == null || !_allowedVersions.Any() ? SqlServerVersion.Unknown : _allowedVersions.OrderByDescending(x => (int)x).First();
             _selectedItems.AddRange(selectedItemsPostedMessage.SelectedItems);
             foreach (var selectedItem in _selectedItems)
             {
@@ -325,7 +325,7 @@ namespace GarbeNix.UI.Sql.Dialog
             }
 
             //reapply default version for new folder items
-            _selectedItems.Where(x => x.SqlServerVersion == SqlServerVersion.None).Each(x => PackageHelper.ApplySqlServerVersion(x, defaultVersion));
+            _selectedItems.Where(x => x.SqlServerVersion == SqlServerVersion.Unknown).Each(x => PackageHelper.ApplySqlServerVersion(x, defaultVersion));
 
             var allowedVersions = _allowedVersions == null || !_allowedVersions.Any() ? new List<SqlServerVersion>() : _allowedVersions.ToList();
             // Only warns here and does not remove anything; the closing handler is what blocks the

@@ -33,7 +33,7 @@ namespace GarbeNix.UI.Sql.Dialog
             // Binds two-way to "Location" on the DataContext, so the value set on the next line is
             // pushed back to the source.
             SetBinding(LocationProperty, new Binding("Location") { Mode = BindingMode.TwoWay });
-            WebLocation = location ?? Location.CreateLocation(ResourceLocationType.Web) as WebLocation;
+            WebLocation = location ?? Location.CreateLocation(ResourceLocationType.SsrsWebLocation) as WebLocation;
         }
 
         public WebLocation WebLocation

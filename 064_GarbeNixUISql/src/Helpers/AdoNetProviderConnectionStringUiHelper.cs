@@ -149,7 +149,7 @@ namespace GarbeNix.UI.Sql.Helpers
 			{
 				// Every failure, including an empty provider name, is shown to the user and
 				// reported as null, the same as a cancel.
-				ErrorDialog.Show(exception.Message, string.Empty, Properties.Strings.AdoNetProviderConnectionStringUiHelper_ShowProviderConnectionStringBuilderUserInterface_Connection_String_Builder_Error);
+				ErrorDialog.Show(exception.Message, string.Empty, Properties.Strings.AdoNetProviderConnectionStringUiHelper_ShowProviderConnectionStringBuilderUserInterface_Connection_String_Builder_Error, null);
 				return null;
 			}
 		}

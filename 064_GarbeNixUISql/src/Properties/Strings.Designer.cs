@@ -1,4 +1,4 @@
-#pragma warning disable 1591
+﻿#pragma warning disable 1591
 
 namespace GarbeNix.UI.Sql.Properties {
     
@@ -2088,6 +2088,84 @@ namespace GarbeNix.UI.Sql.Properties {
         public static string Yes {
             get {
                 return ResourceManager.GetString("Yes", resourceCulture);
+            }
+        }
+        
+        public static string SsisSourceSelector_SSIS_Source_Selector {
+            get {
+                return ResourceManager.GetString("SsisSourceSelector_SSIS_Source_Selector", resourceCulture);
+            }
+        }
+        
+        public static string SsisSourceSelectorViewModel_AllItemsFilter {
+            get {
+                return ResourceManager.GetString("SsisSourceSelectorViewModel_AllItemsFilter", resourceCulture);
+            }
+        }
+        
+        public static string SsisSourceSelectorViewModel_Catalog {
+            get {
+                return ResourceManager.GetString("SsisSourceSelectorViewModel_Catalog", resourceCulture);
+            }
+        }
+        
+        public static string SsisSourceSelectorViewModel_Connection_not_specified {
+            get {
+                return ResourceManager.GetString("SsisSourceSelectorViewModel_Connection_not_specified", resourceCulture);
+            }
+        }
+        
+        public static string SsisSourceSelectorViewModel_No_catalog_selected {
+            get {
+                return ResourceManager.GetString("SsisSourceSelectorViewModel_No_catalog_selected", resourceCulture);
+            }
+        }
+        
+        public static string SsisSourceSelectorViewModel_No_item_specified {
+            get {
+                return ResourceManager.GetString("SsisSourceSelectorViewModel_No_item_specified", resourceCulture);
+            }
+        }
+        
+        public static string SsisSourceSelectorViewModel_Please_choose_a_location_ {
+            get {
+                return ResourceManager.GetString("SsisSourceSelectorViewModel_Please_choose_a_location_", resourceCulture);
+            }
+        }
+        
+        public static string SsisSourceSelectorViewModel_Please_select_a_catalog_ {
+            get {
+                return ResourceManager.GetString("SsisSourceSelectorViewModel_Please_select_a_catalog_", resourceCulture);
+            }
+        }
+        
+        public static string SsisSourceSelectorViewModel_Please_specify_a_server_connection_ {
+            get {
+                return ResourceManager.GetString("SsisSourceSelectorViewModel_Please_specify_a_server_connection_", resourceCulture);
+            }
+        }
+        
+        public static string SsisSourceSelectorViewModel_Select_SSIS_File {
+            get {
+                return ResourceManager.GetString("SsisSourceSelectorViewModel_Select_SSIS_File", resourceCulture);
+            }
+        }
+        
+        public static string SsisSourceSelectorViewModel_Select_SSIS_Folder {
+            get {
+                return ResourceManager.GetString("SsisSourceSelectorViewModel_Select_SSIS_Folder", resourceCulture);
+            }
+        }
+        
+        public static string SsisSourceSelectorViewModel_Validation_failed {
+            get {
+                return ResourceManager.GetString("SsisSourceSelectorViewModel_Validation_failed", resourceCulture);
+            }
+        }
+        
+        public static string SsisSourceSelectorViewModel_While_checking_package___0_____1_ {
+            get {
+                return ResourceManager.GetString("SsisSourceSelectorViewModel_While_checking_package___0_____1_", resourceCulture);
             }
         }
     }

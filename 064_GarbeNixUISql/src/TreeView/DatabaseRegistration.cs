@@ -105,7 +105,7 @@ namespace GarbeNix.UI.Sql.TreeView
 
             // Moving back from the database page keeps the list; any other move clears it so the
             // next visit lists databases afresh.
-            if (e.CurrentPage == notebookPage2 && e.Direction != WizardPageChangeDirection.PreviousPage)
+            if (e.CurrentPage == notebookPage2 && e.Direction != WizardPageChangeDirection.Backward)
             {
                 _targetDatabaseComboInitialised = false;
                 DataBasesList.Items.Clear();

@@ -4,7 +4,6 @@ using System.Globalization;
 using System.Linq;
 using System.Windows.Forms;
 using GarbeNix.Common.Helper;
-using GarbeNix.Common.Services.Logging;
 using GarbeNix.Common.Sql.ConnectivityChecking;
 using GarbeNix.Common.Sql.Grouping;
 using GarbeNix.Common.Sql.Helper;
@@ -448,7 +447,7 @@ namespace GarbeNix.UI.Sql.TreeView
         {
             if (_contextTreeNode != null)
             {
-                _contextTreeNode.StateImageIndex = _contextTreeNode.CurrentStateImage;
+                _contextTreeNode.StateImageIndex = (int)_contextTreeNode.CurrentStateImage;
             }
             _contextTreeNode = null;
             _context = null;
@@ -2658,7 +2657,7 @@ namespace GarbeNix.UI.Sql.TreeView
             // overwritten. Otherwise it would keep showing a connecting or connected image.
             if (_contextTreeNode != null)
             {
-                _contextTreeNode.StateImageIndex = _contextTreeNode.CurrentStateImage;
+                _contextTreeNode.StateImageIndex = (int)_contextTreeNode.CurrentStateImage;
             }
 
             _contextTreeNode = dltn;
@@ -2894,7 +2893,7 @@ namespace GarbeNix.UI.Sql.TreeView
                     // shows the availability image derived from its server entry.
                     if (kdn != _contextTreeNode)
                     {
-                        kdn.StateImageIndex = kdn.CurrentStateImage;
+                        kdn.StateImageIndex = (int)kdn.CurrentStateImage;
                     }
                     else
                     {
@@ -2961,7 +2960,7 @@ namespace GarbeNix.UI.Sql.TreeView
                 // Connectivity results never overwrite the context node's connect-state image.
                 if (rn != _contextTreeNode)
                 {
-                    rn.StateImageIndex = cts == ConnectivityTestStatus.Available
+                    rn.StateImageIndex = cts == ConnectivityTestStatus.ConnectedOk
                                              ? (int)StateImages.Available
                                              : (int)StateImages.NotAvailable;
                 }
@@ -3029,7 +3028,7 @@ namespace GarbeNix.UI.Sql.TreeView
                     }
                     else
                     {
-                        rn.StateImageIndex = rn.CurrentStateImage;
+                        rn.StateImageIndex = (int)rn.CurrentStateImage;
                     }
                 }
             }
@@ -3089,7 +3088,7 @@ namespace GarbeNix.UI.Sql.TreeView
                     }
                     else
                     {
-                        rn.StateImageIndex = rn.CurrentStateImage;
+                        rn.StateImageIndex = (int)rn.CurrentStateImage;
                     }
                 }
             }

@@ -110,7 +110,7 @@ namespace GarbeNix.UI.Sql.TreeView {
 				}
 			}
 			if( !succeeded ) {
-				Dialog.ErrorDialog.Show(
+				UI.Dialog.ErrorDialog.Show(
 					strings.DatabasesTreeViewCredentialChooser_Credential_Not_Chosen,
 					strings.DatabasesTreeViewCredentialChooser_You_must_select_a_credential_to_use_for_the_registration_before_continuing_,
 					Application.ProductName,

@@ -79,7 +79,7 @@ namespace GarbeNix.UI.Sql.ViewModels
                             {
                                 // Once any package fails, the && keeps the flag false for the
                                 // rest.
-                                isAllPackagesValid = isAllPackagesValid && x.SqlServerVersion >= SqlServerVersion._2005;
+                                isAllPackagesValid = isAllPackagesValid && x.SqlServerVersion >= SqlServerVersion.Sql2005;
                             });
                     if (isAllPackagesValid)
                     {
@@ -238,7 +238,7 @@ namespace GarbeNix.UI.Sql.ViewModels
 
             // True for an empty list, because All holds when there are no items. That case falls
             // through to the password prompt.
-            IsAllSqlVersionsKnown = Packages.All(x => x.IsSqlServerVersionKnown && x.SqlServerVersion >= SqlServerVersion._2000);
+            IsAllSqlVersionsKnown = Packages.All(x => x.IsSqlServerVersionKnown && x.SqlServerVersion >= SqlServerVersion.Sql2000);
             // The cast value (-1) is counted as needing a password along with the two password
             // protection levels.
             IsPasswordColumnVisible = Packages.Any(x => x.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptSensitiveWithPassword || x.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptAllWithPassword || x.PackageProtectionLevel == ((SsisPackageProtectionLevel)(-1)));

@@ -825,7 +825,7 @@ namespace GarbeNix.UI.Sql.ViewModels
         /// <summary>
         /// Loads the children of the parent indicated into the <see cref="FileSystemObjects" /> collection,
         /// whether it is the root item or an item with children.  Only integration services objects will be
-        /// loaded {<see cref="FileSystemObjectType" />.Project,  <see cref="FileSystemObjectType" />.SolutionFolder,
+        /// loaded {<see cref="FileSystemObjectType" />.SsisProject,  <see cref="FileSystemObjectType" />.SsisSolution,
         /// <see cref="FileSystemObjectType" />.File, <see cref="FileSystemObjectType" />.Solution, and
         /// <see cref="FileSystemObjectType" />.Package}.
         /// </summary>
@@ -1032,7 +1032,7 @@ namespace GarbeNix.UI.Sql.ViewModels
         {
             List<FileType> fileTypes;
 
-            // Only File, SolutionFolder and SsisCompiledProject get a file type. Every other
+            // Only File, SsisSolution and CompiledProject get a file type. Every other
             // location leaves the list null and goes through the second switch without a file
             // dialog.
             switch (SelectedPackageLocation)
@@ -1043,13 +1043,13 @@ namespace GarbeNix.UI.Sql.ViewModels
                         CommonFileTypes.SsisProjectFileType
                     };
                     break;
-                case PackageLocation.SolutionFolder:
+                case PackageLocation.SsisSolution:
                     fileTypes = new List<FileType>()
                     {
                         CommonFileTypes.VisualStudioSolutionFileType
                     };
                     break;
-                case PackageLocation.SsisCompiledProject:
+                case PackageLocation.CompiledProject:
                     fileTypes = new List<FileType>()
                     {
                         CommonFileTypes.SsisCompiledProjectFileType
@@ -1064,11 +1064,11 @@ namespace GarbeNix.UI.Sql.ViewModels
             {
                 case PackageLocation.FileSystem:
                     break;
-                case PackageLocation.Interactive:
+                case PackageLocation.Unknown:
                     break;
                 case PackageLocation.File:
-                case PackageLocation.SolutionFolder:
-                case PackageLocation.SsisCompiledProject:
+                case PackageLocation.SsisSolution:
+                case PackageLocation.CompiledProject:
                     if (fileTypes == null || fileTypes.Count < 1)
                     {
                         break;
@@ -1082,7 +1082,7 @@ namespace GarbeNix.UI.Sql.ViewModels
                     // OnLocalFileSystemFilesSelected.
                     Messenger.Default.Send(new SelectFilesRequestedMessage(filter, fileTypes, true), InstanceId);
                     break;
-                case PackageLocation.Server:
+                case PackageLocation.SqlServer:
                 {
                     // Server, package store and catalog each send their own request message
                     // carrying this instance. The replies arrive through the handlers registered
@@ -1090,12 +1090,12 @@ namespace GarbeNix.UI.Sql.ViewModels
                     Messenger.Default.Send(new SelectSqlServerRequestedMessage(this), InstanceId);
                 }
                     break;
-                case PackageLocation.SsisPackageStore:
+                case PackageLocation.SsisServer:
                 {
                     Messenger.Default.Send(new SelectSsisPackageStoreRequestedMessage(this), InstanceId);
                 }
                     break;
-                case PackageLocation.SsisPackageCatalog:
+                case PackageLocation.SsisCatalog:
                 {
                     Messenger.Default.Send(new SelectSsisPackageCatalogRequestedMessage(this), InstanceId);
                 }
@@ -1140,16 +1140,16 @@ namespace GarbeNix.UI.Sql.ViewModels
             switch (packageLocation)
             {
                 case PackageLocation.File:
-                    return fileSystemObject.SsisLocationType == FileSystemObjectType.Package || (IsHierarchicalSelectionAllowed && fileSystemObject.SsisLocationType == FileSystemObjectType.Project);
-                case PackageLocation.SolutionFolder:
-                    return fileSystemObject.SsisLocationType == FileSystemObjectType.Package || (IsHierarchicalSelectionAllowed && (fileSystemObject.SsisLocationType == FileSystemObjectType.Project || fileSystemObject.SsisLocationType == FileSystemObjectType.SolutionFolder));
-                case PackageLocation.SsisPackageCatalog:
-                    return fileSystemObject.SsisLocationType == FileSystemObjectType.Package || fileSystemObject.SsisLocationType == FileSystemObjectType.CatalogFolder;
-                case PackageLocation.SsisCompiledProject:
+                    return fileSystemObject.SsisLocationType == FileSystemObjectType.File || (IsHierarchicalSelectionAllowed && fileSystemObject.SsisLocationType == FileSystemObjectType.SsisProject);
+                case PackageLocation.SsisSolution:
+                    return fileSystemObject.SsisLocationType == FileSystemObjectType.File || (IsHierarchicalSelectionAllowed && (fileSystemObject.SsisLocationType == FileSystemObjectType.SsisProject || fileSystemObject.SsisLocationType == FileSystemObjectType.SsisSolution));
+                case PackageLocation.SsisCatalog:
+                    return fileSystemObject.SsisLocationType == FileSystemObjectType.File || fileSystemObject.SsisLocationType == FileSystemObjectType.SsisCatalogFolder;
+                case PackageLocation.CompiledProject:
                     // We can't support loading from an SP-generated .ispac file.
-                    return fileSystemObject.SsisLocationType == FileSystemObjectType.Package && (fileSystemObject.FullPath == null || !fileSystemObject.FullPath.EndsWith(".ispac", StringComparison.OrdinalIgnoreCase));
+                    return fileSystemObject.SsisLocationType == FileSystemObjectType.File && (fileSystemObject.FullPath == null || !fileSystemObject.FullPath.EndsWith(".ispac", StringComparison.OrdinalIgnoreCase));
                 default:
-                    return fileSystemObject.SsisLocationType == FileSystemObjectType.Package || (IsHierarchicalSelectionAllowed && fileSystemObject.SsisLocationType == FileSystemObjectType.File);
+                    return fileSystemObject.SsisLocationType == FileSystemObjectType.File || (IsHierarchicalSelectionAllowed && fileSystemObject.SsisLocationType == FileSystemObjectType.File);
             }
         }
 
@@ -1174,9 +1174,9 @@ namespace GarbeNix.UI.Sql.ViewModels
         {
             switch (packageLocation)
             {
-                // Interactive, nothing to load.
-                case PackageLocation.Interactive:
-                    // Interactive loads nothing and returns false, but items are still marked
+                // Unknown (interactive), nothing to load.
+                case PackageLocation.Unknown:
+                    // Unknown loads nothing and returns false, but items are still marked
                     // selectable.
                     IsItemsSelectable = true;
                     return false;
@@ -1186,30 +1186,30 @@ namespace GarbeNix.UI.Sql.ViewModels
                     return LoadLocalFileSystemObjects(parentFileSystemObject, fileTypes);
                 // File, packages of an SSIS project.
                 case PackageLocation.File:
-                    // This branch alone leaves IsItemsSelectable unchanged. SsisCompiledProject
+                    // This branch alone leaves IsItemsSelectable unchanged. CompiledProject
                     // may later clear it in SearchForAvailableSsisProjectWrappers.
                     return LoadSsisProjectFileSystemObjects(parentFileSystemObject, fileTypes);
-                // SolutionFolder, projects of a solution and their packages.
-                case PackageLocation.SolutionFolder:
+                // SsisSolution, projects of a solution and their packages.
+                case PackageLocation.SsisSolution:
                     IsItemsSelectable = true;
                     return LoadSsisSolutionFileSystemObjects(parentFileSystemObject, fileTypes);
                 // Server, path to SQL Server and then to a Folder.
-                case PackageLocation.Server:
+                case PackageLocation.SqlServer:
                     IsItemsSelectable = true;
                     return LoadSqlServerFileSystemObjects(parentFileSystemObject, _lastSelectedSqlServerMessage);
-                // SsisPackageStore, the SSIS package store.
-                case PackageLocation.SsisPackageStore:
+                // SsisServer, the SSIS package store.
+                case PackageLocation.SsisServer:
                     IsItemsSelectable = true;
                     return LoadSqlPackageStoreFileSystemObjects(parentFileSystemObject, _lasSelectedSsisPackageStoreMessage);
-                // SsisPackageCatalog, SQL 2012 Integration Services Catalog
-                case PackageLocation.SsisPackageCatalog:
+                // SsisCatalog, SQL 2012 Integration Services Catalog
+                case PackageLocation.SsisCatalog:
                     IsItemsSelectable = true;
 
                     // When the catalog root already has children, no reload happens and true is
                     // returned. The catalog load works on _rootFileSystemObject, not on the
                     // argument.
                     return (parentFileSystemObject != null && parentFileSystemObject.Children != null && parentFileSystemObject.Children.Count >= 1) || LoadSqlPackageCatalogFileSystemObjects(_lastSelectedSsisCatalogMessage);
-                case PackageLocation.SsisCompiledProject:
+                case PackageLocation.CompiledProject:
                     IsItemsSelectable = true;
                     return LoadSsisCompiledProjectFileSystemObjects(parentFileSystemObject, fileTypes);
                 default:
@@ -1273,7 +1273,7 @@ namespace GarbeNix.UI.Sql.ViewModels
                                    // Folders and files are always kept. A package is kept only
                                    // when its path ends in one of the allowed extensions. With no
                                    // file types at all, every non-null item is kept.
-                                   List<FileSystemObject> result = task.Result.Where(x => x != null && (x.SsisLocationType == FileSystemObjectType.Folder || x.SsisLocationType == FileSystemObjectType.File || fileTypes == null || (x.SsisLocationType == FileSystemObjectType.Package && fileTypes.Any(fileType => x.FullPath.EndsWith(fileType.Extension, StringComparison.OrdinalIgnoreCase))))).ToList();
+                                   List<FileSystemObject> result = task.Result.Where(x => x != null && (x.SsisLocationType == FileSystemObjectType.Folder || x.SsisLocationType == FileSystemObjectType.File || fileTypes == null || (x.SsisLocationType == FileSystemObjectType.File && fileTypes.Any(fileType => x.FullPath.EndsWith(fileType.Extension, StringComparison.OrdinalIgnoreCase))))).ToList();
 
                                    // If assigning selectability throws, the items are still added,
                                    // with whatever IsSelectable value they already had.
@@ -1502,9 +1502,9 @@ namespace GarbeNix.UI.Sql.ViewModels
             // them.
             parentFileSystemObject.Children.Clear();
 
-            // Server loads pass SqlServerVersion.Unassigned and false where the package-store load
+            // Server loads pass SqlServerVersion.Unknown and false where the package-store load
             // passes its version and true.
-            Task<IEnumerable<FileSystemObject>>.Factory.StartNew(() => SqlServerDatabaseHelper.PopulateSsisPackageList(sqlServerSelectedMessage.InstanceName, sqlServerSelectedMessage.IsWindowsAuthentication, sqlServerSelectedMessage.UserName, sqlServerSelectedMessage.Password, sqlServerSelectedMessage.IsTrustedConnection, sqlServerSelectedMessage.DatabaseName, parentFileSystemObject.FullPath, false, SqlServerVersion.Unassigned))
+            Task<IEnumerable<FileSystemObject>>.Factory.StartNew(() => SqlServerDatabaseHelper.PopulateSsisPackageList(sqlServerSelectedMessage.InstanceName, sqlServerSelectedMessage.IsWindowsAuthentication, sqlServerSelectedMessage.UserName, sqlServerSelectedMessage.Password, sqlServerSelectedMessage.IsTrustedConnection, sqlServerSelectedMessage.DatabaseName, parentFileSystemObject.FullPath, false, SqlServerVersion.Unknown))
                        .ContinueWith(task =>
                        {
                            try
@@ -1604,7 +1604,7 @@ namespace GarbeNix.UI.Sql.ViewModels
 
                                // Without file types every non-null item is kept. With file types,
                                // only packages with a matching extension are kept.
-                               List<FileSystemObject> actualResult = task.Result.Where(x => x != null && (fileTypes == null || (x.SsisLocationType == FileSystemObjectType.Package && fileTypes.Any(fileType => x.FullPath.EndsWith(fileType.Extension, StringComparison.OrdinalIgnoreCase))))).ToList();
+                               List<FileSystemObject> actualResult = task.Result.Where(x => x != null && (fileTypes == null || (x.SsisLocationType == FileSystemObjectType.File && fileTypes.Any(fileType => x.FullPath.EndsWith(fileType.Extension, StringComparison.OrdinalIgnoreCase))))).ToList();
                                AssignAllDescendantsIsSelectable(SelectedPackageLocation, actualResult);
                                actualResult.ForEach(parentFileSystemObject.Children.Add);
 
@@ -1677,7 +1677,7 @@ namespace GarbeNix.UI.Sql.ViewModels
                 // One method therefore serves both the root and expanded projects.
                 FileSystemObjectType fileSystemObjectType = parentFileSystemObject.SsisLocationType;
 
-                if (fileSystemObjectType == FileSystemObjectType.Project)
+                if (fileSystemObjectType == FileSystemObjectType.SsisProject)
                 {
                     return PackageHelper.LoadPackagesFromSsisProject(parentFileSystemObject.FullPath);
                 }
@@ -1697,7 +1697,7 @@ namespace GarbeNix.UI.Sql.ViewModels
                                // With file types given, packages, projects and solution folders
                                // are kept only when their path ends in an allowed extension. Other
                                // types are dropped.
-                               List<FileSystemObject> actualResult = task.Result.Where(x => x != null && (fileTypes == null || ((x.SsisLocationType == FileSystemObjectType.Package || x.SsisLocationType == FileSystemObjectType.Project || x.SsisLocationType == FileSystemObjectType.SolutionFolder) && fileTypes.FirstOrDefault(fileType => x.FullPath.EndsWith(fileType.Extension, StringComparison.OrdinalIgnoreCase)) != null))).ToList();
+                               List<FileSystemObject> actualResult = task.Result.Where(x => x != null && (fileTypes == null || ((x.SsisLocationType == FileSystemObjectType.File || x.SsisLocationType == FileSystemObjectType.SsisProject || x.SsisLocationType == FileSystemObjectType.SsisSolution) && fileTypes.FirstOrDefault(fileType => x.FullPath.EndsWith(fileType.Extension, StringComparison.OrdinalIgnoreCase)) != null))).ToList();
                                AssignAllDescendantsIsSelectable(SelectedPackageLocation, actualResult);
                                actualResult.ForEach(parentFileSystemObject.Children.Add);
 
@@ -1705,7 +1705,7 @@ namespace GarbeNix.UI.Sql.ViewModels
 
                                // Expanding a project does not broadcast a location change. Only
                                // loading a solution level does.
-                               if (parentFileSystemObject.SsisLocationType != FileSystemObjectType.Project)
+                               if (parentFileSystemObject.SsisLocationType != FileSystemObjectType.SsisProject)
                                {
                                    BroadcastPackageLocationChanged(parentFileSystemObject);
                                }
@@ -1836,7 +1836,7 @@ namespace GarbeNix.UI.Sql.ViewModels
 
             switch (SelectedPackageLocation)
             {
-                case PackageLocation.Interactive:
+                case PackageLocation.Unknown:
                 case PackageLocation.FileSystem:
                     BrowseItemContent = null;
                     IsRootItemNeeded = false;
@@ -1846,7 +1846,7 @@ namespace GarbeNix.UI.Sql.ViewModels
                         CommonFileTypes.SsisPackageFileType
                     };
 
-                    // Interactive and FileSystem have no root to browse for, so the change is
+                    // Unknown and FileSystem have no root to browse for, so the change is
                     // broadcast at once with a null object.
                     BroadcastPackageLocationChanged(null);
                     break;
@@ -1859,7 +1859,7 @@ namespace GarbeNix.UI.Sql.ViewModels
                         CommonFileTypes.SsisPackageFileType, CommonFileTypes.SsisProjectFileType, CommonFileTypes.VisualStudioSolutionFileType
                     };
                     break;
-                case PackageLocation.SolutionFolder:
+                case PackageLocation.SsisSolution:
                     BrowseItemContent = Strings.BrowseForSsisSolution;
                     IsRootItemNeeded = true;
                     IsSqlServerVersionNeeded = false;
@@ -1868,7 +1868,7 @@ namespace GarbeNix.UI.Sql.ViewModels
                         CommonFileTypes.SsisPackageFileType, CommonFileTypes.SsisProjectFileType, CommonFileTypes.VisualStudioSolutionFileType
                     };
                     break;
-                case PackageLocation.Server:
+                case PackageLocation.SqlServer:
                     BrowseItemContent = Strings.BrowseForSqlServer;
                     IsRootItemNeeded = true;
                     IsSqlServerVersionNeeded = false;
@@ -1877,7 +1877,7 @@ namespace GarbeNix.UI.Sql.ViewModels
                         CommonFileTypes.SsisPackageFileType, CommonFileTypes.SsisProjectFileType, CommonFileTypes.VisualStudioSolutionFileType
                     };
                     break;
-                case PackageLocation.SsisPackageStore:
+                case PackageLocation.SsisServer:
                     BrowseItemContent = Strings.BrowseForSsisPackageStore;
                     IsRootItemNeeded = true;
                     // Only the package store asks for a SQL Server version, which is used as
@@ -1888,7 +1888,7 @@ namespace GarbeNix.UI.Sql.ViewModels
                         CommonFileTypes.SsisPackageFileType, CommonFileTypes.SsisProjectFileType, CommonFileTypes.VisualStudioSolutionFileType
                     };
                     break;
-                case PackageLocation.SsisPackageCatalog:
+                case PackageLocation.SsisCatalog:
                     BrowseItemContent = Strings.BrowseForSsisPackageCatalog;
                     IsRootItemNeeded = true;
                     IsSqlServerVersionNeeded = false;
@@ -1900,7 +1900,7 @@ namespace GarbeNix.UI.Sql.ViewModels
                     // IsSsisCatalogWrapperAvailable when done.
                     SearchForAvailableSsisCatalogWrappers();
                     break;
-                case PackageLocation.SsisCompiledProject:
+                case PackageLocation.CompiledProject:
                     BrowseItemContent = Strings.BrowseForSsisCompiledProject;
                     IsRootItemNeeded = true;
                     IsSqlServerVersionNeeded = false;
@@ -1966,7 +1966,7 @@ namespace GarbeNix.UI.Sql.ViewModels
 
             // The server root gets the path "\" and the instance name. It is not selectable, and
             // its children load when it is expanded.
-            _rootFileSystemObject = new FileSystemObject(@"\", message.InstanceName, 0, FileSystemObjectType.MsdbStore, DateTime.MinValue, DateTime.MinValue, true)
+            _rootFileSystemObject = new FileSystemObject(@"\", message.InstanceName, 0, FileSystemObjectType.SqlServerInstance, DateTime.MinValue, DateTime.MinValue, true)
             {
                 IsSelectable = false
             };
@@ -2018,13 +2018,13 @@ namespace GarbeNix.UI.Sql.ViewModels
                         return;
                     }
 
-                    // Without a supported wrapper the version is Unassigned, but it is still
+                    // Without a supported wrapper the version is Unknown, but it is still
                     // marked as known.
-                    SqlServerVersion version = t.Result != null ? t.Result.GetSsisCatalogVersion(message.InstanceName, message.DatabaseName) : SqlServerVersion.Unassigned;
+                    SqlServerVersion version = t.Result != null ? t.Result.GetSsisCatalogVersion(message.InstanceName, message.DatabaseName) : SqlServerVersion.Unknown;
 
                     _rootFileSystemObject = new FileSystemObject(@"\", message.InstanceName, 0, FileSystemObjectType.SsisCatalog,
                                                                  DateTime.MinValue, DateTime.MinValue, true, Enumerable.Empty<FileSystemObject>(),
-                                                                 PackageLocation.SsisPackageCatalog)
+                                                                 PackageLocation.SsisCatalog)
                     {
                         SqlServerVersion = version,
                         IsSqlServerVersionKnown = true,
@@ -2062,7 +2062,7 @@ namespace GarbeNix.UI.Sql.ViewModels
             IsItemsSelectable = true;
 
             // This is built like the server root, with the package store instance as its name.
-            _rootFileSystemObject = new FileSystemObject(@"\", message.Instance, 0, FileSystemObjectType.MsdbStore, DateTime.MinValue, DateTime.MinValue, true)
+            _rootFileSystemObject = new FileSystemObject(@"\", message.Instance, 0, FileSystemObjectType.SqlServerInstance, DateTime.MinValue, DateTime.MinValue, true)
             {
                 IsSelectable = false
             };
@@ -2115,7 +2115,7 @@ namespace GarbeNix.UI.Sql.ViewModels
 
             // Connection details are attached only for Server, and only after a server has been
             // chosen.
-            if (SelectedPackageLocation == PackageLocation.Server && _lastSelectedSqlServerMessage != null)
+            if (SelectedPackageLocation == PackageLocation.SqlServer && _lastSelectedSqlServerMessage != null)
             {
                 message.Instance = _lastSelectedSqlServerMessage.InstanceName;
                 message.IsWindowsAuthentication = _lastSelectedSqlServerMessage.IsWindowsAuthentication;
@@ -2124,7 +2124,7 @@ namespace GarbeNix.UI.Sql.ViewModels
                 message.IsTrustedConnection = _lastSelectedSqlServerMessage.IsTrustedConnection;
                 message.DatabaseName = _lastSelectedSqlServerMessage.DatabaseName;
             }
-            else if (SelectedPackageLocation == PackageLocation.SsisPackageStore || SelectedPackageLocation == PackageLocation.SsisPackageCatalog)
+            else if (SelectedPackageLocation == PackageLocation.SsisServer || SelectedPackageLocation == PackageLocation.SsisCatalog)
             {
                 message.Instance = _lastSelectedSsisCatalogMessage != null ? _lastSelectedSsisCatalogMessage.InstanceName : null;
                 message.DatabaseName = _lastSelectedSsisCatalogMessage != null ? _lastSelectedSsisCatalogMessage.DatabaseName : null;

@@ -776,7 +776,7 @@ namespace GarbeNix.UI.Sql.ViewModels
 
             ConnectivityTestResult testResult = ConnectivityTester.TestConnection(ConnectionString);
 
-            if (testResult.Status == ConnectivityTestStatus.InvalidPassword)
+            if (testResult.Status == ConnectivityTestStatus.PasswordChangeRequired)
             {
                 // On an invalid password the user may set a new one. Storing it through Password
                 // clears loaded names and items, and the connection is tested once more. If the
@@ -791,9 +791,9 @@ namespace GarbeNix.UI.Sql.ViewModels
                 }
             }
 
-            // Only NameMapped counts as success; every other status, including one after a
+            // Only ConnectedOk counts as success; every other status, including one after a
             // password change, is reported with the tester's message.
-            if (testResult.Status != ConnectivityTestStatus.NameMapped)
+            if (testResult.Status != ConnectivityTestStatus.ConnectedOk)
             {
                 return ValidationResult.Invalid(string.Format(CultureInfo.CurrentCulture, Strings.ServerLocationEditorViewModel_Could_not_connect_to_the_server___0_____1_, ServerName, testResult.ErrorMessage));
             }

@@ -13,6 +13,7 @@ namespace GarbeNix.UI.Sql.ViewModels
     using System.Linq;
     using System.Threading.Tasks;
     using Dialog;
+    using global::GarbeNix.UI.Dialog;
     using GalaSoft.MvvmLight;
     using GalaSoft.MvvmLight.Command;
     using Helper;
@@ -129,7 +130,7 @@ namespace GarbeNix.UI.Sql.ViewModels
         /// </summary>
         private void Validate()
         {
-            if (Phase == SsisSelectorPhase.Location)
+            if (Phase == SsisSelectorPhase.SelectingSource)
             {
                 ValidateSelection();
             }
@@ -302,9 +303,9 @@ namespace GarbeNix.UI.Sql.ViewModels
 
         private bool IsAllowedVersion(FileSystemObject x)
         {
-            // NotApplicable is accepted regardless of the allowed list.
+            // Unknown is accepted here regardless of the allowed list; PackageFailsValidation flags it on its own.
             return _sourceProvider.AllowedVersions.Contains(x.SqlServerVersion)
-                || x.SqlServerVersion == SqlServerVersion.NotApplicable;
+                || x.SqlServerVersion == SqlServerVersion.Unknown;
         }
 
         /// <summary>
@@ -381,13 +382,13 @@ namespace GarbeNix.UI.Sql.ViewModels
                 switch (SelectedType)
                 {
                     case SsisLocationType.SqlServer:
-                        SelectedLocation = new FileSystemObject("\\", builder.RepresentativeName(), 0, FileSystemObjectType.MsdbFolder, DateTime.MinValue, DateTime.MinValue, true, null, PackageLocation.SqlServer)
+                        SelectedLocation = new FileSystemObject("\\", builder.RepresentativeName(), 0, FileSystemObjectType.Folder, DateTime.MinValue, DateTime.MinValue, true, null, PackageLocation.SqlServer)
                         {
                             ConnectionString = ConnectionString
                         };
                         break;
                     case SsisLocationType.PackageStore:
-                        SelectedLocation = new FileSystemObject("\\", builder.RepresentativeName(), 0, FileSystemObjectType.MsdbFolder, DateTime.MinValue, DateTime.MinValue, true, null, PackageLocation.PackageStore)
+                        SelectedLocation = new FileSystemObject("\\", builder.RepresentativeName(), 0, FileSystemObjectType.Folder, DateTime.MinValue, DateTime.MinValue, true, null, PackageLocation.SsisServer)
                         {
                             ConnectionString = ConnectionString
                         };
@@ -403,7 +404,7 @@ namespace GarbeNix.UI.Sql.ViewModels
                         }
                         // The catalog root path joins the data source and the catalog name with
                         // "|||". A catalog must be chosen first, or no location is created.
-                        SelectedLocation = new FileSystemObject(builder.DataSource + "|||" + SelectedSourceChildItem, builder.RepresentativeName(), 0, FileSystemObjectType.CatalogFolder, DateTime.MinValue, DateTime.MinValue, true, null, PackageLocation.Catalog)
+                        SelectedLocation = new FileSystemObject(builder.DataSource + "|||" + SelectedSourceChildItem, builder.RepresentativeName(), 0, FileSystemObjectType.SsisCatalogFolder, DateTime.MinValue, DateTime.MinValue, true, null, PackageLocation.SsisCatalog)
                         {
                             ConnectionString = ConnectionString
                         };
@@ -431,6 +432,40 @@ namespace GarbeNix.UI.Sql.ViewModels
         public SsisLocationType SelectedType
         {
             get { return _selectedType; }
+            set
+            {
+                if (_selectedType == value)
+                {
+                    return;
+                }
+
+                // A new type drops the previous location and connection and invalidates the
+                // result. A remembered file or folder path then rebuilds the location.
+                _selectedType = value;
+                SelectedLocation = null;
+                ConnectionString = null;
+                FullyValid = false;
+
+                IsConnectionStringLocation = _selectedType != SsisLocationType.File && _selectedType != SsisLocationType.Directory;
+                IsSqlServerSecurityAllowed = _selectedType != SsisLocationType.Catalog;
+                SourceRequiresChildItem = _selectedType == SsisLocationType.Catalog;
+                SourceChildItemName = _selectedType == SsisLocationType.Catalog ? Msg.SsisSourceSelectorViewModel_Catalog : null;
+                SourceChildItemsLoader = _selectedType == SsisLocationType.Catalog
+                    ? new Func<string, IEnumerable<string>>(_sourceProvider.LoadCatalogItems)
+                    : _ => Enumerable.Empty<string>();
+
+                if (_selectedType == SsisLocationType.File && !string.IsNullOrEmpty(FilePath))
+                {
+                    CreateRootFileObject();
+                }
+
+                if (_selectedType == SsisLocationType.Directory && !string.IsNullOrEmpty(FolderPath))
+                {
+                    CreateRootFileSystemObject(_folderPath, FileSystemObjectType.Folder, PackageLocation.File);
+                }
+
+                RaisePropertyChanged("SelectedType");
+            }
         }
 
         public string FilePath
@@ -665,18 +700,18 @@ namespace GarbeNix.UI.Sql.ViewModels
             switch (value.Location)
             {
                 case PackageLocation.File:
-                case PackageLocation.Qsi:
-                case PackageLocation.Project:
+                case PackageLocation.CompiledProject:
+                case PackageLocation.SsisProject:
                     switch (value.SsisLocationType)
                     {
                         case FileSystemObjectType.File:
-                        case FileSystemObjectType.Ispac:
-                        case FileSystemObjectType.Project:
+                        case FileSystemObjectType.SsisSolution:
+                        case FileSystemObjectType.SsisProject:
                             SelectedType = SsisLocationType.File;
                             FilePath = value.FullPath;
                             break;
                         case FileSystemObjectType.Folder:
-                        case FileSystemObjectType.Qsi:
+                        case FileSystemObjectType.Drive:
                             SelectedType = SsisLocationType.Directory;
                             FolderPath = value.FullPath;
                             break;
@@ -686,11 +721,11 @@ namespace GarbeNix.UI.Sql.ViewModels
                     SelectedType = SsisLocationType.SqlServer;
                     ConnectionString = value.ConnectionString;
                     break;
-                case PackageLocation.PackageStore:
+                case PackageLocation.SsisServer:
                     SelectedType = SsisLocationType.PackageStore;
                     ConnectionString = value.ConnectionString;
                     break;
-                case PackageLocation.Catalog:
+                case PackageLocation.SsisCatalog:
                     SelectedType = SsisLocationType.Catalog;
                     ConnectionString = value.ConnectionString;
                     // The catalog name is read from the location so the child item selector shows
@@ -728,7 +763,7 @@ namespace GarbeNix.UI.Sql.ViewModels
             return x.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptAllWithPassword
                    || (x.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptSensitiveWithPassword &&
                        (_sourceProvider.RequiresEncryptSensitivePasswords || x.Location == PackageLocation.SqlServer ||
-                        x.Location == PackageLocation.PackageStore));
+                        x.Location == PackageLocation.SsisServer));
         }
 
         private void EditFilter()
@@ -767,7 +802,7 @@ namespace GarbeNix.UI.Sql.ViewModels
             {
                 if (string.Equals(extension, ".ispac", StringComparison.OrdinalIgnoreCase))
                 {
-                    packageLocation = PackageLocation.Ispac;
+                    packageLocation = PackageLocation.CompiledProject;
                 }
                 fileSystemObjectType = PackageHelper.DetectFileSystemType(extension);
             }

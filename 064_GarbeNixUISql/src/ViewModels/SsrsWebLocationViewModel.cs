@@ -30,7 +30,7 @@ namespace GarbeNix.UI.Sql.ViewModels
 		{
 			// The property wrappers below read and write through this location, so it must not be
 			// null before any of them is used.
-			this.Location = GarbeNix.Common.ResourceLocations.Location.CreateLocation(ResourceLocationType.Web) as WebLocation;
+			this.Location = GarbeNix.Common.ResourceLocations.Location.CreateLocation(ResourceLocationType.SsrsWebLocation) as WebLocation;
 
 			//Validate commands
 			this.ValidateWebServiceCommand = new RelayCommand(this.OnValidateWebService, () => !this.IsWebServiceValidationBusy);

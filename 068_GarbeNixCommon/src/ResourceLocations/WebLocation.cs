@@ -45,6 +45,23 @@ namespace GarbeNix.Common.ResourceLocations
         /// <summary>Gets or sets the username.</summary>
         public string Username { get; set; }
 
+        /// <summary>Gets or sets the folder path on the report server.</summary>
+        public string Path { get; set; }
+
+        /// <summary>Gets or sets the web service address; it is the <see cref="Url"/>.</summary>
+        public Uri WebService
+        {
+            get { return string.IsNullOrEmpty(Url) ? null : new Uri(Url); }
+            set { Url = value == null ? null : value.ToString(); }
+        }
+
+        /// <summary>Gets or sets the user name; it is the <see cref="Username"/>.</summary>
+        public string UserName
+        {
+            get { return Username; }
+            set { Username = value; }
+        }
+
         #endregion
 
         #region Public Methods and Operators
@@ -80,13 +97,14 @@ namespace GarbeNix.Common.ResourceLocations
                 throw new ArgumentException(Alert.LocationNotEmpty, "location");
             }
 
-            // All four attributes are required; a missing one throws ArgumentException.
+            // All five attributes are required; a missing one throws ArgumentException.
             target.Url = GetAttributeValue<string>(element, "Url");
             target.Username = GetAttributeValue<string>(element, "Username");
             target.Password = GetAttributeValue<string>(element, "Password");
             // XAttribute writes a bool as "true" or "false", and the conversion back to bool
             // accepts either case.
             target.Integrated = GetAttributeValue<bool>(element, "Integrated");
+            target.Path = GetAttributeValue<string>(element, "Path");
             return target;
         }
 
@@ -108,7 +126,8 @@ namespace GarbeNix.Common.ResourceLocations
                 new XAttribute("Url", Url),
                 new XAttribute("Username", Username),
                 new XAttribute("Password", Password),
-                new XAttribute("Integrated", Integrated));
+                new XAttribute("Integrated", Integrated),
+                new XAttribute("Path", Path ?? string.Empty));
             return parent;
         }
 

@@ -100,7 +100,7 @@ namespace GarbeNix.UI.Sql.Controls.GridViewer
             // The match type comes only from the regex box; when it is unchecked the search is
             // Normal.
             _findOptions.MatchType = regexCheckBox.Checked
-                                         ? GridViewerFindMatchType.RegularExpression
+                                         ? GridViewerFindMatchType.Regex
                                          : GridViewerFindMatchType.Normal;
             _findOptions.MatchText = findTextBox.Text;
         }
@@ -253,7 +253,7 @@ namespace GarbeNix.UI.Sql.Controls.GridViewer
             this.vistaLabel1.TabIndex = 30;
             this.vistaLabel1.TabStop = false;
             this.vistaLabel1.Text = Strings.GridViewerFindWindow_Find_;
-            this.vistaLabel1.UILabelType = GarbeNix.UI.DisplayElements.UILabelType.Default;
+            this.vistaLabel1.UILabelType = GarbeNix.UI.DisplayElements.UILabelType.Normal;
             // 
             // GridViewerFindWindow
             // 

@@ -1,5 +1,4 @@
 using System.Data.SqlClient;
-using GarbeNix.Common.Models.Connections;
 
 namespace GarbeNix.UI.Sql.TreeView.NodeInterfaces
 {

@@ -1,5 +1,4 @@
 using System.Data.SqlClient;
-using GarbeNix.UI.Sql.Helper;
 using GarbeNix.UI.Sql.Properties;
 using GarbeNix.UI.Sql.TreeView.Events;
 

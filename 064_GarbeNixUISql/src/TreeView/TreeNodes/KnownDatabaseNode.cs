@@ -171,8 +171,8 @@ namespace GarbeNix.UI.Sql.TreeView.TreeNodes
 		{
 			ConnectivityChecker.Instance.SetConnectivityState(dbcd,
 			                                                  _ksr.Available
-				                                                  ? ConnectivityTestStatus.Success
-				                                                  : ConnectivityTestStatus.Failure);
+				                                                  ? ConnectivityTestStatus.ConnectedOk
+				                                                  : ConnectivityTestStatus.CannotConnectToServer);
 		}
 	}
 }

@@ -16,7 +16,7 @@ namespace GarbeNix.UI.Sql.TreeView.TreeNodes
         /// <param name="ksr">The server being represented by the node.</param>
         /// <param name="isNew">Whether the known server being represented is new or not (affects display)</param>
         public KnownServerNode(KnownServerRecord ksr, bool isNew)
-            : base(ksr.ServerName, (int)DatabasesTreeView.NodeImages.FileServer)
+            : base(ksr.ServerName, (int)DatabasesTreeView.DatabaseImages.ServerNode)
         {
             // The record is kept as given and later read by NodeConnectionDetails, so changes made
             // to it after construction show up in the connection string but not in the image
@@ -27,14 +27,14 @@ namespace GarbeNix.UI.Sql.TreeView.TreeNodes
             // file-server image passed to the base constructor.
             if (!ksr.Available)
             {
-                ImageIndex = (int)DatabasesTreeView.NodeImages.UnavailableServer;
+                ImageIndex = (int)DatabasesTreeView.DatabaseImages.ServerNodeNotAvailable;
                 // The selected image is set to match, so the icon does not switch back to the base
                 // image when the node is selected.
                 SelectedImageIndex = ImageIndex;
             }
             else if (isNew)
             {
-                ImageIndex = (int)DatabasesTreeView.NodeImages.NewServer;
+                ImageIndex = (int)DatabasesTreeView.DatabaseImages.NewServerNode;
                 SelectedImageIndex = ImageIndex;
             }
         }

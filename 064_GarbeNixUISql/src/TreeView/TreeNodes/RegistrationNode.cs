@@ -17,7 +17,7 @@ namespace GarbeNix.UI.Sql.TreeView.TreeNodes
         /// </summary>
         /// <param name="connectionString">The database connection string</param>
         public RegistrationNode(string connectionString)
-            : base(new SqlConnectionStringBuilder(connectionString).RepresentativeName(), (int)DatabasesTreeView.NodeImages.Registration)
+            : base(new SqlConnectionStringBuilder(connectionString).RepresentativeName(), (int)DatabasesTreeView.DatabaseImages.RegistrationNode)
         {
             // The string is stored before the status lookup below, so ConnectionDetails is set
             // even if that lookup throws.
@@ -30,17 +30,17 @@ namespace GarbeNix.UI.Sql.TreeView.TreeNodes
                 case ConnectivityTestStatus.None:
                     StateImageIndex = (int)DatabasesTreeView.StateImages.None;
                     break;
-                case ConnectivityTestStatus.ServerNotFound:
+                case ConnectivityTestStatus.HostNameNotAvailable:
                 // Server-not-found, bad credentials and other failures all share the same
                 // not-available image.
-                case ConnectivityTestStatus.BadCredentials:
-                case ConnectivityTestStatus.Other:
+                case ConnectivityTestStatus.DatabaseLoginDenied:
+                case ConnectivityTestStatus.CannotConnectToServer:
                     StateImageIndex = (int)DatabasesTreeView.StateImages.NotAvailable;
                     break;
-                case ConnectivityTestStatus.DatabaseNotFound:
+                case ConnectivityTestStatus.DatabaseDoesNotExist:
                     StateImageIndex = (int)DatabasesTreeView.StateImages.DoesNotExist;
                     break;
-                case ConnectivityTestStatus.OK:
+                case ConnectivityTestStatus.ConnectedOk:
                     StateImageIndex = (int)DatabasesTreeView.StateImages.Available;
                     break;
             }
@@ -82,12 +82,12 @@ namespace GarbeNix.UI.Sql.TreeView.TreeNodes
 
                 var status = ConnectivityChecker.Instance.ConnectivityStatus(_dbcd);
 
-                if (status == ConnectivityTestStatus.OK)
+                if (status == ConnectivityTestStatus.ConnectedOk)
                 {
                     return DatabasesTreeView.StateImages.Available;
                 }
 
-                if (status == ConnectivityTestStatus.DatabaseNotFound)
+                if (status == ConnectivityTestStatus.DatabaseDoesNotExist)
                 {
                     return DatabasesTreeView.StateImages.DoesNotExist;
                 }

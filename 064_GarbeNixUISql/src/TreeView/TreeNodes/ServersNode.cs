@@ -11,7 +11,7 @@ namespace GarbeNix.UI.Sql.TreeView.TreeNodes
         /// Initializes a new instance of the <see cref="ServersNode"/> class.
         /// </summary>
         public ServersNode() 
-            : base(Strings.ServersNode_Servers, (int)DatabasesTreeView.NodeImages.Computer)
+            : base(Strings.ServersNode_Servers, (int)DatabasesTreeView.DatabaseImages.ServersNode)
         {
         }
     }
