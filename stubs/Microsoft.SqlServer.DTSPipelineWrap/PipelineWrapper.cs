@@ -7,7 +7,7 @@ using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 
 namespace Microsoft.SqlServer.Dts.Pipeline.Wrapper
 {
-    public enum DTSValidationStatus { VS_ISVALID = 0, VS_ISBROKEN = 1, VS_NEEDSNEWMETADATA = 2, VS_ISCORRUPT = 3 }
+    public enum DTSValidationStatus { VS_ISVALID = 0, VS_ISBROKEN = 1, VS_NEEDSNEWMETADATA = 2, VS_ISCORRUPT = 3, VS_ERROR = 4, VS_ISDIRTY = 5 }
     public enum DTSUsageType { UT_READONLY = 0, UT_READWRITE = 1, UT_IGNORED = 2 }
     public enum DTSRowDisposition { RD_NotUsed = 0, RD_NotSet = RD_NotUsed, RD_IgnoreFailure = 1, RD_RedirectRow = 2, RD_FailComponent = 3 }
     public enum DTSInsertPlacement { IP_BEFORE = 0, IP_AFTER = 1 }

@@ -45,7 +45,7 @@ namespace Microsoft.SqlServer.Dts.Runtime.Wrapper
         void LockForWrite(string variable);
         void LockOneForRead(string variable, ref IDTSVariables100 variables);
         void LockOneForWrite(string variable, ref IDTSVariables100 variables);
-        void GetVariables(ref IDTSVariables100 variables);
+        void GetVariables(out IDTSVariables100 variables);
         bool Contains(string variable);
         void Reset();
     }

@@ -189,7 +189,7 @@ namespace Microsoft.SqlServer.Dts.Runtime
 
         public void Reset() => _pending.Clear();
 
-        void IDTSVariableDispenser100.GetVariables(ref IDTSVariables100 variables) { Variables v = null; GetVariables(ref v); variables = v; }
+        void IDTSVariableDispenser100.GetVariables(out IDTSVariables100 variables) { Variables v = null; GetVariables(ref v); variables = v; }
         void IDTSVariableDispenser100.LockOneForRead(string variable, ref IDTSVariables100 variables) { Variables v = null; LockOneForRead(variable, ref v); variables = v; }
         void IDTSVariableDispenser100.LockOneForWrite(string variable, ref IDTSVariables100 variables) { Variables v = null; LockOneForWrite(variable, ref v); variables = v; }
     }

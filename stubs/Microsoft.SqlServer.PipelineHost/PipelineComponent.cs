@@ -160,6 +160,9 @@ namespace Microsoft.SqlServer.Dts.Pipeline
         public virtual void OnOutputPathAttached(int outputID) { }
         public virtual void OnDeletingInputColumn(int inputID, int inputColumnID) { }
 
+        /// <summary>The inputs whose data the blocked input waits for (none by default).</summary>
+        public virtual System.Collections.ObjectModel.Collection<int> GetDependentInputs(int blockedInputID) => new System.Collections.ObjectModel.Collection<int>();
+
         public virtual string DescribeRedirectedErrorCode(int iErrorCode) => ComponentMetaData.GetErrorDescription(iErrorCode);
 
         /// <summary>Finds the error output: its ID and its index in the output collection; false when there is none.</summary>

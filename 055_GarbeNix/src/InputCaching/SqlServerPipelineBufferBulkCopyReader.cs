@@ -9,7 +9,7 @@ using Microsoft.SqlServer.Dts.Pipeline;
 using DataReader = System.Data.IDataReader;
 using DataRecord = System.Data.IDataRecord;
 
-using GarbeNix.TaskFactory.Components.Delegates;
+using static GarbeNix.TaskFactory.Components.Delegates;
 using GarbeNix.TaskFactory.Components.Destinations.FactTable;
 
 namespace InputCaching

@@ -6,9 +6,9 @@ namespace InputCaching
     internal class ValueBinding
     {
         /// <summary>
-        /// Literal means Mapping holds a value; Reference means it names another column.
+        /// Literal means Mapping names an input column; Variable means it names a package variable.
         /// </summary>
-        public enum MappingKind { Literal, Reference };
+        public enum MappingKind { Literal, Variable };
 
         public string Mapping { get; set; }
         public MappingKind MappingType { get; set; }

@@ -12,11 +12,9 @@ using Microsoft.SqlServer.Dts.Pipeline;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
-using TaskFactory.ConnectionManagers;
 using System.Globalization;
 using Convert = System.Convert;
 using System.Xml.Schema;
-using GarbeNix.TaskFactory.Common;
 using InputCaching;
 
 namespace GarbeNix.TaskFactory.Components
@@ -169,7 +167,7 @@ namespace GarbeNix.TaskFactory.Components
 		/// <param name="showInExpressionList">if set to <c>true</c> [show in expression list].</param>
 		/// <returns></returns>
 		public IDTSCustomProperty100 CreateCustomProperty<T>(string customPropertyName, string description, T defaultValue,
-			string typeConverter, bool showInExpressionList)
+			string typeConverter = null, bool showInExpressionList = false, bool isRequired = false)
 		{
 			return CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
 				customPropertyName, description, defaultValue, typeConverter, showInExpressionList);
@@ -765,7 +763,7 @@ namespace GarbeNix.TaskFactory.Components
 
 			// "where 1=0" returns no rows, so only schema and key information is read.
 			var selectSql = string.Format(CultureInfo.InvariantCulture, "select * from {0} where 1=0",
-				tableName.FixTableName());
+				Common.FixTableName(tableName));
 
 			var cmd = Common.GetCommand(cm, selectSql, connection,0);
 
@@ -775,7 +773,7 @@ namespace GarbeNix.TaskFactory.Components
 
 			reader.Close();
 
-			var identityColumnName = schemaTable.GetIdentityColumnName();
+			var identityColumnName = Common.GetIdentityColumnName(schemaTable);
 
 			if (schemaTable != null)
 				foreach (DataRow col in schemaTable.Rows)
@@ -897,7 +895,7 @@ namespace GarbeNix.TaskFactory.Components
 				// with the current culture. With UTC conversion "2020-01-02 10:00" local becomes
 				// an ISO 8601 "yyyy-MM-ddTHH:mm:ssZ" string; otherwise only the date part
 				// "2020-01-02" is kept.
-				if (variableObj.DataType == (int)TypeCode.DateTime)
+				if (variableObj.DataType == TypeCode.DateTime)
 				{
 					if (convertDatesToUtc)
 					{

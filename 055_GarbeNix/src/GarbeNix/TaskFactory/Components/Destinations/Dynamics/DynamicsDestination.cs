@@ -5,7 +5,6 @@ using System.Runtime.InteropServices;
 using Microsoft.SqlServer.Dts.Pipeline;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
-using GarbeNix.TaskFactory.Components.Licensing;
 using GarbeNix.TaskFactory.ConnectionManagers.Dynamics;
 using DataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType;
 using DTSRowDisposition = Microsoft.SqlServer.Dts.Pipeline.Wrapper.DTSRowDisposition;

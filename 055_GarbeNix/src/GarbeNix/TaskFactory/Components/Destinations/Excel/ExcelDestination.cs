@@ -16,7 +16,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
     ///     Represents a destination for data to be written to an excel spread sheet.
     /// </summary>
     [DtsPipelineComponent(
-        ComponentType = ComponentType.Destination,
+        ComponentType = ComponentType.DestinationAdapter,
         DisplayName = "TF Excel Destination",
         CurrentVersion = 1,
         UITypeName = "GarbeNix.TaskFactory.Components.UI.Destinations.Excel.ExcelDestinationUI, GarbeNix.TaskFactory.Components140.UI, Version=1.0.0.0, Culture=neutral, PublicKeyToken=47acf905d0337c39",
@@ -156,7 +156,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
                 var evidence = new Evidence();
                 // The new domain is given MyComputer zone evidence, so the writer runs with
                 // local-machine zone evidence rather than inheriting none.
-                evidence.AddHostEvidence<Zone>(new Zone(System.Security.SecurityZone.MyComputer));
+                evidence.AddHost(new Zone(System.Security.SecurityZone.MyComputer));
                 this.unitTestingDomain = AppDomain.CreateDomain("Excel Writer Domain", evidence, unitTestingDomainSetup);
                 // The writer is created in the new domain and unwrapped as a proxy, so every
                 // constructor argument, including the column list, must cross the domain boundary.
@@ -390,13 +390,13 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
             foreach (IDTSInputColumn100 column in this.ComponentMetaData.InputCollection[0].InputColumnCollection)
             {
                 var headerProperty = MetadataHelpers.CreateCustomPropertyInCollection(column.CustomPropertyCollection, "Excel Column Header",
-                    string.Empty, column.Name);
+                    string.Empty, column.Name, null, false);
 
                 var columnMappingProperty = MetadataHelpers.CreateCustomPropertyInCollection(column.CustomPropertyCollection, "Excel Column Mapping",
-                    string.Empty, GarbeNix.TaskFactory.Components.Sources.Excel.ExcelMetadataReader.GetExcelColumnName(columnIndex));
+                    string.Empty, GarbeNix.TaskFactory.Components.Sources.Excel.ExcelMetadataReader.GetExcelColumnName(columnIndex), null, false);
 
                 var styleProperty = MetadataHelpers.CreateCustomPropertyInCollection(column.CustomPropertyCollection, "Style",
-                    string.Empty, string.Empty);
+                    string.Empty, string.Empty, null, false);
                 columnIndex++;
             }
         }

@@ -9,7 +9,6 @@ using Microsoft.SqlServer.Dts.Runtime;
 
 using GarbeNix.TaskFactory;
 using GarbeNix.TaskFactory.Components;
-using GarbeNix.TaskFactory.Components.OracleUpsert;
 using InputCaching;
 using System.Data.Common;
 

@@ -11,8 +11,6 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
     using Microsoft.SqlServer.Dts.Runtime;
     using Microsoft.SqlServer.Dts.Pipeline;
     using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
-    using GarbeNix.TaskFactory.Common;
-    using GarbeNix.TaskFactory.Common.Targets.Oracle;
     using InputCaching;
     using System.ComponentModel;
 
@@ -718,7 +716,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 ComponentFireInformation(0, ComponentMetaData.Name, "Calling CreateTempTable", string.Empty, 0, ref bRetryTimeout);
 
                 tthelper = new OracleTempTableHelper(OracleConn, GetConnectionManager("OracleConnection"));
-                tthelper.FireInformation = new GarbeNix.TaskFactory.Common.Delegates.ComponentFireInformation(FireInformation);
+                tthelper.FireInformation = new GarbeNix.TaskFactory.Components.Delegates.ComponentFireInformation(FireInformation);
                 
                 // The helper is told to update target records only when inserts are enabled and
                 // updates are not.

@@ -141,7 +141,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
 		{
 			var sheet = GetSheet(sheetName);
 			// The sheet's Id is the relationship id of its worksheet part.
-			var data = p_WorkbookPart.GetPartById(sheet.Id).Worksheet.Elements<SheetData>().First();
+			var data = ((WorksheetPart)p_WorkbookPart.GetPartById(sheet.Id)).Worksheet.Elements<SheetData>().First();
 
 			if (columnNamesInFirstRow)
 			{
@@ -302,7 +302,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
 		public Row GetFirstRowInSheet(string sheetName)
 		{
 			var sheet = GetSheet(sheetName);
-			var sheetData = p_WorkbookPart.GetPartById(sheet.Id).Worksheet.Elements<SheetData>().First();
+			var sheetData = ((WorksheetPart)p_WorkbookPart.GetPartById(sheet.Id)).Worksheet.Elements<SheetData>().First();
 			var firstRow = sheetData.Elements<Row>().FirstOrDefault();
 
 			if (firstRow == null)

@@ -194,7 +194,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
                 };
 
                 var evidence = new System.Security.Policy.Evidence();
-                evidence.AddHostEvidence(
+                evidence.AddHost(
                     new System.Security.Policy.Zone(System.Security.SecurityZone.MyComputer));
 
                 // The domain gets the current base directory, so the reader's assembly resolves

@@ -66,7 +66,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
                 throw new ArgumentNullException("provider");
 
 
-            Hash h = new Hash();
+            DotLiquid.Hash h = new DotLiquid.Hash();
             foreach (var t in provider.GetBufferCache().Tables)
             {
                 var tbl = (DataTable)t;
@@ -86,7 +86,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
             foreach (DataColumn c in cacheTable.Columns)
             {
                 if (parentRow[c.Ordinal] == DBNull.Value)
-                    buffer.SetNull(c.Ordinal);
+                    buffer.SetNull(Convert.ToInt32(c.Caption));
                 else
                     buffer[Convert.ToInt32(c.Caption)] = parentRow[c.Ordinal];
             }

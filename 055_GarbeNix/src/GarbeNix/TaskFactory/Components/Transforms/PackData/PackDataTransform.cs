@@ -635,12 +635,11 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
             int packedColumnIndex = BufferManager.FindColumnByLineageID(ComponentMetaData.OutputCollection[0].Buffer, packedColLineageId);
             string template = MetadataHelpers.GetCustomPropertyValueInCollection(ComponentMetaData.CustomPropertyCollection,
                 PackedDataTemplateProperty, string.Empty);
-            // The stored value is cast straight to PackedDataFormatEnum and falls back to 0 when
-            // missing. This relies on its numbers matching TemplateTypeEnum, which is what gets
-            // stored.
+            // The stored value is a TemplateTypeEnum (0 when missing); it is matched to the
+            // PackedDataFormatEnum member of the same name, as the two enums number them differently.
             _templateFormat =
-                (PackedDataFormatEnum)
-                    MetadataHelpers.GetCustomPropertyValueInCollection(ComponentMetaData.CustomPropertyCollection, PackedDataTemplateFormat, 0);
+                (PackedDataFormatEnum)Enum.Parse(typeof(PackedDataFormatEnum), ((TemplateTypeEnum)Convert.ToInt32(
+                    MetadataHelpers.GetCustomPropertyValueInCollection(ComponentMetaData.CustomPropertyCollection, PackedDataTemplateFormat, 0))).ToString());
             _inputCacheDataWriter = new InputCachePackDataWriter(mainInput.Name, template, packedColumnIndex,
                 ComponentMetaData.OutputCollection[0].ID, _templateFormat);
             _inputQueueCache = new InputQueueCache(_inputCacheDataWriter, _packDataProvider);

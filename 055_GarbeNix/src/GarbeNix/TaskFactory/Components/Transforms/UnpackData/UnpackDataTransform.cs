@@ -159,7 +159,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData
                 bool containsPackedDataColumn = false;
                 foreach (IDTSInputColumn100 column in ComponentMetaData.InputCollection[0].InputColumnCollection)
                 {
-                    if (GetCustomPropertyValueInCollection(column.CustomPropertyCollection, "Is Packed Data Column") != null)
+                    if (GetCustomPropertyValueInCollection(column.CustomPropertyCollection, "Is Packed Data Column", null) != null)
                     {
                         containsPackedDataColumn = true;
                         break;
@@ -186,8 +186,8 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData
 
                 foreach (IDTSOutputColumn100 outputColumn in ComponentMetaData.OutputCollection[1].OutputColumnCollection)
                 {
-                    IDTSCustomProperty100 pipelineLineageIdProperty = outputColumn.CustomPropertyCollection.GetCustomPropertyInCollection("Input Column Lineage Id");
-                    if (pipelineLineageIdProperty.DoesPropertyHaveValue())
+                    IDTSCustomProperty100 pipelineLineageIdProperty = GetCustomPropertyInCollection(outputColumn.CustomPropertyCollection, "Input Column Lineage Id");
+                    if (MetadataHelpers.DoesPropertyHaveValue(pipelineLineageIdProperty))
                     {
                         IDTSInputColumn100 currentInputColumn = null;
                         try
@@ -222,8 +222,8 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData
             List<int> badIds = new List<int>();
             foreach (IDTSOutputColumn100 outputColumn in ComponentMetaData.OutputCollection[1].OutputColumnCollection)
             {
-                IDTSCustomProperty100 pipelineLineageIdProperty = outputColumn.CustomPropertyCollection.GetCustomPropertyInCollection("Input Column Lineage Id");
-                if (pipelineLineageIdProperty.DoesPropertyHaveValue())
+                IDTSCustomProperty100 pipelineLineageIdProperty = GetCustomPropertyInCollection(outputColumn.CustomPropertyCollection, "Input Column Lineage Id");
+                if (MetadataHelpers.DoesPropertyHaveValue(pipelineLineageIdProperty))
                 {
                     IDTSInputColumn100 currentInputColumn = null;
                     try
@@ -645,7 +645,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData
             CreateCustomProperty<string>("Test Text", "The test text used to test the unpack columns", string.Empty);
 
             // Error Rows
-            AddErrorOutput("Error Output", input.ID);
+            AddErrorOutput("Error Output", input.ID, 1);
 
             // error output str col
             IDTSOutputColumn100 colError = ComponentMetaData.OutputCollection[2].OutputColumnCollection.New();

@@ -289,7 +289,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.FactTableContro
                 }
                 // Only lookups set to Fail are validated; any other failure action leaves
                 // unmatched keys in the temp table.
-                if (lookup.LookupFailureAction == DimensionLookup.LookupFailActionType.Fail)
+                if (lookup.LookupFailureAction == DimensionLookup.LookupFailureActionEnum.Fail)
                 {
                     nullValidationStatements.Add(lookup.DisplayName, lookupUpdateBuilder.GetNullValidationStatement(TempTableName, lookup, ColumnMappings));
                 }

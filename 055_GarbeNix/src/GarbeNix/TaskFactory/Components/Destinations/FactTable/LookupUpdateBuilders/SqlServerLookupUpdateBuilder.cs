@@ -110,7 +110,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.LookupUpdateBui
             var includedColumns = false;
 
             //We don't need to validate NULLs when we are setting default because we already have default for those columns... so return empty string
-            if (lookup.LookupFailureAction != DimensionLookup.LookupFailureActionEnum.RedirectTo)
+            if (lookup.LookupFailureAction != DimensionLookup.LookupFailureActionEnum.Fail)
             {
                 return string.Empty;
             }

@@ -1,6 +1,6 @@
 using System.Data;
 
-using C = GarbeNix.TaskFactory.Components.DbFunctions;
+using C = GarbeNix.TaskFactory.DbFunctions;
 // ReSharper disable once RedundantUsingDirective
 using D = System.Globalization.CultureInfo;
 

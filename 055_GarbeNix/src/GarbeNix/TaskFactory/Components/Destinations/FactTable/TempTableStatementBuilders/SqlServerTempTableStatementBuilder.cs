@@ -4,7 +4,6 @@ using System.Data;
 using System.Globalization;
 using System.Linq;
 using System.Text;
-using ZENMEFEN.TaskFactory.SCDComponentUtilities140;
 using Wrapper = Microsoft.SqlServer.Dts.Runtime.Wrapper;
 
 namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.TempTableStatementBuilders

@@ -1,5 +1,4 @@
 using System.Data;
-using ZENMEFEN.TaskFactory.SCDComponentUtilities140;
 
 namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.TempTableStatementBuilders
 {

@@ -41,7 +41,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway.OutputColumnConver
                     return ColumnType.String;
 
                 case DataType.DT_CY:
-                    return ColumnType.Currency;
+                    return ColumnType.Decimal;
 
                 case DataType.DT_DATE:
                     return ColumnType.DateTime;
@@ -73,16 +73,16 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway.OutputColumnConver
                     return ColumnType.String;
 
                 case DataType.DT_I1:
-                    return ColumnType.Short;
+                    return ColumnType.Int16;
 
                 case DataType.DT_I2:
-                    return ColumnType.Short;
+                    return ColumnType.Int16;
 
                 case DataType.DT_I4:
-                    return ColumnType.Integer;
+                    return ColumnType.Int32;
 
                 case DataType.DT_I8:
-                    return ColumnType.Long;
+                    return ColumnType.Int64;
 
                 case DataType.DT_IMAGE:
                     return ColumnType.String;
@@ -106,16 +106,16 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway.OutputColumnConver
                     return ColumnType.String;
 
                 case DataType.DT_UI1:
-                    return ColumnType.Short;
+                    return ColumnType.Int16;
 
                 case DataType.DT_UI2:
-                    return ColumnType.Short;
+                    return ColumnType.Int16;
 
                 case DataType.DT_UI4:
-                    return ColumnType.Integer;
+                    return ColumnType.Int32;
 
                 case DataType.DT_UI8:
-                    return ColumnType.Long;
+                    return ColumnType.Int64;
 
                 case DataType.DT_WSTR:
                     return ColumnType.String;
