@@ -480,7 +480,7 @@ namespace GarbeNix.LegiTest.TestResults.ClientApi {
         }
     }
 
-    internal static class WebMethodInvoker {
+    public static class WebMethodInvoker {
         static WebMethodInvoker() {
             // Setting the callback here replaces the process-wide ServicePointManager callback the
             // first time any request is made. From then on it applies to every HTTPS connection in

@@ -1,4 +1,5 @@
 using GarbeNix.DocxPressConnector.Properties;
+using GarbeNix.LegiTest.TestResults.ClientApi;
 using System;
 using System.Collections.Generic;
 using System.Globalization;

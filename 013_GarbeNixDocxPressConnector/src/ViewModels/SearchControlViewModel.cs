@@ -15,6 +15,7 @@ using GarbeNix.Common.Helper;
 using GarbeNix.DocxPressConnector.Helper;
 using GarbeNix.DocxPressConnector.Messages;
 using GarbeNix.DocxPressConnector.Properties;
+using GarbeNix.LegiTest.TestResults.ClientApi;
 using GarbeNix.DocxPressConnector.TransferObjects;
 using GarbeNix.DocxPressConnector.Views;
 using GarbeNix.UI.Dialog;

@@ -44,5 +44,10 @@ namespace GarbeNix.DocumentGen.Enumerations
 		/// The text span is a number and should be formatted accordingly.
 		/// </summary>
 		Number,
+
+		/// <summary>
+		/// The text span is plain text that is written without any formatting.
+		/// </summary>
+		OutlineText,
 	}
 }

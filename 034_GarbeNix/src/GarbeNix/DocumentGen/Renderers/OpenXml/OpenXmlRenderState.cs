@@ -19,6 +19,7 @@ using DocumentFormat.OpenXml.Wordprocessing;
 using MediaPictures = DocumentFormat.OpenXml.Drawing;
 using Pictures = DocumentFormat.OpenXml.Drawing.Pictures;
 using GarbeNix.DocumentGen.Enumerations;
+using ListStyle = GarbeNix.DocumentGen.Enumerations.ListStyle;
 using DocumentFormat.OpenXml.Drawing.Wordprocessing;
 using System.Drawing;
 
