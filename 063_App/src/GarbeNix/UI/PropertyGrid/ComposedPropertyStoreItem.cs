@@ -28,6 +28,30 @@ namespace GarbeNix.UI.PropertyGrid
 
         private T value;
 
+        public ComposedPropertyStoreItem(
+            string propertyName,
+            string displayName,
+            T value,
+            T defaultValue,
+            string description,
+            string category,
+            Action<T> saveValue,
+            Action<T> saveDirtyValue,
+            Func<T, IntPtr, ComposedEditorResult<T>> showDialog,
+            Func<T, string> propertyMap,
+            IntPtr owner)
+            : base(propertyName, displayName, propertyMap(value), propertyMap(defaultValue), description, category, x => { }, x => { })
+        {
+            this.value = value;
+            this._propertyMap = propertyMap;
+            this._showDialog = showDialog;
+            this._owner = owner;
+            this._updateValue = saveDirtyValue;
+            // The grid holds only the shown text; saving writes the typed value kept here.
+            this.SaveTypedValue = x => saveValue(this.value);
+            this.SaveTypedDirtyValue = x => saveDirtyValue(this.value);
+        }
+
         public override IValueEditor CreateEditor()
         {
             // The editor calls back into this item, which owns the typed value and the last dialog

@@ -76,7 +76,7 @@ namespace GarbeNix.UI.PropertyGrid
 
             foreach (var group in groups)
             {
-                var visitor = new RadPropertyVisitor(group.Title, owner);
+                var visitor = new OptionPropertyStoreBuilder(group.Title, owner);
                 group.Each(x => x.Accept(visitor));
 
                 foreach (var item in visitor)
