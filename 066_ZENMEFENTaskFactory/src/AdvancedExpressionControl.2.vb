@@ -18,7 +18,7 @@ Partial Public Class AdvancedExpressionControl
 #Region "Events"
 #End Region
 
-    Public Sub LoadUI(ByVal connections As Microsoft.SqlServer.Dts.Runtime.Connections, ByVal variables As Microsoft.SqlServer.Dts.Runtime.Variables, ByVal th As TaskHost, ByVal metaData As IDTSComponentMetaData100, ByVal serviceProvider As IServiceProvider, ByVal designTimeComponent As CManagedComponentWrapper, ByVal expressionUIMode As Enums.ExpressionMode)
+    Public Sub LoadUI(ByVal connections As Microsoft.SqlServer.Dts.Runtime.Connections, ByVal variables As Microsoft.SqlServer.Dts.Runtime.Variables, ByVal th As TaskHost, ByVal metaData As IDTSComponentMetaData100, ByVal serviceProvider As IServiceProvider, ByVal designTimeComponent As CManagedComponentWrapper, ByVal expressionUIMode As ExpressionMode)
         ' ExpressionMode must be set before the mode checks below, and the context fields before
         ' the loaders that read cMetaData and cVariables.
         ExpressionMode = expressionUIMode
@@ -218,7 +218,7 @@ Partial Public Class AdvancedExpressionControl
         Dim excludedOptions As New System.Collections.Hashtable
         ' Truncate is offered only in the truncation combo. The error combo lists every other
         ' option.
-        excludedOptions.Add(Enums.ErrorAndTruncationOption.Truncate, Nothing)
+        excludedOptions.Add(Enums.ErrorAndTruncationOption.Output_Truncated_Data, Nothing)
         CommonMethods.LoadComboBoxWithEnum(cmbErrorOptions, GetType(Enums.ErrorAndTruncationOption), "Error Option", excludedOptions)
 
         Dim prop As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSCustomProperty100
@@ -231,14 +231,14 @@ Partial Public Class AdvancedExpressionControl
         If prop IsNot Nothing Then
             cmbDataTruncateOptions.EditValue = CType(prop.Value, Enums.ErrorAndTruncationOption)
         Else
-            cmbDataTruncateOptions.EditValue = Enums.ErrorAndTruncationOption.FailComponent
+            cmbDataTruncateOptions.EditValue = Enums.ErrorAndTruncationOption.Fail_Component
         End If
 
         prop = SharedMethods.GetCustomPropertyInCollection(cMetaData.CustomPropertyCollection, "ErrorOption")
         If prop IsNot Nothing Then
             cmbErrorOptions.EditValue = CType(prop.Value, Enums.ErrorAndTruncationOption)
         Else
-            cmbErrorOptions.EditValue = Enums.ErrorAndTruncationOption.FailComponent
+            cmbErrorOptions.EditValue = Enums.ErrorAndTruncationOption.Fail_Component
         End If
 
         prop = SharedMethods.GetCustomPropertyInCollection(cMetaData.CustomPropertyCollection, "MaxWarnings")

@@ -230,7 +230,7 @@ Partial Public Class AdvancedExpressionControl
         With m_dataFlowComponent.OutputCollection(0)
             ' The default output is added as a DT_BOOL stub with zero length, precision, scale and
             ' code page. Its attributes come from the output's custom properties.
-            Dim column As New OutputColumnStub(.Name, Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_BOOL, 0, 0, 0, 0, .ID, .CustomPropertyCollection)
+            Dim column As New ColumnInfo(.Name, Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_BOOL, 0, 0, 0, 0, .ID, .CustomPropertyCollection)
             column.Description = .Description
             AddToGrid(column)
         End With
@@ -241,7 +241,7 @@ Partial Public Class AdvancedExpressionControl
         For Each output As IDTSOutput100 In m_dataFlowComponent.OutputCollection
             ' Error outputs are never added to the grid.
             If output.IsErrorOut = False Then
-                Dim stubColumn As New OutputColumnStub(output.Name, Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_BOOL, 0, 0, 0, 0, output.ID, output.CustomPropertyCollection)
+                Dim stubColumn As New ColumnInfo(output.Name, Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_BOOL, 0, 0, 0, 0, output.ID, output.CustomPropertyCollection)
                 AddToGrid(stubColumn)
             End If
         Next
@@ -257,7 +257,7 @@ Partial Public Class AdvancedExpressionControl
 
         ' Only the first input is read.
         For Each columnInfo As IDTSInputColumn100 In m_dataFlowComponent.InputCollection(0).InputColumnCollection
-            AddToGrid(New OutputColumnStub(columnInfo))
+            AddToGrid(New ColumnInfo(columnInfo))
         Next
 
     End Sub
@@ -265,7 +265,7 @@ Partial Public Class AdvancedExpressionControl
     Private Sub PopulateGridFromComponentOutputs()
 
         For Each columnInfo As IDTSOutputColumn100 In m_dataFlowComponent.OutputCollection(0).OutputColumnCollection
-            AddToGrid(New OutputColumnStub(columnInfo))
+            AddToGrid(New ColumnInfo(columnInfo))
         Next
 
     End Sub
@@ -426,27 +426,27 @@ Partial Public Class AdvancedExpressionControl
     End Sub
 
 
-    Private Sub AddToGrid(ByVal columnInfo As OutputColumnStub)
+    Private Sub AddToGrid(ByVal columnInfo As ColumnInfo)
 
         ' Only columns that carry both the FriendlyExpression and LastError custom properties are
         ' loaded; all others are skipped without notice. Hashtable.Add throws on a duplicate
         ' property name.
-        If (columnInfo.CustomPropertyCollenction.Count > 0) Then
+        If (columnInfo.CustomPropertyCollection.Count > 0) Then
             Dim existingExpressionColumn As New ExpressionColumn
             existingExpressionColumn.ExpressionMode = Me.ExpressionMode
 
             Dim propertyList As New Hashtable
-            For Each property1 As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSCustomProperty100 In columnInfo.CustomPropertyCollenction
+            For Each property1 As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSCustomProperty100 In columnInfo.CustomPropertyCollection
                 propertyList.Add(property1.Name, Nothing)
             Next
 
             If propertyList.ContainsKey("FriendlyExpression") Then
                 If propertyList.ContainsKey("LastError") Then
-                    existingExpressionColumn.Expression = SharedMethods.NullToEmpty((columnInfo.CustomPropertyCollenction("FriendlyExpression").Value)).ToString()
-                    existingExpressionColumn.ErrorText = SharedMethods.NullToEmpty((columnInfo.CustomPropertyCollenction("LastError").Value)).ToString()
-                    existingExpressionColumn.ExpressionWithPlaceHolders = SharedMethods.NullToEmpty((columnInfo.CustomPropertyCollenction("Expression").Value)).ToString()
+                    existingExpressionColumn.Expression = SharedMethods.NullToEmpty((columnInfo.CustomPropertyCollection("FriendlyExpression").Value)).ToString()
+                    existingExpressionColumn.ErrorText = SharedMethods.NullToEmpty((columnInfo.CustomPropertyCollection("LastError").Value)).ToString()
+                    existingExpressionColumn.ExpressionWithPlaceHolders = SharedMethods.NullToEmpty((columnInfo.CustomPropertyCollection("Expression").Value)).ToString()
 
-                    Dim customProp = SharedMethods.GetCustomPropertyInCollection(columnInfo.CustomPropertyCollenction, "EvaluationOrder")
+                    Dim customProp = SharedMethods.GetCustomPropertyInCollection(columnInfo.CustomPropertyCollection, "EvaluationOrder")
                     If customProp IsNot Nothing Then
                         ' Without EvaluationOrder, SortOrder keeps its default, and
                         ' ApplySortOrderIfNeeded may renumber it.
@@ -454,7 +454,7 @@ Partial Public Class AdvancedExpressionControl
                     End If
 
                     If (Me.ExpressionMode = Enums.ExpressionMode.RowExpression) Then
-                        Dim isGroupByCustomProp = SharedMethods.GetCustomPropertyInCollection(columnInfo.CustomPropertyCollenction, "IsGroupBy")
+                        Dim isGroupByCustomProp = SharedMethods.GetCustomPropertyInCollection(columnInfo.CustomPropertyCollection, "IsGroupBy")
                         If isGroupByCustomProp IsNot Nothing Then
                             existingExpressionColumn.GroupBy = CBool(isGroupByCustomProp.Value)
                         End If
@@ -572,7 +572,7 @@ Partial Public Class AdvancedExpressionControl
 
     End Sub
 
-    Private Function context_Match(ByVal column As ZENMEFEN.ExpressionEngine.ExpressionColumn) As Boolean
+    Private Function context_Match(ByVal column As ZENMEFEN.TaskFactory.ExpressionColumn) As Boolean
 
         ' This is an exact, case-sensitive name comparison.
         Return column.Name = m_searchColumnName

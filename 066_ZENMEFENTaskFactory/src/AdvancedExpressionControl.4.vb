@@ -53,11 +53,11 @@ Partial Public Class AdvancedExpressionControl
 
     Private Sub PopulateExpressionActionRiposity()
         Dim source As New List(Of ListItem)
-        source.Add(New ListItem("Set Variable", CInt(enumExpressionTaskAction.SetVar)))
-        source.Add(New ListItem("Set Variable from Expression", CInt(enumExpressionTaskAction.SetVarFromExpr)))
-        source.Add(New ListItem("Set Variable and Replace Placeholders", CInt(enumExpressionTaskAction.SetVarAndReplacePlaceholders)))
-        source.Add(New ListItem("Replace Placeholders", CInt(enumExpressionTaskAction.ReplacePlaceholders)))
-        source.Add(New ListItem("Call Function", CInt(enumExpressionTaskAction.CallFunction)))
+        source.Add(New ListItem("Set Variable", CInt(enumExpressionTaskAction.SetVarFromDirectValue)))
+        source.Add(New ListItem("Set Variable from Expression", CInt(enumExpressionTaskAction.SetVarFromExpression)))
+        source.Add(New ListItem("Set Variable and Replace Placeholders", CInt(enumExpressionTaskAction.SetVarFromValueAndPlaceholder)))
+        source.Add(New ListItem("Replace Placeholders", CInt(enumExpressionTaskAction.ReplacePlaceholder)))
+        source.Add(New ListItem("Call Function", CInt(enumExpressionTaskAction.ExecuteFunction)))
 
         Me.RepositoryItemLookUpEditAction.NullText = "<select action>"
 
@@ -346,7 +346,7 @@ Partial Public Class AdvancedExpressionControl
             If Me.ExpressionMode = ExpressionMode.AssignVariable Then
                 ' AndAlso binds tighter than OrElse: a CallFunction row needs no variable, and any
                 ' other row needs a non-blank name.
-                If row.ColumnAction = enumExpressionTaskAction.CallFunction OrElse Not String.IsNullOrEmpty(row.Name) AndAlso row.Name.Trim() <> "" Then
+                If row.ColumnAction = enumExpressionTaskAction.ExecuteFunction OrElse Not String.IsNullOrEmpty(row.Name) AndAlso row.Name.Trim() <> "" Then
                     Return ""
                 Else
                     Return "Select variable to change"
@@ -484,10 +484,10 @@ Partial Public Class AdvancedExpressionControl
             If Not row Is Nothing Then
                 If e.Column Is Me.NameColumn Then
                     Select Case CType(row.ColumnAction, enumExpressionTaskAction)
-                        Case enumExpressionTaskAction.SetVar,
-                            enumExpressionTaskAction.SetVarFromExpr,
-                            enumExpressionTaskAction.ReplacePlaceholders,
-                            enumExpressionTaskAction.SetVarAndReplacePlaceholders
+                        Case enumExpressionTaskAction.SetVarFromDirectValue,
+                            enumExpressionTaskAction.SetVarFromExpression,
+                            enumExpressionTaskAction.ReplacePlaceholder,
+                            enumExpressionTaskAction.SetVarFromValueAndPlaceholder
                             e.RepositoryItem = Me.RepositoryItemLookUpEditDataTypeOrNames
                         Case Else
                             ' Actions not listed above get no lookup editor, so the column's own

@@ -106,7 +106,7 @@ Partial Public Class AdvancedExpressionControl
     Public DialogResult As DialogResult
     Public editor As ExpressionEditor
 
-    Private _readOnlyBackColor As Drawing.Color = Drawing.Color.LightGray
+    Private _readOnlyBackColor As System.Drawing.Color = System.Drawing.Color.LightGray
     Private _isValid As Boolean
     Private _isReset As Boolean
     Private _isSetup As Boolean

@@ -458,7 +458,7 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
 
         If (e.RowHandle >= 0) Then
             If DirectCast(view.GetRow(e.RowHandle), AdvancedLookupCacheConnectionManager.AdvancedLookupColumn).UseAsOutput Then
-                e.Appearance.BackColor = Drawing.Color.LightGreen
+                e.Appearance.BackColor = System.Drawing.Color.LightGreen
             Else
                 e.Appearance.BackColor = System.Drawing.Color.White
             End If

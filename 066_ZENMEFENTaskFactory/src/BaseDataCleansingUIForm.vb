@@ -114,7 +114,7 @@ Public Class BaseDataCleansingUIForm
             End Try
 
             ' A column with no readable "OutputAction" defaults to Replace.
-            Dim outputAction As OutputActionEnum = OutputActionEnum.Replace
+            Dim outputAction As OutputActionEnum = OutputActionEnum.ReplaceColumn
 
             'For some reason this is throwing an error about the property being used by an expression, this is showing up in a different version of visual studio with the tablefactory version
             Try

@@ -144,7 +144,7 @@ Public Class BaseForm
         ' When HelpLinkURL is empty, the footer keeps the help link set in the designer. Example:
         ' "abc" becomes the base link followed by "abc&ver=" and the license version.
         If Me.HelpLinkURL.Length > 0 Then
-            Me.HelpPanel.HelpLinkURL = HelpLinkBase + Me.HelpLinkURL & "&ver=" & LicenseScheme.Info.Version.ToString()
+            Me.HelpPanel.HelpLinkURL = HelpLinkBase + Me.HelpLinkURL & "&ver=" & My.Application.Info.Version.ToString()
         End If
     End Sub
 
@@ -227,7 +227,7 @@ Public Class BaseForm
                 LoadingWindow.Show()
                 ' DoEvents lets the splash paint before the caller starts blocking work on the UI
                 ' thread.
-                Application.DoEvents()
+                System.Windows.Forms.Application.DoEvents()
             End If
 
         Catch ex As Exception
@@ -241,7 +241,7 @@ Public Class BaseForm
             ' text instead of the previous caller's text.
             CType(LoadingWindow, LoadingForm).SetLabelText("Loading Task Factory...")
             LoadingWindow.Hide()
-            Application.DoEvents()
+            System.Windows.Forms.Application.DoEvents()
         Catch ex As Exception
         End Try
     End Sub
@@ -310,7 +310,7 @@ Public Class BaseForm
 
     Private Sub bannerLink_LinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs)
         Try
-            Process.Start("http://www.vendor.example/pages/?id=taskfactory&ver=" & LicenseScheme.Info.Version.ToString())
+            Process.Start("http://www.vendor.example/pages/?id=taskfactory&ver=" & My.Application.Info.Version.ToString())
         Catch
         End Try
     End Sub

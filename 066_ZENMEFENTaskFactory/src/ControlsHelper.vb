@@ -739,4 +739,12 @@ Public Module ControlsHelper
 
 #End Region
 
+    ''' <summary>
+    ''' Draws the check box of a grid column header (the select-all box) at the given bounds.
+    ''' </summary>
+    Public Sub DrawCheckBox(ByVal g As System.Drawing.Graphics, ByVal edit As DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit, ByVal r As System.Drawing.Rectangle, ByVal checked As Boolean)
+        Dim state As System.Windows.Forms.ButtonState = If(checked, System.Windows.Forms.ButtonState.Checked, System.Windows.Forms.ButtonState.Normal)
+        System.Windows.Forms.ControlPaint.DrawCheckBox(g, r, state)
+    End Sub
+
 End Module

@@ -100,8 +100,8 @@ Public Class CreateSecretKeyForm
 
             ' The text boxes hold connection manager names, not paths. SharedMethods resolves each
             ' name to a file. File.Create overwrites any existing key file.
-            Dim fsSecret As IO.FileStream = IO.File.Create(SharedMethods.GetFileConnectionManager(Me.m_connections, PrivateKeyLocationTextbox.Text))
-            Dim fsPub As IO.Stream = IO.File.Create(SharedMethods.GetFileConnectionManager(Me.m_connections, PublicKeyLocationTextbox.Text))
+            Dim fsSecret As System.IO.FileStream = System.IO.File.Create(SharedMethods.GetFileConnectionManager(Me.m_connections, PrivateKeyLocationTextbox.Text))
+            Dim fsPub As System.IO.Stream = System.IO.File.Create(SharedMethods.GetFileConnectionManager(Me.m_connections, PublicKeyLocationTextbox.Text))
             ' The untrimmed password becomes the passphrase, the same text compared for equality
             ' above.
             PGPTask.PGPMethods.ExportKeyPair(fsSecret, fsPub, kp.Public, kp.Private, id, PasswordTextbox.Text.ToCharArray(), True)

@@ -47,9 +47,9 @@ Public Class FunctionBrowser
     Dim iSubNodes As List(Of TreeNode)
     Dim iallNodes As List(Of TreeNode)
     Public Sub LoadFunctions(funxml As String)
-        Dim dic As SortedDictionary(Of String, clsFncs)
+        Dim dic As SortedDictionary(Of String, FunctionInfo)
         Dim catDic As SortedDictionary(Of String, ArrayList)
-        Dim dicAll As SortedDictionary(Of String, clsFncs) = Nothing
+        Dim dicAll As SortedDictionary(Of String, FunctionInfo) = Nothing
         Dim XMLDoc As Xml.XmlDocument
 
         If Not (String.IsNullOrEmpty(funxml)) Then
@@ -87,14 +87,14 @@ Public Class FunctionBrowser
     End Function
 
 
-    Private Function LoadCategories(XMLDoc As Xml.XmlDocument, dic As SortedDictionary(Of String, clsFncs), ByRef dicAll As SortedDictionary(Of String, clsFncs)) As SortedDictionary(Of String, ArrayList)
+    Private Function LoadCategories(XMLDoc As Xml.XmlDocument, dic As SortedDictionary(Of String, FunctionInfo), ByRef dicAll As SortedDictionary(Of String, FunctionInfo)) As SortedDictionary(Of String, ArrayList)
 
         Dim catDic = New SortedDictionary(Of String, ArrayList)
 
 
         'Load Cats
         Dim allNodes As Xml.XmlNodeList = XMLDoc.SelectNodes("/data/categories/cat")
-        dicAll = New SortedDictionary(Of String, clsFncs)
+        dicAll = New SortedDictionary(Of String, FunctionInfo)
 
 
 
@@ -128,7 +128,7 @@ Public Class FunctionBrowser
 
 
                 Dim fnName As String = GetAttrValSafe(fnNode, "name").ToString
-                Dim fn As clsFncs
+                Dim fn As FunctionInfo
                 If Not String.IsNullOrEmpty(fnName) AndAlso dic.ContainsKey(fnName.ToUpper()) Then
                     fn = dic.Item(fnName.ToUpper())
                     fncArr.Add(fn)
@@ -138,7 +138,7 @@ Public Class FunctionBrowser
                 Else
                     ' A name missing from the functions section still appears, with an empty
                     ' placeholder entry.
-                    fn = New clsFncs(fnName, "")
+                    fn = New FunctionInfo(fnName, "")
                     fncArr.Add(fn)
                 End If
 
@@ -162,8 +162,8 @@ Public Class FunctionBrowser
 
     End Function
 
-    Private Function CreateFunctions(XMLDoc As Xml.XmlDocument) As SortedDictionary(Of String, clsFncs)
-        Dim lstClsFcns As New SortedDictionary(Of String, clsFncs)
+    Private Function CreateFunctions(XMLDoc As Xml.XmlDocument) As SortedDictionary(Of String, FunctionInfo)
+        Dim lstClsFcns As New SortedDictionary(Of String, FunctionInfo)
 
         Dim TArray As Xml.XmlNodeList = XMLDoc.SelectNodes("/data")
 
@@ -171,39 +171,39 @@ Public Class FunctionBrowser
 
         For Each node As Xml.XmlNode In TArray
 
-            Dim f As New clsFncs
-            f.funName = node.Attributes.Item("name").Value
+            Dim f As New FunctionInfo
+            f.Name = node.Attributes.Item("name").Value
 
             ' Keys are upper-cased, so names that differ only in case count as one function. The
             ' first definition wins, and later ones are skipped along with all their children.
-            If Not lstClsFcns.ContainsKey(f.funName.ToUpper()) Then
-                lstClsFcns.Add(f.funName.ToUpper(), f)
+            If Not lstClsFcns.ContainsKey(f.Name.ToUpper()) Then
+                lstClsFcns.Add(f.Name.ToUpper(), f)
                 For Each childNode As Xml.XmlNode In node.ChildNodes
                     Select Case childNode.Name
 
                         Case "desc"
-                            f.description = childNode.InnerText
+                            f.Desc = childNode.InnerText
                         Case "syntax"
                             f.syntax = childNode.InnerText
                         Case "speedrank"
-                            f.speedrank = New Tuple("", childNode.InnerText)
+                            f.SpeedRankInfo = New InfoBase("", childNode.InnerText)
                         Case "parameters"
-                            f.parameters = New List(Of clsParameters)
+                            f.parameters = New List(Of FunctionParaInfo)
                             For Each paramNode As Xml.XmlNode In childNode.ChildNodes
 
                                 ' Each parameter node needs all five attributes, for the same
                                 ' reason.
-                                f.parameters.Add(New clsParameters(GetAttrValSafe(paramNode, "name").ToString, paramNode.InnerText, GetAttrValSafe(paramNode, "type").ToString, GetAttrValSafe(paramNode, "isoptional").ToString, GetAttrValSafe(paramNode, "defval").ToString))
+                                f.parameters.Add(New FunctionParaInfo(GetAttrValSafe(paramNode, "name").ToString, paramNode.InnerText, GetAttrValSafe(paramNode, "type").ToString, GetAttrValSafe(paramNode, "isoptional").ToString, GetAttrValSafe(paramNode, "defval").ToString))
 
 
                             Next
                         Case "return"
-                            f.returns = childNode.InnerText
+                            f.ReturnVal = childNode.InnerText
                         Case "seealso"
                             ' Only functions defined earlier in the catalogue can be linked here,
                             ' because the dictionary is still being filled. A seealso name defined
                             ' later is dropped.
-                            f.seealso = New List(Of clsFncs)
+                            f.seealso = New List(Of FunctionInfo)
                             For Each seeNode As Xml.XmlNode In childNode.ChildNodes
 
                                 Dim fnName As String = GetAttrValSafe(seeNode, "name").ToString
@@ -218,10 +218,10 @@ Public Class FunctionBrowser
 
                             Next
                         Case "examples"
-                            f.examples = New List(Of Tuple)
+                            f.examples = New List(Of InfoBase)
                             For Each exampNode As Xml.XmlNode In childNode.ChildNodes
 
-                                f.examples.Add(New Tuple("", exampNode.InnerText))
+                                f.examples.Add(New InfoBase("", exampNode.InnerText))
 
 
                             Next
@@ -239,15 +239,15 @@ Public Class FunctionBrowser
 
     End Function
 
-    Private Sub LoadTreeView(dic As SortedDictionary(Of String, clsFncs), cats As SortedDictionary(Of String, ArrayList), dicAll As SortedDictionary(Of String, clsFncs))
+    Private Sub LoadTreeView(dic As SortedDictionary(Of String, FunctionInfo), cats As SortedDictionary(Of String, ArrayList), dicAll As SortedDictionary(Of String, FunctionInfo))
 
         ' The count is the number of distinct names in dicAll. For example, 40 entries across the
         ' categories with 5 repeats shows (35).
         Dim node As TreeNode = ControlsHelper.AddTreeNode(Me.tvFunctions.Nodes, "<All Functions> (" & dicAll.Values.Count & ")", Nothing, "closedfolder", "openfolder", "")
 
-        For Each key As clsFncs In dicAll.Values
+        For Each key As FunctionInfo In dicAll.Values
 
-            ControlsHelper.AddTreeNode(node.Nodes, key.funName, key, "function", "function", "")
+            ControlsHelper.AddTreeNode(node.Nodes, key.Name, key, "function", "function", "")
 
         Next
         For Each key As KeyValuePair(Of String, ArrayList) In cats
@@ -256,9 +256,9 @@ Public Class FunctionBrowser
             node = ControlsHelper.AddTreeNode(Me.tvFunctions.Nodes, key.Key & " (" & cnt & ")", Nothing, "closedfolder", "openfolder", "")
             Dim temp = key.Value
 
-            For Each fn As clsFncs In temp
+            For Each fn As FunctionInfo In temp
 
-                Dim n = ControlsHelper.AddTreeNode(node.Nodes, fn.funName, fn, "function", "function", "")
+                Dim n = ControlsHelper.AddTreeNode(node.Nodes, fn.Name, fn, "function", "function", "")
 
             Next
 
@@ -296,12 +296,12 @@ Public Class FunctionBrowser
     Private Sub tvFunctions_AfterSelect(sender As Object, e As TreeViewEventArgs) Handles tvFunctions.AfterSelect
         Try
             If e.Node.Tag IsNot Nothing Then
-                If TypeOf e.Node.Tag Is clsFncs Then
-                    Dim fn As clsFncs = CType(e.Node.Tag, clsFncs)
+                If TypeOf e.Node.Tag Is FunctionInfo Then
+                    Dim fn As FunctionInfo = CType(e.Node.Tag, FunctionInfo)
 
-                    ' PrintSyntax marks headings with <b>. These become RTF bold, preceded by two
+                    ' GetMemo marks headings with <b>. These become RTF bold, preceded by two
                     ' line breaks.
-                    Dim str As String = fn.PrintSyntax().Replace("<b>", "\line \line \b ")
+                    Dim str As String = fn.GetMemo().Replace("<b>", "\line \line \b ")
                     str = str.Replace("</b>", "\b0")
                     str = str.Replace(":", ": ")
                     Me.RichTextBox1.Rtf = "{\rtf1\ansi\deff0" & fn.syntax & str & "}"

@@ -175,7 +175,7 @@ Public Class MappedColumnsBaseForm
                     Dim columnCopy As New ExternalMetadataColumnCopy(row.Item("ColumnName").ToString, dataType, length, precision, scale, codePage, CType(row.Item("IsReadOnly"), Boolean), CType(row.Item("IsKey"), Boolean))
                     columnCopy.IsIdentity = Convert.ToBoolean(row.Item(identityField))
                     columnsList.Add(columnCopy)
-                Catch ex As GarbeNix.TaskFactory.UnexpectedColumnTypeException
+                Catch ex As ZENMEFEN.TaskFactory.UnexpectedColumnTypeException
                     Dim addNote As String = String.Empty
                     If schemaTable.Columns.Contains("DataTypeName") Then
                         addNote = String.Format(System.Globalization.CultureInfo.InvariantCulture, "Server data type: {0}", row.Item("DataTypeName"))

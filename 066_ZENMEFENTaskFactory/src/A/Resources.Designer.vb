@@ -4,7 +4,7 @@ Option Explicit On
 Imports ZENMEFEN.TaskFactory
 Imports System
 
-Namespace Global.A
+Namespace My.Resources
     '''<summary>
     '''  A strongly-typed resource class, for looking up localized strings, etc.
     '''</summary>

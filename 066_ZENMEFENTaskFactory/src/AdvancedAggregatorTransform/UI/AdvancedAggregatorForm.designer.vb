@@ -26,7 +26,7 @@ Partial Class AdvancedAggregatorForm
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(AdvancedAggregatorForm))
-        Me.AdvancedExpressionControl1 = New ZENMEFEN.TaskFactory.UI.AdvancedExpressionControl()
+        Me.AdvancedExpressionControl1 = New ZENMEFEN.TaskFactory.AdvancedExpressionControl()
         CType(Me.PanelControl1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.PanelControl1.SuspendLayout()
         CType(Me.IconPictureBox, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -85,6 +85,6 @@ Partial Class AdvancedAggregatorForm
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents AdvancedExpressionControl1 As ZENMEFEN.TaskFactory.UI.AdvancedExpressionControl
+    Friend WithEvents AdvancedExpressionControl1 As ZENMEFEN.TaskFactory.AdvancedExpressionControl
 End Class
 End Namespace

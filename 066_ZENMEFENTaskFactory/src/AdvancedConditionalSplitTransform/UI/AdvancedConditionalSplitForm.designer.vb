@@ -26,7 +26,7 @@ Partial Class AdvancedConditionalSplitForm
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(AdvancedConditionalSplitForm))
-        Me.AdvancedExpressionControl1 = New ZENMEFEN.TaskFactory.UI.AdvancedExpressionControl()
+        Me.AdvancedExpressionControl1 = New ZENMEFEN.TaskFactory.AdvancedExpressionControl()
         CType(Me.PanelControl1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.PanelControl1.SuspendLayout()
         CType(Me.IconPictureBox, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -86,6 +86,6 @@ Partial Class AdvancedConditionalSplitForm
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents AdvancedExpressionControl1 As ZENMEFEN.TaskFactory.UI.AdvancedExpressionControl
+    Friend WithEvents AdvancedExpressionControl1 As ZENMEFEN.TaskFactory.AdvancedExpressionControl
 End Class
 End Namespace

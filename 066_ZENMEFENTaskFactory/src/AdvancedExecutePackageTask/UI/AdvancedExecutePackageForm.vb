@@ -23,7 +23,7 @@ Public Class AdvancedExecutePackageForm
     ''' _packageInfo holds catalog packages, and m_app holds packages loaded from File or SQL
     ''' Server.
     ''' </summary>
-    Private _packageInfo As PackageInfo
+    Private _packageInfo As Microsoft.SqlServer.Management.IntegrationServices.PackageInfo
     Private _mappings As IList(Of MappingCollection.mappingRecord)
     Private _prev_PackagePath As String = String.Empty
     Private m_serviceProvider As IServiceProvider
@@ -71,7 +71,7 @@ Public Class AdvancedExecutePackageForm
 
                 ' File is the default, and the saved location replaces it only when a package path
                 ' was saved.
-                PackageLocationComboBox.EditValue = Enums.SSISStorageLocation.File
+                PackageLocationComboBox.EditValue = Enums.SSISStorageLocation.File_System
                 RunIn32BitCheckbox.Checked = Convert.ToBoolean(m_th.Properties("RunIn32BitMode").GetValue(m_th))
 
                 ' The saved value is the connection manager ID written by OkButton_Click, used
@@ -89,7 +89,7 @@ Public Class AdvancedExecutePackageForm
 
                     ' Execution mode is restored only for catalog packages. Other locations leave
                     ' it empty.
-                    If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSISDBCatalog Then
+                    If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSIS_Catalog Then
                         ToggleCatalogOptions(True)
                         CatalogExecutionModeLookupEdit.EditValue = CType(CInt(m_th.Properties("CatalogExecutionMode").GetValue(m_th)), Enums.SsisCatalogExecutionMode)
                     End If
@@ -216,7 +216,7 @@ Public Class AdvancedExecutePackageForm
     ''' </summary>
     Private Sub LoadVariableCombo(ByVal host As TaskHost)
 
-        If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSISDBCatalog Then
+        If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSIS_Catalog Then
 
             LoadProjectParams()
             Return
@@ -238,9 +238,9 @@ Public Class AdvancedExecutePackageForm
                     If var.Namespace <> "System" Then
                         ' For ChildToParent and BothWays, read-only child variables are left out.
                         ' Parameters are listed for every direction.
-                        If direction = Enums.AdvancedPackageMappingDirection.ParentToChild Then
+                        If direction = Enums.AdvancedPackageMappingDirection.Write_Variable_To_Child_Package Then
                             TargetPackageVariableCombobox.Properties.Items.Add(var.Namespace + "::" + var.Name)
-                        ElseIf (direction = Enums.AdvancedPackageMappingDirection.ChildToParent OrElse direction = Enums.AdvancedPackageMappingDirection.BothWays) Then
+                        ElseIf (direction = Enums.AdvancedPackageMappingDirection.Read_Variable_Value_From_Child_Package OrElse direction = Enums.AdvancedPackageMappingDirection.Read_And_Write_Variable_From_Child_Package) Then
                             If Not var.ReadOnly Then
                                 TargetPackageVariableCombobox.Properties.Items.Add((var.Namespace + "::") & var.Name)
                             End If
@@ -257,9 +257,9 @@ Public Class AdvancedExecutePackageForm
 
                 For Each var As Microsoft.SqlServer.Dts.Runtime.Variable In loadedPackage.Variables
                     If var.Namespace = "System" Then
-                        If direction = Enums.AdvancedPackageMappingDirection.ParentToChild Then
+                        If direction = Enums.AdvancedPackageMappingDirection.Write_Variable_To_Child_Package Then
                             TargetPackageVariableCombobox.Properties.Items.Add(var.Namespace + "::" + var.Name)
-                        ElseIf (direction = Enums.AdvancedPackageMappingDirection.ChildToParent OrElse direction = Enums.AdvancedPackageMappingDirection.BothWays) Then
+                        ElseIf (direction = Enums.AdvancedPackageMappingDirection.Read_Variable_Value_From_Child_Package OrElse direction = Enums.AdvancedPackageMappingDirection.Read_And_Write_Variable_From_Child_Package) Then
                             If Not var.ReadOnly Then
                                 TargetPackageVariableCombobox.Properties.Items.Add((var.Namespace + "::") & var.Name)
                             End If
@@ -385,13 +385,13 @@ Public Class AdvancedExecutePackageForm
 
         Dim sourceLocation As Enums.SSISStorageLocation = CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation)
 
-        If sourceLocation = Enums.SSISStorageLocation.SQLServer OrElse sourceLocation = Enums.SSISStorageLocation.SSISDBCatalog Then
+        If sourceLocation = Enums.SSISStorageLocation.SQL_Server OrElse sourceLocation = Enums.SSISStorageLocation.SSIS_Catalog Then
             If ConnectionManagerCombobox.Text = SelectConnectionManager Then
                 m_strReturn += "Please select a connection manager." & vbCrLf
             End If
         End If
 
-        If sourceLocation = Enums.SSISStorageLocation.SSISDBCatalog Then
+        If sourceLocation = Enums.SSISStorageLocation.SSIS_Catalog Then
             If CatalogExecutionModeLookupEdit.EditValue Is Nothing Then
                 m_strReturn += "Please choose a catalog execution mode." & vbCrLf
             End If
@@ -414,7 +414,7 @@ Public Class AdvancedExecutePackageForm
         Return m_strReturn
     End Function
 
-    Private Function GetPackage() As PackageInfo
+    Private Function GetPackage() As Microsoft.SqlServer.Management.IntegrationServices.PackageInfo
         Dim connectionManager As ConnectionManager = m_conns.Item(ConnectionManagerCombobox.Text)
         Dim name As String = PackagePathTextbox.Text.Trim()
         If name.StartsWith("\") Then
@@ -561,7 +561,7 @@ Public Class AdvancedExecutePackageForm
 
                     End If
                     ShowLoading(String.Empty, "Loading Package...")
-                    If location = Enums.SSISStorageLocation.File Then
+                    If location = Enums.SSISStorageLocation.File_System Then
                         m_app = app.LoadPackage(pathToPackage, Nothing)
                     Else
                         If ConnectionManagerCombobox.Text = SelectConnectionManager Then
@@ -573,7 +573,7 @@ Public Class AdvancedExecutePackageForm
 
                         ' Catalog packages are not loaded into m_app. Their parameters are read
                         ' through _packageInfo instead.
-                        If location = Enums.SSISStorageLocation.SSISDBCatalog Then
+                        If location = Enums.SSISStorageLocation.SSIS_Catalog Then
                             Dim connectionManager As ConnectionManager = m_conns.Item(ConnectionManagerCombobox.Text)
                             Dim childPackage = GetPackage()
                             Me._packageInfo = childPackage
@@ -640,7 +640,7 @@ Public Class AdvancedExecutePackageForm
     ''' Leave handler checks it again.
     ''' </summary>
     Private Sub PackagePathTextbox_ButtonPressed(ByVal sender As System.Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles PackagePathTextbox.ButtonPressed
-        If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.File Then
+        If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.File_System Then
             Dim fd As OpenFileDialog = New OpenFileDialog
 
             fd.DefaultExt = "dtsx"
@@ -685,7 +685,7 @@ Public Class AdvancedExecutePackageForm
                 Dim connCM As ConnectionManager = Nothing
 
                 Try
-                    If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSISDBCatalog Then
+                    If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSIS_Catalog Then
                         selection.ConnectionInfo.ConnectionLocationType = enumConnectionLocationType.Catalog
 
                         connCM = m_conns(ConnectionManagerCombobox.Text)
@@ -747,7 +747,7 @@ Public Class AdvancedExecutePackageForm
             ' dataType appears only in the message below. The source list is not filtered by type.
             Dim dataType As TypeCode
 
-            If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSISDBCatalog Then
+            If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSIS_Catalog Then
                 'we are usinga project, check scope project or package.
                 Select Case targetScope
                     Case "$Project"
@@ -771,7 +771,7 @@ Public Class AdvancedExecutePackageForm
                 If var.Namespace <> "System" Then
                     ' For ParentToChild and BothWays, read-only parent variables are left out. For
                     ' ChildToParent all of them are listed.
-                    If ((direction = Enums.AdvancedPackageMappingDirection.ParentToChild OrElse direction = Enums.AdvancedPackageMappingDirection.BothWays) And Not var.ReadOnly) Or (direction = Enums.AdvancedPackageMappingDirection.ChildToParent) Then
+                    If ((direction = Enums.AdvancedPackageMappingDirection.Write_Variable_To_Child_Package OrElse direction = Enums.AdvancedPackageMappingDirection.Read_And_Write_Variable_From_Child_Package) And Not var.ReadOnly) Or (direction = Enums.AdvancedPackageMappingDirection.Read_Variable_Value_From_Child_Package) Then
 
                         SourcePackageVariableCombobox.Properties.Items.Add(var.Namespace + "::" + var.Name)
 
@@ -783,7 +783,7 @@ Public Class AdvancedExecutePackageForm
             For Each var As Microsoft.SqlServer.Dts.Runtime.Variable In m_th.Variables
                 ' These entries are added only for ChildToParent.
                 If var.Namespace = "$Project" OrElse var.Namespace = "$Package" Then
-                    If direction = Enums.AdvancedPackageMappingDirection.ChildToParent Then
+                    If direction = Enums.AdvancedPackageMappingDirection.Read_Variable_Value_From_Child_Package Then
                         SourcePackageVariableCombobox.Properties.Items.Add(var.Namespace + "::" + var.Name)
                     End If
                 End If
@@ -796,7 +796,7 @@ Public Class AdvancedExecutePackageForm
             For Each var As Microsoft.SqlServer.Dts.Runtime.Variable In m_th.Variables
 
                 If var.Namespace = "System" Then
-                    If ((direction = Enums.AdvancedPackageMappingDirection.ParentToChild OrElse direction = Enums.AdvancedPackageMappingDirection.BothWays) And Not var.ReadOnly) Or direction = Enums.AdvancedPackageMappingDirection.ChildToParent Then
+                    If ((direction = Enums.AdvancedPackageMappingDirection.Write_Variable_To_Child_Package OrElse direction = Enums.AdvancedPackageMappingDirection.Read_And_Write_Variable_From_Child_Package) And Not var.ReadOnly) Or direction = Enums.AdvancedPackageMappingDirection.Read_Variable_Value_From_Child_Package Then
                         SourcePackageVariableCombobox.Properties.Items.Add(var.Namespace + "::" + var.Name)
 
                     End If
@@ -884,7 +884,7 @@ Public Class AdvancedExecutePackageForm
                 Else
                     m_th.Properties("CatalogEnvironment").SetValue(m_th, String.Empty)
                 End If
-                If Not CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.File Then
+                If Not CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.File_System Then
                     ' The ID is stored, not the name, and the constructor passes it back to
                     ' preselect the entry. For File locations the stored connection manager is
                     ' left unchanged.
@@ -941,9 +941,9 @@ Public Class AdvancedExecutePackageForm
     ''' </summary>
     Private Sub PackageLocationComboBox_EditValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles PackageLocationComboBox.EditValueChanged
         Dim selectedItem As Enums.SSISStorageLocation = CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation)
-        ConnectionManagerLabel.Enabled = Not selectedItem = Enums.SSISStorageLocation.File
-        ConnectionManagerCombobox.Enabled = Not selectedItem = Enums.SSISStorageLocation.File
-        CatalogExecutionModeLookupEdit.Enabled = selectedItem = Enums.SSISStorageLocation.SSISDBCatalog
+        ConnectionManagerLabel.Enabled = Not selectedItem = Enums.SSISStorageLocation.File_System
+        ConnectionManagerCombobox.Enabled = Not selectedItem = Enums.SSISStorageLocation.File_System
+        CatalogExecutionModeLookupEdit.Enabled = selectedItem = Enums.SSISStorageLocation.SSIS_Catalog
 
     End Sub
 
@@ -1002,7 +1002,7 @@ Public Class AdvancedExecutePackageForm
     ''' </summary>
     Private Sub TargetPackageVariableCombobox_Click(sender As Object, e As EventArgs) Handles TargetPackageVariableCombobox.Click
         Try
-            If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSISDBCatalog Then
+            If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSIS_Catalog Then
                 If _packageInfo Is Nothing Then
                     LoadChildPackage(True)
                 End If
@@ -1022,7 +1022,7 @@ Public Class AdvancedExecutePackageForm
     ''' </summary>
     Private Sub TargetConnectionCombobox_Click(sender As Object, e As EventArgs) Handles TargetConnectionCombobox.Click
         Try
-            If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSISDBCatalog Then
+            If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSIS_Catalog Then
                 If _packageInfo Is Nothing Then
                     LoadChildPackage(True)
                 End If
@@ -1091,7 +1091,7 @@ Public Class AdvancedExecutePackageForm
             Dim direction As Enums.AdvancedPackageMappingDirection
             direction = CType(CInt(MappingDirectionLookupEdit.EditValue), Enums.AdvancedPackageMappingDirection)
 
-            If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSISDBCatalog Then
+            If CType(PackageLocationComboBox.EditValue, Enums.SSISStorageLocation) = Enums.SSISStorageLocation.SSIS_Catalog Then
                 If _packageInfo Is Nothing Then
                     LoadChildPackage(True)
                 End If

@@ -77,10 +77,10 @@ Namespace CompressionTask.UI
                 'Load the action combobox
                 LoadComboBoxWithEnum(ZipActionComboBox, GetType(CompressionTaskActionEnum), "Task Action")
                 'Set the default value for the ZipAction
-                ZipActionComboBox.EditValue = CompressionTaskActionEnum.Zip
+                ZipActionComboBox.EditValue = CompressionTaskActionEnum.Compress
 
                 LoadComboBoxWithEnum(CompressionLevelComboBox, GetType(CompressionLevelEnum), "Compression Level")
-                CompressionLevelComboBox.EditValue = CompressionLevelEnum.best
+                CompressionLevelComboBox.EditValue = CompressionLevelEnum.Maximum
 
                 LoadComboBoxWithEnum(CompressionTypeComboBox, GetType(CompressionTypeEnum), "Compression Type")
                 CompressionTypeComboBox.EditValue = CompressionTypeEnum.Zip
@@ -156,7 +156,7 @@ Namespace CompressionTask.UI
                     Case CompressionTypeEnum.Zip
                         Setgroupcontrol(SourceGroupBox, SelectConnectionManagerAndVariableFile)
                         Setgroupcontrol(DestinationGroupControl, SelectConnectionManagerAndVariableFolder)
-                    Case CompressionTypeEnum.TarTarBzip2orGzip
+                    Case CompressionTypeEnum.GZip
                         Setgroupcontrol(SourceGroupBox, SelectConnectionManagerAndVariableFile)
                         Setgroupcontrol(DestinationGroupControl, SelectConnectionManagerAndVariableDirectory)
                     Case Else
@@ -332,7 +332,7 @@ Namespace CompressionTask.UI
             If SharedMethods.GetProperty(_taskHost, "ZipCompressionLevel") IsNot Nothing AndAlso SharedMethods.GetProperty(_taskHost, "ZipCompressionLevel").ToString().Length > 0 Then
                 CompressionLevelComboBox.EditValue = CType(SharedMethods.GetProperty(_taskHost, "ZipCompressionLevel"), CompressionLevelEnum)
             Else
-                CompressionLevelComboBox.EditValue = CompressionLevelEnum.best
+                CompressionLevelComboBox.EditValue = CompressionLevelEnum.Maximum
             End If
 
             If SharedMethods.GetProperty(_taskHost, "CompressionType") IsNot Nothing Then

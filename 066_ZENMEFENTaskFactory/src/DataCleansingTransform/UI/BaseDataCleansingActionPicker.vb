@@ -141,7 +141,7 @@ Public Class BaseDataCleansingActionPicker
 
                 ' AndAlso binds tighter than OrElse, so Unknown is always listed whatever its
                 ' group, and other members only when their GroupName equals groupName.
-                If groupAttributes.Length > 0 AndAlso groupAttributes(0).GroupName = groupName OrElse deEnumValue = DataCleansingActionEnum.Unknown Then
+                If groupAttributes.Length > 0 AndAlso groupAttributes(0).GroupName = groupName OrElse deEnumValue = DataCleansingActionEnum.NoAction Then
 
                     values.Add(New ListItem() With {.Value = deEnumValue, .Text = description})
                 End If
@@ -519,7 +519,7 @@ Public Class BaseDataCleansingActionPicker
 
     End Sub
     Public Function ReadPopupParameterValue() As Object
-        If CType(cmbParameterType.EditValue, ParameterTypeEnum) = ParameterTypeEnum.DirectInput Then
+        If CType(cmbParameterType.EditValue, ParameterTypeEnum) = ParameterTypeEnum.Direct Then
             Return ValueEdit1.GetValue
         Else
             ' With nothing selected, OK stores Nothing as the value.
@@ -598,7 +598,7 @@ Public Class BaseDataCleansingActionPicker
     End Sub
 
     Public Sub OnBindingTypeChange()
-        If CType(cmbParameterType.EditValue, ParameterTypeEnum) = ParameterTypeEnum.DirectInput Then
+        If CType(cmbParameterType.EditValue, ParameterTypeEnum) = ParameterTypeEnum.Direct Then
             Me.ValueEdit1.Visible = True
             Me.lstVariablsOrColumns.Visible = False
             lblValueCaption.Text = "Value"
@@ -742,8 +742,8 @@ Public Class BaseDataCleansingActionPicker
         ' Matches enum names without regard to case, e.g. "column" gives Column; any other text
         ' throws.
         Select Case value.ToString.ToUpper
-            Case ParameterTypeEnum.DirectInput.ToString.ToUpper
-                Return ParameterTypeEnum.DirectInput
+            Case ParameterTypeEnum.Direct.ToString.ToUpper
+                Return ParameterTypeEnum.Direct
 
             Case ParameterTypeEnum.Column.ToString.ToUpper
                 Return ParameterTypeEnum.Column

@@ -369,7 +369,7 @@ Public Class DataCleansingActionGrid
 
                 Dim newColumn As New DataCleansingInputColumn
 
-                newColumn.Action = DataCleansingActionEnum.ReplaceString
+                newColumn.Action = DataCleansingActionEnum.ReplaceSpecifiedCharactersOrWords
 
                 newColumn.CodePage = objCacheColumn.CodePage
                 newColumn.DataType = objCacheColumn.DataType

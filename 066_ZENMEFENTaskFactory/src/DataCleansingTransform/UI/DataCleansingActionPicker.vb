@@ -337,7 +337,7 @@ Public Class DataCleansingActionPicker
             ' Only the first input of the component is listed.
             For Each mInputColumn As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSInputColumn100 In _component.InputCollection.Item(0).InputColumnCollection
                 pColumnValueMember = DataCleansingActionParameter.GetColumnValueFromNameAndID(mInputColumn.LineageID, mInputColumn.Name)
-                Dim mComboBoxEditItem As New DevExpress.XtraEditors.Controls.ImageComboBoxItem(mInputColumn.Name, pColumnValueMember, ZENMEFEN.TaskFactory.Enums.ImageListCellCmbValues.Column)
+                Dim mComboBoxEditItem As New DevExpress.XtraEditors.Controls.ImageComboBoxItem(mInputColumn.Name, pColumnValueMember, ZENMEFEN.TaskFactory.ImageListCellCmbValues.Column)
                 pIndex = Me.lstVariablsOrColumns.Properties.Items.Add(mComboBoxEditItem)
 
                 ' Matching is done on lineage ID, so a renamed column still gets selected.
@@ -359,7 +359,7 @@ Public Class DataCleansingActionPicker
             ' variables sit at the top with their own icon.
             For Each mVar As DTS.Variable In Me._variables
                 If Not mVar.SystemVariable Then
-                    Dim mComboBoxEditItem As New DevExpress.XtraEditors.Controls.ImageComboBoxItem(mVar.QualifiedName, mVar.QualifiedName, ZENMEFEN.TaskFactory.Enums.ImageListCellCmbValues.Variable)
+                    Dim mComboBoxEditItem As New DevExpress.XtraEditors.Controls.ImageComboBoxItem(mVar.QualifiedName, mVar.QualifiedName, ZENMEFEN.TaskFactory.ImageListCellCmbValues.Variable)
                     pIndex = Me.lstVariablsOrColumns.Properties.Items.Add(mComboBoxEditItem)
                     If mVar.QualifiedName = SelectedVariableQualifiedName Then Me.lstVariablsOrColumns.SelectedIndex = pIndex
                 End If
@@ -369,7 +369,7 @@ Public Class DataCleansingActionPicker
             'System Variables
             For Each mVar As DTS.Variable In Me._variables
                 If mVar.SystemVariable Then
-                    Dim mComboBoxEditItem As New DevExpress.XtraEditors.Controls.ImageComboBoxItem(mVar.QualifiedName, mVar.QualifiedName, ZENMEFEN.TaskFactory.Enums.ImageListCellCmbValues.SystemVariable)
+                    Dim mComboBoxEditItem As New DevExpress.XtraEditors.Controls.ImageComboBoxItem(mVar.QualifiedName, mVar.QualifiedName, ZENMEFEN.TaskFactory.ImageListCellCmbValues.SystemVariable)
                     pIndex = Me.lstVariablsOrColumns.Properties.Items.Add(mComboBoxEditItem)
                     If mVar.QualifiedName = SelectedVariableQualifiedName Then Me.lstVariablsOrColumns.SelectedIndex = pIndex
                 End If
@@ -562,8 +562,8 @@ Public Class DataCleansingActionPicker
             ' Matching is case-insensitive against the enum names, so "column" and "COLUMN" both
             ' give Column.
             Select Case Value.ToString.ToUpper
-                Case ZENMEFEN.TaskFactory.Enums.ParameterTypeEnum.DirectInput.ToString.ToUpper
-                    Return ZENMEFEN.TaskFactory.Enums.ParameterTypeEnum.DirectInput
+                Case ZENMEFEN.TaskFactory.Enums.ParameterTypeEnum.Direct.ToString.ToUpper
+                    Return ZENMEFEN.TaskFactory.Enums.ParameterTypeEnum.Direct
                 Case ZENMEFEN.TaskFactory.Enums.ParameterTypeEnum.Column.ToString.ToUpper
                     Return ZENMEFEN.TaskFactory.Enums.ParameterTypeEnum.Column
                 Case ZENMEFEN.TaskFactory.Enums.ParameterTypeEnum.Variable.ToString.ToUpper

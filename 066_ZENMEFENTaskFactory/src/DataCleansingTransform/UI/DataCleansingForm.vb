@@ -103,7 +103,7 @@ Public Class DataCleansingForm
         Dim ic1 As DataCleansingInputColumn
         For Each column As IDTSInputColumn100 In input.InputColumnCollection()
             ' Set default action
-            Dim action As Enums.DataCleansingActionEnum = Enums.DataCleansingActionEnum.Uppercase
+            Dim action As Enums.DataCleansingActionEnum = Enums.DataCleansingActionEnum.NoAction
             If Not column.CustomPropertyCollection Is Nothing Then
                 Select Case column.CustomPropertyCollection.Count
                     Case 0

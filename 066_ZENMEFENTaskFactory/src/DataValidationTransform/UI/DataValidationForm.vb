@@ -6,7 +6,7 @@ Imports ZENMEFEN.TaskFactory.UI
 Namespace DataValidationTransform.UI
 
 Public Class DataValidationForm
-    Inherits ZENMEFEN.TaskFactory.UI.BaseForm
+    Inherits ZENMEFEN.TaskFactory.BaseForm
     ''' <summary>
     ''' Properties go through the design-time wrapper. Errors are raised as event 50 and shown, but
     ''' are not rethrown.

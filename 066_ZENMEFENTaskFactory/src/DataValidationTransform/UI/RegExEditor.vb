@@ -5,7 +5,7 @@ Imports System.Text.RegularExpressions
 
 Namespace DataValidationTransform.UI
 Public Class RegExEditor
-    Inherits ZENMEFEN.TaskFactory.UI.BaseForm
+    Inherits ZENMEFEN.TaskFactory.BaseForm
 
 #Region "Member Variables"
     Private mDS As DataSet

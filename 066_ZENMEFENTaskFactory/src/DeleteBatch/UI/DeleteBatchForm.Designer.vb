@@ -1,7 +1,7 @@
 Namespace DeleteBatch.UI
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class DeleteBatchForm
-    Inherits ZENMEFEN.TaskFactory.UI.MappedColumnsBaseForm
+    Inherits ZENMEFEN.TaskFactory.MappedColumnsBaseForm
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

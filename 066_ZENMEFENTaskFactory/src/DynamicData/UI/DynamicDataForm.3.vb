@@ -35,8 +35,8 @@ Partial Public Class DynamicDataForm
         ' Only the file system location works without a connection manager. Every other location
         ' enables it.
         Dim PackageSettings = CType(PackageLocationComboBox.EditValue, ZENMEFEN.TaskFactory.Enums.SSISStorageLocation)
-        ConnectionManagerLabel.Enabled = (PackageSettings <> SSISStorageLocation.FILESYSTEM)
-        ConnectionManagerCombobox.Enabled = (PackageSettings <> SSISStorageLocation.FILESYSTEM)
+        ConnectionManagerLabel.Enabled = (PackageSettings <> SSISStorageLocation.File_System)
+        ConnectionManagerCombobox.Enabled = (PackageSettings <> SSISStorageLocation.File_System)
 
     End Sub
 
@@ -63,7 +63,7 @@ Partial Public Class DynamicDataForm
     Private Sub PackagePathTextbox_ButtonPressed(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles PackagePathTextbox.ButtonPressed
         Try
             Dim PackageLocation = CType(Me.PackageLocationComboBox.EditValue, SSISStorageLocation)
-            If PackageLocation = SSISStorageLocation.FILESYSTEM Then
+            If PackageLocation = SSISStorageLocation.File_System Then
                 Dim openDlg As New Windows.Forms.OpenFileDialog
                 openDlg.DefaultExt = "dtsx"
                 openDlg.Filter = "SSIS Packages (*.dtsx)|*.dtsx"
@@ -308,7 +308,7 @@ Partial Public Class DynamicDataForm
             Next
 
             'Update our runtime connectionmanager if one has been selected
-            If CType(Me.PackageLocationComboBox.EditValue, SSISStorageLocation) = SSISStorageLocation.FILESYSTEM Then
+            If CType(Me.PackageLocationComboBox.EditValue, SSISStorageLocation) = SSISStorageLocation.File_System Then
                 ' Packages on the file system need no runtime connection, so any existing one is
                 ' removed.
                 CentralInputOutputCollectionComponent.RuntimeConnectionCollection.RemoveAll()

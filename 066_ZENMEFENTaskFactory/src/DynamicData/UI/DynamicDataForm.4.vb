@@ -235,7 +235,7 @@ Partial Public Class DynamicDataForm
 
 		If OutputGridControl.DataSource Is Nothing Then Return "You must map the output columns before saving."
 
-		If (CType(PackageLocationComboBox.EditValue, SSISStorageLocation) <> SSISStorageLocation.FileSystem) Then
+		If (CType(PackageLocationComboBox.EditValue, SSISStorageLocation) <> SSISStorageLocation.File_System) Then
 			If ConnectionManagerCombobox.Text = SelectConnectionManager Then Return "Choose a connection manager for the package location."
 		End If
 
@@ -354,12 +354,12 @@ Partial Public Class DynamicDataForm
 						app.PackagePassword = PasswordTextbox.Text
 					End If
 
-					If myPackageLocation = SSISStorageLocation.FileSystem Then
+					If myPackageLocation = SSISStorageLocation.File_System Then
 						ZENMEFEN.TaskFactory.BaseForm.ShowLoading(String.Empty, "Loading Package...")
 
 						_packageDotx = app.LoadPackage(PackagePath, Nothing)
 
-					ElseIf myPackageLocation = SSISStorageLocation.SqlServer Then
+					ElseIf myPackageLocation = SSISStorageLocation.SQL_Server Then
 
 						'Get the package from SQL Server
 
@@ -379,7 +379,7 @@ Partial Public Class DynamicDataForm
 
 						_packageDotx = app.LoadFromSqlServer2(packageName, cm.AcquireConnection(Nothing), Nothing)
 
-					ElseIf myPackageLocation = SSISStorageLocation.SSISPackageStore Then
+					ElseIf myPackageLocation = SSISStorageLocation.SSIS_Catalog Then
 
 						'Get the package from the SSIS catalog
 						_packageDotx = GetSSISPackageFromPackageStore(_allConnectionManagers, PackagePath, ConnectionManagerCombobox.Text)

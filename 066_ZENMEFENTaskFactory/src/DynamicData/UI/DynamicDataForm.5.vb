@@ -145,6 +145,17 @@ Partial Class DynamicDataForm
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' The wizard steps, in the order of the StepsListBox items.
+    ''' </summary>
+    Private Enum WizardStep
+        ChooseDataFlow
+        MapInputs
+        MapOutputs
+        MapVariables
+        MapConnectionManagers
+    End Enum
+
     Private Sub ShowStep(currentStep As DynamicDataForm.WizardStep)
         Dim panel As DevExpress.XtraEditors.PanelControl = Nothing
         Dim description As String = String.Empty

@@ -124,7 +124,7 @@ Partial Public Class DynamicDataForm
 
             ' File system storage is the default, which matches the file-system autocomplete set
             ' on the path box above.
-            PackageLocationComboBox.EditValue = SSISStorageLocation.FileSystemFile
+            PackageLocationComboBox.EditValue = SSISStorageLocation.File_System
 
             ' This runs after _connections and _metaData are set. The ID is looked up under the
             ' "PackageLocationConnectionManager" name on the component's metadata and is passed in

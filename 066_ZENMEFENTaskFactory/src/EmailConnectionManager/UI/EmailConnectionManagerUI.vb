@@ -11,7 +11,7 @@ Imports System.ComponentModel
 Namespace EmailConnectionManager.UI
 
 
-    <EditorBrowsable(ComponentModel.EditorBrowsableState.Never)> _
+    <EditorBrowsable(EditorBrowsableState.Never)> _
     Public Class EmailConnectionManagerUI
 
         Implements IDtsConnectionManagerUI

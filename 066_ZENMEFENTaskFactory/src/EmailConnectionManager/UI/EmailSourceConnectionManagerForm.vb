@@ -104,16 +104,16 @@ Public Class EmailSourceConnectionManagerForm
         Dim accountType As ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum = CType(AccountTypeComboBox.GetColumnValue(AccountTypeComboBox.Properties.Columns.Item(0)), ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum)
         Dim theConnection As BaseMailConnection = Nothing
         Select Case accountType
-            Case ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.POP3
+            Case ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.Pop3__For_Reading_Emails
                 theConnection = New Pop3ConnectionManager()
                 CType(theConnection, IPop3Connection).UsesSSLConnection = ConnectionRequiresSSLCheckbox.Checked
                 CType(theConnection, IPop3Connection).ConnectionRequiresSPA = ConnectionRequiresSPA.Checked
-            Case ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.Imap
+            Case ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.IMAP__For_Reading_Emails
                 theConnection = New IMapConnectionManager()
                 Dim encryptedConnection As ZENMEFEN.TaskFactory.Enums.MailEncryptionTypeEnum = CType(EncryptedConnectionComboBox.GetColumnValue(EncryptedConnectionComboBox.Properties.Columns.Item(0)), ZENMEFEN.TaskFactory.Enums.MailEncryptionTypeEnum)
                 CType(theConnection, IMapConnection).EncryptionType = encryptedConnection
                 CType(theConnection, IMapConnection).RootFolder = RootFolderTextbox.Text
-            Case ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.Smtp
+            Case ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.SMTP__For_Sending_Emails
                 theConnection = New SMTPConnectionManager()
                 Dim encryptedConnection As ZENMEFEN.TaskFactory.Enums.MailEncryptionTypeEnum = CType(EncryptedConnectionComboBox.GetColumnValue(EncryptedConnectionComboBox.Properties.Columns.Item(0)), ZENMEFEN.TaskFactory.Enums.MailEncryptionTypeEnum)
                 CType(theConnection, IOutgoingMailConnection).EncryptionType = encryptedConnection
@@ -162,7 +162,7 @@ Public Class EmailSourceConnectionManagerForm
         ' it again.
         XtraTabControl1.TabPages(1).PageEnabled = True
 
-        If accountType = ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.POP3 Then
+        If accountType = ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.Pop3__For_Reading_Emails Then
             ServerEncryptionLabel.Text = "This server requires an encrypted connection (SSL):"
             ConnectionRequiresSSLCheckbox.Visible = True
             EncryptedConnectionComboBox.Visible = False
@@ -175,7 +175,7 @@ Public Class EmailSourceConnectionManagerForm
 
             ConnectionRequiresSPA.Enabled = True
             FoldersGroup.Visible = False
-        ElseIf accountType = ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.Imap Then
+        ElseIf accountType = ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.IMAP__For_Reading_Emails Then
 
             If ServerPortNumberTextbox.Text.Length = 0 OrElse ServerPortNumberTextbox.Text = "0" Then
                 ServerPortNumberTextbox.Text = "143"
@@ -187,7 +187,7 @@ Public Class EmailSourceConnectionManagerForm
             ConnectionRequiresSPA.Enabled = False
 
             FoldersGroup.Visible = True
-        ElseIf accountType = ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.Smtp Then
+        ElseIf accountType = ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.SMTP__For_Sending_Emails Then
             If ServerPortNumberTextbox.Text.Length = 0 OrElse ServerPortNumberTextbox.Text = "0" Then
                 ServerPortNumberTextbox.Text = "25"
             End If
@@ -220,8 +220,8 @@ Public Class EmailSourceConnectionManagerForm
 
         ' Only IMAP moves the port when the encryption type changes. SMTP keeps whatever port is
         ' entered.
-        If (accountType = ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.Imap) Then
-            If (encryptedConnection = ZENMEFEN.TaskFactory.Enums.MailEncryptionTypeEnum.SSL_TLS) Then
+        If (accountType = ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.IMAP__For_Reading_Emails) Then
+            If (encryptedConnection = ZENMEFEN.TaskFactory.Enums.MailEncryptionTypeEnum.SSL) Then
                 ServerPortNumberTextbox.Text = "993"
             Else
                 ServerPortNumberTextbox.Text = "143"

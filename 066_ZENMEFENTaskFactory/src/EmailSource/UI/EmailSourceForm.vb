@@ -219,7 +219,7 @@ Public Class EmailSourceForm
 
       ' The combo lists connections by name, and mConnections is indexed by that name. SMTP
       ' accounts can only send, so they are rejected.
-      If CType(mConnections(EmailConnectionManagerComboBox.SelectedItem.ToString).InnerObject, ZENMEFEN.TaskFactory.EmailConnectionManager.EmailConnectionManager).MailAccountType = Enums.MailAccountTypeEnum.SMTP Then
+      If CType(mConnections(EmailConnectionManagerComboBox.SelectedItem.ToString).InnerObject, ZENMEFEN.TaskFactory.EmailConnectionManager.EmailConnectionManager).MailAccountType = Enums.MailAccountTypeEnum.SMTP__For_Sending_Emails Then
         Dim result = MessageHandler.ShowMessage("The connection manager selected does not support incoming messages. You need to choose either an IMAP or POP3 connection.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         Exit Sub
       End If

@@ -183,7 +183,7 @@ Public Class ErrorOutputDescriptionForm
                             outputColumn.SetDataTypeProperties(vc.DataType, vc.Length, vc.Precision, vc.Scale, vc.CodePage)
                             Try
                                 Dim inputcustomproperties = Me.Input_OutputMetadata.InputCollection.GetObjectByID(inputID).InputColumnCollection.GetInputColumnByLineageID(inputColumnLineageId).CustomPropertyCollection
-                                Dim prop = SharedMethods.CreateCustomPropertyInCollection(inputcustomproperties, "Output Lineage ID", String.Empty, Nothing, SharedConstants.PipelineComponent, True, False)
+                                Dim prop = SharedMethods.CreateCustomPropertyInCollection(inputcustomproperties, "Output Lineage ID", String.Empty, Nothing, String.Empty, True, False)
                                 prop.ContainsID = True
                                 ' The "#" prefix together with ContainsID = True marks the value
                                 ' as a lineage ID reference that SSIS keeps in step when IDs are

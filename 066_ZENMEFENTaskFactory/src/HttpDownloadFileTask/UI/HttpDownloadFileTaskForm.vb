@@ -119,13 +119,13 @@ Public Class HttpDownloadFileTaskForm
             ' The file to download cannot come from a connection manager. FinalSave and
             ' ValidateUserInput have no ConnectionManager case for it.
             Dim listValueStorageToIgnore As New List(Of ValueStorageEnum)
-            listValueStorageToIgnore.Add(ValueStorageEnum.ConnectionManager)
+            listValueStorageToIgnore.Add(ValueStorageEnum.Connection_Manager)
             LoadUniqueValueStorages(FileToDownloadStoredLookupEdit, listValueStorageToIgnore)
             ' Starting with DirectInput makes EditValueChanged show the text box. LoadDefaults
             ' then replaces the choice with the saved one, if any.
-            FileToDownloadStoredLookupEdit.EditValue = ValueStorageEnum.DirectInput
+            FileToDownloadStoredLookupEdit.EditValue = ValueStorageEnum.Text_Value
             LoadUniqueValueStorages(LocalFileStorageValueLookupEdit)
-            LocalFileStorageValueLookupEdit.EditValue = ValueStorageEnum.DirectInput
+            LocalFileStorageValueLookupEdit.EditValue = ValueStorageEnum.Text_Value
             ' Must run after both lookups are populated, because LoadDefaults reads their column
             ' 0.
             LoadDefaults()
@@ -171,7 +171,7 @@ Public Class HttpDownloadFileTaskForm
             Select Case CType(FileToDownloadStoredLookupEdit.GetColumnValue(FileToDownloadStoredLookupEdit.Properties.Columns(0)), ValueStorageEnum)
                 Case ValueStorageEnum.Variable
                     LoadStringVariablesIntoComboBox(FileToDownloadVariableCombobox, fileToDownloadValue, Me._taskHost.Variables)
-                Case ValueStorageEnum.DirectInput
+                Case ValueStorageEnum.Text_Value
                     FileToDownloadTextbox.Text = fileToDownloadValue
                 Case ValueStorageEnum.Expression
                     FileToDownloadExpressionTextbox.Text = fileToDownloadValue
@@ -195,11 +195,11 @@ Public Class HttpDownloadFileTaskForm
             Select Case CType(LocalFileStorageValueLookupEdit.GetColumnValue(LocalFileStorageValueLookupEdit.Properties.Columns(0)), ValueStorageEnum)
                 Case ValueStorageEnum.Variable
                     LoadStringVariablesIntoComboBox(LocalFileVariablesCombobox, localFileValue, Me._taskHost.Variables)
-                Case ValueStorageEnum.DirectInput
+                Case ValueStorageEnum.Text_Value
                     LocalFileTextbox.Text = localFileValue
                 Case ValueStorageEnum.Expression
                     LocalFileExpressionTextbox.Text = localFileValue
-                Case ValueStorageEnum.ConnectionManager
+                Case ValueStorageEnum.Connection_Manager
                     ' The EditValueChanged handler loaded this list with no selection. Reloading
                     ' it here selects the saved connection manager name.
                     LoadFileConnectionManagers(LocalFileConnectionManagerCombobox, Me._connections, localFileValue, True)
@@ -234,7 +234,7 @@ Public Class HttpDownloadFileTaskForm
         Select Case fileToDownloadStoreValue
             Case ValueStorageEnum.Variable
                 SharedMethods.SetValue(Me._taskHost, "FileToDownloadURL", FileToDownloadVariableCombobox.SelectedItem)
-            Case ValueStorageEnum.DirectInput
+            Case ValueStorageEnum.Text_Value
                 SharedMethods.SetValue(Me._taskHost, "FileToDownloadURL", FileToDownloadTextbox.Text)
             Case ValueStorageEnum.Expression
                 SharedMethods.SetValue(Me._taskHost, "FileToDownloadURL", FileToDownloadExpressionTextbox.Text)
@@ -245,11 +245,11 @@ Public Class HttpDownloadFileTaskForm
         Select Case localFileStoreValue
             Case ValueStorageEnum.Variable
                 SharedMethods.SetValue(Me._taskHost, "LocalFileValue", LocalFileVariablesCombobox.SelectedItem)
-            Case ValueStorageEnum.DirectInput
+            Case ValueStorageEnum.Text_Value
                 SharedMethods.SetValue(Me._taskHost, "LocalFileValue", LocalFileTextbox.Text)
             Case ValueStorageEnum.Expression
                 SharedMethods.SetValue(Me._taskHost, "LocalFileValue", LocalFileExpressionTextbox.Text)
-            Case ValueStorageEnum.ConnectionManager
+            Case ValueStorageEnum.Connection_Manager
                 SharedMethods.SetValue(Me._taskHost, "LocalFileValue", LocalFileConnectionManagerCombobox.SelectedItem)
         End Select
 
@@ -281,7 +281,7 @@ Public Class HttpDownloadFileTaskForm
                     If FileToDownloadVariableCombobox.SelectedItem.ToString = SelectNewVariable Then
                         strMsg += "Select a variable for the file to download." & ControlChars.NewLine
                     End If
-                Case ValueStorageEnum.DirectInput
+                Case ValueStorageEnum.Text_Value
                     ' Trim makes whitespace-only input count as empty, but FinalSave stores the
                     ' untrimmed text.
                     If FileToDownloadTextbox.Text.Trim = String.Empty Then
@@ -302,7 +302,7 @@ Public Class HttpDownloadFileTaskForm
                     If LocalFileVariablesCombobox.SelectedItem.ToString = SelectNewVariable Then
                         strMsg += "Select a variable for the local file." & ControlChars.NewLine
                     End If
-                Case ValueStorageEnum.DirectInput
+                Case ValueStorageEnum.Text_Value
                     If LocalFileTextbox.Text.Trim = String.Empty Then
                         strMsg += "Enter a path to the local file." & ControlChars.NewLine
                     End If
@@ -310,7 +310,7 @@ Public Class HttpDownloadFileTaskForm
                     If LocalFileExpressionTextbox.Text.Trim = String.Empty Then
                         strMsg += "Enter an expression for the local file." & ControlChars.NewLine
                     End If
-                Case ValueStorageEnum.ConnectionManager
+                Case ValueStorageEnum.Connection_Manager
                     If LocalFileConnectionManagerCombobox.SelectedItem.ToString = SelectConnectionManager Then
                         strMsg += "Select a connection manager for the local file." & ControlChars.NewLine
                     End If
@@ -468,7 +468,7 @@ Public Class HttpDownloadFileTaskForm
                 If connectionManagerCreated.Count > 0 Then
                     Dim connection As ConnectionManager = TryCast(connectionManagerCreated(0), ConnectionManager)
                     If Not connection Is Nothing Then
-                        If GetUsageType(connection.Name, Me._connections) = DTSFileConnectionUsageType.ExistingFile OrElse _
+                        If GetUsageType(connection.Name, Me._connections) = DTSFileConnectionUsageType.FileExists OrElse _
                            GetUsageType(connection.Name, Me._connections) = DTSFileConnectionUsageType.CreateFile Then
 
                             LoadFileConnectionManagers(cbo, Me._connections, connection.Name, True)
@@ -491,7 +491,7 @@ Public Class HttpDownloadFileTaskForm
 
                 Select Case GetUsageType(cbo.SelectedItem.ToString, Me._connections)
                     ' An empty case means the usage type is accepted.
-                    Case DTSFileConnectionUsageType.ExistingFile, DTSFileConnectionUsageType.CreateFile
+                    Case DTSFileConnectionUsageType.FileExists, DTSFileConnectionUsageType.CreateFile
 
                     Case Else
                         'Return Select Connection Manager
@@ -513,7 +513,7 @@ Public Class HttpDownloadFileTaskForm
     Private Sub FileToDownloadStoredLookupEdit_EditValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles FileToDownloadStoredLookupEdit.EditValueChanged
         Try
             Select Case CType(FileToDownloadStoredLookupEdit.GetColumnValue(FileToDownloadStoredLookupEdit.Properties.Columns(0)), ValueStorageEnum)
-                Case ValueStorageEnum.DirectInput
+                Case ValueStorageEnum.Text_Value
                     FileToDownloadLabel.Text = "Enter Path of File To Download:"
                     FileToDownloadVariableCombobox.Visible = False
                     FileToDownloadTextbox.Visible = True
@@ -562,13 +562,13 @@ Public Class HttpDownloadFileTaskForm
     Private Sub LocalFileStorageValueLookupEdit_EditValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles LocalFileStorageValueLookupEdit.EditValueChanged
         Try
             Select Case CType(LocalFileStorageValueLookupEdit.GetColumnValue(LocalFileStorageValueLookupEdit.Properties.Columns(0)), ValueStorageEnum)
-                Case ValueStorageEnum.DirectInput
+                Case ValueStorageEnum.Text_Value
                     LocalFileLabel.Text = "Enter File Path For Local File:"
                     LocalFileConnectionManagerCombobox.Visible = False
                     LocalFileVariablesCombobox.Visible = False
                     LocalFileExpressionTextbox.Visible = False
                     LocalFileTextbox.Visible = True
-                Case ValueStorageEnum.ConnectionManager
+                Case ValueStorageEnum.Connection_Manager
                     LocalFileLabel.Text = "Local File Path Connection Manager:"
                     LocalFileConnectionManagerCombobox.Visible = True
                     ' The list is rebuilt with no selection each time this kind is chosen, so

@@ -99,17 +99,17 @@ Partial Public Class PGPTaskForm
 		'load browse action data
 		Select Case CType(ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)), Enums.PGPTaskActionEnum)
 			'load encryption data
-			Case Enums.PGPTaskActionEnum.Encrypt
+			Case Enums.PGPTaskActionEnum.Encrypt_File
 				' Each action fills its own set of controls, although the same property names are
 				' read. SelectedKeys is read differently for encryption and signing.
 				LoadEncryptionProperties()
 			'load decryption data
-			Case Enums.PGPTaskActionEnum.Decrypt
+			Case Enums.PGPTaskActionEnum.Decrypt_File
 				LoadDecryptionProperties()
 			'load signature data
-			Case Enums.PGPTaskActionEnum.Signing
+			Case Enums.PGPTaskActionEnum.Create_Signature_File
 				LoadSignatureProperties()
-			Case Enums.PGPTaskActionEnum.Verify
+			Case Enums.PGPTaskActionEnum.Verify_File_Signature
 				LoadVerificationProperties()
 		End Select
 	End Sub

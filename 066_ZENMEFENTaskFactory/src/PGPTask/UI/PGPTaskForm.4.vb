@@ -82,7 +82,7 @@ Partial Public Class PGPTaskForm
 		' Column 0 of the action lookup holds the PGPTaskActionEnum value, so this reads the
 		' action from the selected row rather than from the display text.
 		Select Case CType(ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)), PGPTaskActionEnum)
-			Case PGPTaskActionEnum.Encryption
+			Case PGPTaskActionEnum.Encrypt_File
 				'Populate the encryption source file combobox, based on whether it should be populated with variables or file connection managers
 				If EncryptionSourceStoredInVariableCheckbox.Checked Then
 					LoadStringVariablesIntoComboBox(EncryptionSourceFileCombobox, String.Empty, _taskHost.Variables)
@@ -112,7 +112,7 @@ Partial Public Class PGPTaskForm
 				DecryptionPanel.Visible = False
 				VerifySignaturePanel.Visible = False
 
-			Case PGPTaskActionEnum.Decryption
+			Case PGPTaskActionEnum.Decrypt_File
 
 				'Populate the decryption source file combobox, based on whether it should be populated with variables or file connection managers
 				If DecryptionSourceFileIsVariable.Checked Then
@@ -147,7 +147,7 @@ Partial Public Class PGPTaskForm
 
 			' This case shows its panel before filling the comboboxes, while the other cases fill
 			' first. Nothing shown here depends on that order.
-			Case PGPTaskActionEnum.CreateSignature
+			Case PGPTaskActionEnum.Create_Signature_File
 				CreateSignaturePanel.Visible = True
 				EncryptionPanel.Visible = False
 				DecryptionPanel.Visible = False
@@ -172,7 +172,7 @@ Partial Public Class PGPTaskForm
 					LoadFileConnectionManagers(SignaturePrivateKeyFileCombobox, _connections, String.Empty, True)
 				End If
 
-			Case PGPTaskActionEnum.VerifySignature
+			Case PGPTaskActionEnum.Verify_File_Signature
 				CreateSignaturePanel.Visible = False
 				EncryptionPanel.Visible = False
 				DecryptionPanel.Visible = False
@@ -256,13 +256,13 @@ Partial Public Class PGPTaskForm
 		Dim errors As String = String.Empty
 
 		Select Case CType(ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)), PGPTaskActionEnum)
-			Case PGPTaskActionEnum.Encryption
+			Case PGPTaskActionEnum.Encrypt_File
 				errors &= IsValidEncrypt()
-			Case PGPTaskActionEnum.Decryption
+			Case PGPTaskActionEnum.Decrypt_File
 				errors &= IsValidDecrypt()
-			Case PGPTaskActionEnum.CreateSignature
+			Case PGPTaskActionEnum.Create_Signature_File
 				errors &= IsValidCreateSignature()
-			Case PGPTaskActionEnum.VerifySignature
+			Case PGPTaskActionEnum.Verify_File_Signature
 				errors &= IsValidVerifySignature()
 		End Select
 

@@ -24,7 +24,7 @@ Partial Public Class PGPTaskForm
         SharedMethods.SetValue(Executable, "TaskAction", action)
 
         Select Case action
-            Case PGPTaskActionEnum.Encrypt
+            Case PGPTaskActionEnum.Encrypt_File
                 SharedMethods.SetValue(Executable, "SourceFileIsVariable", EncryptionSourceStoredInVariableCheckbox.Checked)
                 SharedMethods.SetValue(Executable, "SourceFile", EncryptionSourceFileCombobox.SelectedItem)
                 SharedMethods.SetValue(Executable, "SourceFileIsSigned", EncryptionSourceFileSignedCheckbox.Checked)
@@ -37,7 +37,7 @@ Partial Public Class PGPTaskForm
                 SharedMethods.SetValue(Executable, "OutputAsAscii", EncryptionOutputAsAsciiCheckbox.Checked)
                 SharedMethods.SetValue(Executable, "UseOldFormat", EncryptionUseOldFormatCheckbox.Checked)
                 SharedMethods.SetValue(Executable, "RemoveSource", EncryptionRemoveSourceFileCheckbox.Checked)
-            Case PGPTaskActionEnum.Decrypt
+            Case PGPTaskActionEnum.Decrypt_File
                 SharedMethods.SetValue(Executable, "SourceFileIsVariable", DecryptionSourceFileIsVariable.Checked)
                 SharedMethods.SetValue(Executable, "SourceFile", DecryptionSourceFileCombobox.SelectedItem)
                 SharedMethods.SetValue(Executable, "DestinationFile", DecryptionDestinationFileCombobox.SelectedItem)
@@ -51,7 +51,7 @@ Partial Public Class PGPTaskForm
                 SharedMethods.SetValue(Executable, "PublicKeyRingIsVariable", DecryptionVerifySignatureIsVariable.Checked)
                 SharedMethods.SetValue(Executable, "VerifySignature", DecryptionVerifySignatureCheckbox.Checked)
                 SharedMethods.SetValue(Executable, "OverwriteExistingFile", DecryptionOverwriteDestinationFile.Checked)
-            Case PGPTaskActionEnum.Sign
+            Case PGPTaskActionEnum.Create_Signature_File
                 SharedMethods.SetValue(Executable, "SourceFileIsVariable", SignatureSourceFileIsVariable.Checked)
                 SharedMethods.SetValue(Executable, "SourceFile", SignatureSourceFileCombobox.SelectedItem)
                 SharedMethods.SetValue(Executable, "DestinationFile", SignatureDestinationFileCombobox.SelectedItem)
@@ -65,7 +65,7 @@ Partial Public Class PGPTaskForm
                 SharedMethods.SetValue(Executable, "OverwriteExistingFile", SignatureDestinationOverwriteFile.Checked)
                 SharedMethods.SetValue(Executable, "OutputAsAscii", SignatureDestinationOutputAsAscii.Checked)
                 SharedMethods.SetValue(Executable, "IncludeFileData", SignatureDestinationIncludeFileData.Checked)
-            Case PGPTaskActionEnum.Verify
+            Case PGPTaskActionEnum.Verify_File_Signature
                 SharedMethods.SetValue(Executable, "SourceFileIsVariable", VerifySourceFileIsVariable.Checked)
                 SharedMethods.SetValue(Executable, "SourceFile", VerifySourceFileCombobox.SelectedItem)
                 ' For Verify, the signature file is stored under DestinationFile.

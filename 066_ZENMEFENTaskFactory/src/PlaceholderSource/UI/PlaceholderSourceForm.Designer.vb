@@ -1,7 +1,7 @@
 Namespace PlaceholderSource.UI
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Class PlaceholderSourceForm
-    Inherits Global.ZENMEFEN.TaskFactory.UI.BaseForm
+    Inherits Global.ZENMEFEN.TaskFactory.BaseForm
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()>
@@ -29,7 +29,7 @@ Partial Class PlaceholderSourceForm
         Me.NumericUpDown1 = New System.Windows.Forms.NumericUpDown()
         Me.Label2 = New System.Windows.Forms.Label()
         Me.LabelControl1 = New DevExpress.XtraEditors.LabelControl()
-        Me.ColumnsEditor1 = New ZENMEFEN.TaskFactory.PlaceholderSource.UI.ColumnsEditor()
+        Me.ColumnsEditor1 = New ZENMEFEN.TaskFactory.ColumnsEditor()
         CType(Me.PanelControl1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.PanelControl1.SuspendLayout()
         CType(Me.IconPictureBox, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -178,6 +178,6 @@ Partial Class PlaceholderSourceForm
     Friend WithEvents NumericUpDown1 As System.Windows.Forms.NumericUpDown
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents ColumnsEditor1 As ZENMEFEN.TaskFactory.PlaceholderSource.UI.ColumnsEditor
+    Friend WithEvents ColumnsEditor1 As ZENMEFEN.TaskFactory.ColumnsEditor
 End Class
 End Namespace

@@ -9,7 +9,7 @@ Imports ZENMEFEN.TaskFactory.PlaceholderSource
 
 Namespace PlaceholderSource.UI
 Public Class PlaceholderSourceForm
-    Inherits ZENMEFEN.TaskFactory.UI.BaseForm
+    Inherits ZENMEFEN.TaskFactory.BaseForm
 
     Private m_Connections As Connections = Nothing
     Private m_Variables As Variables = Nothing
@@ -111,7 +111,7 @@ Public Class PlaceholderSourceForm
 
         For Each col As OutputColumnForPlaceholder In outCols
             Select Case col.ExpressionDataType
-                Case Enums.DataTypeEnum.EMPTY
+                Case CType(0, Enums.DataTypeEnum)
                     message &= String.Format("{0} cannot be set to data type of DT_EMPTY.", col.Name) & vbCrLf
                 Case Else
                     'Do nothing

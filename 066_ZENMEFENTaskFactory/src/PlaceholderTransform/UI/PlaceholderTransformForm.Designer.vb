@@ -1,7 +1,7 @@
 Namespace PlaceholderTransform.UI
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class PlaceholderTransformForm
-    Inherits ZENMEFEN.TaskFactory.UI.BaseForm
+    Inherits ZENMEFEN.TaskFactory.BaseForm
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

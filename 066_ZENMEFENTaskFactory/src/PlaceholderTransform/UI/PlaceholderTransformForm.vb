@@ -8,7 +8,7 @@ Namespace PlaceholderTransform.UI
 ''' metadata; no data settings are shown.
 ''' </summary>
 Public Class PlaceholderTransformForm
-    Inherits ZENMEFEN.TaskFactory.UI.BaseForm
+    Inherits ZENMEFEN.TaskFactory.BaseForm
 
     Private _connections As Connections = Nothing
     Private _variables As Variables = Nothing

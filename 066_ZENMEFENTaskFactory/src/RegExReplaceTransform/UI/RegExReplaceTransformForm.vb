@@ -8,7 +8,7 @@ Namespace RegExReplaceTransform.UI
 ''' key and header text.
 ''' </summary>
 Public Class RegExReplaceTransformForm
-    Inherits ZENMEFEN.TaskFactory.UI.BaseDataCleansingUIForm
+    Inherits ZENMEFEN.TaskFactory.BaseDataCleansingUIForm
 
     Public Sub New(ByVal connections As Connections, ByVal variables As Variables, ByVal metaData As IDTSComponentMetaData100, ByVal serviceProvider As IServiceProvider)
         MyBase.New(connections, variables, metaData, serviceProvider)

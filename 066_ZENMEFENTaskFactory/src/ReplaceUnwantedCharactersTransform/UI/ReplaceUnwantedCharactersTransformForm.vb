@@ -8,7 +8,7 @@ Namespace ReplaceUnwantedCharactersTransform.UI
 ''' differ.
 ''' </summary>
 Public Class ReplaceUnwantedCharactersTransformForm
-    Inherits ZENMEFEN.TaskFactory.UI.BaseDataCleansingUIForm
+    Inherits ZENMEFEN.TaskFactory.BaseDataCleansingUIForm
 
     Public Sub New(ByVal connections As Connections, ByVal variables As Variables, ByVal metaData As IDTSComponentMetaData100, ByVal serviceProvider As IServiceProvider)
         MyBase.New(connections, variables, metaData, serviceProvider)

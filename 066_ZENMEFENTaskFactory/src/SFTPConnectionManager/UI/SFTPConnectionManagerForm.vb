@@ -219,8 +219,8 @@ TryAgain:
 
     Private Sub PopulateAuthenticationModeRadio()
 
-        AuthenticationModeRadio.Properties.Items.Add(New DevExpress.XtraEditors.Controls.RadioGroupItem(Enums.SFTPAuthenticationMode.Password, "By Password"))
-        AuthenticationModeRadio.Properties.Items.Add(New DevExpress.XtraEditors.Controls.RadioGroupItem(Enums.SFTPAuthenticationMode.Key_File, "By Key File"))
+        AuthenticationModeRadio.Properties.Items.Add(New DevExpress.XtraEditors.Controls.RadioGroupItem(Enums.SFTPAuthenticationMode.ByPassword, "By Password"))
+        AuthenticationModeRadio.Properties.Items.Add(New DevExpress.XtraEditors.Controls.RadioGroupItem(Enums.SFTPAuthenticationMode.ByKeyFile, "By Key File"))
 
 
     End Sub
@@ -301,7 +301,7 @@ TryAgain:
 
 
         ' The key file path is required only in Key_File mode. The passphrase may be empty.
-        If CType(AuthenticationModeRadio.EditValue, Enums.SFTPAuthenticationMode) = Enums.SFTPAuthenticationMode.Key_File Then
+        If CType(AuthenticationModeRadio.EditValue, Enums.SFTPAuthenticationMode) = Enums.SFTPAuthenticationMode.ByKeyFile Then
             If String.IsNullOrEmpty(PrivateKeyTextbox.Text.Trim) Then
                 ret &= "Enter the location of the private key" & Environment.NewLine
             End If
@@ -447,7 +447,7 @@ TryAgain:
         With Me.currentConnectionManager
             ' DirectCast throws InvalidCastException if InnerObject is another type. Passwords and
             ' the passphrase are read through this object rather than through Properties.
-            Dim sftpC As Global.SFTPConnectionManager = DirectCast(currentConnectionManager.InnerObject, Global.SFTPConnectionManager)
+            Dim sftpC As ZENMEFEN.TaskFactory.SFTPConnectionManager.SFTPConnectionManager = DirectCast(currentConnectionManager.InnerObject, ZENMEFEN.TaskFactory.SFTPConnectionManager.SFTPConnectionManager)
             ' Setting this raises ConnectionTypeComboBox_EditValueChanged, which adjusts
             ' visibility and may reset the authentication mode before the saved mode is applied
             ' below.
@@ -480,8 +480,8 @@ TryAgain:
             PrivateKeyTextbox.Text = .Properties("KeyFile").GetValue(currentConnectionManager).ToString
 
             'disable min and max dropdowns when sftpprovider
-            SSLVersionLookupEdit.Enabled = CInt(.Properties("ConnectionType").GetValue(currentConnectionManager)) <> Enums.ConnectionTypeEnum.SFTP_Provider__Support_deprecated_SSH_exec_Ciphers_
-            MaxSSLVersionLookupEdit.Enabled = CInt(.Properties("ConnectionType").GetValue(currentConnectionManager)) <> Enums.ConnectionTypeEnum.SFTP_Provider__Support_deprecated_SSH_exec_Ciphers_
+            SSLVersionLookupEdit.Enabled = CInt(.Properties("ConnectionType").GetValue(currentConnectionManager)) <> Enums.ConnectionTypeEnum.SFTP__SSH_FTP_LEGACY
+            MaxSSLVersionLookupEdit.Enabled = CInt(.Properties("ConnectionType").GetValue(currentConnectionManager)) <> Enums.ConnectionTypeEnum.SFTP__SSH_FTP_LEGACY
             ' This is read last. If an earlier line throws, OldConnectionName stays empty and
             ' saving generates a new unique name.
             OldConnectionName = .Properties("Name").GetValue(currentConnectionManager).ToString
@@ -500,7 +500,7 @@ TryAgain:
 
         Try
             Dim connectiontype As Enums.ConnectionTypeEnum = Me.ConnectionTypeComboBox.GetColumnValue(ConnectionTypeComboBox.Properties.Columns(0))
-            If connectiontype = Enums.ConnectionTypeEnum.SFTP_Provider__Support_deprecated_SSH_exec_Ciphers_ OrElse connectiontype = Enums.ConnectionTypeEnum.SECURE_FTP_using_AUTH_TLS_SSL Then
+            If connectiontype = Enums.ConnectionTypeEnum.SFTP__SSH_FTP_LEGACY OrElse connectiontype = Enums.ConnectionTypeEnum.FTPES__FTP_over_explicit_TLS_or_SSL Then
                 PassiveModeCheckbox.Visible = False
                 IgnoreServerIPCheckbox.Visible = False
                 AuthenticationModeRadio.Properties.Items(1).Enabled = True
@@ -510,13 +510,13 @@ TryAgain:
                 AuthenticationModeRadio.Properties.Items(1).Enabled = False
                 ' This switches back to Password so a key-file setting cannot remain under a type
                 ' that disables it.
-                AuthenticationModeRadio.EditValue = Enums.SFTPAuthenticationMode.Password
+                AuthenticationModeRadio.EditValue = Enums.SFTPAuthenticationMode.ByPassword
             End If
 
             ' The SSL version range applies to every type except the SFTP provider. This is the
             ' same rule as in LoadSavedDataIntoForm.
-            SSLVersionLookupEdit.Enabled = connectiontype <> Enums.ConnectionTypeEnum.SFTP_Provider__Support_deprecated_SSH_exec_Ciphers_
-            MaxSSLVersionLookupEdit.Enabled = connectiontype <> Enums.ConnectionTypeEnum.SFTP_Provider__Support_deprecated_SSH_exec_Ciphers_
+            SSLVersionLookupEdit.Enabled = connectiontype <> Enums.ConnectionTypeEnum.SFTP__SSH_FTP_LEGACY
+            MaxSSLVersionLookupEdit.Enabled = connectiontype <> Enums.ConnectionTypeEnum.SFTP__SSH_FTP_LEGACY
 
         Catch ex As Exception
 
@@ -554,7 +554,7 @@ TryAgain:
 
         ' This compares the enum value rather than the index, so it still holds if EditValue is
         ' set in code before a row is selected.
-        If CInt(AuthenticationModeRadio.EditValue) = Enums.SFTPAuthenticationMode.Password Then
+        If CInt(AuthenticationModeRadio.EditValue) = Enums.SFTPAuthenticationMode.ByPassword Then
             PasswordLabel.Text = "Password:"
             PasswordTextbox.Visible = True
             PrivateKeyTextbox.Visible = False

@@ -106,13 +106,13 @@ Public Class SFTPTaskForm
 
       ' The local overwrite option is enabled only for these two actions. Its flag is still saved
       ' whatever the action.
-      If taskAction = TaskActionEnum.Download_files OrElse taskAction = TaskActionEnum.Include_subdirectories Then
+      If taskAction = TaskActionEnum.Download_file_from_server OrElse taskAction = TaskActionEnum.Download_directory_from_server Then
         disableOverwrite = True
-      ElseIf taskAction = TaskActionEnum.Delete_directory OrElse taskAction = TaskActionEnum.Delete_file OrElse _
-        taskAction = TaskActionEnum.Make_directory OrElse taskAction = TaskActionEnum.Check_file_exists _
-        OrElse taskAction = TaskActionEnum.Get_files_list_from_directory OrElse _
-        taskAction = TaskActionEnum.Get_files_list_from_server OrElse _
-        taskAction = TaskActionEnum.Delete_files_from_server Then
+      ElseIf taskAction = TaskActionEnum.Delete_directory_on_server OrElse taskAction = TaskActionEnum.Delete_file_on_server OrElse _
+        taskAction = TaskActionEnum.Create_directory_on_server OrElse taskAction = TaskActionEnum.Check_if_file_exists_on_server _
+        OrElse taskAction = TaskActionEnum.Get_list_of_files OrElse _
+        taskAction = TaskActionEnum.Get_list_of_files_with_metadata OrElse _
+        taskAction = TaskActionEnum.Delete_directory_files_on_server Then
         LocalGroupControl.Enabled = False
       End If
       OverwriteLabel.Enabled = disableOverwrite
@@ -157,7 +157,7 @@ Public Class SFTPTaskForm
 
     Dim action As TaskActionEnum = CType(TaskActionComboBox.GetColumnValue(TaskActionComboBox.Properties.Columns(0)), TaskActionEnum)
 
-    If action = TaskActionEnum.Make_directory Then
+    If action = TaskActionEnum.Create_directory_on_server Then
       RemoteDirectoryLabel.Text = "Directory to create on server:"
       OverwriteRemoteLabel.Enabled = False
       RemoteDirectoryTextbox.Tag = enterTheDirectoryText
@@ -166,14 +166,14 @@ Public Class SFTPTaskForm
       ' files and folders.
       m_BrowserType = FTPBrowser.BrowserTypeEnum.Folders_Only
       LocalGroupControl.Enabled = False
-    ElseIf action = TaskActionEnum.Delete_directory Then
+    ElseIf action = TaskActionEnum.Delete_directory_on_server Then
       RemoteDirectoryLabel.Text = "Directory to delete on the server:"
       OverwriteRemoteLabel.Enabled = False
       RemoteDirectoryTextbox.Tag = enterTheDirectoryText
       RemoteDirectoryVariableComboBox.Tag = selectVariableDirectoryText
       m_BrowserType = FTPBrowser.BrowserTypeEnum.Folders_Only
       LocalGroupControl.Enabled = False
-    ElseIf action = TaskActionEnum.Delete_files_from_server Then
+    ElseIf action = TaskActionEnum.Delete_directory_files_on_server Then
       RemoteDirectoryLabel.Text = "Directory to delete files on server:"
       OverwriteRemoteLabel.Enabled = False
       RemoteDirectoryTextbox.Tag = enterTheDirectoryText
@@ -182,14 +182,14 @@ Public Class SFTPTaskForm
       FileFilterTextbox.Enabled = True
       FilterLabel.Enabled = True
       LocalGroupControl.Enabled = False
-    ElseIf action = TaskActionEnum.Delete_file Then
+    ElseIf action = TaskActionEnum.Delete_file_on_server Then
       RemoteDirectoryLabel.Text = "File to delete on the server:"
       OverwriteRemoteLabel.Enabled = False
       RemoteDirectoryTextbox.Tag = enterTheFileText
       RemoteDirectoryVariableComboBox.Tag = selectVariableFileText
       LocalGroupControl.Enabled = False
       m_BrowserType = FTPBrowser.BrowserTypeEnum.Files_And_Folders
-    ElseIf action = TaskActionEnum.Check_file_exists Then
+    ElseIf action = TaskActionEnum.Check_if_file_exists_on_server Then
       RemoteDirectoryLabel.Text = "File to check on the server:"
       OverwriteRemoteLabel.Visible = Me.Enabled
       RemoteDirectoryTextbox.Tag = enterTheFileText
@@ -204,7 +204,7 @@ Public Class SFTPTaskForm
       m_VariableDatatype = TypeCode.Boolean
       LoadTypedVariableToComboBoxes(m_VariableDatatype)
       LocalGroupControl.Enabled = False
-    ElseIf action = TaskActionEnum.Get_files_list_from_directory OrElse action = TaskActionEnum.Get_files_list_from_server Then
+    ElseIf action = TaskActionEnum.Get_list_of_files OrElse action = TaskActionEnum.Get_list_of_files_with_metadata Then
       RemoteDirectoryLabel.Text = "Directory location on server:"
       OverwriteRemoteLabel.Enabled = False
       RemoteDirectoryTextbox.Tag = enterTheFileText
@@ -219,7 +219,7 @@ Public Class SFTPTaskForm
       m_VariableDatatype = TypeCode.Object
       LoadTypedVariableToComboBoxes(m_VariableDatatype)
       LocalGroupControl.Enabled = False
-    ElseIf action = TaskActionEnum.Include_subdirectories Then
+    ElseIf action = TaskActionEnum.Download_directory_from_server Then
       RemoteDirectoryLabel.Text = "Directory location on server:"
       LeaveBlankLabel.Visible = True
       OverwriteRemoteLabel.Enabled = False
@@ -233,14 +233,14 @@ Public Class SFTPTaskForm
       IncludeLocalSubdirectoriesCheckbox.Enabled = False
       IncludeLocalSubdirectoriesLabel.Enabled = False
       LocalGroupControl.Enabled = True
-    ElseIf action = TaskActionEnum.Download_files Then
+    ElseIf action = TaskActionEnum.Download_file_from_server Then
       RemoteDirectoryLabel.Text = "File to download from server:"
       OverwriteRemoteLabel.Enabled = False
       RemoteDirectoryTextbox.Tag = enterTheFileText
       RemoteDirectoryVariableComboBox.Tag = selectVariableFileText
       m_BrowserType = FTPBrowser.BrowserTypeEnum.Files_And_Folders
       LocalGroupControl.Enabled = True
-    ElseIf action = TaskActionEnum.Send_files Then
+    ElseIf action = TaskActionEnum.Upload_file_to_server Then
       RemoteDirectoryLabel.Text = "Directory on server to upload file:"
       LeaveBlankLabel.Visible = True
       OverwriteRemoteFileCheckbox.Visible = True
@@ -257,7 +257,7 @@ Public Class SFTPTaskForm
       RemoteDirectoryTextbox.Tag = enterTheDirectoryOptionalText
       RemoteDirectoryVariableComboBox.Tag = selectVariableDirectoryOptionalText
       m_BrowserType = FTPBrowser.BrowserTypeEnum.Folders_Only
-    ElseIf action = TaskActionEnum.Get_directory_listing Then
+    ElseIf action = TaskActionEnum.Upload_directory_to_server Then
       RemoteDirectoryLabel.Text = "Directory location on server:"
       LeaveBlankLabel.Visible = True
       OverwriteRemoteFileCheckbox.Enabled = True
@@ -382,7 +382,7 @@ Public Class SFTPTaskForm
     ' enum's zero value, and the remaining checks still run, so all messages are gathered into
     ' one.
     Dim action As TaskActionEnum = CType(TaskActionComboBox.GetColumnValue(TaskActionComboBox.Properties.Columns(0)), TaskActionEnum)
-    If action = TaskActionEnum.Include_subdirectories OrElse action = TaskActionEnum.Download_files OrElse action = TaskActionEnum.Get_directory_listing OrElse action = TaskActionEnum.Send_files Then
+    If action = TaskActionEnum.Download_directory_from_server OrElse action = TaskActionEnum.Download_file_from_server OrElse action = TaskActionEnum.Upload_directory_to_server OrElse action = TaskActionEnum.Upload_file_to_server Then
       If LocalPathVariableCheckBox.Checked Then
         If LocalVariableNameComboBox.SelectedItem.ToString() = SelectNewVariable Then
           emptyFields += "Select the local path variable" & Environment.NewLine
@@ -392,7 +392,7 @@ Public Class SFTPTaskForm
           emptyFields += "Select the local connection manager" & Environment.NewLine
         End If
       End If
-      If action = TaskActionEnum.Download_files Then
+      If action = TaskActionEnum.Download_file_from_server Then
         If RemotePathStoredInVariableCheckbox.Checked Then
           If Me.RemoteDirectoryVariableComboBox.SelectedItem Is Nothing OrElse Me.RemoteDirectoryVariableComboBox.SelectedItem.ToString.Length = 0 Then
             emptyFields += "Select the file to download from server" & Environment.NewLine
@@ -405,7 +405,7 @@ Public Class SFTPTaskForm
       End If
     End If
 
-    If action = TaskActionEnum.Check_file_exists Then
+    If action = TaskActionEnum.Check_if_file_exists_on_server Then
       If RemotePathStoredInVariableCheckbox.Checked Then
         If Me.RemoteDirectoryVariableComboBox.SelectedItem Is Nothing OrElse Me.RemoteDirectoryVariableComboBox.SelectedItem.ToString.Length = 0 Then
           emptyFields += "Select the variable that contains the file to check on the server" & Environment.NewLine
@@ -423,7 +423,7 @@ Public Class SFTPTaskForm
         emptyFields += "Select the variable that will contain the result of the file check" & Environment.NewLine
       End If
     End If
-    If action = TaskActionEnum.Get_files_list_from_directory Then
+    If action = TaskActionEnum.Get_list_of_files Then
       If FileExistsVariableCombobox.SelectedItem.ToString = SelectNewVariable OrElse FileExistsVariableCombobox.SelectedItem.ToString = CreateNewVariable Then
         emptyFields += "Select the variable that will contain the result of the get files list" & Environment.NewLine
       End If
@@ -440,7 +440,7 @@ Public Class SFTPTaskForm
     If RemoteConnectionManagerComboBox.SelectedItem.ToString() = SelectConnectionManager Then
       emptyFields += "Select the remote connection manager" & Environment.NewLine
     End If
-    If action = TaskActionEnum.Make_directory OrElse action = TaskActionEnum.Delete_directory OrElse action = TaskActionEnum.Delete_file Then
+    If action = TaskActionEnum.Create_directory_on_server OrElse action = TaskActionEnum.Delete_directory_on_server OrElse action = TaskActionEnum.Delete_file_on_server Then
       If RemotePathStoredInVariableCheckbox.Checked Then
         If Me.RemoteDirectoryVariableComboBox.SelectedItem Is Nothing OrElse Me.RemoteDirectoryVariableComboBox.SelectedItem.ToString.Length = 0 Then
           emptyFields += "Select the Remote directory variable" & Environment.NewLine
@@ -486,11 +486,11 @@ Public Class SFTPTaskForm
     ' One IncludeSubdirectories property takes its value from the local checkbox for
     ' Get_directory_listing and from the remote one for Include_subdirectories. LoadProperties
     ' maps it back the same way. Other actions leave the stored value as it was.
-    If action = TaskActionEnum.Get_directory_listing Then
+    If action = TaskActionEnum.Upload_directory_to_server Then
       SharedMethods.SetValue(Me.m_TaskHost, "IncludeSubdirectories", Me.IncludeLocalSubdirectoriesCheckbox.Checked)
-    ElseIf action = TaskActionEnum.Include_subdirectories Then
+    ElseIf action = TaskActionEnum.Download_directory_from_server Then
       SharedMethods.SetValue(Me.m_TaskHost, "IncludeSubdirectories", Me.IncludeRemoteSubdirectoriesCheckbox.Checked)
-    ElseIf action = TaskActionEnum.Rename_file OrElse action = TaskActionEnum.Send_files Then
+    ElseIf action = TaskActionEnum.Rename_file OrElse action = TaskActionEnum.Upload_file_to_server Then
       ' For these actions the filter textbox is relabelled as the new file name in
       ' SetVisibleControls. Its text is therefore saved under NewFileName as well as under
       ' FileFilter above.
@@ -627,9 +627,9 @@ Public Class SFTPTaskForm
     ' If no action is stored, the lookup returns Nothing and CType turns it into the enum's zero
     ' value. The branches below then run against that value.
     Dim action As TaskActionEnum = CType(TaskActionComboBox.GetColumnValue(TaskActionComboBox.Properties.Columns(0)), TaskActionEnum)
-    If action = TaskActionEnum.Get_directory_listing Then
+    If action = TaskActionEnum.Upload_directory_to_server Then
       Me.IncludeLocalSubdirectoriesCheckbox.Checked = System.Convert.ToBoolean(SharedMethods.GetProperty(Me.m_TaskHost, "IncludeSubdirectories"))
-    ElseIf action = TaskActionEnum.Include_subdirectories Then
+    ElseIf action = TaskActionEnum.Download_directory_from_server Then
       Me.IncludeRemoteSubdirectoriesCheckbox.Checked = System.Convert.ToBoolean(SharedMethods.GetProperty(Me.m_TaskHost, "IncludeSubdirectories"))
     End If
     If action = TaskActionEnum.Rename_file Then
@@ -813,7 +813,7 @@ Public Class SFTPTaskForm
           ' stays in the textbox even if the browser is cancelled. Other connection types start
           ' from the blank path.
           If Me.RemoteDirectoryTextbox.Text.Trim().Length = 0 Then
-            If remoteConnection.ConnectionType = ZENMEFEN.TaskFactory.SFTP.ConnectionType.Unix Then
+            If remoteConnection.ConnectionType = ZENMEFEN.TaskFactory.SFTP.ConnectionType.SFTP__SSH_FTP Then
               RemoteDirectoryTextbox.Text = "/"
             End If
           End If

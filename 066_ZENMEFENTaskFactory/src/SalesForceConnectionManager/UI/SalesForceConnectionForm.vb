@@ -35,7 +35,7 @@ Public Class SalesForceConnectionForm
             Else
 
                 ' If everything sucessful, connect
-                Dim test As New SalesForceConnection(SharedMethods.IsNet45Installed())
+                Dim test As New SalesForceConnection(ZENMEFEN.TaskFactory.SharedMethods.IsNet45Installed())
                 test.UserName = UsernameTextbox.Text
                 test.Password = PasswordTextbox.Text
                 ' GetValidationMessage does not check the timeout. The Validating handler keeps

@@ -345,7 +345,7 @@ Public Class SalesForceDestinationForm
                 LoadAssignmentRules(GetConnectionManagerFromRuntimeConnection("SALESFORCE", _dtsObject))
             End If
 
-            If DirectCast(ActionLookupEdit.EditValue, SalesForceActionTypesEnum) = SalesForceActionTypesEnum.Delete_Data Then
+            If DirectCast(ActionLookupEdit.EditValue, SalesForceActionTypesEnum) = SalesForceActionTypesEnum.Delete Then
                 DeleteWarningLabel.Visible = True
             End If
 
@@ -432,13 +432,13 @@ Public Class SalesForceDestinationForm
             ActionLookupEdit.EditValue = action
 
             Select Case action
-                Case SalesForceActionTypesEnum.Upsert_Data
+                Case SalesForceActionTypesEnum.Upsert
                     RelationshipNameColumn.Visible = True
                     ReferenceObjectColumn.Visible = True
                     ExternalIDColumn.Visible = True
                     LoadReferenceAvailableFields()
 
-                Case SalesForceActionTypesEnum.Delete_Data
+                Case SalesForceActionTypesEnum.Delete
                     AssignmentRulesComboBoxEdit.Enabled = False
             End Select
         End If
@@ -452,14 +452,14 @@ Public Class SalesForceDestinationForm
             End If
 
             ' Bulk concurrency applies only outside batch mode.
-            If mode <> SalesForceDestinationMode.Send_Records_In_Batches Then
+            If mode <> SalesForceDestinationMode.Normal Then
                 BulkConcurrencyModeLookupEdit.Enabled = True
             End If
         End If
 
         If ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)) IsNot Nothing Then
             If _dtsObject.CustomPropertyCollection("UpsertExternalID").Value.ToString.Length > 0 Then
-                If CType(ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)), SalesForceActionTypesEnum) = SalesForceActionTypesEnum.Upsert_Data Then
+                If CType(ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)), SalesForceActionTypesEnum) = SalesForceActionTypesEnum.Upsert Then
                     'Add desc to list and values will come in later after cbchanged event fired
                     UpsertExternalIDCombobox.Properties.Items.Add(_dtsObject.CustomPropertyCollection("UpsertExternalID").Value)
                     ' The list was empty, so index 0 is the saved ID. LoadUpsertExternalIDs
@@ -584,7 +584,7 @@ Public Class SalesForceDestinationForm
                 Exit Sub
             End If
 
-            If actionMode.Value = SalesForceActionTypesEnum.Upsert_Data Then
+            If actionMode.Value = SalesForceActionTypesEnum.Upsert Then
                 Dim upsertExternalID As String = String.Empty
                 If UpsertExternalIDCombobox.EditValue IsNot Nothing Then
                     upsertExternalID = UpsertExternalIDCombobox.EditValue.ToString.Trim
@@ -801,7 +801,7 @@ Public Class SalesForceDestinationForm
         Dim batchSize As Integer = 0
         Dim batchUpperLimit As Integer = BATCH_RECORD_LIMIT
 
-        If CType(ProcessModeLookupEdit.EditValue, SalesForceDestinationMode) = SalesForceDestinationMode.Send_Records_In_Bulk_Mode OrElse CType(ProcessModeLookupEdit.EditValue, SalesForceDestinationMode) = SalesForceDestinationMode.Send_Records_Sequentially Then
+        If CType(ProcessModeLookupEdit.EditValue, SalesForceDestinationMode) = SalesForceDestinationMode.Bulk OrElse CType(ProcessModeLookupEdit.EditValue, SalesForceDestinationMode) = SalesForceDestinationMode.Normal Then
             batchUpperLimit = RECORD_LIMIT_BULK_MODE
         End If
 
@@ -842,12 +842,12 @@ Public Class SalesForceDestinationForm
                 LoadInputColumnsComboBox()
                 InitializeGridView()
 
-                If action = SalesForceActionTypesEnum.Upsert_Data Then LoadReferenceAvailableFields()
+                If action = SalesForceActionTypesEnum.Upsert Then LoadReferenceAvailableFields()
 
                 If changedSfObject.ToLower = LEAD_OBJECT OrElse changedSfObject.ToLower = CASE_OBJECT OrElse changedSfObject.ToLower = ACCOUNT_OBJECT Then
                     AssignmentRulesComboBoxEdit.Enabled = SetAssignmentRules(changedSfObject)
                 ElseIf changedSfObject.ToLower = ACCOUNT_OBJECT Then
-                    AssignmentRulesComboBoxEdit.Enabled = SetAssignmentRules(changedSfObject) And (action = SalesForceActionTypesEnum.Update_Data)
+                    AssignmentRulesComboBoxEdit.Enabled = SetAssignmentRules(changedSfObject) And (action = SalesForceActionTypesEnum.Update)
                 Else
                     AssignmentRulesComboBoxEdit.Enabled = False
                 End If
@@ -898,7 +898,7 @@ Public Class SalesForceDestinationForm
                     SFObject = ObjectComboBox.EditValue.ToString.Trim
                 End If
 
-                If action = SalesForceActionTypesEnum.Upsert_Data Then
+                If action = SalesForceActionTypesEnum.Upsert Then
                     LoadUpsertExternalIDs()
                     LoadReferenceAvailableFields()
                     RelationshipNameColumn.Visible = True
@@ -921,7 +921,7 @@ Public Class SalesForceDestinationForm
                     ReferenceObjectColumn.Visible = False
                     ExternalIDColumn.Visible = False
                     UpsertExternalIDCombobox.Enabled = False
-                    If action = SalesForceActionTypesEnum.Delete_Data Then
+                    If action = SalesForceActionTypesEnum.Delete Then
                         ObjectComboBox.Enabled = False
                         DeleteWarningLabel.Visible = True
                         AssignmentRulesComboBoxEdit.Enabled = False
@@ -1007,7 +1007,7 @@ Public Class SalesForceDestinationForm
     ''' </summary>
     Private Sub LoadUpsertExternalIDs()
         Try
-            If CType(ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)), SalesForceActionTypesEnum) = SalesForceActionTypesEnum.Upsert_Data Then
+            If CType(ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)), SalesForceActionTypesEnum) = SalesForceActionTypesEnum.Upsert Then
 
                 If ObjectComboBox.SelectedItem IsNot Nothing Then
                     Dim objDesc = GetObjectDescriptionFromSalesForce(ObjectComboBox.SelectedItem.ToString)
@@ -1033,7 +1033,7 @@ Public Class SalesForceDestinationForm
     End Sub
 
     Private Sub ObjectComboBox_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ObjectComboBox.SelectedIndexChanged
-        If CType(ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)), SalesForceActionTypesEnum) = SalesForceActionTypesEnum.Upsert_Data Then
+        If CType(ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)), SalesForceActionTypesEnum) = SalesForceActionTypesEnum.Upsert Then
             LoadUpsertExternalIDs()
         End If
     End Sub
@@ -1074,7 +1074,7 @@ Public Class SalesForceDestinationForm
                 InitializeGridView()
 
                 If ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)) IsNot Nothing Then
-                    If CType(ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)), SalesForceActionTypesEnum) = SalesForceActionTypesEnum.Upsert_Data Then
+                    If CType(ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)), SalesForceActionTypesEnum) = SalesForceActionTypesEnum.Upsert Then
                         LoadUpsertExternalIDs()
                         LoadReferenceAvailableFields()
                     End If
@@ -1101,7 +1101,7 @@ Public Class SalesForceDestinationForm
     ''' <param name="e"></param>
     Private Sub ProcessModeLookupEdit_EditValueChanged(sender As Object, e As EventArgs) Handles ProcessModeLookupEdit.EditValueChanged
         ' Bulk and sequential modes share the 10,000 limit.
-        If CType(ProcessModeLookupEdit.EditValue, SalesForceDestinationMode) = SalesForceDestinationMode.Send_Records_In_Bulk_Mode OrElse CType(ProcessModeLookupEdit.EditValue, SalesForceDestinationMode) = SalesForceDestinationMode.Send_Records_Sequentially Then
+        If CType(ProcessModeLookupEdit.EditValue, SalesForceDestinationMode) = SalesForceDestinationMode.Bulk OrElse CType(ProcessModeLookupEdit.EditValue, SalesForceDestinationMode) = SalesForceDestinationMode.Normal Then
             BatchSizeLabel.Text = "10,000 or less"
             BulkConcurrencyModeLookupEdit.Enabled = True
         Else

@@ -85,7 +85,7 @@ Partial Public Class SalesForceSourceForm
         ShowLoading(String.Empty, "Loading SalesForce Objects...")
         Dim SalesForceConnection As SalesForceConnection = Nothing
         Try
-            SalesForceConnection = GetConnectionFromConnectionManager(_selectedConnectionManager)
+            SalesForceConnection = SalesForceConnectionManager.SharedMethods.GetConnectionFromConnectionManager(_selectedConnectionManager)
 
             ' The list is cleared before the remote call, so a failure leaves it empty.
             ObjectComboBox.Properties.Items.Clear()
@@ -229,7 +229,7 @@ Partial Public Class SalesForceSourceForm
             If (_describeObjectResults.ContainsKey(objectName)) Then
                 Return _describeObjectResults(objectName)
             Else
-                SalesForceConnection = GetConnectionFromConnectionManager(GetConnectionManagerByName(ConnectionComboBox.EditValue.ToString, _connections))
+                SalesForceConnection = SalesForceConnectionManager.SharedMethods.GetConnectionFromConnectionManager(GetConnectionManagerByName(ConnectionComboBox.EditValue.ToString, _connections))
                 Dim d As DescribeSObjectResult = GetConnection(SalesForceConnection).describeSObject(objectName)
                 _describeObjectResults.Add(objectName, d)
                 Return d
@@ -360,7 +360,7 @@ Partial Public Class SalesForceSourceForm
 
         Dim salesForceConnection As SalesForceConnection = Nothing
         Try
-            salesForceConnection = GetConnectionFromConnectionManager(GetConnectionManagerByName(ConnectionComboBox.EditValue.ToString, _connections))
+            salesForceConnection = SalesForceConnectionManager.SharedMethods.GetConnectionFromConnectionManager(GetConnectionManagerByName(ConnectionComboBox.EditValue.ToString, _connections))
 
             Dim binding As SforceService = GetConnection(salesForceConnection)
             Dim previewRows As Int32 = Convert.ToInt32(PreviewRowsTextbox.Text)
@@ -748,7 +748,7 @@ Partial Public Class SalesForceSourceForm
                 Me.SaveConnectionManager(_connections(ConnectionComboBox.SelectedItem.ToString), "SALESFORCE", TaskUIMetaDatasss)
 
                 'Setup up the component
-                SalesForceConnection = GetConnectionFromConnectionManager(GetConnectionManagerByName(ConnectionComboBox.EditValue.ToString, _connections))
+                SalesForceConnection = SalesForceConnectionManager.SharedMethods.GetConnectionFromConnectionManager(GetConnectionManagerByName(ConnectionComboBox.EditValue.ToString, _connections))
 
                 Dim binding As SforceService = GetConnection(SalesForceConnection)
                 binding.QueryOptionsValue = New QueryOptions

@@ -1,7 +1,7 @@
 Namespace SharepointDestination.UI
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class SharepointDestinationForm
-    Inherits ZENMEFEN.TaskFactory.UI.MappedColumnsBaseForm
+    Inherits ZENMEFEN.TaskFactory.MappedColumnsBaseForm
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

@@ -197,7 +197,7 @@ Public Partial Class SurrogateKeyTransformForm
 
             ' Reset mode checks seed and increment. Database mode checks the connection, max
             ' value, table and increment, but not the seed.
-            If CType(CounterOptionRadioGroup.EditValue, Integer) = TaskFactory.Enums.SurrogateKeyExecutionMode.ResetCounterAfterRun Then
+            If CType(CounterOptionRadioGroup.EditValue, Integer) = TaskFactory.Enums.SurrogateKeyExecutionMode.ResetCounter Then
 
                 ' SEED INPUT VALIDATION
                 If SeedRadioGroup.EditValue.ToString = "Text" Then
@@ -719,7 +719,7 @@ Public Partial Class SurrogateKeyTransformForm
 
             ' Reset mode disables every database control. The other mode enables them and also the
             ' reset checkbox.
-            If CType(CounterOptionRadioGroup.EditValue, Integer) = TaskFactory.Enums.SurrogateKeyExecutionMode.ResetCounterAfterRun Then
+            If CType(CounterOptionRadioGroup.EditValue, Integer) = TaskFactory.Enums.SurrogateKeyExecutionMode.ResetCounter Then
                 ConnectionManagerCombobox.Enabled = False
                 TableTextbox.Enabled = False
                 CreateTableButton.Enabled = False

@@ -38,7 +38,7 @@ Partial Class TerminatorDestinationForm
         Me.chkUnicode = New System.Windows.Forms.CheckBox()
         Me.XtraTabControl1 = New DevExpress.XtraTab.XtraTabControl()
         Me.XtraTabPage1 = New DevExpress.XtraTab.XtraTabPage()
-        Me.ColumnsEditor1 = New ZENMEFEN.TaskFactory.TerminatorDestination.UI.ColumnsEditor()
+        Me.ColumnsEditor1 = New ZENMEFEN.TaskFactory.ColumnsEditor()
         Me.XtraTabPage2 = New DevExpress.XtraTab.XtraTabPage()
         Me.GroupBox1 = New System.Windows.Forms.GroupBox()
         CType(Me.PanelControl1, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -313,6 +313,6 @@ Partial Class TerminatorDestinationForm
     Friend WithEvents XtraTabPage1 As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents XtraTabPage2 As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
-    Friend WithEvents ColumnsEditor1 As ZENMEFEN.TaskFactory.TerminatorDestination.UI.ColumnsEditor
+    Friend WithEvents ColumnsEditor1 As ZENMEFEN.TaskFactory.ColumnsEditor
 End Class
 End Namespace

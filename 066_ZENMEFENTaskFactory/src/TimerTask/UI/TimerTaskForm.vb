@@ -168,7 +168,7 @@ Public Class TimerTaskForm
             End If
         End If
 
-        SetRadioButtonOnForm(Enums.TimerType.Pause_for_an_amount_of_time)
+        SetRadioButtonOnForm(Enums.TimerType.PauseFor)
         EnableAndDisableFormControls()
 
     End Sub
@@ -187,16 +187,16 @@ Public Class TimerTaskForm
             ' Column 0 is the hidden Value column, so the enum value is saved, not its display
             ' text. Column order set in CreateDateTimeComboBox must stay.
             SharedMethods.SetValue(_taskHost, "TimerFrom", TimerFromComboBox.GetColumnValue(TimerFromComboBox.Properties.Columns(0)))
-            SharedMethods.SetValue(_taskHost, "TimerOption", Op.Pause_for_an_amount_of_time)
+            SharedMethods.SetValue(_taskHost, "TimerOption", Op.PauseFor)
 
         ElseIf ExactDateRB.Checked Then
             Dim dateAndTime As String = Me.ExactDateEdit.DateTime.Date.ToShortDateString & " " & ExactTimeEdit.Time.ToLongTimeString
             SharedMethods.SetValue(_taskHost, "TimerDateTime", dateAndTime)
-            SharedMethods.SetValue(_taskHost, "TimerOption", Op.Pause_until_a_specific_date_and_time)
+            SharedMethods.SetValue(_taskHost, "TimerOption", Op.ExactDateTime)
 
         ElseIf VariableRB.Checked Then
             SharedMethods.SetValue(_taskHost, "TimerVariable", Me.DateTimeVariableComboBox.SelectedItem)
-            SharedMethods.SetValue(_taskHost, "TimerOption", Op.Pause_until_the_time_specified_by_variable)
+            SharedMethods.SetValue(_taskHost, "TimerOption", Op.DateTimeVariable)
         End If
 
     End Sub
@@ -285,15 +285,15 @@ Public Class TimerTaskForm
 
     Private Sub SetRadioButtonOnForm(ByVal timerType As Enums.TimerType)
         Select Case timerType
-            Case Enums.TimerType.Pause_for_an_amount_of_time
+            Case Enums.TimerType.PauseFor
                 Me.PauseForRB.Checked = True
                 Me.ExactDateRB.Checked = False
                 Me.VariableRB.Checked = False
-            Case Enums.TimerType.Pause_until_a_specific_date_and_time
+            Case Enums.TimerType.ExactDateTime
                 Me.PauseForRB.Checked = False
                 Me.ExactDateRB.Checked = True
                 Me.VariableRB.Checked = False
-            Case Enums.TimerType.Pause_until_the_time_specified_by_variable
+            Case Enums.TimerType.DateTimeVariable
                 Me.PauseForRB.Checked = False
                 Me.ExactDateRB.Checked = False
                 Me.VariableRB.Checked = True

@@ -1,7 +1,7 @@
 Namespace TrimPlusTransform.UI
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class TrimPlusTransformForm
-    Inherits ZENMEFEN.TaskFactory.UI.BaseDataCleansingUIForm
+    Inherits ZENMEFEN.TaskFactory.BaseDataCleansingUIForm
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

@@ -37,7 +37,7 @@ Public Class TrimPlusTransformForm
             Catch ex As Exception
                 ' Any failure while filling the header shows its message and then closes the form,
                 ' so it does not stay open half set up.
-                ZENMEFEN.TaskFactory.Common.MessageHandler.ShowErrorMessage(ex.Message, "Error", Me, False)
+                ZENMEFEN.TaskFactory.MessageHandler.ShowErrorMessage(ex.Message, "Error", Me, False)
                 Me.Close()
             End Try
 

@@ -72,7 +72,7 @@ Namespace UpsertDestinationTask.UI
 
             Dim updateMethod As Enums.UpsertMethod = CType(DirectCast(UpsertMethodCombobox.SelectedItem, ListItem).Value, Enums.UpsertMethod)
             'Row flag method
-            If updateMethod = Enums.UpsertMethod.RowFlagMethod Then
+            If updateMethod = Enums.UpsertMethod.RowFlagCompare Then
                 If RowFlagColumnCombobox.SelectedItem.ToString = SelectRowFlagColumn Then
                     MessageHandler.ShowMessage("Please select the Row Flag Column from Source", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                     Me.XtraTabControl1.SelectedTabPage = Me.GeneralTabPage
@@ -139,7 +139,7 @@ Namespace UpsertDestinationTask.UI
                 End Try
             End If
             ' In Variable access mode the placeholder entry counts as no variable chosen.
-            If (CType(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value, Enums.UpsertAccessModeEnum) = Enums.UpsertAccessModeEnum.Variable AndAlso TableVariableCombobox.SelectedItem.ToString = SelectNewVariable) Then
+            If (CType(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value, Enums.UpsertAccessModeEnum) = Enums.UpsertAccessModeEnum.TableFromVariable AndAlso TableVariableCombobox.SelectedItem.ToString = SelectNewVariable) Then
                 Dim res As DialogResult = MessageHandler.ShowMessage("You must select a variable.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 Return False
             End If
@@ -186,7 +186,7 @@ Namespace UpsertDestinationTask.UI
             Dim customproperty7 As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("AccessMode", CType(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value, Enums.UpsertAccessModeEnum))
             ' The variable name is written only in Variable mode. In other modes any earlier value
             ' is left in place.
-            If (CType(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value, Enums.UpsertAccessModeEnum) = Enums.UpsertAccessModeEnum.Variable) Then
+            If (CType(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value, Enums.UpsertAccessModeEnum) = Enums.UpsertAccessModeEnum.TableFromVariable) Then
                 DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("OpenRowsetVariable", TableVariableCombobox.SelectedItem)
             End If
             Dim customProperty8 As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Use Custom Temp Table", UseCustomTempTableCheckbox.Checked)
@@ -199,7 +199,7 @@ Namespace UpsertDestinationTask.UI
             ' The row flag method always sets the input's error disposition to RedirectRow and
             ' ignores the error handling combo. Every other method takes the disposition from
             ' cmbErrorHandling.
-            If updateMethod = Enums.UpsertMethod.RowFlagMethod Then
+            If updateMethod = Enums.UpsertMethod.RowFlagCompare Then
                 ComponentMetaDataSource.InputCollection(0).ErrorRowDisposition = DTSRowDisposition.RD_RedirectRow
                 Dim customProperty11 As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ROW_FLAG_COLUMN", RowFlagColumnCombobox.SelectedItem)
                 Dim customproperty12 As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ROW_FLAG_COLUMN_INSERT_VALUE", InsertValueForRowFlagTextbox.Text)
@@ -275,7 +275,7 @@ Namespace UpsertDestinationTask.UI
             End If
             ' Switching back to the default method turns the insert and update action checkboxes
             ' back on.
-            If CType(DirectCast(UpsertMethodCombobox.SelectedItem, ListItem).Value, Enums.UpsertMethod) = Enums.UpsertMethod.DefaultMethod Then
+            If CType(DirectCast(UpsertMethodCombobox.SelectedItem, ListItem).Value, Enums.UpsertMethod) = Enums.UpsertMethod.Standard Then
                 EnableDefaultMethodSpecificInformation()
             End If
 

@@ -13,7 +13,7 @@ Imports ZENMEFEN.TaskFactory.SCDComponentUtilities
 
 Namespace UpsertDestinationTask.UI
     Partial Public Class UpsertDestinationForm
-        Inherits ZENMEFEN.TaskFactory.Common.MappedColumnsBaseForm
+        Inherits ZENMEFEN.TaskFactory.MappedColumnsBaseForm
 
 #Region " Fields "
         ''' <summary>

@@ -15,7 +15,7 @@ Namespace XmlDestination.UI
         Private mXmlName As String = String.Empty
 
         Private mStyle As Enums.XmlDestinationColumnStyle = Enums.XmlDestinationColumnStyle.ATTRIBUTE
-        Private mNullOption As Enums.XmlDestinationNullOption = Enums.XmlDestinationNullOption.BLANK
+        Private mNullOption As Enums.XmlDestinationNullOption = Enums.XmlDestinationNullOption.Output_Empty
         Private mNullReplacementValue As String = String.Empty
 
         ''' <summary>

@@ -3,7 +3,7 @@ Imports DevExpress.XtraEditors
 Namespace XmlDestination.UI
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class XmlDestinationForm
-    Inherits ZENMEFEN.TaskFactory140.UI.MappedColumnsBaseForm
+    Inherits ZENMEFEN.TaskFactory.MappedColumnsBaseForm
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

@@ -185,7 +185,7 @@ Public Class XmlDestinationForm
     Private Sub NullOptionLookupEdit_EditValueChanged(sender As System.Object, e As System.EventArgs) Handles NullOptionLookupEdit.EditValueChanged
 
 
-        If CInt(NullOptionLookupEdit.GetColumnValue(NullOptionLookupEdit.Properties.Columns.Item(0))) = Enums.XmlDestinationNullOption.ReplaceWithValue Then
+        If CInt(NullOptionLookupEdit.GetColumnValue(NullOptionLookupEdit.Properties.Columns.Item(0))) = Enums.XmlDestinationNullOption.Replace_Null_Value Then
             Me.ReplacementValueTextbox.Enabled = True
 
         Else
@@ -304,7 +304,7 @@ Public Class XmlDestinationForm
 
         Dim nullOption As IDTSCustomProperty100 = column.CustomPropertyCollection.[New]()
         nullOption.Name = "NullOption"
-        nullOption.Value = Enums.XmlDestinationNullOption.[Default]
+        nullOption.Value = Enums.XmlDestinationNullOption.Output_Empty
         nullOption.TypeConverter = GetType(Enums.XmlDestinationNullOption).AssemblyQualifiedName
 
         Dim replacementValueProperty As IDTSCustomProperty100 = column.CustomPropertyCollection.[New]()
@@ -561,7 +561,7 @@ Public Class XmlDestinationForm
     Private Sub RepositoryItemPopupContainerEdit1_QueryDisplayText(sender As Object, e As DevExpress.XtraEditors.Controls.QueryDisplayTextEventArgs) Handles RepositoryItemPopupContainerEdit1.QueryDisplayText
         Try
             If e.EditValue IsNot Nothing Then
-                e.DisplayText = ZENMEFEN.TaskFactory140.Common.CommonMethods.GetEnumDescription(DirectCast(e.EditValue, System.Enum))
+                e.DisplayText = ZENMEFEN.TaskFactory.CommonMethods.GetEnumDescription(DirectCast(e.EditValue, System.Enum))
             End If
 
         Catch ex As Exception
@@ -917,12 +917,12 @@ Public Class XmlDestinationForm
                                 writer.WriteValue(GetDummyData(col.InputColumn))
                                 writer.WriteEndElement()
 
-                            ElseIf col.Style = Enums.XmlDestinationColumnStyle.CDATAElement Then
+                            ElseIf col.Style = Enums.XmlDestinationColumnStyle.Element_With_CData Then
                                 writer.WriteStartElement(col.XmlName)
                                 writer.WriteCData(GetDummyData(col.InputColumn))
                                 writer.WriteEndElement()
 
-                            ElseIf col.Style = Enums.XmlDestinationColumnStyle.XMLDataElement Then
+                            ElseIf col.Style = Enums.XmlDestinationColumnStyle.Element_With_XMLData Then
                                 writer.WriteStartElement(col.XmlName)
                                 ' WriteRaw does no escaping. The sample is wrapped in an xmldata
                                 ' element so the preview shows nested markup.
