@@ -254,7 +254,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
 
             // The loop stops as soon as the status is anything other than DataAvailable, so with
             // one thread, unmatched keys stay queued until the next buffer calls this again.
-            while (_inputQueue.Status == QueueStatus.DataAvailable)
+            while (_inputQueue.Status == QueueStatus.Available)
             {
                 KeyStruct key = KeyStruct.NullKeyStruct;
                 object[] existingRowData = null;

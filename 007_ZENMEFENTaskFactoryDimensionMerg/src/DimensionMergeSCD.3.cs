@@ -11,8 +11,6 @@ using Microsoft.SqlServer.Dts.Pipeline;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 
-using ZENMEFEN.TaskFactory120.DimensionMerge;
-using TF_SCDComponentUtilities;
 
 #endregion
 

@@ -3,16 +3,12 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Diagnostics;
-using ZENMEFEN.TaskFactory.SCDComponentUtilities;
 using System.Linq;
 
 using Microsoft.SqlServer.Dts.Pipeline;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
-using Microsoft.DataWarehouse.Pipeline;
 using DataType=Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType;
-using Microsoft.SqlServer.Dts.Pipeline.Localization;
-using Microsoft.SqlServer.Dts.Pipeline.Threading;
 using Microsoft.SqlServer.Dts.Runtime;
 
 #endregion

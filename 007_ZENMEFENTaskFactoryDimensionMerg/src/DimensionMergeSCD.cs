@@ -4,6 +4,7 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using System.Threading;
 
+using Microsoft.SqlServer.Dts.Pipeline;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 using SSISUtility;
@@ -371,7 +372,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                 // setting is negative.
                 if( _numRuntimeThreads == 0 )
                 {
-                    _numRuntimeThreads = SSISUtility.GetNumberOfProcessorCores();
+                    _numRuntimeThreads = SSISUtility.SSISUtility.GetNumberOfProcessorCores();
                 }
                 _numRuntimeThreads = Math.Max( 1, _numRuntimeThreads );
             }

@@ -188,7 +188,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
         /// </summary>
         private void CreateAuditingRow_SetColFromValue(ref object[] newAuditingRow, SQL.OutputSpecialColumn specialColumnDefinition, object value)
         {
-            IDTSOutputColumn100 column = SSISUtility.FindColumnByName(_config.Output_Auditing, specialColumnDefinition.Name);
+            IDTSOutputColumn100 column = SSISUtility.SSISUtility.FindColumnByName(_config.Output_Auditing, specialColumnDefinition.Name);
 
             if (null != column)
             {

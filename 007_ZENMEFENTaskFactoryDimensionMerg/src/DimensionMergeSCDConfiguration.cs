@@ -263,7 +263,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
 				// the component metadata; the debugger break only fires when one is attached.
 				if (System.Diagnostics.Debugger.IsAttached)
 					System.Diagnostics.Debugger.Break();
-				throw new Exception(SSISUtility.GetSSISErrorMessage(_componentMetaData, Ex));
+				throw new Exception(SSISUtility.SSISUtility.GetSSISErrorMessage(_componentMetaData, Ex));
 			}
 		}
 

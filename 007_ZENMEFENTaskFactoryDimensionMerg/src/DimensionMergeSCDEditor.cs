@@ -6,16 +6,10 @@ using System.Drawing;
 using System.Threading;
 using Microsoft.SqlServer.Dts.Runtime;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
-using Microsoft.DataWarehouse.Design;
 using Microsoft.DataTransformationServices.Design;
-using GarbeNix.Common.Windows.DataGrid;
 using System.Diagnostics;
 using System.Security.Principal;
 using ZENMEFEN.TaskFactory;
-using ZENMEFEN.TaskFactory.DimensionMerge.Controls;
-using ZENMEFEN.ExtendedProperties;
-using GarbeNix.Common.Windows;
-using ZENMEFEN.ExtendedProperties.DataGridView;
 
 namespace ZENMEFEN.TaskFactory.DimensionMerge
 {

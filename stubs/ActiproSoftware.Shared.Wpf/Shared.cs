@@ -17,6 +17,22 @@ namespace ActiproSoftware.Windows.Extensions
     }
 }
 
+namespace ActiproSoftware.Windows.Extensions
+{
+    /// <summary>Moves an element by an offset through its render transform.</summary>
+    public static class UIElementExtensions
+    {
+        public static void Translate(this System.Windows.UIElement element, double x, double y)
+        {
+            if (element == null) throw new System.ArgumentNullException("element");
+            var transform = element.RenderTransform as System.Windows.Media.TranslateTransform;
+            if (transform == null) element.RenderTransform = transform = new System.Windows.Media.TranslateTransform();
+            transform.X += x;
+            transform.Y += y;
+        }
+    }
+}
+
 namespace ActiproSoftware.Windows.Themes
 {
     public static class AssetResourceKeys

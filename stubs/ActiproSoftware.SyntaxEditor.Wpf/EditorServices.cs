@@ -108,7 +108,7 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
     }
 
     /// <summary>Options of a text change made through a view.</summary>
-    public class EditorViewTextChangeOptions
+    public class EditorViewTextChangeOptions : ITextChangeOptions
     {
         public object CustomData { get; set; }
         public bool RetainSelection { get; set; }
@@ -130,12 +130,36 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
         ITagger GetTagger(IEditorView view);
     }
 
+    /// <summary>A list of open sessions that can be looked up by session type.</summary>
+    public class IntelliPromptSessionCollection : IEnumerable<IIntelliPromptSession>
+    {
+        private readonly IList<IIntelliPromptSession> _sessions;
+
+        internal IntelliPromptSessionCollection(IList<IIntelliPromptSession> sessions)
+        {
+            _sessions = sessions;
+        }
+
+        /// <summary>The open session of the type, or null.</summary>
+        public IntelliPrompt.Implementation.IntelliPromptSessionBase this[IIntelliPromptSessionType sessionType]
+        {
+            get
+            {
+                return _sessions.OfType<IntelliPrompt.Implementation.IntelliPromptSessionBase>()
+                    .FirstOrDefault(s => s.SessionType == sessionType);
+            }
+        }
+
+        public IEnumerator<IIntelliPromptSession> GetEnumerator() { return _sessions.GetEnumerator(); }
+        System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator() { return GetEnumerator(); }
+    }
+
     /// <summary>The open IntelliPrompt sessions of an editor.</summary>
     public class IntelliPromptManager
     {
         private readonly List<IIntelliPromptSession> _sessions = new List<IIntelliPromptSession>();
 
-        public IEnumerable<IIntelliPromptSession> Sessions { get { return _sessions.Where(s => s.IsOpen).ToList(); } }
+        public IntelliPromptSessionCollection Sessions { get { return new IntelliPromptSessionCollection(_sessions.Where(s => s.IsOpen).ToList()); } }
 
         internal void Add(IIntelliPromptSession session)
         {
@@ -168,9 +192,31 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Implementation
     /// <summary>An editing action run on a view.</summary>
     public abstract class EditActionBase
     {
+        /// <summary>An action keyed by its type name.</summary>
+        protected EditActionBase()
+        {
+            Key = GetType().Name;
+        }
+
         protected EditActionBase(string key)
         {
             Key = key;
+        }
+
+        /// <summary>A binding that runs this action on the editor whose command it is.</summary>
+        protected System.Windows.Input.CommandBinding CreateCommandBinding(System.Windows.Input.ICommand command)
+        {
+            return new System.Windows.Input.CommandBinding(command,
+                (sender, e) =>
+                {
+                    var editor = sender as SyntaxEditor;
+                    if (editor != null && CanExecute(editor.ActiveView)) Execute(editor.ActiveView);
+                },
+                (sender, e) =>
+                {
+                    var editor = sender as SyntaxEditor;
+                    e.CanExecute = editor != null && CanExecute(editor.ActiveView);
+                });
         }
 
         public string Key { get; private set; }
@@ -214,6 +260,16 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Adornments
 
         public string Key { get; private set; }
         public IEnumerable<Ordering> Orderings { get; private set; }
+    }
+}
+
+namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Adornments
+{
+    /// <summary>The editor's own adornment layers, which language layers order themselves against.</summary>
+    public static class AdornmentLayerDefinitions
+    {
+        public static readonly AdornmentLayerDefinition TextForeground = new AdornmentLayerDefinition("TextForeground", null);
+        public static readonly AdornmentLayerDefinition Squiggle = new AdornmentLayerDefinition("Squiggle", null);
     }
 }
 
@@ -348,6 +404,15 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Outlining.Implementation
         public ITextSnapshot Snapshot { get; private set; }
         public IEnumerable<IOutliningNode> Nodes { get { return _nodes; } }
 
+        /// <summary>Moves the nodes onto a later snapshot of the same document.</summary>
+        public void TranslateTo(ITextSnapshot snapshot)
+        {
+            if (snapshot == null) throw new ArgumentNullException("snapshot");
+            for (int i = 0; i < _nodes.Count; i++)
+                _nodes[i] = new Node(_nodes[i].Definition, _nodes[i].SnapshotRange.TranslateTo(snapshot, TextRangeTrackingModes.Default));
+            Snapshot = snapshot;
+        }
+
         protected void AddNode(IOutliningNodeDefinition definition, TextRange textRange)
         {
             _nodes.Add(new Node(definition, new TextSnapshotRange(Snapshot, textRange)));
@@ -368,6 +433,25 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Outlining.Implementation
 
             public IOutliningNodeDefinition Definition { get; private set; }
             public TextSnapshotRange SnapshotRange { get; private set; }
+        }
+    }
+}
+
+namespace ActiproSoftware.Windows.Controls.SyntaxEditor
+{
+    /// <summary>The editor's routed commands that keymaps bind to keys.</summary>
+    public static class EditorCommands
+    {
+        public static readonly System.Windows.Input.RoutedUICommand CommentLines = Create("CommentLines");
+        public static readonly System.Windows.Input.RoutedUICommand UncommentLines = Create("UncommentLines");
+        public static readonly System.Windows.Input.RoutedUICommand RequestIntelliPromptQuickInfoSession = Create("RequestIntelliPromptQuickInfoSession");
+        public static readonly System.Windows.Input.RoutedUICommand RequestIntelliPromptParameterInfoSession = Create("RequestIntelliPromptParameterInfoSession");
+        public static readonly System.Windows.Input.RoutedUICommand RequestIntelliPromptSurroundWithSession = Create("RequestIntelliPromptSurroundWithSession");
+        public static readonly System.Windows.Input.RoutedUICommand RequestIntelliPromptInsertSnippetSession = Create("RequestIntelliPromptInsertSnippetSession");
+
+        private static System.Windows.Input.RoutedUICommand Create(string name)
+        {
+            return new System.Windows.Input.RoutedUICommand(name, name, typeof(EditorCommands));
         }
     }
 }

@@ -14,6 +14,9 @@ namespace ActiproSoftware.Text.Tagging.Implementation
     {
         public abstract IClassificationType ClassificationType { get; }
 
+        /// <summary>What a tooltip over the indicator shows; none by default.</summary>
+        public ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.IContentProvider ContentProvider { get; set; }
+
         /// <summary>The glyph drawn for the indicator in the margin; none by default.</summary>
         public virtual FrameworkElement CreateGlyph(IEditorViewLine viewLine, TagSnapshotRange<IIndicatorTag> tagRange, Rect bounds)
         {

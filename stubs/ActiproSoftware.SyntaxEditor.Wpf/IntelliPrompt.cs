@@ -122,6 +122,29 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementa
     public abstract class IntelliPromptSessionBase : IIntelliPromptSession
     {
         private Popup _popup;
+        private readonly Dictionary<Type, object> _services = new Dictionary<Type, object>();
+
+        /// <summary>Registers a service of the session (such as an event sink) under its type.</summary>
+        protected void RegisterService<T>(T service) where T : class
+        {
+            if (service == null) throw new ArgumentNullException("service");
+            _services[typeof(T)] = service;
+        }
+
+        /// <summary>The session's service of type T, or null.</summary>
+        public T GetService<T>() where T : class
+        {
+            object service;
+            return _services.TryGetValue(typeof(T), out service) ? service as T : null;
+        }
+
+        /// <summary>The screen bounds of a popup's content, or null where it is not shown.</summary>
+        protected static Rect? GetPopupBounds(Popup popup)
+        {
+            if (popup == null || !popup.IsOpen || popup.Child == null || PresentationSource.FromVisual(popup.Child) == null) return null;
+            var topLeft = popup.Child.PointToScreen(new Point(0, 0));
+            return new Rect(topLeft, popup.Child.RenderSize);
+        }
 
         public bool IsOpen { get { return _popup != null && _popup.IsOpen; } }
         public IEditorView View { get; private set; }
@@ -160,6 +183,13 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementa
         public void Open(IEditorView view)
         {
             Open(view, new TextRange(view.SyntaxEditor.CaretIndex));
+        }
+
+        internal void Reopen()
+        {
+            if (_popup == null) return;
+            _popup.Child = MakePopupContent();
+            Reposition();
         }
 
         public void Close(bool cancelled)
@@ -322,6 +352,9 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementa
         public IList<char> AllowedCharacters { get { return _allowedCharacters; } }
         public IList<CompletionFilter> Filters { get { return _filters; } }
         public IList<ICompletionItemMatcher> ItemMatchers { get { return _itemMatchers; } }
+
+        /// <summary>Whether a request that matches one item commits it without showing the list.</summary>
+        public bool CanCommitWithoutPopup { get; set; }
         public CompletionMatchOptions MatchOptions { get; set; }
         public CompletionSelection Selection { get; set; }
 
@@ -437,6 +470,23 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementa
         public IList<SignatureItem> Items { get { return _items; } }
         public SignatureItem Selection { get; set; }
 
+        /// <summary>The one-based number of the selected signature (1 where none is selected and there are items).</summary>
+        public int DisplaySelectedIndex
+        {
+            get
+            {
+                if (_items.Count == 0) return 0;
+                int index = Selection == null ? 0 : _items.IndexOf(Selection);
+                return Math.Max(0, index) + 1;
+            }
+        }
+
+        /// <summary>Shows the content again, for example after the current parameter changed.</summary>
+        public void Refresh()
+        {
+            if (IsOpen) Reopen();
+        }
+
         public void Close()
         {
             Close(false);
@@ -549,5 +599,66 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementa
     public class CodeSnippetProvider
     {
         public ICodeSnippetFolder RootFolder { get; set; }
+    }
+}
+
+namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementation
+{
+    /// <summary>A folder of code snippets: the *.snippet files of a directory and its subfolders.</summary>
+    public class CodeSnippetFolder : ICodeSnippetFolder
+    {
+        private readonly List<ICodeSnippetFolder> _folders = new List<ICodeSnippetFolder>();
+        private readonly List<ICodeSnippetMetadata> _items = new List<ICodeSnippetMetadata>();
+
+        public CodeSnippetFolder(string name)
+        {
+            Name = name;
+        }
+
+        public string Name { get; private set; }
+        public IList<ICodeSnippetFolder> Folders { get { return _folders; } }
+        public IList<ICodeSnippetMetadata> Items { get { return _items; } }
+
+        /// <summary>Reads a directory into a folder, named as given or after the directory.</summary>
+        public static CodeSnippetFolder LoadFrom(string path, string name)
+        {
+            var folder = new CodeSnippetFolder(name ?? System.IO.Path.GetFileName(path));
+            foreach (var file in System.IO.Directory.GetFiles(path, "*.snippet"))
+                folder._items.Add(new CodeSnippetFile(file));
+            foreach (var directory in System.IO.Directory.GetDirectories(path))
+                folder._folders.Add(LoadFrom(directory, null));
+            return folder;
+        }
+
+        private sealed class CodeSnippetFile : ICodeSnippetMetadata
+        {
+            public CodeSnippetFile(string path)
+            {
+                Path = path;
+                Title = System.IO.Path.GetFileNameWithoutExtension(path);
+                try
+                {
+                    var header = System.Xml.Linq.XDocument.Load(path).Descendants().FirstOrDefault(e => e.Name.LocalName == "Header");
+                    if (header == null) return;
+                    Title = HeaderValue(header, "Title") ?? Title;
+                    Shortcut = HeaderValue(header, "Shortcut");
+                    Description = HeaderValue(header, "Description");
+                }
+                catch (System.Xml.XmlException)
+                {
+                }
+            }
+
+            private static string HeaderValue(System.Xml.Linq.XElement header, string name)
+            {
+                var element = header.Elements().FirstOrDefault(e => e.Name.LocalName == name);
+                return element == null ? null : element.Value;
+            }
+
+            public string Path { get; private set; }
+            public string Title { get; private set; }
+            public string Shortcut { get; private set; }
+            public string Description { get; private set; }
+        }
     }
 }

@@ -13,7 +13,7 @@ namespace ActiproSoftware.Text
         ITextDocument Document { get; }
         string Text { get; }
         int Length { get; }
-        int Version { get; }
+        ITextVersion Version { get; }
         int LineCount { get; }
         TextPosition OffsetToPosition(int offset);
         int PositionToOffset(TextPosition position);
@@ -23,14 +23,41 @@ namespace ActiproSoftware.Text
         ITextSnapshotReader GetReader(TextPosition position);
         ITextSnapshotLineCollection Lines { get; }
         ITextChange CreateTextChange(ITextChangeType type);
+        ITextChange CreateTextChange(ITextChangeType type, ITextChangeOptions options);
+    }
+
+    /// <summary>The version of a snapshot within its document; the first snapshot is number 0.</summary>
+    public interface ITextVersion
+    {
+        int Number { get; }
+    }
+
+    /// <summary>Options of a text change: data it carries and whether the selection is kept.</summary>
+    public interface ITextChangeOptions
+    {
+        object CustomData { get; }
+        bool RetainSelection { get; }
     }
 
     public interface ITextSnapshotLineCollection
     {
         int Count { get; }
 
+        /// <summary>The line at the zero-based index.</summary>
+        ITextSnapshotLine this[int index] { get; }
+
         /// <summary>The index of the line that holds the offset.</summary>
         int IndexOf(int offset);
+    }
+
+    /// <summary>One line of a snapshot; its range leaves out the line terminator.</summary>
+    public interface ITextSnapshotLine
+    {
+        int Index { get; }
+        int StartOffset { get; }
+        int EndOffset { get; }
+        TextRange TextRange { get; }
+        string Text { get; }
     }
 
     /// <summary>Reads a snapshot's text from a moving offset.</summary>
@@ -65,8 +92,11 @@ namespace ActiproSoftware.Text
         bool IsReadOnly { get; set; }
         event EventHandler<TextSnapshotChangedEventArgs> TextChanged;
         void SetText(string text);
+        bool SetText(ITextChangeType type, string text);
         bool InsertText(ITextChangeType type, int offset, string text);
+        bool InsertText(ITextChangeType type, int offset, string text, ITextChangeOptions options);
         bool DeleteText(ITextChangeType type, int offset, int length);
+        bool DeleteText(ITextChangeType type, int offset, int length, ITextChangeOptions options);
         bool ReplaceText(ITextChangeType type, TextRange textRange, string text);
         ITextChange CreateTextChange(ITextChangeType type);
     }
@@ -97,8 +127,17 @@ namespace ActiproSoftware.Text
     public interface IUndoHistory
     {
         bool CanUndo { get; }
-        System.Collections.Generic.IEnumerable<ITextChange> UndoStack { get; }
+        ITextChangeStack UndoStack { get; }
         bool Undo();
+    }
+
+    /// <summary>Applied text changes, newest first.</summary>
+    public interface ITextChangeStack : System.Collections.Generic.IEnumerable<ITextChange>
+    {
+        int Count { get; }
+
+        /// <summary>The change at the index; 0 is the newest.</summary>
+        ITextChange GetTextChange(int index);
     }
 
     /// <summary>The kind of a text change (typing, paste...).</summary>
@@ -156,7 +195,7 @@ namespace ActiproSoftware.Text.Implementation
         {
             Document = document;
             _text = text ?? string.Empty;
-            Version = version;
+            Version = new TextVersion(version);
             for (int i = 0; i < _text.Length; i++)
             {
                 if (_text[i] == '\r' && i + 1 < _text.Length && _text[i + 1] == '\n') i++;
@@ -167,7 +206,7 @@ namespace ActiproSoftware.Text.Implementation
         public ITextDocument Document { get; private set; }
         public string Text { get { return _text; } }
         public int Length { get { return _text.Length; } }
-        public int Version { get; private set; }
+        public ITextVersion Version { get; private set; }
         public int LineCount { get { return _lineStarts.Count; } }
 
         public TextPosition OffsetToPosition(int offset)
@@ -229,6 +268,20 @@ namespace ActiproSoftware.Text.Implementation
             return new TextChange(this, type);
         }
 
+        public ITextChange CreateTextChange(ITextChangeType type, ITextChangeOptions options)
+        {
+            var change = new TextChange(this, type);
+            if (options != null) change.CustomData = options.CustomData;
+            return change;
+        }
+
+        private sealed class TextVersion : ITextVersion
+        {
+            public TextVersion(int number) { Number = number; }
+            public int Number { get; private set; }
+            public override string ToString() { return Number.ToString(System.Globalization.CultureInfo.InvariantCulture); }
+        }
+
         private List<Lexing.IToken> _tokens;
 
         /// <summary>The snapshot's tokens, read once with the document language's lexer (none without a lexer).</summary>
@@ -287,6 +340,32 @@ namespace ActiproSoftware.Text.Implementation
             public int IndexOf(int offset)
             {
                 return _snapshot.OffsetToPosition(offset).Line;
+            }
+
+            public ITextSnapshotLine this[int index]
+            {
+                get
+                {
+                    if (index < 0 || index >= _snapshot.LineCount) throw new ArgumentOutOfRangeException("index");
+                    return new Line(_snapshot, index);
+                }
+            }
+
+            private sealed class Line : ITextSnapshotLine
+            {
+                private readonly TextSnapshot _snapshot;
+
+                public Line(TextSnapshot snapshot, int index)
+                {
+                    _snapshot = snapshot;
+                    Index = index;
+                }
+
+                public int Index { get; private set; }
+                public int StartOffset { get { return _snapshot.GetLineStartOffset(Index); } }
+                public int EndOffset { get { return _snapshot.GetLineEndOffset(Index); } }
+                public TextRange TextRange { get { return new TextRange(StartOffset, EndOffset); } }
+                public string Text { get { return _snapshot.GetSubstring(TextRange); } }
             }
         }
 
@@ -553,6 +632,21 @@ namespace ActiproSoftware.Text.Implementation
             return ReplaceText(type, new TextRange(offset, offset + length), string.Empty);
         }
 
+        public bool DeleteText(ITextChangeType type, int offset, int length, ITextChangeOptions options)
+        {
+            return DeleteText(type, offset, length);
+        }
+
+        public bool InsertText(ITextChangeType type, int offset, string text, ITextChangeOptions options)
+        {
+            return InsertText(type, offset, text);
+        }
+
+        public bool SetText(ITextChangeType type, string text)
+        {
+            return ApplyChange(type, text ?? string.Empty);
+        }
+
         public bool ReplaceText(ITextChangeType type, TextRange textRange, string text)
         {
             var current = _currentSnapshot.Text;
@@ -565,7 +659,7 @@ namespace ActiproSoftware.Text.Implementation
         {
             var old = _currentSnapshot;
             if (old.Text == newText) return false;
-            var snapshot = new TextSnapshot(this, newText, old.Version + 1);
+            var snapshot = new TextSnapshot(this, newText, old.Version.Number + 1);
             var changing = TextChanging;
             if (changing != null) changing(this, new TextSnapshotChangedEventArgs(old, snapshot, type));
             _currentSnapshot = snapshot;
@@ -623,7 +717,22 @@ namespace ActiproSoftware.Text.Implementation
             }
 
             public bool CanUndo { get { return _stack.Count > 0; } }
-            public IEnumerable<ITextChange> UndoStack { get { return _stack; } }
+            public ITextChangeStack UndoStack { get { return new ChangeStack(new List<ITextChange>(_stack)); } }
+
+            private sealed class ChangeStack : ITextChangeStack
+            {
+                private readonly List<ITextChange> _changes;
+
+                public ChangeStack(List<ITextChange> changes)
+                {
+                    _changes = changes;
+                }
+
+                public int Count { get { return _changes.Count; } }
+                public ITextChange GetTextChange(int index) { return _changes[index]; }
+                public IEnumerator<ITextChange> GetEnumerator() { return _changes.GetEnumerator(); }
+                System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator() { return GetEnumerator(); }
+            }
 
             public void Push(ITextChange change)
             {
@@ -685,6 +794,25 @@ namespace ActiproSoftware.Text.IO
         {
             offset = Math.Max(0, Math.Min(offset, _text.Length));
             return _text.Substring(offset, Math.Max(0, Math.Min(length, _text.Length - offset)));
+        }
+    }
+}
+
+namespace ActiproSoftware.Text
+{
+    /// <summary>Typed reads of a document's property dictionary.</summary>
+    public static class PropertyDictionaryExtensions
+    {
+        public static bool TryGetValue<T>(this IDictionary<object, object> properties, object key, out T value)
+        {
+            object found;
+            if (properties != null && properties.TryGetValue(key, out found) && found is T)
+            {
+                value = (T)found;
+                return true;
+            }
+            value = default(T);
+            return false;
         }
     }
 }

@@ -14,7 +14,7 @@ namespace ActiproSoftware.Text
     public interface ISyntaxLanguage
     {
         string Key { get; }
-        T GetService<T>() where T : class;
+        T GetService<T>();
         IEnumerable<T> GetServices<T>() where T : class;
         void RegisterService<T>(T service) where T : class;
         void UnregisterService<T>() where T : class;
@@ -40,14 +40,14 @@ namespace ActiproSoftware.Text.Implementation
 
         public string Key { get; private set; }
 
-        public T GetService<T>() where T : class
+        public T GetService<T>()
         {
             for (int i = _services.Count - 1; i >= 0; i--)
             {
-                var match = _services[i].Value as T;
-                if (match != null && (_services[i].Key == typeof(T) || typeof(T).IsAssignableFrom(_services[i].Key))) return match;
+                var value = _services[i].Value;
+                if (value is T && (_services[i].Key == typeof(T) || typeof(T).IsAssignableFrom(_services[i].Key))) return (T)value;
             }
-            return null;
+            return default(T);
         }
 
         public IEnumerable<T> GetServices<T>() where T : class
@@ -75,6 +75,16 @@ namespace ActiproSoftware.Text.Implementation
         public void RegisterParser(IParser parser)
         {
             RegisterService<IParser>(parser);
+        }
+
+        public void RegisterWordBreakFinder(Analysis.IWordBreakFinder wordBreakFinder)
+        {
+            RegisterService<Analysis.IWordBreakFinder>(wordBreakFinder);
+        }
+
+        public void RegisterStructureMatcher(Analysis.IStructureMatcher structureMatcher)
+        {
+            RegisterService<Analysis.IStructureMatcher>(structureMatcher);
         }
 
         public override string ToString()

@@ -57,6 +57,15 @@ namespace ActiproSoftware.Text
         public bool IsDeleted { get { return StartOffset < 0 || EndOffset < 0; } }
 
         public bool Contains(int offset) { return offset >= FirstOffset && offset < LastOffset; }
+
+        /// <summary>The overlap of two ranges, or a zero-length range at the second's start where they do not meet.</summary>
+        public static TextRange Intersect(TextRange first, TextRange second)
+        {
+            int start = Math.Max(first.FirstOffset, second.FirstOffset);
+            int end = Math.Min(first.LastOffset, second.LastOffset);
+            return end < start ? new TextRange(second.FirstOffset) : new TextRange(start, end);
+        }
+
         public bool Contains(TextRange other) { return other.FirstOffset >= FirstOffset && other.LastOffset <= LastOffset; }
         public bool IntersectsWith(TextRange other) { return FirstOffset <= other.LastOffset && other.FirstOffset <= LastOffset; }
         public bool OverlapsWith(TextRange other) { return FirstOffset < other.LastOffset && other.FirstOffset < LastOffset; }

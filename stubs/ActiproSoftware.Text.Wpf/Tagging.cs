@@ -92,6 +92,19 @@ namespace ActiproSoftware.Text.Tagging.Implementation
         {
             return (ITagger)Activator.CreateInstance(_taggerType, document);
         }
+
+        /// <summary>The document's tagger of the provider's type, made once and kept in the document's properties.</summary>
+        public ITagger<TTag> GetTagger<TTag>(ICodeDocument document) where TTag : ITag
+        {
+            if (document == null) throw new ArgumentNullException("document");
+            object tagger;
+            if (!document.Properties.TryGetValue(_taggerType, out tagger))
+            {
+                tagger = GetTagger(document);
+                document.Properties[_taggerType] = tagger;
+            }
+            return tagger as ITagger<TTag>;
+        }
     }
 
     public class TokenTaggerProvider<T> : CodeDocumentTaggerProvider<T> where T : class, ITagger<ITokenTag>

@@ -67,7 +67,7 @@ namespace Microsoft.DataWarehouse.Controls
 
     public class MappingSurfaceControl : UserControl
     {
-        public enum MappingConnectorStyle { Straight, Bezier }
+        public enum MappingConnectorStyle { Straight, Bezier, Line }
         public enum EdgeDirectedness { Undirected, Directed }
 
         private readonly SurfaceConnectionCollection _connections;

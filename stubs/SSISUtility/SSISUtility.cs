@@ -8,7 +8,7 @@ using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 
 namespace SSISUtility
 {
-    public static class CustomProperty
+    public static partial class CustomProperty
     {
         /// <summary>Writes &lt;name&gt;value&lt;/name&gt;; a value equal to its default is left out.</summary>
         public static void SerializeProperty(XmlWriter writer, string name, string value, string defaultValue)
@@ -41,13 +41,23 @@ namespace SSISUtility
             return int.TryParse(text.TrimStart('#'), NumberStyles.Integer, CultureInfo.InvariantCulture, out value) ? value : defaultValue;
         }
 
-        private static string ReadElementText(XmlReader reader, string name)
+        /// <summary>The text of the element at the reader (an empty name: whichever element it is on) or the next one
+        /// of that name; the reader is left on the element's end, so a caller's loop reads on from the next node.</summary>
+        internal static string ReadElementText(XmlReader reader, string name)
         {
             reader.MoveToContent();
-            if (!(reader.NodeType == XmlNodeType.Element && reader.LocalName == name) && !reader.ReadToFollowing(name))
+            if (!(reader.NodeType == XmlNodeType.Element && (name.Length == 0 || reader.LocalName == name))
+                && (name.Length == 0 || !reader.ReadToFollowing(name)))
                 return null;
             if (reader.IsEmptyElement) return string.Empty;
-            return reader.ReadElementContentAsString();
+            var text = new StringBuilder();
+            while (reader.Read() && reader.NodeType != XmlNodeType.EndElement)
+            {
+                if (reader.NodeType == XmlNodeType.Text || reader.NodeType == XmlNodeType.CDATA
+                    || reader.NodeType == XmlNodeType.Whitespace || reader.NodeType == XmlNodeType.SignificantWhitespace)
+                    text.Append(reader.Value);
+            }
+            return text.ToString();
         }
     }
 
