@@ -12,7 +12,6 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
     /// <summary>
     /// Code for AmoAggregationDesignCollection
     /// </summary>
-    [System.CodeDom.Compiler.GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]
     public partial class AmoAggregationDesignCollection
     {
         /// <summary>

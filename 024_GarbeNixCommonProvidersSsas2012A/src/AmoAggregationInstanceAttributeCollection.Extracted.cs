@@ -12,7 +12,6 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 	using GarbeNix.CarbonFramework.Providers;
     using GarbeNix.Common.Providers;
     using GarbeNix.Common.Providers.Ssas;
-    using GarbeNix.CarbonFramework.Generators;
     using Microsoft.AnalysisServices;
     
     using sys_Object = System.Object;

@@ -1,7 +1,6 @@
 namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 {
 	using GarbeNix.CarbonFramework;
-	using GarbeNix.CarbonFramework.Collections;
 	using GarbeNix.CarbonFramework.Providers;
 	using System;
 	using System.CodeDom.Compiler;

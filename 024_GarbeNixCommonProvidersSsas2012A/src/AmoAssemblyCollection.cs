@@ -20,10 +20,10 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         carbonObject.Parent == null ? (object) string.Empty : (object) carbonObject.Parent.ObjectName,
         (object) carbonObject.ObjectName
 			}));
-			Extract((Action)(() => ReadCount(originalObject, carbonObject, filterProvider)));
-			Extract((Action)(() => ReadIsFixedSize(originalObject, carbonObject, filterProvider)));
-			Extract((Action)(() => ReadIsReadOnly(originalObject, carbonObject, filterProvider)));
-			Extract((Action)(() => ReadIsSynchronized(originalObject, carbonObject, filterProvider)));
+			Extract((System.Action)(() => ReadCount(originalObject, carbonObject, filterProvider)));
+			Extract((System.Action)(() => ReadIsFixedSize(originalObject, carbonObject, filterProvider)));
+			Extract((System.Action)(() => ReadIsReadOnly(originalObject, carbonObject, filterProvider)));
+			Extract((System.Action)(() => ReadIsSynchronized(originalObject, carbonObject, filterProvider)));
 			Logger.Info((object)string.Format((IFormatProvider)CultureInfo.CurrentCulture, "Finished Processing Object {0}", new object[1]
 			{
         (object) carbonObject.ObjectName

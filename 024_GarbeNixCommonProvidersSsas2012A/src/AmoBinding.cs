@@ -6,7 +6,6 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract {
 	using System.Linq;
 	using Microsoft.AnalysisServices;
 	using GarbeNix.CarbonFramework;
-	using GarbeNix.CarbonFramework.Common;
 	using GarbeNix.CarbonFramework.Providers;
 
     /// <summary>

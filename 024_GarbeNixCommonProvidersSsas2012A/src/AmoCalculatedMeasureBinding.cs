@@ -11,7 +11,6 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;
     using GarbeNix.Common.Providers.Ssas;
-    using GarbeNix.UI.Extended.Design.EntityDesigner.Attributes;
 
     #endregion
 

@@ -51,7 +51,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 		
 		private static void ReadAlgorithmType(System.Globalization.Calendar originalObject, GarbeNix.CarbonFramework.ICarbonObject carbonObject, GarbeNix.CarbonFramework.IFilterProvider filterProvider)
 		{
-			var algorithmTypeProperty = ProviderExtractBase.CreateProperty(
+			ProviderExtractBase.CreateProperty(
 				carbonObject, 
 				"AlgorithmType", 
 				delegate() { return originalObject.AlgorithmType; }, 
@@ -60,7 +60,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 		
 		private static void ReadIsReadOnly(System.Globalization.Calendar originalObject, GarbeNix.CarbonFramework.ICarbonObject carbonObject, GarbeNix.CarbonFramework.IFilterProvider filterProvider)
 		{
-			var isReadOnlyProperty = ProviderExtractBase.CreateProperty(
+			ProviderExtractBase.CreateProperty(
 				carbonObject, 
 				"IsReadOnly", 
 				delegate() { return originalObject.IsReadOnly; }, 
@@ -69,7 +69,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 		
 		private static void ReadMaxSupportedDateTime(System.Globalization.Calendar originalObject, GarbeNix.CarbonFramework.ICarbonObject carbonObject, GarbeNix.CarbonFramework.IFilterProvider filterProvider)
 		{
-			var maxSupportedDateTimeProperty = ProviderExtractBase.CreateProperty(
+			ProviderExtractBase.CreateProperty(
 				carbonObject, 
 				"MaxSupportedDateTime", 
 				delegate() { return originalObject.MaxSupportedDateTime; }, 
@@ -78,7 +78,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 		
 		private static void ReadMinSupportedDateTime(System.Globalization.Calendar originalObject, GarbeNix.CarbonFramework.ICarbonObject carbonObject, GarbeNix.CarbonFramework.IFilterProvider filterProvider)
 		{
-			var minSupportedDateTimeProperty = ProviderExtractBase.CreateProperty(
+			ProviderExtractBase.CreateProperty(
 				carbonObject, 
 				"MinSupportedDateTime", 
 				delegate() { return originalObject.MinSupportedDateTime; }, 
@@ -87,7 +87,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 		
 		private static void ReadTwoDigitYearMax(System.Globalization.Calendar originalObject, GarbeNix.CarbonFramework.ICarbonObject carbonObject, GarbeNix.CarbonFramework.IFilterProvider filterProvider)
 		{
-			var twoDigitYearMaxProperty = ProviderExtractBase.CreateProperty(
+			ProviderExtractBase.CreateProperty(
 				carbonObject, 
 				"TwoDigitYearMax", 
 				delegate() { return originalObject.TwoDigitYearMax; }, 

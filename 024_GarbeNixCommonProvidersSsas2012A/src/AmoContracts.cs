@@ -3,7 +3,6 @@ using System.CodeDom.Compiler;
 using System.Collections.Generic;
 using System.Globalization;
 using GarbeNix.CarbonFramework;
-using GarbeNix.CarbonFramework.Attributes;
 using GarbeNix.CarbonFramework.Providers;
 using RC = GarbeNix.CarbonFramework;
 using AO = Microsoft.AnalysisServices;

@@ -10,7 +10,6 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
     using Common.Messages;
     using Microsoft.AnalysisServices;
     using Ssas.Properties;
-    using Sql.Extensions;
     using Ssas.Helpers;
 
     [System.CodeDom.Compiler.GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]

@@ -7,7 +7,6 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
     using System.Globalization;
 
     using GarbeNix.CarbonFramework.Providers;
-    using GarbeNix.CarbonFramework.Serialization;
 
     using GarbeNix.CarbonFramework;
 

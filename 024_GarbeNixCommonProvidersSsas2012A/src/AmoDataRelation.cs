@@ -53,19 +53,19 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 				carbonObject, 
 				referenceResolver );
 				
-			var relationNameProperty = ProviderExtractBase.CreateProperty(
+			ProviderExtractBase.CreateProperty(
 				carbonObject, 
 				"RelationName", 
 				delegate() { return localObject.RelationName; }, 
 				filterProvider);
 				
-			var nestedProperty = ProviderExtractBase.CreateProperty(
+			ProviderExtractBase.CreateProperty(
 				carbonObject, 
 				"Nested", 
 				delegate() { return localObject.Nested; }, 
 				filterProvider);
 				
-			var parentKeyConstraintProperty = ProviderExtractBase.CreateObject(
+			ProviderExtractBase.CreateObject(
 				carbonObject, 
 				"ParentKeyConstraint", 
 				delegate() { return localObject.ParentKeyConstraint; }, 
@@ -74,7 +74,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 				reporter,
 				referenceResolver);
 				
-			var childKeyConstraintProperty = ProviderExtractBase.CreateObject(
+			ProviderExtractBase.CreateObject(
 				carbonObject, 
 				"ChildKeyConstraint", 
 				delegate() { return localObject.ChildKeyConstraint; }, 
@@ -83,7 +83,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 				reporter,
 				referenceResolver);
 				
-			var extendedPropertiesProperty = ProviderExtractBase.CreateObject(
+			ProviderExtractBase.CreateObject(
 				carbonObject, 
 				"ExtendedProperties", 
 				delegate() { return localObject.ExtendedProperties; }, 
@@ -180,7 +180,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 		
 		private static void ReadChildKeyConstraint(System.Data.DataRelation originalObject, GarbeNix.CarbonFramework.ICarbonObject carbonObject, GarbeNix.CarbonFramework.IFilterProvider filterProvider, GarbeNix.CarbonFramework.Providers.IProgressReporter reporter, GarbeNix.CarbonFramework.Providers.IReferenceResolver referenceResolver)
 		{
-			var childKeyConstraintProperty = ProviderExtractBase.CreateObject(
+			ProviderExtractBase.CreateObject(
 				carbonObject, 
 				"ChildKeyConstraint", 
 				delegate() { return originalObject.ChildKeyConstraint; }, 
@@ -216,7 +216,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 		
 		private static void ReadExtendedProperties(System.Data.DataRelation originalObject, GarbeNix.CarbonFramework.ICarbonObject carbonObject, GarbeNix.CarbonFramework.IFilterProvider filterProvider, GarbeNix.CarbonFramework.Providers.IProgressReporter reporter, GarbeNix.CarbonFramework.Providers.IReferenceResolver referenceResolver)
 		{
-			var extendedPropertiesProperty = ProviderExtractBase.CreateObject(
+			ProviderExtractBase.CreateObject(
 				carbonObject, 
 				"ExtendedProperties", 
 				delegate() { return originalObject.ExtendedProperties; }, 
@@ -228,7 +228,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 		
 		private static void ReadNested(System.Data.DataRelation originalObject, GarbeNix.CarbonFramework.ICarbonObject carbonObject, GarbeNix.CarbonFramework.IFilterProvider filterProvider)
 		{
-			var nestedProperty = ProviderExtractBase.CreateProperty(
+			ProviderExtractBase.CreateProperty(
 				carbonObject, 
 				"Nested", 
 				delegate() { return originalObject.Nested; }, 
@@ -237,7 +237,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 		
 		private static void ReadParentKeyConstraint(System.Data.DataRelation originalObject, GarbeNix.CarbonFramework.ICarbonObject carbonObject, GarbeNix.CarbonFramework.IFilterProvider filterProvider, GarbeNix.CarbonFramework.Providers.IProgressReporter reporter, GarbeNix.CarbonFramework.Providers.IReferenceResolver referenceResolver)
 		{
-			var parentKeyConstraintProperty = ProviderExtractBase.CreateObject(
+			ProviderExtractBase.CreateObject(
 				carbonObject, 
 				"ParentKeyConstraint", 
 				delegate() { return originalObject.ParentKeyConstraint; }, 
@@ -261,7 +261,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 		
 		private static void ReadRelationName(System.Data.DataRelation originalObject, GarbeNix.CarbonFramework.ICarbonObject carbonObject, GarbeNix.CarbonFramework.IFilterProvider filterProvider)
 		{
-			var relationNameProperty = ProviderExtractBase.CreateProperty(
+			ProviderExtractBase.CreateProperty(
 				carbonObject, 
 				"RelationName", 
 				delegate() { return originalObject.RelationName; }, 

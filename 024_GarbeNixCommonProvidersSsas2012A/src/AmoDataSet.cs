@@ -5,7 +5,6 @@ using System.Data;
 
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
-using GarbeNix.CarbonFramework.UI;
 
 using log4net;
 using ExtendedProperties = System.Data.PropertyCollection;

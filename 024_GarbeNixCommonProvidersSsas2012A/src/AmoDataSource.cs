@@ -5,12 +5,12 @@ using System.Globalization;
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
 using GarbeNix.Common.Messages;
-using A = Microsoft.AnalysisServices;
 
 namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 {
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;
+    using A = Microsoft.AnalysisServices;
 
     [System.CodeDom.Compiler.GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]
     public class AmoDataSource : AmoExtractBase

@@ -16,7 +16,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
     {
         private static void PreProcessCarbonObject(ref AMO.DataSourceView originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, ref IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount, ref bool cancel) 
         {
-            reporter.RootMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Common.Providers.Ssas.Properties.Resources.AmoDataSourceView_Reading_data_source_view___0_____1__of__2_____, new object[] {originalObject.Name, itemIndex + 1, itemsCount}), StatusMessageType.Notice);
+            reporter.RootMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Common.Providers.Ssas.Properties.Resources.AmoDataSourceView_Reading_data_source_view___0_____1__of__2_____, new object[] {originalObject.Name, itemIndex + 1, itemsCount}), StatusMessageType.Information);
         }
         
         public static ICarbonObject Read(AMO.DataSourceView originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount) 

@@ -10,7 +10,6 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
     /// <summary>
     /// Code for AmoDataViewSettingCollection
     /// </summary>
-    [System.CodeDom.Compiler.GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]
     public partial class AmoDataViewSettingCollection
     {
         /// <summary>

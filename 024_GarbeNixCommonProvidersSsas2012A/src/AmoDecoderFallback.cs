@@ -6,7 +6,6 @@ using System.Text;
 
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
-using GarbeNix.Common.Extract;
 
 namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 {

@@ -5,7 +5,6 @@ using System.Linq;
 
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
-using GarbeNix.Common.Extract;
 
 using Microsoft.AnalysisServices;
 

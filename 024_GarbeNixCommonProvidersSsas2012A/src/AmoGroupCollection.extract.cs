@@ -1,7 +1,6 @@
 using System;
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
-using GarbeNix.CarbonFramework.Virtual;
 using Microsoft.AnalysisServices;
 using System.Collections.Generic;
 using System.Globalization;

@@ -1,7 +1,6 @@
 using System;
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
-using GarbeNix.CarbonFramework.Virtual;
 using System.Collections.Specialized;
 using System.Collections;
 using System.Collections.Generic;

@@ -27,7 +27,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             // Get a lookup dictionary of calculation names to corresponding objects
             var calculationsLookup = new Dictionary<string, CarbonFramework.ICarbonObject>(StringComparer.OrdinalIgnoreCase);
-            foreach (var calculationObject in carbonObject.FindObjectsByPath(@"CalculationProperties/"))
+            foreach (var calculationObject in CarbonFramework.ObjectPathResolver.FindObjectsByPath(carbonObject, @"CalculationProperties/"))
             {
                 if (calculationObject.Properties.TryGetString("CalculationReference", out string calculationReference))
                 {
@@ -43,9 +43,9 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
             // with the same name exists, copy the calculation VisualizationProperties object onto the end of the command object and append
             // the calculation's annotations to the command's annotations
             
-            foreach (var commandObject in carbonObject.FindObjectsByPath(@"Commands/[./Annotations/[@Name==""FullName""]]"))
+            foreach (var commandObject in CarbonFramework.ObjectPathResolver.FindObjectsByPath(carbonObject, @"Commands/[./Annotations/[@Name==""FullName""]]"))
             {
-                var originalAnnotationCount = commandObject.FindObjectsByPath("Annotations/").Count();
+                var originalAnnotationCount = CarbonFramework.ObjectPathResolver.FindObjectsByPath(commandObject, "Annotations/").Count();
                 var fullNameAnnotation = commandObject.GetObjectByPath(@"Annotations/[@Name==""FullName""]");
 
                 if (fullNameAnnotation != null && fullNameAnnotation.Properties.TryGetString("Value", out string fullNameValue))
@@ -68,7 +68,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
                         if (calculationAnnotations != null)
                         {
                             var index = originalAnnotationCount;
-                            foreach (var calculationAnnotation in calculationObject.FindObjectsByPath(@"Annotations/"))
+                            foreach (var calculationAnnotation in CarbonFramework.ObjectPathResolver.FindObjectsByPath(calculationObject, @"Annotations/"))
                             {
                                 var newObject = new CarbonFramework.CarbonObject(string.Format(CultureInfo.InvariantCulture, @"Item Value {0}", index), calculationAnnotation.ObjectType);
                                 foreach (var prop in calculationAnnotation.Properties)

@@ -8,10 +8,8 @@ using Microsoft.AnalysisServices;
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
 using Properties = GarbeNix.Common.Providers.Ssas.Properties;
-using PWMsg=GarbeNix.Common.Messages.StatusMessageInfo;
 using GarbeNix.Common.Messages;
 using GarbeNix.Common.Providers.Ssas;
-using AmoExtractBase = GarbeNix.Common.Providers.Ssas2012.AmoExtract.AmoExtractBase;
 
 namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 {

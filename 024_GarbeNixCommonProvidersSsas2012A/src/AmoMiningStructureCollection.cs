@@ -1,7 +1,6 @@
 using Microsoft.AnalysisServices;
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
-using GarbeNix.CarbonFramework.UI;
 using System;
 using System.CodeDom.Compiler;
 using System.Collections;

@@ -8,8 +8,6 @@ using System.Diagnostics.CodeAnalysis;
 using Microsoft.AnalysisServices;
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
-using GarbeNix.CarbonFramework.UI;
-using GarbeNix.CarbonFramework.UI.FilterProviders;
 
 namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 {

@@ -64,8 +64,8 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             ProviderExtractBase.CreateProperty<int>(
                     carbonObject: carbonObject, 
-                    propertyName: "Count", 
-                    valueResolver: () => originalObject.Count, 
+                    propertyKey: "Count", 
+                    propertyGetter: () => originalObject.Count, 
                     filterProvider: filterProvider);
         }
         
@@ -79,8 +79,8 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             ProviderExtractBase.CreateProperty<bool>(
                     carbonObject: carbonObject, 
-                    propertyName: "IsFixedSize", 
-                    valueResolver: () => originalObject.IsFixedSize, 
+                    propertyKey: "IsFixedSize", 
+                    propertyGetter: () => originalObject.IsFixedSize, 
                     filterProvider: filterProvider);
         }
         
@@ -94,8 +94,8 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             ProviderExtractBase.CreateProperty<bool>(
                     carbonObject: carbonObject, 
-                    propertyName: "IsReadOnly", 
-                    valueResolver: () => originalObject.IsReadOnly, 
+                    propertyKey: "IsReadOnly", 
+                    propertyGetter: () => originalObject.IsReadOnly, 
                     filterProvider: filterProvider);
         }
         
@@ -109,8 +109,8 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             ProviderExtractBase.CreateProperty<bool>(
                     carbonObject: carbonObject, 
-                    propertyName: "IsSynchronized", 
-                    valueResolver: () => originalObject.IsSynchronized, 
+                    propertyKey: "IsSynchronized", 
+                    propertyGetter: () => originalObject.IsSynchronized, 
                     filterProvider: filterProvider);
         }
         #endregion
@@ -128,9 +128,9 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             var ItemIndex = 0;
             ProviderExtractBase.CreateCollection<PerspectiveCalculation>(originalObject: (System.Collections.ICollection)originalObject, 
-                parentObject: carbonObject,
-                extractMethod: new CarbonConverter<PerspectiveCalculation>(AmoPerspectiveCalculation.Read),
-                labelResolver: item => ProviderExtractBase.CreateLabel("Item", ref ItemIndex), 
+                parentCarbon: carbonObject,
+                converter: new CarbonConverter<PerspectiveCalculation>(AmoPerspectiveCalculation.Read),
+                nameProvider: item => ProviderExtractBase.CreateLabel("Item", ref ItemIndex), 
                 filterProvider: filterProvider,
                 reporter: reporter,
                 referenceResolver: referenceResolver);
@@ -169,9 +169,9 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             var ItemIndex = 0;
             ProviderExtractBase.AddDynamicCollectionNodes<PerspectiveCalculation>((System.Collections.ICollection)originalObject, parent, nodes,
-                labelResolver: item => ProviderExtractBase.CreateLabel("Item", ref ItemIndex),
+                nameProvider: item => ProviderExtractBase.CreateLabel("Item", ref ItemIndex),
                 excludedTypeNames: excludedTypeNames, 
-                readDynamicNodes: AmoPerspectiveCalculation.ReadDynamicNodes);
+                childLoader: AmoPerspectiveCalculation.ReadDynamicNodes);
         }
     }
 }

@@ -64,8 +64,8 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             ProviderExtractBase.CreateProperty<int>(
                     carbonObject: carbonObject, 
-                    propertyName: "Count", 
-                    valueResolver: () => originalObject.Count, 
+                    propertyKey: "Count", 
+                    propertyGetter: () => originalObject.Count, 
                     filterProvider: filterProvider);
         }
         
@@ -79,8 +79,8 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             ProviderExtractBase.CreateProperty<bool>(
                     carbonObject: carbonObject, 
-                    propertyName: "IsFixedSize", 
-                    valueResolver: () => originalObject.IsFixedSize, 
+                    propertyKey: "IsFixedSize", 
+                    propertyGetter: () => originalObject.IsFixedSize, 
                     filterProvider: filterProvider);
         }
         
@@ -94,8 +94,8 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             ProviderExtractBase.CreateProperty<bool>(
                     carbonObject: carbonObject, 
-                    propertyName: "IsReadOnly", 
-                    valueResolver: () => originalObject.IsReadOnly, 
+                    propertyKey: "IsReadOnly", 
+                    propertyGetter: () => originalObject.IsReadOnly, 
                     filterProvider: filterProvider);
         }
         
@@ -109,8 +109,8 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             ProviderExtractBase.CreateProperty<bool>(
                     carbonObject: carbonObject, 
-                    propertyName: "IsSynchronized", 
-                    valueResolver: () => originalObject.IsSynchronized, 
+                    propertyKey: "IsSynchronized", 
+                    propertyGetter: () => originalObject.IsSynchronized, 
                     filterProvider: filterProvider);
         }
         #endregion
@@ -127,9 +127,9 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         private static void ReadItem(PerspectiveDimensionCollection originalObject, ICarbonObject carbonObject,IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver)
         {
             ProviderExtractBase.CreateCollection<PerspectiveDimension>(originalObject: (System.Collections.ICollection)originalObject, 
-                parentObject: carbonObject,
-                extractMethod: new CarbonConverter<PerspectiveDimension>(AmoPerspectiveDimension.Read),
-                labelResolver: item => item.CubeDimensionID, 
+                parentCarbon: carbonObject,
+                converter: new CarbonConverter<PerspectiveDimension>(AmoPerspectiveDimension.Read),
+                nameProvider: item => item.CubeDimensionID, 
                 filterProvider: filterProvider,
                 reporter: reporter,
                 referenceResolver: referenceResolver);
@@ -167,9 +167,9 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         private static void BrowseItem(PerspectiveDimensionCollection originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames, IList<DynamicCarbonObjectNode> nodes)
         {
             ProviderExtractBase.AddDynamicCollectionNodes<PerspectiveDimension>((System.Collections.ICollection)originalObject, parent, nodes,
-                labelResolver: item => item.CubeDimensionID,
+                nameProvider: item => item.CubeDimensionID,
                 excludedTypeNames: excludedTypeNames, 
-                readDynamicNodes: AmoPerspectiveDimension.ReadDynamicNodes);
+                childLoader: AmoPerspectiveDimension.ReadDynamicNodes);
         }
     }
 }

@@ -8,7 +8,6 @@ using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
 using GarbeNix.Common.Sql;
 using AmoProvider = GarbeNix.Common.Providers.Ssas2012;
-using GarbeNix.Common.Providers.Ssas2012.Domain;
 
 namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 {

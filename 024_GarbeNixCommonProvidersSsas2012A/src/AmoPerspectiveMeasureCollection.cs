@@ -1,7 +1,5 @@
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
-using GarbeNix.CarbonFramework.Providers.Impl;
-using GarbeNix.CarbonFramework.PW.DynamicObjects;
 using System;
 using System.Collections;
 using System.Collections.Generic;

@@ -64,8 +64,8 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             ProviderExtractBase.CreateProperty<int>(
                     carbonObject: carbonObject, 
-                    propertyName: "Count", 
-                    valueResolver: () => originalObject.Count, 
+                    propertyKey: "Count", 
+                    propertyGetter: () => originalObject.Count, 
                     filterProvider: filterProvider);
         }
         
@@ -79,8 +79,8 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             ProviderExtractBase.CreateProperty<bool>(
                     carbonObject: carbonObject, 
-                    propertyName: "IsFixedSize", 
-                    valueResolver: () => originalObject.IsFixedSize, 
+                    propertyKey: "IsFixedSize", 
+                    propertyGetter: () => originalObject.IsFixedSize, 
                     filterProvider: filterProvider);
         }
         
@@ -94,8 +94,8 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             ProviderExtractBase.CreateProperty<bool>(
                     carbonObject: carbonObject, 
-                    propertyName: "IsReadOnly", 
-                    valueResolver: () => originalObject.IsReadOnly, 
+                    propertyKey: "IsReadOnly", 
+                    propertyGetter: () => originalObject.IsReadOnly, 
                     filterProvider: filterProvider);
         }
         
@@ -109,8 +109,8 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         {
             ProviderExtractBase.CreateProperty<bool>(
                     carbonObject: carbonObject, 
-                    propertyName: "IsSynchronized", 
-                    valueResolver: () => originalObject.IsSynchronized, 
+                    propertyKey: "IsSynchronized", 
+                    propertyGetter: () => originalObject.IsSynchronized, 
                     filterProvider: filterProvider);
         }
         #endregion
@@ -127,9 +127,9 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         private static void ReadItem(PerspectiveMeasureGroupCollection originalObject, ICarbonObject carbonObject,IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver)
         {
             ProviderExtractBase.CreateCollection<PerspectiveMeasureGroup>(originalObject: (System.Collections.ICollection)originalObject, 
-                parentObject: carbonObject,
-                extractMethod: new CarbonConverter<PerspectiveMeasureGroup>(AmoPerspectiveMeasureGroup.Read),
-                labelResolver: item => item.MeasureGroupID, 
+                parentCarbon: carbonObject,
+                converter: new CarbonConverter<PerspectiveMeasureGroup>(AmoPerspectiveMeasureGroup.Read),
+                nameProvider: item => item.MeasureGroupID, 
                 filterProvider: filterProvider,
                 reporter: reporter,
                 referenceResolver: referenceResolver);
@@ -167,9 +167,9 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         private static void BrowseItem(PerspectiveMeasureGroupCollection originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames, IList<DynamicCarbonObjectNode> nodes)
         {
             ProviderExtractBase.AddDynamicCollectionNodes<PerspectiveMeasureGroup>((System.Collections.ICollection)originalObject, parent, nodes,
-                labelResolver: item => item.MeasureGroupID,
+                nameProvider: item => item.MeasureGroupID,
                 excludedTypeNames: excludedTypeNames, 
-                readDynamicNodes: AmoPerspectiveMeasureGroup.ReadDynamicNodes);
+                childLoader: AmoPerspectiveMeasureGroup.ReadDynamicNodes);
         }
     }
 }

@@ -7,10 +7,8 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
     using System.Linq;
     using System.Runtime.CompilerServices;
     using GarbeNix.CarbonFramework;
-    using GarbeNix.CarbonFramework.Core.Logging;
     using GarbeNix.CarbonFramework.Providers;
     using GarbeNix.Common;
-    using GarbeNix.Common.Providers.Ssas.AmoExtract;
 
     [System.CodeDom.Compiler.GeneratedCodeAttribute("GarbeNix.CodeGen", "1.0.0.0")]
     public class AmoRelationshipEndVisualizationProperties : AmoExtractBase

@@ -20,11 +20,11 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         carbonObject.Parent == null ? (object) string.Empty : (object) carbonObject.Parent.ObjectName,
         (object) carbonObject.ObjectName
 			}));
-			Extract((Action)(() => ReadCount(originalObject, carbonObject, filterProvider)));
-			Extract((Action)(() => ReadIsFixedSize(originalObject, carbonObject, filterProvider)));
-			Extract((Action)(() => ReadIsReadOnly(originalObject, carbonObject, filterProvider)));
-			Extract((Action)(() => ReadIsSynchronized(originalObject, carbonObject, filterProvider)));
-			Extract((Action)(() => ReadItem(originalObject, carbonObject, filterProvider, reporter, referenceResolver)));
+			Extract((System.Action)(() => ReadCount(originalObject, carbonObject, filterProvider)));
+			Extract((System.Action)(() => ReadIsFixedSize(originalObject, carbonObject, filterProvider)));
+			Extract((System.Action)(() => ReadIsReadOnly(originalObject, carbonObject, filterProvider)));
+			Extract((System.Action)(() => ReadIsSynchronized(originalObject, carbonObject, filterProvider)));
+			Extract((System.Action)(() => ReadItem(originalObject, carbonObject, filterProvider, reporter, referenceResolver)));
 			Logger.Info((object)string.Format((IFormatProvider)CultureInfo.CurrentCulture, "Finished Processing Object {0}", new object[1]
 			{
         (object) carbonObject.ObjectName
@@ -67,7 +67,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 			}));
 			if (!readChildren)
 				return (IEnumerable<DynamicCarbonObjectNode>)nodes;
-			Extract((Action)(() => BrowseItem(originalObject, parent, excludedTypeNames, (IList<DynamicCarbonObjectNode>)nodes)));
+			Extract((System.Action)(() => BrowseItem(originalObject, parent, excludedTypeNames, (IList<DynamicCarbonObjectNode>)nodes)));
 			Logger.Info((object)string.Format((IFormatProvider)CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", new object[1]
 			{
         (object) parent.ObjectName

@@ -10,7 +10,6 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
         using GarbeNix.CarbonFramework.Providers;
         using GarbeNix.Common.Providers.Ssas;
         using GarbeNix.Common.Sql;
-        using GarbeNix.Common.Sql.Providers;
         using GarbeNix.Common;
     [System.CodeDom.Compiler.GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]
     public class AmoTextInfo : AmoExtractBase

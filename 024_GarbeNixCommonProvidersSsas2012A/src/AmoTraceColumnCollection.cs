@@ -8,7 +8,6 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
     using Microsoft.AnalysisServices;
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;
-    using GarbeNix.CarbonFramework.Translations;
 
     /// <summary>
     /// Provides functionality for a <see cref="Microsoft.AnalysisServices.TraceColumnCollection"/> object.

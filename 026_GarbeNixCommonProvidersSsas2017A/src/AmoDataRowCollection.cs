@@ -142,7 +142,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
         {
             int ItemIndex = 0;
 
-             AddDynamicCollectionNodes(originalObject,
+             AddDynamicCollectionNodes<System.Data.DataRow>(originalObject,
                 parent,
                 nodes,
                 item => CreateLabel("Item", ref ItemIndex),

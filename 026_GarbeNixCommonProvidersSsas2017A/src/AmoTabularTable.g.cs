@@ -7,7 +7,6 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
     using System.Collections.Generic;
     using System.Globalization;
     using GarbeNix.Common.Providers.Ssas.Properties;
-    using GarbeNix.Common.Messages.Providers.Ssas;
     using GarbeNix.Common.Messages;
 
     
@@ -19,7 +18,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
     {
         private static void PreProcessCarbonObject(ref global::Microsoft.AnalysisServices.Tabular.Table originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, ref IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount, ref bool cancel)
         {
-            reporter.RootMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Resources.AmoTabularTable_Reading_table___0_____1__of__2_____, originalObject.Name, (itemIndex + 1), itemsCount), StatusMessageType.ReadObject);
+            reporter.RootMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Resources.AmoTabularTable_Reading_table___0_____1__of__2_____, originalObject.Name, (itemIndex + 1), itemsCount), StatusMessageType.Information);
         }
 
         /// <summary>

@@ -1,6 +1,6 @@
 // Stands in for the component collections of Analysis Services AMO (Microsoft.AnalysisServices.Core):
-// the non-generic ModelComponentCollection that callers enumerate and count, and the typed base that the
-// AMO collections derive from (typed enumeration, Add, Insert, Remove, Find by ID, FindByName, indexers). Items are kept in memory
+// the non-generic ModelComponentCollection that callers enumerate, count and hand on as an ICollection, and the
+// typed base that the AMO collections derive from (Add, Insert, Remove, Find by ID, FindByName, typed indexers). Items are kept in memory
 // and take the collection's owner as their parent.
 using System;
 using System.Collections;
@@ -8,7 +8,7 @@ using System.Collections.Generic;
 
 namespace Microsoft.AnalysisServices
 {
-    public abstract class ModelComponentCollection : IEnumerable
+    public abstract class ModelComponentCollection : ICollection
     {
         internal readonly List<ModelComponent> Items = new List<ModelComponent>();
 
@@ -75,21 +75,13 @@ namespace Microsoft.AnalysisServices
         }
     }
 
-    public abstract class ModelComponentCollection<T> : ModelComponentCollection, IEnumerable<T> where T : ModelComponent
+    public abstract class ModelComponentCollection<T> : ModelComponentCollection where T : ModelComponent
     {
         protected ModelComponentCollection(ModelComponent parent) : base(parent)
         {
         }
 
         public T this[int index] => (T)Items[index];
-
-        IEnumerator<T> IEnumerable<T>.GetEnumerator()
-        {
-            foreach (var item in Items)
-            {
-                yield return (T)item;
-            }
-        }
 
         /// <summary>The item with this ID; throws when there is none.</summary>
         public T this[string id] => Find(id) ?? throw new ArgumentException("No item has the ID '" + id + "'.", nameof(id));

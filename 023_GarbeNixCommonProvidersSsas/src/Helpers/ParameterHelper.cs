@@ -7,7 +7,7 @@ namespace GarbeNix.Common.Providers.Ssas.Helpers
     public static class ParameterHelper
     {
         /// <summary>
-        /// Offline locations and integrated authentication need only a server; otherwise a user
+        /// On-premises locations and integrated authentication need only a server; otherwise a user
         /// name is also required.
         /// </summary>
         public static ValidationResult Validate(Ssas2016LocationType location, string server, string userName, bool integratedAuthenticationCheckedOption)
@@ -20,7 +20,7 @@ namespace GarbeNix.Common.Providers.Ssas.Helpers
                 invalidParameters += "Server Name\r\n";
             }
 
-            if (location == Ssas2016LocationType.Offline)
+            if (location == Ssas2016LocationType.OnPremises)
             {
                 return isValid ? ValidationResult.Valid : ValidationResult.Invalid(invalidParameters);
             }

@@ -259,7 +259,7 @@ namespace GarbeNix.Common.Providers.Ssas.ViewModels
 			}
 			// SQL Server 2012 providers have only server and filter options; every other version
 			// must also supply location, username, password and integrated authentication.
-			if(_sourceProvider.ServerVersion != Common.Enums.SqlServerVersion.SqlServer2012)
+			if(_sourceProvider.ServerVersion != Common.Enums.SqlServerVersion.Sql2012)
 			{
 				_ssasLocationOption = editableParameters != null ? editableParameters.OfType<EnumOption<Ssas2016LocationType>>().FirstOrDefault(x => x.ElementName == "SsasLocation") : null;
 				_usernameOption = editableParameters != null ? editableParameters.OfType<StringOption>().FirstOrDefault(x => x.ElementName == "Username") : null;
@@ -280,7 +280,7 @@ namespace GarbeNix.Common.Providers.Ssas.ViewModels
 			else
 			{
 				// Without a location option the editor is fixed to on-premises.
-				SsasLocation = Ssas2016LocationType.OnPremise;
+				SsasLocation = Ssas2016LocationType.OnPremises;
 			}
 
 			Server = (_serverNameOption.Value = _serverNameOption.DirtyValue);
@@ -312,7 +312,7 @@ namespace GarbeNix.Common.Providers.Ssas.ViewModels
 			
 			// Must match the version check in SetEditableParameters; for SQL Server 2012 these
 			// option fields were never resolved and are null.
-			if(_sourceProvider.ServerVersion != Common.Enums.SqlServerVersion.SqlServer2012)
+			if(_sourceProvider.ServerVersion != Common.Enums.SqlServerVersion.Sql2012)
 			{
 				_ssasLocationOption.Value = _ssasLocationOption.DirtyValue = SsasLocation;
 				_usernameOption.Value = _usernameOption.DirtyValue = Username;

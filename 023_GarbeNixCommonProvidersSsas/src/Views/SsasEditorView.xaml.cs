@@ -8,10 +8,8 @@ using GarbeNix.Common.Options;
 using GarbeNix.Common.Providers.Ssas.ViewModels;
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.UI;
-using GarbeNix.CarbonFramework.UI.Extensions;
 using GarbeNix.CarbonFramework.UI.Views;
 using GarbeNix.UI.Sql.Helpers;
-using IDialogProvider = GarbeNix.CarbonFramework.UI.Extensions.IDialogProvider;
 using Telerik.Windows.Controls;
 
 namespace GarbeNix.Common.Providers.Ssas.Views

@@ -141,7 +141,7 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract{
 		/// <exception cref="System.ArgumentNullException">original</exception>
 		private static void BrowseItem(Microsoft.AnalysisServices.CubeCollection original, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames, IList<DynamicCarbonObjectNode> nodes)
 		{
-			ProviderExtractBase.AddDynamicCollectionNodes(
+			ProviderExtractBase.AddDynamicCollectionNodes<global::Microsoft.AnalysisServices.Cube>(
                 original,
                 parent,
                 nodes,

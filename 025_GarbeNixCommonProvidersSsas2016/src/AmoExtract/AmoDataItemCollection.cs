@@ -100,7 +100,7 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
 		{
 			var ItemIndex = 0;
 
-			AddDynamicCollectionNodes(originalObject, parent, nodes, item => CreateLabel ("Item", ref ItemIndex), excludedTypeNames, AmoDataItem.ReadDynamicNodes);
+			AddDynamicCollectionNodes<global::Microsoft.AnalysisServices.DataItem>(originalObject, parent, nodes, item => CreateLabel ("Item", ref ItemIndex), excludedTypeNames, AmoDataItem.ReadDynamicNodes);
 		}
 		
 	}

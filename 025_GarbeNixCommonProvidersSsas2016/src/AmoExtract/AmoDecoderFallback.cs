@@ -10,9 +10,7 @@ using System.Security;
 using Microsoft.AnalysisServices.Core;
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
-using GarbeNix.Common.Providers.ProviderExtensions;
 using GarbeNix.Common.Providers.Ssas;
-using GarbeNix.Common.Providers.Ssas.AmoExtract;
 using GarbeNix.Common.Sql;
 
 namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract

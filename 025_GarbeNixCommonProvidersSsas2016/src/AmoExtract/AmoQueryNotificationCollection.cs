@@ -62,7 +62,7 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract {
         
         static void BrowseItem(DDDTO.QueryNotificationCollection originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames, IList<DynamicCarbonObjectNode> nodes) {
             int ItemIndex = 0;
-            AddDynamicCollectionNodes(
+            AddDynamicCollectionNodes<global::Microsoft.AnalysisServices.QueryNotification>(
                 originalObject, 
                 parent, 
                 nodes, 

@@ -26,7 +26,7 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
         /// <param name="cancel">When this method returns, contains a value of true if the caller should cancel 
         ///     processing after the return of this method, otherwise contains a value of false. This parameter is 
         ///     passed uninitialized.</param>
-        static partial void PreProcessCarbonObject(
+        private static void PreProcessCarbonObject(
             ref Microsoft.AnalysisServices.Tabular.Column originalObject,
             ICarbonObject carbonObject,
             IFilterProvider filterProvider,
@@ -568,6 +568,8 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
         #endregion Properties
 
 		#region reading dynamic objects
+
+		static partial void DynamicPreprocessing(Microsoft.AnalysisServices.Tabular.Column originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames, ref bool continueProcessing);
 
 		public static IEnumerable<DynamicCarbonObjectNode> ReadDynamicNodes(Microsoft.AnalysisServices.Tabular.Column originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames)
 		{		

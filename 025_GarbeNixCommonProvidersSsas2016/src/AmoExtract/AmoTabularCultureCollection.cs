@@ -7,7 +7,6 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
     using System.Linq;
     using Microsoft.AnalysisServices.Tabular;
     using GarbeNix.CarbonFramework;
-    using GarbeNix.CarbonFramework.Properties;
     using GarbeNix.CarbonFramework.Providers;
 
     [System.CodeDom.Compiler.GeneratedCode("GarbeNix.CodeGen", "1.0.0.0")]

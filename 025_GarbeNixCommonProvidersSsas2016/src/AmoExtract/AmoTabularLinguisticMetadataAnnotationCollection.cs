@@ -6,7 +6,6 @@ using System.Collections.Generic;
 using System.Linq;
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
-using GarbeNix.CarbonFramework.Providers.Ssas;
 
 
 

@@ -102,7 +102,7 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract {
 		private static void PostProcessCarbonObject(ref Model originalObject, ICarbonObject carbonObject,
 			IFilterProvider filterProvider,
 			ref IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount) {
-			reporter.RootMessageNode.Add(Resources.AmoDatabase_Complete_, StatusMessageType.Complete);
+			reporter.RootMessageNode.Add(Resources.AmoDatabase_Complete_, StatusMessageType.Success);
 		}
 
 		public static ICarbonObject Read(Model originalObject, ICarbonObject carbonObject,

@@ -8,7 +8,6 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
 
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;
-    using GarbeNix.Common.Utilities.Search;
 
     ///<summary>
     /// This class represents the extraction logic for the ModelRole object in the Tabular extraction process. The properties and relationships selected have been given alias assignments that populat the Carbon objects properties and relationships.

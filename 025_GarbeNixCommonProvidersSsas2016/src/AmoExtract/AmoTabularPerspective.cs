@@ -1,5 +1,7 @@
 using System;
 using System.Collections.Generic;
+using CodeDom = System.CodeDom;
+using Globalization = System.Globalization;
 
 namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
 {

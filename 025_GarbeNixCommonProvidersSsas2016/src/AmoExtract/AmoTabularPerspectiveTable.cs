@@ -9,7 +9,7 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
     using m = Microsoft.AnalysisServices;
     
     [GeneratedCodeAttribute("GarbeNix.CodeGen", "1.0.0.0")]
-    public class AmoTabularPerspectiveTable : GarbeNix.Common.Providers.Ssas2016.AmoExtract.AmoExtractBase
+    public class AmoTabularPerspectiveTable : AmoExtractBase
     {
         public static ICarbonObject Read(m.Tabular.PerspectiveTable originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount)
         {

@@ -49,7 +49,7 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
 			ICarbonObject carbonObject,
 			IFilterProvider filterProvider)
 		{
-			ReadableCarbonProperty<Int32> carbonProperty = CreateProperty<Int32>(
+			CreateProperty<Int32>(
 				carbonObject,
 				"Count",
 				delegate { return originalObject.Count; },
@@ -65,7 +65,7 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
 			ICarbonObject carbonObject,
 			IFilterProvider filterProvider)
 		{
-			ReadableCarbonProperty<Boolean> carbonProperty = CreateProperty<Boolean>(
+			CreateProperty<Boolean>(
 				carbonObject,
 				"IsReadOnly",
 				delegate { return originalObject.IsReadOnly; },
@@ -87,7 +87,7 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
 			IProgressReporter reporter,
 			IReferenceResolver referenceResolver)
 		{
-			CarbonCollection<Annotation> carbonCollection = CreateCollection<Annotation>(
+			CreateCollection<Annotation>(
 				originalObject,
 				carbonObject,
 				AmoTabularAnnotation.Read,

@@ -5,10 +5,10 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
     using System.Globalization;
     using Microsoft.AnalysisServices;
     using Microsoft.AnalysisServices.Tabular;
+    using RelationshipCollection = Microsoft.AnalysisServices.Tabular.RelationshipCollection;
 
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.Providers;
-    using GarbeNix.Common.Utilities.Search;
 
     ///<summary>
     /// This class represents the extraction logic for the RelationshipCollection object in the Tabular extraction process. The properties and relationships selected have been given alias assignments that populat the Carbon objects properties and relationships.

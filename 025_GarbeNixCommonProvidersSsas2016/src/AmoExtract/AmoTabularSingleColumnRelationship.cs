@@ -4,7 +4,6 @@ using Microsoft.AnalysisServices.Tabular;
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
 using GarbeNix.Common.Providers.Ssas;
-using GarbeNix.Common.Providers.Ssas.AmoExtract;
 using System;
 using System.CodeDom.Compiler;
 using System.Collections.Generic;

@@ -3,7 +3,6 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
 	using GarbeNix.CarbonFramework;
 	using GarbeNix.CarbonFramework.Providers;
 	using GarbeNix.Common.Messages;
-	using GarbeNix.Common.Providers.Ssas.ConnectionDialog;
 	using GarbeNix.Common.Providers.Ssas.Properties;
 	using System;
 	using System.Collections.Generic;

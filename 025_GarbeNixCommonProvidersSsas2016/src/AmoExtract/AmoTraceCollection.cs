@@ -75,7 +75,7 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract {
         }
         
         static void BrowseItem(DDDTO.TraceCollection originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames, IList<DynamicCarbonObjectNode> nodes) {
-            AddDynamicCollectionNodes(
+            AddDynamicCollectionNodes<global::Microsoft.AnalysisServices.Trace>(
                 originalObject, 
                 parent, 
                 nodes, 

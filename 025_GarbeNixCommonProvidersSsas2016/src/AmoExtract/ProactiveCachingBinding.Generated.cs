@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
 using GarbeNix.CarbonFramework;
-using GarbeNix.CarbonFramework.Linq;
 using GarbeNix.CarbonFramework.Providers;
 using Microsoft.AnalysisServices;
 

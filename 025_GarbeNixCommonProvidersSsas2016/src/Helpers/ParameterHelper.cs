@@ -14,9 +14,9 @@ namespace GarbeNix.Common.Providers.Ssas2016.Helpers
                 valid = false;
                 invalidUI += "Server Name\r\n";
             }
-            // Only the server name is checked for the Ssas location. The username and the
+            // Only the server name is checked for the on-premises location. The username and the
             // authentication choice are ignored there.
-            if (location == Ssas2016LocationType.Ssas)
+            if (location == Ssas2016LocationType.OnPremises)
             {
                 return !valid ? ValidationResult.Invalid(invalidUI) : ValidationResult.Valid;
             }

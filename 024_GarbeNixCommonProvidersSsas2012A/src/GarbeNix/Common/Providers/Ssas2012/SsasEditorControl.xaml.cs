@@ -26,8 +26,8 @@ namespace GarbeNix.Common.Providers.Ssas2012
             // opens.
             if (string.IsNullOrEmpty(ServerNameTextBox.Text))
             {
-                DialogProvider.ShowError(Resources.SsasEditorControl_Server_name_not_set,
-                    Resources.SsasEditorControl_Please_set_the_server_name_before_editing_the_filter);
+                DialogProvider.ShowError(Properties.Resources.SsasEditorControl_Server_name_not_set,
+                    Properties.Resources.SsasEditorControl_Please_set_the_server_name_before_editing_the_filter);
                 return;
             }
             // The typed name is staged as the dirty value so the filter editor works against this
