@@ -1,6 +1,5 @@
 namespace GarbeNix.TaskFactory.Tasks.AzureMLBatchExecution
 {
-    using GarbeNix.TaskFactory.BulkInsertSQL;
     using Microsoft.SqlServer.Dts.Runtime;
     using GarbeNix.TaskFactory.ConnectionManagers.AzureStorage;
     using System;

@@ -16,5 +16,10 @@ namespace Microsoft.Office.Interop.Excel
         [DispId(0x593)]
         bool BackgroundQuery { get; [param: In] set; }
 
+        /// <summary>
+        /// Refreshes this connection.
+        /// </summary>
+        void Refresh();
+
     }
 }

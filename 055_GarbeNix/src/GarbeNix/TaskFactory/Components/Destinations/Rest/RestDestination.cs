@@ -3,6 +3,7 @@ using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 using GarbeNix.Common.Rest;
 using GarbeNix.TaskFactory.ConnectionManagers.RestConnection;
+using IRestConnection = GarbeNix.TaskFactory.ConnectionManagers.RestConnection.IRestConnection;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

@@ -8,13 +8,10 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Runtime.InteropServices;
-using GarbeNix.TaskFactory.Components.Abstractions.Sources;
 using GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors;
 using GarbeNix.TaskFactory.ConnectionManagers.Hadoop;
 using GarbeNix.TaskFactory.DelimitedFileReader;
-using GarbeNix.TaskFactory.Components.Abstractions;
 using System.ComponentModel;
-using Microsoft.SqlServer.Dts.Pipeline.Localization;
 using System.Text.RegularExpressions;
 using System.Globalization;
 

@@ -10,7 +10,6 @@ using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 using GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth;
 using GarbeNix.TaskFactory.Components.Transforms.UnpackData;
 using GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers;
-using TaskFactory.Components;
 using System.Runtime.InteropServices;
 #endregion
 
@@ -20,7 +19,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.LinkedIn
     [DtsPipelineComponent(DisplayName = "TF LinkedIn Source",
         IconResource = "GarbeNix.TaskFactory.Components.Resources.LinkedInSource.ico",
         UITypeName = "GarbeNix.TaskFactory.Components.UI.Sources.LinkedIn.LinkedInSourceUI, GarbeNix.TaskFactory.Components140.UI, Version=1.0.0.0, Culture=neutral, PublicKeyToken=47acf905d0337c39",
-        LocalizationType = typeof(LinkedInSource), ComponentType = Microsoft.SqlServer.Dts.Pipeline.Wrapper.ComponentType.SourceAdapter)]
+        LocalizationType = typeof(LinkedInSource), ComponentType = ComponentType.SourceAdapter)]
     [ComVisible(false)]
     public class LinkedInSource : ComponentBase
     {

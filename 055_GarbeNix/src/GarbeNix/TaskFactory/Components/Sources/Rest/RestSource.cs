@@ -9,7 +9,6 @@ using Microsoft.SqlServer.Dts.Pipeline;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 using Newtonsoft.Json;
-using GarbeNix.Common.Rest;
 using GarbeNix.TaskFactory.ConnectionManagers.Enums;
 using GarbeNix.TaskFactory.ConnectionManagers.RestConnection;
 using GarbeNix.TaskFactory.Components.Transforms.UnpackData;

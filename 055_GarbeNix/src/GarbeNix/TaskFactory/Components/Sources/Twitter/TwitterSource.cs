@@ -4,11 +4,9 @@ using System.Runtime.InteropServices;
 using Microsoft.SqlServer.Dts.Pipeline;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
-using Microsoft.SqlServer.Dts.Pipeline.Localization;
 
 using GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth;
 using GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers;
-using ComponentUtilities = ZENMEFEN.TaskFactory.SCDComponentUtilities140.ComponentUtilities;
 using System.Linq;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
@@ -258,7 +256,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Twitter
             {
                 // Variable references are replaced only in parameters with a non-empty value.
                 // Empty or null parameters are kept in the list but are never sent.
-                EndPointParametersWithValue = endPointParametersJson.DeserializeListObject<SocialEndpointParameterWithValue>();
+                EndPointParametersWithValue = ListToXmlSerializer.DeserializeListObject<SocialEndpointParameterWithValue>(endPointParametersJson);
                 EndPointParametersWithValue.Where(c => c.Value != null && !string.IsNullOrEmpty(c.Value.ToString()))
                                     .ToList()
                                     .ForEach(c => c.Value = ReplaceVariableValue(c.Value.ToString()));
@@ -423,22 +421,22 @@ namespace GarbeNix.TaskFactory.Components.Sources.Twitter
             packageConnection.Description = "Task Factory Social OAuth Connection";
 
             MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
-                Constants.EndPoint, "The end point used to retrieve data from the Twitter API", string.Empty, string.Empty);
+                Constants.EndPoint, "The end point used to retrieve data from the Twitter API", string.Empty, string.Empty, true);
 
             MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
-                Constants.SelectedEndPoint, "The end point selected in the UI. This is not used by the twitter source to retrieve data.", string.Empty, string.Empty);
+                Constants.SelectedEndPoint, "The end point selected in the UI. This is not used by the twitter source to retrieve data.", string.Empty, string.Empty, true);
 
             IDTSCustomProperty100 endpointParameters = MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
-                Constants.EndPointParameters, "Parameters used to build the query string used to retrieve data from the Twitter API", string.Empty, string.Empty);
+                Constants.EndPointParameters, "Parameters used to build the query string used to retrieve data from the Twitter API", string.Empty, string.Empty, true);
 
             IDTSCustomProperty100 rootPath = MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection, 
-                Constants.RootTokenPath, "The root json path used as a starting point when outputting data", string.Empty, string.Empty);
+                Constants.RootTokenPath, "The root json path used as a starting point when outputting data", string.Empty, string.Empty, true);
 
             MetadataHelpers.CreateCustomPropertyInCollection<RootTokenTypeEnum>(ComponentMetaData.CustomPropertyCollection, 
-                Constants.RootTokenType, "The root json data type. Either it's a JSON object or array", RootTokenTypeEnum.Object, typeof(RootTokenTypeEnum).AssemblyQualifiedName);
+                Constants.RootTokenType, "The root json data type. Either it's a JSON object or array", RootTokenTypeEnum.Object, typeof(RootTokenTypeEnum).AssemblyQualifiedName, true);
 
             IDTSCustomProperty100 numOfSecondsBetweenRoundtrips = MetadataHelpers.CreateCustomPropertyInCollection<int>(ComponentMetaData.CustomPropertyCollection,
-                Constants.NumberOfSecondsToPauseBetweenRoundTrips, "The number of seconds to wait between returning to the twitter api to retrieve the next queryset.", 0, string.Empty);
+                Constants.NumberOfSecondsToPauseBetweenRoundTrips, "The number of seconds to wait between returning to the twitter api to retrieve the next queryset.", 0, string.Empty, true);
 
             IDTSOutput100 output = ComponentMetaData.OutputCollection.New();
             ComponentMetaData.OutputCollection[0].Name = "Twitter Source Output";
@@ -684,7 +682,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Twitter
             if (metadataVersion < 1)
             {
                 var numOfSecondsBetweenRoundtrips = MetadataHelpers.CreateCustomPropertyInCollection<int>(ComponentMetaData.CustomPropertyCollection,
-                                    Constants.NumberOfSecondsToPauseBetweenRoundTrips, "The number of seconds to wait between returning to the twitter api to retrieve the next queryset.", 0, string.Empty);
+                                    Constants.NumberOfSecondsToPauseBetweenRoundTrips, "The number of seconds to wait between returning to the twitter api to retrieve the next queryset.", 0, string.Empty, true);
             }
 
             // The stored version is moved forward only after the upgrade steps have run.
