@@ -20,7 +20,6 @@ using ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt;
 using ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementation;
 using GarbeNix.Common.Helper;
 using GarbeNix.Common.ServiceProcess;
-using GarbeNix.SqlEditor.Constructs;
 using GarbeNix.SqlEditor.EditorServices;
 using GarbeNix.SqlEditor.EditorServices.Adornments;
 using GarbeNix.SqlEditor.EditorServices.Indicators;

@@ -1497,7 +1497,38 @@ namespace Garvibex.SchemaEngine.Enumerations {
 
 		LegacyLevel2Type("")]
 
-		ResolvedView = 103
+		ResolvedView = 103,
+
+		#endregion
+
+		#region Built-In, System and Key Index Types (the SQL editor's completion lists)
+
+		[Selectable(false), Noun("Scalar Function"), Plural("Scalar Functions")]
+		BuiltInScalar = 104,
+
+		[Selectable(false), Noun("Table Function"), Plural("Table Functions")]
+		BuiltInTableValued = 105,
+
+		[Selectable(false), Noun("Type"), Plural("Types")]
+		BuiltInType = 106,
+
+		[Selectable(false), Noun("Assembly Type"), Plural("Assembly Types")]
+		BuiltInAssemblyType = 107,
+
+		[Selectable(false), Noun("Table"), Plural("Tables")]
+		SystemTable = 108,
+
+		[Selectable(false), Noun("View"), Plural("Views")]
+		SystemView = 109,
+
+		[Selectable(false), Noun("Scalar Function"), Plural("Scalar Functions")]
+		SystemScalar = 110,
+
+		[Selectable(false), Noun("Table Function"), Plural("Table Functions")]
+		SystemTableValued = 111,
+
+		[Selectable(false), Noun("Key Index"), Plural("Key Indexes")]
+		KeyIndex = 112
 
 		#endregion
 

@@ -29,39 +29,31 @@ namespace GarbeNix.SqlEditor.Categorization {
       AutoScopeDisallowed = new bool[31];
       AutoUppercaseWords = new bool[31];
 
-      // Create, Alter, Database, Use and From are the only tokens that count as reserved here;
-      // this set is separate from the word list in ReservedWordIdentifier.
+      // The ids are those the editor lexer gives (GarbeNix.Common.Sql.Parsing.SqlTokenId): a
+      // keyword is a ReservedWord token unless it has a kind of its own (BEGIN, CASE, END...).
       Set(ReservedWords,
-        SqlTokenId.Create,
-        SqlTokenId.Alter,
-        SqlTokenId.Database,
-        SqlTokenId.Use,
-        SqlTokenId.From);
+        SqlTokenId.ReservedWord);
 
       // Flags, unlike the other two tables, are inverted by IsAutoScopingAllowed, so every token
-      // not named here allows auto-scoping.
+      // not named here allows auto-scoping: no brackets or quotes are closed inside a string
+      // literal or a comment.
       Set(AutoScopeDisallowed,
-        SqlTokenId.Trigger,
-        SqlTokenId.View,
-        SqlTokenId.Procedure,
-        SqlTokenId.Proc,
-        SqlTokenId.Function);
+        SqlTokenId.String,
+        SqlTokenId.Comment,
+        SqlTokenId.LineComment,
+        SqlTokenId.MultilineComment);
 
       Set(AutoUppercaseWords,
-        SqlTokenId.Create,
-        SqlTokenId.Database,
-        SqlTokenId.Use,
-        SqlTokenId.From,
-        SqlTokenId.Alter,
-        SqlTokenId.Dot,
-        SqlTokenId.Comma,
-        SqlTokenId.Period,
-        SqlTokenId.Slash,
-        SqlTokenId.Backslash,
-        SqlTokenId.Where,
-        SqlTokenId.Dollar,
-        SqlTokenId.Select,
-        SqlTokenId.Exec);
+        SqlTokenId.ReservedWord,
+        SqlTokenId.Begin,
+        SqlTokenId.Case,
+        SqlTokenId.End,
+        SqlTokenId.Go,
+        SqlTokenId.Left,
+        SqlTokenId.Right,
+        SqlTokenId.Rollback,
+        SqlTokenId.Transaction,
+        SqlTokenId.Cursor);
     }
 
     public static bool IsReservedWord(this IToken token) {

@@ -7,7 +7,6 @@ using ActiproSoftware.Text;
 using ActiproSoftware.Text.Utility;
 using ActiproSoftware.Windows.Controls.SyntaxEditor;
 
-using GarbeNix.Common.Extensions;
 using GarbeNix.SqlEditor.IntelliPrompt;
 using GarbeNix.SqlEditor.IntelliPrompt.ParameterInfo;
 using GarbeNix.SqlEditor.Properties;

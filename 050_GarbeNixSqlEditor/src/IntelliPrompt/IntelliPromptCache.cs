@@ -303,7 +303,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt
 				case DatabaseObjectSubClass.SystemView:
 				case DatabaseObjectSubClass.SystemScalar:
 				case DatabaseObjectSubClass.SystemTableValued:
-				case DatabaseObjectSubClass.SystemProcedure:
+				case DatabaseObjectSubClass.SystemStoredProcedure:
 					title = "System " + title;
 					break;
 			}
@@ -491,7 +491,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt
 
 
 			// Include referenced object name (if not null)
-			tableEntry = ((SysEntry)sfkc).Container.GetClassedObject(DatabaseObjectClass.Container, sfkc.ReferencedObjectID);
+			tableEntry = ((SysEntry)sfkc).Container.GetClassedObject(DatabaseObjectClass.ObjectOrColumn, sfkc.ReferencedObjectID);
 			if (tableEntry != null)
 			{
 				sb.Append(DoubleLineBreak).Append(Heading("Referenced Object:", false));
@@ -675,7 +675,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt
 		{
 			if (sacm == null) return null;
 			StringBuilder tip = new StringBuilder(64);
-			int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.SCALARCLASSMETHOD);
+			int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.ClrClassMethod);
 
 
 			// Construct the tip
@@ -797,7 +797,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt
 			// No cache exists - create one
 			if (entry.Container.Tag is IntelliPromptCacheDetails container && container.QualificationSettings != null && container.CompletionOptions != null)
 			{
-				result = new IntelliPromptCache(entry, container.QualificationSettings, container.CompletionOptions, resolver);
+				result = IntelliPromptMemberListTableItem.Create(entry, container.QualificationSettings, container.CompletionOptions, resolver);
 				// With caching off a new instance is built on every call and nothing is stored on
 				// the entry.
 				if (container.CompletionOptions.CachingEnabled) entry.Tag = result;

@@ -4,7 +4,6 @@ namespace GarbeNix.SqlEditor.IntelliPrompt
 
     using Garvibex.SchemaEngine.Container;
 
-    using GarbeNix.Common.Sql.Contracts;
     using GarbeNix.SqlEditor.Options;
     using GarbeNix.SqlEditor.IntelliPrompt.Completion;
 

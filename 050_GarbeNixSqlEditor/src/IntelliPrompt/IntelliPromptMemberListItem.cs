@@ -35,6 +35,15 @@ namespace GarbeNix.SqlEditor.IntelliPrompt
         {
         }
 
+        /// <summary>
+        /// Inserts the given text before the caret and nothing after it.
+        /// </summary>
+        [SuppressMessage("Microsoft.Naming", "CA1702:CompoundWordsShouldBeCasedCorrectly", MessageId = "PreText", Justification="Is correct.")]
+        public IntelliPromptMemberListItem(string text, int imageIndex, string description, string autoCompletePreText)
+            : this(text, imageIndex, description, autoCompletePreText, null)
+        {
+        }
+
         [SuppressMessage("Microsoft.Naming", "CA1702:CompoundWordsShouldBeCasedCorrectly", MessageId = "PreText", Justification="Is correct.")]
         public IntelliPromptMemberListItem(string text, int imageIndex, string description, string autoCompletePreText, string autoCompletePostText)
             : this(text, imageIndex, description, autoCompletePreText, autoCompletePostText, null, false)
@@ -42,7 +51,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt
         }
 
         [SuppressMessage("Microsoft.Naming", "CA1702:CompoundWordsShouldBeCasedCorrectly", MessageId = "PreText", Justification="Is correct.")]
-        public IntelliPromptMemberListItem(string text, int imageIndex, string description, string autoCompletePreText, string autoCompletePostText, object tag, bool isHighPriority)
+        public IntelliPromptMemberListItem(string text, int imageIndex, string description, string autoCompletePreText, string autoCompletePostText, object tag, bool isHighPriority = false)
         {
             this.ImageIndex = imageIndex;
             this.Description = description;

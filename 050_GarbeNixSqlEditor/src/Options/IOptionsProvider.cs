@@ -1,14 +1,8 @@
 using Garvibex.SchemaEngine.Configuration;
 using GarbeNix.Common;
-using GarbeNix.Common.Extensions;
-using GarbeNix.Common.OptionsPersistence;
-using GarbeNix.SqlEditor.Document.Formatting;
 using GarbeNix.SqlEditor.EditorServices;
-using GarbeNix.SqlEditor.Interfaces;
 using GarbeNix.SqlEditor.IntelliPrompt.Completion;
 using Microsoft.SqlServer.TransactSql.ScriptDom;
-using GarbeNix.SqlEditor.Document;
-using GarbeNix.SqlEditor.Common;
 
 namespace GarbeNix.SqlEditor.Options {
 	/// <summary>

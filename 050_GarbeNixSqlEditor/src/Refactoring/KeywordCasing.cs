@@ -1,6 +1,6 @@
 using GarbeNix.Common;
 
-namespace GarbeNix.SqlEditor.Refactoring {
+namespace GarbeNix.SqlEditor.Options {
 	/// <summary>
 	/// Enumerates the options for how keyword casing should be implemented when generating a script.
 	/// </summary>

@@ -8,7 +8,6 @@ using ActiproSoftware.Text;
 using Garvibex.SchemaEngine.SchemaElements;
 using Garvibex.SchemaEngine.SchemaElements.Concrete;
 
-using GarbeNix.Common.Extensions;
 using GarbeNix.Common.Sql;
 using GarbeNix.SqlEditor.EditorServices.Indicators;
 using GarbeNix.SqlEditor.Helper;
@@ -16,7 +15,6 @@ using GarbeNix.SqlEditor.Properties;
 using GarbeNix.SqlEditor.Refactoring.ChangeHandling;
 using GarbeNix.SqlEditor.Tokenization;
 
-using SchemaServices = Garvibex.SchemaEngine.Helpers;
 
 namespace GarbeNix.SqlEditor.Refactoring
 {

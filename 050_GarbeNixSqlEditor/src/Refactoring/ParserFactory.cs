@@ -98,19 +98,19 @@ namespace GarbeNix.SqlEditor.Refactoring
         {
             switch (serverVersion)
             {
-                case DatabaseServerVersion.Sql80:
+                case DatabaseServerVersion.SqlServer2000:
                     return TryLoad(Load80Parser);
-                case DatabaseServerVersion.Sql90:
+                case DatabaseServerVersion.SqlServer2005:
                     return TryLoad(Load90Parser, Load80Parser);
-                case DatabaseServerVersion.Sql100:
+                case DatabaseServerVersion.SqlServer2008:
                     return TryLoad(Load100Parser, Load90Parser, Load80Parser);
-                case DatabaseServerVersion.Sql110:
+                case DatabaseServerVersion.SqlServer2012:
                     return TryLoad(Load110Parser, Load100Parser, Load90Parser, Load80Parser);
-                case DatabaseServerVersion.Sql120:
+                case DatabaseServerVersion.SqlServer2014:
                     return TryLoad(Load120Parser, Load110Parser, Load100Parser, Load90Parser, Load80Parser);
-                case DatabaseServerVersion.Sql130:
+                case DatabaseServerVersion.SqlServer2016:
                     return TryLoad(Load130Parser, Load120Parser, Load110Parser, Load100Parser, Load90Parser, Load80Parser);
-                case DatabaseServerVersion.Sql140:
+                case DatabaseServerVersion.SqlServer2017:
                     return TryLoad(Load140Parser, Load130Parser, Load120Parser, Load110Parser, Load100Parser, Load90Parser, Load80Parser);
                 // Unknown versions get null, so callers must handle a missing parser.
                 default:

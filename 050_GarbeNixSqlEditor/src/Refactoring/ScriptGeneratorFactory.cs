@@ -61,22 +61,22 @@ namespace GarbeNix.SqlEditor.Refactoring
         {
             switch (serverVersion)
             {
-                case DatabaseServerVersion.Sql80:
+                case DatabaseServerVersion.SqlServer2000:
                     return TryLoad(options, Load80Generator);
-                case DatabaseServerVersion.Sql90:
+                case DatabaseServerVersion.SqlServer2005:
                     // The fallback list for each version is the same chain minus the newer
                     // entries. A newly added version needs its own case listing every older
                     // loader.
                     return TryLoad(options, Load90Generator, Load80Generator);
-                case DatabaseServerVersion.Sql100:
+                case DatabaseServerVersion.SqlServer2008:
                     return TryLoad(options, Load100Generator, Load90Generator, Load80Generator);
-                case DatabaseServerVersion.Sql110:
+                case DatabaseServerVersion.SqlServer2012:
                     return TryLoad(options, Load110Generator, Load100Generator, Load90Generator, Load80Generator);
-                case DatabaseServerVersion.Sql120:
+                case DatabaseServerVersion.SqlServer2014:
                     return TryLoad(options, Load120Generator, Load110Generator, Load100Generator, Load90Generator, Load80Generator);
-                case DatabaseServerVersion.Sql130:
+                case DatabaseServerVersion.SqlServer2016:
                     return TryLoad(options, Load130Generator, Load120Generator, Load110Generator, Load100Generator, Load90Generator, Load80Generator);
-                case DatabaseServerVersion.Sql140:
+                case DatabaseServerVersion.SqlServer2017:
                     return TryLoad(options, Load140Generator, Load130Generator, Load120Generator, Load110Generator, Load100Generator, Load90Generator, Load80Generator);
                 default:
                     return null;

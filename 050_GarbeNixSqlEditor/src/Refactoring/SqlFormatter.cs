@@ -79,12 +79,12 @@ namespace GarbeNix.SqlEditor.Refactoring
             editor.ClearRefactoringIndicators();
 
             // Sql100 is the version used when no connection or primary container is present.
-            DatabaseServerVersion version = DatabaseServerVersion.Sql100;
+            DatabaseServerVersion version = DatabaseServerVersion.SqlServer2008;
 
             // Get the version information specified by user.
             // This will tell the parser how strict to be when evaluting the object name.
             // If no connection is present, just use the 
-            // specified The DatabaseServerVersion.Sql100 as
+            // specified The DatabaseServerVersion.SqlServer2008 as
             // the version that we want to signify.
             if ((editor.Broker != null) && (editor.Broker.PrimaryContainer != null))
             {

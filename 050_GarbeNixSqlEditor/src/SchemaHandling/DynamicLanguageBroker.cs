@@ -176,7 +176,7 @@ namespace GarbeNix.SqlEditor.SchemaHandling
             if (!CompletionOptions.UseClrMemberReflection)
                 return null;
 
-            var t = column.Container.GetClassedObject(DatabaseObjectClass.UserType, column.UserTypeID) as SysAssemblyType;
+            var t = column.Container.GetClassedObject(DatabaseObjectClass.Type, column.UserTypeID) as SysAssemblyType;
 
             if (t != null)
             {
@@ -214,7 +214,7 @@ namespace GarbeNix.SqlEditor.SchemaHandling
 
                 var entryList = new List<SysEntry>(1);
 
-                SysEntry se = container.GetEntryByClassSchemaAndName(DatabaseObjectClass.Table, schema,
+                SysEntry se = container.GetEntryByClassSchemaAndName(DatabaseObjectClass.ObjectOrColumn, schema,
                     objectName, ComparisonOptions);
                 if (se != null)
                 {
@@ -223,7 +223,7 @@ namespace GarbeNix.SqlEditor.SchemaHandling
                 }
                 else
                 {
-                    se = container.GetEntryByClassSchemaAndName(DatabaseObjectClass.UserType, schema,
+                    se = container.GetEntryByClassSchemaAndName(DatabaseObjectClass.Type, schema,
                         objectName, ComparisonOptions);
                     if (se != null)
                     {
@@ -232,7 +232,7 @@ namespace GarbeNix.SqlEditor.SchemaHandling
                     }
                     else
                     {
-                        se = container.GetEntryByClassSchemaAndName(DatabaseObjectClass.Synonym, schema,
+                        se = container.GetEntryByClassSchemaAndName(DatabaseObjectClass.ObjectOrColumn, schema,
                             objectName, ComparisonOptions);
                         if (se != null)
                         {
@@ -245,7 +245,7 @@ namespace GarbeNix.SqlEditor.SchemaHandling
                 return entryList;
             }
 
-            SysEntry entry = container.GetEntryByClassSchemaAndName(DatabaseObjectClass.Table,
+            SysEntry entry = container.GetEntryByClassSchemaAndName(DatabaseObjectClass.ObjectOrColumn,
                 container.DefaultSchemaName,
                 objectName, ComparisonOptions);
             if (entry != null)
@@ -877,14 +877,14 @@ namespace GarbeNix.SqlEditor.SchemaHandling
             {
                 l = new List<SysEntry>(
                         sc.GetEntryListByClassAndName(
-                        DatabaseObjectClass.UserType, 
+                        DatabaseObjectClass.Type, 
                         typeParts[0],
                         ComparisonOptions));
             }
             else
             {
                 SysEntry e = sc.GetEntryByClassSchemaAndName(
-                        DatabaseObjectClass.UserType,
+                        DatabaseObjectClass.Type,
                         typeParts[0],
                         typeParts[1],
                         ComparisonOptions);
@@ -1016,9 +1016,9 @@ namespace GarbeNix.SqlEditor.SchemaHandling
             }
 
             if (!string.IsNullOrEmpty(s))
-                return _containers[0].GetEntryByClassSchemaAndName(DatabaseObjectClass.UserType, s, t, ComparisonOptions);
+                return _containers[0].GetEntryByClassSchemaAndName(DatabaseObjectClass.Type, s, t, ComparisonOptions);
 
-            return _containers[0].GetEntryListByClassAndName(DatabaseObjectClass.UserType, t, ComparisonOptions).FirstOrDefault();
+            return _containers[0].GetEntryListByClassAndName(DatabaseObjectClass.Type, t, ComparisonOptions).FirstOrDefault();
         }
 
         /// <summary>
@@ -1490,7 +1490,7 @@ namespace GarbeNix.SqlEditor.SchemaHandling
                         cMode = ContainerMode.ServerImpliesSavedDefinition;
 
                     SchemaReader sr =
-                        SchemaReaderFactory.CreateSchemaReaderForSource(cacheFileName, ContainerType.SnapShot,
+                        SchemaReaderFactory.CreateSchemaReaderForSource(cacheFileName, ContainerType.Snapshot,
                             cMode);
 
                     sr.Tag = details.ConnectionDetails;

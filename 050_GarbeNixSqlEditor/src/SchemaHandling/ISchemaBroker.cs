@@ -4,15 +4,10 @@ using System.Diagnostics.CodeAnalysis;
 using System.Windows;
 using Garvibex.SchemaEngine.Container;
 using Garvibex.SchemaEngine.Interfaces;
-using GarbeNix.Common.Security;
 using GarbeNix.SqlEditor.IntelliPrompt.Completion;
 using Garvibex.SchemaEngine.SchemaElements;
 using Garvibex.SchemaEngine.SchemaElements.Concrete;
-using GarbeNix.SqlEditor.Interfaces;
-using GarbeNix.SqlEditor.LocateMe;
 using GarbeNix.SqlEditor.Options;
-using Garvibex.SchemaEngine.Visitors;
-using GarbeNix.SqlEditor.Document;
 
 namespace GarbeNix.SqlEditor.SchemaHandling {
 	/// <summary>
@@ -71,7 +66,7 @@ namespace GarbeNix.SqlEditor.SchemaHandling {
 		/// An enumeration of <see cref="ISqlCompletionItem"/>.
 		/// </returns>
 		/// 
-		IEnumerable<ISqlCompletionItem> GetItemsFor(CodeCompletionListType listType, bool forceNonQualified);
+		IEnumerable<ISqlCompletionItem> GetItemsFor(CodeCompletionListType listType, bool forceNonQualified = false);
 
 		/// <summary>
 		/// Gets a <see cref="SchemaContainer"/> for the provided connection details if one already exists.

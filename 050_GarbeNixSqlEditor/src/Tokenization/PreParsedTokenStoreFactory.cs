@@ -6,7 +6,6 @@ using ActiproSoftware.Text.Lexing;
 using ActiproSoftware.Text.Lexing.Implementation;
 using GarbeNix.SqlEditor;
 using GarbeNix.SqlEditor.Helper;
-using GarbeNix.SqlEditor.Syntax;
 using ActiproSoftware.Text.Utility;
 
 namespace GarbeNix.SqlEditor.Tokenization

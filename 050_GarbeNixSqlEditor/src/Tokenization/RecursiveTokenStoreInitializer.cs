@@ -192,7 +192,7 @@ namespace GarbeNix.SqlEditor.Tokenization
                 return;
             RecursiveTokenStoreWorkData workData = (RecursiveTokenStoreWorkData)e.Tag;
 
-            List<CteReference> cteReferences = workData.CteReferences;
+            IList<CteReference> cteReferences = workData.CteReferences;
 
             foreach (DataStore ds in dataStores)
             {

@@ -39,34 +39,37 @@ namespace GarbeNix.SqlEditor.Tokenization
             RefactoringHighlightStyle = new ClassificationType("RefactoringHighlightStyle");
 
             // Slots left unassigned stay null, which leaves tokens of those ids unclassified.
-            ClassificationTypes[(int) SqlTokenId.Break] = ReservedWordStyle;
+            // Indexed by the editor lexer's ids (GarbeNix.Common.Sql.Parsing.SqlTokenId, 0 to 30).
+            ClassificationTypes[(int) SqlTokenId.Begin] = ReservedWordStyle;
+            ClassificationTypes[(int) SqlTokenId.Case] = ReservedWordStyle;
+            ClassificationTypes[(int) SqlTokenId.End] = ReservedWordStyle;
+            ClassificationTypes[(int) SqlTokenId.Go] = ReservedWordStyle;
+            ClassificationTypes[(int) SqlTokenId.Left] = ReservedWordStyle;
+            ClassificationTypes[(int) SqlTokenId.Right] = ReservedWordStyle;
+            ClassificationTypes[(int) SqlTokenId.ReservedWord] = ReservedWordStyle;
+            ClassificationTypes[(int) SqlTokenId.Rollback] = ReservedWordStyle;
+            ClassificationTypes[(int) SqlTokenId.Transaction] = ReservedWordStyle;
+            ClassificationTypes[(int) SqlTokenId.Cursor] = ReservedWordStyle;
             ClassificationTypes[(int) SqlTokenId.Default] = DefaultStyle;
+            ClassificationTypes[(int) SqlTokenId.CloseParenthesis] = DefaultStyle;
+            ClassificationTypes[(int) SqlTokenId.OpenParenthesis] = DefaultStyle;
+            ClassificationTypes[(int) SqlTokenId.Punctuation] = DefaultStyle;
+            ClassificationTypes[(int) SqlTokenId.LineTerminator] = DefaultStyle;
+            ClassificationTypes[(int) SqlTokenId.WhiteSpace] = DefaultStyle;
+            ClassificationTypes[(int) SqlTokenId.Invalid] = DefaultStyle;
             ClassificationTypes[(int) SqlTokenId.Comment] = CommentStyle;
-            ClassificationTypes[(int) SqlTokenId.Comment4] = CommentStyle;
-            ClassificationTypes[(int) SqlTokenId.BracketedIdentifier] = DefaultStyle;
-            ClassificationTypes[(int) SqlTokenId.DoubleQuotedIdentifier] = DefaultStyle;
-            ClassificationTypes[(int) SqlTokenId.Function] = ReservedWordStyle;
-            ClassificationTypes[(int) SqlTokenId.SingleQuotedLiteral] = FunctionStyle;
-            ClassificationTypes[(int) SqlTokenId.OdbcLiteral] = FunctionStyle;
-            ClassificationTypes[(int) SqlTokenId.IdentifiedLiteral] = ReservedWordStyle;
-            ClassificationTypes[(int) SqlTokenId.DataType] = ReservedWordStyle;
-            ClassificationTypes[(int) SqlTokenId.BinaryLiteral] = IdentifierStyle;
-            ClassificationTypes[(int) SqlTokenId.IdentifierCharacter] = DefaultStyle;
-            ClassificationTypes[(int) SqlTokenId.Identifier] = DefaultStyle;
+            ClassificationTypes[(int) SqlTokenId.LineComment] = CommentStyle;
+            ClassificationTypes[(int) SqlTokenId.MultilineComment] = CommentStyle;
+            ClassificationTypes[(int) SqlTokenId.RegionStart] = CommentStyle;
+            ClassificationTypes[(int) SqlTokenId.RegionEnd] = CommentStyle;
+            ClassificationTypes[(int) SqlTokenId.Function] = FunctionStyle;
+            ClassificationTypes[(int) SqlTokenId.PotentialFunction] = FunctionStyle;
+            ClassificationTypes[(int) SqlTokenId.Identifier] = IdentifierStyle;
             ClassificationTypes[(int) SqlTokenId.Number] = NumberStyle;
-            ClassificationTypes[(int) SqlTokenId.Date] = DefaultStyle;
-            ClassificationTypes[(int) SqlTokenId.Time] = OperatorStyle;
-            ClassificationTypes[(int) SqlTokenId.Timestamp] = DefaultStyle;
-            ClassificationTypes[(int) SqlTokenId.Comment2] = CommentStyle;
-            ClassificationTypes[(int) SqlTokenId.Comment3] = CommentStyle;
-            ClassificationTypes[(int) SqlTokenId.Operator] = ReservedWordStyle;
-            ClassificationTypes[(int) SqlTokenId.SystemIdentifier] = ReservedWordStyle;
-            ClassificationTypes[(int) SqlTokenId.SystemKeyword] = ReservedWordStyle;
-            ClassificationTypes[(int) SqlTokenId.Keyword] = ReservedWordStyle;
-            ClassificationTypes[(int) SqlTokenId.StringDefault] = StringStyle;
+            ClassificationTypes[(int) SqlTokenId.Operator] = OperatorStyle;
+            ClassificationTypes[(int) SqlTokenId.String] = StringStyle;
             ClassificationTypes[(int) SqlTokenId.SystemVariable] = SystemVariableStyle;
             ClassificationTypes[(int) SqlTokenId.Variable] = VariableStyle;
-            ClassificationTypes[(int) SqlTokenId.Whitespace] = DefaultStyle;
         }
 
         public static ClassificationType DefaultStyle { get; private set; }

@@ -184,5 +184,6 @@ namespace GarbeNix.SqlEditor.Tokenization {
 		Snippet,
 		Shortcut,
 
+		FullTextIndexColumnAddClause,
 	}
 }

@@ -18,6 +18,15 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 
     public partial class SysView
     {
+        /// <summary>
+        /// A view can always be selected from.
+        /// </summary>
+        [XmlIgnore]
+        public bool IsSelectable
+        {
+            get { return true; }
+        }
+
         [XmlIgnore]
         public IEnumerable<SysColumn> Columns
         {

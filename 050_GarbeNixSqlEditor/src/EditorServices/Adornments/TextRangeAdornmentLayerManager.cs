@@ -8,6 +8,7 @@ namespace GarbeNix.SqlEditor.EditorServices.Adornments
     using ActiproSoftware.Windows.Controls.SyntaxEditor;
     using ActiproSoftware.Windows.Controls.SyntaxEditor.Adornments;
     using ActiproSoftware.Windows.Controls.SyntaxEditor.Adornments.Implementation;
+    using ActiproSoftware.Windows.Extensions;
 
     /// <summary>
     /// Keeps a list of text ranges, each paired with a factory for the visual drawn over it, and

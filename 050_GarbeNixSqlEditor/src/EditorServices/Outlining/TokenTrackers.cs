@@ -3,7 +3,6 @@ using ActiproSoftware.Text.Lexing;
 using GarbeNix.SqlEditor.Helper;
 using ActiproSoftware.Text;
 
-using GarbeNix.SqlEditor.SqlEdit.Prefabs;
 
 namespace GarbeNix.SqlEditor.EditorServices.Outlining
 {

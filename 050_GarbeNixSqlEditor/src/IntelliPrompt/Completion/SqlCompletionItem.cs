@@ -10,6 +10,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion
         bool IsHighPriority { get; set; }
         int ImageIndex { get; }
         string Description { get; }
+        object Tag { get; set; }
     }
 
     /// <summary>
@@ -46,6 +47,9 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion
         Shortcuts = 25,
         Snippets = 26,
         OutputIntoTargetColumns = 27,
+        NameOnly = 28,
+        AliasDotName = 29,
+        AliasEqualsName = 30,
 
         AggregateFunctions = 100,
         ApplicationRoles = 101,

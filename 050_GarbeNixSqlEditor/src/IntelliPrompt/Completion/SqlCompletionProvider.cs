@@ -1165,7 +1165,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion {
             var tabularEntity = declaration as TabularEntity;
             if (tabularEntity != null) {
                 var tip = new StringBuilder(64);
-                var iColumn = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.ColumnOperator);
+                var iColumn = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.Column);
                 tip.Append(IntelliPromptCache.Image(iColumn)).Append(" ").Append(IntelliPromptCache.Heading("Column", false));
                 var tipHeading = tip.ToString();
 
@@ -1324,7 +1324,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion {
             _memberListEntries.Clear();
 
             if (ds != null) {
-                var iColumn = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.ColumnOperator);
+                var iColumn = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.Column);
 
                 foreach (var column in ds.Columns) {
                     var colName = column.ColumnName;

@@ -19,6 +19,7 @@ using GarbeNix.SqlEditor.Helper;
 using GarbeNix.SqlEditor.IntelliPrompt.Completion;
 using GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders;
 using GarbeNix.SqlEditor.IntelliPrompt.ParameterInfo;
+using GarbeNix.SqlEditor.Options;
 using GarbeNix.SqlEditor.Refactoring;
 using GarbeNix.SqlEditor.Refactoring.ChangeHandling;
 using GarbeNix.SqlEditor.Tokenization;
@@ -596,7 +597,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.SmartTag
                         VariableFinder.GetTemporaryTableDefinitions(snapshot, cteNameRange.EndOffset + 1);
                     var tokenText = rts.Text.UndelimitSqlIdentifier();
                     foreach (TabularEntity tableEntity in
-                        tempTableDefs.Where(tableEntity => tableEntity.EntityType == TabularEntityType.Table &&
+                        tempTableDefs.Where(tableEntity => tableEntity.EntityType == TabularEntityType.TemporaryTable &&
                                                             tableEntity.Name.Equals(tokenText, StringComparison.OrdinalIgnoreCase)))
                     {
                         _watchToken = new SmartTagWatchToken(editor, rts, "temporary table", RefactoringType.RenameTemporaryTable);

@@ -1,3 +1,5 @@
+using GarbeNix.Common.Sql;
+
 namespace GarbeNix.SqlEditor.Tokenization.Entities
 {
     using System.Collections.Generic;

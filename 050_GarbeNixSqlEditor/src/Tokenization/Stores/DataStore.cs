@@ -1,7 +1,6 @@
 using ActiproSoftware.Text;
 using Garvibex.SchemaEngine.SchemaElements;
 using GarbeNix.Common.Sql;
-using GarbeNix.SqlEditor.Interface;
 using GarbeNix.SqlEditor.SchemaHandling;
 using System;
 using System.Collections.Generic;
@@ -127,6 +126,14 @@ namespace GarbeNix.SqlEditor.Tokenization.Stores
             }
 
             return string.Empty;
+        }
+
+        /// <summary>
+        /// A store whose column names are not tied to a store of their own.
+        /// </summary>
+        public DataStore(string identifier, string alias, bool identifierPrefixable, DataStoreType type, RecursiveTokenStore source)
+            : this(identifier, alias, identifierPrefixable, type, source, null)
+        {
         }
 
         public DataStore(string identifier, string alias, bool identifierPrefixable, DataStoreType type, RecursiveTokenStore source, RecursiveTokenStore columnNameSource)

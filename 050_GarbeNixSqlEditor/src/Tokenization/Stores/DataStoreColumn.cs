@@ -104,7 +104,7 @@ namespace GarbeNix.SqlEditor.Tokenization.Stores
                         SysColumn column = columnSource.ColumnEntry;
                         if (column != null)
                         {
-                            SchemaEntry type = column.Container.GetClassedObject(DatabaseObjectClass.UserType, column.UserTypeID);
+                            SysEntry type = column.Container.GetClassedObject(DatabaseObjectClass.Type, column.UserTypeID);
                             SysAssemblyType typeModelData = type as SysAssemblyType;
                             if (typeModelData != null)
                             {
@@ -115,7 +115,7 @@ namespace GarbeNix.SqlEditor.Tokenization.Stores
                     }
                     else if (!string.IsNullOrEmpty(columnSource.TypeName) && broker != null)
                     {
-                        SchemaEntry simpleModelData = broker.GetTypeEntryForIdentifier(columnSource.TypeName);
+                        SysEntry simpleModelData = broker.GetTypeEntryForIdentifier(columnSource.TypeName);
                         SysAssemblyType typeModelData = simpleModelData as SysAssemblyType;
                         if (typeModelData != null)
                         {
@@ -517,7 +517,7 @@ namespace GarbeNix.SqlEditor.Tokenization.Stores
                     .Append(IntelliPromptCache.Heading("Type:"))
                     .Append("&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;")
                     .Append(IntelliPromptCache.TypeDescription(entry.DataTypeDescription));
-                SchemaEntry genericBackReference = entry.ParentObject;
+                SysEntry genericBackReference = entry.ParentObject;
                 if (genericBackReference != null)
                 {
                     StringBuilder sbOrigSource = new StringBuilder();

@@ -25,6 +25,7 @@ namespace GarbeNix.SqlEditor.Tokenization.Stores {
 		CteSource,
 		MergeSourceSubQuery,
 		OutputIntoTarget,
+		SelectProducedColumns,
 
 		// This is used to enumerate; do not use.
 		Maximum,

@@ -7,13 +7,9 @@ using Garvibex.SchemaEngine.Container;
 using Garvibex.SchemaEngine.Interfaces;
 using Garvibex.SchemaEngine.SchemaElements;
 using Garvibex.SchemaEngine.SchemaElements.Concrete;
-using Garvibex.SchemaEngine.SchemaElements.Structure;
 using GarbeNix.Common;
-using GarbeNix.SqlDom;
 using GarbeNix.SqlEditor.IntelliPrompt.Completion;
-using GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders.DotNet;
 using GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders;
-using GarbeNix.SqlEditor.Utility;
 using ActiproSoftware.Text.Implementation;
 using ActiproSoftware.Text;
 
@@ -169,12 +165,6 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
         static IEnumerable<ISqlCompletionItem> StandaloneRules(IEnumerable<SchemaContainer> containers, CodeCompletionOptions options, IContainerResolver resolver, bool forceNonQualified)
         {
             return GetContainerItems(containers, x => x.StandaloneRules, resolver, forceNonQualified);
-        }
-
-        
-        static IEnumerable<ISqlCompletionItem> StoredProcedures(IEnumerable<SchemaContainer> containers, CodeCompletionOptions options, IContainerResolver resolver, bool forceNonQualified)
-        {
-            return GetContainerItems(containers, x => x.StoredProcedures, resolver, forceNonQualified);
         }
 
         

@@ -251,44 +251,6 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
         }
 
         /// <summary>
-        /// Adds a WITH (NOLOCK) table hint to a name. When nolockBeforeCursor is true, the hint
-        /// goes into the pre-text so the caret lands after it. Otherwise it goes into the post-text
-        /// so the caret stays right after the name.
-        /// </summary>
-        private static IntelliPromptMemberListItem _promoteItemToNOLOCK(ISqlCompletionItem listItem,
-            bool nolockBeforeCursor, bool isHighPriority)
-        {
-            return nolockBeforeCursor
-                ? new IntelliPromptMemberListItem(listItem.Text, listItem.ImageIndex, listItem.Description,
-                    listItem.AutoCompletePreText + " WITH (NOLOCK)", string.Empty, listItem.Tag, isHighPriority)
-                : new IntelliPromptMemberListItem(listItem.Text, listItem.ImageIndex, listItem.Description,
-                    listItem.AutoCompletePreText, " WITH (NOLOCK)", listItem.Tag, isHighPriority);
-        }
-
-        /// <summary>
-        /// For a completion at the start of a statement. The name is inserted at the caret, and a
-        /// new line with "FROM &lt;name&gt; WITH (NOLOCK)" is placed after it. The same pre-text
-        /// therefore appears twice in the result.
-        /// </summary>
-        private static IntelliPromptMemberListItem _promoteItemToNOLOCKForStatementStart(ISqlCompletionItem listItem,
-            bool isHighPriority)
-        {
-            return new IntelliPromptMemberListItem(listItem.Text, listItem.ImageIndex, listItem.Description,
-                listItem.AutoCompletePreText, "\r\nFROM " + listItem.AutoCompletePreText + " WITH (NOLOCK)",
-                listItem.Tag, isHighPriority);
-        }
-
-        /// <summary>
-        /// Same as the NOLOCK statement-start variant but without the table hint.
-        /// </summary>
-        private static IntelliPromptMemberListItem _promoteItemToStatementStart(ISqlCompletionItem listItem,
-            bool isHighPriority)
-        {
-            return new IntelliPromptMemberListItem(listItem.Text, listItem.ImageIndex, listItem.Description,
-                listItem.AutoCompletePreText, "\r\nFROM " + listItem.AutoCompletePreText, listItem.Tag, isHighPriority);
-        }
-
-        /// <summary>
         /// Builds the INSERT target text: the object name followed by a delimited column list, or "
         /// DEFAULT VALUES" when no column qualifies. A column qualifies when it is not computed and
         /// is either not an identity column or keepIdentity is set. Example: columns Id (identity),

@@ -8,10 +8,7 @@ using ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt;
 using Garvibex.SchemaEngine;
 using Garvibex.SchemaEngine.Container;
 using Garvibex.SchemaEngine.Interfaces;
-using GarbeNix.SqlEditor.DatabaseEngine;
 
-using GarbeNix.SqlEditor.Definition;
-using SchemaEngine.DataTypes;
 
 // ReSharper disable once CheckNamespace
 

@@ -55,7 +55,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
             // The primary server entry always comes after the linked servers. It is built here
             // instead of through GetItems, so it does not come from the shared IntelliPrompt
             // cache.
-            const DatabaseObjectSubClass Type = DatabaseObjectSubClass.PrimaryServer;
+            const DatabaseObjectSubClass Type = DatabaseObjectSubClass.LinkedServer;
             var image = SqlImageHelper.GetImageIndex(Type);
             var name = c.ServerName;
             // The title is markup: an image tag, a heading, then seven non-breaking spaces that

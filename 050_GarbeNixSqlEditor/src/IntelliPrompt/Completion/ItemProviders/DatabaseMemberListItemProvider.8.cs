@@ -5,11 +5,8 @@ using Garvibex.SchemaEngine.Container;
 using Garvibex.SchemaEngine.Interfaces;
 using Garvibex.SchemaEngine.SchemaElements;
 using Garvibex.SchemaEngine.SchemaElements.Concrete;
-using Garvibex.SchemaEngine.SchemaElements.Internal;
 using GarbeNix.Common;
 using GarbeNix.Common.Sql;
-using GarbeNix.SqlEditor.IntelliPrompt.Completion.CompletionItems;
-using GarbeNix.UI.Sql.IntelliPrompt.Completion.ItemProviders;
 using CodeAnalysis = System.Diagnostics.CodeAnalysis;
 using System.Linq;
 

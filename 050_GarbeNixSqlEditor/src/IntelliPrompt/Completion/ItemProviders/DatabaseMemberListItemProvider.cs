@@ -8,13 +8,9 @@ using Garvibex.SchemaEngine.Container;
 using Garvibex.SchemaEngine.Interfaces;
 using Garvibex.SchemaEngine.SchemaElements;
 using Garvibex.SchemaEngine.SchemaElements.Concrete;
-using Garvibex.SchemaEngine.SchemaElements.Concrete.Columns;
-using Garvibex.SchemaEngine.SchemaElements.Interface;
-using GarbeNix.Common.Code.Extensions;
 
 namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
 {
-    using Garvibex.SchemaEngine.SchemaElements.Concrete.Columns.DataTypes;
 
     [SuppressMessage("Microsoft.Maintainability", "CA1506:AvoidExcessiveClassCoupling", Justification = "Provides entries from a variety of sources")]
     public static partial class DatabaseMemberListItemProvider
@@ -79,12 +75,9 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
             , IContainerResolver resolver
             , bool forceNonQualified)
         {
-            // Only static assembly scalar functions are kept: the kind is compared without regard
-            // to case and instance methods are excluded.
-            return GetItems(
-                GetTypedFunctions(GetAssemblyFunctions(GetAssembliesFor(containers, options.DatabaseContext)))
-                    .Where(x => String.Compare(x.FunctionKind, SchemaElementConstants.AssemblyScalarFunction, StringComparison.OrdinalIgnoreCase) == 0
-                        && !x.IsInstanceMethod), resolver, forceNonQualified);
+            // Only the static methods of the assembly classes are kept; instance methods are
+            // excluded.
+            return GetAssemblyClassMethodItems(containers, options, resolver, forceNonQualified);
         }
 
         /// <summary>
@@ -101,22 +94,11 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
         }
 
         /// <summary>
-        /// Classes come from the assemblies selected for the database context in the options,
-        /// narrowed to their typed form.
+        /// Classes come from the comparable assemblies of the first container.
         /// </summary>
         private static IEnumerable<ISqlCompletionItem> AssemblyClasses(IEnumerable<SchemaContainer> containers, CodeCompletionOptions options, IContainerResolver resolver, bool forceNonQualified)
         {
-            return GetItems(
-                GetAssemblyClasses(GetAssembliesFor(containers, options.DatabaseContext))
-                    .GetTypedAssemblyClasses(), resolver, forceNonQualified);
-        }
-
-        private static IEnumerable<ISqlCompletionItem> LinkedServers(IEnumerable<SchemaContainer> containers
-            , CodeCompletionOptions options
-            , IContainerResolver resolver
-            , bool forceNonQualified)
-        {
-            return GetContainerItems(containers, x => x.LinkedServers, resolver, forceNonQualified);
+            return GetAssemblyClassItems(containers, options, resolver, forceNonQualified);
         }
 
         private static IEnumerable<ISqlCompletionItem> AllProcedures(IEnumerable<SchemaContainer> containers
@@ -124,12 +106,9 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
             , IContainerResolver resolver
             , bool forceNonQualified)
         {
-            // Stored procedures are found among all functions by kind, compared without regard to
-            // case. Instance methods are left out as in the other function lists.
-            return GetItems(
-                GetFunctionsFromContainers(containers)
-                    .Where(x => String.Compare(x.FunctionKind, SchemaElementConstants.StoredProcedure, StringComparison.OrdinalIgnoreCase) == 0
-                        && !x.IsInstanceMethod), resolver, forceNonQualified);
+            // Every kind of procedure: assembly, T-SQL, replication filter, user system and system
+            // procedures, and those reached through synonyms.
+            return StoredProcedures(containers, options, resolver, forceNonQualified);
         }
 
         private static IEnumerable<ISqlCompletionItem> AllTableFunctions(IEnumerable<SchemaContainer> containers
@@ -137,12 +116,9 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
             , IContainerResolver resolver
             , bool forceNonQualified)
         {
-            // Table-valued functions are chosen by kind the same way as procedures, with instance
-            // methods excluded.
-            return GetItems(
-                GetFunctionsFromContainers(containers)
-                    .Where(x => String.Compare(x.FunctionKind, SchemaElementConstants.TableValuedFunction, StringComparison.OrdinalIgnoreCase) == 0
-                        && !x.IsInstanceMethod), resolver, forceNonQualified);
+            // Assembly, inline and multi-statement table-valued functions, and those reached
+            // through synonyms.
+            return UserDefinedFunctions(containers, options, resolver, forceNonQualified);
         }
 
         /// <summary>
@@ -171,7 +147,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
             , IContainerResolver resolver
             , bool forceNonQualified)
         {
-            return GetItems(GetSelectableEntries(containers, options, listType), resolver, forceNonQualified);
+            return GetSelectList(containers, options, resolver, forceNonQualified);
         }
 
         /// <summary>
@@ -194,7 +170,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
             , IContainerResolver resolver
             , bool forceNonQualified)
         {
-            return GetItems(GetStatementStartSelectableEntries(containers, options, listType), resolver, forceNonQualified);
+            return GetSelectList(containers, options, resolver, forceNonQualified);
         }
 
         private static IEnumerable<ISqlCompletionItem> Insertables(IEnumerable<SchemaContainer> containers
@@ -202,7 +178,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
             , IContainerResolver resolver
             , bool forceNonQualified)
         {
-            return GetItems(GetInsertableEntries(containers, options), resolver, forceNonQualified);
+            return GetList(containers, options, resolver, forceNonQualified);
         }
 
         private static IEnumerable<ISqlCompletionItem> Updateables(IEnumerable<SchemaContainer> containers
@@ -210,7 +186,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
             , IContainerResolver resolver
             , bool forceNonQualified)
         {
-            return GetItems(GetUpdateableEntries(containers, options), resolver, forceNonQualified);
+            return GetUpdateList(containers, options, resolver, forceNonQualified);
         }
 
         private static IEnumerable<ISqlCompletionItem> Deleteables(IEnumerable<SchemaContainer> containers
@@ -218,7 +194,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
             , IContainerResolver resolver
             , bool forceNonQualified)
         {
-            return GetItems(GetDeleteableEntries(containers, options), resolver, forceNonQualified);
+            return GetDeleteList(containers, options, resolver, forceNonQualified);
         }
 
         private static IEnumerable<ISqlCompletionItem> AllObjects(IEnumerable<SchemaContainer> containers
@@ -230,15 +206,15 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
             // differently typed collections, can join into one sequence of the shared base type.
             return GetItems(
                 containers.SelectMany(x => x.AggregateFunctions).OfType<SysEntry>()
-                    .Union(containers.SelectMany(x => x.AssemblyClrStoredProcedures))
-                    .Union(containers.SelectMany(x => x.AssemblyClrTableFunctions))
-                    .Union(containers.SelectMany(x => x.AssemblyClrUserDefinedTypes))
-                    .Union(containers.SelectMany(x => x.AssemblyClrScalarFunctions))
+                    .Union(containers.SelectMany(x => x.AssemblyStoredProcedures))
+                    .Union(containers.SelectMany(x => x.AssemblyTableFunctions))
+                    .Union(containers.SelectMany(x => x.AssemblyUserDefinedTypes))
+                    .Union(containers.SelectMany(x => x.AssemblyScalarFunctions))
                     .Union(containers.SelectMany(x => x.Synonyms))
                     .Union(containers.SelectMany(x => x.StoredProcedures))
-                    .Union(containers.SelectMany(x => x.AllTables))
-                    .Union(containers.SelectMany(x => x.TableTypes))
-                    .Union(containers.SelectMany(x => x.TableValuedFunctions))
+                    .Union(containers.SelectMany(x => x.Tables))
+                    .Union(containers.SelectMany(x => x.TableTypes()))
+                    .Union(containers.SelectMany(x => x.TableValuedFunctions()))
                     .Union(containers.SelectMany(x => x.ScalarFunctions))
                     .Union(containers.SelectMany(x => x.Types))
                     .Union(containers.SelectMany(x => x.Views)), resolver, forceNonQualified);
@@ -254,9 +230,9 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
             // order of the items, not their set.
             return GetItems(
                 containers.SelectMany(x => x.Synonyms).OfType<SysEntry>()
-                    .Union(containers.SelectMany(x => x.AllTables))
-                    .Union(containers.SelectMany(x => x.TableTypes))
-                    .Union(containers.SelectMany(x => x.TableValuedFunctions))
+                    .Union(containers.SelectMany(x => x.Tables))
+                    .Union(containers.SelectMany(x => x.TableTypes()))
+                    .Union(containers.SelectMany(x => x.TableValuedFunctions()))
                     .Union(containers.SelectMany(x => x.Views)), resolver, forceNonQualified);
         }
 
@@ -269,17 +245,17 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
             // copy of each, so the list holds one suggestion per object.
             return GetItems(
                 containers.SelectMany(x => x.Synonyms).OfType<SysEntry>()
-                    .Union(containers.SelectMany(x => x.AllTables))
-                    .Union(containers.SelectMany(x => x.TableTypes))
-                    .Union(containers.SelectMany(x => x.TableValuedFunctions))
+                    .Union(containers.SelectMany(x => x.Tables))
+                    .Union(containers.SelectMany(x => x.TableTypes()))
+                    .Union(containers.SelectMany(x => x.TableValuedFunctions()))
                     .Union(containers.SelectMany(x => x.Views))
-                    .Union(containers.SelectMany(x => x.AssemblyClrStoredProcedures))
-                    .Union(containers.SelectMany(x => x.AssemblyClrTableFunctions))
-                    .Union(containers.SelectMany(x => x.AssemblyClrUserDefinedTypes))
-                    .Union(containers.SelectMany(x => x.AssemblyClrScalarFunctions))
+                    .Union(containers.SelectMany(x => x.AssemblyStoredProcedures))
+                    .Union(containers.SelectMany(x => x.AssemblyTableFunctions))
+                    .Union(containers.SelectMany(x => x.AssemblyUserDefinedTypes))
+                    .Union(containers.SelectMany(x => x.AssemblyScalarFunctions))
                     .Union(containers.SelectMany(x => x.Synonyms))
                     .Union(containers.SelectMany(x => x.StoredProcedures))
-                    .Union(containers.SelectMany(x => x.TableValuedFunctions))
+                    .Union(containers.SelectMany(x => x.TableValuedFunctions()))
                     .Union(containers.SelectMany(x => x.ScalarFunctions))
                     .Union(containers.SelectMany(x => x.Types)), resolver, forceNonQualified);
         }

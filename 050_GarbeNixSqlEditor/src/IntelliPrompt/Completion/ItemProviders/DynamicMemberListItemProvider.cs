@@ -74,7 +74,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
 
         #region Provider Getter
 
-        internal static IEnumerable<ISqlCompletionItem> GetItemsFor(CodeCompletionListType listType, RecursiveTokenStore tokenStore, ISqlEditor editor, bool forceNonQualified)
+        internal static IEnumerable<ISqlCompletionItem> GetItemsFor(CodeCompletionListType listType, RecursiveTokenStore tokenStore, ISqlEditor editor, bool forceNonQualified = false)
         {
             // A null editor gives an empty list before any provider runs, because every provider
             // reads the editor's options.
@@ -201,7 +201,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
                     SysXmlIndex entry = index as SysXmlIndex;
                     // Only primary XML indexes are offered. Secondary XML indexes and non-XML
                     // indexes are skipped.
-                    if (entry == null || entry.SecondaryType != XmlIndexSecondaryType.NoSecondary)
+                    if (entry == null || entry.SecondaryType != XmlIndexSecondaryType.None)
                     {
                         continue;
                     }
@@ -327,7 +327,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
         private static IEnumerable<ISqlCompletionItem> ReferencedColumns(RecursiveTokenStore tokenStore, ISqlEditor editor, bool forceNonQualified)
         {
             bool onlyDelimitWhenNecessary = editor.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary;
-            int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.PhysicalTable);
+            int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.Table);
             IEnumerable<DataStore> dataStoreLocations = tokenStore.CursorAccessibleDataStores;
 
             foreach (DataStoreColumn column in from ds in dataStoreLocations
@@ -348,7 +348,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
         private static IEnumerable<ISqlCompletionItem> Columns(RecursiveTokenStore tokenStore, ISqlEditor editor, bool forceNonQualified)
         {
             bool onlyDelimitWhenNecessary = editor.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary;
-            int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.PhysicalTable);
+            int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.Table);
             IEnumerable<DataStore> dataStoreLocations = tokenStore.ReadableCursorAccessibleDataStores;
 
             foreach (DataStoreColumn column in from ds in dataStoreLocations
@@ -431,7 +431,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
         {
             bool onlyDelimitWhenNecessary = editor.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary;
             bool alwaysQualifyColumns = editor.OptionsProvider.CompletionOptions.AlwaysQualifyColumns;
-            int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.PhysicalTable);
+            int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.Table);
             List<ReferencedDataStoreColumn> columnList = new List<ReferencedDataStoreColumn>();
             // This map ignores case, so two columns whose names differ only in case count as
             // ambiguous. It holds the first column seen with each name, so that column can be
@@ -504,7 +504,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
         private static IEnumerable<ISqlCompletionItem> IndexColumns(RecursiveTokenStore tokenStore, ISqlEditor editor, bool forceNonQualified)
         {
             bool onlyDelimitWhenNecessary = editor.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary;
-            int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.PhysicalTable);
+            int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.Table);
             Dictionary<string, object> existingColumns = _getExistingColumnsFromCursorLevelClause(tokenStore, editor.Broker, null);
             RecursiveTokenStore cursorLevelClause = tokenStore.CursorLevelStore;
             // In an INCLUDE clause, columns that are already in the index key list are also
@@ -545,7 +545,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
         private static IEnumerable<ISqlCompletionItem> BracketedXmlColumns(RecursiveTokenStore tokenStore, ISqlEditor editor, bool forceNonQualified)
         {
             bool onlyDelimitWhenNecessary = editor.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary;
-            int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.PhysicalTable);
+            int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.Table);
             IEnumerable<DataStore> dataStoreLocations = tokenStore.ReadableCursorAccessibleDataStores;
 
             // The type check uses only the first column source. Columns with no source, such as
@@ -569,7 +569,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
         private static IEnumerable<ISqlCompletionItem> BracketedSpatialColumns(RecursiveTokenStore tokenStore, ISqlEditor editor, bool forceNonQualified)
         {
             bool onlyDelimitWhenNecessary = editor.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary;
-            int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.PhysicalTable);
+            int imageIndex = SqlImageHelper.GetImageIndex(DatabaseObjectSubClass.Table);
             IEnumerable<DataStore> dataStoreLocations = tokenStore.ReadableCursorAccessibleDataStores;
 
             foreach (DataStoreColumn column in from ds in dataStoreLocations
@@ -919,7 +919,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
                 SysEntry parentEntry = fk.ParentObject;
                 // The referenced object is looked up as a table. When the lookup fails, its name
                 // is shown as empty.
-                SysEntry referencedEntry = fk.Container.GetClassedObject(DatabaseObjectClass.Table, fk.ReferencedObjectID);
+                SysEntry referencedEntry = fk.Container.GetClassedObject(DatabaseObjectClass.ObjectOrColumn, fk.ReferencedObjectID);
                 string parentName = string.Empty;
                 if (parentEntry != null)
                 {

@@ -18,6 +18,14 @@ namespace GarbeNix.Common.Sql.Parsing
 
         public string Value { get; private set; }
 
+        /// <summary>
+        /// Adds text to the end of the token's value.
+        /// </summary>
+        public void Append(string text)
+        {
+            Value += text;
+        }
+
         public override string ToString()
         {
             return Kind + ": " + Value;

@@ -106,6 +106,22 @@ namespace GarbeNix.Common.Sql.Parsing
         /// <summary>
         /// TRAN and TRANSACTION, which end a keyword group: the same kind as <see cref="Transaction"/>.
         /// </summary>
-        KeywordGroupEnd = Transaction
+        KeywordGroupEnd = Transaction,
+
+        // The names the script layout (GarbeNix.SqlEditor) reads: the same kinds under other names.
+        NewLine = LineTerminator,
+        Whitespace = WhiteSpace,
+        MultiLineComment = MultilineComment,
+        SingleLineComment = LineComment,
+        CaseKeyword = Case,
+        EndKeyword = End,
+        Local = Variable,
+
+        // Kinds the layout tells apart that the tokenizer never gives; they lie past Maximum so
+        // that it still counts the kinds above.
+        Tab = 32,
+        LeadingComment = 33,
+        DoubleSlashComment = 34,
+        TripleSlashComment = 35
     }
 }

@@ -4,10 +4,9 @@ using System.Text;
 namespace GarbeNix.Common.Helper
 {
     /// <summary>
-    /// The messages of an exception and of each inner exception, one a line. Internal here, so
-    /// that it does not clash with GarbeNix.Common should Common come to declare it.
+    /// The messages of an exception and of each inner exception, one a line.
     /// </summary>
-    internal static class ExceptionHelper
+    public static class ExceptionHelper
     {
         public static string GetUnwoundMessages(this Exception exception)
         {
