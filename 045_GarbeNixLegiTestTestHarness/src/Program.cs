@@ -72,7 +72,7 @@ namespace GarbeNix.LegiTest.TestHarness
 			{
 				if (i == 4) continue;
 
-				manifest.ComparisonColumnMappings.Add(new ComparisonColumnMapping(i, i, ValueComparisonType.Exact, string.Empty));
+				manifest.ComparisonColumnMappings.Add(new ComparisonColumnMapping(i, i, ValueComparisonType.ExactValue, string.Empty, null, null));
 			}
 
 			return manifest;
@@ -120,21 +120,21 @@ namespace GarbeNix.LegiTest.TestHarness
 				},
 				ComparisonColumnMappings =
 					{
-						new ComparisonColumnMapping(0, 3, ValueComparisonType.Exact, string.Empty),
-						new ComparisonColumnMapping(1, 4, ValueComparisonType.Exact, string.Empty),
-						new ComparisonColumnMapping(2, 0, ValueComparisonType.Exact, string.Empty),
-						new ComparisonColumnMapping(3, 1, ValueComparisonType.Exact, string.Empty),
-						new ComparisonColumnMapping(5, 5, ValueComparisonType.Exact, string.Empty),
-						new ComparisonColumnMapping(6, 6, ValueComparisonType.Exact, string.Empty),
-						new ComparisonColumnMapping(7, 7, ValueComparisonType.Exact, string.Empty),
-						new ComparisonColumnMapping(8, 8, ValueComparisonType.Exact, string.Empty),
-						new ComparisonColumnMapping(9, 9, ValueComparisonType.Exact, string.Empty),
-						new ComparisonColumnMapping(10, 10, ValueComparisonType.Exact, string.Empty),
-						new ComparisonColumnMapping(11, 11, ValueComparisonType.Exact, string.Empty)
+						new ComparisonColumnMapping(0, 3, ValueComparisonType.ExactValue, string.Empty, null, null),
+						new ComparisonColumnMapping(1, 4, ValueComparisonType.ExactValue, string.Empty, null, null),
+						new ComparisonColumnMapping(2, 0, ValueComparisonType.ExactValue, string.Empty, null, null),
+						new ComparisonColumnMapping(3, 1, ValueComparisonType.ExactValue, string.Empty, null, null),
+						new ComparisonColumnMapping(5, 5, ValueComparisonType.ExactValue, string.Empty, null, null),
+						new ComparisonColumnMapping(6, 6, ValueComparisonType.ExactValue, string.Empty, null, null),
+						new ComparisonColumnMapping(7, 7, ValueComparisonType.ExactValue, string.Empty, null, null),
+						new ComparisonColumnMapping(8, 8, ValueComparisonType.ExactValue, string.Empty, null, null),
+						new ComparisonColumnMapping(9, 9, ValueComparisonType.ExactValue, string.Empty, null, null),
+						new ComparisonColumnMapping(10, 10, ValueComparisonType.ExactValue, string.Empty, null, null),
+						new ComparisonColumnMapping(11, 11, ValueComparisonType.ExactValue, string.Empty, null, null)
 					},
 				AggregateComparisonColumnMappings =
 					{
-						new AggregatedComparisonColumnMapping(11, 11, ValueComparisonType.Tolerance, "<Average fixedTolerance=\"50\" />", AggregationType.Average)
+						new AggregatedComparisonColumnMapping(11, 11, ValueComparisonType.WithinFixedTolerance, "<Average fixedTolerance=\"50\" />", AggregationType.Average, null, null)
 					}
 				};
 

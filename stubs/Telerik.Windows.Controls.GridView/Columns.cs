@@ -26,6 +26,9 @@ namespace Telerik.Windows.Controls
             set { SetValue(TagProperty, value); }
         }
 
+        /// <summary>Whether the column offers a filter; the stand-in grid shows no filter row.</summary>
+        public bool IsFilterable { get; set; } = true;
+
         public string UniqueName
         {
             get { return (string)GetValue(UniqueNameProperty); }

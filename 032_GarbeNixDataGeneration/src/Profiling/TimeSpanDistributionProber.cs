@@ -23,6 +23,11 @@ namespace GarbeNix.DataGeneration.Profiling
 			get { return typeof(TimeSpan); }
 		}
 
+		public TimeSpanDistributionProber()
+			: base(x => x.Ticks, UniqueTypeId, ProberName)
+		{
+		}
+
 		public override IEmitter<TimeSpan> CreateTypedEmitter()
 		{
 			// The generated double is cast to ticks, and the fraction is truncated. For example,

@@ -6,10 +6,8 @@ using GarbeNix.Common.Options;
 using GarbeNix.Common.Wrappers;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Contracts.Generation;
-using GarbeNix.LegiTest.Contracts.Miscellaneous;
 using GarbeNix.LegiTest.Core.Categories;
 using GarbeNix.LegiTest.Core.Helper;
-using GarbeNix.LegiTest.Core.Model.Types;
 
 namespace GarbeNix.LegiTest.Core.Actions
 {

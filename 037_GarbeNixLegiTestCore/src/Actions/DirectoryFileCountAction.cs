@@ -52,11 +52,11 @@ namespace GarbeNix.LegiTest.Core.Actions
             // The option keys added here must match the dictionary keys used by the properties
             // below, or those getters will not find their values.
             OptionGroup group = new OptionGroup("DirectoryCreate", "Directory file count", "Count the files in a directory on disk");
-            group.Add(new Common.Options.FolderOption("Target", "Target", "The name of the directory in which to count files", string.Empty, false));
-            group.Add(new Common.Options.BoolOption("Recursive", "Recursive", "True if files in sub-folders should be counted", false));
+            group.Add(new GarbeNix.Common.Options.FolderOption("Target", "Target", "The name of the directory in which to count files", string.Empty, false));
+            group.Add(new GarbeNix.Common.Options.BoolOption("Recursive", "Recursive", "True if files in sub-folders should be counted", false));
             // The pattern defaults to "*.*", so a new step passes the pattern check until the user
             // clears it.
-            group.Add(new Common.Options.StringOption("Pattern", "Pattern", "The pattern for files to match", "*.*", false));
+            group.Add(new GarbeNix.Common.Options.StringOption("Pattern", "Pattern", "The pattern for files to match", "*.*", false));
             group.Add(new GeneratedResourceKeyOption("TargetResourceKey", "Resource key", "The key to give to the file count placed in the test resources", false));
 
             return group;

@@ -51,7 +51,7 @@ namespace GarbeNix.LegiTest.Core.Actions
             parameters.Add(new GeneratedResourceKeyOption("TargetResourceKey",
                                                            "Resource key",
                                                            "The key to give to the process exit code placed in the test resources",
-                                                           canBeEmpty: true));
+                                                           emptyOrNullAllowed: true));
 
             return parameters;
         }
@@ -69,7 +69,7 @@ namespace GarbeNix.LegiTest.Core.Actions
             }
         }
 
-        protected override Common.Wrappers.IValidationResult ValidateParameters(IParameterProvider parameterProvider)
+        protected override GarbeNix.Common.Wrappers.IValidationResult ValidateParameters(IParameterProvider parameterProvider)
         {
             var validationResult = ValidationResultFactory.Create(errors =>
                                                                   {

@@ -75,7 +75,7 @@ namespace GarbeNix.LegiTest.Core.Actions
         /// </summary>
         public override IEnumerable<string> ParameterizablePropertyNames { get { yield return PropertyHelper.GetPropertyName<int>(() => Timeout); } }
 
-        protected override Common.Wrappers.IValidationResult ValidateParameters(IParameterProvider parameterProvider)
+        protected override GarbeNix.Common.Wrappers.IValidationResult ValidateParameters(IParameterProvider parameterProvider)
         {
             // Every failing check is collected, so a step missing both assets reports both errors
             // at once.

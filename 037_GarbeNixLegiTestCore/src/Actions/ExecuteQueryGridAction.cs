@@ -3,7 +3,6 @@ using GarbeNix.Common.Options;
 using GarbeNix.Common.Sql.RowStoreGrid;
 using GarbeNix.Common.Wrappers;
 using GarbeNix.LegiTest.Contracts.Core;
-using GarbeNix.LegiTest.Contracts.Factories;
 using GarbeNix.LegiTest.Contracts.Generation;
 using GarbeNix.LegiTest.Core.AssetGatherers;
 using GarbeNix.LegiTest.Core.Assets;
@@ -56,7 +55,7 @@ namespace GarbeNix.LegiTest.Core.Actions
             // The group is named after ExecuteSqlAction rather than this type; the option keys
             // below come from nameof and must match the string keys used by the properties.
             var group = new OptionGroup(
-                typeof(ExecuteSqlAction).Name,
+                "ExecuteSqlAction",
                 Strings.ExecuteQueryGridAction_CreateOptions_Execute_Query__Grid_,
                 Strings.ExecuteQueryGridAction_CreateOptions_Configure_the_parameters_to_load_a_grid_from_a_data_source_into_the_test_resources);
 

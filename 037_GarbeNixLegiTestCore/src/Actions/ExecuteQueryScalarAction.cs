@@ -15,7 +15,6 @@ using GarbeNix.LegiTest.Core.Helper;
 using GarbeNix.LegiTest.Core.Options;
 using GarbeNix.LegiTest.Core.Properties;
 using GarbeNix.LegiTest.DataComparison.Helper;
-using GarbeNix.LegiTest.Core.Elements.Helper;
 
 namespace GarbeNix.LegiTest.Core.Actions
 {

@@ -17,7 +17,6 @@ using GarbeNix.LegiTest.Core.Categories;
 using GarbeNix.LegiTest.Core.Elements;
 using GarbeNix.LegiTest.Core.Helper;
 using GarbeNix.LegiTest.Core.Options;
-using GarbeNix.LegiTest.Core.Serialization;
 
 namespace GarbeNix.LegiTest.Core.Actions {
   public class FileLineCountAction : TestStepAction {

@@ -88,7 +88,7 @@ namespace GarbeNix.LegiTest.Core.Actions
         /// can both be reported. An empty Guid is reported as "not selected", as opposed to a
         /// selection that no longer resolves to an asset.
         /// </summary>
-        protected override Common.Wrappers.IValidationResult ValidateParameters(IParameterProvider parameterProvider)
+        protected override GarbeNix.Common.Wrappers.IValidationResult ValidateParameters(IParameterProvider parameterProvider)
         {
             return ValidationResultFactory.Create(errors =>
                 {
@@ -223,12 +223,12 @@ namespace GarbeNix.LegiTest.Core.Actions
             IGrid grid = null;
             DelimitedDataAsset delimited = asset as DelimitedDataAsset;
             if (delimited != null)
-                grid = DelimitedFileSourceLoader.LoadGrid(delimited.FileInformation, disk: false, maxRowCount: 1);
+                grid = DelimitedFileSourceLoader.LoadGrid(delimited.FileInformation, false, 1);
             else
             {
                 FixedWidthDataAsset fixedWidth = asset as FixedWidthDataAsset;
                 if (fixedWidth != null)
-                    grid = FixedWidthFileSourceLoader.LoadGrid(fixedWidth.FileInformation, disk: false, maxRowCount: 1);
+                    grid = FixedWidthFileSourceLoader.LoadGrid(fixedWidth.FileInformation, false, 1);
             }
             if (grid == null)
                 return new List<GridColumn>();

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.CompilerServices;
 using GarbeNix.Common.Sql.RowStoreGrid;
+using GarbeNix.Common.Helper;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Categories;
 using GarbeNix.LegiTest.Core.Helper;
@@ -42,8 +43,8 @@ namespace GarbeNix.LegiTest.Core.Actions
             options.Add(new TestResourceOption("GridResourceKey", Properties.Strings.GridFilterAction_CreateOptions_Grid, Properties.Strings.GridFilterAction_CreateOptions_The_grid_resource_that_the_filter_should_apply_to, typeof(IGrid).FullName));
             // Defaults to false, so a new step keeps the grid in memory unless disk-based mode is
             // turned on.
-            options.Add(new Common.Options.BoolOption("DiskBased", Properties.Strings.ExecuteQueryGridAction_CreateOptions_Low_memory_mode, Properties.Strings.ExecuteQueryGridAction_CreateOptions_True_if_the_grid_should_be_a_disk_based_grid__rather_than_in_memory__for_larger_grids_, false));
-            options.Add(new Common.Options.StringOption("FilterExpression", Properties.Strings.GridFilterAction_CreateOptions_Filter_text, Properties.Strings.GridFilterAction_CreateOptions_The_filter_specification_used_to_filter_the_grid, String.Empty));           
+            options.Add(new GarbeNix.Common.Options.BoolOption("DiskBased", Properties.Strings.ExecuteQueryGridAction_CreateOptions_Low_memory_mode, Properties.Strings.ExecuteQueryGridAction_CreateOptions_True_if_the_grid_should_be_a_disk_based_grid__rather_than_in_memory__for_larger_grids_, false));
+            options.Add(new GarbeNix.Common.Options.StringOption("FilterExpression", Properties.Strings.GridFilterAction_CreateOptions_Filter_text, Properties.Strings.GridFilterAction_CreateOptions_The_filter_specification_used_to_filter_the_grid, String.Empty));           
             return options;
         }
 
@@ -76,7 +77,7 @@ namespace GarbeNix.LegiTest.Core.Actions
         /// Validation is limited to the grid resource; an empty filter expression adds no error
         /// here.
         /// </summary>
-        protected override Common.Wrappers.IValidationResult ValidateParameters(IParameterProvider parameterProvider)
+        protected override GarbeNix.Common.Wrappers.IValidationResult ValidateParameters(IParameterProvider parameterProvider)
         {
             return ValidationResultFactory.Create(errors =>
                 {

@@ -6,7 +6,6 @@ using System.Globalization;
 using System.Linq;
 using GarbeNix.Common.Options;
 using GarbeNix.Common.Sql.RowStoreGrid;
-using GarbeNix.LegiTest.Contracts.Configuration;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Contracts.Generation;
 using GarbeNix.LegiTest.Core.AssetGatherers;

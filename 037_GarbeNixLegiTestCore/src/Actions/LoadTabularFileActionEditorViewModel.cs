@@ -9,7 +9,6 @@ using ActiproSoftware.Windows.Extensions;
 using GalaSoft.MvvmLight.Command;
 using GarbeNix.Common.Helper;
 using GarbeNix.Common.Sql.TabularData;
-using GarbeNix.LegiTest.Core.Contracts.Actions;
 using GarbeNix.LegiTest.Core.Helper;
 using GarbeNix.LegiTest.Core.Properties;
 using GarbeNix.UI.Dialog;
@@ -68,7 +67,7 @@ namespace GarbeNix.LegiTest.Core.Actions
         {
             string fileName;
 
-            if (!FileHandler.GetOpenFileName(out fileName, "*", "Data Package Json|*.json|Json file (*.json)|*.json", "Select data package file"))
+            if (!FileHandler.GetOpenFileName(out fileName, "*", "Data Package Json|*.json|Json file (*.json)|*.json", "Select data package file", null, null))
                 return;
 
             DataPackageFile = fileName;

@@ -1,5 +1,4 @@
 using GarbeNix.LegiTest.Core.Assertions;
-using GarbeNix.LegiTest.Core.Contracts.Assertions;
 using GarbeNix.LegiTest.Core.Enums;
 using GarbeNix.LegiTest.Core.Helper;
 using GarbeNix.LegiTest.Core.Options;
@@ -51,16 +50,16 @@ namespace GarbeNix.LegiTest.Core.Actions
 
         public ReadHistoricalResultsEditorViewModel ViewModel { get; }
 
-        protected override void SetEditableParameters(Common.Options.IOptionGroup editableParameters)
+        protected override void SetEditableParameters(GarbeNix.Common.Options.IOptionGroup editableParameters)
         {
         }
 
         /// <summary>
         /// Changes are written to the action as they happen, so commit has nothing left to check.
         /// </summary>
-        protected override void Commit(Action<Common.Wrappers.IValidationResult> onComplete)
+        protected override void Commit(Action<GarbeNix.Common.Wrappers.IValidationResult> onComplete)
         {
-            onComplete(Common.Wrappers.ValidationResult.Valid);
+            onComplete(GarbeNix.Common.Wrappers.ValidationResult.Valid);
         }
     }
 

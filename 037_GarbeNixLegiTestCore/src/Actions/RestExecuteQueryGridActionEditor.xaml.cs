@@ -4,6 +4,7 @@ using System.Windows.Controls;
 using Telerik.Windows.Controls;
 using GarbeNix.Common.Options;
 using GarbeNix.Common.Wrappers;
+using ValidationResult = GarbeNix.Common.Wrappers.ValidationResult;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Properties;
 using GarbeNix.UI.Helper;

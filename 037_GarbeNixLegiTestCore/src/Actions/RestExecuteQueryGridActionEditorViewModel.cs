@@ -10,6 +10,7 @@ using GalaSoft.MvvmLight.Command;
 using GarbeNix.Common.Helper;
 using GarbeNix.Common.Rest;
 using GarbeNix.Common.Rest.Unpackers;
+using UnpackerFactory = GarbeNix.Common.Rest.Unpackers.UnpackerFactory;
 using GarbeNix.LegiTest.Core.Assets;
 using GarbeNix.LegiTest.Core.Filtering;
 using GarbeNix.LegiTest.Core.Helper;
@@ -871,7 +872,7 @@ namespace GarbeNix.LegiTest.Core.Actions
             }
 
             if (_dialogProvider.ShowYesNo(
-                DialogType.YesNo,
+                DialogType.Question,
                 "Delete Column?",
                 "Are you sure you want to delete this column?"))
             {

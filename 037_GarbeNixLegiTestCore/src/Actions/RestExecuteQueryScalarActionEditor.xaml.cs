@@ -3,6 +3,7 @@ using System.Diagnostics.CodeAnalysis;
 using System.Windows.Controls;
 using GarbeNix.Common.Options;
 using GarbeNix.Common.Wrappers;
+using ValidationResult = GarbeNix.Common.Wrappers.ValidationResult;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Properties;
 using GarbeNix.UI.Helper;

@@ -10,6 +10,7 @@ using GalaSoft.MvvmLight.Command;
 using GarbeNix.Common.Helper;
 using GarbeNix.Common.Rest;
 using GarbeNix.Common.Rest.Unpackers;
+using UnpackerFactory = GarbeNix.Common.Rest.Unpackers.UnpackerFactory;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Assets;
 using GarbeNix.LegiTest.Core.Enums;

@@ -4,7 +4,6 @@ using System.CodeDom;
 using System.Linq.Expressions;
 using GarbeNix.Common.Options;
 using GarbeNix.LegiTest.Contracts.Core;
-using GarbeNix.Common.Contracts;
 using GarbeNix.Common.Wrappers;
 using GarbeNix.LegiTest.Core.Helper;
 using GarbeNix.LegiTest.Contracts.Generation;
@@ -76,7 +75,7 @@ namespace GarbeNix.LegiTest.Core.Actions
             var options = new OptionGroup("TableRowCount", ActionDisplayName, "Count the number of rows in a table");
             options.Add(new TestAssetPickerOption(nameof(ConnectionAssetId), "Connection Asset", "The connection asset", new[] { CoreAssetGroups.Connections }));
             options.Add(new StringOption(nameof(TargetTableName), "Target Table Name", "The name of the table to get the row count for", string.Empty, false));
-            options.Add(new GeneratedResourceKeyOption(nameof(TargetResourceKey), "Target Resource Key", "The key to give to the row count value", allowStaticResources: false));
+            options.Add(new GeneratedResourceKeyOption(nameof(TargetResourceKey), "Target Resource Key", "The key to give to the row count value"));
             return options;
         }
 

@@ -5,10 +5,8 @@ using GarbeNix.Common.Wrappers;
 using GarbeNix.UI.Helper;
 using System;
 using GarbeNix.LegiTest.Core.Helper;
-using GarbeNix.LegiTest.Core.Handlers;
 using GarbeNix.LegiTest.Core.Elements;
 using GarbeNix.LegiTest.Core.Assets;
-using GarbeNix.LegiTest.Core.Commands;
 using GarbeNix.LegiTest.Core.Categories;
 
 namespace GarbeNix.LegiTest.Core.Actions

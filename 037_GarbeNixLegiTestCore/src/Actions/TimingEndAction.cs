@@ -4,7 +4,6 @@ namespace GarbeNix.LegiTest.Core.Actions
     using GarbeNix.Common.Options;
     using GarbeNix.Common.Wrappers;
     using GarbeNix.LegiTest.Contracts.Core;
-    using GarbeNix.LegiTest.Contracts.Execution;
     using GarbeNix.LegiTest.Contracts.Generation;
     using GarbeNix.LegiTest.Core.Categories;
     using GarbeNix.LegiTest.Core.Elements;

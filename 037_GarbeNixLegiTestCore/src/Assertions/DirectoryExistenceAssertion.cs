@@ -146,7 +146,7 @@ namespace GarbeNix.LegiTest.Core.Assertions
 			// whitespace-only paths all fail.
 			var result = ValidationResultFactory.Create(errors =>
 			{
-				if (string.IsNullOrWhiteSpace(parameterProvider.GetTypedParameter<string>(this.UniqueId, this.GetParameterExpression(() => this.TargetDirectoryPath))))
+				if (string.IsNullOrWhiteSpace(parameterProvider.GetTypedParameter<string>(this.UniqueId, () => this.TargetDirectoryPath)))
 				{
 					errors.Add(Properties.Strings.DirectoryExistenceAssertion_ValidateParameters_No_target_folder_path_provided);
 				}

@@ -6,7 +6,6 @@ using System.Linq;
 using GarbeNix.Common.Options;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Contracts.Generation;
-using GarbeNix.LegiTest.Contracts.UI;
 using GarbeNix.LegiTest.Core.Categories;
 using GarbeNix.LegiTest.Core.Helper;
 using GarbeNix.LegiTest.Core.Options;
@@ -52,15 +51,15 @@ namespace GarbeNix.LegiTest.Core.Assertions
         private static IOptionGroup GridValidationAssertionCreateParameters()
         {
             var group = new OptionGroup("GridValidationAssertion", GridValidationAssertionNameKey, Properties.Strings.GridValidationAssertion_CreateParameters_Asserts_that_the_contents_of_a_grid_meet_a_set_of_requirements);
-            group.Add(new TestResourceOption(GridResourceKeyKey, Properties.Strings.GridValidationAssertion_CreateParameters_Grid, Properties.Strings.GridValidationAssertion_CreateParameters_The_grid_resource_to_be_validated, typeof (Common.Sql.RowStoreGrid.IGrid).FullName));
+            group.Add(new TestResourceOption(GridResourceKeyKey, Properties.Strings.GridValidationAssertion_CreateParameters_Grid, Properties.Strings.GridValidationAssertion_CreateParameters_The_grid_resource_to_be_validated, typeof (GarbeNix.Common.Sql.RowStoreGrid.IGrid).FullName));
             group.Add(new TestAssetPickerOption(ValidationManifestUniqueIdKey, Properties.Strings.GridValidationAssertion_CreateParameters_Grid_Validation_Manifest, Properties.Strings.GridValidationAssertion_CreateParameters_Defines_the_grid_validation_rules, Assets.CoreAssetGroups.ValidationManifests));
             // The minimum of 1 matches the check in ValidateParameters. Only this property is
             // listed as parameterizable.
-            group.Add(new Int32Option(FailureRowLimitKey, Properties.Strings.GridValidationAssertion_CreateParameters_Failure_Row_Limit, Properties.Strings.GridValidationAssertion_CreateParameters_Limits_the_number_of_failure_rows_sent_to_LegiTest_Server_when_server_integration_is_enabled_, 50, minimumValue: 1, maximumValue: int.MaxValue));
+            group.Add(new Int32Option(FailureRowLimitKey, Properties.Strings.GridValidationAssertion_CreateParameters_Failure_Row_Limit, Properties.Strings.GridValidationAssertion_CreateParameters_Limits_the_number_of_failure_rows_sent_to_LegiTest_Server_when_server_integration_is_enabled_, 50, minValue: 1, maxValue: int.MaxValue));
             // This option is not among ParameterizablePropertyNames, so it is read from the
             // creation parameters. Its range is 0 to 50, and 0 leaves no failing rows in the
             // message text.
-            group.Add(new Int32Option("TestOutputMessageRowLimit", "Test output message row limit", "The number of rows that failed validation that will be included in the error message", 10, minimumValue: 0, maximumValue: 50));
+            group.Add(new Int32Option("TestOutputMessageRowLimit", "Test output message row limit", "The number of rows that failed validation that will be included in the error message", 10, minValue: 0, maxValue: 50));
             return group;
         }
 
@@ -103,7 +102,7 @@ namespace GarbeNix.LegiTest.Core.Assertions
             yield return new System.CodeDom.CodeSnippetStatement();
 
             yield return new System.CodeDom.CodeCommentStatement(Properties.Strings.GridValidationAssertion_CreateStatements_Get_grid_resource);
-            yield return context.TestResources.GetAsType(GridResourceKey, typeof (Common.Sql.RowStoreGrid.IGrid), "grid");
+            yield return context.TestResources.GetAsType(GridResourceKey, typeof (GarbeNix.Common.Sql.RowStoreGrid.IGrid), "grid");
             yield return new System.CodeDom.CodeSnippetStatement();
 
             yield return new System.CodeDom.CodeCommentStatement(Properties.Strings.GridValidationAssertion_CreateStatements_Perform_grid_validation);
@@ -115,7 +114,7 @@ namespace GarbeNix.LegiTest.Core.Assertions
             yield return new System.CodeDom.CodeSnippetStatement();
 
             yield return new System.CodeDom.CodeCommentStatement(Properties.Strings.GridValidationAssertion_CreateStatements_Get_results);
-            yield return new System.CodeDom.CodeVariableDeclarationStatement(typeof (Common.Sql.RowStoreGrid.IGrid), "failureRows", new System.CodeDom.CodePropertyReferenceExpression(new System.CodeDom.CodeVariableReferenceExpression("validationResult"), "ValidationFailureRows"));
+            yield return new System.CodeDom.CodeVariableDeclarationStatement(typeof (GarbeNix.Common.Sql.RowStoreGrid.IGrid), "failureRows", new System.CodeDom.CodePropertyReferenceExpression(new System.CodeDom.CodeVariableReferenceExpression("validationResult"), "ValidationFailureRows"));
             yield return new System.CodeDom.CodeVariableDeclarationStatement(typeof(IList<DataComparison.Aggregation.AggregationResult>), "aggregationRows", new System.CodeDom.CodePropertyReferenceExpression(new System.CodeDom.CodeVariableReferenceExpression("validationResult"), "AggregationResults"));
             yield return new System.CodeDom.CodeSnippetStatement();
 
@@ -195,7 +194,7 @@ namespace GarbeNix.LegiTest.Core.Assertions
                     // throw here.
                     if (GarbeNix.Common.Helper.EnumerableExtensions.None(resources, x => x.ResourceKey == this.GridResourceKey))
                         errors.Add(GarbeNix.LegiTest.Core.Properties.Strings.GridValidationAssertion_ValidateParameters_Grid_resource_not_created_by_any_previous_test_actions);
-                    else if (resources.First(x => x.ResourceKey == this.GridResourceKey).TypeName != typeof (Common.Sql.RowStoreGrid.IGrid).FullName)
+                    else if (resources.First(x => x.ResourceKey == this.GridResourceKey).TypeName != typeof (GarbeNix.Common.Sql.RowStoreGrid.IGrid).FullName)
                         errors.Add(GarbeNix.LegiTest.Core.Properties.Strings.GridValidationAssertion_ValidateParameters_Grid_resource_not_of_the_correct_type);
                 }
 

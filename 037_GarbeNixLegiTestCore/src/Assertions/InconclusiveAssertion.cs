@@ -6,8 +6,6 @@ using GarbeNix.Common.Wrappers;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Contracts.Generation;
 using GarbeNix.LegiTest.Core.Categories;
-using GarbeNix.LegiTest.Core.Environment;
-using GarbeNix.LegiTest.Core.Metadata;
 using GarbeNix.LegiTest.Core.Properties;
 
 using Strings = GarbeNix.LegiTest.Core.Properties.Strings;

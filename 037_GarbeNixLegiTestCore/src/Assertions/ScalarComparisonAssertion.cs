@@ -1,6 +1,5 @@
 #region Imports
 
-using GarbeNix.Common.Categories;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Contracts.Generation;
 using GarbeNix.LegiTest.Core.Helper;
@@ -14,7 +13,6 @@ using System.CodeDom;
 using System.ComponentModel;
 using System.Globalization;
 using System.Linq;
-using GarbeNix.LegiTest.Contracts.Core.Metadata;
 using System.ComponentModel.Composition;
 using GarbeNix.LegiTest.Core.Categories;
 

@@ -366,7 +366,7 @@ namespace GarbeNix.LegiTest.Core.Assertions
         /// </summary>
         public sealed override TestObjectType TestObjectType
         {
-            get { return TestObjectType.Assertion; }
+            get { return TestObjectType.Assert; }
         }
 
         /// <summary>

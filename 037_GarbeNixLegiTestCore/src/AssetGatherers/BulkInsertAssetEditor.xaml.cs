@@ -58,7 +58,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
         void BrowseForFile(object sender, RoutedEventArgs e)
         {
             string filename;
-            if (FileHandler.GetOpenFileName(out filename, "*", "All files (*)|*", "Select source file"))
+            if (FileHandler.GetOpenFileName(out filename, "*", "All files (*)|*", "Select source file", null, null))
             {
                 // The TextChanged handler on this box raises the commit request.
                 FilenameTextBox.Text = filename;

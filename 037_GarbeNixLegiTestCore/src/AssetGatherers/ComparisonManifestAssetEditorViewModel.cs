@@ -342,7 +342,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
             if (leftType != null && rightType != null && TypeCompatibilityMap.GetComparisonType(leftType, rightType) != null)
             {
 
-                comparisonColumnMappings.Add(new ComparisonColumnMapping(leftColumn.Index, rightColumn.Index, ValueComparisonType.Trimmed, string.Empty, leftColumn.ColumnName, rightColumn.ColumnName));
+                comparisonColumnMappings.Add(new ComparisonColumnMapping(leftColumn.Index, rightColumn.Index, ValueComparisonType.StringMatch, string.Empty, leftColumn.ColumnName, rightColumn.ColumnName));
             }
         }
 

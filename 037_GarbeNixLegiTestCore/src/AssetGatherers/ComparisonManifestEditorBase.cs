@@ -218,10 +218,10 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
 
             switch (this.SelectedValueComparisonType)
             {
-                case ValueComparisonType.FixedEqual:
+                case ValueComparisonType.WithinFixedTolerance:
                     this.Tolerance = GetDoubleAttributeValue(comparerData, "fixedTolerance", 0.0);
                     break;
-                case ValueComparisonType.PercentageEqual:
+                case ValueComparisonType.WithinPercentageTolerance:
                     this.Tolerance = GetDoubleAttributeValue(comparerData, "percentageTolerance", 5.0);
                     break;
                 default:
@@ -315,20 +315,20 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
             // the previous line is checked against the current columns.
             switch (this.SelectedValueComparisonType)
             {
-                case ValueComparisonType.Equal:
-                case ValueComparisonType.Unequal:
+                case ValueComparisonType.ExactValue:
+                case ValueComparisonType.NotEqual:
                     this.TrimSpaces = false;
                     this.IgnoreCase = false;
                     this.IgnoreLineEndings = false;
                     this.Tolerance = 0.0;
                     break;
-                case ValueComparisonType.FixedEqual:
+                case ValueComparisonType.WithinFixedTolerance:
                     this.Tolerance = GetDoubleAttributeValue(comparerData, "fixedTolerance", 0.0);
                     break;
-                case ValueComparisonType.PercentageEqual:
+                case ValueComparisonType.WithinPercentageTolerance:
                     this.Tolerance = GetDoubleAttributeValue(comparerData, "percentageTolerance", 5.0);
                     break;
-                case ValueComparisonType.StringEqual:
+                case ValueComparisonType.StringMatch:
                     this.TrimSpaces = GetBoolAttributeValue(comparerData, "trimSpaces", false);
                     this.IgnoreCase = GetBoolAttributeValue(comparerData, "ignoreCase", false);
                     this.IgnoreLineEndings = GetBoolAttributeValue(comparerData, "ignoreLineEndings", false);
@@ -618,8 +618,8 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
 
                 // Derived flags follow the selected type: string options only for StringEqual,
                 // tolerance only for FixedEqual and PercentageEqual. Null disables both.
-                this.CanEnterStringOptions = value == ValueComparisonType.StringEqual;
-                this.CanEnterTolerance = value == ValueComparisonType.FixedEqual || value == ValueComparisonType.PercentageEqual;
+                this.CanEnterStringOptions = value == ValueComparisonType.StringMatch;
+                this.CanEnterTolerance = value == ValueComparisonType.WithinFixedTolerance || value == ValueComparisonType.WithinPercentageTolerance;
             }
         }
 
@@ -916,7 +916,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
 
                 if (this.SelectedLeftColumn == null || this.SelectedRightColumn == null)
                 {
-                    this.AvailableValueComparisonTypes.Add(ValueComparisonType.Equal);
+                    this.AvailableValueComparisonTypes.Add(ValueComparisonType.ExactValue);
                     return;
                 }
 
@@ -925,7 +925,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
 
                 if (leftType == null || rightType == null)
                 {
-                    this.AvailableValueComparisonTypes.Add(ValueComparisonType.Equal);
+                    this.AvailableValueComparisonTypes.Add(ValueComparisonType.ExactValue);
                     return;
                 }
 
@@ -933,7 +933,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
 
                 if (comparisonType == null)
                 {
-                    this.AvailableValueComparisonTypes.Add(ValueComparisonType.Equal);
+                    this.AvailableValueComparisonTypes.Add(ValueComparisonType.ExactValue);
                     return;
                 }
             }
@@ -988,10 +988,10 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
             XElement comparerData;
             switch (this.SelectedValueComparisonType)
             {
-                case ValueComparisonType.FixedEqual:
+                case ValueComparisonType.WithinFixedTolerance:
                     comparerData = new XElement("ComparerData", this.Tolerance.ToXAttribute("fixedTolerance"));
                     break;
-                case ValueComparisonType.PercentageEqual:
+                case ValueComparisonType.WithinPercentageTolerance:
                     comparerData = new XElement("ComparerData", this.Tolerance.ToXAttribute("percentageTolerance"));
                     break;
                 default:
@@ -1056,13 +1056,13 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
             XElement comparerData;
             switch (this.SelectedValueComparisonType)
             {
-                case ValueComparisonType.FixedEqual:
+                case ValueComparisonType.WithinFixedTolerance:
                     comparerData = new XElement("ComparerData", this.Tolerance.ToXAttribute("fixedTolerance"));
                     break;
-                case ValueComparisonType.PercentageEqual:
+                case ValueComparisonType.WithinPercentageTolerance:
                     comparerData = new XElement("ComparerData", this.Tolerance.ToXAttribute("percentageTolerance"));
                     break;
-                case ValueComparisonType.StringEqual:
+                case ValueComparisonType.StringMatch:
                     comparerData = new XElement(
                         "ComparerData",
                         this.TrimSpaces.ToXAttribute("trimSpaces"),

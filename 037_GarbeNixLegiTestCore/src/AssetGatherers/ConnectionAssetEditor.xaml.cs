@@ -213,7 +213,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
 			
 			switch (asTestObject.TestObjectType)
 			{
-				case TestObjectType.Suite:
+				case TestObjectType.TestSuite:
 					var asSuite = treeItem.Item as ITestSuite;
 					if (asSuite == null)
 					{
@@ -221,13 +221,13 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
 					}
 					AddConnectionProviderItems(treeItem, Strings.ConnectionAssetEditor_Suite_Assets, asSuite.Assets);
 					break;
-				case TestObjectType.Group:
+				case TestObjectType.TestGroup:
 					ApplyConnectionProviderItems(treeItem, treeItem.Item as ITestGroup);
 					break;
 				case TestObjectType.Test:
 					ApplyConnectionProviderItems(treeItem, treeItem.Item as ITest);
 					break;
-				case TestObjectType.TestComparison:
+				case TestObjectType.Assert:
 					break;
 			}
 			// Suite, group and test nodes only act as containers: they can't be picked, and they

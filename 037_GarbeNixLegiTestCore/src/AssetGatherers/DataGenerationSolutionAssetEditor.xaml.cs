@@ -58,11 +58,11 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
         {
             string filepath;
             if (FileHandler.GetOpenFileName(out filepath, "dgsln", Strings.DataGenerationSolutionAssetEditor_Data_generation_solutions____dgsln____dgsln,
-                Strings.DataGenerationSolutionAssetEditor_Select_data_generation_solution_file))
+                Strings.DataGenerationSolutionAssetEditor_Select_data_generation_solution_file, null, null))
             {
                 var solution = new DataGenerationSolution();
                 // ReSharper disable once RedundantArgumentNameForNamedArgument
-                solution.LoadContentFrom(filepath, isInResourceSection: false);
+                solution.LoadContentFrom(filepath, isCompressed: false);
                 _solution = solution;
                 ShowSolutionSummary();
                 // Unlike the text-based editors, there is no TextChanged event here, so the commit

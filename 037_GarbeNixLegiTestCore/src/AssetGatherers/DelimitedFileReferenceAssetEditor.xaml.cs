@@ -6,7 +6,6 @@ using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Assets;
 using GarbeNix.LegiTest.Core.Properties;
 using GarbeNix.UI.Helper;
-using GarbeNix.UI.Mvvm;
 using GarbeNix.UI.VisualStudioExtensibility.Helper;
 
 #pragma warning disable 1591

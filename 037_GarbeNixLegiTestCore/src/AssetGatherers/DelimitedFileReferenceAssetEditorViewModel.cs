@@ -12,8 +12,8 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
     using App.Validation;
     using Assets;
     using Common;
-    using Common.FileHandling;
-    using Common.Helper;
+    using GarbeNix.Common.FileHandling;
+    using GarbeNix.Common.Helper;
     using Helper;
     using UI.Dialog;
     using UI.Helper;

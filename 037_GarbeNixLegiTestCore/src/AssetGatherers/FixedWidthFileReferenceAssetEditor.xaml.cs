@@ -4,7 +4,6 @@ using System.Diagnostics.CodeAnalysis;
 using GarbeNix.Common.FileHandling;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Assets;
-using GarbeNix.LegiTest.Core.ExtensionMethods;
 using GarbeNix.UI.VisualStudioExtensibility.Helper;
 using GarbeNix.LegiTest.Core.Properties;
 using System.Windows;

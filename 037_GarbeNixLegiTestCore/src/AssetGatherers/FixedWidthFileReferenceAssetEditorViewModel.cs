@@ -223,7 +223,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
         {
             GoToSelectFilePage();
             string location;
-            if (DialogProvider.GetOpenFileName(out location, string.Empty, @"All files|*.*", "Select file"))
+            if (DialogProvider.GetOpenFileName(out location, string.Empty, @"All files|*.*", "Select file", null))
             {
                 FileName = location;
             }

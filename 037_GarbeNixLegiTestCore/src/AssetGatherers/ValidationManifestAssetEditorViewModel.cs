@@ -18,7 +18,6 @@ using GarbeNix.LegiTest.DataComparison.Helper;
 using GarbeNix.LegiTest.DataComparison.Validation;
 using GarbeNix.UI.Dialog;
 using GarbeNix.UI.Helper;
-using Telerik.Windows.Controls.MaskedInput;
 
 namespace GarbeNix.LegiTest.Core.AssetGatherers
 {
@@ -785,7 +784,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
             // Item holds a ValueComparisonType because ComparisonTypes is filled only from
             // GetValueComparisonTypes.
             var comparisonType = (ValueComparisonType)SelectedComparisonType.Item;
-            if (comparisonType == ValueComparisonType.AbsoluteTolerance || comparisonType == ValueComparisonType.RelativeTolerance)
+            if (comparisonType == ValueComparisonType.WithinFixedTolerance || comparisonType == ValueComparisonType.WithinPercentageTolerance)
             {
                 IsToleranceComparison = true;
             }
@@ -811,7 +810,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
             var comparisonType = (ValueComparisonType)SelectedComparisonType.Item;
 
             // Trim, case and line-ending options apply only to equality checks on string columns.
-            RequiresStringOptions = columnType == typeof(string) && comparisonType == ValueComparisonType.EqualTo;
+            RequiresStringOptions = columnType == typeof(string) && comparisonType == ValueComparisonType.ExactValue;
         }
         public void AddNewValidationColumn()
         {
@@ -900,7 +899,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
             var comparisonType = (ValueComparisonType)SelectedComparisonType.Item;
 
             // Non-equality comparisons on string columns accept an empty comparison value.
-            if (columnType == typeof(string) && comparisonType != ValueComparisonType.EqualTo)
+            if (columnType == typeof(string) && comparisonType != ValueComparisonType.ExactValue)
             {
                 return true;
             }
@@ -955,7 +954,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
         {
             // Only equality and the two tolerance comparisons carry comparer data. All others get
             // an empty string, which passes the null check in AddNewValidationColumn.
-            if (comparisonType != ValueComparisonType.EqualTo && comparisonType != ValueComparisonType.AbsoluteTolerance && comparisonType != ValueComparisonType.RelativeTolerance)
+            if (comparisonType != ValueComparisonType.ExactValue && comparisonType != ValueComparisonType.WithinFixedTolerance && comparisonType != ValueComparisonType.WithinPercentageTolerance)
             {
                 return string.Empty;
             }
@@ -974,7 +973,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
         }
         private string GetDateTimeComparerData(ValueComparisonType comparisonType)
         {
-            if (comparisonType == ValueComparisonType.AbsoluteTolerance)
+            if (comparisonType == ValueComparisonType.WithinFixedTolerance)
             {
                 // Absolute date tolerance is stored in ticks. For example, 5 minutes gives 5 ×
                 // 600,000,000 = 3,000,000,000 ticks. The int value is promoted to long before the

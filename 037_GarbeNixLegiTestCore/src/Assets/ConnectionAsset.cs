@@ -99,7 +99,7 @@ namespace GarbeNix.LegiTest.Core.Assets
             element.Add(StringEncrypt.Encrypt(ConnectionString).ToXAttribute(ConnectionStringName));
         }
 
-        protected override Common.Wrappers.IValidationResult Validate(IParameterProvider parameterProvider)
+        protected override GarbeNix.Common.Wrappers.IValidationResult Validate(IParameterProvider parameterProvider)
         {
             // Connection string and provider are checked separately, so both can report an error
             // at once. A blank value gets the "not entered" message and skips the format check.
@@ -243,11 +243,11 @@ namespace GarbeNix.LegiTest.Core.Assets
             get { return true; }
         }
 
-        public Common.Sql.RowStoreGrid.IGrid Execute(string query, ITestStepAction executeAction, int timeout, bool diskBased)
+        public GarbeNix.Common.Sql.RowStoreGrid.IGrid Execute(string query, ITestStepAction executeAction, int timeout, bool diskBased)
         {
             // Only the first grid is returned. It is null when no grid is loaded or when the first
             // result is not a RowStoreGrid.Grid.
-            return GridCollectionLoader.LoadGrid(EffectiveProviderInvariantName, EffectiveConnectionString, query, diskBased, timeout).FirstOrDefault() as Common.Sql.RowStoreGrid.Grid;
+            return GridCollectionLoader.LoadGrid(EffectiveProviderInvariantName, EffectiveConnectionString, query, diskBased, timeout).FirstOrDefault() as GarbeNix.Common.Sql.RowStoreGrid.Grid;
         }
 
         /// <summary>
@@ -262,7 +262,7 @@ namespace GarbeNix.LegiTest.Core.Assets
             }
             // Generated code always loads into memory with a 900 second timeout, whatever disk or
             // timeout settings the action has.
-            yield return new CodeVariableDeclarationStatement(typeof(Common.Sql.RowStoreGrid.GridCollection),
+            yield return new CodeVariableDeclarationStatement(typeof(GarbeNix.Common.Sql.RowStoreGrid.GridCollection),
                 "gridCollection",
                 new CodeMethodInvokeExpression(new CodeMethodReferenceExpression(new CodeTypeReferenceExpression(typeof(GridCollectionLoader)), "LoadGrid"),
                                                new CodePropertyReferenceExpression(new CodeVariableReferenceExpression("connection"), "ProviderInvariantName"),

@@ -10,7 +10,6 @@ using GarbeNix.Common.Sql.RowStoreGrid;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Actions;
 using GarbeNix.LegiTest.Core.Helper;
-using GarbeNix.LegiTest.Core.Model;
 
 namespace GarbeNix.LegiTest.Core.Assets
 {

@@ -4,21 +4,16 @@ using System.Linq.Expressions;
 using System.ComponentModel.Composition;
 using GarbeNix.Common;
 using GarbeNix.Common.Helper;
-using GarbeNix.Common.Security;
 using GarbeNix.Common.Serialization;
 using GarbeNix.Common.Wrappers;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Helper;
 using GarbeNix.LegiTest.Core.Properties;
-using GarbeNix.Common.Validation;
-using GarbeNix.LegiTest.Contracts.Services;
 using System.CodeDom;
 using GarbeNix.LegiTest.Core.Actions;
 using GarbeNix.Common.Sql.RowStoreGrid;
 using GarbeNix.LegiTest.Core.Categories;
 using System.Collections;
-using GarbeNix.Common.Icons;
-using GarbeNix.Common.Service;
 
 namespace GarbeNix.LegiTest.Core.Assets
 {

@@ -7,7 +7,6 @@ using GarbeNix.LegiTest.Core.Properties;
 using System.CodeDom;
 using GarbeNix.LegiTest.Core.Helper;
 using System.Xml.Linq;
-using GarbeNix.Common.Service;
 
 
 namespace GarbeNix.LegiTest.Core.Assets

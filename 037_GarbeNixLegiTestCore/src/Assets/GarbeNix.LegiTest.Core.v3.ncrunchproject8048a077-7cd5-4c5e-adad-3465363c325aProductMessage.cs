@@ -1,6 +1,5 @@
 using System;
 using System.Linq;
-using GarbeNix.LegiTest.Core.ViewModels;
 using GarbeNix.Common.Wrappers;
 using GarbeNix.LegiTest.Contracts.Core;
 using System.Xml.Linq;
@@ -8,8 +7,6 @@ using GarbeNix.Common.Helper;
 using GarbeNix.LegiTest.Core.Helper;
 using GarbeNix.UI;
 using System.CodeDom;
-using GarbeNix.LegiTest.Core.LegiTestAdapter;
-using GarbeNix.LegiTest.Core.AssetExecutors;
 using GarbeNix.LegiTest.HostIntegration;
 
 namespace GarbeNix.LegiTest.Core.Assets

@@ -1,16 +1,13 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using GarbeNix.LegiTest.Core.ViewModels;
 using GarbeNix.Common.Wrappers;
 using System.Xml.Linq;
 using GarbeNix.Common.Helper;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Helper;
 using GarbeNix.UI;
-using GarbeNix.LegiTest.Core.LegiTestAdapter;
 using System.CodeDom;
-using GarbeNix.LegiTest.Core.AssetExecutors;
 using GarbeNix.LegiTest.HostIntegration;
 using System.IO;
 

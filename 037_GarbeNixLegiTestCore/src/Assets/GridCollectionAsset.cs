@@ -274,7 +274,7 @@ namespace GarbeNix.LegiTest.Core.Assets
                             var connectionString = parameterProvider.GetTypedParameter(this.UniqueId, () => this.ConnectionString);
                             var query = parameterProvider.GetTypedParameter(this.UniqueId, () => this.Query);
 
-                            _loadedValue = GridCollectionLoader.LoadGrid(providerInvariantName, connectionString, query, IsDiskBased);
+                            _loadedValue = GridCollectionLoader.LoadGrid(providerInvariantName, connectionString, query, IsDiskBased, 30);
                         }
                         else
                         {

@@ -10,13 +10,14 @@ namespace GarbeNix.LegiTest.Core.Assets
   using System.IO;
   using System.Linq.Expressions;
   using Categories;
-  using Common.Rest;
+  using GarbeNix.Common.Rest;
   using Contracts.Core;
   using Elements;
   using Helper;
   using Properties;
-  using Common.Wrappers;
+  using GarbeNix.Common.Wrappers;
   using Contracts;
+  using JetBrains.Annotations;
 
   /// <summary>
   /// The oauth 2 rest connection asset.

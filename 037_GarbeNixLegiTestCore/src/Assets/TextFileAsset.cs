@@ -4,7 +4,7 @@ namespace GarbeNix.LegiTest.Core.Assets
     using Core.Categories;
     using Properties;
     using System;
-    using Common.Wrappers;
+    using GarbeNix.Common.Wrappers;
 
     /// <summary>
     /// Text-file asset whose string value is the file content; Value reads and writes FileContent,

@@ -10,8 +10,9 @@ namespace GarbeNix.LegiTest.Core.Assets
     using DataComparison.Comparison;
     using DataComparison.Validation;
     using Helper;
-    using XElementExtensions = Common.Helper.XElementExtensions;
-    using XAttributeParsers = Common.Helper.XAttributeParsers;
+    using GarbeNix.Common.Wrappers;
+    using XElementExtensions = GarbeNix.Common.Helper.XElementExtensions;
+    using XAttributeParsers = GarbeNix.Common.Helper.XAttributeParsers;
     using Properties;
 
     /// <summary>

@@ -68,18 +68,18 @@ namespace GarbeNix.LegiTest.Core.Composition
                 // Flags are combined, so one wizard can be both a creator and a modifier; a
                 // modifier needs either a target group or a target suite, never both.
                 WizardType |= modifierWizard.RequiresTargetGroup
-                    ? TestSuiteWizardTypes.RequiresGroup
-                    : TestSuiteWizardTypes.RequiresSuite;
+                    ? TestSuiteWizardTypes.TestGroupModifier
+                    : TestSuiteWizardTypes.TestSuiteModifier;
             }
 
             if (instance is ITestSuiteCreatorWizard)
             {
-                WizardType |= TestSuiteWizardTypes.CreateSuite;
+                WizardType |= TestSuiteWizardTypes.TestSuiteCreator;
             }
 
             if (instance is ITestModifierWizard)
             {
-                WizardType |= TestSuiteWizardTypes.ModifySuite;
+                WizardType |= TestSuiteWizardTypes.TestModifier;
             }
         }
 

@@ -16,12 +16,12 @@ namespace GarbeNix.LegiTest.Core.Filtering
         private static readonly Dictionary<ValueComparisonType, string> ComparisonTypeSymbols =
             new Dictionary<ValueComparisonType, string>
             {
-                {ValueComparisonType.Equal, "="},
+                {ValueComparisonType.ExactValue, "="},
                 {ValueComparisonType.NotEqual, "<>"},
                 {ValueComparisonType.GreaterThan, ">"},
-                {ValueComparisonType.GreaterThanOrEqual, ">="},
+                {ValueComparisonType.GreaterThanOrEqualTo, ">="},
                 {ValueComparisonType.LessThan, "<"},
-                {ValueComparisonType.LessThanOrEqual, "<="},
+                {ValueComparisonType.LessThanOrEqualTo, "<="},
             };
 
         #endregion

@@ -40,7 +40,7 @@ namespace GarbeNix.LegiTest.Core.Filtering
             // here rather than reading lazily.
             using (var gridReader = new GridReader(grid))
             using (var reader = Apply(gridReader))
-                return new Grid(reader, loadInGridThread: false);
+                return new Grid(reader, false);
         }
 
         /// <summary>

@@ -4,9 +4,9 @@ namespace GarbeNix.LegiTest.Core.Filtering
     using ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting;
     using ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting.Implementation;
     using IronyIntegration;
-    using GarbeNix.Common.Irony.Parsing;
-    using GarbeNix.Common.Irony.Parsing.Grammar;
-    using GarbeNix.Common.Irony.Parsing.Terminals;
+    using Irony.Parsing;
+    using Irony.Parsing;
+    using Irony.Parsing;
 
     /// <summary>
     /// Class defining the grammar of the syntax highlighter. This

@@ -4,9 +4,9 @@ namespace GarbeNix.LegiTest.Core.Filtering
     using System.Collections.Generic;
     using System.Globalization;
     using System.Linq;
-    using GarbeNix.Common.Irony.Parsing;
-    using GarbeNix.Common.Irony.Parsing.Parser;
-    using GarbeNix.Common.Irony.Utilities;
+    using Irony.Parsing;
+    using Irony.Parsing;
+    using Irony;
 
     /// <summary>
     /// Provides static methods to allow consumers to validate that their input is a valid expression in terms of the grammar.

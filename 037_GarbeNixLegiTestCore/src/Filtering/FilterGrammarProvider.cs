@@ -1,6 +1,6 @@
 namespace GarbeNix.LegiTest.Core.Filtering
 {
-    using GarbeNix.Common.Irony.Parsing.Data;
+    using Irony.Parsing;
 
     /// <summary>
     /// Provides a wrapper around Irony LanguageData

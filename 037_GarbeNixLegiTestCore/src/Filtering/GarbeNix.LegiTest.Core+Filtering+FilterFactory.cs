@@ -12,7 +12,7 @@ namespace GarbeNix.LegiTest.Core.Filtering
 
     using App.Validation;
 
-    using GarbeNix.Common.Irony.Parsing.Parser;
+    using Irony.Parsing;
     using GarbeNix.LegiTest.DataComparison.Comparison;
 
     /// <summary>
@@ -292,7 +292,7 @@ namespace GarbeNix.LegiTest.Core.Filtering
             switch (term)
             {
                 case "=":
-                    return ValueComparisonType.Equal;
+                    return ValueComparisonType.ExactValue;
                 case ">":
                     return ValueComparisonType.GreaterThan;
                 case "<":
@@ -432,7 +432,7 @@ namespace GarbeNix.LegiTest.Core.Filtering
                     // one. Any() stops at the first match. An empty list gives false for IN and
                     // true for NOT IN.
                     bool result = setArray.Any(
-                        f => Compare(f(a), inner(a), ValueComparisonType.Equal, "IN"));
+                        f => Compare(f(a), inner(a), ValueComparisonType.ExactValue, "IN"));
                     if (!isNot)
                     {
                         return result;

@@ -5,7 +5,7 @@ namespace GarbeNix.LegiTest.Core.Helper
     using System.Linq;
     using System.Windows;
     using Contracts.Core;
-    using Common.Helper;
+    using GarbeNix.Common.Helper;
     using Schema;
     using Telerik.Windows.Controls.Primitives;
 

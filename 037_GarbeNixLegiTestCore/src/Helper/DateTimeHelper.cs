@@ -18,7 +18,7 @@ namespace GarbeNix.LegiTest.Core.Helper
         /// <summary>
         /// Parses a string into a DateTime value. Returns DateTime.MinValue if the string isn't a valid DateTime.
         /// </summary>
-        public static DateTime CreateUtcDateTime(string value)
+        public static DateTime CreateUtcDateTime(this string value)
         {
             DateTime result;
             // Text without a zone is read as UTC using invariant culture. Null, empty or

@@ -14,7 +14,7 @@ using GarbeNix.Common.Helper;
         /// </summary>
         /// <param name="value">The value.</param>
         /// <returns>Enum Friednly Name</returns>
-        public static string GetEnumValueFriendlyName(Enum value) {
+        public static string GetEnumValueFriendlyName(this Enum value) {
             // A null value gives an empty string. Otherwise a non-blank description wins, and
             // ToString is the fallback.
             if (value == null) return string.Empty;

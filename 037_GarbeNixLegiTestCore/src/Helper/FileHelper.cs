@@ -83,7 +83,7 @@ namespace GarbeNix.LegiTest.Core.Helper
 				ignoreLineEndings: ignoreLineEndings);
 
             // Only a Pass result counts as equal; any other comparison outcome returns false.
-            return stringComparer(left, right) == GarbeNix.LegiTest.DataComparison.Comparison.ValueComparisonResult.Pass;
+            return stringComparer(left, right) == GarbeNix.LegiTest.DataComparison.Comparison.ValueComparisonResult.Equal;
 		}
 	}
 }

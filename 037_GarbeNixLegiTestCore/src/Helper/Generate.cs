@@ -48,7 +48,7 @@ namespace GarbeNix.LegiTest.Core.Helper
             {
                 // Logging happens before the throw so the target records the failure even if the
                 // caller swallows the exception.
-                target.LogMessage(GenerationLogMessageLevel.Fatal, string.Format(CultureInfo.CurrentCulture, Strings.Generate_Error_while_generating__0____1_____2_, component.ComponentTypeName.ToLowerInvariant(), component.Name, ex.GetUnwoundStackTraces()));
+                target.LogMessage(GenerationLogMessageLevel.Error, string.Format(CultureInfo.CurrentCulture, Strings.Generate_Error_while_generating__0____1_____2_, component.ComponentTypeName.ToLowerInvariant(), component.Name, ex.GetUnwoundStackTraces()));
                 throw new TestGenerationException(component.Name, component.ComponentTypeName.ToLowerInvariant(), ex);
             }
         }
@@ -88,7 +88,7 @@ namespace GarbeNix.LegiTest.Core.Helper
             {
                 // Nested Context calls log once per level, because each level catches the inner
                 // wrapper and wraps it again.
-                target.LogMessage(GenerationLogMessageLevel.Fatal, string.Format(CultureInfo.CurrentCulture, Strings.Generate_Error_while_generating__0____1_____2_, typeName.ToLowerInvariant(), name, ex.GetUnwoundStackTraces()));
+                target.LogMessage(GenerationLogMessageLevel.Error, string.Format(CultureInfo.CurrentCulture, Strings.Generate_Error_while_generating__0____1_____2_, typeName.ToLowerInvariant(), name, ex.GetUnwoundStackTraces()));
                 throw new TestGenerationException(name, typeName.ToLowerInvariant(), ex);
             }
         }

@@ -49,7 +49,7 @@ namespace GarbeNix.LegiTest.Core.Helper
 			{
 				// A step action can belong to a group rather than a test. The owning test wins
 				// when both are set, and the result is null when neither is.
-				return stepAction.OwningTest ?? stepAction.OwningGroup;
+				return (ITestObject)stepAction.OwningTest ?? stepAction.OwningGroup;
 			}
 
 			return element.OwningTest;

@@ -4,10 +4,7 @@ using System.Windows.Controls;
 using System.Windows.Media;
 using GalaSoft.MvvmLight.Command;
 using GarbeNix.LegiTest.Contracts.Core;
-using GarbeNix.LegiTest.Core.Commands;
 using GarbeNix.LegiTest.Core.Properties;
-using GarbeNix.LegiTest.Core.ViewModel;
-using GarbeNix.UI.Extended.Views;
 
 namespace GarbeNix.LegiTest.Core.Helper
 {

@@ -952,7 +952,7 @@ namespace GarbeNix.LegiTest.Core.Helper
 			var actualParentId = parentRun.TestObjectId;
 			var actualParentUidd = parentRun.TestObjectUniqueId;
 			// Change the parent values for setup or teardown nodes
-			if (stepType == TestStepType.GroupTestSetup || stepType == TestStepType.GroupTestTeardown)
+			if (stepType == TestStepType.TestGroupSetup || stepType == TestStepType.TestGroupTeardown)
 			{
 				if (TestGroupObjectRun == null)
 				{
@@ -974,7 +974,7 @@ namespace GarbeNix.LegiTest.Core.Helper
 			var to = new TestObjectModel
 			{
 				TestObjectName = elementName,
-				TestObjectType = TestObjectType.Step,
+				TestObjectType = TestObjectType.Action,
 				TestObjectUniqueId = elementId,
 				TestStepType = stepType,
 				ParentId = actualParentId,
@@ -1155,7 +1155,7 @@ namespace GarbeNix.LegiTest.Core.Helper
 				TestObjectName = elementName,
 				TestObjectType = TestObjectType.Assert,
 				TestObjectUniqueId = elementId,
-				TestStepType = TestStepType.ResultAssertion,
+				TestStepType = TestStepType.Assert,
 				ParentId = parentRun.TestObjectId,
 				ParentUniqueId = parentRun.TestObjectUniqueId
 			};

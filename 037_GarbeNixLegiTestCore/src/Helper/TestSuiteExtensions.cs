@@ -6,7 +6,7 @@ using System.Linq;
 
 namespace GarbeNix.LegiTest.Core.Helper
 {
-    using Common.Helper;
+    using GarbeNix.Common.Helper;
     
     public static class TestSuiteExtensions
     {

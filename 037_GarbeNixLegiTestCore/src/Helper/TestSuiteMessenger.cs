@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using GalaSoft.MvvmLight.Messaging;
 using GarbeNix.LegiTest.Contracts.Core;
-using GarbeNix.LegiTest.Core.ViewModel;
 
 namespace GarbeNix.LegiTest.Core.Helper
 {

@@ -103,7 +103,7 @@ namespace GarbeNix.LegiTest.Core.Helper
         /// <param name="value">The string value to convert to an object.</param>
         /// <returns>An instance of <paramref name="type"/> built from <paramref name="value"/>.</returns>
         [SuppressMessage("Microsoft.Design", "CA1031:DoNotCatchGeneralExceptionTypes", Justification = "Need to suppress any exception")]
-        public static object ParseObjectFromString(Type type, string value)
+        public static object ParseObjectFromString(this Type type, string value)
         {
             if (type == null)
             {
@@ -171,7 +171,7 @@ namespace GarbeNix.LegiTest.Core.Helper
         /// </summary>
         /// <param name="element">The element that contains serialized type.</param>
         /// <returns>The type the <paramref name="element"/> contains.</returns>
-        public static Type TypeFromXElement(XElement element)
+        public static Type TypeFromXElement(this XElement element)
         {
             if (element == null)
             {

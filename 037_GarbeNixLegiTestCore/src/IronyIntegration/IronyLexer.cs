@@ -4,11 +4,11 @@ using ActiproSoftware.Text;
 using ActiproSoftware.Text.Lexing;
 using ActiproSoftware.Text.Parsing;
 using ActiproSoftware.Text.Utility;
-using GarbeNix.Common.Irony.Parsing.Data;
-using GarbeNix.Common.Irony.Parsing.Grammar;
-using GarbeNix.Common.Irony.Parsing.Parser;
-using GarbeNix.Common.Irony.Parsing.Scanner;
-using GarbeNix.Common.Irony.Utilities;
+using Irony.Parsing;
+using Irony.Parsing;
+using Irony.Parsing;
+using Irony.Parsing;
+using Irony;
 
 namespace GarbeNix.LegiTest.Core.IronyIntegration
 {

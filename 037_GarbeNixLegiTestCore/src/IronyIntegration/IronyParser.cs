@@ -6,9 +6,9 @@ using ActiproSoftware.Text.Lexing;
 using ActiproSoftware.Text.Parsing;
 using ActiproSoftware.Text.Parsing.Implementation;
 using App.Validation;
-using GarbeNix.Common.Irony.Parsing.Grammar;
-using GarbeNix.Common.Irony.Parsing.Parser;
-using GarbeNix.Common.Irony.Utilities;
+using Irony.Parsing;
+using Irony.Parsing;
+using Irony;
 
 namespace GarbeNix.LegiTest.Core.IronyIntegration {
     /// <summary>

@@ -1,6 +1,6 @@
 using System;
 using ActiproSoftware;
-using GarbeNix.Common.Irony.Parsing.Grammar;
+using Irony.Parsing;
 using ActiproSoftware.Text;
 using ActiproSoftware.Text.Analysis;
 using ActiproSoftware.Text.Analysis.Implementation;
@@ -14,7 +14,7 @@ using ActiproSoftware.Text.Tagging;
 using ActiproSoftware.Text.Tagging.Implementation;
 using ActiproSoftware.Windows.Controls.SyntaxEditor;
 using ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting.Implementation;
-using GarbeNix.Common.Irony.Utilities;
+using Irony;
 
 namespace GarbeNix.LegiTest.Core.IronyIntegration {
     /// <summary>

@@ -2,7 +2,7 @@ using System;
 using ActiproSoftware.Text;
 using ActiproSoftware.Text.Lexing;
 using ActiproSoftware.Text.Lexing.Implementation;
-using GarbeNix.Common.Irony.Utilities;
+using Irony;
 
 namespace GarbeNix.LegiTest.Core.IronyIntegration {
     /// <summary>

@@ -3,10 +3,10 @@ using System.Collections.Generic;
 using System.Linq;
 using ActiproSoftware.Text;
 using ActiproSoftware.Text.Lexing;
-using GarbeNix.Common.Irony.Parsing;
-using GarbeNix.Common.Irony.Parsing.Data;
-using GarbeNix.Common.Irony.Parsing.Grammar;
-using GarbeNix.Common.Irony.Parsing.Terminals;
+using Irony.Parsing;
+using Irony.Parsing;
+using Irony.Parsing;
+using Irony.Parsing;
 
 namespace GarbeNix.LegiTest.Core.IronyIntegration {
     /// <summary>

@@ -1,4 +1,4 @@
-using GarbeNix.Common.Irony.Parsing.Grammar;
+using Irony.Parsing;
 using ActiproSoftware.Text;
 using ActiproSoftware.Text.Analysis;
 using ActiproSoftware.Text.Analysis.Implementation;
@@ -9,7 +9,7 @@ namespace GarbeNix.LegiTest.Core.IronyIntegration {
     /// Base for grammars that can drive the editor. Each one must supply bracket matching and
     /// default highlighting styles.
     /// </summary>
-    public abstract class SyntaxEditableGrammar : GarbeNix.Common.Irony.Parsing.Grammar.Grammar {
+    public abstract class SyntaxEditableGrammar : Irony.Parsing.Grammar {
 
         protected SyntaxEditableGrammar() {
 

@@ -5,7 +5,7 @@ namespace GarbeNix.LegiTest.Core.Options
     using System.Globalization;
     using System.Linq;
     using System.Windows;
-    using Common.Options;
+    using GarbeNix.Common.Options;
     using Composition;
     using Contracts.Core;
     using Helper;

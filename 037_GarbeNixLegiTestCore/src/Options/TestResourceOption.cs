@@ -1,6 +1,5 @@
 using GarbeNix.Common.Options;
 using GarbeNix.LegiTest.Contracts.Core;
-using GarbeNix.LegiTest.Contracts.Resources;
 
 namespace GarbeNix.LegiTest.Core.Options
 {

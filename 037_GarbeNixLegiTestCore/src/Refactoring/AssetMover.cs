@@ -129,7 +129,7 @@ namespace GarbeNix.LegiTest.Core.Refactoring
             // Now, for each new container we need to handle the proper asset stuffs
             foreach (var assetContainer1 in newLocations)
             {
-                var newAsset = asset.CopyTo(assetContainer1.Assets);
+                var newAsset = asset.CopyTo(assetContainer1.Assets, new Dictionary<Guid, Guid>());
                 
                 // Each copy gets its own copies of the original's parameter mappings, pointed at
                 // the copy's id, so parameters reach it too.

@@ -7,7 +7,6 @@ using GalaSoft.MvvmLight.Command;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.UI.Dialog;
 using GarbeNix.UI.Helper;
-using Validator = GarbeNix.Common.Helper.Validator;
 
 namespace GarbeNix.LegiTest.Core.Refactoring
 {

@@ -12,8 +12,6 @@ using GalaSoft.MvvmLight.Command;
 using GarbeNix.Common.Helper;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Composition;
-using GarbeNix.LegiTest.Core.Controls;
-using GarbeNix.LegiTest.Core.Controls.Refactoring;
 using GarbeNix.LegiTest.Core.Helper;
 using GarbeNix.LegiTest.Core.Properties;
 using GarbeNix.LegiTest.Core.Wrappers;

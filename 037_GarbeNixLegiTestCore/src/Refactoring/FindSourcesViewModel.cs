@@ -146,9 +146,9 @@ namespace GarbeNix.LegiTest.Core.Refactoring
             var current = testObject;
 
             while (current != null
-                   && current.TestObjectType != TestObjectType.TestCase
+                   && current.TestObjectType != TestObjectType.Test
                    && current.TestObjectType != TestObjectType.TestSuite
-                   && current.TestObjectType != TestObjectType.TestProcess)
+                   && current.TestObjectType != TestObjectType.TestGroup)
             {
                 current = current.Parent;
             }

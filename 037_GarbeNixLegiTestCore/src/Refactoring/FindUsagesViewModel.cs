@@ -68,8 +68,8 @@ namespace GarbeNix.LegiTest.Core.Refactoring
             if (testObject == null) return;
 
             ITestElement testElement = null;
-            if (testObject.TestObjectType == TestObjectType.TestColumn
-                || testObject.TestObjectType == TestObjectType.TestSource)
+            if (testObject.TestObjectType == TestObjectType.Action
+                || testObject.TestObjectType == TestObjectType.Assert)
             {
                 // A column or source cannot be selected on its own; the designer gets the nearest
                 // enclosing test or group, plus the picked item as the element to select within

@@ -10,7 +10,7 @@ namespace GarbeNix.LegiTest.Core.Refactoring
     using System.Windows.Controls;
     using App.Validation;
     using Assets;
-    using Common.Helper;
+    using GarbeNix.Common.Helper;
     using Contracts.Core;
     using Helper;
     using Options;
@@ -28,8 +28,8 @@ namespace GarbeNix.LegiTest.Core.Refactoring
         /// <summary>
         /// Imports groups and tests from another test suite that has been loaded.
         /// </summary>
-        /// <param name="testObject">The target object that is receiving the import. Must be of type <see cref="TestObjectType.Suite"/
-        /// /> or <see cref="TestObjectType.Group"/>.</param>
+        /// <param name="testObject">The target object that is receiving the import. Must be of type <see cref="TestObjectType.TestSuite"/
+        /// /> or <see cref="TestObjectType.TestGroup"/>.</param>
         /// <param name="dialogProvider">The dialog provider used to send user notifications.</param>
         public static void ImportTo(ITestObject testObject, IExtendedDialogProvider dialogProvider)
         {
@@ -39,8 +39,8 @@ namespace GarbeNix.LegiTest.Core.Refactoring
         /// <summary>
         /// Imports groups and tests from another test suite that has been loaded.
         /// </summary>
-        /// <param name="testObject">The target object that is receiving the import. Must be of type <see cref="TestObjectType.Suite"/
-        /// /> or <see cref="TestObjectType.Group"/></param>
+        /// <param name="testObject">The target object that is receiving the import. Must be of type <see cref="TestObjectType.TestSuite"/
+        /// /> or <see cref="TestObjectType.TestGroup"/></param>
         /// <param name="dialogProvider">The dialog provider used to send user notifications.</param>
         /// <param name="getImportableItems">A method that gets the items to import.</param>
         /// <param name="loadImportableSuite">A method that loads the suite to import.</param>
@@ -85,7 +85,7 @@ namespace GarbeNix.LegiTest.Core.Refactoring
                 out file,
                 Strings.ImportHandler_ImportTo_legiTest,
                 Strings.ImportHandler_ImportTo_LegiTest_Suites____legitest____legitest,
-                Strings.ImportHandler_ImportTo_Choose_the_source_to_import_from))
+                Strings.ImportHandler_ImportTo_Choose_the_source_to_import_from, null))
             {
                 return;
             }
@@ -407,12 +407,12 @@ namespace GarbeNix.LegiTest.Core.Refactoring
         {
             // Get the item to import
             string message = Strings.ImportHandler_GetImportableItems_Choose_the_items_to_import;
-            string messagePostfixPattern = expectedType == TestObjectType.Group ?
+            string messagePostfixPattern = expectedType == TestObjectType.TestGroup ?
                 Strings.ImportHandler_GetImportableItems_Choose_the_groups_to_import_from___0__ :
                 Strings.ImportHandler_GetImportableItems_Choose_the_tests_to_import_from___0__;
             string messagePostfix = string.Format(CultureInfo.InvariantCulture, messagePostfixPattern, Path.GetFileName(file));
 
-            var itemToImport = new TreeItemSelectorDialog(rootItem.Children, message, messagePostfix, true);
+            var itemToImport = new TreeItemSelectorDialog(rootItem.Children, message, messagePostfix, true, false);
             // ShowVsDialog returns a nullable bool, so a cancel or a closed window both count as
             // not confirmed.
             if (WindowHelper.ShowVsDialog(itemToImport) != true)

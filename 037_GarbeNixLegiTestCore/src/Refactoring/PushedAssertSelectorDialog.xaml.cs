@@ -9,7 +9,6 @@ using GarbeNix.Common.Helper;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.UI.Helper;
 using GarbeNix.UI.VisualStudioExtensibility.Helper;
-using GarbeNix.UI.WorkProgressViewer;
 
 namespace GarbeNix.LegiTest.Core.Refactoring
 {

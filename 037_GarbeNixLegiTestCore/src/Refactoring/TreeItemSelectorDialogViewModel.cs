@@ -8,7 +8,6 @@ using GalaSoft.MvvmLight.Command;
 using GarbeNix.Common.Helper;
 using GarbeNix.UI.Dialog;
 using GarbeNix.UI.Helper;
-using Validator = GarbeNix.Common.Helper.Validator;
 
 namespace GarbeNix.LegiTest.Core.Refactoring
 {

@@ -8,7 +8,7 @@ using GarbeNix.LegiTest.Contracts.Core;
 
 namespace GarbeNix.LegiTest.Core.Schema
 {
-    using Common.Serialization;
+    using GarbeNix.Common.Serialization;
 
     /// <summary>
     /// Basic implementation of the IAnnotation interface.

@@ -8,7 +8,7 @@ using GarbeNix.LegiTest.Core.Properties;
 
 namespace GarbeNix.LegiTest.Core.Schema
 {
-    using Common.Serialization;
+    using GarbeNix.Common.Serialization;
 
     /// <summary>
     /// Basic implementation of the IAnnotationType interface.

@@ -16,7 +16,7 @@ using GarbeNix.LegiTest.HostIntegration;
 
 namespace GarbeNix.LegiTest.Core.Schema
 {
-    public class DataDrivenDataTarget : ViewModelBase, IDataDrivenDataTarget
+    public class DataDrivenDataTarget : ViewModelBase, IDataDrivenDataTarget, GarbeNix.Common.Serialization.IXElementSerializable
     {
         #region Constants
         /// <summary>

@@ -353,7 +353,7 @@ namespace GarbeNix.LegiTest.Core.Schema
                 Annotations.ToXElement(AnnotationsElementName),
 
                 // Assets
-                Assets.ToXElement(AssetsElementName),
+                ((GarbeNix.Common.Serialization.IXElementSerializable)Assets).ToXElement(AssetsElementName),
 
                 // Actions
                 InitializationSteps.ToXElement(InitializationStepsElementName),

@@ -283,7 +283,7 @@ namespace GarbeNix.LegiTest.Core.Schema
             var assetFile = GetAssetFileName(asset);
             // FileMode.Create truncates an existing file, so the parent folder is the only thing
             // that has to be prepared first.
-            FileHelper.EnsureDirectoryExistsForFile(assetFile);
+            GarbeNix.Common.Helper.FileHelper.EnsureDirectoryExistsForFile(assetFile);
 
             using (var fs = new FileStream(assetFile, FileMode.Create, FileAccess.Write, FileShare.None))
             {

@@ -375,7 +375,7 @@ namespace GarbeNix.LegiTest.Core.Schema
             var result = new XElement(TestGroupElementName,
                 ((IEnumerable<ICoverageTarget>)CoverageTargets).ToXElement(CoverageTargetsElementName),
                 ((IEnumerable<IAnnotation>)Annotations).ToXElement(AnnotationsElementName),
-                Assets.ToXElement(AssetsElementName),
+                ((GarbeNix.Common.Serialization.IXElementSerializable)Assets).ToXElement(AssetsElementName),
                 ConditionFlag.ToXAttribute(ConditionFlagAttributeName),
                 ((IEnumerable<ITestStepAction>)GroupInitializationSteps).ToXElement(GroupInitializationStepsElementName),
                 ((IEnumerable<ITestStepAction>)TestInitializationSteps).ToXElement(TestInitializationStepsElementName),

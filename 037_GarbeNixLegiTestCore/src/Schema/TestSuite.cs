@@ -10,13 +10,11 @@ using GarbeNix.Common;
 using GarbeNix.Common.Helper;
 using GarbeNix.Common.Serialization;
 using GarbeNix.Common.SoftSecure.Client;
-using GarbeNix.Common.Sql.DataSets;
 using GarbeNix.Common.Wrappers;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Contracts.Generation;
 using GarbeNix.LegiTest.Core.Elements;
 using GarbeNix.LegiTest.Core.Helper;
-using GarbeNix.LegiTest.Core.Helper.ParameterSetConverters;
 using GarbeNix.LegiTest.Core.Properties;
 using GarbeNix.LegiTest.Core.Schema;
 
@@ -145,7 +143,7 @@ namespace GarbeNix.LegiTest.Core.Schema
             CustomKeys.CollectionChanged += ChildCollectionChangedWithNotification;
             Assets.CollectionChanged += (sender, args) => SetDirty();
 
-            _targetFrameworkType = TestFrameworkType.Net40;
+            _targetFrameworkType = TestFrameworkType.NUnit;
 
             IconGeometry = DefaultIconGeometry;
 
@@ -213,7 +211,7 @@ namespace GarbeNix.LegiTest.Core.Schema
         {
             get
             {
-                return TestObjectType.Suite;
+                return TestObjectType.TestSuite;
             }
         }
 
@@ -570,7 +568,7 @@ namespace GarbeNix.LegiTest.Core.Schema
 
             var ret = new XElement(SuiteElementName
                 , TargetFrameworkType.ToXAttribute(TargetFrameworkAttributeName)
-                , Assets.ToXElement(AssetsElementName)
+                , ((GarbeNix.Common.Serialization.IXElementSerializable)Assets).ToXElement(AssetsElementName)
                 , FailOnServerPublishFailure.ToXAttribute(FailOnServerPublishFailureAttributeName)
                 , Revision.ToXAttribute(RevisionAttributeName)
                 , PushRevisionToAssembly.ToXAttribute(PushRevisionAttributeName)

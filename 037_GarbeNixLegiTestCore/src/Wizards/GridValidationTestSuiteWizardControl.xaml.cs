@@ -3,8 +3,8 @@ namespace GarbeNix.LegiTest.Core.Wizards
     using System.Collections.Generic;
     using System.Diagnostics.CodeAnalysis;
     using System.Windows;
+    using JetBrains.Annotations;
 
-    using GarbeNix.LegiTest.Contracts.Annotations;
     using GarbeNix.LegiTest.Contracts.Core;
     using GarbeNix.LegiTest.Core.Properties;
 

@@ -10,8 +10,8 @@ namespace GarbeNix.LegiTest.Core.Wizards
     using Microsoft.VisualStudio.Shell;
 
     using GarbeNix.UI.VisualStudioExtensibility.Helper;
+    using JetBrains.Annotations;
 
-    using GarbeNix.LegiTest.Contracts.Annotations;
 
     /// <summary>
     /// Represents the UI for a wizard that assist in creating a read historical results test.

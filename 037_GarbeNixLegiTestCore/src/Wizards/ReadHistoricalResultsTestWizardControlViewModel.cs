@@ -1259,7 +1259,7 @@ namespace GarbeNix.LegiTest.Core.Wizards
         private void ValidateSelectDefaultValuePage(Action onComplete)
         {
             // Validate constant default value.
-            if (SelectedDefaultValueSource == ComparableValueSource.Constant && !String.IsNullOrWhiteSpace(DefaultValue))
+            if (SelectedDefaultValueSource == ComparableValueSource.StaticValue && !String.IsNullOrWhiteSpace(DefaultValue))
             {
                 var type = DetermineSelectedAssertValueType();
                 if (type == null)

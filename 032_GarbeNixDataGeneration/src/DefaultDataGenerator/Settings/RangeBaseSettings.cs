@@ -169,7 +169,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 
 		[System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Design", "CA1030:UseEventsWhereAppropriate", Justification = "Is event raiser.")]
 		[NotifyPropertyChangedInvocator]
-		protected virtual void RaisePropertyChanged(string propertyName)
+		protected virtual void RaisePropertyChanged([System.Runtime.CompilerServices.CallerMemberName] string propertyName = null)
 		{
 			PropertyChanged.Raise(this, propertyName);
 		}

@@ -406,7 +406,7 @@ namespace GarbeNix.DataGeneration.Models.DataGenerationDataSources
       // connection string to null.
       string encryptedConnectionString = element.GetChildAttributeValue(ConnectionStringAttributeName);
       EditorConnectionString = !string.IsNullOrWhiteSpace(encryptedConnectionString)
-        ? encryptedConnectionString.Decrypt()
+        ? StringEncrypt.Decrypt(encryptedConnectionString)
         : null;
 
       // When the attribute is missing or cannot be parsed, this falls back to sequential reading,
@@ -429,7 +429,7 @@ namespace GarbeNix.DataGeneration.Models.DataGenerationDataSources
         BatchSize.ToXAttribute(BatchSizeAttributeName),
         String.IsNullOrWhiteSpace(Query) ? String.Empty.ToXAttribute(QueryAttributeName) : Query.ToXAttribute(QueryAttributeName),
         String.IsNullOrWhiteSpace(InvariantName) ? String.Empty.ToXAttribute(InvariantNameAttributeName) : InvariantName.ToXAttribute(InvariantNameAttributeName),
-        String.IsNullOrWhiteSpace(EditorConnectionString) ? String.Empty.ToXAttribute(ConnectionStringAttributeName) : EditorConnectionString.Encrypt().ToXAttribute(ConnectionStringAttributeName),
+        String.IsNullOrWhiteSpace(EditorConnectionString) ? String.Empty.ToXAttribute(ConnectionStringAttributeName) : StringEncrypt.Encrypt(EditorConnectionString).ToXAttribute(ConnectionStringAttributeName),
         IsSequential.ToXAttribute(IsSequentialAttributeName)
       );
 

@@ -116,12 +116,8 @@ namespace GarbeNix.DataGeneration.Models.DataGenerationDataSources
         /// <param name="reader">The data reader.</param>
         public void FillFromDataReader(IDataReader reader)
         {
-            // The grid is handed to Fill and then disposed when the using block ends, so _grid
-            // refers to a disposed instance afterwards.
-            using (var grid = new Grid(reader, IsDiskBased))
-            {
-                Fill(grid);
-            }
+            // The data source keeps the grid, as it keeps a deserialized one.
+            Fill(new Grid(reader, IsDiskBased));
         }
 
         /// <summary>
@@ -135,10 +131,7 @@ namespace GarbeNix.DataGeneration.Models.DataGenerationDataSources
                 throw new ArgumentNullException("table");
             }
 
-            using (var grid = new Grid(table.CreateDataReader(), IsDiskBased))
-            {
-                Fill(grid);
-            }
+            Fill(new Grid(table.CreateDataReader(), IsDiskBased));
         }
 
         /// <summary>
@@ -151,10 +144,7 @@ namespace GarbeNix.DataGeneration.Models.DataGenerationDataSources
             // IsDiskBased setting.
             using (var reader = new GridReader(grid))
             {
-                using (var gridCopy = new Grid(reader, IsDiskBased))
-                {
-                    Fill(gridCopy);
-                }
+                Fill(new Grid(reader, IsDiskBased));
             }
         }
 

@@ -60,7 +60,7 @@ namespace App.TestGeneration
                             step,
                             ErrorFactory.ForTestGroupInitialization(Group.Name, step.Name)),
                         GenerationContext.ForGroupMethod(),
-                        TestStepType.GroupInitialize));
+                        TestStepType.TestGroupSetup));
                 }
             });
         }
@@ -106,7 +106,7 @@ namespace App.TestGeneration
                         step,
                         ErrorFactory.ForTestGroupInitialization(Group.Name, step.Name)),
                     GenerationContext.ForTestMethod(),
-                    TestStepType.GroupTestInitialize));
+                    TestStepType.TestLevelSetup));
             });
         }
 
@@ -129,7 +129,7 @@ namespace App.TestGeneration
                         step,
                         ErrorFactory.ForTestGroupTeardown(Group.Name, step.Name)),
                     GenerationContext.ForTestMethod(),
-                    TestStepType.GroupTestTeardown));
+                    TestStepType.TestLevelTeardown));
 
                 _groupTestTeardown.Statements.Add(new CodeCommentStatement(GenerationResources.TestContainer_PrepareSuite_Inform_the_server_that_the_test_has_ended_));
                 _groupTestTeardown.Statements.Add(new CodeMethodInvokeExpression(TestStateTracker.FieldReference, "RegisterTestEnded", Target.TestDecorator.CurrentTestNameExpression, Target.TestDecorator.IsTestPassedExpression, Target.TestDecorator.IsTestFailedExpression, Target.TestDecorator.IsTestInconclusiveExpression, Target.TestDecorator.IsTestSkippedExpression));
@@ -154,7 +154,7 @@ namespace App.TestGeneration
                         step,
                         ErrorFactory.ForTestGroupTeardown(Group.Name, step.Name)),
                     GenerationContext.ForGroupMethod(),
-                    TestStepType.GroupCleanup));
+                    TestStepType.TestGroupTeardown));
 
                 // This is added after the steps, so the group end is reported last among these
                 // statements. Clearing the resources is appended later and runs after it.

@@ -177,7 +177,7 @@ namespace App.TestGeneration
                                                       step,
                                                       ErrorFactory.ForTestInitialization(group.Name, Name,
                                                                                          step.Name)), context,
-                                                  TestStepType.TestInitialization));
+                                                  TestStepType.TestSetup));
         }
 
         private void PrepareExecutionTracks(ITestSuiteContainer suite, ITestGroupContainer group,
@@ -196,7 +196,7 @@ namespace App.TestGeneration
                                                       ErrorFactory.CreateUserErrorMessageRethrow(
                                                           step,
                                                           ErrorFactory.ForTestExecutionStep(group.Name, Name, step.Name, 0)), context,
-                                                      TestStepType.TestExecutionStep));
+                                                      TestStepType.Test));
             }
             else
             {
@@ -220,7 +220,7 @@ namespace App.TestGeneration
                                                           step,
                                                           ErrorFactory.ForTestAssertion(
                                                               group.Name, Name,
-                                                              step.Name)), context, TestStepType.TestValidation));
+                                                              step.Name)), context, TestStepType.Assert));
         }
 
         private void AddBeforeTestCall(IGenerationContext context)
@@ -297,7 +297,7 @@ namespace App.TestGeneration
                                                       step,
                                                       ErrorFactory.ForTestExecutionStep(group.Name, Name,
                                                                                         step.Name, trackIndex)), context,
-                                                  TestStepType.TestExecutionStep));
+                                                  TestStepType.Test));
 
             // The delegate refers to the track method through "this", so the generated test class
             // must be the one that holds the ancillary method.

@@ -407,7 +407,7 @@ namespace App.TestGeneration
                     }
 
                     suite.GenerationTarget.LogMessage(
-                        GenerationLogMessageLevel.Verbose,
+                        GenerationLogMessageLevel.Diagnostic,
                         string.Format(CultureInfo.CurrentCulture, GenerationResources.TestGroupContainer_Generating_code_graph_for_test___0_____, x.Name));
                     x.PrepareForEmit(suite, this, context);
                 });

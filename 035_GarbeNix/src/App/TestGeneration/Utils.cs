@@ -6,19 +6,15 @@ using System.Globalization;
 using System.Linq;
 using System.Reflection;
 using System.Security.Permissions;
-using GarbeNix.LegiTest.CodeGeneration.CodeDom;
 using GarbeNix.LegiTest.Contracts.Core;
-using GarbeNix.LegiTest.Contracts.Data;
-using GarbeNix.LegiTest.Contracts.Data.SqlLegitConstraints;
 using GarbeNix.LegiTest.Contracts.Generation;
-using GarbeNix.LegiTest.Contracts.Generation.Exceptions;
-using GarbeNix.LegiTest.Contracts.Resources;
 using GarbeNix.LegiTest.Core;
 using GarbeNix.Common;
 using GarbeNix.LegiTest.Core.Helper;
+using GarbeNix.LegiTest.CodeGeneration;
 
 namespace App.TestGeneration{
-internal static class TestCallGenerator
+internal static partial class TestCallGenerator
 {
 #region Public
 	public static CodeMemberMethod CreateContainerTestMethod<T>(
@@ -85,13 +81,13 @@ internal static class TestCallGenerator
 		// Assertions go through RunAssert and carry no step type, so stepType is ignored for them.
 		if(source is ITestAssertion)
 		{
-			statements.Add(new CodeMethodInvokeExpression(TestStateTracker.FieldReference, nameof(ITestExecutionTracker.RunAssert), uniqueIdExpression, nameExpression, methodReference));
+			statements.Add(new CodeMethodInvokeExpression(TestStateTracker.FieldReference, nameof(ITestStateTracker.RunAssert), uniqueIdExpression, nameExpression, methodReference));
 		}
 		else
 		{
 			var stepTypeExpression = new CodePropertyReferenceExpression(new CodeTypeReferenceExpression(typeof(TestStepType)),
                 Enum.GetName(typeof(TestStepType), stepType));
-			statements.Add(new CodeMethodInvokeExpression(TestStateTracker.FieldReference, nameof(ITestExecutionTracker.RunElement), uniqueIdExpression, nameExpression, stepTypeExpression, methodReference));
+			statements.Add(new CodeMethodInvokeExpression(TestStateTracker.FieldReference, nameof(ITestStateTracker.RunElement), uniqueIdExpression, nameExpression, stepTypeExpression, methodReference));
 		}
 	}
 	public static void AddBeforeTestCall<T>(
@@ -127,7 +123,7 @@ internal static class TestCallGenerator
 		// reachable from the class the generated method lives in.
 		var beforeTestElementCall = new CodeMethodInvokeExpression
 		{
-			Method = new CodeMethodReferenceExpression(null, nameof(IEventRouter.BeforeTestElement)),
+			Method = new CodeMethodReferenceExpression(null, "BeforeTestElement"),
 		};
 
 		beforeTestElementCall.Parameters.Add(new CodePrimitiveExpression(testName));

@@ -98,7 +98,7 @@ namespace App.Validation
 
             errorConfiguration
                 .ParseChildAttribute(
-                    IncludeDerivedTypesAttributeName, new Action<bool>(x => IncludeDerivedTypes = x).Boolean());
+                    IncludeDerivedTypesAttributeName, XAttributeParsers.Boolean(new Action<bool>(x => IncludeDerivedTypes = x)));
 
             // Types are appended to the existing list, so reading twice into the same object
             // duplicates entries. Elements whose type cannot be resolved are skipped silently.

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using GarbeNix.Common.Helper;
 using GarbeNix.LegiTest.Contracts.Core;
-using GarbeNix.LegiTest.Core.Wizards.Import;
 using GarbeNix.UI.VisualStudioExtensibility.Helper;
 using GarbeNix.LegiTest.Core.Schema;
 using GarbeNix.LegiTest.Core.Composition;

@@ -1,7 +1,7 @@
 using System.Collections.Generic;
 using ActiproSoftware.Text;
 using ActiproSoftware.Text.Parsing;
-using GarbeNix.Common.Irony.Parsing.Parser;
+using Irony.Parsing;
 using GarbeNix.LegiTest.Core.IronyIntegration;
 
 namespace App.Validation

@@ -1,7 +1,7 @@
 using System;
 using ActiproSoftware.Text;
 using ActiproSoftware.Text.Parsing;
-using GarbeNix.Common.Irony.Utilities;
+using Irony;
 
 namespace App.Validation
 {

@@ -90,7 +90,7 @@ namespace App.Validation
 
         #region Overrides of TestObject
 
-        public sealed override TestObjectType TestObjectType { get { return TestObjectType.Assertion; } }
+        public sealed override TestObjectType TestObjectType { get { return TestObjectType.Assert; } }
 
         #endregion
 

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using GarbeNix.LegiTest.Contracts.Core;
 using System.Linq;
 using GarbeNix.Common.Helper;
+using GarbeNix.LegiTest.Core.Helper;
 using GarbeNix.LegiTest.Core.Elements;
 
 namespace App.Validation
@@ -10,9 +11,9 @@ namespace App.Validation
     /// <summary>
     /// Collects quick fixes from a test's elements and assets into one group per fix type name.
     /// </summary>
-    internal class QuickFixGatherer
+    internal static class QuickFixGatherer
     {
-        public static void GatherQuickFixGroups(ITest test)
+        public static void GatherQuickFixGroups(this ITest test)
         {
             // first clear everything out
             test.QuickFixGroups.Clear();

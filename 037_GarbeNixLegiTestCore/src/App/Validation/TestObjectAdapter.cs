@@ -20,7 +20,7 @@ namespace App.Validation
             _suite = testObject as ITestSuite;
             // A suite's importable children are groups and a group's are tests, so the object type
             // records what this target accepts, not what it is.
-            ObjectType = testObject.TestObjectType == TestObjectType.Suite ? TestObjectType.Group : TestObjectType.Test;
+            ObjectType = testObject.TestObjectType == TestObjectType.TestSuite ? TestObjectType.TestGroup : TestObjectType.Test;
         }
         public ITestAssetContainer Container { get { return _container; } }
         public ITestSuite Suite

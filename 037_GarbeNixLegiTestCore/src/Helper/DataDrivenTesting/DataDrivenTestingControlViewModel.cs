@@ -9,6 +9,7 @@ using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Properties;
 using GarbeNix.LegiTest.Core.Schema;
 using GarbeNix.LegiTest.Core.Wizards.InteractiveComparison;
+using ComparisonSide = GarbeNix.LegiTest.Core.Wizards.InteractiveComparison.ComparisonSide;
 using GarbeNix.RowStoreGrid.UI;
 using GarbeNix.UI.Dialog;
 using GarbeNix.UI.Helper;
@@ -127,8 +128,8 @@ namespace GarbeNix.LegiTest.Core.Helper.DataDrivenTesting
             if (testSuite != null)
                 query = testSuite.CreateParameterProvider().ExpandParametersAndEnvironmentVariables(query);
 
-            // The timeout is passed as zero and progress tracing is off.
-            Data.SourceGrid = Data.Connection.DataProvider.Execute(query, Data.ExecuteAction, timeout: 0, traceProgress: false);
+            // The timeout is passed as zero and the grid is held in memory.
+            Data.SourceGrid = Data.Connection.DataProvider.Execute(query, Data.ExecuteAction, 0, false);
         }
 
         #endregion
@@ -284,7 +285,7 @@ namespace GarbeNix.LegiTest.Core.Helper.DataDrivenTesting
                 }
                 catch (Exception e)
                 {
-                    Dispatch(() => DialogProvider.ShowException(e, "loading grid"));
+                    Dispatch(() => DialogProvider.ShowException(e, "loading grid", false, GetType().Assembly));
                 }
                 finally
                 {

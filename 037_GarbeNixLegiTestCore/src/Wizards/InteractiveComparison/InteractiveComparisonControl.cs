@@ -9,7 +9,6 @@ using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Converters;
 using GarbeNix.RowStoreGrid.UI;
 using GarbeNix.UI.Dialog;
-using GarbeNix.UI.Extended;
 using GarbeNix.UI.Helper;
 using Telerik.Windows.Controls;
 using Telerik.Windows;

@@ -589,10 +589,10 @@ namespace GarbeNix.LegiTest.Core.Wizards.InteractiveComparison
                 System.Threading.Tasks.Task.WaitAll(runningTasks.ToArray());
                 ColumnIndexChange.RemapColumnEntries(Manifest.KeyColumnMappings, Expected.IndexChanges, x => x.LeftColumnIndex, KeyColumnMapping.ChangeLeftIndex);
                 ColumnIndexChange.RemapColumnEntries(Manifest.ComparisonColumnMappings, Expected.IndexChanges, x => x.LeftColumnIndex, ComparisonColumnMapping.ChangeLeftIndex);
-                ColumnIndexChange.RemapColumnEntries(Manifest.AggregateComparisonColumnMappings, Expected.IndexChanges, x => x.LeftColumnIndex, AggregatedComparisonColumnMapping.ChangeLeftIndex);
+                ColumnIndexChange.RemapColumnEntries(Manifest.AggregateComparisonColumnMappings, Expected.IndexChanges, x => x.LeftColumnIndex, ChangeAggregateLeftIndex);
                 ColumnIndexChange.RemapColumnEntries(Manifest.KeyColumnMappings, Actual.IndexChanges, x => x.RightColumnIndex, KeyColumnMapping.ChangeRightIndex);
                 ColumnIndexChange.RemapColumnEntries(Manifest.ComparisonColumnMappings, Actual.IndexChanges, x => x.RightColumnIndex, ComparisonColumnMapping.ChangeRightIndex);
-                ColumnIndexChange.RemapColumnEntries(Manifest.AggregateComparisonColumnMappings, Actual.IndexChanges, x => x.RightColumnIndex, AggregatedComparisonColumnMapping.ChangeRightIndex);
+                ColumnIndexChange.RemapColumnEntries(Manifest.AggregateComparisonColumnMappings, Actual.IndexChanges, x => x.RightColumnIndex, ChangeAggregateRightIndex);
                 // The changes are cleared after they are applied so that a later reload does not
                 // shift the same indexes a second time.
                 Expected.IndexChanges.Clear();
@@ -1006,6 +1006,18 @@ namespace GarbeNix.LegiTest.Core.Wizards.InteractiveComparison
             if (issues.Any())
                 DialogProvider.ShowWarning(Strings.InteractiveComparisonControlViewModel_Validate_Configuration_is_incomplete, string.Format(CultureInfo.CurrentCulture, Strings.InteractiveComparisonControlViewModel_Validate_, issues.Aggregate((x, y) => x + Environment.NewLine + y)));
             return true;
+        }
+
+        // DataComparison's aggregated mapping has no ChangeLeftIndex/ChangeRightIndex (unlike the key and
+        // comparison mappings): these copy a mapping with one side moved to a new column.
+        private static AggregatedComparisonColumnMapping ChangeAggregateLeftIndex(AggregatedComparisonColumnMapping existing, int newIndex, string newColumnName)
+        {
+            return new AggregatedComparisonColumnMapping(newIndex, existing.RightColumnIndex, existing.ComparisonType, existing.ComparerData, existing.AggregationType, newColumnName, existing.RightColumnName);
+        }
+
+        private static AggregatedComparisonColumnMapping ChangeAggregateRightIndex(AggregatedComparisonColumnMapping existing, int newIndex, string newColumnName)
+        {
+            return new AggregatedComparisonColumnMapping(existing.LeftColumnIndex, newIndex, existing.ComparisonType, existing.ComparerData, existing.AggregationType, existing.LeftColumnName, newColumnName);
         }
     }
 }

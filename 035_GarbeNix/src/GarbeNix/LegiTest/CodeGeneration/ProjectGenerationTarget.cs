@@ -80,7 +80,7 @@ namespace GarbeNix.LegiTest.CodeGeneration
                                                      GenerationResources.ProjectGenerationTarget_Emitting_output_for_class___0_____,
                                                      type.Name));
 
-                                             GeneratedItems.Add(new GeneratedItem(fullpath, filename, GeneratedItemType.CodeFile));
+                                             GeneratedItems.Add(new GeneratedItem(fullpath, filename, GeneratedItemType.Code));
 
                                              // Generate the resource file - end of class generation
                                              if (String.Equals(type.Name, "Resources", StringComparison.OrdinalIgnoreCase))
@@ -96,7 +96,7 @@ namespace GarbeNix.LegiTest.CodeGeneration
                                                  var genFilename = type.Name + ".Generated." + provider.FileExtension;
                                                  var genFullpath = Path.Combine(_outputPath, genFilename);
 
-                                                 GeneratedItems.Add(new GeneratedItem(genFullpath, genFilename, GeneratedItemType.CodeFile));
+                                                 GeneratedItems.Add(new GeneratedItem(genFullpath, genFilename, GeneratedItemType.Code));
 
                                                  using (var writer = new StreamWriter(genFullpath, false, Encoding.UTF8))
                                                  {
@@ -364,7 +364,7 @@ namespace GarbeNix.LegiTest.CodeGeneration
         {
             var resourceFile = Path.Combine(_outputPath, ResourceFilename);
 
-            GeneratedItems.Add(new GeneratedItem(resourceFile, ResourceFilename, GeneratedItemType.CodeFile));
+            GeneratedItems.Add(new GeneratedItem(resourceFile, ResourceFilename, GeneratedItemType.Code));
 
             return new ResXResourceWriter(resourceFile);
         }

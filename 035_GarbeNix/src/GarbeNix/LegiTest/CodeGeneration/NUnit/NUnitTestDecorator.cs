@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.CodeDom;
 using App.TestGeneration;
 using NUnit.Framework;
+using NUnit.Framework.Interfaces;
 using GarbeNix.Common.Sql.RowStoreGrid;
 using GarbeNix.LegiTest.CodeGeneration.Helper;
 using GarbeNix.LegiTest.Contracts.Generation;
@@ -57,7 +58,7 @@ namespace GarbeNix.LegiTest.CodeGeneration.NUnit
         }
 
         /// <summary>
-        /// Builds "TestContext.CurrentContext.Result.Status == TestStatus.&lt;resultProperty&gt;"
+        /// Builds "TestContext.CurrentContext.Result.Outcome.Status == TestStatus.&lt;resultProperty&gt;"
         /// in the generated code; resultProperty must name a TestStatus member or the generated
         /// code will not compile.
         /// </summary>
@@ -66,8 +67,8 @@ namespace GarbeNix.LegiTest.CodeGeneration.NUnit
             return new CodeBinaryOperatorExpression(
                 new CodePropertyReferenceExpression(
                     new CodePropertyReferenceExpression(
-                        new CodePropertyReferenceExpression(
-                            new CodeTypeReferenceExpression(typeof(TestContext)), "CurrentContext"), "Result"), "Status"),
+                        new CodePropertyReferenceExpression(new CodePropertyReferenceExpression(
+                            new CodeTypeReferenceExpression(typeof(TestContext)), "CurrentContext"), "Result"), "Outcome"), "Status"),
                 CodeBinaryOperatorType.ValueEquality,
                 new CodePropertyReferenceExpression(
                     new CodeTypeReferenceExpression(typeof(TestStatus)), resultProperty));
