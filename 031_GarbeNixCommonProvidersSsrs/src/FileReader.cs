@@ -189,7 +189,7 @@ namespace GarbeNix.Common.Providers.Ssrs
                 return;
             }
 
-            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.ProcessingFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Trace);
+            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.ProcessingFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Debug);
             System.Xml.Linq.XElement document;
             using (var reader = CreateSafeReader(path))
             {
@@ -202,7 +202,7 @@ namespace GarbeNix.Common.Providers.Ssrs
             // The whole XML tree is stored under the node, converted by XElementConverter.
             carbonObject.Add(XElementConverter.Convert(document));
             carbonObject.Properties.Set("Path", path);
-            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.CompletedFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Trace);
+            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.CompletedFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Debug);
         }
 
         /// <summary>
@@ -248,7 +248,7 @@ namespace GarbeNix.Common.Providers.Ssrs
                 throw new ArgumentException(Strings.Data_Source_has_no_name_property, "path");
             }
 
-            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.ProcessingFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Trace);
+            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.ProcessingFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Debug);
 
             if (preFilterProvider != null && !preFilterProvider.ShouldIncludeObject(dataTypeName, name, parent))
             {
@@ -262,7 +262,7 @@ namespace GarbeNix.Common.Providers.Ssrs
             resultElement.Properties.Set("ConnectString", document.Descendants("ConnectString").First().Value);
             resultElement.Properties.Set("Extension", document.Descendants("Extension").First().Value);
             parent.Add(resultElement);
-            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.CompletedFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Trace);
+            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.CompletedFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Debug);
         }
 
         /// <summary>
@@ -277,7 +277,7 @@ namespace GarbeNix.Common.Providers.Ssrs
         {
             // Messages for every project item are nested under this node, so each item's progress
             // and errors are grouped under the project.
-            ActivityMessageNode projectMessage = message.Add(string.Format(CultureInfo.CurrentCulture, Strings.ProcessingFileMessage, path));
+            ActivityMessageNode projectMessage = message.Add(string.Format(CultureInfo.CurrentCulture, Strings.ProcessingFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Info);
 
             if (preFilterProvider != null && !preFilterProvider.ShouldIncludeObject(dataTypeName, Path.GetFileNameWithoutExtension(path), parent))
             {
@@ -308,7 +308,7 @@ namespace GarbeNix.Common.Providers.Ssrs
                 ProcessFileLocation(carbonObject, fullPath, preFilterProvider, projectMessage, referenceResolver);
             }
 
-            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.CompletedFileMessage, path));
+            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.CompletedFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Info);
         }
         #endregion
 
@@ -323,7 +323,7 @@ namespace GarbeNix.Common.Providers.Ssrs
         /// <param name="referenceResolver"> The reference Resolver.</param>
         private void ProcessRdl(ICarbonObject parent, string path, IFilterProvider preFilterProvider, string dataTypeName, ActivityMessageNode message, IReferenceResolver referenceResolver)
         {
-            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.ProcessingFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Trace);
+            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.ProcessingFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Debug);
             var name = Path.GetFileNameWithoutExtension(path);
             // Skeleton browsing adds a bare Report node by file name without running the helper,
             // so the filter is not consulted here.
@@ -379,7 +379,7 @@ namespace GarbeNix.Common.Providers.Ssrs
                 }
             }
 
-            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.CompletedFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Trace);
+            message.Add(string.Format(CultureInfo.CurrentCulture, Strings.CompletedFileMessage, path), GarbeNix.Common.Messages.StatusMessageType.Debug);
         }
 
         /// <summary>

@@ -96,17 +96,17 @@ namespace GarbeNix.Common.Providers.Ssrs
 		{
 			ActivityMessageNode providerNode = RootMessageNode.Add(string.Format(CultureInfo.CurrentCulture,
 				Strings.ProcessingLocationMessage, 
-				_reportLocation.LocationName));
+				_reportLocation.LocationName), GarbeNix.Common.Messages.StatusMessageType.Info);
 			ICarbonObjectRoot root;
 			// Each location type gets its own root type name. The cast that follows depends on
 			// LocationType matching the concrete Location subclass.
 			switch (_reportLocation.LocationType)
 			{
-				case ResourceLocationType.FileSystem:
+				case ResourceLocationType.SsrsFileLocation:
 					root = new CarbonObjectRoot(_reportLocation.LocationName, "Carbon.Virtual.Microsoft.ReportingServices.FileSystem", _carbonProviderEntryUniqueId);
 					_fileReader.ProcessFileLocation(root, ((FileLocation)_reportLocation).Path, preFilterProvider, providerNode, referenceResolver);
 					break;
-				case ResourceLocationType.WebService:
+				case ResourceLocationType.SsrsWebLocation:
 					root = new CarbonObjectRoot(_reportLocation.LocationName, "Carbon.Virtual.Microsoft.ReportingServices.WebService", _carbonProviderEntryUniqueId);
 					// The web path gets no reference resolver, unlike the file system path.
 					_webReader.ProcessWebLocation(root, (WebLocation)_reportLocation, preFilterProvider, providerNode);

@@ -32,7 +32,7 @@ namespace GarbeNix.Common.Providers.Ssrs {
 		/// <param name="endpointUri">The URI of the Report Server web management service</param>
 		/// <param name="useNegotiate">If this is true, Negotiate will be used instaed of Ntlm</param>
 		public SsrsWebService2010(Uri endpointUri, bool useNegotiate)
-			: this(endpointUri, useNegotiate ? HttpClientCredentialType.Negotiate : HttpClientCredentialType.Ntlm) {
+			: this(endpointUri, useNegotiate ? HttpClientCredentialType.Windows : HttpClientCredentialType.Ntlm) {
 		}
 
 		private SsrsWebService2010(Uri endpointUri, HttpClientCredentialType credentialType) {

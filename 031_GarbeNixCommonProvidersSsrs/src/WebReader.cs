@@ -13,6 +13,7 @@ namespace GarbeNix.Common.Providers.Ssrs
     using CarbonFramework;
     using Messages;
     using Models;
+    using GarbeNix.Common.Messages;
     using GarbeNix.Common.ResourceLocations;
     using GarbeNix.UI.Activities;
     using Properties;

@@ -457,7 +457,7 @@ namespace GarbeNix.Common.Providers.Ssrs.Editor
             {
                 if (FileLocation == null)
                 {
-                    FileLocation = (FileLocation) Location.CreateLocation(ResourceLocationType.File);
+                    FileLocation = (FileLocation) Location.CreateLocation(ResourceLocationType.SsrsFileLocation);
                     FileSystemLocation = FileLocation.Path;
                 }
 
@@ -469,7 +469,7 @@ namespace GarbeNix.Common.Providers.Ssrs.Editor
             {
                 if (FolderLocation == null)
                 {
-                    FolderLocation = (FileLocation) Location.CreateLocation(ResourceLocationType.File);
+                    FolderLocation = (FileLocation) Location.CreateLocation(ResourceLocationType.SsrsFileLocation);
                     FolderPathLocation = FolderLocation.Path;
                 }
 
@@ -486,7 +486,7 @@ namespace GarbeNix.Common.Providers.Ssrs.Editor
 
             if (WebLocation == null)
             {
-                WebLocation = (WebLocation) Location.CreateLocation(ResourceLocationType.Web);
+                WebLocation = (WebLocation) Location.CreateLocation(ResourceLocationType.SsrsWebLocation);
                 WebServiceLocation = WebLocation.WebService;
                 WebServicePath = WebLocation.Path;
                 WebServiceUserName = WebLocation.UserName;
@@ -612,7 +612,7 @@ namespace GarbeNix.Common.Providers.Ssrs.Editor
             // A fresh WebLocation gets copies of the incoming fields so the sender's object is not
             // edited by this dialog. It is assigned last, so the property setters above do not
             // write into the previous WebLocation's replacement.
-            var webLocation = (WebLocation) Location.CreateLocation(ResourceLocationType.Web);
+            var webLocation = (WebLocation) Location.CreateLocation(ResourceLocationType.SsrsWebLocation);
 
             WebServiceLocation = webLocation.WebService = location.WebService;
             WebServicePath = webLocation.Path = location.Path;
@@ -806,7 +806,7 @@ namespace GarbeNix.Common.Providers.Ssrs.Editor
 
         #region Nested Type(d)
 
-        private sealed class ValidationCompleteEventArgs : EventArgs
+        private sealed class ValidationCompleteEventArgs : System.EventArgs
         {
             public ValidationCompleteEventArgs(ValidateSsrsLocationMessage validateSsrsLocationMessage)
             {

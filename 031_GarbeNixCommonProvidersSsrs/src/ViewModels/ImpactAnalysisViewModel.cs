@@ -12,7 +12,6 @@ using GarbeNix.Common.Messages;
 using GarbeNix.Common.Providers.Ssrs.Messages;
 using GarbeNix.Common.Providers.Ssrs.Models;
 using GarbeNix.Common.Providers.Ssrs.Properties;
-using GarbeNix.UI.Core;
 using GarbeNix.UI.Sql.ViewModels;
 
 namespace GarbeNix.Common.Providers.Ssrs.ViewModels

@@ -7,6 +7,7 @@ namespace GarbeNix.Common.Providers.Ssrs.Views
     using System.Windows.Data;
     using System.Windows.Markup;
     using Converters;
+    using GarbeNix.UI.Sql.Converters;
     using GalaSoft.MvvmLight.Threading;
     using Messages;
     using Telerik.Windows.Controls;

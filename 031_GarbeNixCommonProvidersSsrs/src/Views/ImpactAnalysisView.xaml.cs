@@ -7,6 +7,7 @@ namespace GarbeNix.Common.Providers.Ssrs.Views
     using System.Windows;
     using System.Windows.Data;
     using Converters;
+    using GarbeNix.UI.Sql.Converters;
     using GalaSoft.MvvmLight.Messaging;
     using GalaSoft.MvvmLight.Threading;
     using Messages;
