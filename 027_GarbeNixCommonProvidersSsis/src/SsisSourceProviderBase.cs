@@ -212,7 +212,7 @@ namespace GarbeNix.Common.Providers.Ssis
             // Items held on a server or in a catalog count as packages whatever their name, since
             // they have no file extension to test.
             if (fileSystemObject.Location == PackageLocation.SqlServer
-                || fileSystemObject.Location == PackageLocation.Catalog)
+                || fileSystemObject.Location == PackageLocation.SsisCatalog)
             {
                 return true;
             }
@@ -236,7 +236,7 @@ namespace GarbeNix.Common.Providers.Ssis
             // This repeats the location test so server and catalog items succeed without the
             // extension checks.
             if (fileSystemObject.Location == PackageLocation.SqlServer
-                || fileSystemObject.Location == PackageLocation.Catalog)
+                || fileSystemObject.Location == PackageLocation.SsisCatalog)
             {
                 return true;
             }
@@ -255,7 +255,7 @@ namespace GarbeNix.Common.Providers.Ssis
             // Projects exist only as files, so server and catalog items are never projects,
             // whatever their name.
             if (fileSystemObject == null || fileSystemObject.Location == PackageLocation.SqlServer
-                || fileSystemObject.Location == PackageLocation.Catalog)
+                || fileSystemObject.Location == PackageLocation.SsisCatalog)
             {
                 return false;
             }
@@ -274,7 +274,7 @@ namespace GarbeNix.Common.Providers.Ssis
             // Compiled projects are only recognised as files; server and catalog entries never
             // qualify.
             if (fileSystemObject == null || fileSystemObject.Location == PackageLocation.SqlServer
-                || fileSystemObject.Location == PackageLocation.Catalog)
+                || fileSystemObject.Location == PackageLocation.SsisCatalog)
             {
                 return false;
             }
@@ -319,7 +319,7 @@ namespace GarbeNix.Common.Providers.Ssis
             switch (fileSystemObject.SsisLocationType)
             {
                 case FileSystemObjectType.Folder:
-                case FileSystemObjectType.PackageFolder:
+                case FileSystemObjectType.Directory:
                     {
                         switch (fileSystemObject.Location)
                         {
@@ -329,7 +329,7 @@ namespace GarbeNix.Common.Providers.Ssis
                             case PackageLocation.FileSystem:
                                 return FileSystemHelper.LoadChildrenOfFolder(fileSystemObject.FullPath);
                             case PackageLocation.SqlServer:
-                            case PackageLocation.Catalog:
+                            case PackageLocation.SsisCatalog:
                                 {
                                     return LoadSqlServerInstanceChildren(fileSystemObject);
                                 }
@@ -338,7 +338,7 @@ namespace GarbeNix.Common.Providers.Ssis
                         break;
                     }
 
-                case FileSystemObjectType.Package:
+                case FileSystemObjectType.File:
                     {
                         if (fileSystemObject.Location == PackageLocation.CompiledProject)
                         {
@@ -367,7 +367,7 @@ namespace GarbeNix.Common.Providers.Ssis
                         break;
                     }
 
-                case FileSystemObjectType.Project:
+                case FileSystemObjectType.SsisProject:
                     {
                         // Only entries with a path ending in .dtsx are kept as packages; other
                         // project items and entries without a path are dropped.
@@ -382,7 +382,7 @@ namespace GarbeNix.Common.Providers.Ssis
                         return packages.Concat(templates);
                     }
 
-                case FileSystemObjectType.Solution:
+                case FileSystemObjectType.SsisSolution:
                     return _packageHelper.LoadProjectsFromSsisSolution(fileSystemObject.FullPath);
 
                 case FileSystemObjectType.SqlServerInstance:
@@ -419,8 +419,8 @@ namespace GarbeNix.Common.Providers.Ssis
 
             // Past this point, only projects and packages get their own version assigned at root
             // level.
-            if (fileSystemObject.SsisLocationType != FileSystemObjectType.Project
-                && fileSystemObject.SsisLocationType != FileSystemObjectType.Package)
+            if (fileSystemObject.SsisLocationType != FileSystemObjectType.SsisProject
+                && fileSystemObject.SsisLocationType != FileSystemObjectType.File)
             {
                 return;
             }
@@ -451,8 +451,7 @@ namespace GarbeNix.Common.Providers.Ssis
                 case FileSystemObjectType.Unknown:
                     return true;
 
-                case FileSystemObjectType.Package:
-                case FileSystemObjectType.ExecutableTemplate:
+                case FileSystemObjectType.File:
                     if (assignProtectionLevels)
                     {
                         if (PackagesToCheckProtectionLevel.Count == 0
@@ -475,9 +474,9 @@ namespace GarbeNix.Common.Providers.Ssis
                               CompiledProjectExtension,
                               StringComparison.OrdinalIgnoreCase));
 
-                case FileSystemObjectType.Root:
-                case FileSystemObjectType.Folders:
-                case FileSystemObjectType.ProtectedRegion:
+                case FileSystemObjectType.SsisCatalog:
+                case FileSystemObjectType.SsisCatalogFolder:
+                case FileSystemObjectType.SsisCatalogProject:
                     {
                         // Catalog children are fetched only when the catalog is supported and
                         // nothing is loaded yet, starting at depth 0. The method then reports
@@ -651,14 +650,14 @@ namespace GarbeNix.Common.Providers.Ssis
                 switch (fileSystemObject.SsisLocationType)
                 {
                     case FileSystemObjectType.Folder:
-                    case FileSystemObjectType.PackageFolder:
+                    case FileSystemObjectType.Directory:
                         {
                             // Folders carry no version of their own, so they take the server's
                             // version when it exists and otherwise fall back to unknown.
                             var allowedVersion = GetImplicitSqlServerVersion(fileSystemObject);
                             fileSystemObject.SqlServerVersion = allowedVersion.HasValue
                                 ? allowedVersion.Value
-                                : SqlServerVersion.UnknownOrPreSql2005;
+                                : SqlServerVersion.Unknown;
                             fileSystemObject.PackageProtectionLevel = SsisPackageProtectionLevel.Unknown;
                             break;
                         }
@@ -673,8 +672,8 @@ namespace GarbeNix.Common.Providers.Ssis
                             break;
                         }
 
-                    case FileSystemObjectType.Root:
-                    case FileSystemObjectType.Folders:
+                    case FileSystemObjectType.SsisCatalog:
+                    case FileSystemObjectType.SsisCatalogFolder:
                         {
                             // Root and folder-list nodes take the catalog provider's version, not
                             // a detected server version.
@@ -683,8 +682,8 @@ namespace GarbeNix.Common.Providers.Ssis
                             break;
                         }
 
-                    case FileSystemObjectType.ProtectedRegion:
-                    case FileSystemObjectType.ExecutableTemplate:
+                    case FileSystemObjectType.SsisCatalogProject:
+                    case FileSystemObjectType.File:
                         {
                             fileSystemObject.SqlServerVersion = _catalogWrapper.ProviderSqlServerVersion;
 
@@ -696,7 +695,7 @@ namespace GarbeNix.Common.Providers.Ssis
                             break;
                         }
 
-                    case FileSystemObjectType.Project:
+                    case FileSystemObjectType.SsisProject:
                         {
                             // Project version and protection level both come from the project file
                             // via the package helper.
@@ -710,7 +709,7 @@ namespace GarbeNix.Common.Providers.Ssis
                             break;
                         }
 
-                    case FileSystemObjectType.Solution:
+                    case FileSystemObjectType.SsisSolution:
                         {
                             fileSystemObject.SqlServerVersion = _packageHelper.GetSolutionVersion(fileSystemObject);
                             fileSystemObject.PackageProtectionLevel = SsisPackageProtectionLevel.Unknown;
@@ -751,7 +750,7 @@ namespace GarbeNix.Common.Providers.Ssis
                             }
                             catch
                             {
-                                fileSystemObject.SqlServerVersion = SqlServerVersion.UnknownOrPreSql2005;
+                                fileSystemObject.SqlServerVersion = SqlServerVersion.Unknown;
                                 fileSystemObject.PackageProtectionLevel = SsisPackageProtectionLevel.Unknown;
                             }
 
@@ -762,7 +761,7 @@ namespace GarbeNix.Common.Providers.Ssis
             catch (InvalidDataException ex)
             {
                 Logger.Error("Error while assigning SQL Server version", ex);
-                fileSystemObject.SqlServerVersion = SqlServerVersion.UnknownOrPreSql2005;
+                fileSystemObject.SqlServerVersion = SqlServerVersion.Unknown;
                 fileSystemObject.PackageProtectionLevel = SsisPackageProtectionLevel.Unknown;
             }
             catch (Exception ex)
@@ -786,7 +785,7 @@ namespace GarbeNix.Common.Providers.Ssis
             // unknown values.
             if (string.IsNullOrWhiteSpace(fileSystemObject.FullPath))
             {
-                fileSystemObject.SqlServerVersion = SqlServerVersion.UnknownOrPreSql2005;
+                fileSystemObject.SqlServerVersion = SqlServerVersion.Unknown;
                 fileSystemObject.PackageProtectionLevel = SsisPackageProtectionLevel.Unknown;
                 return;
             }
@@ -809,7 +808,7 @@ namespace GarbeNix.Common.Providers.Ssis
 
             // Packages at the 2005 level are always treated as EncryptAllWithPassword without
             // further inspection. Other versions defer to the derived provider.
-            if (fileSystemObject.SqlServerVersion == SqlServerVersion.SqlServer2005)
+            if (fileSystemObject.SqlServerVersion == SqlServerVersion.Sql2005)
             {
                 fileSystemObject.PackageProtectionLevel = SsisPackageProtectionLevel.EncryptAllWithPassword;
                 return;

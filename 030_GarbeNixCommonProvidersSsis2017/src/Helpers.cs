@@ -69,12 +69,12 @@ namespace GarbeNix.Common.Providers.Ssis2017
             }
         }
 
-        public static ICarbonObject GetDtsNameObject<T>(T @object) where T : class, IDTSName
+        public static ICarbonObject GetDtsNameObject<T>(this T @object) where T : class, IDTSName
         {
             return GetDtsNameObject(@object, x => x.Name);
         }
 
-        public static ICarbonObject GetDtsNameObject<T>(T @object, Func<T, string> nameSelector) where T : class, IDTSName
+        public static ICarbonObject GetDtsNameObject<T>(this T @object, Func<T, string> nameSelector) where T : class, IDTSName
         {
             if (@object == null) return null;
 
@@ -115,7 +115,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             return @object.GetType().FullName;
         }
 
-        public static ICarbonObject CreateWithChildren<T>(IEnumerable collection,
+        public static ICarbonObject CreateWithChildren<T>(this IEnumerable collection,
                                                         [Localizable(false)] string parentObjectName,
                                                         Func<T, ICarbonObject> converter,
                                                         Func<T, string> uniqueExtensionProvider,
@@ -136,7 +136,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             return obj;
         }
 
-        public static void AddChildren<T>(IEnumerable collection,
+        public static void AddChildren<T>(this IEnumerable collection,
                                         ICarbonObject parent,
                                         Func<T, ICarbonObject> converter,
                                         Func<T, string> uniqueExtensionProvider,
@@ -145,7 +145,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             AddChildren(collection, parent, (obj, i) => converter(obj), uniqueExtensionProvider, filterProvider);
         }
 
-        public static void AddChildren<T>(IEnumerable collection,
+        public static void AddChildren<T>(this IEnumerable collection,
                                         ICarbonObject parent,
                                         Func<T, int, ICarbonObject> converter,
                                         Func<T, string> uniqueExtensionProvider,

@@ -9,7 +9,7 @@ using GarbeNix.Common.Sql.Helper;
 using GarbeNix.Common.Sql.Interface;
 using GarbeNix.Common.Sql.Models;
 using GarbeNix.Common.Wrappers;
-using GarbeNix.CarbonFramework.UI.Properties;
+using GarbeNix.Common.Providers.Ssis2017.Properties;
 
 namespace GarbeNix.Common.Providers.Ssis2017
 {
@@ -176,7 +176,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             // The catalog and project branches never touch ApplicationInstance and do not receive
             // dtsEvents. Events passed in get nothing from these loads, so the retry in the
             // wrapping overloads gathers no messages for them.
-            if (fileSystemObject.Location == PackageLocation.Ssisdb)
+            if (fileSystemObject.Location == PackageLocation.SsisCatalog)
             {
                 ISsisCatalogWrapper target = new SsisCatalogWrapper();
                 var location = SsisCatalogPackageLocationWrapper.Create(fileSystemObject);
@@ -191,7 +191,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
                 return target.LoadPackageFromSsisCatalog(location.SsisInstance, location.CatalogName, location.FolderName, location.ProjectName, location.PackageName, fileSystemObject.Password, connectTimeoutInSeconds) as Package;
             }
 
-            if (fileSystemObject.Location == PackageLocation.Project)
+            if (fileSystemObject.Location == PackageLocation.SsisProject)
             {
                 var target = new SsisProjectWrapper();
 
@@ -208,7 +208,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             ApplicationInstance.PackagePassword = fileSystemObject.Password;
 
             // These locations treat FullPath as a file path and do not read ConnectionString.
-            if (fileSystemObject.Location == PackageLocation.File || fileSystemObject.Location == PackageLocation.Dts10 || fileSystemObject.Location == PackageLocation.FileSystem)
+            if (fileSystemObject.Location == PackageLocation.File || fileSystemObject.Location == PackageLocation.File || fileSystemObject.Location == PackageLocation.FileSystem)
             {
                 return ApplicationInstance.LoadPackage(fileSystemObject.FullPath, dtsEvents);
             }
@@ -218,7 +218,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             // used.
             var connectionStringBuilder = new SqlConnectionStringBuilder(fileSystemObject.ConnectionString);
 
-            if (fileSystemObject.Location == PackageLocation.Dts)
+            if (fileSystemObject.Location == PackageLocation.SsisServer)
             {
                 var server = connectionStringBuilder.MachineName();
                 return ApplicationInstance.LoadFromDtsServer(fileSystemObject.FullPath, server, dtsEvents);

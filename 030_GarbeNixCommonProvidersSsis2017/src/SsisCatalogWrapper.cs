@@ -8,6 +8,7 @@ using Microsoft.SqlServer.Dts.Runtime;
 using Microsoft.SqlServer.Management.IntegrationServices;
 using GarbeNix.Common.Enums;
 using GarbeNix.Common.Helper;
+using GarbeNix.Common.Providers.Ssis.Helpers;
 using GarbeNix.Common.Providers.Ssis2017.Models;
 using GarbeNix.Common.Sql.Exceptions;
 using GarbeNix.Common.Sql.Interface;
@@ -77,7 +78,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
         {
             get
             {
-                return SqlServerVersion.SqlServer2017;
+                return SqlServerVersion.Sql2017;
             }
         }
 
@@ -319,7 +320,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
                         projectInfoObject.FullPath + CatalogPathSeparator + packageInfo.Name,
                         packageInfo.Name,
                         0,
-                        FileSystemObjectType.SsisCatalogPackage,
+                        FileSystemObjectType.SsisPackageInCatalog,
                         DateTime.MinValue,
                         projectInfo.LastDeployedTime.LocalDateTime,
                         false,
@@ -484,7 +485,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
 
         #region Static Wrapper Methods
 
-        public static Catalog FindCatalog(SsisCatalogPackageLocationWrapper locationWrapper, int timeoutInSeconds)
+        public static Catalog FindCatalog(SsisCatalogPackageLocationWrapper locationWrapper, int timeoutInSeconds = 0)
         {
             // Verify our object exists
             if (locationWrapper == null) { throw new ArgumentNullException("locationWrapper"); }
@@ -684,7 +685,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
         /// and must dispose it, as LoadProjectConnectionManagerNames does with its using block.
         /// projectPassword is passed straight to OpenProject and may be null.
         /// </summary>
-        public object LoadProject(string catalogServerName, string catalogName, string catalogFolderName, string catalogProjectName, string projectPassword, int timeoutInSeconds)
+        public object LoadProject(string catalogServerName, string catalogName, string catalogFolderName, string catalogProjectName, string projectPassword, int timeoutInSeconds = 0)
         {
             // Verify we have values
             if (string.IsNullOrWhiteSpace(catalogServerName)) { throw new ArgumentException("The catalog server name must not be null, empty, or whitespace.", "catalogServerName"); }

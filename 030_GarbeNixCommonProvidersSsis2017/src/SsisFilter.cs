@@ -14,7 +14,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
 		private static Guid ProviderCompatibilityGroupId
 		{
 			// Ties this filter to the compatibility group of the SQL Server 2017 provider entry.
-			get { return Ssis2017CarbonProviderEntry.CompatibilityGroupId; }
+			get { return WellKnownRegister.Providers.Ssis2017.CompatibilityGroupId; }
 		}
 
 		public SsisFilter()

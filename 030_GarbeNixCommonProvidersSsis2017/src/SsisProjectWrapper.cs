@@ -22,7 +22,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             get { return true; }
         }
 
-        public SqlServerVersion SqlServerVersion => SqlServerVersion.VersionS2017;
+        public SqlServerVersion SqlServerVersion => SqlServerVersion.Sql2017;
 
         /// <summary>
         ///     Loads a package that has been compiled into an SSIS project container

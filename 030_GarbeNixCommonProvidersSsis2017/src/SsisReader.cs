@@ -25,13 +25,10 @@ namespace GarbeNix.Common.Providers.Ssis2017
     using CarbonFramework;
     using CarbonFramework.Providers;
     using log4net;
-    using Microsoft.DataTransformationServices.VsIntegration;
     using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
     using Microsoft.SqlServer.Dts.Runtime;
     using Microsoft.SqlServer.Management.IntegrationServices;
-    using Microsoft.SqlServer.Management.Sdk.Sfc;
     using UI.Activities;
-    using UI.Extensions;
     using UI.Helper;
     using Project = Microsoft.SqlServer.Dts.Runtime.Project;
     using SqlStrings = UI.Sql.Properties.Strings;
@@ -98,7 +95,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
 
         #region Properties
 
-        private static Guid ProviderUniqueId => Ssis2017CarbonProviderEntry.UniqueId;
+        private static Guid ProviderUniqueId => WellKnownRegister.Providers.Ssis2017.UniqueId;
 
         #endregion Properties
 
@@ -124,11 +121,10 @@ namespace GarbeNix.Common.Providers.Ssis2017
                 switch (fileSystemObject.SsisLocationType)
                 {
                     case FileSystemObjectType.File:
-                    case FileSystemObjectType.Package:
                         {
                             Logger.InfoFormat("Adding file child '{0}'", fileSystemObject.FullPath);
 
-                            if (fileSystemObject.Location == PackageLocation.Compiled)
+                            if (fileSystemObject.Location == PackageLocation.CompiledProject)
                             {
                                 this.AddCompiledProjectChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
                                 break;
@@ -142,7 +138,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
                                 && !(filterProvider is SsisBrowseSkeletonFilterProvider)
                                 && ((fileSystemObject.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptSensitiveWithPassword)
                                     || ((fileSystemObject.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptSensitiveWithUserKey)
-                                        && (fileSystemObject.Location == PackageLocation.Sql || (fileSystemObject.Location == PackageLocation.Dtssql))));
+                                        && (fileSystemObject.Location == PackageLocation.SqlServer || (fileSystemObject.Location == PackageLocation.SqlServer))));
 
                             if (!isEarlyReturn && SsisSourceProviderBase.IsPackageOrExecutableTemplate(fileSystemObject))
                             {
@@ -186,16 +182,13 @@ namespace GarbeNix.Common.Providers.Ssis2017
                                                     {
                                                         case PackageLocation.File:
                                                         case PackageLocation.FileSystem:
-                                                        case PackageLocation.FILE:
 
                                                             // Newer SSIS designer requires the 'PackageLocation' property. The property contains a string where the.
                                                             // type precedes the location. Example: File:c:\MyPackage.dtsx
                                                             item.Properties.Set("PackageLocation", "file:" + fileSystemObject.FullPath);
                                                             break;
 
-                                                        case PackageLocation.Sql:
-                                                        case PackageLocation.Dtssql:
-                                                        case PackageLocation.SQL:
+                                                        case PackageLocation.SqlServer:
 
                                                             // Newer SSIS designer requires the 'PackageLocation' property. The property contains a string where the.
                                                             // type precedes the location. Example: Sql:c:\MyPackage.dtsx
@@ -251,23 +244,23 @@ namespace GarbeNix.Common.Providers.Ssis2017
                         Logger.InfoFormat("Adding folder child '{0}'", fileSystemObject.FullPath);
                         this.AddFolderChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
                         break;
-                    case FileSystemObjectType.Catalog:
+                    case FileSystemObjectType.SsisCatalog:
                         Logger.InfoFormat("Adding catalog child '{0}'", fileSystemObject.FullPath);
                         this.AddCatalogChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
                         break;
-                    case FileSystemObjectType.CatalogFolder:
+                    case FileSystemObjectType.SsisCatalogFolder:
                         Logger.InfoFormat("Adding catalog folder child '{0}'", fileSystemObject.FullPath);
                         this.AddCatalogFolderChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
                         break;
-                    case FileSystemObjectType.CatalogProject:
+                    case FileSystemObjectType.SsisCatalogProject:
                         Logger.InfoFormat("Adding catalog project child '{0}'", fileSystemObject.FullPath);
                         this.AddCatalogProjectChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
                         break;
-                    case FileSystemObjectType.Project:
+                    case FileSystemObjectType.SsisProject:
                         Logger.InfoFormat("Adding project child '{0}'", fileSystemObject.FullPath);
                         this.AddProjectChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
                         break;
-                    case FileSystemObjectType.Solution:
+                    case FileSystemObjectType.SsisSolution:
                         Logger.InfoFormat("Adding solution child '{0}'", fileSystemObject.FullPath);
                         this.AddSolutionChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
                         break;
@@ -483,7 +476,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
 
             // In a folder, only children of a supported version or the 2005 feature pack version
             // are read, while subfolders are always read. The skeleton read ignores the version.
-            Func<FileSystemObject, bool> versionIsValid = x => Version.Contains(x.SqlServerVersion) || (x.SqlServerVersion == SqlServerVersion.SQLServer2005FeaturePack);
+            Func<FileSystemObject, bool> versionIsValid = x => Version.Contains(x.SqlServerVersion) || (x.SqlServerVersion == SqlServerVersion.Sql2005);
 
             if (filterProvider is SsisBrowseSkeletonFilterProvider)
             {
@@ -508,7 +501,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
         private void AddSqlServerInstanceChild(FileSystemObject fileSystemObject, ICarbonObject parent,
             IEnumerable<string> variables, ActivityMessageNode currentMessageNode, IFilterProvider filterProvider)
         {
-            var isSql = fileSystemObject.Location == PackageLocation.Sql;
+            var isSql = fileSystemObject.Location == PackageLocation.SqlServer;
             var messageFormat = isSql
                 ? SqlStrings.SsisReader_Reading_SQL_Server___0_____
                 : SqlStrings.SsisReader_Reading_package_store___0_____;
@@ -532,7 +525,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             // Unlike folders, a server instance also accepts children whose version is
             // undetermined. Subfolders are not exempted here.
             fileSystemObject.Children
-                .Where(x => Version.Contains(x.SqlServerVersion) || (x.SqlServerVersion == SqlServerVersion.SQLServer2005FeaturePack) || (x.SqlServerVersion == SqlServerVersion.Undetermined))
+                .Where(x => Version.Contains(x.SqlServerVersion) || (x.SqlServerVersion == SqlServerVersion.Sql2005) || (x.SqlServerVersion == SqlServerVersion.Unknown))
                 .Each(x => this.AddChild(x, newParent, variables, messageNode, filterProvider));
         }
 
@@ -623,7 +616,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             catalogObject.Properties.Set("OperationLogNumberOfRecords", catalog.OperationLogNumberOfRecords);
             catalogObject.Properties.Set("OperationLogRetentionTime", catalog.OperationLogRetentionTime);
             catalogObject.Properties.Set("OperationLogSize", catalog.OperationLogSize);
-            catalogObject.AddIfNotNull(Helpers.CreateWithChildren(catalog.Operations, "Operations", ReadOperation,
+            catalogObject.AddIfNotNull(Helpers.CreateWithChildren<Operation>(catalog.Operations, "Operations", ReadOperation,
                 x => x.Id.ToString(CultureInfo.InvariantCulture), filterProvider));
             catalogObject.Properties.Set("SchemaBuild", catalog.SchemaBuild);
             catalogObject.Properties.Set("SchemaVersion", catalog.SchemaVersion);
@@ -658,7 +651,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             obj.Properties.Set("Completed", operation.Completed);
             obj.Properties.Set("Id", operation.Id);
             obj.Properties.Set("ObjectName", operation.ObjectName);
-            obj.Properties.Set("OperationType", operation.OperationType);
+            obj.Properties.SetEnum("OperationType", operation.OperationType);
             obj.Properties.SetEnum("Status", operation.Status);
             obj.Properties.Set("StoppedByName", operation.StoppedByName);
             obj.Properties.Set("Urn", (string)operation.Urn);
@@ -668,7 +661,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
         {
             var folder = SsisCatalogWrapper.FindFolder(SsisCatalogWrapper.FindCatalog(wrapper), wrapper);
             catalogObject.Properties.Set("Description", folder.Description);
-            catalogObject.AddIfNotNull(Helpers.CreateWithChildren(folder.Environments, "Environments", x => ReadEnvironment(x, filterProvider),
+            catalogObject.AddIfNotNull(Helpers.CreateWithChildren<EnvironmentInfo>(folder.Environments, "Environments", x => ReadEnvironment(x, filterProvider),
                 x => x.EnvironmentId.ToString(CultureInfo.InvariantCulture), filterProvider));
             catalogObject.Properties.Set("FolderId", folder.FolderId);
             catalogObject.Properties.Set("Name", folder.Name);
@@ -680,7 +673,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             child.Properties.Set("Description", environmentInfo.Description);
             child.Properties.Set("EnvironmentId", environmentInfo.EnvironmentId);
             child.Properties.Set("Name", environmentInfo.Name);
-            child.AddIfNotNull(Helpers.CreateWithChildren(environmentInfo.Variables, "Variables", ReadEnvironmentVariable,
+            child.AddIfNotNull(Helpers.CreateWithChildren<EnvironmentVariable>(environmentInfo.Variables, "Variables", ReadEnvironmentVariable,
                                                           x => x.VariableId.ToString(CultureInfo.InvariantCulture), filterProvider));
             return child;
         }
@@ -721,7 +714,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             }
 
             // This always uses a session filter, regardless of the caller.
-            return Helpers.CreateWithChildren(project.Parameters, "Parameters", ReadParameter, x => x.ID,
+            return Helpers.CreateWithChildren<Parameter>(project.Parameters, "Parameters", ReadParameter, x => x.ID,
                 new SsisSessionFilterProvider());
         }
 
@@ -735,7 +728,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             }
 
             var connectionManagerItems = new CarbonObject("ConnectionManagers", typeof(ConnectionManagerItems));
-            connections.AddChildren(connectionManagerItems, x => CreateObject(x, variables, null, filterProvider),
+            connections.AddChildren<ConnectionManager>(connectionManagerItems, x => CreateObject(x, variables, null, filterProvider),
                 x => x.ID, filterProvider);
             projectObject.AddIfNotNull(connectionManagerItems);
 
@@ -746,7 +739,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             projectObject.Properties.Set("ID", project.ID);
             projectObject.Properties.Set("Name", project.Name);
             projectObject.Properties.Set("OfflineMode", project.OfflineMode);
-            projectObject.AddIfNotNull(Helpers.CreateWithChildren(project.Parameters, "Parameters", ReadParameter, x => x.ID,
+            projectObject.AddIfNotNull(Helpers.CreateWithChildren<Parameter>(project.Parameters, "Parameters", ReadParameter, x => x.ID,
                 filterProvider));
             projectObject.Properties.SetEnum("ProtectionLevel", project.ProtectionLevel);
             projectObject.Properties.Set("VersionBuild", project.VersionBuild);
@@ -836,19 +829,39 @@ namespace GarbeNix.Common.Providers.Ssis2017
             this._currentParentPackagesRead = 0;
             // Only children that are packages or files and count as packages are included, so the
             // "n of m" progress text matches the children that AddChild will actually read.
-            this._currentParentPackagesCount = fileSystemObject.Children.Count(x => (x.SsisLocationType == FileSystemObjectType.Package || x.SsisLocationType == FileSystemObjectType.File) && SsisSourceProviderBase.IsPackage(x));
+            this._currentParentPackagesCount = fileSystemObject.Children.Count(x => (x.SsisLocationType == FileSystemObjectType.File || x.SsisLocationType == FileSystemObjectType.File) && SsisSourceProviderBase.IsPackage(x));
         }
 
         private void ResetExecutableTemplateCount(FileSystemObject fileSystemObject)
         {
             this._currentExecutableTemplatesRead = 0;
-            this._currentExecutableTemplatesCount = fileSystemObject.Children.Count(x => (x.SsisLocationType == FileSystemObjectType.Package || x.SsisLocationType == FileSystemObjectType.File) && SsisSourceProviderBase.IsExecutableTemplate(x));
+            this._currentExecutableTemplatesCount = fileSystemObject.Children.Count(x => (x.SsisLocationType == FileSystemObjectType.File || x.SsisLocationType == FileSystemObjectType.File) && SsisSourceProviderBase.IsExecutableTemplate(x));
         }
 
         protected override ICarbonObjectRoot ReadObjectsInternal(IFilterProvider preFilterProvider,
             IReferenceResolver referenceResolver)
         {
             return this.ReadObjectsInternal(preFilterProvider, referenceResolver, this.RootMessageNode);
+        }
+
+        /// <summary>
+        /// Reads every object to read under one root (versions and protection levels assigned first), then
+        /// finishes the tree: a single top-level object becomes the root itself and the filter is applied.
+        /// </summary>
+        private ICarbonObjectRoot ReadObjectsInternal(IFilterProvider preFilterProvider, IReferenceResolver referenceResolver, ActivityMessageNode rootMessageNode)
+        {
+            this._rootMessageNode = rootMessageNode;
+
+            var sourceProvider = new SsisSourceProvider(_packageHelper);
+            var root = new CarbonObjectRoot(Strings.SsisReader_Objects_Label, typeof(Package), ProviderUniqueId);
+            this._objectsToRead.Each(x =>
+            {
+                sourceProvider.AssignSqlServerVersion(x, true);
+                x.IsSqlServerVersionKnown = (int)x.SqlServerVersion >= (int)SqlServerVersion.Sql2000;
+                this.ProcessRootItem(x, root, preFilterProvider);
+            });
+
+            return this.TransformResult(preFilterProvider, root);
         }
 
         public ISet<string> GetReadableFileSystemObjects(IFilterProvider preFilterProvider, IList<FileSystemObject> fileSystemObjects)
@@ -942,7 +955,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
                 this._currentParentPackagesRead += 1;
                 currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture,
                     SqlStrings.SsisReader_Reading_package___0_____1__of__2_____, name, this._currentParentPackagesRead,
-                    this._currentParentPackagesCount), StatusMessageType.ProgressStep);
+                    this._currentParentPackagesCount), StatusMessageType.Progress);
             }
             else
             {
@@ -950,7 +963,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
                 this._currentExecutableTemplatesRead += 1;
                 currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture,
                     SqlStrings.SsisReader_Reading_template___0_____1__of__2_____, name, this._currentExecutableTemplatesRead,
-                    this._currentExecutableTemplatesCount), StatusMessageType.ProgressStep);
+                    this._currentExecutableTemplatesCount), StatusMessageType.Progress);
             }
 
             var packageObject = CreatePackageObject(name);
@@ -1034,7 +1047,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
         {
             lock (LockObject)
             {
-                return PackageLoader.LoadPackage(fileSystemObject);
+                return PackageLoader.LoadPackage(fileSystemObject, 0);
             }
         }
 
@@ -1155,26 +1168,26 @@ namespace GarbeNix.Common.Providers.Ssis2017
 
             if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(Configurations).FullName))
             {
-                packageObject.AddIfNotNull(Helpers.CreateWithChildren(package.Configurations, "Configurations",
+                packageObject.AddIfNotNull(Helpers.CreateWithChildren<Configuration>(package.Configurations, "Configurations",
                     Converters.Configuration, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
             }
 
             if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(Parameters).FullName))
             {
-                packageObject.AddIfNotNull(Helpers.CreateWithChildren(package.Parameters, "Parameters",
+                packageObject.AddIfNotNull(Helpers.CreateWithChildren<Parameter>(package.Parameters, "Parameters",
                     ReadParameter, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
             }
 
             if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(Connections).FullName))
             {
-                packageObject.AddIfNotNull(Helpers.CreateWithChildren(package.Connections, "Connections",
+                packageObject.AddIfNotNull(Helpers.CreateWithChildren<ConnectionManager>(package.Connections, "Connections",
                     x => CreateObject(x, localVariables, context, filterProvider), x => x.ID.ToString(CultureInfo.InvariantCulture),
                     filterProvider));
             }
 
             if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(ExtendedProperties).FullName))
             {
-                packageObject.AddIfNotNull(Helpers.CreateWithChildren(package.ExtendedProperties, "ExtendedProperties",
+                packageObject.AddIfNotNull(Helpers.CreateWithChildren<ExtendedProperty>(package.ExtendedProperties, "ExtendedProperties",
                     Converters.ExtendedProperty, x => x.ID.ToString(CultureInfo.InvariantCulture),
                     filterProvider));
             }
@@ -1182,7 +1195,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(LogProvider).FullName))
             {
                 packageObject.AddIfNotNull(
-                    Helpers.CreateWithChildren(package.LogProviders, "LogProviders", x => CreateObject(x, localVariables, context, filterProvider),
+                    Helpers.CreateWithChildren<LogProvider>(package.LogProviders, "LogProviders", x => CreateObject(x, localVariables, context, filterProvider),
                         x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
             }
 
@@ -1274,11 +1287,11 @@ namespace GarbeNix.Common.Providers.Ssis2017
             var localVariables = new HashSet<string>(existingVariables);
             // Executables get a fresh random GUID as their key on every read, so the keys are
             // unique within the collection but do not stay the same from one read to the next.
-            parent.AddIfNotNull(Helpers.CreateWithChildren(dtsSequence.Executables, "Executables",
+            parent.AddIfNotNull(Helpers.CreateWithChildren<Executable>(dtsSequence.Executables, "Executables",
                 x => GetExecutable(x, localVariables, context, filterProvider), x => Guid.NewGuid().ToString(),
                 filterProvider));
 
-            parent.AddIfNotNull(Helpers.CreateWithChildren(dtsSequence.PrecedenceConstraints, "PrecendenceConstraints",
+            parent.AddIfNotNull(Helpers.CreateWithChildren<PrecedenceConstraint>(dtsSequence.PrecedenceConstraints, "PrecendenceConstraints",
                 Converters.PrecedenceConstraint, x => x.ID.ToString(CultureInfo.InvariantCulture),
                 filterProvider));
         }
@@ -1288,10 +1301,10 @@ namespace GarbeNix.Common.Providers.Ssis2017
         {
             AddDtsContainerChildren(parent, eventsProvider, existingVariables, filterProvider);
 
-            parent.AddIfNotNull(Helpers.CreateWithChildren(eventsProvider.EventHandlers, "EventHandlers",
+            parent.AddIfNotNull(Helpers.CreateWithChildren<DtsEventHandler>(eventsProvider.EventHandlers, "EventHandlers",
                 x => CreateEventHandler(existingVariables, x, context, filterProvider), x => x.ID.ToString(CultureInfo.InvariantCulture),
                 filterProvider));
-            parent.AddIfNotNull(Helpers.CreateWithChildren(eventsProvider.EventInfos, "EventInfos", Converters.EventInfo,
+            parent.AddIfNotNull(Helpers.CreateWithChildren<EventInfo>(eventsProvider.EventInfos, "EventInfos", Converters.EventInfo,
                 x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 
             // The same rule applies as for containers: when the events provider is also a
@@ -1341,7 +1354,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
         private static void AddDtsContainerChildren(ICarbonObject parent, DtsContainer container, ISet<string> existingVariables, IFilterProvider filterProvider)
         {
             var propertiesProvider = container as IDTSPropertiesProvider;
-            parent.AddIfNotNull(Helpers.CreateWithChildren(GetExpressions(propertiesProvider, filterProvider), "Expressions",
+            parent.AddIfNotNull(Helpers.CreateWithChildren<PropertyExpression>(GetExpressions(propertiesProvider, filterProvider), "Expressions",
                 Converters.PropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
             parent.AddIfNotNull(Converters.LoggingOptions(container.LoggingOptions, filterProvider));
             var variables = new CarbonObject("Variables", typeof(Variables));
@@ -1355,7 +1368,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             }
 
             parent.Add(variables);
-            parent.AddIfNotNull(Helpers.CreateWithChildren(container.LogEntryInfos, "LogEntryInfos", Converters.LogEntryInfo,
+            parent.AddIfNotNull(Helpers.CreateWithChildren<LogEntryInfo>(container.LogEntryInfos, "LogEntryInfos", Converters.LogEntryInfo,
                 x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 
             // Containers that expose IDTSPropertiesProvider return here and skip the explicit
@@ -1432,7 +1445,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             var logProvider = @object as LogProvider;
             if (logProvider != null)
             {
-                child.AddIfNotNull(Helpers.CreateWithChildren(GetExpressions(logProvider, filterProvider), "Expressions",
+                child.AddIfNotNull(Helpers.CreateWithChildren<PropertyExpression>(GetExpressions(logProvider, filterProvider), "Expressions",
                     Converters.PropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture),
                     filterProvider));
             }
@@ -1441,7 +1454,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
                 var connectionManager = @object as ConnectionManager;
                 if (connectionManager != null)
                 {
-                    child.AddIfNotNull(Helpers.CreateWithChildren(GetExpressions(connectionManager, filterProvider), "Expressions",
+                    child.AddIfNotNull(Helpers.CreateWithChildren<PropertyExpression>(GetExpressions(connectionManager, filterProvider), "Expressions",
                         Converters.PropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
                 }
             }
@@ -1449,7 +1462,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             var forEachEnumeratorHost = @object as ForEachEnumeratorHost;
             if (forEachEnumeratorHost != null)
             {
-                child.AddIfNotNull(Helpers.CreateWithChildren(GetExpressions(forEachEnumeratorHost, filterProvider), "Expressions",
+                child.AddIfNotNull(Helpers.CreateWithChildren<PropertyExpression>(GetExpressions(forEachEnumeratorHost, filterProvider), "Expressions",
                     Converters.PropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
             }
 
@@ -1462,7 +1475,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             var localVariables = new HashSet<string>(existingVariables);
             var forEachLoopObject = CreateObject(forEachLoop, localVariables, context, filterProvider);
             forEachLoopObject.AddIfNotNull(CreateObject(forEachLoop.ForEachEnumerator, localVariables, context, filterProvider));
-            forEachLoopObject.AddIfNotNull(Helpers.CreateWithChildren(forEachLoop.VariableMappings, "VariableMappings",
+            forEachLoopObject.AddIfNotNull(Helpers.CreateWithChildren<ForEachVariableMapping>(forEachLoop.VariableMappings, "VariableMappings",
                 Converters.ForEachVariableMapping, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 
             return forEachLoopObject;
@@ -1557,7 +1570,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             dataFlowObject.Add(Helpers.CreateWithChildren(dataFlow.ComponentMetaDataCollection, "Components",
                 (IDTSComponentMetaData100 x) => DataFlowConverters.Component(x, filterProvider),
                 x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
-            dataFlowObject.Add(Helpers.CreateWithChildren(dataFlow.PathCollection, "Paths", DataFlowConverters.Path,
+            dataFlowObject.Add(Helpers.CreateWithChildren<IDTSPath100>(dataFlow.PathCollection, "Paths", DataFlowConverters.Path,
                 x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 
             var properties = dataFlowObject.Properties;

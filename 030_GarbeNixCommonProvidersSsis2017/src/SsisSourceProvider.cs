@@ -30,7 +30,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
         /// The single version this provider accepts; IsCatalogAvailable and the version stamped on
         /// server-listed packages both derive from it.
         /// </summary>
-        private static SqlServerVersion[] Version = { SqlServerVersion.SqlServer2017};
+        private static SqlServerVersion[] Version = { SqlServerVersion.Sql2017};
 
         private static readonly ILog Logger = LogManager.GetLogger(typeof(SsisSourceProvider));
 
@@ -47,7 +47,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
         /// <summary>
         /// True here because the only allowed version is at or above 2012.
         /// </summary>
-        public override bool IsCatalogAvailable => AllowedVersions.Any(x => x >= SqlServerVersion.SqlServer2012);
+        public override bool IsCatalogAvailable => AllowedVersions.Any(x => x >= SqlServerVersion.Sql2012);
 
         public override object LoadPackage(FileSystemObject fileSystemObject)
         {
@@ -82,7 +82,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
                 return CheckCompiledProjectPassword(fileSystemObject);
             }
 
-            return PasswordValidationState.NotValidPassword;
+            return PasswordValidationState.Invalid;
         }
 
         /// <summary>
@@ -100,13 +100,13 @@ namespace GarbeNix.Common.Providers.Ssis2017
                         new Dictionary<string, string>(),
                         null))
                 {
-                    return PasswordValidationState.ValidPassword;
+                    return PasswordValidationState.Valid;
                 }
             }
             catch (PackageEncryptedException)
             {
                 // Invalid password.
-                return PasswordValidationState.NotValidPassword;
+                return PasswordValidationState.Invalid;
             }
         }
 
@@ -128,14 +128,14 @@ namespace GarbeNix.Common.Providers.Ssis2017
                     // Opening can succeed while some nodes still failed to decrypt, so the event
                     // flag decides the result.
                     return events.HadInvalidPasswordNodes
-                        ? PasswordValidationState.NotValidPassword
-                        : PasswordValidationState.ValidPassword;
+                        ? PasswordValidationState.Invalid
+                        : PasswordValidationState.Valid;
                 }
             }
             catch (DtsException ex)
             {
                 if (ex.ErrorCode == -1073659849L)
-                    return PasswordValidationState.NotValidPassword;
+                    return PasswordValidationState.Invalid;
                 // Any other DtsException is not a password problem and is rethrown unchanged.
                 throw;
             }
@@ -154,14 +154,14 @@ namespace GarbeNix.Common.Providers.Ssis2017
                 using (PackageLoader.LoadPackage(fileSystemObject, 0, events))
                 {
                     return events.HadInvalidPasswordNodes
-                        ? PasswordValidationState.NotValidPassword
-                        : PasswordValidationState.ValidPassword;
+                        ? PasswordValidationState.Invalid
+                        : PasswordValidationState.Valid;
                 }
             }
             catch (DtsException ex)
             {
                 if (ex.ErrorCode == -1073659849L)
-                    return PasswordValidationState.NotValidPassword;
+                    return PasswordValidationState.Invalid;
                 throw;
             }
         }
@@ -189,7 +189,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
 
             // The DTS service is reached by machine name only; direct SQL Server storage passes
             // credentials, and null user and password select integrated security.
-            PackageInfos infos = fileSystemObject.Location == PackageLocation.SqlServerDtsService
+            PackageInfos infos = fileSystemObject.Location == PackageLocation.SsisServer
                 ? PackageLoader.ApplicationInstance.GetDtsServerPackageInfos(
                     fileSystemObject.FullPath,
                     sqlConnection.MachineName())
@@ -252,15 +252,15 @@ namespace GarbeNix.Common.Providers.Ssis2017
             {
                 switch (ex.ErrorCode)
                 {
-                    case -1073676250L:
+                    case -1073676250:
                         // -1 lies outside the named enum members and marks this case separately
                         // from every real protection level.
                         fileSystemObject.PackageProtectionLevel = (SsisPackageProtectionLevel)(-1);
                         break;
-                    case -1073659849L:
+                    case -1073659849:
                         fileSystemObject.PackageProtectionLevel = SsisPackageProtectionLevel.EncryptAllWithPassword;
                         break;
-                    case -1073659807L:
+                    case -1073659807:
                         fileSystemObject.PackageProtectionLevel = SsisPackageProtectionLevel.ServerStorage;
                         break;
                     default:

@@ -29,8 +29,9 @@ using SourceUI = Microsoft.SqlServer.Dts.Pipeline;
 using GarbeNix.TaskFactory.Components.UI.TFClasses;
 using GarbeNix.TaskFactory.Components;
 using GarbeNix.TaskFactory.Components.UI.TFControls;
-using SyntaxBox = ZENMEFEN.TaskFactory.SyntaxBox.SyntaxBox;
 using System.ComponentModel;
+using FooterControl = ZENMEFEN.TaskFactory.FooterControl;
+using LoadingForm = ZENMEFEN.TaskFactory.LoadingForm;
 
 namespace GarbeNix.TaskFactory.Components.UI
 {

@@ -262,6 +262,27 @@ namespace GarbeNix.TaskFactory.Components.UI
         #region Validation code
 
         /// <summary>
+        /// These values are left out of the data type choices: all by-reference types plus the raw
+        /// values 0 and 1.
+        /// </summary>
+        protected int[] GetDataTypesToExclude()
+        {
+            return new[]
+                           {
+                               (int)wr.DataType.DT_BYREF_BOOL, (int)wr.DataType.DT_BYREF_CY, (int)wr.DataType.DT_BYREF_DATE,
+                               (int)wr.DataType.DT_BYREF_DBDATE, (int)wr.DataType.DT_BYREF_DBTIME,
+                               (int)wr.DataType.DT_BYREF_DBTIME2, (int)wr.DataType.DT_BYREF_DBTIMESTAMP,
+                               (int)wr.DataType.DT_BYREF_DBTIMESTAMP2, (int)wr.DataType.DT_BYREF_DBTIMESTAMPOFFSET,
+                               (int)wr.DataType.DT_BYREF_DECIMAL, (int)wr.DataType.DT_BYREF_FILETIME,
+                               (int)wr.DataType.DT_BYREF_GUID, (int)wr.DataType.DT_BYREF_I1, (int)wr.DataType.DT_BYREF_I2,
+                               (int)wr.DataType.DT_BYREF_I4, (int)wr.DataType.DT_BYREF_I8, (int)wr.DataType.DT_BYREF_NUMERIC,
+                               (int)wr.DataType.DT_BYREF_R4, (int)wr.DataType.DT_BYREF_R8, (int)wr.DataType.DT_BYREF_UI1,
+                               (int)wr.DataType.DT_BYREF_UI2, (int)wr.DataType.DT_BYREF_UI4, (int)wr.DataType.DT_BYREF_UI8,
+                               0, 1
+                           };
+        }
+
+        /// <summary>
         /// Stops at the first unnamed column and returns only that message, dropping errors
         /// gathered so far. Otherwise it returns every column's messages joined, or an empty string
         /// when all are valid.

@@ -181,7 +181,7 @@ namespace Microsoft.SqlServer.Dts.Runtime
             var type = Type.GetType(name, false);
             if (type != null && typeof(ConnectionManagerBase).IsAssignableFrom(type)) return type;
             string shortName = name.Split(',')[0].Trim();
-            foreach (var asm in AppDomain.CurrentDomain.GetAssemblies())
+            foreach (var asm in AppDomain.CurrentDomain.GetAssemblies().Where(Application.MayHoldSsisTypes))
             {
                 Type[] types;
                 try { types = asm.GetTypes(); } catch (System.Reflection.ReflectionTypeLoadException ex) { types = ex.Types.Where(t => t != null).ToArray(); }

@@ -243,8 +243,12 @@ namespace Microsoft.SqlServer.Dts.Runtime
         public ForEachVariableMappings VariableMappings { get; } = new ForEachVariableMappings();
     }
 
-    public class ForEachEnumeratorHost : DtsObject
+    public class ForEachEnumeratorHost : DtsObject, IDTSName, IDTSPropertiesProvider
     {
+        private readonly Dictionary<string, string> _expressions = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+        public string ID { get; set; } = "{" + Guid.NewGuid().ToString().ToUpperInvariant() + "}";
+        public string GetExpression(string propertyName) => _expressions.TryGetValue(propertyName, out var e) ? e : null;
+        public void SetExpression(string propertyName, string expression) => _expressions[propertyName] = expression;
         public string Name { get; set; }
         public string Description { get; set; }
         public string CreationName { get; set; }
@@ -506,9 +510,12 @@ namespace Microsoft.SqlServer.Dts.Runtime
     public class LoggingOptions : DtsObject
     {
         public SelectedLogProviders SelectedLogProviders { get; } = new SelectedLogProviders();
-        public string EventFilter { get; set; }
-        public string[] EventFilterKind { get; set; }
+        public string[] EventFilter { get; set; } = new string[0];
+        public DTSEventFilterKind EventFilterKind { get; set; }
     }
+
+    /// <summary>Whether a logging event filter lists the events to leave out or the events to log.</summary>
+    public enum DTSEventFilterKind { Exclusion = 0, Inclusion = 1 }
 
     public class EventInfo : DtsObject, IDTSName
     {

@@ -18,7 +18,16 @@ namespace Microsoft.SqlServer.Dts.Runtime
         public static void Load(Package package, string xml, IDTSEvents events)
         {
             var doc = new XmlDocument();
-            doc.LoadXml(xml);
+            try
+            {
+                doc.LoadXml(xml);
+            }
+            catch (XmlException ex)
+            {
+                // As the runtime does, an unreadable document is reported to the events and ends in a DtsException.
+                events?.OnError(null, unchecked((int)0xC0010014), "Package", "The package XML could not be read: " + ex.Message, string.Empty, 0, string.Empty);
+                throw new DtsRuntimeException("The package failed to load: " + ex.Message, ex);
+            }
             var root = doc.DocumentElement;
             if (root == null || root.LocalName != "Executable") throw new DtsRuntimeException("The package XML is not a DTS:Executable document.");
             package.PackageFormatVersion = int.TryParse(Prop(root, "PackageFormatVersion"), out var fmt) ? fmt : 8;
@@ -113,9 +122,22 @@ namespace Microsoft.SqlServer.Dts.Runtime
                     ReadContainer(provider.EventHandlers.Add(Prop(h, "EventName")), h, package, ids, events);
         }
 
+        // A .dtsx file gives a variable value's type as a VARTYPE (VT_I4 = 3, VT_BSTR = 8, VT_BOOL = 11 ...).
+        private static readonly (int VarType, TypeCode Code)[] VarTypes =
+        {
+            (0, TypeCode.Empty), (2, TypeCode.Int16), (3, TypeCode.Int32), (4, TypeCode.Single), (5, TypeCode.Double),
+            (7, TypeCode.DateTime), (8, TypeCode.String), (11, TypeCode.Boolean), (13, TypeCode.Object), (14, TypeCode.Decimal),
+            (16, TypeCode.SByte), (17, TypeCode.Byte), (18, TypeCode.UInt16), (19, TypeCode.UInt32), (20, TypeCode.Int64), (21, TypeCode.UInt64)
+        };
+
+        internal static TypeCode TypeCodeOf(int varType) => VarTypes.FirstOrDefault(x => x.VarType == varType).Code is var c && (c != TypeCode.Empty || varType == 0) ? c : TypeCode.String;
+
+        internal static int VarTypeOf(TypeCode code) => VarTypes.Any(x => x.Code == code) ? VarTypes.First(x => x.Code == code).VarType : 8;
+
         private static object ConvertValue(string text, string dataType)
         {
-            if (!int.TryParse(dataType, out var code)) return text;
+            if (!int.TryParse(dataType, out var varType)) return text;
+            var code = (int)TypeCodeOf(varType);
             try
             {
                 switch ((TypeCode)code)
@@ -442,7 +464,7 @@ namespace Microsoft.SqlServer.Dts.Runtime
                 if (!string.IsNullOrEmpty(v.Expression)) ve.SetAttribute("Expression", Ns, v.Expression);
                 if (v.EvaluateAsExpression) ve.SetAttribute("EvaluateAsExpression", Ns, "True");
                 var value = Element(doc, "VariableValue");
-                value.SetAttribute("DataType", Ns, ((int)v.DataType).ToString(CultureInfo.InvariantCulture));
+                value.SetAttribute("DataType", Ns, DtsxReader.VarTypeOf(v.DataType).ToString(CultureInfo.InvariantCulture));
                 value.InnerText = Convert.ToString(v.Value, CultureInfo.InvariantCulture) ?? string.Empty;
                 ve.AppendChild(value);
                 vars.AppendChild(ve);

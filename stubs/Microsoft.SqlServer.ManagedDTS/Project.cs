@@ -72,6 +72,9 @@ namespace Microsoft.SqlServer.Dts.Runtime
 
         public static Project OpenProject(Stream stream) => OpenProject(stream, AccessMode.Default, null, null);
 
+        public static Project OpenProject(string fileName, string password, IDTSEvents events) =>
+            OpenProject(new MemoryStream(File.ReadAllBytes(fileName)), AccessMode.Default, password, events);
+
         public static Project OpenProject(Stream stream, string password) => OpenProject(stream, AccessMode.Default, password, null);
 
         public static Project OpenProject(Stream stream, AccessMode mode, string password, IDTSEvents events)
@@ -93,7 +96,7 @@ namespace Microsoft.SqlServer.Dts.Runtime
             return project;
         }
 
-        private static ConnectionManagerItem ReadConnection(string streamName, string xml)
+        internal static ConnectionManagerItem ReadConnection(string streamName, string xml)
         {
             var doc = new XmlDocument();
             doc.LoadXml(xml);
@@ -171,11 +174,11 @@ namespace Microsoft.SqlServer.Dts.Runtime
             if (_xml == null) return _package;
             var package = new Package { Project = _project, PackagePassword = _project.Password };
             DtsxReader.Load(package, _xml, events);
-            return package;
+            return _package = package;
         }
     }
 
-    public enum PackageItemState { Unloaded = 0, Loaded = 1 }
+    public enum PackageItemState { Unloaded = 0, Loaded = 1, Unknown = Unloaded, PackageLoaded = Loaded, Valid = Loaded }
 
     public class PackageItems : DtsObject, IEnumerable<PackageItem>
     {
@@ -194,6 +197,18 @@ namespace Microsoft.SqlServer.Dts.Runtime
         internal ConnectionManagerItem(string streamName, ConnectionManager cm) { StreamName = streamName; ConnectionManager = cm; }
         public string StreamName { get; }
         public ConnectionManager ConnectionManager { get; }
+
+        /// <summary>Reads the connection manager's settings from a .conmgr document.</summary>
+        public void Load(IDTSEvents events, Stream stream)
+        {
+            string xml;
+            using (var reader = new StreamReader(stream)) xml = reader.ReadToEnd();
+            var read = Project.ReadConnection(StreamName, xml).ConnectionManager;
+            ConnectionManager.Name = read.Name;
+            ConnectionManager.Description = read.Description;
+            ConnectionManager.ID = read.ID;
+            ConnectionManager.ConnectionString = read.ConnectionString;
+        }
     }
 
     public class ConnectionManagerItems : DtsObject, IEnumerable<ConnectionManagerItem>

@@ -11,7 +11,7 @@ using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 
 namespace Microsoft.SqlServer.Dts.Runtime
 {
-    public class Package : Sequence, IDTSPackage100
+    public class Package : Sequence, IDTSPackage100, IDisposable
     {
         public Package()
         {
@@ -55,7 +55,11 @@ namespace Microsoft.SqlServer.Dts.Runtime
         public void SaveToXML(out string packageXml, IDTSEvents events) => packageXml = DtsxWriter.Save(this);
     }
 
-    public class PackageUpgradeOptions : DtsObject { }
+    public class PackageUpgradeOptions : DtsObject
+    {
+        public bool RegeneratePackageID { get; set; }
+        public bool UpgradeConnectionProviders { get; set; }
+    }
 
     public class Configurations : DtsObject, IEnumerable
     {
@@ -86,8 +90,12 @@ namespace Microsoft.SqlServer.Dts.Runtime
         public IEnumerator GetEnumerator() => _items.GetEnumerator();
     }
 
-    public class LogProvider : DtsObject, IDTSName
+    public class LogProvider : DtsObject, IDTSName, IDTSPropertiesProvider
     {
+        private readonly Dictionary<string, string> _expressions = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+        public DtsProperties Properties => new DtsProperties(this);
+        public string GetExpression(string propertyName) => _expressions.TryGetValue(propertyName, out var e) ? e : null;
+        public void SetExpression(string propertyName, string expression) => _expressions[propertyName] = expression;
         public string ID { get; set; } = "{" + Guid.NewGuid().ToString().ToUpperInvariant() + "}";
         public string Name { get; set; }
         public string Description { get; set; }
@@ -234,7 +242,34 @@ namespace Microsoft.SqlServer.Dts.Runtime
         }
 
         public bool Contains(object index) => index is string s ? _items.Any(p => string.Equals(p.Name, s, StringComparison.OrdinalIgnoreCase)) : Convert.ToInt32(index) < _items.Count;
-        public IEnumerator GetEnumerator() => _items.GetEnumerator();
+        public IEnumerator<DtsProperty> GetEnumerator() => _items.GetEnumerator();
+        IEnumerator IEnumerable.GetEnumerator() => _items.GetEnumerator();
+    }
+
+    /// <summary>Thrown when a project is opened with a wrong password or its data cannot be read.</summary>
+    public class DtsInvalidProjectPasswordOrDataException : DtsException
+    {
+        public DtsInvalidProjectPasswordOrDataException() { }
+        public DtsInvalidProjectPasswordOrDataException(string message) : base(message) { }
+    }
+
+    /// <summary>An events sink that ignores everything; callers derive from it or pass it where events are required.</summary>
+    public class DefaultEvents : IDTSEvents
+    {
+        public virtual void OnPreValidate(Executable exec, ref bool fireAgain) { }
+        public virtual void OnPostValidate(Executable exec, ref bool fireAgain) { }
+        public virtual void OnPreExecute(Executable exec, ref bool fireAgain) { }
+        public virtual void OnPostExecute(Executable exec, ref bool fireAgain) { }
+        public virtual void OnWarning(DtsObject source, int warningCode, string subComponent, string description, string helpFile, int helpContext, string idofInterfaceWithError) { }
+        public virtual void OnInformation(DtsObject source, int informationCode, string subComponent, string description, string helpFile, int helpContext, string idofInterfaceWithError, ref bool fireAgain) { }
+        public virtual bool OnError(DtsObject source, int errorCode, string subComponent, string description, string helpFile, int helpContext, string idofInterfaceWithError) => false;
+        public virtual void OnTaskFailed(TaskHost taskHost) { }
+        public virtual void OnProgress(TaskHost taskHost, string progressDescription, int percentComplete, int progressCountLow, int progressCountHigh, string subComponent, ref bool fireAgain) { }
+        public virtual bool OnQueryCancel() => false;
+        public virtual void OnExecutionStatusChanged(Executable exec, DTSExecStatus newStatus, ref bool fireAgain) { }
+        public virtual void OnVariableValueChanged(DtsContainer DtsContainer, Variable variable, ref bool fireAgain) { }
+        public virtual void OnCustomEvent(TaskHost taskHost, string eventName, string eventText, ref object[] arguments, string subComponent, ref bool fireAgain) { }
+        public virtual void OnBreakpointHit(IDTSBreakpointSite breakpointSite, BreakpointTarget breakpointTarget) { }
     }
 
     public class DtsException : Exception
@@ -410,7 +445,12 @@ namespace Microsoft.SqlServer.Dts.Runtime
                 ID = x.Type.AssemblyQualifiedName
             }));
 
-        private static IEnumerable<Type> LoadedTypes() => AppDomain.CurrentDomain.GetAssemblies().SelectMany(a =>
+        // Only assemblies built against this runtime can hold tasks or components; the others are not looked into
+        // (under Mono, asking a type whose fields need a missing assembly such as WPF can bring the runtime down).
+        internal static bool MayHoldSsisTypes(Assembly a) =>
+            a == typeof(Application).Assembly || a.GetReferencedAssemblies().Any(n => n.Name == typeof(Application).Assembly.GetName().Name);
+
+        private static IEnumerable<Type> LoadedTypes() => AppDomain.CurrentDomain.GetAssemblies().Where(MayHoldSsisTypes).SelectMany(a =>
         {
             try { return a.GetTypes(); }
             catch (ReflectionTypeLoadException ex) { return ex.Types.Where(t => t != null).ToArray(); }
@@ -444,6 +484,8 @@ namespace Microsoft.SqlServer.Dts.Runtime
         string IDTSName.CreationName => CreationName;
         public string TaskType { get; set; }
         public string UITypeName { get; set; }
+        public string IconFile { get; set; }
+        public string IconResource { get; set; }
     }
 
     public class TaskInfos : DtsObject, IEnumerable
@@ -458,6 +500,7 @@ namespace Microsoft.SqlServer.Dts.Runtime
     public class PipelineComponentInfo : DtsObject, IDTSName
     {
         public string IconResource { get; set; }
+        public string IconFile { get; set; }
         public string Name { get; set; }
         public string Description { get; set; }
         public string ID { get; set; }

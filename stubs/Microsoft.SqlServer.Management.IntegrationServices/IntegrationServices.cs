@@ -458,7 +458,26 @@ namespace Microsoft.SqlServer.Management.IntegrationServices
         }
     }
 
-    public class ValidationOperation : Operation { }
+    public class ValidationOperation : Operation
+    {
+        public string FolderName { get; set; }
+        public string ProjectName { get; set; }
+    }
+
+    public class CatalogFolderCollection : CatalogCollection<CatalogFolder>
+    {
+        internal CatalogFolderCollection(Func<List<CatalogFolder>> load) : base(load, x => x.Name) { }
+    }
+
+    public class ProjectCollection : CatalogCollection<ProjectInfo>
+    {
+        internal ProjectCollection(Func<List<ProjectInfo>> load) : base(load, x => x.Name) { }
+    }
+
+    public class PackageCollection : CatalogCollection<PackageInfo>
+    {
+        internal PackageCollection(Func<List<PackageInfo>> load) : base(load, x => x.Name) { }
+    }
 
     public class ExecutionOperation : Operation
     {

@@ -58,7 +58,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Hadoop
             // The assembly name carries the version number, so the pack URI must be built at
             // runtime to find the XAML in the matching versioned assembly.
             var resourceLocator = new Uri("/GarbeNix.TaskFactory.Components" + ControlsHelper.GetVersionNumber() + ".UI;component/sources/hadoop/hadoopsourceform.xaml", UriKind.Relative);
-            Application.LoadComponent(this, resourceLocator);
+            System.Windows.Application.LoadComponent(this, resourceLocator);
         }
     }
 }

@@ -52,7 +52,7 @@ namespace GarbeNix.Common.Providers.Ssis.Helpers {
 
 			// Connections files are always reported as password protected, without inspecting the
 			// XML.
-			if (fileSystemObject.SqlServerVersion == SqlServerVersion.SQL_CONNECTIONS_FILE)
+			if (fileSystemObject.SqlServerVersion == SqlServerVersion.Encrypted)
 				fileSystemObject.PackageProtectionLevel = SsisPackageProtectionLevel.EncryptAllWithPassword;
 			else {
 				// An Executable root with Encrypted="1" means the whole package is encrypted, so
@@ -75,7 +75,7 @@ namespace GarbeNix.Common.Providers.Ssis.Helpers {
 				// Older packages keep the level as a DTS:Property child; 2012 and later keep it as
 				// a DTS:ProtectionLevel attribute on the root. SqlServerVersion must already be
 				// set on the object for this branch to be chosen.
-				if (fileSystemObject.SqlServerVersion < SqlServerVersion.SQL_SERVER_2012) {
+				if (fileSystemObject.SqlServerVersion < SqlServerVersion.Sql2012) {
 					//==============================================
 					// Check 2005 and 2008 package protection level
 					//==============================================
@@ -120,11 +120,11 @@ namespace GarbeNix.Common.Providers.Ssis.Helpers {
 			// Anything other than .dtproj or .sln, including an empty extension, is treated as a
 			// package.
 			if (string.Equals(extension, ".dtproj", StringComparison.OrdinalIgnoreCase))
-				objectType = FileSystemObjectType.SSIS_PROJECT;
+				objectType = FileSystemObjectType.SsisProject;
 			else if (string.Equals(extension, ".sln", StringComparison.OrdinalIgnoreCase))
-				objectType = FileSystemObjectType.VS_SOLUTION;
+				objectType = FileSystemObjectType.SsisSolution;
 			else
-				objectType = FileSystemObjectType.SSIS_PACKAGE;
+				objectType = FileSystemObjectType.File;
 
 			return objectType;
 		}
@@ -158,13 +158,13 @@ namespace GarbeNix.Common.Providers.Ssis.Helpers {
 		/// </summary>
 		/// <param name="fileSystemObject">The .dtsx file. Must have a valid path to the file.</param>
 		/// <returns>The version that matches the .dtsx file's product version.</returns>
-		/// <remarks>If the package format version is 8 or 9, the method returns <see cref="SqlServerVersion.SQL_SERVER_2014" />.</remarks>
+		/// <remarks>If the package format version is 8 or 9, the method returns <see cref="SqlServerVersion.Sql2014" />.</remarks>
 		public SqlServerVersion GetPackageSsisVersion(FileSystemObject fileSystemObject) {
 			return GetPackageSsisVersion(GetFileContents(fileSystemObject.FullPath));
 		}
 
 		public SqlServerVersion GetPackageSsisVersion(string packageContent) {
-			return GetPackageSsisVersion(packageContent, SqlServerVersion.SQL_SERVER_2014);
+			return GetPackageSsisVersion(packageContent, SqlServerVersion.Sql2014);
 		}
 
 		public SqlServerVersion GetPackageSsisVersion(
@@ -189,7 +189,7 @@ namespace GarbeNix.Common.Providers.Ssis.Helpers {
 			// checks, and AssignPackageProtectionLevel keys off this value.
 			if (string.Compare(element.Name.LocalName, "EncryptedData", StringComparison.InvariantCultureIgnoreCase)
 				== 0)
-				return SqlServerVersion.SQL_CONNECTIONS_FILE;
+				return SqlServerVersion.Encrypted;
 
 			if (element.Name == DtsName + "Executable") {
 				var typeAttribute = element.Attribute(DtsName + "ExecutableType");
@@ -205,23 +205,23 @@ namespace GarbeNix.Common.Providers.Ssis.Helpers {
 					// Microsoft.Package out of this chain.
 					if (!isPackageProject &&
 						string.Compare(typeAttribute.Value, @"SSIS.Package.3", StringComparison.InvariantCultureIgnoreCase)
-						== 0) return SqlServerVersion.SQL_SERVER_2012;
+						== 0) return SqlServerVersion.Sql2012;
 
 					if (!isPackageProject &&
 						string.Compare(typeAttribute.Value, @"SSIS.Package.2", StringComparison.InvariantCultureIgnoreCase)
-						== 0) return SqlServerVersion.SQL_SERVER_2008;
+						== 0) return SqlServerVersion.Sql2008;
 
 					if (!isPackageProject &&
 						string.Compare(typeAttribute.Value, "MSDTS.Package.1", StringComparison.InvariantCultureIgnoreCase)
 						== 0)
-						return SqlServerVersion.SQL_SERVER_2005;
+						return SqlServerVersion.Sql2005;
 
 					//check if belongs to Sql2016
-					if (isPackageProjectPart) return SqlServerVersion.SQL_SERVER_2016;
+					if (isPackageProjectPart) return SqlServerVersion.Sql2016;
 
 					//If we got here the ExecutableType isn't what we were expecting
 					//so assume Unknown
-					if (!isPackageProject) return SqlServerVersion.SQL_SERVER_UNKNOWN;
+					if (!isPackageProject) return SqlServerVersion.Unknown;
 				}
 			}
 
@@ -243,7 +243,7 @@ namespace GarbeNix.Common.Providers.Ssis.Helpers {
 
 			if (string.IsNullOrEmpty(formatVersionProperty?.Value) ||
 				!int.TryParse(formatVersionProperty.Value, out packageFormatVersionValue))
-				return SqlServerVersion.SQL_SERVER_UNKNOWN;
+				return SqlServerVersion.Unknown;
 			// Format versions 8 and 9 are not mapped to a fixed release; the caller's default is
 			// returned, which is SQL_SERVER_2014 for the overloads without one. Any other value
 			// outside 0 to 9 gives SQL_SERVER_UNKNOWN.
@@ -251,19 +251,19 @@ namespace GarbeNix.Common.Providers.Ssis.Helpers {
 				case 0:
 				case 1:
 				case 2:
-					return SqlServerVersion.SQL_SERVER_2005;
+					return SqlServerVersion.Sql2005;
 				case 3:
 				case 4:
 				case 5:
-					return SqlServerVersion.SQL_SERVER_2008;
+					return SqlServerVersion.Sql2008;
 				case 6:
 				case 7:
-					return SqlServerVersion.SQL_SERVER_2012;
+					return SqlServerVersion.Sql2012;
 				case 8:
 				case 9:
 					return defaultSqlServerVersion;
 				default:
-					return SqlServerVersion.SQL_SERVER_UNKNOWN;
+					return SqlServerVersion.Unknown;
 			}
 		}
 
@@ -497,7 +497,7 @@ namespace GarbeNix.Common.Providers.Ssis.Helpers {
 						fileInfo.FullName,
 						fileInfo.Name,
 						fileInfo.Length,
-						FileSystemObjectType.SSIS_PACKAGE,
+						FileSystemObjectType.File,
 						fileInfo.CreationTime,
 						fileInfo.LastWriteTime,
 						false));
@@ -565,7 +565,7 @@ namespace GarbeNix.Common.Providers.Ssis.Helpers {
 			// non-numeric group gives SQL_SERVER_UNKNOWN rather than an exception.
 			return result.Groups.Count > 1 && int.TryParse(result.Groups[1].Value, out mappedSqlServerVersion)
 					   ? mappedSqlServerVersion.ToSqlServerVersion()
-					   : SqlServerVersion.SQL_SERVER_UNKNOWN;
+					   : SqlServerVersion.Unknown;
 		}
 		#endregion	// Static Methods
 	}

@@ -163,7 +163,7 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
 
         void Validate()
         {
-            if (Phase == SsisSelectorPhase.GatherInformation)
+            if (Phase == SsisSelectorPhase.SelectingSource)
             {
                 ValidateSelection();
             }
@@ -193,7 +193,7 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
             IEnumerable<FileSystemObject> requiringPasswords = SelectedLocation
                 .DescendantsRequiringPasswords
                 .Where(
-                    x => x.PasswordValidationState != PasswordValidationState.Success
+                    x => x.PasswordValidationState != PasswordValidationState.Valid
                         && !string.IsNullOrEmpty(x.Password));
 
             foreach (FileSystemObject fileSystemObjectLocal in requiringPasswords)
@@ -250,7 +250,7 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
                 SelectedLocation.DescendantsRequiringPasswords.All(
                     x => string.IsNullOrEmpty(x.Password) ||
                         x.PasswordValidationState ==
-                            PasswordValidationState.Success);
+                            PasswordValidationState.Valid);
 
             ValidationComplete(allPasswordsValid);
         }
@@ -340,7 +340,7 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
                 SelectedLocation.DescendantsRequiringPasswords.Each(
                     PackagesRequiringPasswords.Add);
 
-                Phase = SsisSelectorPhase.CredentialEntry;
+                Phase = SsisSelectorPhase.EnteringPasswords;
                 ValidationComplete(false);
                 return;
             }
@@ -363,14 +363,14 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
 
             bool isPackageOrTemplateType =
                 (x.SsisLocationType == FileSystemObjectType.File ||
-                    x.SsisLocationType == FileSystemObjectType.StorageObject)
+                    x.SsisLocationType == FileSystemObjectType.File)
                     && SsisSourceProviderBase.IsPackageOrExecutableTemplate(x);
 
             bool versionIsNotValid = isPackageOrTemplateType &&
                 !IsAllowedVersion(x);
 
             bool versioniIsZero =
-                x.SqlServerVersion == SqlServerVersion.Unspecified;
+                x.SqlServerVersion == SqlServerVersion.Unknown;
 
             return isPackageOrTemplateType &&
             (versionIsNotValid || versioniIsZero);
@@ -382,7 +382,7 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
         bool IsAllowedVersion(FileSystemObject x)
         {
             return _sourceProvider.AllowedVersions.Contains(x.SqlServerVersion)
-                || x.SqlServerVersion == SqlServerVersion.DontCheckVersion;
+                || x.SqlServerVersion == SqlServerVersion.UnknownDueToPasswordEncryption;
         }
 
         void ValidationComplete(bool success)
@@ -410,9 +410,9 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
 
                 switch (SelectedType)
                 {
-                    case SsisLocationType.ConnectionString:
-                    case SsisLocationType.MsdbFolder:
-                    case SsisLocationType.SsisCatalog:
+                    case SsisLocationType.SqlServer:
+                    case SsisLocationType.PackageStore:
+                    case SsisLocationType.Catalog:
                         var connectionSpecified = false;
 
                         try
@@ -467,13 +467,13 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
 
                 switch (SelectedType)
                 {
-                    case SsisLocationType.ConnectionString:
+                    case SsisLocationType.SqlServer:
                         SelectedLocation = new FileSystemObject(
                             "\\",
                             SqlConnectionStringBuilderExtensions.RepresentativeName(
                                 connectionStringBuilder),
                             0L,
-                            FileSystemObjectType.Connection,
+                            FileSystemObjectType.SqlServerInstance,
                             DateTime.MinValue,
                             DateTime.MinValue,
                             true,
@@ -485,25 +485,25 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
 
                         break;
 
-                    case SsisLocationType.MsdbFolder:
+                    case SsisLocationType.PackageStore:
                         SelectedLocation = new FileSystemObject(
                             "\\",
                             SqlConnectionStringBuilderExtensions.RepresentativeName(
                                 connectionStringBuilder),
                             0L,
-                            FileSystemObjectType.Connection,
+                            FileSystemObjectType.SqlServerInstance,
                             DateTime.MinValue,
                             DateTime.MinValue,
                             true,
                             null,
-                            PackageLocation.SqlServerImport)
+                            PackageLocation.SsisServer)
                         {
                             ConnectionString = ConnectionString
                         };
 
                         break;
 
-                    case SsisLocationType.SsisCatalog:
+                    case SsisLocationType.Catalog:
                         if (string.IsNullOrEmpty(SelectedSourceChildItem))
                         {
                             if (!suppressDialogs)
@@ -524,12 +524,12 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
                             SqlConnectionStringBuilderExtensions.RepresentativeName(
                                 connectionStringBuilder),
                             0L,
-                            FileSystemObjectType.Catalog,
+                            FileSystemObjectType.SsisCatalog,
                             DateTime.MinValue,
                             DateTime.MinValue,
                             true,
                             null,
-                            PackageLocation.SqlServerCatalog)
+                            PackageLocation.SsisCatalog)
                         {
                             ConnectionString = ConnectionString
                         };
@@ -557,7 +557,7 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
                 || (x.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptSensitiveWithPassword
                     && (_sourceProvider.RequiresEncryptSensitivePasswords
                         || x.Location == PackageLocation.SqlServer
-                        || x.Location == PackageLocation.SqlServerImport));
+                        || x.Location == PackageLocation.SsisServer));
         }
 
         void EditFilter()
@@ -608,7 +608,7 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
                     ".ispac",
                     StringComparison.OrdinalIgnoreCase))
                 {
-                    locationType = PackageLocation.IntegrationServicesProject;
+                    locationType = PackageLocation.CompiledProject;
                 }
 
                 fileSystemType = _packageHelper.DetectFileSystemType(extension);
@@ -682,21 +682,21 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
                 // File and Folder are the only types that do not use a connection string.
                 IsConnectionStringLocation =
                     _selectedType != SsisLocationType.File
-                    && _selectedType != SsisLocationType.Folder;
+                    && _selectedType != SsisLocationType.Directory;
 
                 IsSqlServerSecurityAllowed =
-                    _selectedType != SsisLocationType.SsisCatalog;
+                    _selectedType != SsisLocationType.Catalog;
 
                 SourceRequiresChildItem =
-                    _selectedType == SsisLocationType.SsisCatalog;
+                    _selectedType == SsisLocationType.Catalog;
 
-                SourceChildItemName = _selectedType == SsisLocationType.SsisCatalog
+                SourceChildItemName = _selectedType == SsisLocationType.Catalog
                     ? Strings.SsisSourceSelectorViewModel_Catalog
                     : null;
 
                 // Only a catalog source lists child items. Other types get a loader that returns
                 // nothing.
-                SourceChildItemsLoader = _selectedType == SsisLocationType.SsisCatalog
+                SourceChildItemsLoader = _selectedType == SsisLocationType.Catalog
                     ? new Func<string, IEnumerable<string>>(_sourceProvider.LoadCatalogItems)
                     : _ => Enumerable.Empty<string>();
 
@@ -705,7 +705,7 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
                     CreateRootFileObject();
                 }
 
-                if (_selectedType == SsisLocationType.Folder
+                if (_selectedType == SsisLocationType.Directory
                     && !string.IsNullOrEmpty(FolderPath))
                 {
                     CreateRootFileSystemObject(
@@ -955,34 +955,31 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
             {
                 case PackageLocation.FileSystem:
                 case PackageLocation.File:
-                case PackageLocation.Package:
-                case PackageLocation.IntegrationServicesProject:
+                case PackageLocation.CompiledProject:
                     switch (value.SsisLocationType)
                     {
                         case FileSystemObjectType.File:
-                        case FileSystemObjectType.Package:
-                        case FileSystemObjectType.ExecutableTemplate:
                             SelectedType = SsisLocationType.File;
                             FilePath = value.FullPath;
                             break;
                         case FileSystemObjectType.Folder:
-                        case FileSystemObjectType.StorageFolder:
-                            SelectedType = SsisLocationType.Folder;
+                        case FileSystemObjectType.Directory:
+                            SelectedType = SsisLocationType.Directory;
                             FolderPath = value.FullPath;
                             break;
                     }
 
                     break;
                 case PackageLocation.SqlServer:
-                    SelectedType = SsisLocationType.ConnectionString;
+                    SelectedType = SsisLocationType.SqlServer;
                     ConnectionString = value.ConnectionString;
                     break;
-                case PackageLocation.SqlServerImport:
-                    SelectedType = SsisLocationType.MsdbFolder;
+                case PackageLocation.SsisServer:
+                    SelectedType = SsisLocationType.PackageStore;
                     ConnectionString = value.ConnectionString;
                     break;
-                case PackageLocation.SqlServerCatalog:
-                    SelectedType = SsisLocationType.SsisCatalog;
+                case PackageLocation.SsisCatalog:
+                    SelectedType = SsisLocationType.Catalog;
                     ConnectionString = value.ConnectionString;
                     // For a catalog location, the catalog name is read back through the wrapper so
                     // the child item selection matches.

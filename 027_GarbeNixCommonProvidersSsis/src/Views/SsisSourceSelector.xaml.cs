@@ -19,26 +19,7 @@ namespace GarbeNix.Common.Providers.Ssis.Views
     {
         private SsisSourceSelectorViewModel _viewModel;
 
-        #region Controls
-        [SuppressMessage("Microsoft.Performance", "CA1823:AvoidUnusedPrivateFields")]
-        internal RadRadioButton AddFile;
-        [SuppressMessage("Microsoft.Performance", "CA1823:AvoidUnusedPrivateFields")]
-        internal RadRadioButton AddFolder;
-        [SuppressMessage("Microsoft.Performance", "CA1823:AvoidUnusedPrivateFields")]
-        internal RadRadioButton AddSqlServer;
-        [SuppressMessage("Microsoft.Performance", "CA1823:AvoidUnusedPrivateFields")]
-        internal RadRadioButton AddPackageStore;
-        [SuppressMessage("Microsoft.Performance", "CA1823:AvoidUnusedPrivateFields")]
-        internal RadRadioButton AddCatalog;
-        [SuppressMessage("Microsoft.Performance", "CA1823:AvoidUnusedPrivateFields")]
-        internal TextBox FileSystemPathTextBox;
-        [SuppressMessage("Microsoft.Performance", "CA1823:AvoidUnusedPrivateFields")]
-        internal TextBox FolderPathTextBox;
-        [SuppressMessage("Microsoft.Performance", "CA1823:AvoidUnusedPrivateFields")]
-        internal SqlServerLocationEditor SqlServerLocationEditor;
-        [SuppressMessage("Microsoft.Performance", "CA1823:AvoidUnusedPrivateFields")]
-        internal RadGridView PasswordGridView;
-        #endregion
+        // The controls (AddFile ... PasswordGridView) are declared by SsisSourceSelector.xaml.
 
         /// <summary>
         /// Sets up the UserControl and the default theme

@@ -1,4 +1,3 @@
-using GarbeNix.Common.Exceptions;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime;
 

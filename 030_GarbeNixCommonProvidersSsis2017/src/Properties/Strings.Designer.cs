@@ -74,5 +74,51 @@ namespace GarbeNix.Common.Providers.Ssis2017.Properties {
                         "ncorrect_", resourceCulture);
             }
         }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to While reading &apos;{0}&apos;: {1}.
+        /// </summary>
+        internal static string PackageLoader_While_reading___0_____1_ {
+            get {
+                return ResourceManager.GetString("PackageLoader_While_reading___0_____1_", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Error {0} ({1}): {2}.
+        /// </summary>
+        internal static string DtsEvents_Error {
+            get {
+                return ResourceManager.GetString("DtsEvents_Error", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Information {0} ({1}): {2}.
+        /// </summary>
+        internal static string DtsEvents_Info {
+            get {
+                return ResourceManager.GetString("DtsEvents_Info", resourceCulture);
+            }
+        }
+        
+        /// <summary>
+        ///   Looks up a localized string similar to Warning {0} ({1}): {2}.
+        /// </summary>
+        internal static string DtsEvents_Warning {
+            get {
+                return ResourceManager.GetString("DtsEvents_Warning", resourceCulture);
+            }
+        }
+
+        
+        /// <summary>
+        ///   Looks up a localized string similar to SSIS Objects.
+        /// </summary>
+        internal static string SsisReader_Objects_Label {
+            get {
+                return ResourceManager.GetString("SsisReader_Objects_Label", resourceCulture);
+            }
+        }
     }
 }

@@ -99,7 +99,7 @@ namespace SSIS2008Provider
 					case FileSystemObjectType.File:
 					case FileSystemObjectType.Sql:
 						Logger.InfoFormat("Adding file child '{0}'", fileSystemObject.FullPath);
-						if (fileSystemObject.Location == PackageLocation.Project)
+						if (fileSystemObject.Location == PackageLocation.SsisProject)
 						{
 							AddCompiledProjectChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
 							break;
@@ -118,7 +118,7 @@ namespace SSIS2008Provider
 						{
 							// we cannot and should not attempt to decrypt an object with an empty password
 							// this will often result in exceptions being thrown or worse blocking the application on modal dialogs.
-							var isSql = fileSystemObject.Location == PackageLocation.Sql || fileSystemObject.Location == PackageLocation.SqlEntity;
+							var isSql = fileSystemObject.Location == PackageLocation.SqlServer || fileSystemObject.Location == PackageLocation.SqlEntity;
 							isDecrypted = fileSystemObject.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptSensitiveWithPassword
 										  || (fileSystemObject.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptAllWithPassword && isSql);
 						}
@@ -174,7 +174,7 @@ namespace SSIS2008Provider
 																					 String.Concat("file:", fileSystemObject.FullPath));
 														break;
 
-													case PackageLocation.Sql:
+													case PackageLocation.SqlServer:
 													case PackageLocation.SqlEntity:
 													case PackageLocation.SsisService:
 														packageObject.Properties.Set("PackageLocation",
@@ -223,11 +223,11 @@ namespace SSIS2008Provider
 						Logger.InfoFormat("Adding folder child '{0}'", fileSystemObject.FullPath);
 						AddFolderChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
 						break;
-					case FileSystemObjectType.Project:
+					case FileSystemObjectType.SsisProject:
 						Logger.InfoFormat("Adding project child '{0}'", fileSystemObject.FullPath);
 						AddProjectChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
 						break;
-					case FileSystemObjectType.Solution:
+					case FileSystemObjectType.SsisSolution:
 						Logger.InfoFormat("Adding solution child '{0}'", fileSystemObject.FullPath);
 						AddSolutionChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
 						break;
@@ -410,7 +410,7 @@ namespace SSIS2008Provider
 		{
 			// The same method serves both SQL Server instances and package stores. Only the Sql
 			// location is treated as a server; every other location is labelled a package store.
-			bool isSql = fileSystemObject.Location == PackageLocation.Sql;
+			bool isSql = fileSystemObject.Location == PackageLocation.SqlServer;
 			string message = isSql ? Strings.SsisReader_Reading_SQL_Server___0_____ : Strings.SsisReader_Reading_package_store___0_____;
 			var objectAlias = isSql ? "Carbon.Virtual.Ssis.SqlServer" : "Carbon.Virtual.Ssis.PackageStore";
 			if (filterProvider != null && !filterProvider.ShouldIncludeObject(objectAlias, fileSystemObject.Name, parent))

@@ -59,7 +59,7 @@ namespace SSIS2008Provider
                 return CheckPackagePassword(fileSystemObject);
             }
 
-            return PasswordValidationState.No;
+            return PasswordValidationState.Invalid;
         }
 
         /// <summary>
@@ -150,7 +150,7 @@ namespace SSIS2008Provider
                 // Loading with the detection events is the whole test. If the load raised the
                 // tracked error code on any node, the package reports No; a clean load reports
                 // Yes.
-                return pvess.HadInvalidPasswordNodes ? PasswordValidationState.No : PasswordValidationState.Yes;
+                return pvess.HadInvalidPasswordNodes ? PasswordValidationState.Invalid : PasswordValidationState.Valid;
             }
             catch (DtsException ex)
             {
@@ -158,7 +158,7 @@ namespace SSIS2008Provider
                 // load failure goes to the caller unchanged.
                 if (ex.ErrorCode == -1073659849)
                 {
-                    return PasswordValidationState.No;
+                    return PasswordValidationState.Invalid;
                 }
                 throw;
             }

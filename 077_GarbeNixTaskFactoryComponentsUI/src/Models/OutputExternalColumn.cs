@@ -3,7 +3,6 @@ using System.Linq;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 
 using GarbeNix.TaskFactory.Models;
-using GarbeNix.TaskFactory.Components.UI.Common;
 using System.ComponentModel;
 
 namespace GarbeNix.TaskFactory.Components.UI.Models {

@@ -13,7 +13,7 @@ namespace GarbeNix.TaskFactory.Components.UI.TFClasses
     {
         public static string GetVersionNumber()
         {
-            return "110";
+            return "140";
         }
 
         /// <summary>

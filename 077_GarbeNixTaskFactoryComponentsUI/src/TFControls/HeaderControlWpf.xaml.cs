@@ -7,7 +7,7 @@ namespace GarbeNix.TaskFactory.Components.UI.TFControls
 {
     public partial class HeaderControlWpf : UserControl
     {
-        private const string VersionNumber = "110";
+        private const string VersionNumber = "140";
 
         #region Constructor
 
@@ -26,7 +26,7 @@ namespace GarbeNix.TaskFactory.Components.UI.TFControls
             _contentLoaded = true;
             // Unlike the footer, the assembly name here is fixed to the 110 build, so this path
             // must change if the assembly is renamed.
-            var resourceLocator = new Uri("/GarbeNix.TaskFactory.Components110.UI;component/tfcontrols/headercontrolwpf.xaml",
+            var resourceLocator = new Uri("/GarbeNix.TaskFactory.Components140.UI;component/tfcontrols/headercontrolwpf.xaml",
                                           UriKind.Relative);
             Application.LoadComponent(this, resourceLocator);
         }

@@ -128,6 +128,42 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.Views
             {}
         }
 
+        private void FileFiltersOnCollectionChanged(object sender, System.Collections.Specialized.NotifyCollectionChangedEventArgs e)
+        {
+            CopyRules(FilePropertiesValidationRulesFilter.FilterDescriptors, _viewModel.FilePropertiesValidationRules);
+        }
+
+        private void FilePropertiesFilterOnItemChanged(object sender, ItemChangedEventArgs<IFilterDescriptor> e)
+        {
+            CopyRules(FilePropertiesValidationRulesFilter.FilterDescriptors, _viewModel.FilePropertiesValidationRules);
+        }
+
+        private void RowValidationFiltersOnCollectionChanged(object sender, System.Collections.Specialized.NotifyCollectionChangedEventArgs e)
+        {
+            CopyRules(RowValidationRulesFilter.FilterDescriptors, _viewModel.RowValidationRules);
+        }
+
+        private void RowValidationRulesFilterOnItemChanged(object sender, ItemChangedEventArgs<IFilterDescriptor> e)
+        {
+            CopyRules(RowValidationRulesFilter.FilterDescriptors, _viewModel.RowValidationRules);
+        }
+
+        /// <summary>
+        /// Hands the rules edited in a filter control to the view model, which saves them. While the saved rules are
+        /// being loaded into the control nothing is copied back.
+        /// </summary>
+        private void CopyRules(CompositeFilterDescriptorCollection edited, CompositeFilterDescriptorCollection rules)
+        {
+            if (_isLoading || rules == null || ReferenceEquals(edited, rules))
+            {
+                return;
+            }
+
+            rules.Clear();
+            rules.AddRange(edited);
+            rules.LogicalOperator = edited.LogicalOperator;
+        }
+
         private void InitComponent()
         {
             if (_contentLoaded)

@@ -54,7 +54,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
 
             if (packTemplate == null) throw new Exception("Could not parse packed template");
            
-            var parms = new Hash();
+            var parms = new DotLiquid.Hash();
 
             foreach (DataTable dt in _testDataSet.Tables)
             {

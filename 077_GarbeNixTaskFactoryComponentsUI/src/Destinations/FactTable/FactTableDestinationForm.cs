@@ -614,7 +614,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.FactTable
                     LoadFilterColumns(GetExternalMetaDataColumnCopyList(LookupDimensionTableCombobox.SelectedItem.ToString()));
                     // The filter columns must be loaded before the criteria are applied, or the
                     // criteria cannot bind to the columns.
-                    FilterControl1.FilterCriteria = lookup.LookupCriteria;
+                    FilterControl1.FilterCriteria = CriteriaOperator.Parse(lookup.LookupCriteria);
                 }
                 catch (Exception ex)
                 {
@@ -692,14 +692,14 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.FactTable
         }
 
         /// <summary>
-        /// A new lookup starts with the placeholder name and an empty column list, and redirects to
-        /// the no-match output by default. It is selected immediately so that it can be edited.
+        /// A new lookup starts with the placeholder name and an empty column list, and fails the load
+        /// on a failed lookup by default (the runtime has no no-match output). It is selected immediately so that it can be edited.
         /// </summary>
         private void AddLookupButton_Click(object sender, EventArgs e)
         {
             try
             {
-                var newLookup = new DimensionLookup(DefaultLookup, string.Empty, string.Empty, new List<DimensionColumn>(), DimensionLookup.LookupFailureActionEnum.RedirectToNoMatchOutput);
+                var newLookup = new DimensionLookup(DefaultLookup, string.Empty, string.Empty, new List<DimensionColumn>(), DimensionLookup.LookupFailureActionEnum.Fail);
                 _lookups.Add(newLookup);
                 LookupDimensionTableCombobox.Properties.Items.Clear();
                 LookupColumnsListBox.DataSource = _lookups;
@@ -1480,7 +1480,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.FactTable
                     }
                     e.Painter.DrawObject(info);
 
-                    DrawCheckBox(e.Graphics, mCheckEdit, rect, IsAllSelected(LookupColumnsGridView));
+                    ZENMEFEN.TaskFactory.ControlsHelper.DrawCheckBox(e.Graphics, mCheckEdit, rect, IsAllSelected(LookupColumnsGridView));
                     e.Handled = true;
                 }
             }

@@ -10,7 +10,6 @@ using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime;
 using GarbeNix.TaskFactory.Components.Destinations.OracleUpsert;
 using GarbeNix.TaskFactory.Components.UI.TFClasses;
-using GarbeNix.TaskFactory.SCDComponentUtilities;
 using DataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType;
 
 namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
@@ -26,12 +25,12 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                 var method = (OracleUpsertDestination.UpsertUpdateMethod)UpdateMethodLookupEdit.EditValue;
                 switch (method)
                 {
-                    case OracleUpsertDestination.UpsertUpdateMethod.None:
+                    case OracleUpsertDestination.UpsertUpdateMethod.BulkUpdate:
                         UpdateGroupControl.Visible = false;
                         UpdateRowCountVariableComboBox.Enabled = false;
                         InsertRowCountVariableComboBox.Enabled = false;
                         break;
-                    case OracleUpsertDestination.UpsertUpdateMethod.UpdateByColumn:
+                    case OracleUpsertDestination.UpsertUpdateMethod.ColumnCompare:
                         UpdateGroupControl.Text = "Select columns to be used for update comparison.";
                         TreeList1.Tag = "Only rows in the destination where the selected source column values do not match the destination columns values will be updated.";
                         UpdateGroupControl.Visible = true;
@@ -47,7 +46,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                         // otherwise TreeList1.Nodes would still be empty.
                         CheckSelectedColumnMappings(_mColumnUpdateMappings);
                         break;
-                    case OracleUpsertDestination.UpsertUpdateMethod.UpdateByLastUpdatedDateTime:
+                    case OracleUpsertDestination.UpsertUpdateMethod.LastUpdateCompare:
 
                         UpdateGroupControl.Text = "Select the 'Last Updated' column in the source and destination";
                         UpdateGroupControl.Visible = true;
@@ -114,7 +113,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
             var dataTypes = new List<DataType>();
             // For any other method the type list stays empty, so no input column matches and the
             // exception below is thrown.
-            if (updateMethod == OracleUpsertDestination.UpsertUpdateMethod.UpdateByLastUpdatedDateTime)
+            if (updateMethod == OracleUpsertDestination.UpsertUpdateMethod.LastUpdateCompare)
             {
                 var dtColumnTypes = new[] { DataType.DT_DATE, DataType.DT_DBDATE, DataType.DT_DBTIME, DataType.DT_DBTIMESTAMP };
                 dataTypes.AddRange(dtColumnTypes);
@@ -219,7 +218,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                 var updateMethod = (OracleUpsertDestination.UpsertUpdateMethod)UpdateMethodLookupEdit.EditValue;
                 List<ColumnMapping> updateColumnMethods = null;
                 //Retreives the users update mapping for the destination table.
-                if (updateMethod != OracleUpsertDestination.UpsertUpdateMethod.None)
+                if (updateMethod != OracleUpsertDestination.UpsertUpdateMethod.BulkUpdate)
                     updateColumnMethods = GetUpdateMethodColumnMappings();
 
                 var inputCollection = mMetaData.InputCollection[0];
@@ -265,7 +264,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                             AddOrUpdateColumnProperty(mapping.IsKey, inputColumn, "IsKeyColumn", "Is Column A Key Column");
                             AddOrUpdateColumnProperty(mapping.IsDestinationIdentity, inputColumn, "IsIdentityColumn", "Is Column An Identity Column");
 
-                            if (updateMethod != OracleUpsertDestination.UpsertUpdateMethod.None && updateColumnMethods != null)
+                            if (updateMethod != OracleUpsertDestination.UpsertUpdateMethod.BulkUpdate && updateColumnMethods != null)
                             {
                                 // Only the first update mapping whose input column name matches is
                                 // applied, because every path through the match ends with break.
@@ -295,9 +294,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                 // by whether "DestinationColumn" is present.
                 RemoveMappedInputColumnsNotInUse(virtualInput, inputCollection);
 
-                // For every upsert method except truncate-insert, a key is required, but only when
+                // For every upsert method except row-flag compare, a key is required, but only when
                 // the update action is checked.
-                if ((OracleUpsertDestination.UpsertMethod)UpsertMethodLookupEdit.EditValue != OracleUpsertDestination.UpsertMethod.TruncateInsert)
+                if ((OracleUpsertDestination.UpsertMethod)UpsertMethodLookupEdit.EditValue != OracleUpsertDestination.UpsertMethod.RowFlagCompare)
                 {
                     if (!keySelected && (isUsingUpdate))
                     {

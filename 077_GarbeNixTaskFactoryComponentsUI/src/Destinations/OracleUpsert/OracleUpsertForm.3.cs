@@ -54,7 +54,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
 
             // The Last Update method needs both Last Updated columns chosen and the source column
             // mapped, otherwise the lookup would run without a correlation.
-            if (updateMethod == OracleUpsertDestination.UpsertUpdateMethod.UpdateWhenTheLastUpdateIsLaterThanInDatabase)
+            if (updateMethod == OracleUpsertDestination.UpsertUpdateMethod.LastUpdateCompare)
             {
                 // SelectedIndex -1 means nothing was picked in that combo box.
                 if (SourceUpdateMethodColumnComboBox.SelectedIndex == -1 || DestinationUpdateMethodColumnComboBox.SelectedIndex == -1)
@@ -79,7 +79,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                     }
                 }
             }
-            else if (updateMethod == OracleUpsertDestination.UpsertUpdateMethod.OnlyUpdateWhenSpecificColumnHaveChanged && updateColumnMappings.Count == 0)
+            else if (updateMethod == OracleUpsertDestination.UpsertUpdateMethod.ColumnCompare && updateColumnMappings.Count == 0)
             {
                 MessageHandler.ShowMessage("Please select the columns that you would like to compare as part of the update process or change the Update Method to Bulk Update."
                     , "Information", MessageBoxButtons.OK
@@ -89,7 +89,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
             }
 
             OracleUpsertDestination.UpsertMethod upsertMethod = (OracleUpsertDestination.UpsertMethod)UpsertMethodLookupEdit.EditValue;
-            if (upsertMethod == OracleUpsertDestination.UpsertMethod.UseRowFlagColumn)
+            if (upsertMethod == OracleUpsertDestination.UpsertMethod.RowFlagCompare)
             {
                 if (RowFlagColumnComboBox.SelectedItem.ToString() == SelectRowFlagColumn)
                 {
@@ -195,7 +195,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
 
 
             OracleUpsertDestination.UpsertAccessModeEnum o = (OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue;
-            if (o == OracleUpsertDestination.UpsertAccessModeEnum.AccessModeVariable)
+            if (o == OracleUpsertDestination.UpsertAccessModeEnum.TableFromVariable)
             {
                 // In variable access mode the placeholder item means no table variable was chosen.
                 if (TableVariableComboBox.SelectedItem.ToString() == SelectNewVariable)
@@ -260,14 +260,14 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
             // The access mode is cast again from the lookup edit rather than reusing o; both read
             // the same EditValue.
             mDesignTimeComponent.SetComponentProperty("AccessMode", (OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue);
-            if ((OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue == OracleUpsertDestination.UpsertAccessModeEnum.AccessModeVariable)
+            if ((OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue == OracleUpsertDestination.UpsertAccessModeEnum.TableFromVariable)
             {
                 mDesignTimeComponent.SetComponentProperty("OpenRowsetVariable", TableVariableComboBox.SelectedItem);
             }
 
             // The row-flag properties are written only for the row-flag method, so values saved
             // under that method are left unchanged when another method is chosen.
-            if (upsertMethod == OracleUpsertDestination.UpsertMethod.UseRowFlagColumn)
+            if (upsertMethod == OracleUpsertDestination.UpsertMethod.RowFlagCompare)
             {
                 // With the row-flag method, rows are redirected on error, presumably so rows whose
                 // flag matches the Reject value can leave on the error output; every other method
@@ -323,7 +323,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
             // list.
             OracleUpsertDestination.UpsertUpdateMethod o = (OracleUpsertDestination.UpsertUpdateMethod)UpdateMethodLookupEdit.EditValue;
             
-            if (o == OracleUpsertDestination.UpsertUpdateMethod.OnlyUpdateWhenSpecificColumnHaveChanged)
+            if (o == OracleUpsertDestination.UpsertUpdateMethod.ColumnCompare)
             {
                 foreach (TreeListNode n in TreeList1.Nodes)
                 {
@@ -335,7 +335,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                     }
                 }
             }
-            else if (o == OracleUpsertDestination.UpsertUpdateMethod.UpdateWhenTheLastUpdateIsLaterThanInDatabase)
+            else if (o == OracleUpsertDestination.UpsertUpdateMethod.LastUpdateCompare)
             {
                 // Last Update mode always yields exactly one mapping, the pair of Last Updated
                 // columns.
@@ -580,7 +580,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
             {
                 // In variable mode the table name comes from the variable's value, otherwise from
                 // the selected table.
-                string tableName = (OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue == OracleUpsertDestination.UpsertAccessModeEnum.AccessModeVariable ? GetTableVariableValue() : this.DestinationTableNameComboBox.SelectedItem.ToString();
+                string tableName = (OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue == OracleUpsertDestination.UpsertAccessModeEnum.TableFromVariable ? GetTableVariableValue() : this.DestinationTableNameComboBox.SelectedItem.ToString();
                 if (string.IsNullOrEmpty(tableName)) return;
                 // Clearing the cached external mapping forces a fresh load from the table.
                 this._mExternalColumnMapping = null;

@@ -275,7 +275,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                     typeof(Components.Destinations.OracleUpsert.OracleUpsertDestination.UpsertUpdateMethod),
                     "Select Update Method");
 
-                this.UpdateMethodLookupEdit.EditValue = Components.Destinations.OracleUpsert.OracleUpsertDestination.UpsertUpdateMethod.UpdateTable;
+                this.UpdateMethodLookupEdit.EditValue = Components.Destinations.OracleUpsert.OracleUpsertDestination.UpsertUpdateMethod.BulkUpdate;
                 //Update method lookup edits
 
                 LoadLookupEditWithEnum(
@@ -283,7 +283,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                     typeof(Components.Destinations.OracleUpsert.OracleUpsertDestination.UpsertMethod),
                     "Select Upsert Method");
 
-                this.UpsertMethodLookupEdit.EditValue = Components.Destinations.OracleUpsert.OracleUpsertDestination.UpsertMethod.MatchAndUpdateOrInsert;
+                this.UpsertMethodLookupEdit.EditValue = Components.Destinations.OracleUpsert.OracleUpsertDestination.UpsertMethod.Standard;
                 //Upsert method lookup edits
 
                 //Access Mode lookup edits
@@ -292,7 +292,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                     typeof(Components.Destinations.OracleUpsert.OracleUpsertDestination.UpsertAccessModeEnum),
                     "Select Table Access Mode");
 
-                this.TableAccessModeLookupEdit.EditValue = Components.Destinations.OracleUpsert.OracleUpsertDestination.UpsertAccessModeEnum.TableOrView;
+                this.TableAccessModeLookupEdit.EditValue = Components.Destinations.OracleUpsert.OracleUpsertDestination.UpsertAccessModeEnum.Table;
                 //Access Mode lookup edits
 
                 LoadColumnsForRowFlagColumn(this.RowFlagColumnComboBox);
@@ -386,7 +386,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                     if (inputColumn != null)
                     {
                         externalMetadataColumnCopy.IsKey = GetCustomPropertyValueInCollection<bool>(inputColumn.CustomPropertyCollection,
-                            "IsKeyColumn");
+                            "IsKeyColumn", false);
                     }
 
                     returnColumnMappings.Add(externalMetadataColumnCopy);
@@ -412,7 +412,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
 
             if (_mPreviousSelectedDestinationTableName != null)
             {
-                if ((Components.Destinations.OracleUpsert.OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue == Components.Destinations.OracleUpsert.OracleUpsertDestination.UpsertAccessModeEnum.TableOrView)
+                if ((Components.Destinations.OracleUpsert.OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue == Components.Destinations.OracleUpsert.OracleUpsertDestination.UpsertAccessModeEnum.Table)
                 {
                     if (DestinationTableNameComboBox.SelectedItem != null &&
                         DestinationTableNameComboBox.SelectedItem.ToString() != _mPreviousSelectedDestinationTableName)
@@ -599,7 +599,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                         int codepage = 0;
 
 
-                        TaskFactory.Common.GetDtsTypeFromDataRecord(row, false, out dtsDataType, out length, out precision, out scale, out codepage);
+                        TaskFactory.Common.GetDtsTypeFromDataRecord(row, false, ref dtsDataType, ref length, ref precision, ref scale, ref codepage);
 
                         TaskFactory.ExternalMetadataColumnCopy extendedColumn = new TaskFactory.ExternalMetadataColumnCopy(row["ColumnName"].ToString(), dtsDataType,
                             length, precision, scale, codepage,

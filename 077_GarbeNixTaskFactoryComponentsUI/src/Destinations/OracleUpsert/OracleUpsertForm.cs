@@ -7,7 +7,6 @@ using System.Data;
 using System.Linq;
 using System.Windows.Forms;
 using DevExpress.XtraEditors;
-using GarbeNix.TaskFactory.Common.Events;
 using GarbeNix.TaskFactory.Components.Destinations.OracleUpsert;
 using Microsoft.SqlServer.Dts.Pipeline.Design;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
@@ -117,7 +116,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
             }
             // Both DML checkboxes are re-enabled here only for the SQL command method; the
             // row-flag method hides them instead.
-            if ((OracleUpsertDestination.UpsertMethod)UpsertMethodLookupEdit.EditValue == OracleUpsertDestination.UpsertMethod.SqlCommand)
+            if ((OracleUpsertDestination.UpsertMethod)UpsertMethodLookupEdit.EditValue == OracleUpsertDestination.UpsertMethod.Standard)
             {
                 EnableDmlChecksAndTabsBasedOnSelections();
             }
@@ -291,7 +290,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
 
             // In OpenRowset mode the table name is the current value of the chosen variable, so
             // _mVariables must contain that variable name or the lookup throws.
-            if ((OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue == OracleUpsertDestination.UpsertAccessModeEnum.OpenRowset)
+            if ((OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue == OracleUpsertDestination.UpsertAccessModeEnum.TableFromVariable)
             {
                 IDTSCustomProperty100 tableVariableProp = mMetaData.CustomPropertyCollection["OpenRowsetVariable"];
                 if (tableVariableProp?.Value != null)
@@ -671,7 +670,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
             // SQL command mode uses the insert/update checkboxes and the update method tab;
             // row-flag mode takes the action per row from a source column and shows the flag value
             // tab.
-            if ((OracleUpsertDestination.UpsertMethod)UpsertMethodLookupEdit.EditValue == OracleUpsertDestination.UpsertMethod.SqlCommand)
+            if ((OracleUpsertDestination.UpsertMethod)UpsertMethodLookupEdit.EditValue == OracleUpsertDestination.UpsertMethod.Standard)
             {
                 RowFlagColumnComboBox.Visible = false;
                 UpdateActionCheckbox.Visible = true;
@@ -681,7 +680,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                 RowFlagTabPage.PageVisible = false;
                 // With the LastRow update method both row-count variable combos are disabled;
                 // row-flag mode always re-enables them.
-                if ((OracleUpsertDestination.UpsertUpdateMethod)UpdateMethodLookupEdit.EditValue == OracleUpsertDestination.UpsertUpdateMethod.LastRow)
+                if ((OracleUpsertDestination.UpsertUpdateMethod)UpdateMethodLookupEdit.EditValue == OracleUpsertDestination.UpsertUpdateMethod.BulkUpdate)
                 {
                     UpdateRowCountVariableComboBox.Enabled = false;
                     InsertRowCountVariableComboBox.Enabled = false;

@@ -1,8 +1,6 @@
 using System.ComponentModel;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
-using GarbeNix.TaskFactory.Components.UI.Definitions;
-using GarbeNix.TaskFactory.Components.UI.Helpers;
 using GarbeNix.TaskFactory.Components.UI.Models;
 
 namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel

@@ -11,7 +11,6 @@ using Microsoft.DataTransformationServices.Controls;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime.Design;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
-using ZENMEFEN.TaskFactory.SCDComponentUtilities;
 using GarbeNix.TaskFactory.Components.UI.TFClasses;
 using GarbeNix.TaskFactory.Models;
 
@@ -116,26 +115,6 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.SocialBase
             return value;
         }
 
-        /// <summary>
-        /// These values are left out of the data type choices: all by-reference types plus the raw
-        /// values 0 and 1.
-        /// </summary>
-        protected int[] GetDataTypesToExclude()
-        {
-            return new[]
-                           {
-                               (int)DataType.DT_BYREF_BOOL, (int)DataType.DT_BYREF_CY, (int)DataType.DT_BYREF_DATE,
-                               (int)DataType.DT_BYREF_DBDATE, (int)DataType.DT_BYREF_DBTIME,
-                               (int)DataType.DT_BYREF_DBTIME2, (int)DataType.DT_BYREF_DBTIMESTAMP,
-                               (int)DataType.DT_BYREF_DBTIMESTAMP2, (int)DataType.DT_BYREF_DBTIMESTAMPOFFSET,
-                               (int)DataType.DT_BYREF_DECIMAL, (int)DataType.DT_BYREF_FILETIME,
-                               (int)DataType.DT_BYREF_GUID, (int)DataType.DT_BYREF_I1, (int)DataType.DT_BYREF_I2,
-                               (int)DataType.DT_BYREF_I4, (int)DataType.DT_BYREF_I8, (int)DataType.DT_BYREF_NUMERIC,
-                               (int)DataType.DT_BYREF_R4, (int)DataType.DT_BYREF_R8, (int)DataType.DT_BYREF_UI1,
-                               (int)DataType.DT_BYREF_UI2, (int)DataType.DT_BYREF_UI4, (int)DataType.DT_BYREF_UI8,
-                               0, 1
-                           };
-        }
 
         #endregion
     }

@@ -51,7 +51,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData
             // The assembly name carries the version number, so the XAML is loaded by a URI built
             // at run time rather than a fixed one.
             Uri layoutUri = new Uri("/GarbeNix.TaskFactory.Components" + ControlsHelper.GetVersionNumber() + ".UI;component/transforms/unpackdata/views/unpackdatatransformform.xaml", UriKind.Relative);
-            Application.LoadComponent(this, layoutUri);
+            System.Windows.Application.LoadComponent(this, layoutUri);
         }
 
         /// <summary>

@@ -2,7 +2,6 @@ using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime.Design;
-using GarbeNix.TaskFactory.Factories.Metadata;
 using GarbeNix.TaskFactory.Models;
 using System;
 using System.Collections.Generic;

@@ -54,7 +54,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.AzureML.Views
             // The assembly name carries the version number, so the pack URI is built at runtime,
             // not hard-coded in the XAML.
             var resourceLocator = new Uri("/GarbeNix.TaskFactory.Components" + ControlsHelper.GetVersionNumber() + ".UI;component/destinations/azureml/views/azuremldestinationform.xaml", UriKind.Relative);
-            Application.LoadComponent(this, resourceLocator);
+            System.Windows.Application.LoadComponent(this, resourceLocator);
         }
     }
 }

@@ -13,7 +13,6 @@ using Microsoft.SqlServer.Dts.Runtime;
 using GarbeNix.TaskFactory.Components.Destinations.Excel;
 using GarbeNix.TaskFactory.Components.Sources.Excel;
 using GarbeNix.TaskFactory.ConnectionManagers;
-using GarbeNix.TaskFactory.Validations;
 namespace GarbeNix.TaskFactory.Components.UI.Destinations.Excel.ViewModels {
     public class ExcelDestinationViewModel : TfViewModelBase {
         #region Members

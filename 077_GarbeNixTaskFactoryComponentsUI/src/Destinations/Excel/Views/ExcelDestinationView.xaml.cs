@@ -9,7 +9,6 @@ using GarbeNix.TaskFactory.Components.UI.Destinations.Excel.ViewModels;
 using GarbeNix.TaskFactory.Components.UI.TFClasses;
 using GarbeNix.TaskFactory.Components.UI.TFControls;
 using GarbeNix.TaskFactory.Components.UI.TFControls.ViewModels;
-using GarbeNix.TaskFactory.Components.UI.TFControls.Controls;
 
 
 namespace GarbeNix.TaskFactory.Components.UI.Destinations.Excel.Views

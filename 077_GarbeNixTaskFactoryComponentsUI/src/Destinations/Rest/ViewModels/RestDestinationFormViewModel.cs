@@ -20,11 +20,11 @@ using GarbeNix.Common.Rest;
 using GarbeNix.TaskFactory.Components.Destinations.Rest;
 using GarbeNix.TaskFactory.Components.UI.Sources.Rest.Messages;
 using GarbeNix.TaskFactory.Components.UI.Sources.SocialBase;
-using GarbeNix.TaskFactory.Components.UI.Sources.SocialBase.ViewModels;
-using GarbeNix.TaskFactory.Components.UI.ViewModels;
 using GarbeNix.TaskFactory.ConnectionManagers.RestConnection;
 using GarbeNix.TaskFactory.Models;
 using GarbeNix.TaskFactory.PrettyFormatting;
+using IRestConnection = GarbeNix.TaskFactory.ConnectionManagers.RestConnection.IRestConnection;
+using WebRequestMethod = GarbeNix.TaskFactory.ConnectionManagers.Enums.WebRequestMethod;
 
 namespace GarbeNix.TaskFactory.Components.UI.Destinations.Rest.ViewModels
 {
@@ -663,7 +663,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Rest.ViewModels
         private void SetRestPropertiesWithConfiguration(IRestApiEndPoint endpoint)
         {
             EndPoint = endpoint.Url;
-            HttpMethod = endpoint.HttpMethod;
+            HttpMethod = (WebRequestMethod)endpoint.HttpMethod;
             PostData = endpoint.PostBody;
             if (endpoint.Headers != null)
             {
@@ -760,7 +760,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Rest.ViewModels
 
                 // A value of 0 is treated as "no formatter". Any other type is pretty-printed
                 // before it is shown.
-                var rawResults = resultType != 0 ? PrettyFormattingFactory.GetPrettyFormat(resultType).Format(results) : results;
+                var rawResults = resultType != 0 ? PrettyFormattingFactory.GetPrettyFormat((PrettyFormattingFactory.PrettyFormatTypeEnum)resultType).Format(results) : results;
 
                 RawDataResults = rawResults;
             }
@@ -774,14 +774,14 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Rest.ViewModels
 
         /// <summary>
         /// Guesses the format only from the first and last characters after trimming. Null or empty
-        /// results count as text. Example: "[1,2]" is treated as Json, "&lt;a/&gt;" as XmlFile.
+        /// results count as None. Example: "[1,2]" is treated as Json, "&lt;a/&gt;" as Xml.
         /// </summary>
         private static ReplacementEncoding GetResultType(string result)
         {
 
             if (String.IsNullOrEmpty(result))
             {
-                return ReplacementEncoding.Text;
+                return ReplacementEncoding.None;
             }
 
             result = result.Trim();
@@ -791,7 +791,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Rest.ViewModels
                 return ReplacementEncoding.Json;
             }
 
-            return result.StartsWith("<") && result.EndsWith(">") ? ReplacementEncoding.XmlFile : ReplacementEncoding.Text;
+            return result.StartsWith("<") && result.EndsWith(">") ? ReplacementEncoding.Xml : ReplacementEncoding.None;
         }
 
         private List<ListItem> BuildInputReplacementParameters(List<ListItem> items)
@@ -883,6 +883,60 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Rest.ViewModels
             headers.AddRange(connection.Headers.Select(header => new Header(header.Name, header.Value)));
 
             connection.Headers = headers;
+        }
+
+        /// <summary>
+        /// Writes the settings back under the names LoadProperties reads. Column names typed in the endpoint, body
+        /// and header values go back as lineage-id tokens; then the wrapper and the chosen connection manager go to
+        /// the view and the dialog closes.
+        /// </summary>
+        private void Save()
+        {
+            try
+            {
+                string messages = Validate();
+                if (!string.IsNullOrEmpty(messages))
+                {
+                    _dialogService.ShowMessage(messages, "Validation Failed");
+                    return;
+                }
+
+                _metaDataWrapper.Inputs[0].ErrorRowDisposition = _errorHandlingDisposition;
+
+                var properties = _metaDataWrapper.CustomProperties;
+                SetProperty(properties, "End Point", ReplaceInputColumnNamesWithLineageIds(_endPoint));
+                SetProperty(properties, "Http Method", _httpMethod);
+                SetProperty(properties, "Post Body", ReplaceInputColumnNamesWithLineageIds(_postData));
+                SetProperty(properties, "Content Type", _contentType);
+                SetProperty(properties, "Execution Timeout", _executionTimeout);
+                SetProperty(properties, "Number Of Retries", _numberOfRetries);
+                SetProperty(properties, "Valid Status Codes", _validStatusCodes);
+
+                var headers = (Headers ?? new ObservableCollection<Header>())
+                    .Select(x => new Header { Name = x.Name, Value = ReplaceInputColumnNamesWithLineageIds(x.Value) })
+                    .ToList();
+                SetProperty(properties, "Headers", ListToXmlSerializer.SerializeListObject(headers));
+
+                SelectedConnectionManager.IsSelected = true;
+                _saveMetaData(ref _metaDataWrapper, _internalConnections);
+                Close();
+            }
+            catch (Exception e)
+            {
+                _dialogService.ShowErrorMessage(e.Message, "Error Occurred");
+            }
+        }
+
+        private static void SetProperty(IList<CustomProperty> properties, string name, object value)
+        {
+            var property = properties.FirstOrDefault(x => x.Name == name);
+            if (property == null)
+            {
+                property = new CustomProperty { Name = name };
+                properties.Add(property);
+            }
+
+            property.Value = value;
         }
 
         /// <summary>

@@ -13,8 +13,6 @@ using GarbeNix.TaskFactory.Components.UI.TFControls.ViewModels;
 using GarbeNix.TaskFactory.Models;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime;
-using GarbeNix.TaskFactory.ConnectionManagerWrapperFactory;
-using GarbeNix.TaskFactory.PropertyEditor;
 using Telerik.Windows.Controls;
 using Telerik.Windows.Controls.GridView;
 using DialogResult = System.Nullable<bool>;

@@ -11,7 +11,6 @@ using Microsoft.SqlServer.Dts.Runtime;
 using Microsoft.SqlServer.Dts.Runtime.Design;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
-using GarbeNix.TaskFactory.Components.UI.Sources.AzureML.Models;
 
 namespace GarbeNix.TaskFactory.Components.UI.Sources.AzureML.ViewModels
 {

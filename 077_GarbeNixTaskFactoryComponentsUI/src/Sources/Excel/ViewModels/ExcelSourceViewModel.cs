@@ -11,12 +11,9 @@ using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime;
-using GarbeNix.TaskFactory.Attributes;
 using GarbeNix.TaskFactory.Components.Sources.Excel;
-using GarbeNix.TaskFactory.UI.Framework.CompositeLayout;
-using GarbeNix.TaskFactory.Utility;
 using DataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType;
-using MetadataHelpers = GarbeNix.TaskFactory.Components.Utility.MetadataHelpers;
+using MetadataHelpers = GarbeNix.TaskFactory.MetadataHelpers;
 
 namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
 {
@@ -156,7 +153,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
         /// </summary>
         private IEnumerable<ExcelHeader> GetHeaders()
         {
-            return RegionMode == RegionMode.Region && string.IsNullOrEmpty(NamedRange) == false 
+            return RegionMode == RegionMode.NamedRange && string.IsNullOrEmpty(NamedRange) == false 
                 ? GetMetadataReader().GetHeaders(WorksheetName, NamedRange, FirstRowContainsColumnName) 
                 : GetMetadataReader().GetHeaders(WorksheetName, GetExcelRangeSettings(), FirstRowContainsColumnName);
         }
@@ -181,7 +178,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
                     return;
                 }
 
-                var namedRanges = metadataReader.GetNamedRanges(WorksheetName);
+                var namedRanges = metadataReader.GetNamedRanges();
                 // An empty result keeps the previous list, so a value loaded from metadata stays
                 // selectable.
                 if (namedRanges.Any() == false)
@@ -284,7 +281,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
 
             OutputFormat = (OutputFormatStyle)MetadataHelpers.GetCustomPropertyValueInCollection(_metaData.CustomPropertyCollection, "Output Format", 0);
 
-            RegionMode = (RegionMode)MetadataHelpers.GetCustomPropertyValueInCollection(_metaData.CustomPropertyCollection, "Region Mode", (int)RegionMode.Range);
+            RegionMode = (RegionMode)MetadataHelpers.GetCustomPropertyValueInCollection(_metaData.CustomPropertyCollection, "Region Mode", (int)RegionMode.Region);
             // The backing field is set directly. Going through the NamedRange setter would trigger
             // a preview refresh.
             _namedRange = MetadataHelpers.GetCustomPropertyValueInCollection(_metaData.CustomPropertyCollection, "Named Range", string.Empty);
@@ -338,7 +335,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
                 _regionMode = value;
                 // Switching to Region mode does not refresh the preview here. That refresh happens
                 // once a NamedRange is set.
-                if (_regionMode == RegionMode.Range)
+                if (_regionMode == RegionMode.Region)
                 {
                     RefreshPreview();
                 }
@@ -401,8 +398,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
             var connectionString = Convert.ToString(_selectedConnectionManager.Connection.AcquireConnection(null));
             // The same header list defines both the reader's columns and the table's columns, so
             // names and indexes stay aligned.
-            var sharedSettings = GetHeaders();
-            if (RegionMode == RegionMode.Region && string.IsNullOrEmpty(NamedRange) == false)
+            var sharedSettings = GetHeaders().ToList();
+            if (RegionMode == RegionMode.NamedRange && string.IsNullOrEmpty(NamedRange) == false)
             {
                 excelReader.Open(connectionString, WorksheetName, NamedRange, FirstRowContainsColumnName, sharedSettings, OutputFormat);
             }
@@ -707,8 +704,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
                 }
                 _regionModes = new List<ListItem>
                 {
-                    new ListItem("Region", RegionMode.Range),
-                    new ListItem("Named Range", RegionMode.Region)
+                    new ListItem("Region", RegionMode.Region),
+                    new ListItem("Named Range", RegionMode.NamedRange)
                 };
                 return _regionModes;
             }
@@ -1024,7 +1021,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
                 result += "You must define at least one column.\n";   
             }
 
-            if (RegionMode == RegionMode.Range)
+            if (RegionMode == RegionMode.Region)
             {
                 // -1 means "to the end". Any other end must be strictly greater than the start.
                 // For example, start 1 with end 1 fails, and start 1 with end 2 passes.
@@ -1039,7 +1036,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
                 }
             }
 
-            if (RegionMode == RegionMode.Region && string.IsNullOrEmpty(NamedRange))
+            if (RegionMode == RegionMode.NamedRange && string.IsNullOrEmpty(NamedRange))
             {
                 result += "You must choose a named range.\n";
             }

@@ -4,7 +4,6 @@ using GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels;
 using GarbeNix.TaskFactory.Components.UI.TFClasses;
 using GarbeNix.TaskFactory.Components.UI.TFControls;
 using GarbeNix.TaskFactory.Components.UI.TFControls.ViewModels;
-using GarbeNix.TaskFactory.Components.UI.TFControls.ViewModels.ConnectionManagersControlSettings;
 using IDTSComponentMetaData100 = Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSComponentMetaData100;
 
 namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.Views

@@ -11,7 +11,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Facebook.ViewModels
     using Components.Transforms.UnpackData.Unpackers;
     using GalaSoft.MvvmLight.Command;
     using Microsoft.SqlServer.Dts.Runtime.Design;
-    using Models;
+    using GarbeNix.TaskFactory.Models;
+    using ConnectionManagerWrapper = GarbeNix.TaskFactory.ConnectionManagerWrapper;
     using SocialBase;
     using DataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType;
     using GraphFacebookConnection = GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth.GraphFacebookConnection;

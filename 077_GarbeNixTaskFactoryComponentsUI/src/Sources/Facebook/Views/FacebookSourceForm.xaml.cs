@@ -12,6 +12,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Facebook.Views
     using GarbeNix.TaskFactory.Components.UI;
     using GarbeNix.TaskFactory.Components.UI.TFControls.ViewModels;
     using GarbeNix.TaskFactory.Models;
+    using ConnectionManagerWrapper = GarbeNix.TaskFactory.ConnectionManagerWrapper;
 
     using System.Collections.Generic;
 

@@ -4,7 +4,6 @@ using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 using GarbeNix.TaskFactory.CompositeFilterExtensions;
 using GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.OutputColumns;
-using GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.Windows;
 using GarbeNix.TaskFactory.FileGateway;
 using GarbeNix.TaskFactory.FileGateway.ColumnDefinitions;
 using GarbeNix.TaskFactory.FileGateway.DataReaders;
@@ -257,7 +256,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
             FilePath = MetadataHelpers.GetCustomPropertyValueInCollection(_metaData.CustomPropertyCollection, "Source File", string.Empty);
             // If the property is absent, the file type defaults to FixedFormatCsv, stored as an
             // int.
-            FileType = (FileType)MetadataHelpers.GetCustomPropertyValueInCollection(_metaData.CustomPropertyCollection, "File Type", (int)FileType.FixedFormatCsv);
+            FileType = (FileType)MetadataHelpers.GetCustomPropertyValueInCollection(_metaData.CustomPropertyCollection, "File Type", (int)FileType.Csv);
 
             var filePropertiesRules = MetadataHelpers.GetCustomPropertyValueInCollection(_metaData.CustomPropertyCollection, "File Properties Validation Rules", string.Empty);
             // An empty property gives an empty rule collection. A non-empty value must be
@@ -383,7 +382,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
         {
             switch (FileType)
             {
-                case FileType.FixedFormatCsv:
+                case FileType.Csv:
                     return "CSV Files (*.*)|*.*";
                 default:
                     return "Any Files (*.*)|*.*";
@@ -512,10 +511,10 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
 
                 _metaData.CustomPropertyCollection["Source File"].Value = FilePath;
                 _metaData.CustomPropertyCollection["File Reader Settings"].Value = SerializeFileReaderSettings(FileType, FileFormatSettings);
-                var filePropertiesRules = FilePropertiesValidationRules.GetXDocument();
+                var filePropertiesRules = FilePropertiesValidationRules.GetXDocument<GarbeNix.TaskFactory.FileGateway.FileProperties.FilePropertiesBase>();
                 _metaData.CustomPropertyCollection["File Properties Validation Rules"].Value = filePropertiesRules.ToString();
 
-                var rowValidationRules = RowValidationRules.GetXDocument();
+                var rowValidationRules = RowValidationRules.GetXDocument<GarbeNix.TaskFactory.FileGateway.DynamicCollectionWrapper<string, object>>();
                 _metaData.CustomPropertyCollection["Row Validation Rules"].Value = rowValidationRules.ToString();
                 // The enum value is written here and read back as an int cast in LoadProperties.
                 _metaData.CustomPropertyCollection["Invalid Row Disposition"].Value = InvalidRowHandlingType;
@@ -708,7 +707,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
         {
             switch (fileType)
             {
-                case FileType.FixedFormatCsv:
+                case FileType.Csv:
                     return ListToXmlSerializer.DeserializeListObject<CsvColumnDefinition>(sourceFileColumnDefinitions);
                 default:
                     return ListToXmlSerializer.DeserializeListObject<ColumnDefinition>(sourceFileColumnDefinitions);
@@ -773,7 +772,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
         {
             switch (type)
             {
-                case FileType.FixedFormatCsv:
+                case FileType.Csv:
                     {
                         // Index is read before the column is added, so with three columns present
                         // the new one gets Index 3.
@@ -810,7 +809,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
         {
             switch (type)
             {
-                case FileType.FixedFormatCsv:
+                case FileType.Csv:
                     {
                         return new CsvExternalOutputColumn();
                     }

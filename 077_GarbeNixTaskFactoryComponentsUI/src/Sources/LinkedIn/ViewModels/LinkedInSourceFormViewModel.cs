@@ -7,7 +7,6 @@ using Microsoft.SqlServer.Dts.Runtime.Design;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 using System.Collections.ObjectModel;
 using GarbeNix.TaskFactory.Components.Sources.LinkedIn;
-using GarbeNix.TaskFactory.Components.UI.Helpers;
 using GarbeNix.TaskFactory.Components.UI.Sources.SocialBase;
 using GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth;
 using GarbeNix.TaskFactory.Models;
@@ -16,7 +15,6 @@ using Microsoft.SqlServer.Dts.Runtime;
 using ConnectionManager = Microsoft.SqlServer.Dts.Runtime.ConnectionManager;
 using System.Linq;
 using System.Windows;
-using GarbeNix.TaskFactory.Components.Transforms.CustomScript.Helper;
 using GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers;
 
 namespace GarbeNix.TaskFactory.Components.UI.Sources.LinkedIn.ViewModels
@@ -35,7 +33,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.LinkedIn.ViewModels
 
         private string _endPoint = string.Empty; 
         private string _rootTokenPath = string.Empty;
-        private LinkedInSource.RootTokenTypeEnum _rootTokenType = LinkedInSource.RootTokenTypeEnum.JsonPath;
+        private LinkedInSource.RootTokenTypeEnum _rootTokenType = LinkedInSource.RootTokenTypeEnum.Object;
         private ObservableCollection<ConnectionManagerWrapper> _internalConnections;
         private ObservableCollection<OutputColumn> _outputColumns;
         private ObservableCollection<SocialEndpointParameterWithValue> _parameters;
@@ -130,12 +128,12 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.LinkedIn.ViewModels
                 _metaDataWrapper.CustomProperties,
                 "End Point",
                 string.Empty);
-            // A package with no stored root token type loads as None, not the field's JsonPath
+            // A package with no stored root token type loads as Object, the runtime's
             // default.
             _rootTokenType = this.GetValueFromProperties(
                 _metaDataWrapper.CustomProperties,
                 "Root Token Type",
-                LinkedInSource.RootTokenTypeEnum.None);
+                LinkedInSource.RootTokenTypeEnum.Object);
 
             _rootTokenPath = this.GetValueFromProperties(
                 _metaDataWrapper.CustomProperties,

@@ -15,7 +15,6 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Marketo.ViewModels
 
     using GalaSoft.MvvmLight.Command;
     using GalaSoft.MvvmLight.Messaging;
-    using GalaSoft.MvvmLight.Messaging.Messages;
 
     using Microsoft.SqlServer.Dts.Runtime.Design;
     using Microsoft.SqlServer.Dts.Runtime;
@@ -26,6 +25,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Marketo.ViewModels
     using GarbeNix.TaskFactory.Components.UI.Sources.SocialBase;
     using GarbeNix.TaskFactory.ConnectionManagers.RestConnection;
     using GarbeNix.TaskFactory.Models;
+    using ConnectionManagerWrapper = GarbeNix.TaskFactory.ConnectionManagerWrapper;
 
     /// <summary>
     /// View model for the source's settings dialog; it reads the component's custom properties and

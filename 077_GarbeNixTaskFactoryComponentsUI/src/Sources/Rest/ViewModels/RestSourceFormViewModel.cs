@@ -24,8 +24,6 @@ using System.Text.RegularExpressions;
 using GarbeNix.TaskFactory.Components.Sources.Rest;
 using GarbeNix.TaskFactory.Components.UI;
 using GarbeNix.Common.Rest;
-using GarbeNix.TaskFactory.Components.UI.Sources.Rest.Behaviors;
-using GarbeNix.TaskFactory.Components.Sources.Rest.Configuration;
 using System.Collections;
 using System.Security.Cryptography;
 using System.Windows;
@@ -34,8 +32,14 @@ using MsgBox = System.Windows.Forms.MessageBox;
 using DialogResult = System.Windows.Forms.DialogResult;
 using DataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType;
 using IServiceProvider = System.IServiceProvider;
-using GarbeNix.TaskFactory.ConnectionManagers.RestOAuthConnection;
 using MessageBoxButtons = System.Windows.Forms.MessageBoxButtons;
+using IRestConnection = GarbeNix.TaskFactory.ConnectionManagers.RestConnection.IRestConnection;
+using IUnpacker = GarbeNix.TaskFactory.Components.Transforms.UnpackData.IUnpacker;
+using ApiReturnFormat = GarbeNix.TaskFactory.ConnectionManagers.Enums.ApiReturnFormat;
+using WebRequestMethod = GarbeNix.TaskFactory.ConnectionManagers.Enums.WebRequestMethod;
+using RestConnection = GarbeNix.TaskFactory.ConnectionManagers.RestConnection.RestConnection;
+using XmlUnpacker = GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers.XmlUnpacker;
+using JsonUnpacker = GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers.JsonUnpacker;
 
 namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
 {
@@ -954,10 +958,10 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
         {
             // Then set the stuff manually, which will update the UI in the mean time
             EndPoint = endpoint.Url;
-            HttpMethod = endpoint.HttpMethod;
+            HttpMethod = (WebRequestMethod)endpoint.HttpMethod;
             // Setting the format through the property also renames the Properties step and
             // refreshes the root label.
-            ApiReturnResultsFormat = endpoint.ReturnType;
+            ApiReturnResultsFormat = (ApiReturnFormat)endpoint.ReturnType;
             OutputColumns = new ObservableCollection<OutputColumn>(endpoint.OutputColumns);
             PostData = endpoint.PostBody;
 
@@ -1137,7 +1141,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
 
                 // The pretty-printed text is only for display; unpacking below uses the raw
                 // results.
-                RawDataResults = PrettyFormatting.PrettyFormattingFactory.GetPrettyFormat(ApiReturnResultsFormat).Format(results);
+                RawDataResults = PrettyFormatting.PrettyFormattingFactory.GetPrettyFormat((PrettyFormatting.PrettyFormattingFactory.PrettyFormatTypeEnum)ApiReturnResultsFormat).Format(results);
 
                 //Setup the queries in the unpacker
                 var queries = OutputColumns.Where(y => y.ColumnMetadata != null && !string.IsNullOrEmpty(y.ColumnMetadata.ToString())).ToDictionary(x => x.Name, x => x.ColumnMetadata.ToString());
@@ -1299,6 +1303,74 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
                     }
                 }
             }
+        }
+
+        /// <summary>
+        /// Writes the settings back under the names LoadProperties reads, each output column's query as its
+        /// "Token Path", then hands the wrapper and the chosen connection manager to the view and closes.
+        /// </summary>
+        private void Save()
+        {
+            try
+            {
+                string messages = Validate();
+                if (!string.IsNullOrEmpty(messages))
+                {
+                    _dialogService.ShowMessage(messages, "Validation Failed");
+                    return;
+                }
+
+                foreach (var column in _outputColumns)
+                {
+                    SetProperty(column.Properties, "Token Path", column.ColumnMetadata);
+                }
+
+                _metaDataWrapper.Outputs.First().OutputColumns = _outputColumns;
+
+                var properties = _metaDataWrapper.CustomProperties;
+                SetProperty(properties, "End Point", _endPoint);
+                SetProperty(properties, "Root Token Path", _rootTokenPath);
+                SetProperty(properties, "Results Format", _apiReturnResultsFormat);
+                SetProperty(properties, "Result Set Cursor Token Path", _cursorResultsTokenPath);
+                SetProperty(properties, "Cursor Query String Parameter", _cursorQueryStringParameter);
+                SetProperty(properties, "Result Set Cursor Finished Value", _cursorResultsFinishedValue);
+                SetProperty(properties, "Show Advanced Settings In UI", _showAdvancedSettings);
+                SetProperty(properties, "Http Method", _httpMethod);
+                SetProperty(properties, "Post Data", _postData);
+                SetProperty(properties, "Content Type", _contentType);
+                SetProperty(properties, "Execution Timeout", _executionTimeout);
+                SetProperty(properties, "Is Cursor Url Based", _isCursorUrlBased);
+                SetProperty(properties, "Round Trip Pause In Seconds", _roundTripPauseInSeconds);
+                SetProperty(properties, "Number Of Retries", _numberOfRetries);
+                SetProperty(properties, "Authentication Results Mapping Step",
+                    AuthenticationResultsVariableMappings == null || AuthenticationResultsVariableMappings.Count == 0
+                        ? string.Empty
+                        : JsonConvert.SerializeObject(new RestExecutionMappingStep { VariableMappings = AuthenticationResultsVariableMappings.ToList() }));
+                SetProperty(properties, "Headers",
+                    ListToXmlSerializer.SerializeListObject(new List<GarbeNix.TaskFactory.ConnectionManagers.RestConnection.Header>(Headers ?? new ObservableCollection<GarbeNix.TaskFactory.ConnectionManagers.RestConnection.Header>())));
+                SetProperty(properties, "Xml Namespaces",
+                    ListToXmlSerializer.SerializeListObject(new List<XmlNamespace>(XmlNamespacesViewModel?.Namespaces ?? new ObservableCollection<XmlNamespace>())));
+
+                SelectedConnectionManager.IsSelected = true;
+                _saveMetaData(ref _metaDataWrapper, _internalConnections);
+                Close();
+            }
+            catch (Exception e)
+            {
+                _dialogService.ShowErrorMessage(e.Message, "Error Occurred");
+            }
+        }
+
+        private static void SetProperty(IList<CustomProperty> properties, string name, object value)
+        {
+            var property = properties.FirstOrDefault(x => x.Name == name);
+            if (property == null)
+            {
+                property = new CustomProperty { Name = name };
+                properties.Add(property);
+            }
+
+            property.Value = value;
         }
 
         /// <summary>

@@ -158,8 +158,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.Views
             }
             _contentLoaded = true;
 
-            // With a version number of "110" this resolves to
-            // "/GarbeNix.TaskFactory.Components110.UI;component/sources/rest/views/restsourceform.xaml".
+            // With a version number of "140" this resolves to
+            // "/GarbeNix.TaskFactory.Components140.UI;component/sources/rest/views/restsourceform.xaml".
             var resourceLocator =
                 new Uri(
                     "/GarbeNix.TaskFactory.Components" + ControlsHelper.GetVersionNumber() +

@@ -17,7 +17,6 @@ using GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers;
 using GarbeNix.TaskFactory.Components.UI.Sources.SocialBase;
 using GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth;
 using GarbeNix.TaskFactory.Models;
-using TaskFactory.DataFlowUI.Retailers;
 
 namespace GarbeNix.TaskFactory.Components.UI.Sources.Twitter.ViewModels
 {
@@ -32,7 +31,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Twitter.ViewModels
 
         private DataTable _testResults;
         private string _endPoint = string.Empty;
-        private TwitterSource.RootTokenTypeEnum _rootTokenType = TwitterSource.RootTokenTypeEnum.Data; 
+        private TwitterSource.RootTokenTypeEnum _rootTokenType = TwitterSource.RootTokenTypeEnum.Object; 
         private string _rawDataResults;
         private string _rootTokenPath = string.Empty;
         private ObservableCollection<ConnectionManagerWrapper> _internalConnections;
@@ -98,7 +97,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Twitter.ViewModels
             }
 
             _endPoint = GetValueFromProperties<string>(_metaDataWrapper.CustomProperties, "End Point", string.Empty);
-            _rootTokenType = GetValueFromProperties(_metaDataWrapper.CustomProperties, "Root Token Type", TwitterSource.RootTokenTypeEnum.Data);
+            _rootTokenType = GetValueFromProperties(_metaDataWrapper.CustomProperties, "Root Token Type", TwitterSource.RootTokenTypeEnum.Object);
             _rootTokenPath = GetValueFromProperties<string>(_metaDataWrapper.CustomProperties, "Root Token Path", string.Empty);
             _numberOfSecondsBetweenRoundTrips = GetValueFromProperties<int>(_metaDataWrapper.CustomProperties, "Number Of Seconds Between Round Trips", 0);
             var parameters = GetValueFromProperties<string>(_metaDataWrapper.CustomProperties, "End Point Parameters", string.Empty);

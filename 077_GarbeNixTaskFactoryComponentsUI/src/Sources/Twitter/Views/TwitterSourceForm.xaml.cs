@@ -11,7 +11,6 @@ using GarbeNix.TaskFactory.Components.UI.Sources.Twitter.ViewModels;
 using GarbeNix.TaskFactory.Components.UI.TFClasses;
 using GarbeNix.TaskFactory.Components.UI.TFControls.ViewModels;
 using GarbeNix.TaskFactory.Models;
-using TaskFactoryDialogService;
 using ConnectionManagerWrapper = GarbeNix.TaskFactory.ConnectionManagerWrapper;
 using System.IO;
 using Microsoft.Win32;
@@ -84,7 +83,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Twitter.Views
             var resourceLocator = new Uri(
                 "/GarbeNix.TaskFactory.Components" + ControlsHelper.GetVersionNumber() +
                 ".UI;component/sources/twitter/views/twittersourceform.xaml", UriKind.Relative);
-            Application.LoadComponent(this, resourceLocator);
+            System.Windows.Application.LoadComponent(this, resourceLocator);
         }
 
         /// <summary>

@@ -98,7 +98,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.PackData.ViewModels
         /// </summary>
         private void Ok()
         {
-            Messenger.Default.Send(new TemplateCreateOptionsDefinedMessage(PackDataTransform.TemplateTypeEnum.DelimitedTemplate, Options));
+            Messenger.Default.Send(new TemplateCreateOptionsDefinedMessage(PackDataTransform.TemplateTypeEnum.Delimited, Options));
             Close();
         }
 

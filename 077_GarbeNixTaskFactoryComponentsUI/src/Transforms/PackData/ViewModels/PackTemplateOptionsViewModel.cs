@@ -34,10 +34,10 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.PackData.ViewModels
         {
             switch (type)
             {
-                case PackDataTransform.TemplateTypeEnum.DelimitedTemplate:
+                case PackDataTransform.TemplateTypeEnum.Delimited:
                     return new PackDelimitedControlViewModel();
 
-                case PackDataTransform.TemplateTypeEnum.XmlTemplate:
+                case PackDataTransform.TemplateTypeEnum.Xml:
                     return new PackXmlControlViewModel();
 
                 default:

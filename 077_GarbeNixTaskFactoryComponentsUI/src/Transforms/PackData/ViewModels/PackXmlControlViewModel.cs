@@ -62,7 +62,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.PackData.ViewModels
         /// </summary>
         private void Ok()
         {
-            Messenger.Default.Send(new TemplateCreateOptionsDefinedMessage(PackDataTransform.TemplateTypeEnum.XmlTemplate, Options));
+            Messenger.Default.Send(new TemplateCreateOptionsDefinedMessage(PackDataTransform.TemplateTypeEnum.Xml, Options));
             Close();
         }
 

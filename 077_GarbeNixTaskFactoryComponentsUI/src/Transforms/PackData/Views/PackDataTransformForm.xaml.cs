@@ -83,7 +83,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.PackData.Views
 			// The assembly name carries the version number, so the pack URI is built at run time
 			// rather than left to generated code.
 			var resourceLocator = new Uri("/GarbeNix.TaskFactory.Components" + ControlsHelper.GetVersionNumber() + ".UI;component/transforms/packdata/views/packdatatransformform.xaml", UriKind.Relative);
-			Application.LoadComponent(this, resourceLocator);
+			System.Windows.Application.LoadComponent(this, resourceLocator);
 		}
 
 		/// <summary>
@@ -104,9 +104,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.PackData.Views
 						var xmlControl = new PackXmlControlView();
 						xmlControl.ShowDialog();
 						break;
-					case PackDataTransform.TemplateTypeEnum.Custom:
-						//switch off this template option, we are sending back some custom options (none exist)
-						Messenger.Default.Send(new TemplateCreateOptionsDefinedMessage(PackDataTransform.TemplateTypeEnum.Custom, new Dictionary<string, object>()));
+					case PackDataTransform.TemplateTypeEnum.Json:
+						// Json has no options dialog: empty options are sent back
+						Messenger.Default.Send(new TemplateCreateOptionsDefinedMessage(PackDataTransform.TemplateTypeEnum.Json, new Dictionary<string, object>()));
 						break;
 				}
 			}
@@ -192,11 +192,11 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.PackData.Views
 							return;
 
 						StringBuilder sb = new StringBuilder();
-						var item = tree.SelectedItem as Models.Input;
+						var item = tree.SelectedItem as GarbeNix.TaskFactory.Models.Input;
 						if (item == null)
 						{
 							//Model may be a column
-							var inputColumn = tree.SelectedItem as Models.InputColumn;
+							var inputColumn = tree.SelectedItem as GarbeNix.TaskFactory.Models.InputColumn;
 							if (inputColumn == null)
 								return;
 

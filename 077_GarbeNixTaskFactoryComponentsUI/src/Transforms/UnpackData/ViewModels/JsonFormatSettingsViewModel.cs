@@ -16,7 +16,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
     using System.Diagnostics.CodeAnalysis;
     using System.Globalization;
     using System.Windows.Forms;
-    using GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers.JsonUnpacker;
+    using static GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers.JsonUnpacker;
 
     /// <summary>
     /// View model behind the JSON settings screen; it edits the unpacked output (index 1 of the
@@ -142,7 +142,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
             // The returned property's Value is set as well, so an already existing property gets
             // the new path too.
             MetadataHelpers.CreateCustomPropertyInCollection(_unpackedOutput.CustomPropertyCollection,
-                "Root Token Path", "Root Token Path", _rootTokenPath, string.Empty).Value = _rootTokenPath;
+                "Root Token Path", "Root Token Path", _rootTokenPath, string.Empty, false).Value = _rootTokenPath;
 
             SaveOutputColumns();
         }

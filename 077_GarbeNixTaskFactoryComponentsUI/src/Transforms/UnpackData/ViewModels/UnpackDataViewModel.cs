@@ -10,7 +10,6 @@ using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 using GarbeNix.TaskFactory.Components.Transforms.UnpackData;
 using GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers;
 using GarbeNix.TaskFactory.Models;
-using GarbeNix.TaskFactory.UI.Helpers;
 using System.Linq;
 using System.Windows.Input;
 
@@ -707,7 +706,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
             // FindOutputByLineageIDProperty reads back.
             outputColumn.CustomPropertyCollection.RemoveAll();
 
-            var customProperty = MetadataHelpers.CreateCustomPropertyInCollection(outputColumn.CustomPropertyCollection, "Input Column Lineage Id", "Input Column Lineage Id", string.Format("#{0}", column.LineageID), string.Empty);
+            var customProperty = MetadataHelpers.CreateCustomPropertyInCollection(outputColumn.CustomPropertyCollection, "Input Column Lineage Id", "Input Column Lineage Id", string.Format("#{0}", column.LineageID), string.Empty, false);
             // ContainsID marks the value as holding a lineage ID, which lets the pipeline remap
             // the "#" reference when IDs change.
             customProperty.ContainsID = true;
@@ -717,7 +716,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
         {
             var virtualInputColumn = virtualInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(PackedDataColumn.LineageID);
             var inputColumn = _designTimeComponent.SetUsageType(input.ID, virtualInput, virtualInputColumn.LineageID, DTSUsageType.UT_READONLY);
-            MetadataHelpers.CreateCustomPropertyInCollection(inputColumn.CustomPropertyCollection, "Is Packed Data Column", "Is Packed Data Column", true, string.Empty);
+            MetadataHelpers.CreateCustomPropertyInCollection(inputColumn.CustomPropertyCollection, "Is Packed Data Column", "Is Packed Data Column", true, string.Empty, false);
         }
 
         private void ClearCurrentPackedColumn(IDTSInput100 input)

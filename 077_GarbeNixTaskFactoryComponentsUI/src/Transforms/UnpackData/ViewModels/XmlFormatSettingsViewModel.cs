@@ -17,7 +17,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
     using System.Diagnostics.CodeAnalysis;
     using System.Globalization;
     using System.Windows.Forms;
-    using GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers.JsonUnpacker;
+    using static GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers.JsonUnpacker;
 
     /// <summary>
     /// View model behind the XML settings screen; it edits the root XPath query, the namespaces and
@@ -169,11 +169,11 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
             }
 
             MetadataHelpers.CreateCustomPropertyInCollection(_unpackedOutput.CustomPropertyCollection,
-                "Root XPath Query", "Root XPath Query", _rootXPathQuery, string.Empty).Value = _rootXPathQuery;
+                "Root XPath Query", "Root XPath Query", _rootXPathQuery, string.Empty, false).Value = _rootXPathQuery;
 
             // The namespaces are written back in the same serialized form the constructor reads.
             MetadataHelpers.CreateCustomPropertyInCollection(_unpackedOutput.CustomPropertyCollection,
-                "Xml Namespaces", "Xml Namespaces", string.Empty, string.Empty)
+                "Xml Namespaces", "Xml Namespaces", string.Empty, string.Empty, false)
                 .Value =
                 ListToXmlSerializer.SerializeListObject(XmlNamespacesViewModel.Namespaces.ToList());
 

@@ -7,9 +7,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.PackData.ViewModels
     using GalaSoft.MvvmLight.Messaging;
     using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
     using Microsoft.SqlServer.Dts.Runtime.Wrapper;
-    using Models;
+    using GarbeNix.TaskFactory.Models;
     using GarbeNix.TaskFactory.Components.Transforms.PackData;
-    using GarbeNix.TaskFactory.Components.UI.Converters;
     using GarbeNix.TaskFactory.Components.UI.Transforms.PackData.Messages;
     using GarbeNix.TaskFactory.Components.UI.Transforms.PackData.TemplateGenerators;
     using System;

@@ -53,7 +53,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification
             // steps below must follow it.
             this.InitializeComponent();
 
-            this.ComponentLevel = ComponentLevelEnum.AddressVerificationTransform;
+            this.ComponentLevel = ComponentLevelEnum.Professional;
             this.HelpId = "taskfactory-help-addressverificationtransform";
 
             // The footer gets its own view model holding this window, separate from the form's

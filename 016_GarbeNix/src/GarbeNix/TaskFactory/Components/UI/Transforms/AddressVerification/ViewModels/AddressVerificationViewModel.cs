@@ -92,9 +92,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
                 int.TryParse(MetadataHelpers.GetCustomPropertyValueInCollection<string>(metaData.CustomPropertyCollection, "State Source Column", "-1").Replace("#", ""), out stateLineageId);
                 int.TryParse(MetadataHelpers.GetCustomPropertyValueInCollection<string>(metaData.CustomPropertyCollection, "Zip Source Column", "-1").Replace("#", ""), out zipCodeLineageId);
 
-                // The value is stored as an int and cast to the enum, falling back to PassThrough
+                // The value is stored as an int and cast to the enum, falling back to the runtime's default
                 // when the property is absent.
-                unverifiedAddressBehavior = (UnverifiedAddressBehavior) MetadataHelpers.GetCustomPropertyValueInCollection<int>(metaData.CustomPropertyCollection, "Unverifiable Address Behavior", (int) UnverifiedAddressBehavior.PassThrough);
+                unverifiedAddressBehavior = (UnverifiedAddressBehavior) MetadataHelpers.GetCustomPropertyValueInCollection<int>(metaData.CustomPropertyCollection, "Unverifiable Address Behavior", (int) UnverifiedAddressBehavior.RedirectUnverifiedToUnverifiedOutput);
 
                 verificationOutputColumns = new ObservableCollection<VerificationOutputColumn>(GetOutputColumns());
 
@@ -194,12 +194,13 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
             // skipped, so each address field appears once. The filter is evaluated lazily while
             // items are added, so a name listed twice here, such as "City", produces only its
             // first entry.
-            foreach (var cacheColumn in cacheColumns.Where(cacheColumn => outputColumns.FirstOrDefault(c => c.AddressColumnName == cacheColumn.Item1) == null))
+            var existingColumns = outputColumns;
+            foreach (var cacheColumn in cacheColumns.Where(cacheColumn => existingColumns.FirstOrDefault(c => c.AddressColumnName == cacheColumn.Item1) == null))
             {
-                // Cache columns start as Ignore with precision, scale, code page and id all 0. An
+                // Cache columns start as DoNotOutput with precision, scale, code page and id all 0. An
                 // id of 0 marks a column that has no metadata column behind it yet.
                 outputColumns.Add(new VerificationOutputColumn(cacheColumn.Item1,
-                    ColumnBehavior.Ignore, cacheColumn.Item1, cacheColumn.Item3, cacheColumn.Item2, 0, 0, 0, 0));
+                    ColumnBehavior.DoNotOutput, cacheColumn.Item1, cacheColumn.Item3, cacheColumn.Item2, 0, 0, 0, 0));
             }
         }
 
@@ -262,7 +263,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
                 if (MetadataHelpers.DoesPropertyHaveValue(inputAddressColumn))
                 {
                     var addColumn = new VerificationOutputColumn(inputAddressColumn.Value.ToString(),
-                        ColumnBehavior.PassThrough, column.Name, column.DataType, column.Length,
+                        ColumnBehavior.ReplaceColumn, column.Name, column.DataType, column.Length,
                         column.Precision, column.Scale, column.CodePage, column.ID)
                     {
                         LineageId = column.LineageID
@@ -283,7 +284,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
                 }
 
                 var column = new VerificationOutputColumn(addressColumnName.Value.ToString(),
-                    ColumnBehavior.Add, outputColumn.Name, outputColumn.DataType, outputColumn.Length,
+                    ColumnBehavior.AddNewColumn, outputColumn.Name, outputColumn.DataType, outputColumn.Length,
                     outputColumn.Precision, outputColumn.Scale, outputColumn.CodePage, outputColumn.ID);
                 outputColumns.Add(column);
             }
@@ -694,7 +695,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
                 #region Check/Set the Output Columns
 
                 // This must run after the source columns are set to read-only above. The
-                // PassThrough branch looks up input columns by name, and that lookup only finds
+                // ReplaceColumn branch looks up input columns by name, and that lookup only finds
                 // columns already added to the input. A name that cannot be found throws, and
                 // Save's catch shows the error.
                 UpdateMetaDataColumnsToReflectUserConfig();
@@ -724,7 +725,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
             foreach (IDTSInputColumn100 column in metaData.InputCollection[0].InputColumnCollection)
             {
                 // Every custom property on every input column is cleared here, not only
-                // AddressDataColumn. The PassThrough branch below writes back AddressDataColumn
+                // AddressDataColumn. The ReplaceColumn branch below writes back AddressDataColumn
                 // for the columns still in use, so the input side ends up holding only the current
                 // mappings.
                 column.CustomPropertyCollection.RemoveAll(); //using the ForEach here doesn't work because it is a collection is a pipeline wrapper.
@@ -733,7 +734,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
             foreach (var outputColumn in VerificationOutputColumns)
             {
                 var inputColumn = MetadataHelpers.GetOutputColumnById(metaData.OutputCollection[0].OutputColumnCollection, outputColumn.Id);
-                if (outputColumn.Behavior == ColumnBehavior.PassThrough) //this block will take care of the passed through address columns
+                if (outputColumn.Behavior == ColumnBehavior.ReplaceColumn) //this block will take care of the passed through address columns
                 {
                     if (inputColumn != null) //If we previously added the column and had selected "ADD", remove it and map the input to the output
                     {
@@ -752,11 +753,11 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
                     addressDataColumnProperty.Value = outputColumn.AddressColumnName;
 
                     // The id now refers to the input column, so the next launch rebuilds this row
-                    // as PassThrough from the input side rather than from the output collection.
+                    // as ReplaceColumn from the input side rather than from the output collection.
                     outputColumn.Id = mappedColumn.ID; //update the output columns id to reflect the lineage/ID of the column so we can remove it in the next time the UI is launched if reflecting the user's choices
                 }
 
-                if (outputColumn.Behavior == ColumnBehavior.Add)
+                if (outputColumn.Behavior == ColumnBehavior.AddNewColumn)
                 {
                     if (inputColumn == null) //If the output column does not exist - create the column and set its' properties.
                     {
@@ -772,7 +773,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
 
                         IDTSCustomProperty100 keyColumnProperty = addedOutputColumn.CustomPropertyCollection.New();
                         keyColumnProperty.Name = "ColumnBehavior";
-                        keyColumnProperty.Value = ColumnBehavior.Add;
+                        keyColumnProperty.Value = ColumnBehavior.AddNewColumn;
                         // The type converter lets the stored value be read back as ColumnBehavior
                         // rather than as a bare integer.
                         keyColumnProperty.TypeConverter = typeof(ColumnBehavior).AssemblyQualifiedName;
@@ -812,9 +813,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
                     }
                 }
 
-                // Ignore only removes a column that already exists in the output. Cache rows that
+                // DoNotOutput only removes a column that already exists in the output. Cache rows that
                 // were never added have nothing to remove.
-                if (outputColumn.Behavior == ColumnBehavior.Ignore) //if the oputput column is to be ignored, delete it from the metadata
+                if (outputColumn.Behavior == ColumnBehavior.DoNotOutput) //if the oputput column is to be ignored, delete it from the metadata
                 {
                     if (inputColumn != null) //If we previously added the column and had selected "ADD", remove it
                     {

@@ -1,0 +1,114 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Windows.Forms;
+using GarbeNix.TaskFactory.Components.Sources.Rest;
+using GarbeNix.TaskFactory.Components.Transforms.UnpackData;
+using GarbeNix.TaskFactory.Components.UI;
+using GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels;
+using GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels;
+using GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager;
+using GarbeNix.TaskFactory.Models;
+using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
+using Microsoft.SqlServer.Dts.Runtime;
+using Microsoft.SqlServer.Dts.Runtime.Wrapper;
+using Xunit;
+
+namespace GarbeNix.TaskFactory.Components.UI.Tests
+{
+    /// <summary>
+    /// The editors' view models over a component the pipeline stand-in creates, as the designer hands it to the
+    /// editor; no window is opened.
+    /// </summary>
+    public class EditorViewModelTests
+    {
+        private static IDTSComponentMetaData100 NewComponent(Type componentType)
+        {
+            var component = new MainPipeClass().ComponentMetaDataCollection.New();
+            component.ComponentClassID = componentType.AssemblyQualifiedName;
+            component.Instantiate().ProvideComponentProperties();
+            return component;
+        }
+
+        private static string Property(IEnumerable<CustomProperty> properties, string name)
+        {
+            return (string)properties.First(p => p.Name == name).Value;
+        }
+
+        private class Dialogs : ITfDialogService
+        {
+            public readonly List<string> Messages = new List<string>();
+            public DialogResult ShowMessage(string message, string title) { Messages.Add(title + ": " + message); return DialogResult.OK; }
+            public DialogResult ShowMessage(string message, string title, MessageBoxButtons buttons) => ShowMessage(message, title);
+            public void ShowErrorMessage(string message, string title) => ShowMessage(message, title);
+            public string OpenFileDialog(string filter, string initialDirectory, bool checkIfFileExists = true) => string.Empty;
+        }
+
+        private class Services : IServiceProvider
+        {
+            public object GetService(Type serviceType) => null;
+        }
+
+        private static RestSourceFormViewModel RestEditor(IMetaDataWrapper wrapper, Dialogs dialogs, List<IMetaDataWrapper> saved, out ConnectionManager connection)
+        {
+            // Made by its class name: the stand-in's look-up by connection type also reads the editors' WPF types,
+            // which don't load under Mono. The designer's creation name is the connection type.
+            connection = new Package().Connections.Add(typeof(RestConnectionManager).AssemblyQualifiedName);
+            var manager = new ConnectionManagerWrapper(connection) { CreationName = "RestConnectionManagerTF" };
+            return new RestSourceFormViewModel(wrapper, new Services(), dialogs, new[] { manager },
+                new VariablesWrapper(), (ref IMetaDataWrapper w, IEnumerable<ConnectionManagerWrapper> c) => saved.Add(w));
+        }
+
+        [Fact]
+        public void RestSourceEditorLoadsTheEndPointAndSavesTheChangedOne()
+        {
+            var component = NewComponent(typeof(RestSource));
+            component.CustomPropertyCollection.Cast<IDTSCustomProperty100>().First(p => p.Name == "End Point").Value = "http://127.0.0.1/orders";
+            var wrapper = new MetaDataWrapper(component);
+            var saved = new List<IMetaDataWrapper>();
+            var editor = RestEditor(wrapper, new Dialogs(), saved, out var connection);
+            Assert.Equal("http://127.0.0.1/orders", editor.EndPoint);
+
+            editor.EndPoint = "http://127.0.0.1/customers";
+            editor.SelectedConnectionManager = editor.ConnectionManagers.First(c => c.ID == connection.ID);
+            editor.OutputColumns.Add(new OutputColumn { Name = "Id", DataType = DataType.DT_I4, ColumnMetadata = "id" });
+            editor.SaveCommand.Execute(null);
+
+            Assert.Same(wrapper, saved.Single());
+            Assert.Equal("http://127.0.0.1/customers", Property(wrapper.CustomProperties, "End Point"));
+            Assert.Equal("id", Property(wrapper.Outputs.First().OutputColumns.Single().Properties, "Token Path"));
+        }
+
+        [Fact]
+        public void RestSourceEditorRefusesToSaveAnEmptyEndPoint()
+        {
+            var saved = new List<IMetaDataWrapper>();
+            var dialogs = new Dialogs();
+            var editor = RestEditor(new MetaDataWrapper(NewComponent(typeof(RestSource))), dialogs, saved, out var connection);
+            editor.SelectedConnectionManager = editor.ConnectionManagers.First(c => c.ID == connection.ID);
+            editor.OutputColumns.Add(new OutputColumn { Name = "Id", DataType = DataType.DT_I4, ColumnMetadata = "id" });
+
+            editor.SaveCommand.Execute(null);
+
+            Assert.Empty(saved);
+            Assert.Contains("Validation Failed: API Endpoint cannot be empty.", dialogs.Messages.Single());
+        }
+
+        [Fact]
+        public void DelimitedUnpackSettingsLoadAndSaveTheColumnDelimiter()
+        {
+            var component = NewComponent(typeof(UnpackDataTransform));
+            var unpacked = component.OutputCollection[1];
+            var delimiter = unpacked.CustomPropertyCollection.New();
+            delimiter.Name = "Column Delimiter";
+            delimiter.Value = ";";
+            var settings = new DelimitedFormatSettingsViewModel(component, new Dialogs(), 1);
+            Assert.Equal(";", settings.ColumnDelimiter);
+
+            settings.ColumnDelimiter = "|";
+            settings.Save();
+
+            Assert.Equal("|", unpacked.CustomPropertyCollection.Cast<IDTSCustomProperty100>().Single(p => p.Name == "Column Delimiter").Value);
+        }
+    }
+}
