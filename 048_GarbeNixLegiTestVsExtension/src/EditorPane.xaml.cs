@@ -7,7 +7,8 @@ using System.Diagnostics.CodeAnalysis;
 using System.Globalization;
 using System.IO;
 using System.Linq;
-using System.Management.Instrumentation;
+// Mono's System.Core has no System.Management.Instrumentation.InstanceNotFoundException.
+using InstanceNotFoundException = System.InvalidOperationException;
 using System.Runtime.InteropServices;
 using System.Windows;
 using EnvDTE;
@@ -25,6 +26,7 @@ using GarbeNix.LegiTest.VsExtension.Messages;
 using GarbeNix.LegiTest.VsExtension.Helper;
 using GarbeNix.LegiTest.VsExtension.Views;
 using IDataObject = Microsoft.VisualStudio.OLE.Interop.IDataObject;
+using SelectionContainer = Microsoft.VisualStudio.Shell.SelectionContainer;
 
 namespace GarbeNix.LegiTest.VsExtension
 {
@@ -117,7 +119,7 @@ namespace GarbeNix.LegiTest.VsExtension
 			_testSuiteDesigner.GotFocus += OnGotFocus;
 			_testSuiteDesigner.InstantiableComponentSelectionChanged += OnEditableElementEditableElementSelectionChanged;
 			_testSuiteDesigner.TestSuiteChanged += this.OnTestSuiteChanged;
-			_testSuiteDesigner.RunTestSuiteTests += this.OnRunTestSuiteTests;
+			_testSuiteDesigner.RunTestSuiteTests += OnRunTestSuiteTests;
 
 			Messenger.Default.Register<ShowToolboxMessage>(this, OnShowToolbox);
 
@@ -429,12 +431,12 @@ namespace GarbeNix.LegiTest.VsExtension
 
 			if (menuCommandService != null)
 			{
-				this.AddCommand(menuCommandService, VSConstants.GUID_VSStandardCommandSet97, (int)VSConstants.VSStd97CmdID.Undo, OnUndo, OnQueryUndo);
-				this.AddCommand(menuCommandService, VSConstants.GUID_VSStandardCommandSet97, (int)VSConstants.VSStd97CmdID.Redo, OnRedo, OnQueryRedo);
-				this.AddCommand(menuCommandService, VSConstants.GUID_VSStandardCommandSet97, (int)VSConstants.VSStd97CmdID.PasteNextTBXCBItem, OnPasteNextTbxcbItem, OnQueryPasteNextTbxcbItem);
+				AddCommand(menuCommandService, VSConstants.GUID_VSStandardCommandSet97, (int)VSConstants.VSStd97CmdID.Undo, OnUndo, OnQueryUndo);
+				AddCommand(menuCommandService, VSConstants.GUID_VSStandardCommandSet97, (int)VSConstants.VSStd97CmdID.Redo, OnRedo, OnQueryRedo);
+				AddCommand(menuCommandService, VSConstants.GUID_VSStandardCommandSet97, (int)VSConstants.VSStd97CmdID.PasteNextTBXCBItem, OnPasteNextTbxcbItem, OnQueryPasteNextTbxcbItem);
 
-				this.AddCommand(menuCommandService, VSConstants.GUID_VSStandardCommandSet97, (int)VSConstants.VSStd97CmdID.UndoMultiple, OnUndo, OnQueryUndo);
-				this.AddCommand(menuCommandService, VSConstants.GUID_VSStandardCommandSet97, (int)VSConstants.VSStd97CmdID.RedoMultiple, OnRedo, OnQueryRedo);
+				AddCommand(menuCommandService, VSConstants.GUID_VSStandardCommandSet97, (int)VSConstants.VSStd97CmdID.MultiLevelUndo, OnUndo, OnQueryUndo);
+				AddCommand(menuCommandService, VSConstants.GUID_VSStandardCommandSet97, (int)VSConstants.VSStd97CmdID.MultiLevelRedo, OnRedo, OnQueryRedo);
 			}
 		}
 
@@ -810,7 +812,7 @@ namespace GarbeNix.LegiTest.VsExtension
 			this._testSuiteDesigner.GotFocus -= this.OnGotFocus;
 			this._testSuiteDesigner.InstantiableComponentSelectionChanged -= this.OnEditableElementEditableElementSelectionChanged;
 			this._testSuiteDesigner.TestSuiteChanged -= this.OnTestSuiteChanged;
-			this._testSuiteDesigner.RunTestSuiteTests -= this.OnRunTestSuiteTests;
+			this._testSuiteDesigner.RunTestSuiteTests -= OnRunTestSuiteTests;
 			this.UnsetToolWindowContent();
 			return VSConstants.S_OK;
 		}

@@ -19,7 +19,6 @@ using GarbeNix.LegiTest.Core.Options;
 using GarbeNix.LegiTest.Core.Schema;
 using GarbeNix.LegiTest.VsExtension.Helper;
 using GarbeNix.LegiTest.VsExtension.Messages;
-using GarbeNix.LegiTest.VsExtension.Options;
 using GarbeNix.LegiTest.VsExtension.Views;
 using Telerik.Windows.Controls.Navigation;
 using Task = System.Threading.Tasks.Task;
@@ -90,25 +89,25 @@ namespace GarbeNix.LegiTest.VsExtension
             var dte = automationObject as DTE;
             if (dte == null)
             {
-                return TestFrameworkType.Mstest;
+                return TestFrameworkType.MSTest;
             }
 
             var projects = dte.ActiveSolutionProjects as Array;
             if (projects == null || projects.Length <= 0)
             {
-                return TestFrameworkType.Mstest;
+                return TestFrameworkType.MSTest;
             }
 
             var project = projects.GetValue(0) as Project;
             if (project == null)
             {
-                return TestFrameworkType.Mstest;
+                return TestFrameworkType.MSTest;
             }
 
             var existingLegiTestSuiteProjectItem = project.ProjectItems.OfType<ProjectItem>().FirstOrDefault(IsLegiTestSuite);
             if (existingLegiTestSuiteProjectItem == null)
             {
-                return TestFrameworkType.Mstest;
+                return TestFrameworkType.MSTest;
             }
 
             var existingTestSuite = new TestSuite();

@@ -103,12 +103,12 @@ namespace GarbeNix.LegiTest.VsExtension
 
         private static void OnSortCategorically(object sender, EventArgs e)
         {
-            OnSortItems(SortKind.Categories);
+            OnSortItems(SortKind.Categorically);
         }
 
         private static void OnSortAlphabetically(object sender, EventArgs e)
         {
-            OnSortItems(SortKind.Alphabetical);
+            OnSortItems(SortKind.Alphabetically);
         }
 
         private static void OnSortItems(SortKind sortKind)

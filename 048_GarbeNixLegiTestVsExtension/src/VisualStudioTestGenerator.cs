@@ -153,7 +153,7 @@ namespace GarbeNix.LegiTest.VsExtension
             targetFolder.Refresh();
             List<string> list = ((IEnumerable<FileInfo>)targetFolder.EnumerateFiles("*.*", SearchOption.TopDirectoryOnly)).Select<FileInfo, string>((Func<FileInfo, string>)(x => x.FullName)).ToList<string>();
             LogMessage(this._loggers, GenerationLogMessageLevel.Info, GarbeNix.LegiTest.VsExtension.Resources.VisualStudioTestGenerator_GenerateTestOutput_Adding_files_to_project___);
-            VsHierarchyHelper.AddFilesToProject(hierarchy, destinationFolderName, (IEnumerable<string>)list, Constants.GroupableFileExtensions, true);
+            VsHierarchyHelper.AddFilesToProject(hierarchy, destinationFolderName, list, Constants.GroupableFileExtensions, true);
             LogMessage(this._loggers, GenerationLogMessageLevel.Info, GarbeNix.LegiTest.VsExtension.Resources.VisualStudioTestGenerator_GenerateTestOutput_Adding_references_to_project___);
             VsHierarchyHelper.AddReferencesToProject(hierarchy, target.ReferencedAssemblies);
             // The temporary folder is removed only after its files have been added to the project.

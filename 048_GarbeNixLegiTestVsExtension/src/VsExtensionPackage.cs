@@ -9,6 +9,7 @@ using System.Runtime.InteropServices;
 using EnvDTE;
 using EnvDTE80;
 using GalaSoft.MvvmLight.Messaging;
+using log4net;
 using Microsoft.VisualStudio;
 using Microsoft.VisualStudio.OLE.Interop;
 using Microsoft.VisualStudio.Shell;
@@ -176,7 +177,7 @@ namespace GarbeNix.LegiTest.VsExtension
         /// <summary>Gets the active project.</summary>
         /// <param name="dte">The DTE.</param>
         /// <returns></returns>
-        private static Project GetActiveProject(_DTE dte)
+        private static Project GetActiveProject(DTE dte)
         {
             if (dte == null)
             {
@@ -417,6 +418,82 @@ namespace GarbeNix.LegiTest.VsExtension
         #endregion
 
         #region Package Members
+
+        /// <summary>
+        /// Runs when Visual Studio loads the package: reads the licence without prompting, wires the
+        /// menu commands (ids in LegiTestPackageCommands and GarbeNixCommands), registers the
+        /// .legitest editor, the find windows, the build watcher and rename handling, and registers
+        /// the custom tool.
+        /// </summary>
+        protected override void Initialize()
+        {
+            base.Initialize();
+            try
+            {
+                CheckLicense(true);
+            }
+            catch (InvalidOperationException exc)
+            {
+                // A licence manager that cannot start leaves the package unlicensed; each command
+                // that needs the licence meets the check again.
+                LogManager.GetLogger("VsExtensionPackage").Error("The license could not be read", exc);
+            }
+
+            var commandService = GetService(typeof(IMenuCommandService)) as OleMenuCommandService;
+            if (commandService != null)
+            {
+                var commands = LegiTestExtensionGuids.PackageCommands;
+                AddCommand(commandService, commands, LegiTestPackageCommands.RunAllTests, RunAllTestsCallback, null);
+                AddCommand(commandService, commands, LegiTestPackageCommands.ShowToolbox, ShowTestSuiteComponentsToolWindow, null);
+                AddCommand(commandService, commands, LegiTestPackageCommands.ShowToolboxMenu, ShowTestSuiteComponentsToolWindow, null);
+                AddCommand(commandService, commands, LegiTestPackageCommands.ShowElementEditor, ShowElementEditorToolWindow, null);
+                AddCommand(commandService, commands, LegiTestPackageCommands.PurchaseLegiTest, ShowPurchaseLegiTestBrowserWindow, null);
+                AddCommand(commandService, commands, LegiTestPackageCommands.AddLegiTestSuiteProjectNodeContextMenu, AddSuite, AddSuiteMenuItemOnBeforeQueryStatus);
+                AddCommand(commandService, commands, LegiTestPackageCommands.AddLegiTestSuiteProjectMenu, AddSuite, AddSuiteMenuItemOnBeforeQueryStatus);
+                AddCommand(commandService, commands, LegiTestPackageCommands.PublishLegiTestProject, PublishProject, PublishProjectMenuItemOnBeforeQueryStatus);
+                AddCommand(commandService, GarbeNixGuids.TopMenuCommandSet, GarbeNixCommands.RegisterTopMenu, RegisterCallback, null);
+            }
+
+            RegisterEditorFactory(new EditorFactory(this));
+            Messenger.Default.Register<ShowUsagesWindowMessage>(this, ShowUsagesWindow);
+            Messenger.Default.Register<ShowSourcesWindowMessage>(this, ShowSourcesWindow);
+
+            _solutionBuildManager = GetService(typeof(SVsSolutionBuildManager)) as IVsSolutionBuildManager2;
+            if (_solutionBuildManager != null)
+            {
+                _buildEventWatcher = new BuildEventWatcher(this);
+                _solutionBuildManager.AdviseUpdateSolutionEvents(_buildEventWatcher, out _updateSolutionEventsCookie);
+            }
+
+            // The events object is kept in a field; a collected one stops raising its events.
+            var events = (GetService(typeof(DTE)) as DTE)?.Events as Events2;
+            if (events != null)
+            {
+                _projectItemsEvents = events.ProjectItemsEvents;
+                _projectItemsEvents.ItemRenamed += OnItemRenamed;
+            }
+
+            try
+            {
+                ExecuteCustomToolRegistration();
+            }
+            catch (System.ComponentModel.Win32Exception exc)
+            {
+                // Without the registration tool beside the package the custom tool stays
+                // unregistered; the package works on.
+                LogManager.GetLogger("VsExtensionPackage").Error("The custom tool could not be registered", exc);
+            }
+        }
+
+        private static void AddCommand(OleMenuCommandService commandService, Guid commandSet, int commandId, EventHandler invoke, EventHandler beforeQueryStatus)
+        {
+            var command = new OleMenuCommand(invoke, new CommandID(commandSet, commandId));
+            if (beforeQueryStatus != null)
+            {
+                command.BeforeQueryStatus += beforeQueryStatus;
+            }
+            commandService.AddCommand(command);
+        }
 
         /// <param name="disposing">true if called from Dispose</param>
         protected override void Dispose(bool disposing)

@@ -6,9 +6,10 @@ namespace GarbeNix.LegiTest.VsExtension
     using System.Globalization;
     using System.IO;
     using System.Linq;
-    using System.Management.Instrumentation;
+    // Mono's System.Core has no System.Management.Instrumentation.InstanceNotFoundException.
+    using InstanceNotFoundException = System.InvalidOperationException;
     using System.Runtime.InteropServices;
-    using Common.Helper;
+    using GarbeNix.Common.Helper;
     using Contracts.Generation;
     using EnvDTE;
     using Helper;
@@ -435,7 +436,7 @@ namespace GarbeNix.LegiTest.VsExtension
 
         [SuppressMessage("Microsoft.Naming", "CA2204:Literals should be spelled correctly", MessageId = "EnvDTE", Justification = "Is correct")]
         [SuppressMessage("Microsoft.Design", "CA1031:DoNotCatchGeneralExceptionTypes", Justification = "External exception types unknown")]
-        private static Project GetProject(string projectFilepath, EnvDTE._DTE dte)
+        private static Project GetProject(string projectFilepath, EnvDTE.DTE dte)
         {
             // Only top-level projects of the solution are searched; a solution without projects
             // gives an empty sequence, which leads to the exception below.

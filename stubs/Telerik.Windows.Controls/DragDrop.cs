@@ -29,6 +29,9 @@ namespace Telerik.Windows.DragDrop.Behaviors
     public class ListBoxDragDropBehavior
     {
         public bool AllowReorder { get; set; }
+        /// <summary>The type of item the list takes; drops of other items are refused by derived behaviours.</summary>
+        public System.Type ItemType { get; set; }
+
 
         public virtual bool CanStartDrag(DragDropState state)
         {

@@ -189,12 +189,12 @@ namespace GarbeNix.LegiTest.VsExtension.Helper
             // Any framework type other than MsTest falls back to the NUnit decorator and assert
             // emitter.
             ITestDecorator decorator =
-                testSuite.TargetFrameworkType == Contracts.Generation.TestFrameworkType.MsTest
+                testSuite.TargetFrameworkType == Contracts.Generation.TestFrameworkType.MSTest
                     ? (ITestDecorator)new MSTestTestDecorator()
                     : new NUnitTestDecorator();
 
             IAssertEmitter assertEmitter =
-                   testSuite.TargetFrameworkType == Contracts.Generation.TestFrameworkType.MsTest
+                   testSuite.TargetFrameworkType == Contracts.Generation.TestFrameworkType.MSTest
                        ? (IAssertEmitter)new MSTestAssertEmitter()
                        : new NUnitAssertEmitter();
 

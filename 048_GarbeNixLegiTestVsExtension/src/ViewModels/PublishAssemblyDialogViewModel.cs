@@ -11,18 +11,11 @@ using System.Threading.Tasks;
 using GalaSoft.MvvmLight.Command;
 using GalaSoft.MvvmLight.Messaging;
 using GarbeNix.Common.Helper;
-using GarbeNix.LegiTest.Core.Extensibility;
 using GarbeNix.LegiTest.Core.Helper;
-using GarbeNix.LegiTest.Core.Model;
-using GarbeNix.LegiTest.Core.Model.Messages;
-using GarbeNix.LegiTest.Core.Modeling.Helper;
 using GarbeNix.LegiTest.Core.Properties;
 using GarbeNix.LegiTest.Core.Publishing;
 using GarbeNix.LegiTest.Core.Schema;
-using GarbeNix.LegiTest.Core.Templates;
-using GarbeNix.LegiTest.Core.Utilities;
 using GarbeNix.LegiTest.Core.Wrappers;
-using GarbeNix.UI.ApplicationInterface;
 using GarbeNix.UI.Dialog;
 using GarbeNix.UI.Helper;
 
@@ -82,10 +75,10 @@ namespace GarbeNix.LegiTest.VsExtension.ViewModels
 			AddNewServerOkCommand = new RelayCommand(AddNewServer, () => AddingNewServer && !string.IsNullOrWhiteSpace(NewServerAddress));
 			ResultsPublishingModes = new ObservableCollection<EnumItemWrapper>
 			{
-				new EnumItemWrapper(ResultsPublishingMode.AddOrOverwrite, Resources.PublishAssemblyDialogViewModel_PublishAssemblyDialogViewModel_Set_all_suites_to_publish_results),
-				new EnumItemWrapper(ResultsPublishingMode.Remove, Resources.PublishAssemblyDialogViewModel_PublishAssemblyDialogViewModel_Set_all_suites_not_to_publish_results),
-				new EnumItemWrapper(ResultsPublishingMode.DoNothing, Resources.PublishAssemblyDialogViewModel_PublishAssemblyDialogViewModel_Do_not_change_suite_settings),
-				new EnumItemWrapper(ResultsPublishingMode.RemoveSetting, Resources.PublishAssemblyDialogViewModel_PublishAssemblyDialogViewModel_Remove_suite_settings_to_inherit_global_configuration)
+				new EnumItemWrapper(ResultsPublishingMode.SetAllToPublish, Resources.PublishAssemblyDialogViewModel_PublishAssemblyDialogViewModel_Set_all_suites_to_publish_results),
+				new EnumItemWrapper(ResultsPublishingMode.SetAllToNotPublish, Resources.PublishAssemblyDialogViewModel_PublishAssemblyDialogViewModel_Set_all_suites_not_to_publish_results),
+				new EnumItemWrapper(ResultsPublishingMode.DoNotChangeSettings, Resources.PublishAssemblyDialogViewModel_PublishAssemblyDialogViewModel_Do_not_change_suite_settings),
+				new EnumItemWrapper(ResultsPublishingMode.RemoveSettings, Resources.PublishAssemblyDialogViewModel_PublishAssemblyDialogViewModel_Remove_suite_settings_to_inherit_global_configuration)
 			};
 			_selectedPublishingMode = ResultsPublishingModes.First();
 		}
@@ -332,7 +325,7 @@ namespace GarbeNix.LegiTest.VsExtension.ViewModels
 			get
 			{
 				// With no mode selected, suite settings are left as they are.
-				var resultsMode = ResultsPublishingMode.DoNothing;
+				var resultsMode = ResultsPublishingMode.DoNotChangeSettings;
 				if (SelectedPublishingMode != null)
 				{
 					resultsMode = (ResultsPublishingMode)SelectedPublishingMode.Item;

@@ -86,7 +86,7 @@ namespace GarbeNix.LegiTest.VsExtension.ViewModels
 
             // For ByCategory the category sort is added before the Name sort, so items sort by
             // category and then by name within it; any other kind sorts by Name alone.
-            if (sortKind == SortKind.ByCategory)
+            if (sortKind == SortKind.Categorically)
             {
                 FilteredTestAssets.GroupDescriptions.Add(new PropertyGroupDescription("TestCategory.Name"));
                 FilteredTestAssertions.GroupDescriptions.Add(new PropertyGroupDescription("TestCategory.Name"));

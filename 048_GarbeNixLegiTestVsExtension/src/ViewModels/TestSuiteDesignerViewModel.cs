@@ -137,7 +137,7 @@ namespace GarbeNix.LegiTest.VsExtension.ViewModels
 			AvailableTestFrameworkTypes = new ObservableCollection<TestFrameworkType>(Enum.GetValues(typeof(TestFrameworkType)).OfType<TestFrameworkType>());
 			ExecutionTrackItems = new ObservableCollection<ITestStepAction>();
 			EnableableTestObjectTypes = new ObservableCollection<TestObjectType> { TestObjectType.TestGroup, TestObjectType.Test };
-			ExceptionableTestObjectTypes = new ObservableCollection<TestObjectType> { TestObjectType.TestStepAction, TestObjectType.TestAssertion };
+			ExceptionableTestObjectTypes = new ObservableCollection<TestObjectType> { TestObjectType.Action, TestObjectType.Assert };
 			QuickFixGroups = new ObservableCollection<IQuickFixGroup>();
 			AvailableCoverageReports = new ObservableCollection<CoverageReportWrapper>();
 			CurrentCoverageReportItems = new ObservableCollection<CalculatedCoverageReportItemWrapper>();
@@ -409,7 +409,7 @@ namespace GarbeNix.LegiTest.VsExtension.ViewModels
 
 			// The status goes to Indeterminate and the validate and credential commands turn off
 			// until the task's finally block clears ValidatingServer.
-			ServerValidationStatus = ServerValidationState.Indeterminate;
+			ServerValidationStatus = ServerValidationState.None;
 			ValidatingServer = true;
 			ValidateServerCommand.RaiseCanExecuteChanged();
 			ChangeServerCredentialsCommand.RaiseCanExecuteChanged();
@@ -498,7 +498,7 @@ namespace GarbeNix.LegiTest.VsExtension.ViewModels
 					// while the task ran; then the status stays Indeterminate.
 					if (string.IsNullOrWhiteSpace(TestSuite?.EffectiveServerUrl))
 					{
-						ServerValidationStatus = ServerValidationState.Indeterminate;
+						ServerValidationStatus = ServerValidationState.None;
 					}
 					else if (success)
 					{
@@ -506,16 +506,16 @@ namespace GarbeNix.LegiTest.VsExtension.ViewModels
 						{
 							// A server that requires authorization is Valid only when credentials
 							// exist and were accepted; otherwise it is Unauthorized.
-							ServerValidationStatus = api.HasAuthorizationCredentials && authenticated ? ServerValidationState.Valid : ServerValidationState.Unauthorized;
+							ServerValidationStatus = api.HasAuthorizationCredentials && authenticated ? ServerValidationState.Success : ServerValidationState.CredentialsRequired;
 						}
 						else
 						{
-							ServerValidationStatus = ServerValidationState.Valid;
+							ServerValidationStatus = ServerValidationState.Success;
 						}
 					}
 					else
 					{
-						ServerValidationStatus = ServerValidationState.Invalid;
+						ServerValidationStatus = ServerValidationState.CannotConnect;
 					}
 
 					//We only want to show this error to users when they are in the middle of interacting with a DAW and
@@ -2316,7 +2316,7 @@ namespace GarbeNix.LegiTest.VsExtension.ViewModels
 		{
 			if (e.PropertyName == "ServerUrl" || e.PropertyName == "PublishToServer")
 			{
-				ServerValidationStatus = ServerValidationState.Indeterminate;
+				ServerValidationStatus = ServerValidationState.None;
 				ValidateServerCommand.RaiseCanExecuteChanged();
 				ChangeServerCredentialsCommand.RaiseCanExecuteChanged();
 			}
@@ -2481,11 +2481,11 @@ namespace GarbeNix.LegiTest.VsExtension.ViewModels
 		{
 			var title = String.Format(CultureInfo.CurrentCulture, Resources.TestSuiteDesignerViewModel_CheckDeleteComponent_Delete__0_, component.ComponentTypeName.ToLowerInvariant());
 
-			var message = component.TestObjectType == TestObjectType.InitializationWrapper
+			var message = component.TestObjectType == TestObjectType.ExecutionTrack
 				? String.Format(CultureInfo.CurrentCulture, Resources.TestSuiteDesignerViewModel_CheckDeleteComponent_Are_you_sure_you_want_to_delete_this__0__, component.ComponentTypeName.ToLowerInvariant())
 				: String.Format(CultureInfo.CurrentCulture, Resources.TestSuiteDesignerViewModel_CheckDeleteComponent_Are_you_sure_you_want_to_delete_the__0____1___, component.ComponentTypeName.ToLowerInvariant(), component.Name);
 
-			return _dialogProvider.ShowYesNo(DialogType.Delete, title, message);
+			return _dialogProvider.ShowYesNo(DialogType.Warning, title, message);
 		}
 
 		private void OnDelete(ITestObject testObject)
@@ -2520,7 +2520,7 @@ namespace GarbeNix.LegiTest.VsExtension.ViewModels
 				return;
 			}
 
-			if (_dialogProvider.ShowYesNo(DialogType.Delete, String.Format(CultureInfo.CurrentCulture, Resources.AreYouSureYouWantToDeleteTheSelectedXXX, Resources.Items), String.Empty))
+			if (_dialogProvider.ShowYesNo(DialogType.Warning, String.Format(CultureInfo.CurrentCulture, Resources.AreYouSureYouWantToDeleteTheSelectedXXX, Resources.Items), String.Empty))
 				testObjects.Each(OnDelete);
 		}
 
@@ -2817,8 +2817,8 @@ namespace GarbeNix.LegiTest.VsExtension.ViewModels
 				var message = String.Format(CultureInfo.CurrentCulture, Resources.TestSuiteDesignerViewModel_CheckDeleteComponent_Are_you_sure_you_want_to_delete_the__0____1___, selectedObject.ComponentTypeName.ToLowerInvariant(), selectedObject.Name);
 
 				var results = string.IsNullOrWhiteSpace(objectDependencyText)
-					? _dialogProvider.ShowYesNo(DialogType.Delete, title, message)
-					: _dialogProvider.ShowYesNo(DialogType.Delete, title, message + Environment.NewLine + Environment.NewLine + objectDependencyText);
+					? _dialogProvider.ShowYesNo(DialogType.Warning, title, message)
+					: _dialogProvider.ShowYesNo(DialogType.Warning, title, message + Environment.NewLine + Environment.NewLine + objectDependencyText);
 
 				if (results)
 				{

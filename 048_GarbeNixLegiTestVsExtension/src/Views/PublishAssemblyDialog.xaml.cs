@@ -22,7 +22,7 @@ namespace GarbeNix.LegiTest.VsExtension.Views
             InitializeComponent();
             // The view model gets this window's dispatcher and a dialog provider owned by this
             // window, so its prompts appear over the dialog.
-            DataContext = _viewModel = new PublishAssemblyDialogViewModel(new DispatcherWrapper(Dispatcher), VsDialogProviderFactory.CreateDialogProvider(this, Resources.NewItemWizardDialog_NewItemWizardDialog_Add_Test_Suite), legiTestFileNames, configurationNames);
+            DataContext = _viewModel = new PublishAssemblyDialogViewModel(new DispatcherWrapper(Dispatcher), VsDialogProviderFactory.CreateDialogProvider(this, VsExtension.Resources.NewItemWizardDialog_NewItemWizardDialog_Add_Test_Suite), legiTestFileNames, configurationNames);
             Loaded += OnLoaded;
         }
 

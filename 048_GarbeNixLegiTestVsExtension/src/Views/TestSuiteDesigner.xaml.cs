@@ -163,7 +163,7 @@ namespace GarbeNix.LegiTest.VsExtension.Views
 
                     switch (testObject.TestObjectType)
                     {
-                        case TestObjectType.TestAssertion:
+                        case TestObjectType.Assert:
                             {
                                 if (test.Assertions.Select(x => x.UniqueId).Contains(testObject.UniqueId))
                                 {
@@ -172,7 +172,7 @@ namespace GarbeNix.LegiTest.VsExtension.Views
                                 }
                             }
                             break;
-                        case TestObjectType.TestInitializationStep:
+                        case TestObjectType.Action:
                             {
                                 if (test.InitializationSteps.Select(x => x.UniqueId).Contains(testObject.UniqueId))
                                 {
@@ -205,7 +205,7 @@ namespace GarbeNix.LegiTest.VsExtension.Views
                                 }
                             }
                             break;
-                        case TestObjectType.TestAsset:
+                        case TestObjectType.Asset:
                             {
                                 if (((ITestAssetContainer) test).Assets.Select(x => x.UniqueId).Contains(testObject.UniqueId))
                                 {
@@ -755,7 +755,7 @@ namespace GarbeNix.LegiTest.VsExtension.Views
         private void TestSuiteTreeView_OnKeyDown(object sender, KeyEventArgs e)
         {
             // Only the Delete key is handled; an empty tree selection does nothing.
-            if (e.Key != Key.Delete)
+            if (e.Key != System.Windows.Input.Key.Delete)
                 return;
 
             if (TestSuiteTreeView.SelectedItems == null || !TestSuiteTreeView.SelectedItems.Any())
