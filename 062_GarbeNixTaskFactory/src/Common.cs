@@ -628,7 +628,7 @@ namespace GarbeNix.TaskFactory
 
         public static String GetVersionNumber()
         {
-            return "120";
+            return "140";
         }
     }
 }

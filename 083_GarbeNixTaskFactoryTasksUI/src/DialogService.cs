@@ -8,9 +8,7 @@ using Microsoft.SqlServer.Dts.Pipeline;
 using Microsoft.SqlServer.Dts.Pipeline.Design;
 using ManagedPipeline = Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using ManagedRuntime = Microsoft.SqlServer.Dts.Runtime.Wrapper;
-using GarbeNix.TaskFactory.Custom.Extensions.ConnectionManagers;
 using GarbeNix.TaskFactory.Tasks.UI.TFClasses;
-using GarbeNix.TaskFactory.ConnectionManagers.UI;
 
 namespace GarbeNix.TaskFactory.Tasks.UI
 {

@@ -142,7 +142,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache
                         var destColumn = new AdvancedLookupColumn();
                         destColumn.Name = sourceColumn.Name;
                         destColumn.CodePage = sourceColumn.CodePage;
-                        destColumn.DataType = sourceColumn.DataType;
+                        destColumn.DataType = (DataTypeEnum)sourceColumn.DataType;
                         // Every imported column starts at index position 0 and is marked for
                         // output. UseAsInput and ID keep the defaults of a new
                         // AdvancedLookupColumn.

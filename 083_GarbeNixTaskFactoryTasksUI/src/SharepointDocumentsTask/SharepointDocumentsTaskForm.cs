@@ -5,8 +5,6 @@ using Microsoft.SqlServer.Dts.Runtime;
 using Microsoft.SqlServer.Dts.Runtime.Design;
 using GarbeNix.TaskFactory.ConnectionManagers.Sharepoint;
 using GarbeNix.TaskFactory.Tasks.UI.TFClasses;
-using GarbeNix.TaskFactory.UI;
-using GarbeNix.TaskFactory.UI.ConnectionManagers;
 using GarbeNix.TaskFactory.Tasks.SharepointDocumentsTask;
 
 namespace GarbeNix.TaskFactory.Tasks.UI.SharepointDocumentsTask
@@ -165,21 +163,21 @@ namespace GarbeNix.TaskFactory.Tasks.UI.SharepointDocumentsTask
             var taskMode = (SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum)TaskModeLookupEdit.EditValue;
             switch (taskMode)
             {
-                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.DownloadFile:
+                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.Download_File:
                     LocalFileLabel.Text = "Local File Path:";
                     RemoteFileLabel.Text = "SP Document Path:";
                     CheckinCheckbox.Text = "Check out file";
                     break;
-                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.UploadFile:
+                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.Upload_File:
                     LocalFileLabel.Text = "Local File Path:";
                     RemoteFileLabel.Text = "Documents Subfolder:";
                     CheckinCheckbox.Text = "Check in file";
                     break;
-                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.DownloadFolder:
-                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.UploadFolder:
+                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.Download_Directory:
+                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.Upload_Directory:
                     LocalFileLabel.Text = "Local Directory:";
                     RemoteFileLabel.Text = "Documents Subfolder:";
-                    CheckinCheckbox.Text = string.Format("Check {0} files", taskMode == SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.UploadFolder ? "in" : "out");
+                    CheckinCheckbox.Text = string.Format("Check {0} files", taskMode == SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.Upload_Directory ? "in" : "out");
                     break;
             }
         }
@@ -248,7 +246,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI.SharepointDocumentsTask
             // Only DownloadFile requires a remote path. The other modes accept an empty subfolder.
             switch ((SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum)TaskModeLookupEdit.EditValue)
             {
-                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.DownloadFile:
+                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.Download_File:
                     if (LocalFileTextbox.Text.Trim().Length == 0)
                     {
                         sb += "You must choose a local file path. \n";
@@ -258,14 +256,14 @@ namespace GarbeNix.TaskFactory.Tasks.UI.SharepointDocumentsTask
                         sb += "You must enter the URL of the file to download. \n";
                     }
                     break;
-                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.UploadFile:
+                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.Upload_File:
                     if (LocalFileTextbox.Text.Trim().Length == 0)
                     {
                         sb += "You must choose a file to upload. \n";
                     }
                     break;
-                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.UploadFolder:
-                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.DownloadFolder:
+                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.Upload_Directory:
+                case SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.Download_Directory:
                     if (LocalFileTextbox.Text.Trim().Length == 0)
                     {
                         sb += "You must choose a local directory.\n";
@@ -290,7 +288,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI.SharepointDocumentsTask
             try
             {
                 var taskMode = (SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum)TaskModeLookupEdit.EditValue;
-                if (taskMode == SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.UploadFile || taskMode == SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.DownloadFile)
+                if (taskMode == SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.Upload_File || taskMode == SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.Download_File)
                 {
                     openFileDialog1.FileName = LocalFileTextbox.Text;
                     openFileDialog1.Filter = "All Files (*.*)|*.*";
@@ -429,7 +427,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI.SharepointDocumentsTask
                 // Only DownloadFile selects a document. Every other mode picks a subfolder, so the
                 // browser shows folders only.
                 var mode = SharepointDocumentBrowser.BrowserTypeEnum.Folders_Only;
-                if (taskMode == SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.DownloadFile)
+                if (taskMode == SharepointDocumentsTask.SharepointDocumentsTask.SharepointDocumentsTaskActionEnum.Download_File)
                 {
                     mode = SharepointDocumentBrowser.BrowserTypeEnum.Files_And_Folders;
                 }

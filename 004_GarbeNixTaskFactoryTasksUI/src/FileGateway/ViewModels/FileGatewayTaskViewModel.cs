@@ -18,16 +18,9 @@ using GalaSoft.MvvmLight.Command;
 using GalaSoft.MvvmLight.Messaging;
 using Microsoft.SqlServer.Dts.Runtime;
 using GarbeNix.TaskFactory.CompositeFilterExtensions;
-using GarbeNix.TaskFactory.Connections.Factories;
 using GarbeNix.TaskFactory.FileGateway;
 using GarbeNix.TaskFactory.FileGateway.ColumnDefinitions;
 using GarbeNix.TaskFactory.FileGateway.DataReaders;
-using GarbeNix.TaskFactory.FileGateway.RowValidation;
-using GarbeNix.TaskFactory.Tasks.UI.FileGateway.FilterDescriptor;
-using GarbeNix.TaskFactory.Tasks.UI.FileGateway.Models;
-using GarbeNix.TaskFactory.Tasks.UI.Helpers;
-using GarbeNix.TaskFactory.Tasks.UI.Helpers.Excel;
-using GarbeNix.TaskFactory.Tasks.UI.XmlHelpers;
 using Telerik.Windows.Controls.Data.DataFilter;
 using Telerik.Windows.Data;
 
@@ -410,11 +403,11 @@ namespace GarbeNix.TaskFactory.Tasks.UI.FileGateway.ViewModels
                 _taskHost.Properties["FileReaderSettings"]
                          .SetValue(_taskHost, SerializeFileReaderSettings(FileType,FileFormatSettings));
                 XDocument fileValidationDoc
-                    = FilePropertiesValidationRules.GetXDocument();
+                    = FilePropertiesValidationRules.GetXDocument<GarbeNix.TaskFactory.FileGateway.FileProperties.FilePropertiesBase>();
                 _taskHost.Properties["FilePropertiesValidationRules"]
                          .SetValue(_taskHost, fileValidationDoc.ToString());
                 XDocument rowValidationDoc
-                    = RowValidationRules.GetXDocument();
+                    = RowValidationRules.GetXDocument<DynamicCollectionWrapper<string, object>>();
                 _taskHost.Properties["RowValidationRules"]
                          .SetValue(_taskHost, rowValidationDoc.ToString());
                 OnRequestClose();

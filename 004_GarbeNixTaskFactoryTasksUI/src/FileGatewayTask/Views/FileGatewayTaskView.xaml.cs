@@ -143,6 +143,34 @@ namespace GarbeNix.TaskFactory.Tasks.UI.FileGatewayTask.Views
             }
         }
 
+        private void FileFiltersOnCollectionChanged(object sender, System.Collections.Specialized.NotifyCollectionChangedEventArgs e)
+        {
+            if (!_isLoading)
+                _viewModel.FilePropertiesValidationRules = FilePropertiesValidationRulesFilter.FilterDescriptors;
+        }
+
+        private void FilePropertiesFilterOnItemChanged(object sender, Telerik.Windows.Data.ItemChangedEventArgs<Telerik.Windows.Data.IFilterDescriptor> e)
+        {
+            if (!_isLoading)
+                _viewModel.FilePropertiesValidationRules = FilePropertiesValidationRulesFilter.FilterDescriptors;
+        }
+
+        /// <summary>
+        /// The rules edited in the row filter become the view model's row rules, which Save writes to
+        /// the task; the rules added while loading change nothing.
+        /// </summary>
+        private void RowValidationFiltersOnCollectionChanged(object sender, System.Collections.Specialized.NotifyCollectionChangedEventArgs e)
+        {
+            if (!_isLoading)
+                _viewModel.RowValidationRules = RowValidationRulesFilter.FilterDescriptors;
+        }
+
+        private void RowValidationRulesFilterOnItemChanged(object sender, Telerik.Windows.Data.ItemChangedEventArgs<Telerik.Windows.Data.IFilterDescriptor> e)
+        {
+            if (!_isLoading)
+                _viewModel.RowValidationRules = RowValidationRulesFilter.FilterDescriptors;
+        }
+
         #endregion
         private void InitComponent()
         {
@@ -158,7 +186,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI.FileGatewayTask.Views
             var resourceLocater =
                 new Uri("/GarbeNix.TaskFactory.Tasks" + ControlsHelper.GetVersionNumber() + ".UI;" +
                         "component/filegateway/views/filegatewaytaskview.xaml", UriKind.Relative);
-            Application.LoadComponent(this, resourceLocater);
+            System.Windows.Application.LoadComponent(this, resourceLocater);
         }
     }
 }

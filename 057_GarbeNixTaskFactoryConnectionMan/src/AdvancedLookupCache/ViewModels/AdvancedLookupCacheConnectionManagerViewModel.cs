@@ -18,7 +18,6 @@ using Microsoft.SqlServer.Dts.Runtime;
 using Microsoft.SqlServer.Dts.Runtime.Design;
 using GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.Model;
 using GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.QueryConverters;
-using GarbeNix.TaskFactory.ConnectionManagers.UI.Common.ViewModels;
 using GarbeNix.TaskFactory.ConnectionManagers.UI.Messages;
 using ZENMEFEN.TaskFactory.Enums;
 using GarbeNix.TaskFactory;
@@ -698,7 +697,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.ViewMod
                 // takes precedence over the condition string. This throws when FilterObjectState
                 // is null, and the catch below reports it after earlier properties have already
                 // been written.
-                var filterStateAsString = FilterObjectState.GetXDocument().ToString();
+                var filterStateAsString = FilterObjectState.GetXDocument<AdvancedLookupColumn>().ToString();
                 _connectionManager.Properties[FilterObjectStateProperty].SetValue(
                     _connectionManager, filterStateAsString);
                 _connectionManager.Properties[CaseSensitiveComparisonProperty].SetValue(

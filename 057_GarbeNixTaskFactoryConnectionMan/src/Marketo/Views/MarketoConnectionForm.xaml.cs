@@ -39,7 +39,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.Marketo.Views
             // The assembly name includes the version number, so the component URI must be built at
             // run time.
             var resourceLocator = new Uri("/GarbeNix.TaskFactory.ConnectionManagers" + GarbeNix.TaskFactory.Common.GetVersionNumber() + ".UI;component/marketo/views/marketoconnectionform.xaml", UriKind.Relative);
-            Application.LoadComponent(this, resourceLocator);
+            System.Windows.Application.LoadComponent(this, resourceLocator);
         }
 
         public void Close()

@@ -12,7 +12,6 @@ using GalaSoft.MvvmLight.Messaging;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 using GarbeNix.Common.Rest;
-using GarbeNix.TaskFactory.ConnectionManagers.UI.Models;
 using GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Messages;
 
 namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.ViewModels

@@ -12,7 +12,6 @@ using Microsoft.SqlServer.Dts.Runtime;
 using GarbeNix.Common.Rest;
 using GarbeNix.TaskFactory.ConnectionManagers.RestConnection;
 using GarbeNix.TaskFactory.ConnectionManagers.RestOAuth2ConnectionManager;
-using GarbeNix.TaskFactory.ConnectionManagers.UI.Controls.Messages;
 using GarbeNix.TaskFactory.ConnectionManagers.UI.Controls.ViewModel;
 using GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Messages;
 using GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views;

@@ -1,9 +1,12 @@
 using System;
+using System.Collections.Generic;
+using System.Collections.Specialized;
 using System.ComponentModel;
 using System.Linq;
 using System.Windows;
 using Telerik.Windows.Controls;
 using Telerik.Windows.Controls.Data.DataFilter;
+using Telerik.Windows.Data;
 using Microsoft.SqlServer.Dts.Runtime;
 using GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.ViewModels;
 
@@ -155,6 +158,53 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.Views
             }
         }
 
+        private void FilterDescriptorsOnCollectionChanged(object sender, NotifyCollectionChangedEventArgs e)
+        {
+            UpdateFilterFromDescriptors();
+        }
+
+        private void FilterDescriptorsOnItemChanged(object sender, ItemChangedEventArgs<IFilterDescriptor> e)
+        {
+            UpdateFilterFromDescriptors();
+        }
+
+        /// <summary>
+        /// Hands the edited filter to the view model: the descriptors as the saved filter state, and
+        /// their text ("(Member Operator Value)" joined by AND/OR) as the criteria its query
+        /// converter turns into SQL. Descriptors restored while loading change nothing.
+        /// </summary>
+        private void UpdateFilterFromDescriptors()
+        {
+            if (_isLoading)
+                return;
+
+            _viewModel.FilterObjectState = ParametersFilter.FilterDescriptors;
+            _viewModel.FilterCriteria = GetCriteriaText(ParametersFilter.FilterDescriptors, ParametersFilter.FilterDescriptors.LogicalOperator);
+        }
+
+        private static string GetCriteriaText(IEnumerable<IFilterDescriptor> descriptors, FilterCompositionLogicalOperator logicalOperator)
+        {
+            var parts = new List<string>();
+            foreach (var descriptor in descriptors)
+            {
+                var composite = descriptor as CompositeFilterDescriptor;
+                var single = descriptor as FilterDescriptor;
+                if (composite != null)
+                {
+                    var text = GetCriteriaText(composite.FilterDescriptors, composite.LogicalOperator);
+                    if (!string.IsNullOrEmpty(text))
+                        parts.Add("(" + text + ")");
+                }
+                else if (single != null && !string.IsNullOrEmpty(single.Member))
+                {
+                    var value = single.Value == FilterDescriptor.UnsetValue || single.Value == null ? string.Empty : single.Value.ToString();
+                    parts.Add("(" + single.Member + " " + single.Operator + " " + value + ")");
+                }
+            }
+
+            return string.Join(logicalOperator == FilterCompositionLogicalOperator.Or ? " OR " : " AND ", parts);
+        }
+
         /// <summary>
         /// Loads the compiled layout from the versioned assembly.
         /// </summary>
@@ -165,7 +215,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.Views
             if (_contentLoaded) return;
             _contentLoaded = true;
             var resourceLocator = new Uri("/GarbeNix.TaskFactory.ConnectionManagers" + Common.GetVersionNumber() + ".UI;component/advancedlookupcache/views/advancedlookupcacheconnectionview.xaml", UriKind.Relative);
-            Application.LoadComponent(this, resourceLocator);
+            System.Windows.Application.LoadComponent(this, resourceLocator);
         }
     }
 }

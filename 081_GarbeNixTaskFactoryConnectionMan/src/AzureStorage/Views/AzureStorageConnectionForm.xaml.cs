@@ -41,7 +41,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AzureStorage.Views
             _contentLoaded = true;
             // The path embeds the version number, so it must match the versioned assembly name.
             var resourceLocater = new Uri("/GarbeNix.TaskFactory.ConnectionManagers" + Common.GetVersionNumber() + ".UI;component/azurestorage/views/azurestorageconnectionform.xaml", UriKind.Relative);
-            Application.LoadComponent(this, resourceLocater);
+            System.Windows.Application.LoadComponent(this, resourceLocater);
         }
 
         /// <summary>

@@ -33,7 +33,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.Controls.ViewModel
         {
             // Built on first read and cached, so the ComboBox always gets the same list instance.
             // OAuth2 is passed in as a special-case value.
-            get { return _proxyAuthorizationSchemes ?? (_proxyAuthorizationSchemes = GetListOfItemsFromEnum(typeof (AuthorizationScheme), new[] {(int) AuthorizationScheme.OAuth2})); }
+            get { return _proxyAuthorizationSchemes ?? (_proxyAuthorizationSchemes = GetListOfItemsFromEnum(typeof (AuthorizationScheme), new[] {(int) AuthorizationScheme.OAuth})); }
         }
 
         private string _proxyHost;

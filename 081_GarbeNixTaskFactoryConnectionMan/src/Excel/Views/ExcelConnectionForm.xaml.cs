@@ -39,7 +39,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.Excel.Views
             // The assembly name includes the version number, so this path follows the versioned
             // assembly name.
             var resourceLocater = new Uri("/GarbeNix.TaskFactory.ConnectionManagers" + Common.GetVersionNumber() + ".UI;component/excel/views/excelconnectionform.xaml", UriKind.Relative);
-            Application.LoadComponent(this, resourceLocater);
+            System.Windows.Application.LoadComponent(this, resourceLocater);
         }
 
         /// <summary>

@@ -13,7 +13,6 @@ using System.Windows.Threading;
 using GalaSoft.MvvmLight.Messaging;
 using Microsoft.SqlServer.Dts.Runtime;
 using Newtonsoft.Json;
-using GarbeNix.Common.Rest.Helper;
 using GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Messages;
 using GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.ViewModels;
 using Telerik.Windows.Controls;

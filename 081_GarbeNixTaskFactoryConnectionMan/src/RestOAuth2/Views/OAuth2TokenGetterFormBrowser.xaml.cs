@@ -237,7 +237,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
                     RefreshTokenRequestUrl = refreshTokenRequestUrl,
                     RefreshTokenRequestUrlQueryParameters = refreshTokenRequestUrlQueryParameters,
                     AccessTokenJsonPath = tokenPath,
-                    RefreshTokenRequestMethod = _configuration.RefreshTokenRequestMethod,
+                    RefreshTokenRequestMethod = (GarbeNix.TaskFactory.ConnectionManagers.Enums.WebRequestMethod)_configuration.RefreshTokenRequestMethod,
                     ApiKey = parameters.FirstOrDefault(x => x.Key == "{ApiKey}") == null ? string.Empty : parameters.FirstOrDefault(x => x.Key == "{ApiKey}").Value,
                     ApiSecret = parameters.FirstOrDefault(x => x.Key == "{ApiSecret}") == null ? string.Empty : parameters.FirstOrDefault(x => x.Key == "{ApiSecret}").Value,
                 };

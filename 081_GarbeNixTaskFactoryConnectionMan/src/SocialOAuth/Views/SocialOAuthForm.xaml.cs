@@ -60,7 +60,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.SocialOAuth.Views
             }
             _contentLoaded = true;
             var uri = new Uri("/GarbeNix.TaskFactory.ConnectionManagers" + global::GarbeNix.TaskFactory.Common.GetVersionNumber() + ".UI;component/socialoauth/views/socialoauthform.xaml", UriKind.Relative);
-            Application.LoadComponent(this, uri);
+            System.Windows.Application.LoadComponent(this, uri);
         }
 
         /// <summary>

@@ -1,6 +1,6 @@
 namespace ZENMEFEN.TaskFactory
 {
-  public class Enums
+  namespace Enums
   {
     /// <summary>
     /// Values follow the SSIS DataType codes, so a stored or exchanged number maps back to its

@@ -58,7 +58,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI.ExcelPowerRefresh.Views
             // The assembly name includes the version number, so the pack URI must be built at
             // runtime to match the loaded assembly.
             var resourceLocator = new Uri("/GarbeNix.TaskFactory.Tasks" + ControlsHelper.GetVersionNumber() + ".UI;component/excelpowerrefresh/views/excelpowerrefreshview.xaml", UriKind.Relative);
-            Application.LoadComponent(this, resourceLocator);
+            System.Windows.Application.LoadComponent(this, resourceLocator);
         }
 
     }
