@@ -73,8 +73,8 @@ namespace ComparisonDocumentation
 		{
 			// Report some initial progress to the user
 			RootMessageNode
-				.Add(Strings.ComparisonDocumentGenerationActivity_Preparing___)
-				.Add(Strings.ComparisonDocumentGenerationActivity_Creating_output_renderers___);
+				.Add(Strings.ComparisonDocumentGenerationActivity_Preparing___, StatusMessageType.Information)
+				.Add(Strings.ComparisonDocumentGenerationActivity_Creating_output_renderers___, StatusMessageType.Information);
 
 			// Declared outside the try so the finally block can dispose whatever renderers were
 			// created, including after generation throws.
@@ -213,23 +213,23 @@ namespace ComparisonDocumentation
 		private void GeneratorOnRenderFinalizationStarted(object sender, EventArgs eventArgs)
 		{
 			var messageNode = RootMessageNode.Add(
-				Strings.ComparisonDocumentGenerationActivity_Finalizing_documentation___);
+				Strings.ComparisonDocumentGenerationActivity_Finalizing_documentation___, StatusMessageType.Information);
 
 			// The long-running notice appears only when a renderer declared a finalization stage,
 			// matching the progress scaling.
 			if (_hasFinalizationStage)
 			{
 				messageNode.Add(
-					Strings.ComparisonDocumentGenerationActivity_One_or_more_of_the_selected_document_output_types_have_a_long_running_finalization_process_);
+					Strings.ComparisonDocumentGenerationActivity_One_or_more_of_the_selected_document_output_types_have_a_long_running_finalization_process_, StatusMessageType.Information);
 
 				messageNode.Add(
-					Strings.ComparisonDocumentGenerationActivity_This_process_may_take_a_few_minutes___);
+					Strings.ComparisonDocumentGenerationActivity_This_process_may_take_a_few_minutes___, StatusMessageType.Information);
 			}
 		}
 
 		private void GeneratorOnRenderStarted(object sender, EventArgs eventArgs)
 		{
-			RootMessageNode.Add(Strings.ComparisonDocumentGenerationActivity_Rendering___);
+			RootMessageNode.Add(Strings.ComparisonDocumentGenerationActivity_Rendering___, StatusMessageType.Information);
 		}
 
 		public override bool ShowsProgress

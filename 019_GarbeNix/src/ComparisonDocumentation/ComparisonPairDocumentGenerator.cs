@@ -157,8 +157,8 @@ namespace ComparisonDocumentation
         }
 
         /// <summary>
-        /// An Ambiguous pair whose own state is Equal means only its children differ. Every state
-        /// other than LeftOnly, RightOnly and Ambiguous maps to Equal.
+        /// A NotEqual pair whose own state is Equal means only its children differ. Every state
+        /// other than LeftOnly, RightOnly and NotEqual maps to Equal.
         /// </summary>
         private static ChildPairState ToChildPairState(ICarbonComparisonPair pair)
         {
@@ -170,7 +170,7 @@ namespace ComparisonDocumentation
                 case PairState.RightOnly:
                     return ChildPairState.RightOnly;
 
-                case PairState.Ambiguous:
+                case PairState.NotEqual:
                     return pair.ExclusiveState == PairState.Equal
                         ? ChildPairState.EqualWithNotEqualChildren
                         : ChildPairState.NotEqual;

@@ -143,7 +143,7 @@ namespace ComparisonDocumentation
                 if (!validationResult.IsValid)
                 {
                     var errorStr = GetErrorMessage(validationResult);
-                    ErrorDialog.Show(Strings.NewCompareScenario_Validation_Error, errorStr, Application.ProductName);
+                    ErrorDialog.Show(Strings.NewCompareScenario_Validation_Error, errorStr, Application.ProductName, null);
                     return ComposedEditorResult<IFilterProvider>.Invalid(errorStr);
                 }
 

@@ -12,17 +12,17 @@ namespace ComparisonDocumentation
   {
     private string description;
 
-    public IronyParseError(GarbeNix.Common.Irony.Utilities.LogMessage message, ITextSnapshot snapshot)
+    public IronyParseError(Irony.LogMessage message, ITextSnapshot snapshot)
     {
       Description = message.Message;
 
       // Irony levels other than Error and Warning are shown as Info.
       switch (message.Level)
       {
-        case GarbeNix.Common.Irony.Utilities.ErrorLevel.Error:
+        case Irony.ErrorLevel.Error:
           Level = ParseErrorLevel.Error;
           break;
-        case GarbeNix.Common.Irony.Utilities.ErrorLevel.Warning:
+        case Irony.ErrorLevel.Warning:
           Level = ParseErrorLevel.Warning;
           break;
         default:

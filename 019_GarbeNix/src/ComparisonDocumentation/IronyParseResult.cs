@@ -1,8 +1,7 @@
 using System.Collections.Generic;
-using GarbeNix.Common.Irony.Parsing.Parser;
+using Irony.Parsing;
 using ActiproSoftware.Text;
 using ActiproSoftware.Text.Parsing;
-using GarbeNix.Common.Irony.Utilities;
 using GarbeNix.CarbonFramework.UI.IronyIntegration;
 
 namespace ComparisonDocumentation

@@ -9,7 +9,6 @@ using GarbeNix.Common;
 using GarbeNix.Common.Helper;
 using GarbeNix.Common.Options;
 using GarbeNix.Common.Serialization;
-using GarbeNix.UI.Configuration;
 using GarbeNix.UI.Dialog;
 using GarbeNix.UI.Events;
 using GarbeNix.UI.PropertyGrid;

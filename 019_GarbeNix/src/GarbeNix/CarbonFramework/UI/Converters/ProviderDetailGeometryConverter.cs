@@ -1,7 +1,6 @@
 namespace GarbeNix.CarbonFramework.UI.Converters
 {
     using System.Windows.Media;
-    using GarbeNix.CarbonFramework.UI.ViewModels;
 
     /// <summary>
     /// Converts a provider into a geometry for an icon.

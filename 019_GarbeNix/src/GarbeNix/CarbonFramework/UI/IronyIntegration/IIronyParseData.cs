@@ -1,5 +1,5 @@
 using ActiproSoftware.Text.Parsing;
-using GarbeNix.Common.Irony.Parsing.Parser;
+using Irony.Parsing;
 
 namespace GarbeNix.CarbonFramework.UI.IronyIntegration
 {

@@ -4,10 +4,7 @@ using ActiproSoftware.Text;
 using ActiproSoftware.Text.IO;
 using ActiproSoftware.Text.Lexing;
 using ActiproSoftware.Text.Parsing;
-using GarbeNix.Common.Irony.Parsing.Scanner;
-using GarbeNix.Common.Irony.Parsing.Grammar;
-using GarbeNix.Common.Irony.Parsing.Parser;
-using GarbeNix.Common.Irony.Parsing.Data;
+using Irony.Parsing;
 
 using System.Diagnostics.CodeAnalysis;
 namespace GarbeNix.CarbonFramework.UI.IronyIntegration
@@ -32,7 +29,7 @@ namespace GarbeNix.CarbonFramework.UI.IronyIntegration
     
       // LanguageData is built here only to supply the token IDs; the scanner gets its own parser.
       LanguageData data = new LanguageData(grammar);
-      var parser = new GarbeNix.Common.Irony.Parsing.Parser.Parser(grammar);
+      var parser = new Irony.Parsing.Parser(grammar);
 
       this.scanner = new Scanner(parser);
 

@@ -1,8 +1,7 @@
 using System;
 using System.Linq;
 
-using GarbeNix.Common.Irony.Parsing.Grammar;
-using GarbeNix.Common.Irony.Parsing.Parser;
+using Irony.Parsing;
 using ActiproSoftware.Text.Lexing;
 using ActiproSoftware.Text.Parsing;
 using ActiproSoftware.Text.Parsing.Implementation;
@@ -15,12 +14,12 @@ namespace GarbeNix.CarbonFramework.UI.IronyIntegration
   /// </summary>
   public class IronyParser : ParserBase
   {
-    private readonly GarbeNix.Common.Irony.Parsing.Parser.Parser parser;
+    private readonly Irony.Parsing.Parser parser;
 
     public IronyParser(Grammar grammar)
       : base((grammar == null ? "UnknownParser" : grammar.GetType().Name + "Parser"))
     {
-      this.parser = new GarbeNix.Common.Irony.Parsing.Parser.Parser(grammar);
+      this.parser = new Irony.Parsing.Parser(grammar);
     }
 
     public override IParseData Parse(IParseRequest request)

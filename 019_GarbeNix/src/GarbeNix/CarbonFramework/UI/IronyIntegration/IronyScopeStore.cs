@@ -1,4 +1,4 @@
-using GarbeNix.Common.Irony.Parsing.Parser;
+using Irony.Parsing;
 using ActiproSoftware.Text;
 using ActiproSoftware.Text.IO;
 using ActiproSoftware.Text.Lexing;

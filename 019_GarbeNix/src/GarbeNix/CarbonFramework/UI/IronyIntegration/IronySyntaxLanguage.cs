@@ -8,7 +8,7 @@ namespace GarbeNix.CarbonFramework.UI.IronyIntegration
     using ActiproSoftware.Windows.Controls.SyntaxEditor;
     using ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting;
     using ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting.Implementation;
-    using Common.Irony.Parsing.Grammar;
+    using global::Irony.Parsing;
     using System.Windows.Media;
 
     #endregion ## Using Directives ##

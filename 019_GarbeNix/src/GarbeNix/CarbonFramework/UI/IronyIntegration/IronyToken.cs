@@ -1,6 +1,6 @@
 namespace GarbeNix.CarbonFramework.UI.IronyIntegration
 {
-    using Common.Irony.Parsing;
+    using global::Irony.Parsing;
     using System;
     using ActiproSoftware.Text;
     using ActiproSoftware.Text.Lexing.Implementation;

@@ -1,6 +1,6 @@
 namespace GarbeNix.CarbonFramework.UI.IronyIntegration
 {
-    using Common.Irony.Parsing.Data;
+    using global::Irony.Parsing;
     using System;
     using System.Collections.Generic;
     using System.Linq;
@@ -25,7 +25,7 @@ namespace GarbeNix.CarbonFramework.UI.IronyIntegration
             List<string> values = new List<string>();
             int counter = 0;
 
-            foreach (Common.Irony.Parsing.Terminals.Terminal t in data.GrammarData.Terminals)
+            foreach (Terminal t in data.GrammarData.Terminals)
             {
                 // When several terminals share a name, the first one keeps its id and the rest are
                 // skipped, so ids stay unique and contiguous.

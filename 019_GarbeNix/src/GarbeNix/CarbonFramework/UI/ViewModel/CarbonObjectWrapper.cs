@@ -23,10 +23,10 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
 		/// <summary>
 		/// The chained call runs before the null checks in the body, so it picks names with
 		/// null-tolerant conditionals; an absent side gives an empty name and a missing property
-		/// reads as Identical.
+		/// reads as Equal.
 		/// </summary>
 		public CarbonObjectWrapper(ICarbonComparisonPair node, ICarbonPropertyComparisonPair property)
-			: this(property != null && property.LeftProperty != null ? property.LeftProperty.PropertyKey : string.Empty, property != null && property.RightProperty != null ? property.RightProperty.PropertyKey : string.Empty, property != null ? property.State : PairState.Identical, node != null ? node.ObjectTypeName : string.Empty)
+			: this(property != null && property.LeftProperty != null ? property.LeftProperty.PropertyKey : string.Empty, property != null && property.RightProperty != null ? property.RightProperty.PropertyKey : string.Empty, property != null ? property.State : PairState.Equal, node != null ? node.ObjectTypeName : string.Empty)
 		{
 			if(node == null)
 			{

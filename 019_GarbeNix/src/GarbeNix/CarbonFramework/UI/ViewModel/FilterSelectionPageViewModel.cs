@@ -120,21 +120,21 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
 				{
 					case FilterState.Excluded:
 
-						provider.AddObjectFilter(carbonObject.ObjectParent != null ? ObjectPathResolver.GetObjectPath(carbonObject.ObjectParent) : null, carbonObject.ObjectName, ExclusionState.Exclude);
+						provider.AddObjectFilter(carbonObject.ObjectParent != null ? ObjectPathResolver.GetObjectPath(carbonObject.ObjectParent) : null, carbonObject.ObjectName, ExclusionState.Excluded, false);
 						break;
 
 					case FilterState.Included:
 
-						provider.AddObjectFilter(carbonObject.ObjectParent != null ? ObjectPathResolver.GetObjectPath(carbonObject.ObjectParent) : null, carbonObject.ObjectName, ExclusionState.Include);
+						provider.AddObjectFilter(carbonObject.ObjectParent != null ? ObjectPathResolver.GetObjectPath(carbonObject.ObjectParent) : null, carbonObject.ObjectName, ExclusionState.Included, false);
 
 						// An included node is reachable only if each ancestor is included or
 						// explicit, so ancestors up to the nearest included one are added as
-						// Explicit.
+						// IncludedForChild (kept for the path, their other children left out).
 						for (var parent = objectNodeModel.Parent; (parent != null) && (parent.FilterState != FilterState.Included); parent = parent.Parent)
 						{
 							carbonObject = parent.CarbonObject;
 
-							provider.AddObjectFilter(carbonObject.ObjectParent != null ? ObjectPathResolver.GetObjectPath(carbonObject.ObjectParent) : null, carbonObject.ObjectName, ExclusionState.Explicit);
+							provider.AddObjectFilter(carbonObject.ObjectParent != null ? ObjectPathResolver.GetObjectPath(carbonObject.ObjectParent) : null, carbonObject.ObjectName, ExclusionState.IncludedForChild, false);
 						}
 
 						break;
@@ -164,11 +164,11 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
 			// unchanged.
 			foreach(var filterEntry in _filterSet.Values.Where(x => !x.HasBeenVisited))
 			{
-				provider.AddObjectFilter(filterEntry.ObjectParentPath, filterEntry.ObjectName, filterEntry.ExclusionState);
+				provider.AddObjectFilter(filterEntry.ObjectParentPath, filterEntry.ObjectName, filterEntry.ExclusionState, false);
 			}
 
-            // Excluded types are added as type filters that leave their children included.
-            _excludedTypeNames.Each(x => provider.AddObjectFilter(x, excludeChildren: false));
+            // Excluded types are added as type filters of this session.
+            _excludedTypeNames.Each(x => provider.AddObjectFilter(x, false));
 
 			SendMessage(new FilterProviderHolder(provider));
 		}

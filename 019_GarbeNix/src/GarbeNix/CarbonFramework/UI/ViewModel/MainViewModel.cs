@@ -860,7 +860,7 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
 			ChildContentStates visibilityMask = RootComparisonPair.VisibilityMask;
 			// Generation needs every differing item whatever the on-screen filter is, so equal
 			// items are left out and the three difference states are included.
-			RootComparisonPair.VisibilityMask = ChildContentStates.BothWithContentDifference | ChildContentStates.LeftOnlyContent | ChildContentStates.RightOnlyContent;
+			RootComparisonPair.VisibilityMask = ChildContentStates.NotEqual | ChildContentStates.LeftOnly | ChildContentStates.RightOnly;
 
 			// Request the document generation.
 			var outputList = new List<DocumentationOutput>(outputs);
@@ -903,7 +903,7 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
 		/// This method is sealed because it is never valid to extend this method.
 		/// </remarks>
 		/// <param name="propertyName">The name of the property.</param>
-		protected sealed override void RaisePropertyChanged(string propertyName)
+		public sealed override void RaisePropertyChanged(string propertyName)
 		{
 			base.RaisePropertyChanged(propertyName);
 		}
@@ -1218,10 +1218,10 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
 			{
 				// Each toggle adds one ChildContentStates flag; with all four off the mask is
 				// zero.
-				var currentMask = (ChildContentStates)((_showEqualObjects ? (int)ChildContentStates.Both : 0) |
-					(_showNotEqualObjects ? (int)ChildContentStates.BothWithContentDifference : 0) |
-					(_showLeftOnlyObjects ? (int)ChildContentStates.LeftOnlyContent : 0) |
-					(_showRightOnlyObjects ? (int)ChildContentStates.RightOnlyContent : 0));
+				var currentMask = (ChildContentStates)((_showEqualObjects ? (int)ChildContentStates.Equal : 0) |
+					(_showNotEqualObjects ? (int)ChildContentStates.NotEqual : 0) |
+					(_showLeftOnlyObjects ? (int)ChildContentStates.LeftOnly : 0) |
+					(_showRightOnlyObjects ? (int)ChildContentStates.RightOnly : 0));
 				if (RootComparisonPair.VisibilityMask != currentMask)
 				{
 					RootComparisonPair.VisibilityMask = currentMask;

@@ -801,7 +801,7 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
         /// <param name="propertyName">
         /// Name of the property.
         /// </param>
-        protected override void RaisePropertyChanged(string propertyName)
+        public override void RaisePropertyChanged(string propertyName)
         {
             base.RaisePropertyChanged(propertyName);
             // A change of browser node clears the property filter and rebuilds the selector. The

@@ -343,7 +343,7 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
 
 			// Collects per-item load status; a Failure type on this node means the tree was only
 			// partly read.
-			var topLevelStatusMessage = new ActivityMessageNode("Root");
+			var topLevelStatusMessage = new ActivityMessageNode("Root", StatusMessageType.Information);
 
 			var rootNode = providerSet.ObjectReader.ReadObjects(topLevelStatusMessage);
 

@@ -6,11 +6,9 @@ using GarbeNix.CarbonFramework.UI.Properties;
 using GarbeNix.CarbonFramework.UI.ViewModel;
 using GarbeNix.CarbonFramework.UI.WrapperModels;
 using GarbeNix.UI.Dialog;
-using GarbeNix.UI.Extended.Progress;
 using GarbeNix.UI.Helper;
 using Telerik.Windows;
 using Telerik.Windows.Controls;
-using MessageBoxIcon = GarbeNix.UI.MessageBoxIcon;
 
 namespace GarbeNix.CarbonFramework.UI.Views
 {

@@ -334,7 +334,7 @@ namespace GarbeNix.CarbonFramework.UI.Views
 
             // The answer is handed back through SetResult, so the sender decides how to go on.
             // Nothing happens when there is no callback to receive it.
-            var result = YesNoDialog.Show(DialogType.WarningQuestion, TextExpressions.PathBuilder_InvalidSyntaxWarning_Caption, TextExpressions.PathBuilder_InvalidSyntaxWarning_Question, TextExpressions.PathBuilder_InvalidSyntaxWarning_Caption);
+            var result = YesNoDialog.Show(DialogType.Warning, TextExpressions.PathBuilder_InvalidSyntaxWarning_Caption, TextExpressions.PathBuilder_InvalidSyntaxWarning_Question, TextExpressions.PathBuilder_InvalidSyntaxWarning_Caption, null);
             message.SetResult(result);
         }
 
@@ -569,7 +569,7 @@ namespace GarbeNix.CarbonFramework.UI.Views
                 return;
             }
 
-            foreach (var column in gridView.Columns)
+            foreach (Telerik.Windows.Controls.GridViewColumn column in gridView.Columns)
             {
                 if (column.UniqueName != "PropertyName")
                 {

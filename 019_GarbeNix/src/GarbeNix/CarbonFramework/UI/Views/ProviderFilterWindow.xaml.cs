@@ -51,6 +51,15 @@ namespace GarbeNix.CarbonFramework.UI.Views
 	    /// </summary>
 	    private void OnLoaded(object sender, RoutedEventArgs routedEventArgs)
 	    {
+		    // OK and Cancel on the pages end the dialog through the view model's DialogResult.
+		    this.ViewModel.PropertyChanged += (s, e) =>
+		    {
+			    if (e.PropertyName == "DialogResult")
+			    {
+				    this.DialogResult = this.ViewModel.DialogResult;
+			    }
+		    };
+
 		    this.ViewModel.ViewLoaded();
 
 		    // Unhooked after the first call so that ViewLoaded runs once even if the window is

@@ -6,7 +6,6 @@ using System.Windows.Controls;
 using System.Windows.Input;
 using System.Windows.Threading;
 using GarbeNix.CarbonFramework.UI.Controls;
-using GarbeNix.CarbonFramework.UI.Model;
 using GarbeNix.CarbonFramework.UI.Properties;
 using GarbeNix.CarbonFramework.UI.ViewModel;
 using GarbeNix.Common.Helper;

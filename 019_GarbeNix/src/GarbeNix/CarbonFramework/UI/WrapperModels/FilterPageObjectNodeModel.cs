@@ -335,7 +335,7 @@ namespace GarbeNix.CarbonFramework.UI.WrapperModels
 
                 switch (excludedPath.ExclusionState)
                 {
-                    case ExclusionState.ExcludeSingle:
+                    case ExclusionState.Excluded:
                     {
                         // A single-item exclusion shows as inherited when the parent is already
                         // excluded. Toggling it then cycles as if it had no mark of its own.
@@ -350,11 +350,8 @@ namespace GarbeNix.CarbonFramework.UI.WrapperModels
                         return FilterState.Excluded;
                     }
 
-                    case ExclusionState.IncludeWithFavorites:
+                    case ExclusionState.Included:
                         return FilterState.Included;
-
-                    case ExclusionState.ExcludeWithoutFavorites:
-                        return FilterState.Excluded;
                 }
             }
 

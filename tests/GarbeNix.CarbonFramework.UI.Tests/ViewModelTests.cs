@@ -1,0 +1,142 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Reflection;
+using System.Windows;
+using ComparisonDocumentation;
+using GalaSoft.MvvmLight.Messaging;
+using GarbeNix.CarbonFramework.Providers;
+using GarbeNix.CarbonFramework.UI.ViewModel;
+using GarbeNix.CarbonFramework.UI.WrapperModels;
+using GarbeNix.Common.Text.Differencing;
+using GarbeNix.UI.Dialog;
+using GarbeNix.UI.Helper;
+using Xunit;
+
+namespace GarbeNix.CarbonFramework.UI.Tests
+{
+    /// <summary>
+    /// Runs where WPF is: under Mono no object can implement IExtendedDialogProvider (its
+    /// ApplyOwner&lt;T&gt; is constrained to WPF's Window), so the page view models can't be built there.
+    /// </summary>
+    public sealed class WpfFactAttribute : FactAttribute
+    {
+        public WpfFactAttribute()
+        {
+            if (Type.GetType("Mono.Runtime") != null)
+            {
+                Skip = "Needs WPF: Mono can't build the IExtendedDialogProvider that the view model takes.";
+            }
+        }
+    }
+
+    public class ViewModelTests
+    {
+        [Fact]
+        public void TextComparerDiffPairsChangedLinesAndKeepsTheRest()
+        {
+            var left = new TextFile("select a\nfrom t\nwhere x = 1\norder by a");
+            var right = new TextFile("select a\nfrom t\nwhere x = 2\norder by a\ngo");
+            var engine = new DiffEngine();
+
+            engine.ProcessDiff(left, right, DiffEngineLevel.SlowPerfect);
+
+            var spans = engine.DiffReport().Select(x => x.Status + ":" + x.SourceIndex + "," + x.DestinationIndex + "," + x.Length);
+            Assert.Equal(new[] { "NoChange:0,0,2", "Replace:2,2,1", "NoChange:3,3,1", "AddDestination:4,4,1" }, spans);
+        }
+
+        [Fact]
+        public void FiltersWindowRemovesATypesPropertyFilterFromTheProvider()
+        {
+            var provider = new FilterProvider(Guid.Empty, false);
+            provider.AddPropertyFilter("Table", "RowCount", false);
+            provider.AddObjectFilter("View", false);
+            var viewModel = new FiltersWindowViewModel(provider);
+
+            viewModel.SelectedItem = viewModel.FilterEntries.Single(x => x.PropertyKeyName == "RowCount");
+            viewModel.RemoveFilter.Execute(null);
+
+            Assert.DoesNotContain(provider.FilterEntries, x => x.PropertyKeyName == "RowCount");
+            Assert.Contains(provider.FilterEntries, x => x.ObjectTypeName == "View");
+            Assert.True(viewModel.FiltersChanged);
+            Assert.False(viewModel.SelectedItemAvailable);
+        }
+
+        [Fact]
+        public void TypeStartsExcludedWhenTheExistingFilterRejectsIt()
+        {
+            var provider = new FilterProvider(Guid.Empty, false);
+            provider.AddObjectFilter("Model.View", false);
+
+            var view = new TypeNameModel(new TypeDescriptor("View", "Model.View"), provider);
+            var table = new TypeNameModel(new TypeDescriptor("Table", "Model.Table"), provider);
+
+            Assert.Equal(FilterState.Excluded, view.FilterState);
+            Assert.Equal(FilterState.Included, table.FilterState);
+            view.ChangeFilterStateCommand.Execute(null);
+            Assert.Equal(FilterState.Included, view.FilterState);
+        }
+
+        [Fact]
+        public void FilterPageShowsTheSavedPathFiltersOnTheTree()
+        {
+            var database = new CarbonObject("Sales", "Database");
+            var tables = new CarbonObject("Tables", "Folder");
+            var orders = new CarbonObject("Orders", "Table");
+            var views = new CarbonObject("Views", "Folder");
+            var recent = new CarbonObject("Recent", "View");
+            database.Add(tables);
+            tables.Add(orders);
+            database.Add(views);
+            views.Add(recent);
+            var provider = new FilterProvider(Guid.Empty, false);
+            provider.AddObjectFilter(ObjectPathResolver.GetObjectPath(database), "Views", ExclusionState.Excluded, false);
+            provider.AddObjectFilter(ObjectPathResolver.GetObjectPath(tables), "Orders", ExclusionState.Included, false);
+            var filterSet = provider.PathFilterEntries.ToDictionary(x => x, x => new VisitablePathFilterEntry(x));
+
+            var root = new FilterPageObjectNodeModel(database, filterSet);
+            var viewsNode = new FilterPageObjectNodeModel(views, filterSet, root);
+
+            Assert.Equal(FilterState.None, root.FilterState);
+            Assert.Equal(FilterState.Excluded, viewsNode.FilterState);
+            Assert.Equal(FilterState.ExcludedByParent, new FilterPageObjectNodeModel(recent, filterSet, viewsNode).FilterState);
+            Assert.Equal(FilterState.Included, new FilterPageObjectNodeModel(orders, filterSet, new FilterPageObjectNodeModel(tables, filterSet, root)).FilterState);
+            Assert.All(filterSet.Values, x => Assert.True(x.HasBeenVisited));
+        }
+
+        [WpfFact]
+        public void TypePageSendsTheExcludedTypeNamesOnNext()
+        {
+            var token = Guid.NewGuid();
+            var viewModel = new TypeSelectionPageViewModel(token, new InlineDispatcher(), new SilentDialogs(),
+                new[] { new TypeDescriptor("Table", "Model.Table"), new TypeDescriptor("View", "Model.View") }, null);
+            IList<string> excluded = null;
+            Messenger.Default.Register<TypeExclusionList>(this, token, x => excluded = x.TypesToExclude);
+
+            viewModel.SelectNoneCommand.Execute(null);
+            viewModel.TypeNames.First().ChangeFilterStateCommand.Execute(null);
+            viewModel.NextCommand.Execute(null);
+
+            Assert.Equal(new[] { "Model.View" }, excluded);
+        }
+
+        private sealed class InlineDispatcher : IDispatcher
+        {
+            public void BeginInvoke(Action action) { action(); }
+            public void Invoke(Action action) { action(); }
+        }
+
+        private sealed class SilentDialogs : IExtendedDialogProvider
+        {
+            public T ApplyOwner<T>(T window) where T : Window { return window; }
+            public bool GetFolder(out string folderName, string description, string @default) { folderName = null; return false; }
+            public bool GetOpenFileName(out string fileName, string extension, string filter, string title, string initialFolder) { fileName = null; return false; }
+            public bool GetSaveFileName(out string fileName, string extension, string filter, string title, string @default, string initialFolder) { fileName = null; return false; }
+            public void ShowError(string instruction, string content) { }
+            public void ShowInfo(string instruction, string content) { }
+            public void ShowWarning(string instruction, string content) { }
+            public bool ShowYesNo(DialogType type, string instruction, string content) { return false; }
+            public void ShowException(Exception sourceException, string attemptedOperation, bool isExpected, Assembly callingAssembly) { }
+        }
+    }
+}
