@@ -67,8 +67,8 @@ namespace Microsoft.DataWarehouse.Controls
 
     public class MappingSurfaceControl : UserControl
     {
-        public enum MappingConnectorStyle { Straight, Bezier, Line }
-        public enum EdgeDirectedness { Undirected, Directed }
+        public enum MappingConnectorStyle { Straight, Bezier, Line, Cascading }
+        public enum EdgeDirectedness { Undirected, Directed, Right }
 
         private readonly SurfaceConnectionCollection _connections;
         private SurfaceConnection _selected;

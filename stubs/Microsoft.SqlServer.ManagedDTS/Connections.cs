@@ -28,6 +28,9 @@ namespace Microsoft.SqlServer.Dts.Runtime
         private readonly string _kind;
         public StockConnectionManager(string kind) { _kind = kind ?? string.Empty; }
 
+        /// <summary>The FILE connection manager's use of its path (an existing file by default).</summary>
+        public DTSFileConnectionUsageType FileUsageType { get; set; }
+
         private bool IsAdoNet => _kind.StartsWith("ADO.NET", StringComparison.OrdinalIgnoreCase);
         private bool IsOleDb => _kind.StartsWith("OLEDB", StringComparison.OrdinalIgnoreCase);
 
@@ -187,10 +190,16 @@ namespace Microsoft.SqlServer.Dts.Runtime
                 try { types = asm.GetTypes(); } catch (System.Reflection.ReflectionTypeLoadException ex) { types = ex.Types.Where(t => t != null).ToArray(); }
                 foreach (var t in types)
                 {
-                    if (!typeof(ConnectionManagerBase).IsAssignableFrom(t) || t.IsAbstract) continue;
-                    if (t.FullName == shortName) return t;
-                    var attr = (DtsConnectionAttribute)Attribute.GetCustomAttribute(t, typeof(DtsConnectionAttribute));
-                    if (attr != null && string.Equals(attr.ConnectionType, name, StringComparison.OrdinalIgnoreCase)) return t;
+                    // Under Mono, a type whose base or interfaces can't be loaded (WPF types) throws here: skip it.
+                    try
+                    {
+                        if (!typeof(ConnectionManagerBase).IsAssignableFrom(t) || t.IsAbstract) continue;
+                        if (t.FullName == shortName) return t;
+                        var attr = (DtsConnectionAttribute)Attribute.GetCustomAttribute(t, typeof(DtsConnectionAttribute));
+                        if (attr != null && string.Equals(attr.ConnectionType, name, StringComparison.OrdinalIgnoreCase)) return t;
+                    }
+                    catch (TypeLoadException) { }
+                    catch (System.IO.FileNotFoundException) { }
                 }
             }
             return null;

@@ -31,6 +31,15 @@ Public Class EditorTests
     ''' </summary>
     Private Shared Function RunEditor(ByVal editor As IDtsComponentUI, ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
         Dim package As New Package()
+        Return Run(Function() editor.Edit(Nothing, package.Variables, package.Connections), userPart, messages)
+    End Function
+
+    ''' <summary>The same for a task's editor form, shown as the designer shows the view it gets.</summary>
+    Private Shared Function RunForm(ByVal view As Form, ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
+        Return Run(Function() view.ShowDialog() = DialogResult.OK, userPart, messages)
+    End Function
+
+    Private Shared Function Run(ByVal showEditor As Func(Of Boolean), ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
         Dim seen As New List(Of String)
         Dim ticks As Integer = 0
         Dim acted As Boolean = False
@@ -39,15 +48,19 @@ Public Class EditorTests
             AddHandler timer.Tick,
                 Sub()
                     ticks += 1
+                    Dim othersOpen = False
                     For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
                         If editorForm Is Nothing AndAlso TypeOf open Is ZENMEFEN.TaskFactory.BaseForm Then
                             editorForm = open
                         ElseIf open IsNot editorForm Then
                             seen.Add(open.Text & ": " & AllText(open))
+                            othersOpen = othersOpen OrElse open.Visible
                             open.Close()
                         End If
                     Next
-                    If editorForm IsNot Nothing AndAlso Not acted Then
+                    ' A box shown while the editor loads (e.g. the licence manager's error) holds its Load up: act
+                    ' only once no such box is open.
+                    If editorForm IsNot Nothing AndAlso Not acted AndAlso Not othersOpen Then
                         acted = True
                         ' Posted, not called: a message box the user's part opens then runs its own loop, in which
                         ' this timer still ticks and closes it.
@@ -60,7 +73,7 @@ Public Class EditorTests
                     End If
                 End Sub
             timer.Start()
-            Dim result = editor.Edit(Nothing, package.Variables, package.Connections)
+            Dim result = showEditor()
             timer.Stop()
             messages = String.Join(Environment.NewLine, seen)
             Return result
@@ -113,6 +126,49 @@ Public Class EditorTests
         ' The validation message comes up in an "Information" box (its text is drawn, not held in a control).
         Assert.Contains("Information:", messages)
         Assert.Equal(before, component.CustomPropertyCollection("KeyColumnName").Value)
+    End Sub
+
+    ''' <summary>The designer's services: the package's connections and variables.</summary>
+    Private NotInheritable Class Services
+        Implements IServiceProvider
+        Private ReadOnly _connections As Microsoft.SqlServer.Dts.Runtime.Design.DtsConnectionService
+        Public Sub New(ByVal package As Package)
+            _connections = New Microsoft.SqlServer.Dts.Runtime.Design.DtsConnectionService(package.Connections)
+        End Sub
+        Public Function GetService(ByVal serviceType As Type) As Object Implements IServiceProvider.GetService
+            If serviceType Is GetType(Microsoft.SqlServer.Dts.Runtime.Design.IDtsConnectionService) Then Return _connections
+            If serviceType Is GetType(Microsoft.SqlServer.Dts.Runtime.Design.IDtsVariableService) Then Return New Microsoft.SqlServer.Dts.Runtime.Design.DtsVariableService()
+            Return Nothing
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub PgpEditorSavesTheVerifyActionAndItsFilesIntoTheTask()
+        Dim package As New Package()
+        For Each name In {"data.txt", "data.sig", "pubring.gpg"}
+            package.Connections.Add("FILE").Name = name
+        Next
+        Dim host = DirectCast(package.Executables.Add(GetType(ZENMEFEN.TaskFactory.PGPTask.PGPTask).AssemblyQualifiedName), TaskHost)
+        host.Variables.Add("Verified", False, "User", False)
+        Dim editor As New ZENMEFEN.TaskFactory.PGPTask.UI.PGPTaskUI()
+        editor.Initialize(host, New Services(package))
+        Dim messages As String = Nothing
+
+        Dim saved = RunForm(DirectCast(editor.GetView(), Form),
+            Sub(form)
+                Find(Of DevExpress.XtraEditors.LookUpEdit)(form, "ActionLookupEdit").EditValue = ZENMEFEN.TaskFactory.Enums.PGPTaskActionEnum.Verify_File_Signature
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "VerifySourceFileCombobox").SelectedItem = "data.txt"
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "VerifySignatureFileCombobox").SelectedItem = "data.sig"
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "VerifyPublicKeyRingFileCombobox").SelectedItem = "pubring.gpg"
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "VerifyResultsVariableCombobox").SelectedItem = "User::Verified"
+                Find(Of DevExpress.XtraEditors.SimpleButton)(form, "SaveButton").PerformClick()
+            End Sub, messages)
+
+        Assert.True(saved, messages)
+        Assert.Equal(ZENMEFEN.TaskFactory.Enums.PGPTaskActionEnum.Verify_File_Signature, host.Properties("TaskAction").GetValue(host))
+        Assert.Equal("data.txt", host.Properties("SourceFile").GetValue(host))
+        Assert.Equal("pubring.gpg", host.Properties("PublicKeyRing").GetValue(host))
+        Assert.Equal("User::Verified", host.Properties("ResultsVariable").GetValue(host))
     End Sub
 
 End Class

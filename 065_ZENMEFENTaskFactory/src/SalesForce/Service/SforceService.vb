@@ -242,13 +242,19 @@ Namespace SalesForce.Service
 
     <Serializable(), XmlType([Namespace]:="urn:partner.soap.sforce.com")>
     Public Class DescribeSObjectResult
+        Public Property activateable As Boolean
         Public Property createable As Boolean
         Public Property custom As Boolean
+        Public Property deletable As Boolean
         <XmlElement("fields", IsNullable:=True)>
         Public Property fields As Field()
         Public Property label As String
         Public Property name As String
         Public Property queryable As Boolean
+        Public Property replicateable As Boolean
+        Public Property retrieveable As Boolean
+        Public Property searchable As Boolean
+        Public Property undeletable As Boolean
         Public Property updateable As Boolean
     End Class
 

@@ -71,7 +71,7 @@ Partial Public Class DynamicDataForm
 
             SetAutoCompleteMode(PackagePathTextbox, AutoCompleteSource.FileSystem, AutoCompleteMode.Suggest)
             LoadComboBoxWithEnum(PackageLocationComboBox, GetType(Enums.SSISStorageLocation), "Select Storage Location")
-            PackageLocationComboBox.EditValue = Enums.SSISStorageLocation.FileSystem
+            PackageLocationComboBox.EditValue = Enums.SSISStorageLocation.File_System
 
             ' Preselects the manager saved in the "PackageLocationConnectionManager" runtime
             ' connection, if one exists.
@@ -87,8 +87,8 @@ Partial Public Class DynamicDataForm
         ' A connection manager is needed only when the package is not in the file system.
         Dim locationType As Enums.SSISStorageLocation = CType(CInt(PackageLocationComboBox.EditValue), Enums.SSISStorageLocation)
 
-        ConnectionManagerLabel.Enabled = Not (locationType = Enums.SSISStorageLocation.FileSystem)
-        ConnectionManagerCombobox.Enabled = Not (locationType = Enums.SSISStorageLocation.FileSystem)
+        ConnectionManagerLabel.Enabled = Not (locationType = Enums.SSISStorageLocation.File_System)
+        ConnectionManagerCombobox.Enabled = Not (locationType = Enums.SSISStorageLocation.File_System)
     End Sub
 
 
@@ -680,10 +680,10 @@ OutputColumnWasNameChanged:
                         pkgApp.PackagePassword = PasswordTextbox.Text
                     End If
 
-                    If locationType = Enums.SSISStorageLocation.FileSystem Then
+                    If locationType = Enums.SSISStorageLocation.File_System Then
                         ShowLoading(String.Empty, "Loading Package...")
                         targetPackage = pkgApp.LoadPackage(pkgFileName, Nothing)
-                    ElseIf locationType = Enums.SSISStorageLocation.MSDB Then
+                    ElseIf locationType = Enums.SSISStorageLocation.SQL_Server Then
                         Dim cm As Microsoft.SqlServer.Dts.Runtime.ConnectionManager = mConnections(ConnectionManagerCombobox.Text)
 
                         ' The text before the first backslash is dropped and the rest is the

@@ -39,11 +39,6 @@ Partial Public Class PGPTaskForm
     Friend WithEvents DecryptionVerifySignatureIsVariable As DevExpress.XtraEditors.CheckEdit
     Friend WithEvents DecryptionVerifySignatureCombobox As DevExpress.XtraEditors.ComboBoxEdit
 
-    ''' <summary>
-    ''' Shown by GenerateKeyButton. It is not created in this file.
-    ''' </summary>
-    Private Property keyForm As CreateSecretKeyForm
-
 #Region "Control Events"
 
 #Region "Decryption Events"

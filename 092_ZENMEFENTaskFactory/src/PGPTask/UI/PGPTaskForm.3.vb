@@ -59,13 +59,13 @@ Namespace PGPTask.UI
             ' If that matches none of the four actions, no saved settings are loaded and no panel
             ' is shown.
             Select Case CType(Me.ActionLookupEdit.GetColumnValue(Me.ActionLookupEdit.Properties.Columns(0)), ZENMEFEN.TaskFactory.Enums.PGPTaskActionEnum)
-                Case Enums.PGPTaskActionEnum.Encrypt
+                Case Enums.PGPTaskActionEnum.Encrypt_File
                     LoadEncryptionForm()
-                Case Enums.PGPTaskActionEnum.Decrypt
+                Case Enums.PGPTaskActionEnum.Decrypt_File
                     LoadDecryptionForm()
-                Case Enums.PGPTaskActionEnum.Sign
+                Case Enums.PGPTaskActionEnum.Create_Signature_File
                     LoadCreateSignatureForm()
-                Case Enums.PGPTaskActionEnum.Verify
+                Case Enums.PGPTaskActionEnum.Verify_File_Signature
                     LoadVerifyForm()
             End Select
 
@@ -324,7 +324,7 @@ Namespace PGPTask.UI
         ''' </summary>
         Private Sub ActionLookupEdit_EditValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ActionLookupEdit.EditValueChanged
             Select Case CType(Me.ActionLookupEdit.GetColumnValue(Me.ActionLookupEdit.Properties.Columns(0)), ZENMEFEN.TaskFactory.Enums.PGPTaskActionEnum)
-                Case Enums.PGPTaskActionEnum.Encrypt
+                Case Enums.PGPTaskActionEnum.Encrypt_File
                     If EncryptionSourceStoredInVariableCheckbox.Checked Then
                         LoadStringVariablesIntoComboBox(Me.EncryptionSourceFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
                     Else
@@ -350,7 +350,7 @@ Namespace PGPTask.UI
                     Me.DecryptionPanel.Visible = False
                     Me.VerifySignaturePanel.Visible = False
 
-                Case Enums.PGPTaskActionEnum.Decrypt
+                Case Enums.PGPTaskActionEnum.Decrypt_File
                     If DecryptionSourceFileIsVariable.Checked Then
                         LoadStringVariablesIntoComboBox(Me.DecryptionSourceFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
                     Else
@@ -383,7 +383,7 @@ Namespace PGPTask.UI
                     Me.DecryptionPanel.Visible = True
                     Me.VerifySignaturePanel.Visible = False
 
-                Case Enums.PGPTaskActionEnum.Sign
+                Case Enums.PGPTaskActionEnum.Create_Signature_File
                     Me.CreateSignaturePanel.Visible = True
                     Me.EncryptionPanel.Visible = False
                     Me.DecryptionPanel.Visible = False
@@ -407,7 +407,7 @@ Namespace PGPTask.UI
                         LoadFileConnectionManagers(Me.SignaturePrivateKeyFileCombobox, mConnections, String.Empty, True)
                     End If
 
-                Case Enums.PGPTaskActionEnum.Verify
+                Case Enums.PGPTaskActionEnum.Verify_File_Signature
                     Me.CreateSignaturePanel.Visible = False
                     Me.EncryptionPanel.Visible = False
                     Me.DecryptionPanel.Visible = False

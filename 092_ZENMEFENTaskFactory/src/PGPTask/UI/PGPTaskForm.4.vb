@@ -76,13 +76,13 @@ Partial Public Class PGPTaskForm
 
         'Different action has different requirements for the form.  
         Select Case CType(ActionLookupEdit.GetColumnValue(ActionLookupEdit.Properties.Columns(0)), PGPTaskActionEnum)
-            Case PGPTaskActionEnum.Encrypt
+            Case PGPTaskActionEnum.Encrypt_File
                 missingItems = ValidateEncryptionForm()
-            Case PGPTaskActionEnum.Decrypt
+            Case PGPTaskActionEnum.Decrypt_File
                 missingItems = ValidateDecryptionForm()
-            Case PGPTaskActionEnum.Sign
+            Case PGPTaskActionEnum.Create_Signature_File
                 missingItems = ValidateSignatureForm()
-            Case PGPTaskActionEnum.Verify
+            Case PGPTaskActionEnum.Verify_File_Signature
                 missingItems = ValidateVerifyForm()
         End Select
 
@@ -354,7 +354,7 @@ Partial Public Class PGPTaskForm
         SharedMethods.SetValue(mTaskHost, "TaskAction", selection) 'Saves the action
 
         Select Case selection
-            Case PGPTaskActionEnum.Encrypt
+            Case PGPTaskActionEnum.Encrypt_File
                 'Set values necessary for encryption.
                 SharedMethods.SetValue(mTaskHost, "SourceFileIsVariable", Me.EncryptionSourceStoredInVariableCheckbox.Checked)
                 SharedMethods.SetValue(mTaskHost, "SourceFile", Me.EncryptionSourceFileCombobox.SelectedItem)
@@ -376,7 +376,7 @@ Partial Public Class PGPTaskForm
                 SharedMethods.SetValue(mTaskHost, "RemoveSource", EncryptionRemoveSourceFileCheckbox.Checked)
 
 
-            Case PGPTaskActionEnum.Decrypt
+            Case PGPTaskActionEnum.Decrypt_File
                 'Set values necessary for decryption.
                 SharedMethods.SetValue(mTaskHost, "SourceFileIsVariable", Me.DecryptionSourceFileIsVariable.Checked)
                 SharedMethods.SetValue(mTaskHost, "SourceFile", Me.DecryptionSourceFileCombobox.SelectedItem)
@@ -396,7 +396,7 @@ Partial Public Class PGPTaskForm
                 SharedMethods.SetValue(mTaskHost, "VerifySignature", Me.DecryptionVerifySignatureCheckbox.Checked)
                 SharedMethods.SetValue(mTaskHost, "OverwriteExistingFile", Me.DecryptionOverwriteDestinationFile.Checked)
 
-            Case PGPTaskActionEnum.Sign
+            Case PGPTaskActionEnum.Create_Signature_File
                 SharedMethods.SetValue(mTaskHost, "SourceFileIsVariable", Me.SignatureSourceFileIsVariable.Checked)
                 SharedMethods.SetValue(mTaskHost, "SourceFile", Me.SignatureSourceFileCombobox.SelectedItem)
 
@@ -416,7 +416,7 @@ Partial Public Class PGPTaskForm
                 SharedMethods.SetValue(mTaskHost, "OutputAsAscii", Me.SignatureDestinationOutputAsAscii.Checked)
                 SharedMethods.SetValue(mTaskHost, "IncludeFileData", Me.SignatureDestinationIncludeFileData.Checked)
 
-            Case PGPTaskActionEnum.Verify
+            Case PGPTaskActionEnum.Verify_File_Signature
                 SharedMethods.SetValue(mTaskHost, "SourceFileIsVariable", VerifySourceFileIsVariable.Checked)
                 SharedMethods.SetValue(mTaskHost, "SourceFile", VerifySourceFileCombobox.SelectedItem)
 
