@@ -34,6 +34,27 @@ namespace GarbeNix.UI.DisplayElements
             };
         }
 
+        /// <summary>
+        /// Fill-docked (as beside the Find Local Servers link of the database connector), the pointer
+        /// takes its cell's size and asks the table for none. With the designer's fixed height counted,
+        /// Mono's TableLayout made the row taller than the link measures itself there, and the link's
+        /// auto-size and the row then resized each other without end, so the dialog never painted.
+        /// </summary>
+        protected override void OnDockChanged(EventArgs e)
+        {
+            if (Dock == DockStyle.Fill)
+            {
+                AutoSize = true;
+            }
+
+            base.OnDockChanged(e);
+        }
+
+        public override Size GetPreferredSize(Size proposedSize)
+        {
+            return Dock == DockStyle.Fill ? Size.Empty : base.GetPreferredSize(proposedSize);
+        }
+
         [DefaultValue(false)]
         public bool Active
         {
