@@ -22,6 +22,7 @@ namespace SsisHost
         private const string Usage =
             "SsisHost run-task <assembly path> <task class> [Property=value | Namespace::Variable=value | connection:<Name>:<CreationName>=<connection string> ...]\n" +
             "SsisHost run-component <assembly path> <component class> <input.csv> [CustomProperty=value | Column.CustomProperty=value ...]\n" +
+            "SsisHost run-connection <assembly path> <connection manager class> [Property=value ...]\n" +
             "SsisHost open-editor <UITypeName> [<assembly path> <task, component or connection manager class>]\n" +
             "(CSV: header row = column names, read as DT_WSTR; an empty unquoted field is NULL.\n" +
             " Editor assemblies are looked up in the assembly path's folder, the current folder and SSISHOST_PATH.)";
@@ -37,6 +38,7 @@ namespace SsisHost
                 string command = args.Length > 0 ? args[0] : string.Empty;
                 if (command == "run-task" && args.Length >= 3) return RunTask(args[1], args[2], args.Skip(3).ToArray());
                 if (command == "run-component" && args.Length >= 4) return RunComponent(args[1], args[2], args[3], args.Skip(4).ToArray());
+                if (command == "run-connection" && args.Length >= 3) return RunConnection(args[1], args[2], args.Skip(3).ToArray());
                 if (command == "open-editor" && (args.Length == 2 || args.Length == 4)) return OpenEditor(args[1], args.Length == 4 ? args[2] : null, args.Length == 4 ? args[3] : null);
                 Console.WriteLine(Usage);
                 return 2;
@@ -107,6 +109,24 @@ namespace SsisHost
             Console.WriteLine("Execute: " + result + (host.ExecutionValue != null ? " (execution value " + host.ExecutionValue + ")" : string.Empty));
             foreach (Variable v in package.Variables) Console.WriteLine("  " + v.QualifiedName + " = " + v.Value);
             return result == DTSExecResult.Success ? 0 : 1;
+        }
+
+        // ---- run-connection ----
+
+        private static int RunConnection(string assemblyPath, string className, string[] settings)
+        {
+            var type = LoadType(assemblyPath, className);
+            var package = new Package();
+            var cm = package.Connections.Add(type.AssemblyQualifiedName);
+            foreach (var s in settings.Select(Setting)) cm.Properties[s.Key].SetValue(cm, s.Value);
+            Console.WriteLine("Connection manager " + cm.Name + " (" + type.FullName + "): " + cm.ConnectionString);
+            var result = cm.Validate(new ConsoleEvents());
+            Console.WriteLine("Validate: " + result);
+            if (result != DTSExecResult.Success) return 1;
+            var connection = cm.AcquireConnection(null);
+            Console.WriteLine("AcquireConnection: " + (connection == null ? "null" : connection.GetType().FullName));
+            cm.ReleaseConnection(connection);
+            return connection == null ? 1 : 0;
         }
 
         // ---- run-component ----
@@ -294,7 +314,7 @@ namespace SsisHost
     }
 
     /// <summary>Prints what the package's tasks and the data flow's components report.</summary>
-    internal sealed class ConsoleEvents : IDTSEvents, IDTSComponentEvents100
+    internal sealed class ConsoleEvents : IDTSEvents, IDTSComponentEvents100, IDTSInfoEvents
     {
         private static void Print(string kind, string subComponent, string description) => Console.WriteLine("[" + kind + "] " + subComponent + ": " + description);
 
@@ -321,6 +341,11 @@ namespace SsisHost
         {
             Print("Error", subComponent, description);
             pbCancel = false;
+        }
+        bool IDTSInfoEvents.FireError(int errorCode, string subComponent, string description, string helpFile, int helpContext)
+        {
+            Print("Error", subComponent, description);
+            return false;
         }
         public void FireWarning(int warningCode, string subComponent, string description, string helpFile, int helpContext) => Print("Warning", subComponent, description);
         public void FireInformation(int informationCode, string subComponent, string description, string helpFile, int helpContext, ref bool pbFireAgain) => Print("Information", subComponent, description);

@@ -74,7 +74,16 @@ namespace Microsoft.SqlServer.Dts.Pipeline
         }
 
         // Design time.
-        public virtual void ProvideComponentProperties() => RemoveAllInputsOutputsAndCustomProperties();
+        /// <summary>Resets the component and gives it one input and one output synchronous with it (callers then use InputCollection(0)/OutputCollection(0)).</summary>
+        public virtual void ProvideComponentProperties()
+        {
+            RemoveAllInputsOutputsAndCustomProperties();
+            var input = ComponentMetaData.InputCollection.New();
+            input.Name = "Input";
+            var output = ComponentMetaData.OutputCollection.New();
+            output.Name = "Output";
+            output.SynchronousInputID = input.ID;
+        }
 
         public void RemoveAllInputsOutputsAndCustomProperties()
         {

@@ -1,6 +1,6 @@
 Imports ZENMEFEN.TaskFactory.Enums
 
-''' <summary>Rows in, rows out through the data cleansing transforms (Null Handler, Trim Plus, Case, RegEx Replace, Replace Unwanted Characters).</summary>
+''' <summary>Rows in, rows out through the data cleansing transforms (Null Handler, Trim Plus, Case, RegEx Replace, Replace Unwanted Characters, Data Cleansing).</summary>
 Public Class DataCleansingTransformTests
 
     <Fact>
@@ -74,6 +74,19 @@ Public Class DataCleansingTransformTests
         Dim rows = h.Run(New Object() {"a#b DARN!"})
 
         Assert.Equal("a_b __", rows.GetValue(0, 0))
+    End Sub
+
+    <Fact>
+    Public Sub DataCleansing_RunsEachColumnsOwnAction()
+        Dim h As New PipelineHarness(GetType(DataCleansingTransform.DataCleansingTransform), "Phone", "City")
+        h.SetAction("Phone", DataCleansingActionEnum.RegXReplace, "[^0-9]", "", "False", "-1")
+        h.SetAction("City", DataCleansingActionEnum.ConvertNULLToUserDefinedValue, "unknown")
+
+        Dim rows = h.Run(New Object() {"(555) 123-4567", Nothing}, New Object() {"555", "Oslo"})
+
+        Assert.Equal({"5551234567", "unknown"}, {rows.GetValue(0, 0), rows.GetValue(0, 1)})
+        Assert.Equal({"555", "Oslo"}, {rows.GetValue(1, 0), rows.GetValue(1, 1)})
+        Assert.Equal(h.OutputID(0), rows.GetRowOutput(1))
     End Sub
 
     <Fact>

@@ -2,9 +2,9 @@ Imports Microsoft.SqlServer.Dts.Runtime.Wrapper
 Imports ZENMEFEN.TaskFactory.Enums
 
 ''' <summary>
-''' Does the data flow engine's part for one synchronous transform: an upstream output of string
+''' Does the data flow engine's part for one transform: an upstream output of string
 ''' columns, the component created from its class, a path to its input, the columns it reads, and
-''' one buffer of rows through PreExecute and ProcessInput. Validate, where the licence check
+''' one buffer of rows through PreExecute, PrimeOutput (for asynchronous outputs) and ProcessInput. Validate, where the licence check
 ''' sits, is not called: the tests start behind it.
 ''' </summary>
 Friend Class PipelineHarness
@@ -13,6 +13,11 @@ Friend Class PipelineHarness
     Public ReadOnly Wrapper As CManagedComponentWrapper
 
     Public Sub New(ByVal componentType As Type, ParamArray columnNames As String())
+        Me.New(componentType, Nothing, columnNames)
+    End Sub
+
+    ''' <param name="beforeAttach">What the designer does between adding the component and connecting its input.</param>
+    Public Sub New(ByVal componentType As Type, ByVal beforeAttach As Action(Of PipelineHarness), ParamArray columnNames As String())
         Dim source = Pipe.ComponentMetaDataCollection.New()
         source.Name = "Source"
         Dim output = source.OutputCollection.New()
@@ -29,6 +34,7 @@ Friend Class PipelineHarness
         Wrapper.ProvideComponentProperties()
         ' The designer names every component it adds.
         If String.IsNullOrEmpty(Component.Name) Then Component.Name = componentType.Name
+        If beforeAttach IsNot Nothing Then beforeAttach(Me)
         Pipe.PathCollection.New().AttachPathAndPropagateNotifications(output, Component.InputCollection(0))
     End Sub
 
@@ -53,9 +59,15 @@ Friend Class PipelineHarness
         outputAction.Value = OutputActionEnum.ReplaceColumn
     End Sub
 
+    ''' <summary>The buffers of the asynchronous outputs (SynchronousInputID 0), in output order, filled by the last Run.</summary>
+    Public AsyncBuffers As IDTSBuffer100()
+
     ''' <summary>Runs the rows through the component; returns the buffer, where each row keeps the output it was sent to.</summary>
     Public Function Run(ParamArray rows As Object()()) As IDTSBuffer100
         Wrapper.PreExecute()
+        Dim asyncOutputs = Component.OutputCollection.Cast(Of IDTSOutput100)().Where(Function(o) o.SynchronousInputID = 0).ToArray()
+        AsyncBuffers = asyncOutputs.Select(Function(o) Pipe.BufferManager.CreateBuffer(o.Buffer, Component)).ToArray()
+        If asyncOutputs.Length > 0 Then Wrapper.PrimeOutput(asyncOutputs.Length, asyncOutputs.Select(Function(o) o.ID).ToArray(), AsyncBuffers)
         Dim input = Component.InputCollection(0)
         Dim buffer = Pipe.BufferManager.CreateBuffer(input.Buffer, Component)
         For Each row In rows

@@ -1,0 +1,48 @@
+Imports ZENMEFEN.TaskFactory.AdvancedLookupCacheConnectionManager
+Imports WrapperDataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType
+
+''' <summary>The Advanced Lookup Cache transform fills the cache connection's in-memory cache; the Advanced Lookup transform looks rows up in it.</summary>
+Public Class AdvancedLookupTransformTests
+
+    <Fact>
+    Public Sub LooksRowsUpInTheCacheFilledUpstream()
+        ' What the connection manager's editor stores, as the package saves it and the run loads it.
+        Dim edited As New AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager()
+        edited.Columns = New List(Of AdvancedLookupColumn) From {
+            New AdvancedLookupColumn With {.Name = "Code", .DataType = ZENMEFEN.TaskFactory.Enums.DataTypeEnum.DT_WSTR, .Length = 100, .UseAsInput = True},
+            New AdvancedLookupColumn With {.Name = "Country", .DataType = ZENMEFEN.TaskFactory.Enums.DataTypeEnum.DT_WSTR, .Length = 100, .UseAsOutput = True}}
+        edited.FilterCriteria = "[Code] = @Code"
+        Dim saved As New Xml.XmlDocument()
+        edited.SaveToXML(saved, Nothing)
+        Dim package As New Package()
+        Dim cm = package.Connections.Add(GetType(AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager).AssemblyQualifiedName)
+        DirectCast(cm.InnerObject, AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager).LoadFromXML(saved.DocumentElement, Nothing)
+
+        Dim fill As New PipelineHarness(GetType(AdvancedLookupCacheTransform.AdvancedLookupCacheTransform), "Code", "Country")
+        fill.Component.RuntimeConnectionCollection("ConnectionManager").ConnectionManager = cm
+        For Each column As IDTSInputColumn100 In fill.Component.InputCollection(0).InputColumnCollection
+            column.CustomPropertyCollection.New().Name = "CacheColumnName"
+            column.CustomPropertyCollection("CacheColumnName").Value = column.Name
+        Next
+        fill.Wrapper.AcquireConnections(Nothing)
+        fill.Run(New Object() {"NO", "Norway"}, New Object() {"SE", "Sweden"})
+
+        Dim lookup As New PipelineHarness(GetType(AdvancedLookupTransform.AdvancedLookupTransform), "Code")
+        lookup.UseColumn("Code").CustomPropertyCollection.New().Name = "InputParameterName"
+        lookup.Component.InputCollection(0).InputColumnCollection("Code").CustomPropertyCollection("InputParameterName").Value = "Code"
+        Dim country = lookup.Component.OutputCollection(0).OutputColumnCollection.New()
+        country.Name = "Country"
+        country.SetDataTypeProperties(WrapperDataType.DT_WSTR, 100, 0, 0, 0)
+        country.CustomPropertyCollection.New().Name = "CacheColumnName"
+        country.CustomPropertyCollection("CacheColumnName").Value = "Country"
+        lookup.Component.RuntimeConnectionCollection("CacheConnection").ConnectionManager = cm
+        lookup.Wrapper.AcquireConnections(Nothing)
+        Dim at = lookup.Pipe.BufferManager.FindColumnByLineageID(lookup.Component.InputCollection(0).Buffer, country.LineageID)
+
+        Dim rows = lookup.Run(New Object() {"SE"}, New Object() {"DK"})
+
+        Assert.Equal("Sweden", rows.GetValue(0, at))
+        Assert.Equal(lookup.OutputID(0), rows.GetRowOutput(0))
+        Assert.Equal(lookup.OutputID(1), rows.GetRowOutput(1))
+    End Sub
+End Class
