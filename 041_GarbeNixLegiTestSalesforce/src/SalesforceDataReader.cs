@@ -7,6 +7,7 @@ using System.Net;
 using System.Text.RegularExpressions;
 using System.Xml;
 using System.Xml.Serialization;
+using GarbeNix.LegiTest.Salesforce.wsdl;
 
 namespace GarbeNix.LegiTest.Salesforce
 {

@@ -14,7 +14,6 @@ using GarbeNix.Common.Options;
 using GarbeNix.LegiTest.Ssis.Properties;
 using GarbeNix.LegiTest.Core.Options;
 using GarbeNix.Common.Helper;
-using GarbeNix.LegiTest.Core.Resources;
 using GarbeNix.LegiTest.Core.Elements;
 
 namespace GarbeNix.LegiTest.Ssis

@@ -144,7 +144,7 @@ namespace GarbeNix.LegiTest.Ssis
                 // This applies only to a step owned by a group rather than a test. If the group
                 // has no suite, the null-conditional skips the warning.
                 if (this.OwningTest == null && this.OwningGroup != null &&
-                    this.OwningGroup.OwningSuite?.TargetFrameworkType == TestFrameworkType.MsTest)
+                    this.OwningGroup.OwningSuite?.TargetFrameworkType == TestFrameworkType.MSTest)
                 {
                     errors.Add("Package load assets at the group level may cause test failures when using the MSTest framework. Please load packages at the test level, or switch to the NUnit test framework.");
                 }

@@ -24,6 +24,7 @@ namespace GarbeNix.LegiTest.Ssis
     using UI.Dialog;
     using UI.Helper;
     using UI.Sql.Enums;
+    using ConnectionStringHelper = GarbeNix.LegiTest.Core.Helper.ConnectionStringHelper;
 
     public class PackageLocationEditorViewModel : MessengerViewModel
     {
@@ -94,7 +95,7 @@ namespace GarbeNix.LegiTest.Ssis
                 "|Integration Services project (*.dtproj)|*.dtproj" +
                 "|Solution (*.sln)|*.sln" +
                 "|Integration Services compiled project (*.ispac)|*.ispac"
-                , "Select source file"))
+                , "Select source file", null, true, true, IntPtr.Zero))
             {
                 FilePath = path;
             }
@@ -112,7 +113,7 @@ namespace GarbeNix.LegiTest.Ssis
             {
                 case SsisLocationType.File:
                     return !string.IsNullOrWhiteSpace(FilePath);
-                case SsisLocationType.Sql:
+                case SsisLocationType.SqlServer:
                 case SsisLocationType.Catalog:
                     return !string.IsNullOrWhiteSpace(ConnectionString);
                 default:
@@ -310,7 +311,7 @@ namespace GarbeNix.LegiTest.Ssis
             }
         }
 
-        public bool NeedsCredentials => !UseWindowsAuthentication && (Source == SsisLocationType.Catalog || Source == SsisLocationType.Sql);
+        public bool NeedsCredentials => !UseWindowsAuthentication && (Source == SsisLocationType.Catalog || Source == SsisLocationType.SqlServer);
 
         public FileSystemObject RootLocation
         {
@@ -335,12 +336,12 @@ namespace GarbeNix.LegiTest.Ssis
             var originalFilePath = GetParameterValue(() => _asset.OriginalItemPath, FilePath);
             var extension = Path.GetExtension(originalFilePath);
             var fileSystemObjectType = FileSystemObjectType.File;
-            var packageLocation = PackageLocation.Folder;
+            var packageLocation = PackageLocation.FileSystem;
             if (!string.IsNullOrEmpty(extension))
             {
                 if (string.Equals(extension, ".ispac", StringComparison.OrdinalIgnoreCase))
                 {
-                    packageLocation = PackageLocation.Project;
+                    packageLocation = PackageLocation.SsisProject;
                 }
 
                 fileSystemObjectType = PackageHelper.DetectFileSystemType(extension);
@@ -358,7 +359,7 @@ namespace GarbeNix.LegiTest.Ssis
 
             // Only projects and solutions keep the original source, since their children are
             // resolved against it.
-            if (fileSystemObjectType == FileSystemObjectType.Project || fileSystemObjectType == FileSystemObjectType.Solution)
+            if (fileSystemObjectType == FileSystemObjectType.SsisProject || fileSystemObjectType == FileSystemObjectType.SsisSolution)
             {
                 RootLocation.OriginalSource = originalFilePath;
             }
@@ -501,7 +502,7 @@ namespace GarbeNix.LegiTest.Ssis
             switch (Source)
             {
                 case SsisLocationType.Catalog:
-                case SsisLocationType.Sql:
+                case SsisLocationType.SqlServer:
                     if (!CreateConnectionRootLocation())
                     {
                         return false;
@@ -559,12 +560,12 @@ namespace GarbeNix.LegiTest.Ssis
             // data source and the catalog name, so items of different servers stay apart.
             if (Source != SsisLocationType.Catalog)
             {
-                location = new FileSystemObject(@"\", builder.RepresentativeName(), 0, FileSystemObjectType.Server, DateTime.MinValue, DateTime.MinValue, true, null, PackageLocation.MsdbPackageStore);
+                location = new FileSystemObject(@"\", builder.RepresentativeName(), 0, FileSystemObjectType.SqlServer, DateTime.MinValue, DateTime.MinValue, true, null, PackageLocation.SqlPackageStore);
                 location.ConnectionString = connectionString;
             }
             else
             {
-                location = new FileSystemObject(builder.DataSource + "|||SSISDB", builder.RepresentativeName(), 0, FileSystemObjectType.Catalog, DateTime.MinValue, DateTime.MinValue, true, null, PackageLocation.Catalog);
+                location = new FileSystemObject(builder.DataSource + "|||SSISDB", builder.RepresentativeName(), 0, FileSystemObjectType.SsisCatalog, DateTime.MinValue, DateTime.MinValue, true, null, PackageLocation.SsisCatalog);
                 location.ConnectionString = connectionString;
             }
 
@@ -653,10 +654,10 @@ namespace GarbeNix.LegiTest.Ssis
                 var isValidSelection = IsValidSelection(_selectedItem);
 
                 var selectedItemPath = isValidSelection ? _selectedItem.Name : string.Empty;
-                // A password is treated as needed for a 2008 R2 server version or for either
+                // A password is treated as needed for a version unread due to encryption or for either
                 // password-based protection level. Metadata is read only when no password is
                 // needed, because reading an encrypted package would fail without one.
-                var passwordRequired = _selectedItem.SqlServerVersion == SqlServerVersion.Sql2008r2 ||
+                var passwordRequired = _selectedItem.SqlServerVersion == SqlServerVersion.UnknownDueToPasswordEncryption ||
                                        _selectedItem.PackageProtectionLevel ==
                                        SsisPackageProtectionLevel.EncryptAllWithPassword ||
                                        _selectedItem.PackageProtectionLevel ==
@@ -699,7 +700,7 @@ namespace GarbeNix.LegiTest.Ssis
             // An .ispac path is excluded even when its type says File, since it is a project
             // container, not a package.
             return 
-                (fileSystemObject.SsisLocationType == FileSystemObjectType.Package || fileSystemObject.SsisLocationType == FileSystemObjectType.File)
+                (fileSystemObject.SsisLocationType == FileSystemObjectType.File || fileSystemObject.SsisLocationType == FileSystemObjectType.File)
                 && !fileSystemObject.FullPath.EndsWith(".ispac", StringComparison.OrdinalIgnoreCase);
         }
 
@@ -933,7 +934,7 @@ namespace GarbeNix.LegiTest.Ssis
             var defaultCatalogName = string.Empty;
             switch (Source)
             {
-                case SsisLocationType.Sql:
+                case SsisLocationType.SqlServer:
                     defaultCatalogName = Msdb;
                     break;
                 case SsisLocationType.Catalog:

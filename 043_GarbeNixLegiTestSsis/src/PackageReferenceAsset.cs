@@ -8,7 +8,6 @@ namespace GarbeNix.LegiTest.Ssis
 
     using CarbonFramework;
     using Common.Enums;
-    using Common.Extensions;
     using Common.Helper;
     using Common.Wrappers;
     using LegiTest.Contracts.Core;
@@ -101,11 +100,11 @@ namespace GarbeNix.LegiTest.Ssis
                         errors.Add(Strings.PackageReferenceAsset_Validate_No_package_selected);
                         return;
                     }
-                    // None and CatalogReference are not checked against the provider version, so
-                    // packages without a known version and catalog references always pass this
+                    // Unknown and password-encrypted versions are not checked against the provider version, so
+                    // packages whose version could not be read always pass this
                     // test.
-                    if (packageObject.SqlServerVersion != SqlServerVersion.None
-                             && packageObject.SqlServerVersion != SqlServerVersion.CatalogReference
+                    if (packageObject.SqlServerVersion != SqlServerVersion.Unknown
+                             && packageObject.SqlServerVersion != SqlServerVersion.UnknownDueToPasswordEncryption
                              && packageObject.SqlServerVersion != ActionProvider.Version)
                         errors.Add(Strings.PackageReferenceAsset_Validate_The_selected_package_is_not_from_the_correct_version_of_SQL_Server_);
 
@@ -146,7 +145,7 @@ namespace GarbeNix.LegiTest.Ssis
                     {
                         // A 2008 target is offered only for non-catalog sources, matching the
                         // check in MigratePackageReference.
-                        if (gatherer2008 != null && Source != SsisLocationType.CatalogReference)
+                        if (gatherer2008 != null && Source != SsisLocationType.Catalog)
                             QuickFixes.Add(new QuickFix("Migrate package reference asset to 2008", Strings.PackageReferenceAsset_Validate_Other_package_reference_versions_are_available,
                                            Strings.PackageReferenceAsset_Validate_Downgrade_to_SSIS_2008_Package_Reference_Asset,
                                            () => MigratePackageReference(Ssis2008PackageReferenceAssetUniqueId)));
@@ -168,7 +167,7 @@ namespace GarbeNix.LegiTest.Ssis
                     }
                     else if (UniqueTypeId.Equals(Ssis2014PackageReferenceAssetUniqueId))
                     {
-                        if (gatherer2008 != null && Source != SsisLocationType.CatalogReference)
+                        if (gatherer2008 != null && Source != SsisLocationType.Catalog)
                             QuickFixes.Add(new QuickFix("Migrate package reference asset to 2008", Strings.PackageReferenceAsset_Validate_Other_package_reference_versions_are_available,
                                            Strings.PackageReferenceAsset_Validate_Downgrade_to_SSIS_2008_Package_Reference_Asset,
                                            () => MigratePackageReference(Ssis2008PackageReferenceAssetUniqueId)));
@@ -192,7 +191,7 @@ namespace GarbeNix.LegiTest.Ssis
                     // type ids differ, at most one branch still runs.
                     if (UniqueTypeId.Equals(Ssis2016PackageReferenceAssetUniqueId))
                     {
-                        if (gatherer2008 != null && Source != SsisLocationType.CatalogReference)
+                        if (gatherer2008 != null && Source != SsisLocationType.Catalog)
                             QuickFixes.Add(new QuickFix("Migrate package reference asset to 2008", Strings.PackageReferenceAsset_Validate_Other_package_reference_versions_are_available,
                                            Strings.PackageReferenceAsset_Validate_Downgrade_to_SSIS_2008_Package_Reference_Asset,
                                            () => MigratePackageReference(Ssis2008PackageReferenceAssetUniqueId)));
@@ -214,7 +213,7 @@ namespace GarbeNix.LegiTest.Ssis
                     }
                     if (UniqueTypeId.Equals(Ssis2017PackageReferenceAssetUniqueId))
                     {
-                        if (gatherer2008 != null && Source != SsisLocationType.CatalogReference)
+                        if (gatherer2008 != null && Source != SsisLocationType.Catalog)
                             QuickFixes.Add(new QuickFix("Migrate package reference asset to 2008", Strings.PackageReferenceAsset_Validate_Other_package_reference_versions_are_available,
                                            Strings.PackageReferenceAsset_Validate_Downgrade_to_SSIS_2008_Package_Reference_Asset,
                                            () => MigratePackageReference(Ssis2008PackageReferenceAssetUniqueId)));
@@ -314,7 +313,7 @@ namespace GarbeNix.LegiTest.Ssis
             // A catalog reference cannot become a 2008 asset; Validate offers no such quick fix,
             // and this check still rejects a direct call.
             if (packageReferenceTypeUniqueId == Ssis2008PackageReferenceAssetUniqueId &&
-                Source == SsisLocationType.CatalogReference)
+                Source == SsisLocationType.Catalog)
             {
                 throw new InvalidOperationException(Strings.PackageReferenceAsset_MigratePackageReference_Cannot_migrate_catalog_references_to_2008);
             }

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using GarbeNix.Common.Helper;
 using GarbeNix.LegiTest.Contracts.Core;
-using GarbeNix.LegiTest.Contracts.Core.Configuration;
 using GarbeNix.LegiTest.Core;
 using GarbeNix.LegiTest.Core.Actions;
 using GarbeNix.LegiTest.Core.Categories;

@@ -485,7 +485,7 @@ namespace GarbeNix.LegiTest.Ssis
             catch (Exception ex)
             {
                 // ex is captured by the dispatched lambda and shown on the UI thread.
-                Dispatch(() => DialogProvider.ShowException(ex, "Refresh Metadata" /* Do not localize this, as it is a literal like the stack overflow message */));
+                Dispatch(() => DialogProvider.ShowException(ex, "Refresh Metadata" /* Do not localize this, as it is a literal like the stack overflow message */, false, null));
             }
             finally
             {

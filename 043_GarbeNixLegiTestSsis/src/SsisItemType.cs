@@ -34,6 +34,10 @@ namespace GarbeNix.LegiTest.Ssis
         /// <summary>
         /// Represents a connection manager.
         /// </summary>
-        ConnectionManager
+        ConnectionManager,
+        /// <summary>
+        /// Represents a container of tasks.
+        /// </summary>
+        Container
     }
 }

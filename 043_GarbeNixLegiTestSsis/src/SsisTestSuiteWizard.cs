@@ -225,7 +225,7 @@ namespace GarbeNix.LegiTest.Ssis
                 {
                     Name = "Validate " + itemName + " Execution Time",
                     ResourceKey = "Execute" + itemName + "_TimeToExecute",
-                    ComparableValueSource = ComparableValueSource.User,
+                    ComparableValueSource = ComparableValueSource.StaticValue,
                     ComparisonValue = viewModel.MaximumExecutionTime,
                     ComparisonMode = IntegerComparisonMode.LessThan
                 });
@@ -381,11 +381,11 @@ namespace GarbeNix.LegiTest.Ssis
                                     {
                                         Name = "Check " + resourceKey,
                                         ResourceKey = resourceKey,
-                                        ComparableValueSource = ComparableValueSource.User,
-                                        ComparisonType = ScalarComparisonType.Equals,
+                                        ComparableValueSource = ComparableValueSource.StaticValue,
+                                        ComparisonType = ScalarComparisonType.Text,
                                         ComparisonValue = "Value",
                                         EqualityType =
-                                            ScalarEqualityType.Value
+                                            ScalarEqualityType.Equal
                                     });
 
                                     hasVariableChecks = true;

@@ -340,7 +340,7 @@ namespace GarbeNix.LegiTest.Ssis
             {
                 if (String.Equals(extension, ".ispac", StringComparison.OrdinalIgnoreCase))
                 {
-                    pkgLocation = PackageLocation.IspacFile;
+                    pkgLocation = PackageLocation.CompiledProject;
                 }
 
                 fileSystemObjectType = PackageHelper.DetectFileSystemType(extension);
@@ -365,8 +365,8 @@ namespace GarbeNix.LegiTest.Ssis
                                                  pkgLocation);
 
             // Only solution and project roots record OriginalSource.
-            if (fileSystemObjectType == FileSystemObjectType.SolutionFile ||
-                fileSystemObjectType == FileSystemObjectType.ProjectFile)
+            if (fileSystemObjectType == FileSystemObjectType.SsisSolution ||
+                fileSystemObjectType == FileSystemObjectType.SsisProject)
             {
                 _rootLocation.OriginalSource = fullPath;
             }
@@ -460,24 +460,24 @@ namespace GarbeNix.LegiTest.Ssis
                                                               new FileSystemObject(ServerName + "|||SSISDB",
                                                                                    connectionStringBuilder.RepresentativeName(),
                                                                                    0,
-                                                                                   FileSystemObjectType.Catalog,
+                                                                                   FileSystemObjectType.SsisCatalog,
                                                                                    DateTime.MinValue,
                                                                                    DateTime.MinValue,
                                                                                    true,
                                                                                    null,
-                                                                                   PackageLocation.Catalog)
+                                                                                   PackageLocation.SsisCatalog)
                                                             {
                                                                 ConnectionString = connectionString
                                                             } :
                                                               new FileSystemObject(@"\",
                                                                                    connectionStringBuilder.RepresentativeName(),
                                                                                   0,
-                                                                                  FileSystemObjectType.Server,
+                                                                                  FileSystemObjectType.SqlServer,
                                                                                   DateTime.MinValue,
                                                                                   DateTime.MinValue,
                                                                                   true,
                                                                                   null,
-                                                                                  PackageLocation.DbServer)
+                                                                                  PackageLocation.SqlServer)
                                                             {
                                                                 ConnectionString = connectionString
                                                             };
@@ -575,7 +575,7 @@ namespace GarbeNix.LegiTest.Ssis
         /// </summary>
         private static Boolean RequiresPassword(FileSystemObject item)
         {
-            return item.SqlServerVersion == SqlServerVersion.Version2005 ||
+            return item.SqlServerVersion == SqlServerVersion.UnknownDueToPasswordEncryption ||
                    item.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptAllWithPassword ||
                    item.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptSensitiveWithPassword;
         }
@@ -587,7 +587,7 @@ namespace GarbeNix.LegiTest.Ssis
         private static Boolean IsValidSelection(FileSystemObject fileSystemObject)
         {
             return (fileSystemObject.SsisLocationType == FileSystemObjectType.File ||
-                    fileSystemObject.SsisLocationType == FileSystemObjectType.Package) &&
+                    fileSystemObject.SsisLocationType == FileSystemObjectType.File) &&
                    !fileSystemObject.FullPath.EndsWith(".ispac", StringComparison.OrdinalIgnoreCase);
         }
 

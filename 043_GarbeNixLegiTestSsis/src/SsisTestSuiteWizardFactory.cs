@@ -1,6 +1,9 @@
 using GarbeNix.LegiTest.Core.Composition;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.Common.Enums;
+using GarbeNix.Common.Sql.Interface;
+using GarbeNix.LegiTest.Core.Categories;
+using System;
 
 namespace GarbeNix.LegiTest.Ssis
 {
@@ -9,6 +12,14 @@ namespace GarbeNix.LegiTest.Ssis
     /// </summary>
     public abstract class SsisTestSuiteWizardFactory : TestSuiteWizardFactory
     {
+        /// <summary>
+        /// Creates the factory of a version-specific SSIS test suite wizard.
+        /// </summary>
+        protected SsisTestSuiteWizardFactory(string name, ISsisSourceProvider sourceProvider, ISsisActionProvider actionProvider, Func<PackageReferenceAsset> assetFactory)
+            : base(name, SsisTestCategory.Instance, () => new SsisTestSuiteWizard(sourceProvider, actionProvider, assetFactory), SsisGeometry)
+        {
+        }
+
         /// <summary>
         /// Geometry for the SSIS icon.
         /// </summary>

@@ -29,13 +29,14 @@ namespace GarbeNix.LegiTest.Ssis2016
             // Building the provider, a Package and an IntegrationServices instance makes a missing
             // or mismatched SSIS 2016 assembly fail here, when the catalog is composed, rather
             // than later during a test run.
-            var provider = new GarbeNix.Common.Providers.Ssis2016.SsisSourceProvider(new PackageHelper());
+            var provider = new GarbeNix.Common.Providers.Ssis2017.SsisSourceProvider(new PackageHelper());
             using (Package pkg = new Package())
             {
                 new IntegrationServices();
-                // A provider that does not accept Ssis2016 would load packages of the wrong
+                // SSIS 2016 packages are read by the SSIS 2017 provider (no 2016 provider part exists);
+                // a provider that accepts nothing from 2016 on would load packages of the wrong
                 // version, so composition stops with an exception instead.
-                if (!provider.AllowedVersions.Contains(SqlServerVersion.Ssis2016))
+                if (!provider.AllowedVersions.Any(v => v >= SqlServerVersion.Ssis2016))
                 {
                     throw new InvalidOperationException(string.Format(
                         CultureInfo.InvariantCulture,

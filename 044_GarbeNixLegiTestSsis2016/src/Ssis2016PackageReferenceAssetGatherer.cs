@@ -10,7 +10,7 @@ namespace GarbeNix.LegiTest.Ssis2016
     internal class Ssis2016PackageReferenceAssetGatherer : PackageReferenceAssetGatherer
     {
         public Ssis2016PackageReferenceAssetGatherer()
-            : base(PackageReferenceAsset.Ssis2016PackageReferenceAssetUniqueId, new GarbeNix.Common.Providers.Ssis2016.SsisSourceProvider(new PackageHelper()))
+            : base(PackageReferenceAsset.Ssis2016PackageReferenceAssetUniqueId, new GarbeNix.Common.Providers.Ssis2017.SsisSourceProvider(new PackageHelper()))
         {
         }
     }

@@ -10,7 +10,7 @@ namespace GarbeNix.LegiTest.Ssis2016
     internal class Ssis2016TestSuiteWizardFactory : SsisTestSuiteWizardFactory
     {
         public Ssis2016TestSuiteWizardFactory()
-            : base("Package test (SSIS 2016)", new GarbeNix.Common.Providers.Ssis2016.SsisSourceProvider(new PackageHelper()), new SsisActionProvider(), () => new Ssis2016PackageReferenceAsset())
+            : base("Package test (SSIS 2016)", new GarbeNix.Common.Providers.Ssis2017.SsisSourceProvider(new PackageHelper()), new SsisActionProvider(), () => new Ssis2016PackageReferenceAsset())
         {
         }
     }

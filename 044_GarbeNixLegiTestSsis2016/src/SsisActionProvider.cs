@@ -6,7 +6,7 @@ using GarbeNix.CarbonFramework;
 using GarbeNix.Common.Enums;
 using GarbeNix.Common.Helper;
 using GarbeNix.Common.Providers.Ssis.Helpers;
-using GarbeNix.Common.Providers.Ssis2016;
+using GarbeNix.Common.Providers.Ssis2017;
 using GarbeNix.Common.Sql.Interface;
 using GarbeNix.Common.Wrappers;
 using GarbeNix.LegiTest.Contracts.Core;
@@ -237,7 +237,7 @@ private readonly ISsisSourceProvider _sourceProvider = new SsisSourceProvider(ne
 
             // ToList takes a snapshot first, because the Children collections are changed while
             // the items are being removed.
-            parent.Flatten(o => o.Children).Where(x => x.ItemType == SsisItemType.Event && (x.Children == null || x.Children.Count == 0)).ToList().Each(
+            parent.Flatten(o => o.Children).Where(x => x.ItemType == SsisItemType.EventHandler && (x.Children == null || x.Children.Count == 0)).ToList().Each(
                 x =>
                 {
                     x.Parent.Children.Remove(x);

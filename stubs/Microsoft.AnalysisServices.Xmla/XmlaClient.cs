@@ -1,6 +1,6 @@
 // Stands in for the Analysis Services XMLA client (Microsoft.AnalysisServices.Xmla.XmlaClient, XmlaException).
 // No Analysis Services server exists here: Connect opens a session to the named server in name only, and Send
-// answers every command with an XMLA error saying that no server is there to run it.
+// answers every command with an XMLA error saying that no server is there to run it, naming the command it got.
 using System;
 using System.Collections;
 using System.Data;
@@ -38,7 +38,7 @@ namespace Microsoft.AnalysisServices.Xmla
                 throw new ArgumentNullException(nameof(command));
             }
 
-            var description = "No Analysis Services server '" + _serverName + "' exists here to run the command.";
+            var description = "No Analysis Services server '" + _serverName + "' exists here to run the command: " + command;
             return "<return xmlns=\"urn:schemas-microsoft-com:xml-analysis\"><root xmlns=\"urn:schemas-microsoft-com:xml-analysis:empty\">"
                 + "<Exception xmlns=\"urn:schemas-microsoft-com:xml-analysis:exception\" /><Messages xmlns=\"urn:schemas-microsoft-com:xml-analysis:exception\">"
                 + "<Error ErrorCode=\"-1055784777\" Description=\"" + SecurityElement.Escape(description) + "\" Source=\"Microsoft.AnalysisServices.Xmla\" />"

@@ -130,7 +130,7 @@ namespace AssemblyAttributes
                 {
                     Name = StringResources.SsrsTestSuiteWizard_ModifyTestSuite_Validate_Report_Execution_Time,
                     ResourceKey = "ExecuteReport_TimeToExecute",
-                    ComparableValueSource = ComparableValueSource.Static,
+                    ComparableValueSource = ComparableValueSource.StaticValue,
                     ComparisonValue = viewModel.MaximumExecutionTime,
                     ComparisonMode = IntegerComparisonMode.LessThan,
                 });
@@ -160,10 +160,10 @@ namespace AssemblyAttributes
                 {
                     Name = StringResources.SsrsTestSuiteWizard_ModifyTestSuite_Validate_Extracted_Value,
                     ResourceKey = "ExecuteReport_ExtractedValue",
-                    ComparableValueSource = ComparableValueSource.Static,
+                    ComparableValueSource = ComparableValueSource.StaticValue,
                     ComparisonValue = viewModel.ReportValueExpected,
-                    ComparisonType = ScalarComparisonType.AreEqual,
-                    EqualityType = ScalarEqualityType.CaseSensitive,
+                    ComparisonType = ScalarComparisonType.Text,
+                    EqualityType = ScalarEqualityType.Equal,
                 });
             }
         }

@@ -42,8 +42,8 @@ namespace GarbeNix.LegiTest.Ssrs
             options.Add(new StringOption("InitialPath", "Initial Path", "The path on the server from which to load items to choose from", String.Empty));
             options.Add(new StringOption("ItemPath", "Item Path", "The path of the report to run", String.Empty));
             options.Add(new GeneratedResourceKeyOption("TargetResourceKey", "Resource key", "The key to give to the report XML placed in the test resources"));
-            options.Add(new BoolOption("UseNegotiate", "Use Negotiate", "True if negotiate should be used for connections"));
-            options.Add(new BoolOption("IsSharePoint", "Is SharePoint", "True if connecting to a SharePoint report server"));
+            options.Add(new BoolOption("UseNegotiate", "Use Negotiate", "True if negotiate should be used for connections", false));
+            options.Add(new BoolOption("IsSharePoint", "Is SharePoint", "True if connecting to a SharePoint report server", false));
             options.Add(new ComposedOption<IList<SsrsReportParameter>>("Parameters", "Report Parameters", "Parameter values to supply to the report", new List<SsrsReportParameter>(), new SsrsParameterListOptionEditor()));
 
 		    return options;
@@ -234,7 +234,7 @@ namespace GarbeNix.LegiTest.Ssrs
                 yield break;
             }
 
-            var location = (WebLocation)Location.CreateLocation(ResourceLocationType.WebLocation);
+            var location = (WebLocation)Location.CreateLocation(ResourceLocationType.SsrsWebLocation);
             location.WebService = new Uri(ReportServerAddress);
             location.Path = ItemPath;
 
@@ -289,7 +289,7 @@ namespace GarbeNix.LegiTest.Ssrs
         private static IEnumerable<IConnection> ReadSharedDataSources(string reportServerAddress,
             IFilterProvider filterprovider, IEnumerable<ProviderEntry> providerEntries, string dataSourceFilename)
         {
-            var location = (WebLocation)Location.CreateLocation(ResourceLocationType.WebLocation);
+            var location = (WebLocation)Location.CreateLocation(ResourceLocationType.SsrsWebLocation);
             location.WebService = new Uri(reportServerAddress);
             location.Path = dataSourceFilename;
 

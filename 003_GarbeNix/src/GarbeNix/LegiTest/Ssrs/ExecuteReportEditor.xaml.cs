@@ -20,7 +20,7 @@ namespace GarbeNix.LegiTest.Ssrs
         public ExecuteReportEditor(ExecuteReportAction action)
         {
             this.InitializeComponent();
-            DataContext = ViewModel = new ExecuteReportEditorViewModel(Guid.NewGuid(), new DispatcherWrapper(this.Dispatcher), this.CreateDialogProvider("Execute Report"), action);
+            DataContext = ViewModel = new ExecuteReportEditorViewModel(Guid.NewGuid(), new DispatcherWrapper(this.Dispatcher), VsDialogProviderFactory.CreateDialogProvider(this, "Execute Report"), action);
             ViewModel.PropertyChanged += ViewModelOnPropertyChanged;
             // Initialization waits for Loaded so the view model starts only once the view is in
             // the visual tree.
@@ -35,7 +35,7 @@ namespace GarbeNix.LegiTest.Ssrs
 				|| propertyName == nameof(ViewModel.ReportServerAddress) 
 				|| propertyName == nameof(ViewModel.UseNegotiate) 
 				|| propertyName == nameof(ViewModel.IsSharePoint)
-				|| propertyName == nameof(ViewModel.ParameterValue) 
+				|| propertyName == ExecuteReportEditorViewModel.ParameterValuePropertyName 
 				|| propertyName == nameof(ViewModel.InitialFolder))
 
             {

@@ -113,7 +113,7 @@ namespace GarbeNix.LegiTest.Ssrs
                             }
                             catch (Exception exc)
                             {
-                                Dispatch(() => DialogProvider.ShowException(exc, "Loading parameters", true));
+                                Dispatch(() => DialogProvider.ShowException(exc, "Loading parameters", true, null));
                                 // The finally block still runs after this return, so IsBusy is
                                 // cleared.
                                 return;
@@ -403,7 +403,7 @@ namespace GarbeNix.LegiTest.Ssrs
             }
             catch (Exception exc)
             {
-                Dispatch(() => DialogProvider.ShowException(exc, "Loading items", true));
+                Dispatch(() => DialogProvider.ShowException(exc, "Loading items", true, null));
             }
             finally
             {
@@ -493,7 +493,7 @@ namespace GarbeNix.LegiTest.Ssrs
                 // waiting callers are not left hanging.
                 Dispatch(() =>
                 {
-                    DialogProvider.ShowException(exc, "Loading parameters", true);
+                    DialogProvider.ShowException(exc, "Loading parameters", true, null);
                     IsBusy = false;
                     OnParameterLoadingComplete.Raise();
                 });

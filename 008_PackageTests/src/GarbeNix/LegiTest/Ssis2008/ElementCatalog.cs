@@ -80,9 +80,9 @@ namespace GarbeNix.LegiTest.Ssis2008
                 package = new global::Microsoft.SqlServer.Dts.Runtime.Package();
                 // The version check throws on mismatch; the finally block still disposes the
                 // Package.
-                if (!provider.AllowedVersions.Contains(Common.Enums.SqlServerVersion.SqlServer2008))
+                if (!provider.AllowedVersions.Contains(Common.Enums.SqlServerVersion.Sql2008))
                 {
-                    throw new InvalidOperationException(string.Format(System.Globalization.CultureInfo.InvariantCulture, "Expected source provider allowed versions to contain '{0}'", Common.Enums.SqlServerVersion.SqlServer2008));
+                    throw new InvalidOperationException(string.Format(System.Globalization.CultureInfo.InvariantCulture, "Expected source provider allowed versions to contain '{0}'", Common.Enums.SqlServerVersion.Sql2008));
                 }
             }
             finally

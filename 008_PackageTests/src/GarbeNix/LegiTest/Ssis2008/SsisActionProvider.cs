@@ -102,7 +102,7 @@ namespace GarbeNix.LegiTest.Ssis2008
         {
             get
             {
-                return SqlServerVersion.SqlServer2008;
+                return SqlServerVersion.Sql2008;
             }
         }
 
@@ -122,7 +122,7 @@ namespace GarbeNix.LegiTest.Ssis2008
             var dtspackage = package.Package as Package;
             if (dtspackage != null)
             {
-                var events = new SSIS2008Provider.PackageLoader.DtsEvents();
+                var events = new GarbeNix.Common.Providers.Ssis2017.PackageLoader.DtsEvents();
                 // Completion is counted as success alongside Success, so a package that finishes
                 // with a Completion result still passes.
                 var packageResult = dtspackage.Execute(null, null, events, null, null);
@@ -145,7 +145,7 @@ namespace GarbeNix.LegiTest.Ssis2008
             var dtspackage = package.Package as Package;
             if (dtspackage != null)
             {
-                var events = new SSIS2008Provider.PackageLoader.DtsEvents();
+                var events = new GarbeNix.Common.Providers.Ssis2017.PackageLoader.DtsEvents();
                 // The task is looked up through the source provider by path; anything found there
                 // that is not an Executable is treated as missing and reported as "Could not find
                 // task".
@@ -251,7 +251,7 @@ namespace GarbeNix.LegiTest.Ssis2008
 
 
             // Connection managers are found at any depth, not only at package level.
-            tree.FindObjectsByPath(connectionManagerXPath)
+            ObjectPathResolver.FindObjectsByPath(tree, connectionManagerXPath)
                 .Each((connectionManager) =>
                 {
                     var connectionString = GetProperty(connectionManager, connectionStringPropertyName);

@@ -81,13 +81,13 @@ namespace App.Ssas.TestSuiteWizard
             if (!string.IsNullOrWhiteSpace(databaseName))
             {
                 // This filter is keyed on the "/Databases" path with the given name, using
-                // ExclusionState.Exclude and false. It narrows the reader to the one named
+                // ExclusionState.Excluded and false. It narrows the reader to the one named
                 // database. Its effect depends on how SessionFilterProvider combines path filters
                 // with the type filters added by PopulateFilter.
                 filterProvider.AddObjectFilter(
                     "/Databases",
                     databaseName,
-                    ExclusionState.Exclude,
+                    ExclusionState.Excluded,
                     false);
             }
 

@@ -109,7 +109,7 @@ namespace App.Ssas.TestSuiteWizard
             var tableName = table.GetObjectByPath("./Annotations/_TM_ExtProp_DbTableName")?.Properties.Get("Value", string.Empty);
 
             //prepare columns
-            IEnumerable<ICarbonObject> columns = table.FindObjectsByPath("./Columns/[@Type != \"RowNumber\"]");
+            IEnumerable<ICarbonObject> columns = ObjectPathResolver.FindObjectsByPath(table, "./Columns/[@Type != \"RowNumber\"]");
             // With the limit on, only the first MaximumAttributesToGenerate columns in path order
             // get tests.
             if (viewModel.LimitAttributeGeneration)
@@ -180,7 +180,7 @@ namespace App.Ssas.TestSuiteWizard
 
             //prepare attributes
             IEnumerable<ICarbonObject> attributes =
-                dimension.FindObjectsByPath("./Attributes/[@AttributeHierarchyVisible==\"True\"]");
+                ObjectPathResolver.FindObjectsByPath(dimension, "./Attributes/[@AttributeHierarchyVisible==\"True\"]");
 
             // With the limit on, only the first MaximumAttributesToGenerate visible attributes get
             // tests.
@@ -195,7 +195,7 @@ namespace App.Ssas.TestSuiteWizard
                 if (dataSourceView != null)
                 {
                     var sourceTable = GetSourceTableName(attribute.GetObjectByPath("./KeyColumns/*/Source"), dataSourceView);
-                    var columnNames = attribute.FindObjectsByPath("./KeyColumns/*/Source").Select(x => GetColumnName(x, dataSourceView)).Where(x => !string.IsNullOrWhiteSpace(x)).ToList();
+                    var columnNames = ObjectPathResolver.FindObjectsByPath(attribute, "./KeyColumns/*/Source").Select(x => GetColumnName(x, dataSourceView)).Where(x => !string.IsNullOrWhiteSpace(x)).ToList();
                     // When no key column resolves to a database column name, the test falls back
                     // to counting the source table's rows.
                     if (columnNames.Count < 1)
@@ -359,7 +359,7 @@ namespace App.Ssas.TestSuiteWizard
                 Name = Strings.SsasTestSuiteWizard_CreateStaticComparisonTest_Check_value,
                 ResourceKey = "MDXValue",
                 ComparisonValue = comparableValue,
-                ComparableValueSource = ComparableValueSource.Value,
+                ComparableValueSource = ComparableValueSource.StaticValue,
                 ComparisonType =
                     ScalarComparisonAssertion.GetComparisonType(dataType),
                 EqualityType = ScalarEqualityType.Equal
@@ -436,7 +436,7 @@ namespace App.Ssas.TestSuiteWizard
             if (dataType == typeof(float) || dataType == typeof(double))
             {
                 //we need to have a bit of a tolerance for floats/doubles
-                comparisonAssertion.EqualityType = ScalarEqualityType.WithinTolerance;
+                comparisonAssertion.EqualityType = ScalarEqualityType.WithinFixedTolerance;
                 comparisonAssertion.Tolerance = 0.00001;
             }
 
@@ -571,7 +571,7 @@ namespace App.Ssas.TestSuiteWizard
                 return;
 
             //handle dimensions, handle attribute counting
-            foreach (var dimensionRef in cube.FindObjectsByPath("./Dimensions/"))
+            foreach (var dimensionRef in ObjectPathResolver.FindObjectsByPath(cube, "./Dimensions/"))
             {
                 //look up dimension
                 var dim = GetChildByReference(dimensionRef, "Dimension");
@@ -595,7 +595,7 @@ namespace App.Ssas.TestSuiteWizard
             //get data source view reference
             var dataSourceView = GetChildByReference(cube, "DataSourceView");
             //get measures
-            var measures = cube.FindObjectsByPath("./MeasureGroups/*/Measures/");
+            var measures = ObjectPathResolver.FindObjectsByPath(cube, "./MeasureGroups/*/Measures/");
 
             foreach (var measure in measures)
             {

@@ -3,7 +3,6 @@ using System.Windows;
 using System.Windows.Controls;
 
 using GarbeNix.LegiTest.Contracts.Core;
-using GarbeNix.LegiTest.Core.Wizards.Events;
 using GarbeNix.LegiTest.Ssas.Enums;
 using GarbeNix.LegiTest.Ssas.Properties;
 using GarbeNix.LegiTest.Ssas.ViewModels;

@@ -63,7 +63,7 @@ namespace GarbeNix.LegiTest.Ssas.ViewModels
             // Returning without it keeps the user on the step.
             this.RegisterForwardValidator(SsasTestSuiteWizardStep.SpecifyServerAndDatabase, ValidateServerAndDatabase);
 
-            RootMessageNode = new ActivityMessageNode(string.Empty);
+            RootMessageNode = new ActivityMessageNode(string.Empty, GarbeNix.Common.Messages.StatusMessageType.Information);
 
             this.RegisterForwardValidator(SsasTestSuiteWizardStep.SelectItems, ValidateSelectedItems);
             this.RegisterForwardValidator(SsasTestSuiteWizardStep.SpecifyOptions, ValidateOptions);
