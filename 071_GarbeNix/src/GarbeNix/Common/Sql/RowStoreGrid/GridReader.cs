@@ -8,7 +8,7 @@ namespace GarbeNix.Common.Sql.RowStoreGrid
     /// A forward-only <see cref="IDataReader"/> over the rows of a grid, with the grid's column names and types.
     /// It only wraps the grid and holds no resources of its own.
     /// </summary>
-    internal sealed class GridReader : IDataReader
+    public sealed class GridReader : IDataReader
     {
         private readonly IGrid _grid;
         private readonly IList<ITypeHandler> _handlers;
