@@ -3,6 +3,7 @@ using System.Linq;
 using System.Security.Cryptography.X509Certificates;
 using Microsoft.SqlServer.Dts.Runtime;
 using GarbeNix.CarbonFramework;
+using App;
 
 namespace PackageCrypto
 {
@@ -40,7 +41,7 @@ namespace PackageCrypto
             if (configuration == null)
                 return null;
 
-            ICarbonObject carbonObject = CarbonObjectFactory.Object(configuration);
+            ICarbonObject carbonObject = SsisTaskCatalog.CreateCarbonObject(configuration);
 
             ICarbonPropertySet carbonProperties = carbonObject.Properties;
             carbonProperties.Set("ConfigurationString", configuration.ConfigurationString);
@@ -61,7 +62,7 @@ namespace PackageCrypto
             if (configuration == null)
                 return null;
 
-            ICarbonObject carbonObject = CarbonObjectFactory.Object(configuration);
+            ICarbonObject carbonObject = SsisTaskCatalog.CreateCarbonObject(configuration);
 
             ICarbonPropertySet carbonProperties = carbonObject.Properties;
             carbonProperties.Set("AllowEventHandlers", configuration.AllowEventHandlers);
@@ -91,7 +92,7 @@ namespace PackageCrypto
             if (configuration == null)
                 return null;
 
-            ICarbonObject carbonObject = CarbonObjectFactory.Object(configuration);
+            ICarbonObject carbonObject = SsisTaskCatalog.CreateCarbonObject(configuration);
             
             ICarbonPropertySet carbonProperties = carbonObject.Properties;
             carbonProperties.Set("CreationName", configuration.CreationName);
@@ -118,7 +119,7 @@ namespace PackageCrypto
             // Log providers are keyed by ID in invariant culture, so the key text does not depend
             // on the machine's regional settings. AddIfNotNull leaves the child out when the
             // factory returns nothing.
-            carbonObject.AddIfNotNull(CarbonObjectFactory.Object<LogProvider>(configuration.SelectedLogProviders, "SelectedLogProviders", CarbonObjectFactory.Object<LogProvider>, logProvider => logProvider.ID.ToString(CultureInfo.InvariantCulture), filters));
+            carbonObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<LogProvider>(configuration.SelectedLogProviders, "SelectedLogProviders", SsisTaskCatalog.CreateCarbonObject<LogProvider>, logProvider => logProvider.ID.ToString(CultureInfo.InvariantCulture), filters));
             
             ICarbonPropertySet carbonProperties = carbonObject.Properties;
             carbonProperties.Set(new CarbonProperty("EventFilterKind", configuration.EventFilterKind.GetType(), configuration.EventFilterKind.ToString()));
@@ -136,7 +137,7 @@ namespace PackageCrypto
             if (mapping == null)
                 return null;
 
-            ICarbonObject carbonObject = CarbonObjectFactory.Object(mapping);
+            ICarbonObject carbonObject = SsisTaskCatalog.CreateCarbonObject(mapping);
 
             ICarbonPropertySet carbonProperties = carbonObject.Properties;
             carbonProperties.Set("CreationName", mapping.CreationName);
@@ -161,7 +162,7 @@ namespace PackageCrypto
             if (configuration == null)
                 return null;
 
-            ICarbonObject carbonObject = CarbonObjectFactory.Object(configuration);
+            ICarbonObject carbonObject = SsisTaskCatalog.CreateCarbonObject(configuration);
 
             ICarbonPropertySet carbonProperties = carbonObject.Properties;
             carbonProperties.Set("CreationName", configuration.CreationName);
@@ -199,7 +200,7 @@ namespace PackageCrypto
         /// </summary>
         public static ICarbonObject MapPrecedenceConstraint(PrecedenceConstraint constraint)
         {
-            ICarbonObject carbonObject = CarbonObjectFactory.Object(constraint);
+            ICarbonObject carbonObject = SsisTaskCatalog.CreateCarbonObject(constraint);
 
             ICarbonPropertySet carbonProperties = carbonObject.Properties;
             carbonProperties.Set("CreationName", constraint.CreationName);

@@ -2,13 +2,14 @@ using System;
 using System.Collections.Generic;
 using Ssis2008Provider.Editor;
 using GarbeNix.CarbonFramework;
-using GarbeNix.CarbonFramework.Helper;
 using GarbeNix.Common.Options;
-using GarbeNix.Common.Sql.Asset;
 using GarbeNix.Common.Wrappers;
 using GarbeNix.UI.Sql.Properties;
 using System.Linq;
 using GarbeNix.CarbonFramework.UI;
+using GarbeNix.Common.Providers.Ssis.Helpers;
+using GarbeNix.Common.Providers.Ssis2017;
+using PackageCrypto;
 
 namespace SSIS2008Provider
 {
@@ -52,7 +53,7 @@ namespace SSIS2008Provider
                 // committed.
                 parameterGroup.Add(new FilterProviderOption("FilterProvider",
                     SsisTypeListProvider.GetTypes(),
-                    o => new SsisReader(locationsParameter.DirtyValue, new TypeListFilterProvider(o)).ReadObjects(),
+                    o => new SsisReader(locationsParameter.DirtyValue, new BrowseSkeletonFilterProvider(o), new PackageHelper()).ReadObjects(),
                     () => ValidateLocations(locationsParameter),
                     DescriptiveName,
                     () => new SsisSessionFilterProvider()));
@@ -112,9 +113,9 @@ namespace SSIS2008Provider
             return new CarbonProviderSet(
                 new DefaultComparisonProvider(new SsisFilter()),
                 new DefaultIdentificationProvider(),
-                new SsisReader(locations, filterProvider),
-                new SsisWriter(),
-                new SsisSynchronizationProvider()
+                new SsisReader(locations, filterProvider, new PackageHelper()),
+                new NullObjectWriter(),
+                new NullSynchronizationProvider()
             );
         }
     }

@@ -24,7 +24,7 @@ namespace SSIS2008Provider
         /// </summary>
         private static Guid ProviderCompatibilityGroupId
         {
-            get { return Ssis2008CarbonProviderEntry.CompatibilityGroupId; }
+            get { return SSIS2008CarbonProviderEntry.CompatibilityGroupId; }
         }
         #endregion
     }

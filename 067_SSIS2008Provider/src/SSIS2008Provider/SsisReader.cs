@@ -31,6 +31,8 @@ using GarbeNix.UI.Helper;
 using FileSystemObject = GarbeNix.Common.Wrappers.FileSystemObject;
 using SSIS2008Provider.Parser;
 using PackageCrypto;
+using App;
+using GarbeNix.Common.Providers.Ssis2017;
 
 namespace SSIS2008Provider
 {
@@ -64,7 +66,7 @@ namespace SSIS2008Provider
 
 		private static Guid ProviderUniqueId
 		{
-			get { return Ssis2008CarbonProviderEntry.UniqueId; }
+			get { return SSIS2008CarbonProviderEntry.UniqueId; }
 		}
 
 		private readonly Dictionary<string, string> _passwordLookup = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
@@ -97,7 +99,7 @@ namespace SSIS2008Provider
 				switch (fileSystemObject.SsisLocationType)
 				{
 					case FileSystemObjectType.File:
-					case FileSystemObjectType.Sql:
+					case FileSystemObjectType.SqlServer:
 						Logger.InfoFormat("Adding file child '{0}'", fileSystemObject.FullPath);
 						if (fileSystemObject.Location == PackageLocation.SsisProject)
 						{
@@ -105,20 +107,20 @@ namespace SSIS2008Provider
 							break;
 						}
 						// this has never been updated to work with projects
-						bool isFilterProvide = filterProvider is NameOnlyFilterProvider;
+						bool isFilterProvide = filterProvider is BrowseSkeletonFilterProvider;
 						bool isDecrypted = false;
 
 						// If no password was given, a package protected with a password is not
 						// loaded and is left out silently. This covers
 						// EncryptSensitiveWithPassword from any location, and
-						// EncryptAllWithPassword only for the Sql or SqlEntity locations. Loading
+						// EncryptAllWithPassword only for the SqlServer or SqlPackageStore locations. Loading
 						// it could throw or block on a password prompt. Other protection levels
 						// still load without a password.
 						if ((!isFilterProvide) && String.IsNullOrEmpty(fileSystemObject.Password))
 						{
 							// we cannot and should not attempt to decrypt an object with an empty password
 							// this will often result in exceptions being thrown or worse blocking the application on modal dialogs.
-							var isSql = fileSystemObject.Location == PackageLocation.SqlServer || fileSystemObject.Location == PackageLocation.SqlEntity;
+							var isSql = fileSystemObject.Location == PackageLocation.SqlServer || fileSystemObject.Location == PackageLocation.SqlPackageStore;
 							isDecrypted = fileSystemObject.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptSensitiveWithPassword
 										  || (fileSystemObject.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptAllWithPassword && isSql);
 						}
@@ -167,16 +169,15 @@ namespace SSIS2008Provider
 											{
 												switch (fileSystemObject.Location)
 												{
-													case PackageLocation.SystemTask:
+													case PackageLocation.FileSystem:
 													case PackageLocation.File:
-													case PackageLocation.Registry:
 														packageObject.Properties.Set("PackageLocation",
 																					 String.Concat("file:", fileSystemObject.FullPath));
 														break;
 
 													case PackageLocation.SqlServer:
-													case PackageLocation.SqlEntity:
-													case PackageLocation.SsisService:
+													case PackageLocation.SqlPackageStore:
+													case PackageLocation.SsisServer:
 														packageObject.Properties.Set("PackageLocation",
 																					 String.Concat("sql:", fileSystemObject.FullPath));
 														break;
@@ -200,7 +201,7 @@ namespace SSIS2008Provider
 								// message. Every other DtsException is recorded as it is.
 								if (dtsException.ErrorCode == -1073659849L)
 								{
-									currentMessageNode.Add(ResourceStrings.SsisReader_The_package_could_not_be_loaded_because_the_package_password_was_incorrect_,
+									currentMessageNode.Add(Strings.SsisReader_The_package_could_not_be_loaded_because_the_package_password_was_incorrect_,
 														   StatusMessageType.Error);
 								}
 								else
@@ -309,7 +310,7 @@ namespace SSIS2008Provider
 			ResetPackageCount(fileSystemObject);
 			ResetExecutableTemplateCount(fileSystemObject);
 
-			var projectNode = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_project___0_____, fileSystemObject.Name));
+			var projectNode = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_project___0_____, fileSystemObject.Name), StatusMessageType.Info);
 
 			var projectObject = new CarbonObject(fileSystemObject.Name, "Carbon.Virtual.Ssis.Project");
 			parent.Add(projectObject);
@@ -349,7 +350,7 @@ namespace SSIS2008Provider
 			ResetPackageCount(fileSystemObject);
 			ResetExecutableTemplateCount(fileSystemObject);
 
-			var solutionNode = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, ResourceStrings.SsisReader_Reading_solution___0_____, fileSystemObject.Name));
+			var solutionNode = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_solution___0_____, fileSystemObject.Name), StatusMessageType.Info);
 
 			var solutionObject = new CarbonObject(fileSystemObject.Name, "Carbon.Virtual.Ssis.Solution");
 			solutionObject.Properties.Set("SolutionName", fileSystemObject.Name);
@@ -373,17 +374,17 @@ namespace SSIS2008Provider
 			ResetPackageCount(fileSystemObject);
 			ResetExecutableTemplateCount(fileSystemObject);
 
-			var folderNode = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_folder___0_____, fileSystemObject.Name));
+			var folderNode = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_folder___0_____, fileSystemObject.Name), StatusMessageType.Info);
 
 			var folderObject = new CarbonObject(fileSystemObject.Name, "Carbon.Virtual.Ssis.Folder");
 			folderObject.Properties.Set("FullPath", fileSystemObject.FullPath);
 			parent.Add(folderObject);
 
-			// Folder children are kept when their version is Sql2008 or Default. Subfolders are
+			// Folder children are kept when their version is Sql2008 or unknown for its password encryption. Subfolders are
 			// always kept, so the filter is applied again at each level. A name-only read keeps
 			// everything.
-			Func<FileSystemObject, bool> projectFilter = x => Version.Contains(x.SqlServerVersion) || x.SqlServerVersion == SqlServerVersion.Default;
-			if (filterProvider is NameOnlyFilterProvider)
+			Func<FileSystemObject, bool> projectFilter = x => Version.Contains(x.SqlServerVersion) || x.SqlServerVersion == SqlServerVersion.UnknownDueToPasswordEncryption;
+			if (filterProvider is BrowseSkeletonFilterProvider)
 			{
 				projectFilter = x => true;
 			}
@@ -421,7 +422,7 @@ namespace SSIS2008Provider
 			ResetPackageCount(fileSystemObject);
 			ResetExecutableTemplateCount(fileSystemObject);
 
-			var sqlServerInstanceNode = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, message, fileSystemObject.Name));
+			var sqlServerInstanceNode = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, message, fileSystemObject.Name), StatusMessageType.Info);
 
 			var sqlServerInstanceObject = new CarbonObject(fileSystemObject.Name, objectAlias);
 			sqlServerInstanceObject.Properties.Set("FullPath", fileSystemObject.FullPath);
@@ -432,7 +433,7 @@ namespace SSIS2008Provider
 
 			// Unlike folders, server children with an Unknown version are also kept, and
 			// subfolders pass only if their own version matches.
-			fileSystemObject.Children.Where(x => Version.Contains(x.SqlServerVersion) || x.SqlServerVersion == SqlServerVersion.Default || x.SqlServerVersion == SqlServerVersion.Unknown)
+			fileSystemObject.Children.Where(x => Version.Contains(x.SqlServerVersion) || x.SqlServerVersion == SqlServerVersion.UnknownDueToPasswordEncryption || x.SqlServerVersion == SqlServerVersion.Unknown)
 				.Each(x =>
 						  {
 							  if (SsisSourceProviderBase.IsExecutableTemplate(x))
@@ -456,7 +457,7 @@ namespace SSIS2008Provider
 			_currentParentPackagesRead = 0;
 			// For example, a folder holding three .dtsx files and one subfolder gives a count of
 			// 3.
-			_currentParentPackagesCount = fileSystemObject.Children.Count(x => (x.SsisLocationType == FileSystemObjectType.Sql || x.SsisLocationType == FileSystemObjectType.File)
+			_currentParentPackagesCount = fileSystemObject.Children.Count(x => (x.SsisLocationType == FileSystemObjectType.SqlServer || x.SsisLocationType == FileSystemObjectType.File)
 																			   && SsisSourceProviderBase.IsPackage(x));
 		}
 
@@ -491,11 +492,11 @@ namespace SSIS2008Provider
 
 			try
 			{
-				SetFilterProvider(new NameOnlyFilterProvider(Enumerable.Empty<string>()));
+				SetFilterProvider(new BrowseSkeletonFilterProvider(Enumerable.Empty<string>()));
 				_skipFinalTransform = true;
 				_objectsToRead = fileSystemObjects.ToList();
 				// A null message node is passed here, so this pass reports no progress.
-				// NameOnlyFilterProvider makes AddChild create placeholder packages instead of
+				// BrowseSkeletonFilterProvider makes AddChild create placeholder packages instead of
 				// loading them.
 				var root = ReadObjects(GetFilterProvider(), new ReferenceResolver(), null);
 
@@ -530,7 +531,7 @@ namespace SSIS2008Provider
 			_currentMessageNode = rootMessageNode;
 
 			var sourceProvider = new SsisSourceProvider();
-			var root = new CarbonObjectRoot(Strings.SsisReader_Objects_Label, typeof(Package), ProviderUniqueId);
+			var root = new CarbonObjectRoot(ResourceStrings.SsisReader_Objects_Label, typeof(Package), ProviderUniqueId);
 			// Each root item registers its passwords in the shared lookup before it is walked.
 			// Passwords from earlier roots therefore remain available to later ones.
 			_objectsToRead.Each(x =>
@@ -539,7 +540,7 @@ namespace SSIS2008Provider
 										// IsSqlServerVersionKnown compares enum values
 										// numerically, so every version ordered at or above
 										// Sql2000 counts as known and anything ordered below it,
-										// such as Default or Unknown, does not.
+										// such as Unknown or UnknownDueToPasswordEncryption, does not.
 										// AssignSqlServerVersion must run first, because this flag
 										// reads the version it assigns.
 										x.IsSqlServerVersionKnown = (int)x.SqlServerVersion >= (int)SqlServerVersion.Sql2000;
@@ -548,7 +549,7 @@ namespace SSIS2008Provider
 
 			// If we have only a single root node just return that root.
 			var _root = FinalizeRoot(preFilterProvider, root);
-			referenceResolver.Resolve(_root);
+			referenceResolver.CreateReferences();
 			return _root;
 		}
 
@@ -717,7 +718,7 @@ namespace SSIS2008Provider
 		{
 			var items = new List<SsisItem>();
 			var taskLookup = new Dictionary<Guid, SsisItem>();
-			PackageTraverser.Traverse(sequence, items, taskLookup, PackageLoader.PackageHelperImplementation);
+			PackageTraverser.Traverse(sequence, items, taskLookup, new Application());
 
 			SsisPackageParser.ApplyControlAndDataFlowLayout(context.LayoutCache, taskLookup, id, annotations);
 
@@ -868,29 +869,29 @@ namespace SSIS2008Provider
 			// One set is shared by the event handlers and the executables. Package-level variables
 			// recorded while reading events are therefore not repeated under child containers.
 			var variableSet = new HashSet<string>(existingVariables);
-			CarbonObjectFactory.GetProperties(packageObject.Properties, package);
+			SsisTaskCatalog.GetProperties(packageObject.Properties, package);
 			AddEventsProviderChildren(packageObject, package, variableSet, context, filterProvider);
 			AddIDTSSequenceChildren(packageObject, package, variableSet, context, filterProvider);
-			CarbonObjectFactory.LoadDesignTimeProperties(packageObject);
+			SsisTaskCatalog.LoadDesignTimeProperties(packageObject);
 
 			packageObject.AddIfNotNull(CarbonObjectMapper.MapCertificate(package.CertificateObject));
 			if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(Configurations).FullName))
 			{
-				packageObject.AddIfNotNull(CarbonObjectFactory.CollectionConvert(package.Configurations, "Configurations",
+				packageObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<Configuration>(package.Configurations, "Configurations",
 																				CarbonObjectMapper.MapConfiguration, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 			}
 			if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(Connections).FullName))
 			{
-				packageObject.AddIfNotNull(CarbonObjectFactory.CollectionConvert(package.Connections, "Connections",
+				packageObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<ConnectionManager>(package.Connections, "Connections",
 																				x => ReadSequenceObject(x, variableSet, context, filterProvider), x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 			}
 			if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(ExtendedProperties).FullName))
 			{
-				packageObject.AddIfNotNull(CarbonObjectFactory.CollectionConvert(package.ExtendedProperties, "ExtendedProperties", CarbonObjectMapper.MapExtendedProperty, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+				packageObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<ExtendedProperty>(package.ExtendedProperties, "ExtendedProperties", CarbonObjectMapper.MapExtendedProperty, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 			}
 			if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(LogProvider).FullName))
 			{
-				packageObject.AddIfNotNull(CarbonObjectFactory.CollectionConvert(package.LogProviders, "LogProviders",
+				packageObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<LogProvider>(package.LogProviders, "LogProviders",
 																				x => ReadSequenceObject(x, variableSet, context, filterProvider), x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 			}
 
@@ -900,19 +901,19 @@ namespace SSIS2008Provider
 			}
 		}
 
-		private static ExpressionCollection ReadExpressions(IDTSPropertiesProvider sender, IFilterProvider filterProvider)
+		private static Expressions ReadExpressions(IDTSPropertiesProvider sender, IFilterProvider filterProvider)
 		{
 			if (sender == null)
 			{
 				return null;
 			}
 
-			if (filterProvider != null && !filterProvider.ShouldIncludeObject(typeof(ExpressionCollection).FullName))
+			if (filterProvider != null && !filterProvider.ShouldIncludeObject(typeof(Expressions).FullName))
 			{
 				return null;
 			}
 
-			var result = new ExpressionCollection();
+			var result = new Expressions();
 			foreach (DtsProperty property in sender.Properties)
 			{
 				// A property counts as having an expression only when GetExpression returns
@@ -965,7 +966,7 @@ namespace SSIS2008Provider
 				var computedValue = xElement?.Elements().FirstOrDefault(x => x.Name.LocalName == "ObjectData")?.Elements().FirstOrDefault();
 				if (computedValue != null)
 				{
-					taskHostObject.Add(XmlObjectReaderFactory.GetReader(computedValue.Name.NamespaceName).Invoke(computedValue));
+					taskHostObject.Add(ConverterRegistry.GetConverter(computedValue.Name.NamespaceName).Invoke(computedValue));
 				}
 			}
 		}
@@ -974,7 +975,7 @@ namespace SSIS2008Provider
 		{
 			// The variable name is formatted from its namespace and name using the resource format
 			// string.
-			var result = CarbonObjectFactory.SingleObjectConvert(variable, x => string.Format(CultureInfo.InvariantCulture, Strings.SsisReader_VariableFormat, x.Namespace, x.Name));
+			var result = SsisTaskCatalog.CreateCarbonObject(variable, x => string.Format(CultureInfo.InvariantCulture, Strings.SsisReader_VariableFormat, x.Namespace, x.Name));
 
 			// DataType is stored as its numeric enum value.
 			result.Properties.Set("DataType", (int)variable.DataType);
@@ -998,7 +999,7 @@ namespace SSIS2008Provider
 		/// </summary>
 		private static ICarbonObject ReadSequenceObject<T>(T executable, IEnumerable<string> existingVariables, RenderContext context, IFilterProvider filterProvider) where T : class, IDTSName
 		{
-			var sequenceObject = CarbonObjectFactory.SingleObjectConvert(executable);
+			var sequenceObject = SsisTaskCatalog.CreateCarbonObject(executable);
 			// The variable set is copied, so variables found inside this object are hidden from
 			// its descendants but not from its siblings.
 			var variableSet = new HashSet<string>(existingVariables);
@@ -1034,7 +1035,7 @@ namespace SSIS2008Provider
 			var logProvider = executable as LogProvider;
 			if (logProvider != null)
 			{
-				ICarbonObject expressionsCollection = CarbonObjectFactory.CollectionConvert(ReadExpressions(logProvider, filterProvider), "Expressions", CarbonObjectMapper.MapPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider);
+				ICarbonObject expressionsCollection = SsisTaskCatalog.CreateObjectTree<PropertyExpression>(ReadExpressions(logProvider, filterProvider), "Expressions", CarbonObjectMapper.MapPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider);
 				sequenceObject.AddIfNotNull(expressionsCollection);
 			}
 			else
@@ -1042,7 +1043,7 @@ namespace SSIS2008Provider
 				var connection = executable as ConnectionManager;
 				if (connection != null)
 				{
-					ICarbonObject expressionsCollection = CarbonObjectFactory.CollectionConvert(ReadExpressions(connection, filterProvider), "Expressions", CarbonObjectMapper.MapPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider);
+					ICarbonObject expressionsCollection = SsisTaskCatalog.CreateObjectTree<PropertyExpression>(ReadExpressions(connection, filterProvider), "Expressions", CarbonObjectMapper.MapPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider);
 					sequenceObject.AddIfNotNull(expressionsCollection);
 				}
 			}
@@ -1050,7 +1051,7 @@ namespace SSIS2008Provider
 			var forEach = executable as ForEachEnumeratorHost;
 			if (forEach != null)
 			{
-				ICarbonObject expressionsCollection = CarbonObjectFactory.CollectionConvert(ReadExpressions(forEach, filterProvider), "Expressions", CarbonObjectMapper.MapPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider);
+				ICarbonObject expressionsCollection = SsisTaskCatalog.CreateObjectTree<PropertyExpression>(ReadExpressions(forEach, filterProvider), "Expressions", CarbonObjectMapper.MapPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider);
 				sequenceObject.AddIfNotNull(expressionsCollection);
 			}
 
@@ -1067,7 +1068,7 @@ namespace SSIS2008Provider
 			var forEachLoopObject = ReadSequenceObject(forEachLoop, variableSet, context, filterProvider);
 			forEachLoopObject.AddIfNotNull(ReadSequenceObject(forEachLoop.ForEachEnumerator, variableSet, context, filterProvider));
 
-			forEachLoopObject.AddIfNotNull(CarbonObjectFactory.CollectionConvert(forEachLoop.VariableMappings, "VariableMappings",
+			forEachLoopObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<ForEachVariableMapping>(forEachLoop.VariableMappings, "VariableMappings",
 																				CarbonObjectMapper.MapForEachVariableMapping, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 
 			return forEachLoopObject;
@@ -1082,10 +1083,10 @@ namespace SSIS2008Provider
 		{
 			AddDtsContainerChildren(parent, eventsProvider, existingVariables, filterProvider);
 
-			parent.AddIfNotNull(CarbonObjectFactory.CollectionConvert(eventsProvider.EventHandlers, "EventHandlers",
+			parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<DtsEventHandler>(eventsProvider.EventHandlers, "EventHandlers",
 																	 x => ReadEventHandler(x, existingVariables, context, filterProvider), x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 
-			parent.AddIfNotNull(CarbonObjectFactory.CollectionConvert(eventsProvider.EventInfos, "EventInfos",
+			parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<EventInfo>(eventsProvider.EventInfos, "EventInfos",
 																	 CarbonObjectMapper.MapEventInfo, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 
 			// DisableEventHandlers is written only for providers that are not
@@ -1128,7 +1129,7 @@ namespace SSIS2008Provider
 		{
 			var taskHost = container as IDTSPropertiesProvider;
 
-			parent.AddIfNotNull(CarbonObjectFactory.CollectionConvert(ReadExpressions(taskHost, filterProvider), "Expressions", CarbonObjectMapper.MapPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+			parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<PropertyExpression>(ReadExpressions(taskHost, filterProvider), "Expressions", CarbonObjectMapper.MapPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 			parent.AddIfNotNull(CarbonObjectMapper.MapLoggingOptions(container.LoggingOptions, filterProvider));
 
 			// Note: Possible performance improvements could be made if we process
@@ -1147,7 +1148,7 @@ namespace SSIS2008Provider
 			// The Variables node is always added, even when it is empty.
 			parent.Add(vars);
 
-			parent.AddIfNotNull(CarbonObjectFactory.CollectionConvert(container.LogEntryInfos, "LogEntryInfos",
+			parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<LogEntryInfo>(container.LogEntryInfos, "LogEntryInfos",
 																	 CarbonObjectMapper.MapLogEntryInfo, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 			// Containers that are IDTSPropertiesProvider stop here. The execution properties below
 			// are written only for the other containers.
@@ -1239,7 +1240,7 @@ namespace SSIS2008Provider
 				}
 			}
 			// ExecValueVariable is added as a child when it is set.
-			taskHostObject.AddIfNotNull(CarbonObjectFactory.SingleObjectConvert(taskHost.ExecValueVariable));
+			taskHostObject.AddIfNotNull(SsisTaskCatalog.CreateCarbonObject(taskHost.ExecValueVariable));
 			ProcessInnerObject(taskHost, taskHostObject, filterProvider);
 			return taskHostObject;
 		}
@@ -1248,12 +1249,12 @@ namespace SSIS2008Provider
 		private static void AddIDTSSequenceChildren(ICarbonObject parent, IDTSSequence dtsSequence, IEnumerable<string> existingVariables, RenderContext context, IFilterProvider filterProvider)
 		{
 			var variableSet = new HashSet<string>(existingVariables);
-			parent.AddIfNotNull(CarbonObjectFactory.CollectionConvert(dtsSequence.Executables, "Executables",
+			parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<Executable>(dtsSequence.Executables, "Executables",
 																	   x => ReadExecutable(x, variableSet, context, filterProvider), x => Guid.NewGuid().ToString(), filterProvider));
 
 			// The collection name "PrecendenceConstraints" is kept exactly as it is, because
 			// consumers look nodes up by this name.
-			parent.AddIfNotNull(CarbonObjectFactory.CollectionConvert(dtsSequence.PrecedenceConstraints, "PrecendenceConstraints",
+			parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<PrecedenceConstraint>(dtsSequence.PrecedenceConstraints, "PrecendenceConstraints",
 																	   CarbonObjectMapper.MapPrecedenceConstraint, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 		}
 		#endregion
@@ -1269,8 +1270,8 @@ namespace SSIS2008Provider
 			}
 
 			var result = new CarbonObject("DataFlow", typeof(MainPipe));
-			result.Add(CarbonObjectFactory.CollectionConvert(altMainPipe.ComponentMetaDataCollection, "Components", x => PipelineObjectConverters.ConvertComponent(x, filterProvider), x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
-			result.Add(CarbonObjectFactory.CollectionConvert(altMainPipe.PathCollection, "Paths", PipelineObjectConverters.ConvertPath, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+			result.Add(SsisTaskCatalog.CreateObjectTree<IDTSComponentMetaData100>(altMainPipe.ComponentMetaDataCollection, "Components", x => PipelineComponentMapper.BuildComponentObject(x, filterProvider), x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+			result.Add(SsisTaskCatalog.CreateObjectTree<IDTSPath100>(altMainPipe.PathCollection, "Paths", PipelineComponentMapper.BuildPathObject, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 			var pipeProperties = result.Properties;
 			pipeProperties.Set("AutoGenerateIDForNewObjects", altMainPipe.AutoGenerateIDForNewObjects);
 			pipeProperties.Set("BLOBTempStoragePath", altMainPipe.BLOBTempStoragePath);

@@ -9,6 +9,7 @@ using System.Text;
 using Microsoft.SqlServer.Dts.Runtime;
 using GarbeNix.Common.Enums;
 using GarbeNix.Common.Providers.Ssis;
+using GarbeNix.Common.Providers.Ssis2017;
 using GarbeNix.Common.Providers.Ssis.Helpers;
 using GarbeNix.Common.Providers.Ssis.Interfaces;
 using GarbeNix.Common.Sql.Helper;
@@ -189,12 +190,12 @@ namespace SSIS2008Provider
             // Packages stored on the server are listed through the service on the builder's
             // machine. Other locations query the instance directly, passing credentials only when
             // integrated security is off.
-            PackageInfos packageInfos = fileSystemObject.Location == PackageLocation.SqlServer ? PackageLoader.Application.GetDtsServerPackageInfos(fileSystemObject.FullPath, builder.MachineName()) : PackageLoader.Application.GetPackageInfos(fileSystemObject.FullPath, builder.DataSource, builder.IntegratedSecurity ? null : builder.UserID, builder.IntegratedSecurity ? null : builder.Password);
+            PackageInfos packageInfos = fileSystemObject.Location == PackageLocation.SqlServer ? new Application().GetDtsServerPackageInfos(fileSystemObject.FullPath, builder.MachineName()) : new Application().GetPackageInfos(fileSystemObject.FullPath, builder.DataSource, builder.IntegratedSecurity ? null : builder.UserID, builder.IntegratedSecurity ? null : builder.Password);
             foreach (PackageInfo pkgInfo in packageInfos)
             {
                 string path = System.IO.Path.Combine(pkgInfo.Folder, pkgInfo.Name);
-                // An entry with no flags is treated as a folder. Any flag at all makes it a file.
-                FileSystemObjectType fType = (pkgInfo.Flags == DTSPackageInfoFlags.None) ? FileSystemObjectType.Folder : FileSystemObjectType.File;
+                // An entry flagged as a folder is a folder; any other entry is a package file.
+                FileSystemObjectType fType = (pkgInfo.Flags == DTSPackageInfoFlags.Folder) ? FileSystemObjectType.Folder : FileSystemObjectType.File;
                 yield return new FileSystemObject(path, pkgInfo.Name, 0, fType, pkgInfo.CreationDate, pkgInfo.CreationDate, true, null, fileSystemObject.Location)
                 {
                     ConnectionString = fileSystemObject.ConnectionString,
@@ -241,7 +242,7 @@ namespace SSIS2008Provider
         }
 
         /// <summary>
-        /// Both "encrypt all" levels map to one value. An unlisted level throws.
+        /// Each level maps to the value of the same name. An unlisted level throws.
         /// </summary>
         private static SsisPackageProtectionLevel ConvertProtectionLevel(DTSProtectionLevel protectionLevel)
         {
@@ -250,9 +251,9 @@ namespace SSIS2008Provider
                 case DTSProtectionLevel.DontSaveSensitive:
                     return SsisPackageProtectionLevel.DontSaveSensitive;
                 case DTSProtectionLevel.EncryptAllWithPassword:
-                    return SsisPackageProtectionLevel.EncryptProtection;
+                    return SsisPackageProtectionLevel.EncryptAllWithPassword;
                 case DTSProtectionLevel.EncryptAllWithUserKey:
-                    return SsisPackageProtectionLevel.EncryptProtection;
+                    return SsisPackageProtectionLevel.EncryptAllWithUserKey;
                 case DTSProtectionLevel.EncryptSensitiveWithPassword:
                     return SsisPackageProtectionLevel.EncryptSensitiveWithPassword;
                 case DTSProtectionLevel.EncryptSensitiveWithUserKey:

@@ -17,7 +17,9 @@ namespace Ssis2008Provider.Editor
 
     using GarbeNix.Common.Helper;
     using GarbeNix.Common.Options;
-    using GarbeNix.Common.Providers.Ssis2012;
+    using GarbeNix.Common.Providers.Ssis;
+    using GarbeNix.Common.Providers.Ssis.Helpers;
+    using SSIS2008Provider;
     using GarbeNix.CarbonFramework;
     using GarbeNix.CarbonFramework.UI;
     using GarbeNix.CarbonFramework.UI.Views;
@@ -48,7 +50,7 @@ namespace Ssis2008Provider.Editor
 
             sourceProvider.EditFilter = this.EditFilter;
 
-            this.SourceSelector.SetDataContext(sourceProvider, true, false, this.SetValidationConstraints);
+            this.SourceSelector.SetDataContext(sourceProvider, true, false, this.SetValidationConstraints, new PackageHelper());
         }
 
         /// <summary>
@@ -63,7 +65,7 @@ namespace Ssis2008Provider.Editor
                 //empty the collected packages
                 targetSourceProvider.PackagesToCheckProtectionLevel.Clear();
 
-                SsisReader.GetReadableFileSystemObjects(provider, new[] { location }).Each(x => targetSourceProvider.PackagesToCheckProtectionLevel.Add(x));
+                new SsisReader(new List<FileSystemObject>(), null, new PackageHelper()).GetReadableFileSystemObjects(provider, new[] { location }).Each(x => targetSourceProvider.PackagesToCheckProtectionLevel.Add(x));
 
                 Logger.InfoFormat("Validation constraints set, {0} packages included.", targetSourceProvider.PackagesToCheckProtectionLevel.Count);
             }

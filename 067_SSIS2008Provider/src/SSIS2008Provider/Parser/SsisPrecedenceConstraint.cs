@@ -47,10 +47,10 @@ namespace SSIS2008Provider.Parser
                         return SsisPrecedenceConstraintValueType.Failure;
                     }
                 // Any result other than Success or Failure, including Completion, maps to
-                // Completition.
+                // Completion.
                 default:
                     {
-                        return SsisPrecedenceConstraintValueType.Completition;
+                        return SsisPrecedenceConstraintValueType.Completion;
                     }
             }
         }

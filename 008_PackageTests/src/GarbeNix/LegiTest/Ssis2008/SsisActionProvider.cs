@@ -334,7 +334,7 @@ namespace GarbeNix.LegiTest.Ssis2008
         {
             // A new filter is built on every read, so the excluded object types are applied to
             // each package tree separately.
-            var filter = new SsisSessionFilterProvider();
+            var filter = new GarbeNix.Common.Providers.Ssis2017.SsisSessionFilterProvider();
 
             // The flag passed with each type name excludes it, keeping configurations, logging,
             // expressions, parameters and diagram data out of the tree.
