@@ -199,6 +199,8 @@ namespace Microsoft.SqlServer.Dts.Pipeline
         }
 
         // Run time.
+        // Called once the component is loaded, before design-time or run-time work (the Dynamics CRM destination overrides it).
+        public virtual void Initialize() { }
         public virtual void PrepareForExecute() { }
         public virtual void PreExecute() { }
         public virtual void PrimeOutput(int outputs, int[] outputIDs, PipelineBuffer[] buffers) { }

@@ -150,7 +150,7 @@ namespace A
 					}
 					value = ((OptionSetValue)obj).Value;
 				}
-				result = this.connection.c5d416cb39ae95e3b987577472ccb5697(value);
+				result = this.connection.GetOptionSetValues_Crm2011(value);
 			}
 			return result;
 		}
@@ -196,9 +196,9 @@ namespace A
 		/// Loads every entity with privileges and relationships, using only published metadata.
 		/// Entries are keyed by logical name, so a repeated name keeps the last one.
 		/// </summary>
-		public Dictionary<string, DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f> RetrieveEntityMetadata()
+		public Dictionary<string, DynamicsConnection.DynamicsEntityMetadata> RetrieveEntityMetadata()
 		{
-			Dictionary<string, DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f> dictionary = new Dictionary<string, DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f>();
+			Dictionary<string, DynamicsConnection.DynamicsEntityMetadata> dictionary = new Dictionary<string, DynamicsConnection.DynamicsEntityMetadata>();
 			OrganizationRequest organizationRequest = new OrganizationRequest
 			{
 				RequestName = "RetrieveAllEntities"
@@ -209,13 +209,13 @@ namespace A
 			EntityMetadata[] array = (EntityMetadata[])organizationResponse["EntityMetadata"];
 			foreach (EntityMetadata entityMetadata in array)
 			{
-				DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f entityInfo = new DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f
+				DynamicsConnection.DynamicsEntityMetadata entityInfo = new DynamicsConnection.DynamicsEntityMetadata
 				{
-					c2a06133bdddc4b7d120cd070c389aa60 = entityMetadata,
-					c5f1e91e2970a92ff4dd68aa5179d3dd2 = entityMetadata.LogicalName,
-					cbaff12d6bb217d571711f15747baade0 = entityMetadata.PrimaryIdAttribute
+					entityMetadata = entityMetadata,
+					Name = entityMetadata.LogicalName,
+					PrimaryKey = entityMetadata.PrimaryIdAttribute
 				};
-				dictionary[entityInfo.c5f1e91e2970a92ff4dd68aa5179d3dd2] = entityInfo;
+				dictionary[entityInfo.Name] = entityInfo;
 			}
 			return dictionary;
 		}
@@ -267,7 +267,7 @@ namespace A
 			}
 			this.discoveryClient = new DiscoveryServiceClient();
 			this.discoveryClient.DeviceFolder = this.GetDeviceFolder();
-			this.discoveryClient.ServerUrl = DynamicsConnection.cc5f01f163b35d684c411a6b04997dceb(string.Format("https://{0}/XRMServices/2011/Discovery.svc", this.connection.ServerHost), cc07b326f18754de09ff6c029026486c9.cf42c948d075ff8a0193cc3d03cbf8845(25220));
+			this.discoveryClient.ServerUrl = DynamicsConnection._BuildUrl(string.Format("https://{0}/XRMServices/2011/Discovery.svc", this.connection.ServerHost), cc07b326f18754de09ff6c029026486c9.cf42c948d075ff8a0193cc3d03cbf8845(25220));
 			this.discoveryClient.Username = this.connection.ServerUser;
 			this.discoveryClient.Password = this.connection.ServerPassword;
 			// ServerTimeout is in seconds and the client expects milliseconds. For example, 120
@@ -417,12 +417,12 @@ namespace A
 		public ExecuteMultipleAction CreateUpsertAction(IDynamicsEntity entity, bool bypassPlugins)
 		{
 			ExecuteMultipleAction executeMultipleAction = null;
-			DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f entityInfo = this.connection.ce9e89d0af3774ae594cf6334aa73ad91()[entity.Name];
-			object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.cbaff12d6bb217d571711f15747baade0);
+			DynamicsConnection.DynamicsEntityMetadata entityInfo = this.connection._GetEntityMetadata()[entity.Name];
+			object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.PrimaryKey);
 			bool flag = entityPropertyValue == null;
 			if (flag)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.cbaff12d6bb217d571711f15747baade0));
+				throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.PrimaryKey));
 			}
 			// The primary key value must be text that parses as a GUID. Otherwise the Guid
 			// constructor throws.
@@ -546,20 +546,20 @@ namespace A
 						{
 							throw new System.Exception("isupdate was true and entity is null");
 						}
-						DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f entityInfo = this.connection.ce9e89d0af3774ae594cf6334aa73ad91()[entity.Name];
-						Guid guid = (Guid)this.FindAttributeValue(existingEntity.Attributes, entityInfo.cbaff12d6bb217d571711f15747baade0);
+						DynamicsConnection.DynamicsEntityMetadata entityInfo = this.connection._GetEntityMetadata()[entity.Name];
+						Guid guid = (Guid)this.FindAttributeValue(existingEntity.Attributes, entityInfo.PrimaryKey);
 						IDynamicsEntity dynamicsEntity = entity.Clone();
 						// The clone gets the existing record's id, either by adding the key
 						// property or by overwriting it. The original entity is left unchanged.
-						bool flag7 = !dynamicsEntity.DoesPropertyExist(entityInfo.cbaff12d6bb217d571711f15747baade0);
+						bool flag7 = !dynamicsEntity.DoesPropertyExist(entityInfo.PrimaryKey);
 						if (flag7)
 						{
-							int index = dynamicsEntity.AddEntityProperty(entityInfo.cbaff12d6bb217d571711f15747baade0, 15, string.Empty);
+							int index = dynamicsEntity.AddEntityProperty(entityInfo.PrimaryKey, 15, string.Empty);
 							dynamicsEntity.SetEntityPropertyValue(index, guid);
 						}
 						else
 						{
-							dynamicsEntity.SetEntityPropertyValue(entityInfo.cbaff12d6bb217d571711f15747baade0, guid);
+							dynamicsEntity.SetEntityPropertyValue(entityInfo.PrimaryKey, guid);
 						}
 						ExecuteMultipleAction executeMultipleAction = this.CreateUpsertAction(dynamicsEntity, updateDuplicates);
 						executeMultipleAction.Id = new Guid?(guid);
@@ -578,7 +578,7 @@ namespace A
 			{
 				// The original action is looked up by the id assigned above. Its entity and error
 				// fields are then replaced with the retry's outcome.
-				ExecuteMultipleAction executeMultipleAction2 = actions.cfc1f3b0bd1212dbe4a2cdaed68d343f2(keyValuePair2.Value.Id);
+				ExecuteMultipleAction executeMultipleAction2 = actions.GetActionById(keyValuePair2.Value.Id);
 				executeMultipleAction2.Entity = keyValuePair2.Value.Entity;
 				executeMultipleAction2.ErrorCode = keyValuePair2.Value.ErrorCode;
 				executeMultipleAction2.ErrorMessage = keyValuePair2.Value.ErrorMessage;
@@ -791,7 +791,7 @@ namespace A
 			bool flag4 = int.TryParse(text, out value);
 			if (flag4)
 			{
-				text = this.connection.c5d416cb39ae95e3b987577472ccb5697(value);
+				text = this.connection.GetOptionSetValues_Crm2011(value);
 			}
 			organizationRequest["DynamicEntity"] = text;
 			return (Guid)((OrganizationService.OrganizationServiceClient)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService)).Execute(organizationRequest)["Entity"];
@@ -829,7 +829,7 @@ namespace A
 			bool flag4 = int.TryParse(text, out value);
 			if (flag4)
 			{
-				text = this.connection.c5d416cb39ae95e3b987577472ccb5697(value);
+				text = this.connection.GetOptionSetValues_Crm2011(value);
 			}
 			organizationRequest["DynamicEntity"] = text;
 			ExecuteMultipleAction result = new ExecuteMultipleAction(organizationRequest, "Entity")
@@ -871,7 +871,7 @@ namespace A
 			bool flag4 = int.TryParse(text, out value);
 			if (flag4)
 			{
-				text = this.connection.c5d416cb39ae95e3b987577472ccb5697(value);
+				text = this.connection.GetOptionSetValues_Crm2011(value);
 			}
 			organizationRequest["DynamicEntity"] = text;
 			return (Guid)((OrganizationService.OrganizationServiceClient)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService)).Execute(organizationRequest)["Entity"];
@@ -909,7 +909,7 @@ namespace A
 			bool flag4 = int.TryParse(text, out value);
 			if (flag4)
 			{
-				text = this.connection.c5d416cb39ae95e3b987577472ccb5697(value);
+				text = this.connection.GetOptionSetValues_Crm2011(value);
 			}
 			organizationRequest["DynamicEntity"] = text;
 			ExecuteMultipleAction result = new ExecuteMultipleAction(organizationRequest, "Entity")
@@ -978,12 +978,12 @@ namespace A
 			bool flag = executeMultipleAction == null;
 			if (flag)
 			{
-				DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f entityInfo = this.connection.ce9e89d0af3774ae594cf6334aa73ad91()[entity.Name];
-				object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.cbaff12d6bb217d571711f15747baade0);
+				DynamicsConnection.DynamicsEntityMetadata entityInfo = this.connection._GetEntityMetadata()[entity.Name];
+				object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.PrimaryKey);
 				bool flag2 = entityPropertyValue == null;
 				if (flag2)
 				{
-					throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.cbaff12d6bb217d571711f15747baade0));
+					throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.PrimaryKey));
 				}
 				OrganizationRequest organizationRequest = new OrganizationRequest
 				{
@@ -1006,12 +1006,12 @@ namespace A
 			bool flag = this.DeleteSpecialEntity(entity);
 			if (!flag)
 			{
-				DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f entityInfo = this.connection.ce9e89d0af3774ae594cf6334aa73ad91()[entity.Name];
-				object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.cbaff12d6bb217d571711f15747baade0);
+				DynamicsConnection.DynamicsEntityMetadata entityInfo = this.connection._GetEntityMetadata()[entity.Name];
+				object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.PrimaryKey);
 				bool flag2 = entityPropertyValue == null;
 				if (flag2)
 				{
-					throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.cbaff12d6bb217d571711f15747baade0));
+					throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.PrimaryKey));
 				}
 				OrganizationRequest organizationRequest = new OrganizationRequest
 				{
@@ -1431,7 +1431,7 @@ namespace A
 					entityListWriter.Builder.Insert(0, text).Append("</NewOrUpdatedContent>");
 					// The built XML goes through the connection's post-processing together with
 					// the requested attributes.
-					result = this.connection.c23439aa91aff44cf3973c54e9bde7479(entityListWriter.Builder.ToString(), entityListWriter.Attributes, 10);
+					result = this.connection._FillActivityPartyAttributes(entityListWriter.Builder.ToString(), entityListWriter.Attributes, 10);
 				}
 			}
 			return result;
@@ -1623,15 +1623,15 @@ namespace A
 		internal Dictionary<int, string> GetObjectTypeCodes()
 		{
 			Dictionary<int, string> dictionary = new Dictionary<int, string>();
-			using (Dictionary<string, DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f>.ValueCollection.Enumerator enumerator = this.connection.ce9e89d0af3774ae594cf6334aa73ad91().Values.GetEnumerator())
+			using (Dictionary<string, DynamicsConnection.DynamicsEntityMetadata>.ValueCollection.Enumerator enumerator = this.connection._GetEntityMetadata().Values.GetEnumerator())
 			{
 				while (enumerator.MoveNext())
 				{
-					DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f entityInfo = enumerator.Current;
-					EntityMetadata entityMetadata = (EntityMetadata)entityInfo.c2a06133bdddc4b7d120cd070c389aa60;
+					DynamicsConnection.DynamicsEntityMetadata entityInfo = enumerator.Current;
+					EntityMetadata entityMetadata = (EntityMetadata)entityInfo.entityMetadata;
 					// Keyed by object type code. This throws if a type code is null, and for a
 					// repeated code the last entity read wins.
-					dictionary[entityMetadata.ObjectTypeCode.Value] = entityInfo.c5f1e91e2970a92ff4dd68aa5179d3dd2;
+					dictionary[entityMetadata.ObjectTypeCode.Value] = entityInfo.Name;
 				}
 			}
 			return dictionary;
@@ -1706,7 +1706,7 @@ namespace A
 			};
 			foreach (AttributeMetadata attributeMetadata in ((EntityMetadata)this.organizationClient.Execute(organizationRequest)["EntityMetadata"]).Attributes)
 			{
-				int num = arrayList.Add(new c0d2919b548ff859a0f5fc17de355e0fb(attributeMetadata));
+				int num = arrayList.Add(new DynamicsAttribute2011(attributeMetadata));
 			}
 			return arrayList;
 		}
@@ -1739,24 +1739,24 @@ namespace A
 		public ArrayList GetEntityNames(int privilegeTypeCode)
 		{
 			ArrayList arrayList = new ArrayList();
-			Dictionary<string, DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f> dictionary = this.connection.ce9e89d0af3774ae594cf6334aa73ad91();
+			Dictionary<string, DynamicsConnection.DynamicsEntityMetadata> dictionary = this.connection._GetEntityMetadata();
 			PrivilegeType privilegeType = (PrivilegeType)privilegeTypeCode;
-			foreach (DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f entityInfo in dictionary.Values)
+			foreach (DynamicsConnection.DynamicsEntityMetadata entityInfo in dictionary.Values)
 			{
-				EntityMetadata entityMetadata = (EntityMetadata)entityInfo.c2a06133bdddc4b7d120cd070c389aa60;
+				EntityMetadata entityMetadata = (EntityMetadata)entityInfo.entityMetadata;
 				// PrivilegeType.None lists every entity. Otherwise an entity is dropped only when
 				// it is not custom, not importable, lacks the privilege, and fails the
 				// connection's own check.
 				bool flag = privilegeType != PrivilegeType.None;
 				if (flag)
 				{
-					bool flag2 = (entityMetadata.IsCustomEntity == null || !entityMetadata.IsCustomEntity.Value) && !entityMetadata.IsImportable.Value && !this.HasPrivilege(entityMetadata.Privileges, privilegeType) && !this.connection.c00fdaef01949962f4b4770bd7fe6eac9(entityInfo.c5f1e91e2970a92ff4dd68aa5179d3dd2);
+					bool flag2 = (entityMetadata.IsCustomEntity == null || !entityMetadata.IsCustomEntity.Value) && !entityMetadata.IsImportable.Value && !this.HasPrivilege(entityMetadata.Privileges, privilegeType) && !this.connection._HaveGenericAttribute(entityInfo.Name);
 					if (flag2)
 					{
 						continue;
 					}
 				}
-				int num = arrayList.Add(entityInfo.c5f1e91e2970a92ff4dd68aa5179d3dd2);
+				int num = arrayList.Add(entityInfo.Name);
 			}
 			return arrayList;
 		}
@@ -1764,13 +1764,13 @@ namespace A
 		internal Dictionary<int, string> GetEntityTypeCodes()
 		{
 			Dictionary<int, string> dictionary = new Dictionary<int, string>();
-			using (Dictionary<string, DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f>.ValueCollection.Enumerator enumerator = this.connection.ce9e89d0af3774ae594cf6334aa73ad91().Values.GetEnumerator())
+			using (Dictionary<string, DynamicsConnection.DynamicsEntityMetadata>.ValueCollection.Enumerator enumerator = this.connection._GetEntityMetadata().Values.GetEnumerator())
 			{
 				while (enumerator.MoveNext())
 				{
-					DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f entityInfo = enumerator.Current;
-					EntityMetadata entityMetadata = (EntityMetadata)entityInfo.c2a06133bdddc4b7d120cd070c389aa60;
-					dictionary[entityMetadata.ObjectTypeCode.Value] = entityInfo.c5f1e91e2970a92ff4dd68aa5179d3dd2;
+					DynamicsConnection.DynamicsEntityMetadata entityInfo = enumerator.Current;
+					EntityMetadata entityMetadata = (EntityMetadata)entityInfo.entityMetadata;
+					dictionary[entityMetadata.ObjectTypeCode.Value] = entityInfo.Name;
 				}
 			}
 			return dictionary;
@@ -1811,12 +1811,12 @@ namespace A
 
 		public Guid UpsertEntity(IDynamicsEntity entity, bool bypassPlugins)
 		{
-			DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f entityInfo = this.connection.ce9e89d0af3774ae594cf6334aa73ad91()[entity.Name];
-			object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.cbaff12d6bb217d571711f15747baade0);
+			DynamicsConnection.DynamicsEntityMetadata entityInfo = this.connection._GetEntityMetadata()[entity.Name];
+			object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.PrimaryKey);
 			bool flag = entityPropertyValue == null;
 			if (flag)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.cbaff12d6bb217d571711f15747baade0));
+				throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.PrimaryKey));
 			}
 			Guid result = new Guid(entityPropertyValue.ToString());
 			Entity crmEntity = (Entity)entity.CreateEntityWithProperties(string.Empty);
@@ -2125,7 +2125,7 @@ namespace A
 		{
 			// The connection maps the incoming statecode value, and a null result means no state
 			// request. A statuscode that is absent is sent as -1.
-			object obj = this.connection.c5466abaed30184762b06158c6b82d222(entity.Name, "statecode", entity.GetEntityPropertyValue("statecode"));
+			object obj = this.connection.GetOptionSetName_Crm2011(entity.Name, "statecode", entity.GetEntityPropertyValue("statecode"));
 			bool flag = obj == null;
 			OrganizationRequest result;
 			if (flag)
@@ -2268,10 +2268,10 @@ namespace A
 						throw;
 					}
 					Entity existingEntity = this.RetrieveExistingEntity(entity);
-					DynamicsConnection.c31315900ec208029a82db1c30a2fbf3f entityInfo = this.connection.ce9e89d0af3774ae594cf6334aa73ad91()[entity.Name];
-					Guid guid = (Guid)this.FindAttributeValue(existingEntity.Attributes, entityInfo.cbaff12d6bb217d571711f15747baade0);
+					DynamicsConnection.DynamicsEntityMetadata entityInfo = this.connection._GetEntityMetadata()[entity.Name];
+					Guid guid = (Guid)this.FindAttributeValue(existingEntity.Attributes, entityInfo.PrimaryKey);
 					IDynamicsEntity dynamicsEntity = entity.Clone();
-					int index = dynamicsEntity.AddEntityProperty(entityInfo.cbaff12d6bb217d571711f15747baade0, 15, string.Empty);
+					int index = dynamicsEntity.AddEntityProperty(entityInfo.PrimaryKey, 15, string.Empty);
 					dynamicsEntity.SetEntityPropertyValue(index, guid);
 					return this.UpsertEntity(dynamicsEntity, updateDuplicates);
 				}

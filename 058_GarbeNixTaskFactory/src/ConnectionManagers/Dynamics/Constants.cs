@@ -7,6 +7,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         #region USED REGARDLESS
         public const string PROPERTY_FILE_UI_DESCRIPTION = "GarbeNix.TaskFactory.ConnectionManagers.Dynamics.UI.DynamicsConnectionManagerUI, GarbeNix.TaskFactory.ConnectionManagers140.UI, Version=1.0.0.0, Culture=neutral, PublicKeyToken=47acf905d0337c39";
         public const string CONNECTION_TYPE_NAME = "DynamicsCrmConnectionManager";
+        public const string DTSNamespace = "www.microsoft.com/SqlServer/Dts";
         public const string DiscoveryServiceUrlFormatString2011 = "{0}/XRMServices/2011/Discovery.svc";
         #endregion
 

@@ -7,7 +7,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
     /// <summary>
     /// Dynamics Attribute MetaData
     /// </summary>
-    internal class DynamicsAttribute : IDynamicsAttribute
+    internal class DynamicsAttribute2011 : IDynamicsAttribute
     {
         #region Instance Variables
         /// <summary>
@@ -23,7 +23,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         #endregion
 
         #region Constructors
-        public DynamicsAttribute(AttributeMetadata attribute)
+        public DynamicsAttribute2011(AttributeMetadata attribute)
         {
             dynamicsAttribute = attribute;
             // Defaults FetchName to the logical name; FetchName can be changed later without
@@ -118,11 +118,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         { 
             get
             {
-                // When the metadata says no, DynamicMetadata still gets a say; it can only turn
+                // When the metadata says no, DynamicsConnection still gets a say; it can only turn
                 // false into true.
                 if (!dynamicsAttribute.IsValidForCreate.Value)
                 {
-                    return DynamicMetadata.IsAttributeCreatable(dynamicsAttribute.EntityLogicalName, Name);
+                    return DynamicsConnection.IsAttributeCreateable(dynamicsAttribute.EntityLogicalName, Name);
                 }
 
                 return true;
@@ -144,7 +144,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                     // Uniqueidentifier attributes are always reported updateable, even when the
                     // metadata marks them invalid for update.
                     if(dynamicsAttribute.AttributeType.Value != AttributeTypeCode.Uniqueidentifier)
-                        return DynamicMetadata.IsAttributeUpdateable(dynamicsAttribute.EntityLogicalName, Name);
+                        return DynamicsConnection.IsAttributeUpdateable(dynamicsAttribute.EntityLogicalName, Name);
                 }
 
                 return true;
@@ -177,7 +177,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 // entity and name.
                 if (dynamicsAttribute.AttributeType.Value != AttributeTypeCode.Uniqueidentifier)
                 {
-                    return DynamicMetadata.IsKeyAttribute(dynamicsAttribute.EntityLogicalName, Name);
+                    return DynamicsConnection.IsPrimaryKeyAttribute(dynamicsAttribute.EntityLogicalName, Name);
                 }
 
                 return true;

@@ -33,7 +33,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         private DiscoveryService.OrganizationDetail[] _orgList;
         private int _ProxyPort;
         private CrmServiceSupreme _serviceProxy;
-        private DynamicsConnection2011Helper _connectionManagerHelper2011;
+        private A.Dynamics2011Service _connectionManagerHelper2011;
         /// <summary>
         /// The attribute type number that marks activity-party columns in fetch metadata for the
         /// CRM 4 path.
@@ -353,7 +353,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             }
             else
             {
-                return _connectionManagerHelper2011.GetOrganizations2011();
+                return _connectionManagerHelper2011.GetOrganizationNames();
             }
 
             return (string[])arrayList.ToArray(typeof(string));
@@ -677,7 +677,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 _InternalConnect();
                 return;
             }
-            _connectionManagerHelper2011 = new DynamicsConnection2011Helper(this);
+            _connectionManagerHelper2011 = new A.Dynamics2011Service(this);
             try
             {
                 _connectionManagerHelper2011.Connect();
@@ -707,7 +707,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         {
             if (CRMVersion != VersionEnum.Crm4)
             {
-                return _connectionManagerHelper2011.GetCreateEntityAction2011(entity, detectDuplicate, primaryKeyToIgnore);
+                return _connectionManagerHelper2011.CreateInsertAction(entity, detectDuplicate, primaryKeyToIgnore);
             }
 
             return null;
@@ -717,7 +717,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         {
             if (CRMVersion != VersionEnum.Crm4)
             {
-                return _connectionManagerHelper2011.GetDeleteEntityAction2011(entity);
+                return _connectionManagerHelper2011.CreateDeleteAction(entity);
             }
 
             return null;
@@ -727,7 +727,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         {
             if (CRMVersion != VersionEnum.Crm4)
             {
-                return _connectionManagerHelper2011.GetUpdateEntityAction2011(entity, detectDuplicate);
+                return _connectionManagerHelper2011.CreateWriteAction(entity, detectDuplicate);
             }
 
             return null;
@@ -737,7 +737,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         {
             if (CRMVersion != VersionEnum.Crm4)
             {
-                return _connectionManagerHelper2011.GetUpsertEntityAction2011(entity, detectDuplicate);
+                return _connectionManagerHelper2011.CreateUpsertAction(entity, detectDuplicate);
             }
 
             return null;
@@ -750,7 +750,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         {
             if (CRMVersion != VersionEnum.Crm4)
             {
-                _connectionManagerHelper2011.ExecuteActions2011(ref actions);
+                _connectionManagerHelper2011.ExecuteMultiple(ref actions);
             }
         }
 
@@ -758,7 +758,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         {
             if (CRMVersion != VersionEnum.Crm4)
             {
-                _connectionManagerHelper2011.ExecuteUpsertActions2011(ref actions, detectDuplicateRecords);
+                _connectionManagerHelper2011.ExecuteWithDuplicateHandling(ref actions, detectDuplicateRecords);
             }
         }
 
@@ -777,7 +777,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             }
             else
             {
-                guid = _connectionManagerHelper2011.CreateEntityRecord2011(entity, detectDuplicate, primaryKeyToIgnore);
+                guid = _connectionManagerHelper2011.InsertEntity(entity, detectDuplicate, primaryKeyToIgnore);
             }
 
             return guid.ToString();
@@ -796,7 +796,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             }
             else
             {
-                _connectionManagerHelper2011.DeleteEntityRecord2011(entity);
+                _connectionManagerHelper2011.DeleteEntity(entity);
             }
         }
 
@@ -815,7 +815,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             }
             else
             {
-                guid = _connectionManagerHelper2011.UpsertEntityRecord2011(entity, detectDuplicateRecords);
+                guid = _connectionManagerHelper2011.UpsertEntity(entity, detectDuplicateRecords);
             }
             return guid.ToString();
         }
@@ -835,7 +835,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             }
             else
             {
-                guid = _connectionManagerHelper2011.UpdateEntityRecord2011(entity, detectDuplicate);
+                guid = _connectionManagerHelper2011.WriteEntity(entity, detectDuplicate);
             }
 
             return guid.ToString();
@@ -867,7 +867,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 }
             }
 
-            return _connectionManagerHelper2011.GetServiceObject2011(service);
+            return _connectionManagerHelper2011.GetService(service);
         }
 
         /// <summary>
@@ -905,7 +905,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 }
                 else
                 {
-                    _optionSetValues = _connectionManagerHelper2011.GetOptionSetValues_2011();
+                    _optionSetValues = _connectionManagerHelper2011.GetEntityTypeCodes();
                 }
             }
 
@@ -968,7 +968,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 }
                 else
                 {
-                    dOptionsCombined = _connectionManagerHelper2011.GetOptionSetByAttributes(entity, attribute);
+                    dOptionsCombined = _connectionManagerHelper2011.GetOptionSetValues(entity, attribute);
                 }
 
                 dynamicsEntityMetadata.dCombinedEntityMetadata[attribute] = dOptionsCombined;
@@ -1061,7 +1061,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             }
             else
             {
-                arrayList = _connectionManagerHelper2011.GetEntityList2011(privilege);
+                arrayList = _connectionManagerHelper2011.GetEntityNames(privilege);
             }
 
             return (string[])arrayList.ToArray(typeof(string));
@@ -1105,7 +1105,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 }
                 else
                 {
-                    dEntityMetadata = _connectionManagerHelper2011.GetEntityMetadata();
+                    dEntityMetadata = _connectionManagerHelper2011.RetrieveEntityMetadata();
                 }
                 _entityMetadata = dEntityMetadata;
             }
@@ -1930,7 +1930,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 return _FillActivityPartyAttributes(_serviceProxy.Fetch(fetchXML), attributes, ActivityPartyAttributeType);
             }
 
-            return _connectionManagerHelper2011.ExecuteFetch2011(fetchXML, attributes);
+            return _connectionManagerHelper2011.FetchXml(fetchXML, attributes);
         }
 
         /// <summary>
@@ -1943,7 +1943,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 throw new Exception("<unreadable:56506>");
             }
 
-            return _connectionManagerHelper2011.ExecuteChangeTrackingRequest2011(entityName, columns, pageNumber, batchSize, dataToken);
+            return _connectionManagerHelper2011.RetrieveChanges(entityName, columns, pageNumber, batchSize, dataToken);
         }
 
         /// <summary>
@@ -2187,7 +2187,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             }
             else
             {
-                arrayList = _connectionManagerHelper2011.GetEntityAttributes2011(entity);
+                arrayList = _connectionManagerHelper2011.GetAttributes(entity);
             }
 
             return (IDynamicsAttribute[])arrayList.ToArray(typeof(IDynamicsAttribute));
@@ -2210,7 +2210,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 return ((MetadataService.RetrieveEntityResponse)_metadataProxy.Execute(request)).EntityMetadata.PrimaryKey;
             }
 
-            return _connectionManagerHelper2011.GetEntityPrimaryKey2011(entity);
+            return _connectionManagerHelper2011.GetPrimaryIdAttribute(entity);
         }
 
         /// <summary>
@@ -2476,7 +2476,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
                 if (_connectionManagerHelper2011 != null)
                 {
-                    _connectionManagerHelper2011.Close2011orHigher();
+                    _connectionManagerHelper2011.Close();
                     _connectionManagerHelper2011 = null;
                 }
 

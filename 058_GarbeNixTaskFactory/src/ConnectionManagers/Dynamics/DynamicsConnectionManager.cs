@@ -1,4 +1,3 @@
-using GarbeNix.TaskFactory.Common;
 using Microsoft.SqlServer.Dts.Runtime;
 using System;
 using System.ComponentModel;
@@ -104,7 +103,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         }
 
         /// <summary>
-        /// Returns a connection string fragment such as ServerPassword="abc"; for a plain child
+        /// Returns a connection string fragment such as ServerPassword=abc; for a plain child
         /// element or a DTS:Property element with that name, or an empty string when neither
         /// exists.
         /// </summary>
@@ -115,20 +114,20 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
             if (childNode != null)
             {
-                // The inner text is wrapped in double quotes unescaped, so a value containing a
-                // quote or semicolon would change how the fragment parses.
-                xpathConnectionString = string.Format("{0}=\"{1}\";", childName, childNode.InnerText);
+                // The inner text is added as it is (the connection string parser keeps quotes), so
+                // a value containing a semicolon would change how the fragment parses.
+                xpathConnectionString = string.Format("{0}={1};", childName, childNode.InnerText);
             }
             else
             {
-                // Second lookup for the property form written under the DTS namespace, which a
-                // plain name lookup would not match.
+                // Second lookup under the DTS namespace, which a plain name lookup would not match:
+                // the sensitive element SaveToXML writes, or the property form.
                 XmlNamespaceManager nsMgr = new XmlNamespaceManager(rootElement.OwnerDocument.NameTable);
                 nsMgr.AddNamespace("DTS", Constants.DTSNamespace);
-                childNode = rootElement.SelectSingleNode(string.Format(@"DTS:Property[@DTS:Name=""{0}""]", childName), nsMgr);
+                childNode = rootElement.SelectSingleNode(string.Format(@"DTS:{0} | DTS:Property[@DTS:Name=""{0}""]", childName), nsMgr);
                 if (childNode != null)
                 {
-                    xpathConnectionString = string.Format("{0}=\"{1}\";", childName, childNode.InnerText);
+                    xpathConnectionString = string.Format("{0}={1};", childName, childNode.InnerText);
                 }
             }
             return xpathConnectionString;

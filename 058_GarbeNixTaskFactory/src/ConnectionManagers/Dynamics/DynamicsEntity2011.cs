@@ -334,7 +334,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                             // The raw value is first passed to the connection's option set lookup,
                             // and only a non-null result becomes an OptionSetValue.
                             // Convert.ToInt32 throws if that result is not numeric.
-                            value = mConnection.GetPicklistValue(mEntityName, Name, value);
+                            value = mConnection.GetOptionSetName_Crm2011(mEntityName, Name, value);
                             if (value != null)
                             {
                                 value = new OptionSetValue() { Value = Convert.ToInt32(value) };

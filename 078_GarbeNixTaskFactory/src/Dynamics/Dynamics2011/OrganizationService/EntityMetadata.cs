@@ -829,6 +829,8 @@ namespace GarbeNix.TaskFactory.Dynamics.Dynamics2011.OrganizationService {
     public class EntityMetadataCollection : System.Collections.Generic.List<EntityMetadata> {
     }
 
+    // MetadataBase and RelationshipMetadataBase repeat 058's MetadataMarkup.cs member for member: that copy is built.
+#if REPEATED_IN_058_METADATAMARKUP
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Runtime.Serialization", "4.0.0.0")]
     [System.SerializableAttribute()]
     [System.Diagnostics.DebuggerStepThroughAttribute()]
@@ -1008,4 +1010,5 @@ namespace GarbeNix.TaskFactory.Dynamics.Dynamics2011.OrganizationService {
             }
         }
     }
+#endif
 }

@@ -448,8 +448,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Dynamics
         }
 
         /// <summary>
-        /// For CRM versions other than CRM_11, rows are queued and sent in batches of Batch. For
-        /// CRM_11, each row is sent and routed as soon as it is read. Any exception that escapes
+        /// For CRM versions other than Crm4, rows are queued and sent in batches of Batch. For
+        /// Crm4, each row is sent and routed as soon as it is read. Any exception that escapes
         /// fails the component with the message reported.
         /// </summary>
         protected override void ProcessBuffer(int inputId, PipelineBuffer buffer)
@@ -500,7 +500,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Dynamics
                     var errorCode = -1;
 
                     // initialize and populate the ExecuteMultipleRequest object with the Requests
-                    if (_connection.CRMVersion != DynamicsConnection.VersionEnum.CRM_11)
+                    if (_connection.CRMVersion != DynamicsConnection.VersionEnum.Crm4)
                     {
                         try
                         {
@@ -671,7 +671,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Dynamics
 
                 // Queued actions left over at the end of the buffer are sent here, so none carry
                 // over into the next buffer.
-                if (_connection.CRMVersion != DynamicsConnection.VersionEnum.CRM_11 && _actions.Count > 0)
+                if (_connection.CRMVersion != DynamicsConnection.VersionEnum.Crm4 && _actions.Count > 0)
                 {
                     if (action == DestinationActionTypeEnum.Upsert)
                     {
