@@ -1,3 +1,4 @@
+using System.Linq;
 using System.Windows.Forms;
 using GarbeNix.UI.Dialog;
 using Xunit;
@@ -46,14 +47,18 @@ namespace GarbeNix.UI.Tests
         public void InputBoxReturnsTheTextEnteredBeforeOk()
         {
             string value = null;
+            bool linksFit = false;
             bool ok = ModalDialog.Answer("Rename", form =>
             {
+                // A link taller than its row made the table and the link resize each other without end.
+                linksFit = form.Controls[0].Controls.OfType<CommandLinks.CommandLinkControl>().All(c => c.Bottom <= form.ClientSize.Height);
                 ModalDialog.Find(form, c => c is TextBox).Text = "Orders";
                 var okLink = ModalDialog.Find(form, c => c is CommandLinks.CommandLinkControl && c.Text == Properties.Strings.Global_OK);
                 okLink.GetType().GetMethod("OnClick", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)
                     .Invoke(okLink, new object[] { System.EventArgs.Empty });
             }, () => InputBox.Show("Rename", "New name of the table:", "Customers", out value));
 
+            Assert.True(linksFit);
             Assert.True(ok);
             Assert.Equal("Orders", value);
         }

@@ -48,7 +48,8 @@ namespace Garvibex.SchemaEngine.Tests
         }
 
         // The schema container checks the licence when it is created and the check refuses here,
-        // so the export is loaded as container data and its entries are compared with a changed copy.
+        // so the export is loaded as container data, its entries are compared with a changed copy, and
+        // the difference goes through the batch generator, which takes action list items, not containers.
         [Fact]
         public void ExportedSchemaLoadsBackAndDiffersFromChangedCopy()
         {
@@ -71,6 +72,15 @@ namespace Garvibex.SchemaEngine.Tests
             Assert.Equal(new[] { "LoginName" }, fields.Select(f => f.FieldName));
             Assert.False(loaded.ObjectEntryList.OfType<SysPlanGuide>().Single().IsEqualTo(changed.ObjectEntryList.OfType<SysPlanGuide>().Single(), new ComparisonOptions(), new List<SchemaDifference>(), out fields));
             Assert.Equal(new[] { "QueryText" }, fields.Select(f => f.FieldName));
+
+            // The sync script for the changed user, as the action list would script it.
+            user.IsEqualTo(changedUser, new ComparisonOptions(), new List<SchemaDifference>(), out fields);
+            ScriptGenerationType generationType;
+            Assert.True(changedUser.CanAlter(fields, SynchronizationDirection.LeftToRight, out generationType));
+            var batches = BatchGenerator.GenerateBatches(new[] { new ActionListItem(generationType, changedUser, user, fields, null) },
+                new GenerationOptions { UseTransactedSchemaModificationSql = false }, DatabaseServerVersion.SqlServer2016);
+            Assert.Contains("EXEC sp_executesql N'ALTER USER [app]" + Environment.NewLine + "WITH DEFAULT_SCHEMA = [dbo], LOGIN = [other_login];'",
+                string.Concat(batches.Select(b => b.BatchSql)));
         }
 
         [Fact]

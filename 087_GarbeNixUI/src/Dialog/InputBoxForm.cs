@@ -47,9 +47,10 @@ namespace GarbeNix.UI.Dialog
 
             using(var graphics = this.CreateGraphics())
             {
-                // Height fits the wrapped caption plus 108 pixels of fixed content scaled for DPI
-                // plus the frame; at 144 DPI the extra is 162 pixels.
-                Height = captionLabel.Height + (int)(108 * (graphics.DpiY / 96f)) + (Height - ClientRectangle.Height);
+                // Height fits the wrapped caption, the taller command link as it measured its text,
+                // and 62 pixels of padding, margins and value row scaled for DPI, plus the frame. A row
+                // lower than a link makes the table and the link resize each other without end.
+                Height = captionLabel.Height + (int)(62 * (graphics.DpiY / 96f)) + Math.Max(okButton.Height, cancelButtonX.Height) + (Height - ClientRectangle.Height);
             }
 
             valueBox.Text = defaultValue;
