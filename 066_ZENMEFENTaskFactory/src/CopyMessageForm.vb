@@ -7,7 +7,8 @@ Imports System.Text.RegularExpressions
 Public Class CopyMessageForm
     Inherits System.Windows.Forms.Form
 
-    Private ReadOnly _textBox As New System.Windows.Forms.TextBox()
+    ' The memo the expression editors reach as MemoEdit1 (to make it editable).
+    Friend ReadOnly MemoEdit1 As New DevExpress.XtraEditors.MemoEdit()
     Private ReadOnly _closeButton As New System.Windows.Forms.Button()
 
     Public Property StripHTML As Boolean = True
@@ -16,21 +17,19 @@ Public Class CopyMessageForm
         Me.Text = "Message"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Size = New System.Drawing.Size(500, 350)
-        _textBox.Multiline = True
-        _textBox.ReadOnly = True
-        _textBox.ScrollBars = System.Windows.Forms.ScrollBars.Both
-        _textBox.Dock = System.Windows.Forms.DockStyle.Fill
+        MemoEdit1.Properties.ReadOnly = True
+        MemoEdit1.Dock = System.Windows.Forms.DockStyle.Fill
         _closeButton.Text = "Close"
         _closeButton.Dock = System.Windows.Forms.DockStyle.Bottom
         _closeButton.DialogResult = System.Windows.Forms.DialogResult.OK
-        Me.Controls.Add(_textBox)
+        Me.Controls.Add(MemoEdit1)
         Me.Controls.Add(_closeButton)
         Me.AcceptButton = _closeButton
     End Sub
 
     Public Property Message As String
         Get
-            Return _textBox.Text
+            Return MemoEdit1.Text
         End Get
         Set(ByVal value As String)
             Dim text As String = If(value, String.Empty)
@@ -38,7 +37,7 @@ Public Class CopyMessageForm
                 text = Regex.Replace(text, "<br\s*/?>", vbCrLf, RegexOptions.IgnoreCase)
                 text = Regex.Replace(text, "<[^>]+>", String.Empty)
             End If
-            _textBox.Text = text.Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf)
+            MemoEdit1.Text = text.Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf)
         End Set
     End Property
 End Class

@@ -42,22 +42,22 @@ Partial Public Class AdvancedExpressionControl
             RepositoryItemLookUpEditDataTypeOrNames.ShowFooter = False
 
             If EnableSimpleView = False Then
-                Dim isForAggregate As Boolean = Me.ExpressionMode = ExpressionMode.AggregateTransform
+                Dim isForAggregate As Boolean = Me.ExpressionMode = ExpressionMode.Aggregator
                 ' Only the Expression Task hides the non-path functions in the browser.
                 Dim includeNonPath As Boolean = Me.ExpressionMode <> ExpressionMode.ExpressionTask
                 FunctionBrowser1.LoadUI(isForAggregate, includeNonPath)
                 ColumnBrowser1.LoadUI(Me._inColList, Me.mVariables, Me.mConnections)
             End If
 
-            If Me.ExpressionMode = ExpressionMode.AdvancedConditionalSplit Then
+            If Me.ExpressionMode = ExpressionMode.ConditionalSplit Then
                 LoadUI_AdvConditionalSplit()
             ElseIf Me.ExpressionMode = ExpressionMode.ExpressionTask Then
                 LoadUI_ExpressionTask()
-            ElseIf Me.ExpressionMode = ExpressionMode.FilterCompare Then
+            ElseIf Me.ExpressionMode = ExpressionMode.FilterRows Then
                 LoadUI_FilterRows()
-            ElseIf Me.ExpressionMode = ExpressionMode.AdvanceDerivedColumnTransform Then
+            ElseIf Me.ExpressionMode = ExpressionMode.DerivedColumn Then
                 LoadUI_AdvDerivedCol()
-            ElseIf Me.ExpressionMode = ExpressionMode.AggregateTransform Then
+            ElseIf Me.ExpressionMode = ExpressionMode.Aggregator Then
                 LoadUI_Aggregator()
             Else
                 LoadUI_Default()
@@ -96,7 +96,7 @@ Partial Public Class AdvancedExpressionControl
         DisableAddNew = False
         ' Only Aggregate and Advanced Derived Column show the Advanced page; every other mode
         ' using this loader hides it.
-        xtraTabPageAdvanced.PageVisible = Me.ExpressionMode = ExpressionMode.AggregateTransform OrElse Me.ExpressionMode = ExpressionMode.AdvanceDerivedColumnTransform
+        xtraTabPageAdvanced.PageVisible = Me.ExpressionMode = ExpressionMode.Aggregator OrElse Me.ExpressionMode = ExpressionMode.DerivedColumn
         LoadDatatypeCombo()
         LoadActionCombo_Transform()
         HideDefaultOutputTextBox()
@@ -193,7 +193,7 @@ Partial Public Class AdvancedExpressionControl
     Private Sub LoadUI_ErrorHandlingOptions()
         CommonMethods.LoadComboBoxWithEnum(cmbDataTruncateOptions, GetType(Enums.ErrorAndTruncationOption), "Truncation Option")
         Dim excludedValueList As New Hashtable
-        excludedValueList.Add(Enums.ErrorAndTruncationOption.Redirect, Nothing)
+        excludedValueList.Add(Enums.ErrorAndTruncationOption.Redirect_Row_to_Error_Output, Nothing)
         ' Redirect is offered for truncation but excluded from the error option list.
         CommonMethods.LoadComboBoxWithEnum(cmbErrorOptions, GetType(Enums.ErrorAndTruncationOption), "Error Option", excludedValueList)
 
@@ -204,14 +204,14 @@ Partial Public Class AdvancedExpressionControl
         If Not customProp Is Nothing Then
             cmbDataTruncateOptions.EditValue = CType(customProp.Value, Enums.ErrorAndTruncationOption)
         Else
-            cmbDataTruncateOptions.EditValue = Enums.ErrorAndTruncationOption.Default
+            cmbDataTruncateOptions.EditValue = Enums.ErrorAndTruncationOption.Not_Set
         End If
 
         customProp = SharedMethods.GetCustomPropertyInCollection(mMetaData.CustomPropertyCollection, "ErrorOption")
         If Not customProp Is Nothing Then
             cmbErrorOptions.EditValue = CType(customProp.Value, Enums.ErrorAndTruncationOption)
         Else
-            cmbErrorOptions.EditValue = Enums.ErrorAndTruncationOption.Default
+            cmbErrorOptions.EditValue = Enums.ErrorAndTruncationOption.Not_Set
         End If
 
         customProp = SharedMethods.GetCustomPropertyInCollection(mMetaData.CustomPropertyCollection, "MaxWarnings")

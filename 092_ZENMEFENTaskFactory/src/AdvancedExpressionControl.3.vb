@@ -178,7 +178,7 @@ Partial Public Class AdvancedExpressionControl
 
         ' The output name and flag are written to the metadata before SaveExpressionColumns so
         ' they are saved with the columns.
-        If Me.ExpressionMode = ExpressionMode.ComponentEvents Then
+        If Me.ExpressionMode = ExpressionMode.ConditionalSplit Then
             mMetaData.OutputCollection.Item(0).Name = DefaultOutputNameTextbox.Text
             SharedMethods.SetCustomPropertySafe("SendRowsToAllMatchingOutputs", SendRowsMatchingOutputCheckbox.Checked, mMetaData.CustomPropertyCollection, False)
         End If
@@ -198,17 +198,17 @@ Partial Public Class AdvancedExpressionControl
         Dim properties As New Hashtable
         ' Which keys are present depends on the mode. Only ErrorsToSkip is always added, and
         ' LegacyMode is added only when metadata exists.
-        If Me.ExpressionMode = ExpressionMode.Transform AndAlso Me.ExpressionMode = ExpressionMode.Transform Then
+        If Me.ExpressionMode = ExpressionMode.Aggregator AndAlso Me.ExpressionMode = ExpressionMode.Aggregator Then
             properties.Add("IsSortedInput", Me.chkSortedInput.Checked)
         End If
 
-        If Me.ExpressionMode = ExpressionMode.Transform OrElse Me.ExpressionMode = ExpressionMode.SourceOrDestination Then
+        If Me.ExpressionMode = ExpressionMode.Aggregator OrElse Me.ExpressionMode = ExpressionMode.DerivedColumn Then
             properties.Add("TurncationOption", Me.cmbDataTruncateOptions.EditValue)            'cmbDataTruncateOptions
             properties.Add("ErrorOption", Me.cmbErrorOptions.EditValue)         'cmbErrorOptions
             properties.Add("MaxWarnings", Me.upDownMaxWarnings.Value)
         End If
 
-        If Me.ExpressionMode = ExpressionMode.Transform OrElse Me.ExpressionMode = ExpressionMode.ComponentEvents Then
+        If Me.ExpressionMode = ExpressionMode.Aggregator OrElse Me.ExpressionMode = ExpressionMode.ConditionalSplit Then
             properties.Add("SendRowsToAllMatchingOutputs", Me.SendRowsMatchingOutputCheckbox.Checked)
         End If
         properties.Add("ErrorsToSkip", Me.upDownMaxErrorsToSkip.Value)
@@ -259,7 +259,7 @@ Partial Public Class AdvancedExpressionControl
             row = row + 1
 
             ' Action rows may have no name, so the name check is skipped for them.
-            If Not Me.ExpressionMode = ExpressionMode.Action Then
+            If Not Me.ExpressionMode = ExpressionMode.ExpressionTask Then
                 'Check for empty column names
                 If String.IsNullOrEmpty(exprColumn.Name) OrElse exprColumn.Name.Trim.Length = 0 Then
                     msg = msg & String.Format("ERROR: [At row {0}] Please enter output column name.{1}", row, Environment.NewLine)
@@ -314,7 +314,7 @@ Partial Public Class AdvancedExpressionControl
                     expressionColumn.SortOrder = Convert.ToDouble(customPropertyValue.Value)
                 End If
 
-                If Me.ExpressionMode = ExpressionMode.Transform Then
+                If Me.ExpressionMode = ExpressionMode.Aggregator Then
                     Dim isGroupByColumnProperty As IDTSCustomProperty100 = SharedMethods.GetCustomPropertyInCollection(column.CustomPropertyCollection, "IsGroupBy")
                     If isGroupByColumnProperty IsNot Nothing Then
                         expressionColumn.GroupBy = CType(isGroupByColumnProperty.Value, Boolean)
@@ -329,7 +329,7 @@ Partial Public Class AdvancedExpressionControl
                 expressionColumn.CodePage = column.CodePage
                 expressionColumn.ExpressionInfo = New ExpressionFieldInfo
                 expressionColumn.Description = column.Description
-                If Me.ExpressionMode = ExpressionMode.ComponentEvents OrElse Me.ExpressionMode = ExpressionMode.SortOrFilter Then
+                If Me.ExpressionMode = ExpressionMode.ConditionalSplit OrElse Me.ExpressionMode = ExpressionMode.FilterRows Then
                     'Output by default
                     expressionColumn.IsOutput = True
                 End If
@@ -369,9 +369,9 @@ Partial Public Class AdvancedExpressionControl
                 Me._expressionColumnBindingList = New BindingList(Of ExpressionColumn)
             End If
 
-            If Me.ExpressionMode = ExpressionMode.Action Then
+            If Me.ExpressionMode = ExpressionMode.ExpressionTask Then
                 For Each expressionColumn As ExpressionColumn In Me._expressionColumnBindingList
-                    ' In Action mode, action 2 ("Set Variable from Expression") takes its data
+                    ' In ExpressionTask mode, action 2 ("Set Variable from Expression") takes its data
                     ' type from the variable's current type, so the stored type cannot drift
                     ' from the variable.
                     If expressionColumn.ColumnAction = 2 AndAlso mVariables IsNot Nothing AndAlso mVariables.Contains(expressionColumn.Name) Then
@@ -519,8 +519,8 @@ Partial Public Class AdvancedExpressionControl
             End If
         Next
 
-        ' This is true only in SourceOrDestination mode.
-        Dim isDerivedColumn As Boolean = (Me.ExpressionMode = ExpressionMode.SourceOrDestination)
+        ' This is true only in DerivedColumn mode.
+        Dim isDerivedColumn As Boolean = (Me.ExpressionMode = ExpressionMode.DerivedColumn)
         Dim dict As List(Of ListItem) = CommonMethods.GetSSISColumnActionList(Me.GetVirtualInput(), cols, isDerivedColumn)
 
         With RepositoryItemLookUpEditAction
@@ -659,7 +659,7 @@ Partial Public Class AdvancedExpressionControl
 
             Dim simpleMode As Boolean = False
             'Activating simple mode (OutputBranchBox) if selected row is "not" action or function/ expression type row
-            If Me.ExpressionMode = ExpressionMode.Action AndAlso Not ExpressionBaseUtil.IsRowExpression(Me.ExpressionMode, exprColumn) Then
+            If Me.ExpressionMode = ExpressionMode.ExpressionTask AndAlso Not ExpressionBaseUtil.IsRowExpression(Me.ExpressionMode, exprColumn) Then
                 simpleMode = True
             End If
 
@@ -717,7 +717,7 @@ Partial Public Class AdvancedExpressionControl
     Private Overloads Sub PopulatesInputInfo(ByVal forcePopulate As Boolean, ByRef inputCols As List(Of ExpressionFieldInfo), ByRef inputVars As List(Of ExpressionFieldInfo), ByRef inputConns As List(Of ExpressionFieldInfo), ByVal inputVarCols As List(Of ExpressionFieldInfo))
         ' Without forcing, the lists are rebuilt only when any of them is Nothing or empty.
         If forcePopulate OrElse inputCols Is Nothing OrElse inputCols.Count = 0 OrElse inputVars Is Nothing OrElse inputVars.Count = 0 OrElse inputConns Is Nothing OrElse inputConns.Count = 0 Then
-            ' Variable columns are built only for Transform and SourceOrDestination, and only
+            ' Variable columns are built only for Aggregator and DerivedColumn, and only
             ' when the caller did not pass them in.
             If Me.HasVariableColumnSupport AndAlso inputVarCols Is Nothing Then
                 inputVarCols = GetVariableColumns()
@@ -740,7 +740,7 @@ Partial Public Class AdvancedExpressionControl
 
     Private ReadOnly Property HasVariableColumnSupport() As Boolean
         Get
-            Return (Me.ExpressionMode = ExpressionMode.Transform OrElse Me.ExpressionMode = ExpressionMode.SourceOrDestination)
+            Return (Me.ExpressionMode = ExpressionMode.Aggregator OrElse Me.ExpressionMode = ExpressionMode.DerivedColumn)
         End Get
     End Property
 

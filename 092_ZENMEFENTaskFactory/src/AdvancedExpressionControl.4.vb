@@ -58,10 +58,10 @@ Partial Public Class AdvancedExpressionControl
         If (cRow Is Nothing) Then Return Nothing
 
         If column Is NameColumn Then
-            ' In Task mode only the name matters. Remove rows need none, so they never report a
+            ' In ExpressionTask mode only the name matters. Remove rows need none, so they never report a
             ' name error here.
-            If ExpressionMode = ExpressionMode.Task Then
-                If Not cRow.ColumnAction = enumExpressionTaskAction.remove Then
+            If ExpressionMode = ExpressionMode.ExpressionTask Then
+                If Not cRow.ColumnAction = enumExpressionTaskAction.ExecuteFunction Then
                     If String.IsNullOrEmpty(cRow.Name) OrElse cRow.Name.Trim = "" Then
                         Return "Select variable to change"
                     End If
@@ -110,9 +110,9 @@ Partial Public Class AdvancedExpressionControl
 
     Private Sub GridView1_CustomColumnDisplayText(ByVal sender As Object, ByVal e As DevExpress.XtraGrid.Views.Base.CustomColumnDisplayTextEventArgs) Handles GridView1.CustomColumnDisplayText
         Try
-            ' Task mode shows raw values. Other modes blank the size fields the row's data type
+            ' ExpressionTask mode shows raw values. Other modes blank the size fields the row's data type
             ' does not use.
-            If (ExpressionMode <> ExpressionMode.Task) Then
+            If (ExpressionMode <> ExpressionMode.ExpressionTask) Then
                 Dim lengthstr As String = ""
                 Dim precisionstr As String = ""
                 Dim scalestr As String = ""
@@ -191,15 +191,15 @@ Partial Public Class AdvancedExpressionControl
 
     Private Sub GridView1_CustomRowCellEdit(ByVal sender As System.Object, ByVal e As XtraGrid.Views.Grid.CustomRowCellEditEventArgs) Handles GridView1.CustomRowCellEdit
         Try
-            ' Only Task mode picks editors per row. Other modes keep the editors defined on the
+            ' Only ExpressionTask mode picks editors per row. Other modes keep the editors defined on the
             ' columns.
-            If ExpressionMode = ExpressionMode.Task Then
+            If ExpressionMode = ExpressionMode.ExpressionTask Then
                 Dim cExpressionRow As ExpressionColumn = GetRowData(e.RowHandle)
                 If cExpressionRow Is Nothing Then Exit Sub
                 If e.Column Is NameColumn Then
                     Select Case cExpressionRow.ColumnAction
-                        Case enumExpressionTaskAction.add, enumExpressionTaskAction.change, _
-                            enumExpressionTaskAction.renameto, enumExpressionTaskAction.ReplaceExisting
+                        Case enumExpressionTaskAction.SetVarFromDirectValue, enumExpressionTaskAction.SetVarFromExpression, _
+                            enumExpressionTaskAction.ReplacePlaceholder, enumExpressionTaskAction.SetVarFromValueAndPlaceholder
                             e.RepositoryItem = Me.RepositoryItemLookUpEditDataTypeOrNames
                         Case Else
                             e.RepositoryItem = Nothing
@@ -254,12 +254,12 @@ Partial Public Class AdvancedExpressionControl
             ' ReAdjustSortOrder runs before SortOrder is taken from the current DataRowCount.
             ReAdjustSortOrder()
             cRow.SortOrder = GridView1.DataRowCount
-            ' In output modes every new row is flagged as output. Task mode instead stamps the
+            ' In output modes every new row is flagged as output. ExpressionTask mode instead stamps the
             ' row's own ExpressionMode.
-            If (ExpressionMode = ExpressionMode.TransformationOutput OrElse ExpressionMode = ExpressionMode.DataflowOutput) Then
+            If (ExpressionMode = ExpressionMode.ConditionalSplit OrElse ExpressionMode = ExpressionMode.FilterRows) Then
                 cRow.IsOutput = True
-            ElseIf (ExpressionMode = ExpressionMode.Task) Then
-                cRow.ExpressionMode = ExpressionMode.Task
+            ElseIf (ExpressionMode = ExpressionMode.ExpressionTask) Then
+                cRow.ExpressionMode = ExpressionMode.ExpressionTask
             End If
         Catch ex As Exception
         End Try
@@ -268,7 +268,7 @@ Partial Public Class AdvancedExpressionControl
 
     Private Sub GridView1_RowCellStyle(ByVal sender As Object, ByVal e As DevExpress.XtraGrid.Views.Grid.RowCellStyleEventArgs) Handles GridView1.RowCellStyle
         Try
-            If ExpressionMode = ExpressionMode.Task Then
+            If ExpressionMode = ExpressionMode.ExpressionTask Then
                 FormatRowCell_Task(e)
             Else
                 FormatRowCell_Transform(e)
@@ -280,7 +280,7 @@ Partial Public Class AdvancedExpressionControl
     Private Sub GridView1_ShowingEditor(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles GridView1.ShowingEditor
         Try
 
-            If ExpressionMode = ExpressionMode.Task Then
+            If ExpressionMode = ExpressionMode.ExpressionTask Then
                 GridCell_EnableOrDisableEditing_Task(e)
             Else
                 GridCell_EnableOrDisableEditing_Transform(e)
@@ -339,11 +339,11 @@ Partial Public Class AdvancedExpressionControl
 
             ' Remove rows need no target name, so the Name cell stays locked. Add rows lock the
             ' Expression cell below.
-            If (Not eResult OrElse (GridView1.FocusedColumn Is NameColumn AndAlso currentRow.ColumnAction = enumExpressionTaskAction.remove)) Then
+            If (Not eResult OrElse (GridView1.FocusedColumn Is NameColumn AndAlso currentRow.ColumnAction = enumExpressionTaskAction.ExecuteFunction)) Then
                 e.Cancel = True
                 Exit Sub
             End If
-            If (Not eResult OrElse (GridView1.FocusedColumn Is Me.ExpressionColumn AndAlso currentRow.ColumnAction = enumExpressionTaskAction.add)) Then
+            If (Not eResult OrElse (GridView1.FocusedColumn Is Me.ExpressionColumn AndAlso currentRow.ColumnAction = enumExpressionTaskAction.SetVarFromDirectValue)) Then
                 e.Cancel = True
             End If
         End If
@@ -415,10 +415,10 @@ Partial Public Class AdvancedExpressionControl
             ' This branch and the next mirror GridCell_EnableOrDisableEditing_Task: Add locks
             ' Expression and Remove locks Name. Both methods must change together, or a cell will
             ' look enabled while refusing edits, or the reverse.
-            If (Not eResult OrElse (e.Column Is Me.ExpressionColumn AndAlso currentRow.ColumnAction = enumExpressionTaskAction.add)) Then
+            If (Not eResult OrElse (e.Column Is Me.ExpressionColumn AndAlso currentRow.ColumnAction = enumExpressionTaskAction.SetVarFromDirectValue)) Then
                 SetDisableColor(e)
                 Return
-            ElseIf (Not eResult OrElse (e.Column Is NameColumn AndAlso currentRow.ColumnAction = enumExpressionTaskAction.remove)) Then
+            ElseIf (Not eResult OrElse (e.Column Is NameColumn AndAlso currentRow.ColumnAction = enumExpressionTaskAction.ExecuteFunction)) Then
                 SetDisableColor(e)
                 Return
             End If

@@ -36,9 +36,9 @@ Partial Public Class AdvancedExpressionControl
     Public Sub RefreshUsedColumns(ByVal reloadControls As Boolean)
         'all used columns should be disabled
         'every used column/variable or connection should be enabled
-        If ExpressionMode <> ExpressionMode.Task Then
+        If ExpressionMode <> ExpressionMode.ExpressionTask Then
             ' Every flag is cleared first so that inputs no longer referenced by any row end up
-            ' unmarked. Task mode skips the whole refresh.
+            ' unmarked. ExpressionTask mode skips the whole refresh.
             ResetColVarUsedStatus()
             For Each ec As ExpressionColumn In _expressionColumnBindingList
                 If Not ec.ExpressionInfo Is Nothing Then
@@ -77,9 +77,9 @@ Partial Public Class AdvancedExpressionControl
                     End If
                 End If
             Next
-            ' In Columns mode, every row's target column is marked, including rows whose
+            ' In DerivedColumn mode, every row's target column is marked, including rows whose
             ' ExpressionInfo is Nothing and so were skipped above.
-            If ExpressionMode = ExpressionMode.Columns Then
+            If ExpressionMode = ExpressionMode.DerivedColumn Then
                 For Each row As ExpressionColumn In _expressionColumnBindingList
                     If row.ColumnAction > 0 Then
                         For Each c As ExpressionFieldInfo In _inColList
@@ -125,44 +125,44 @@ Partial Public Class AdvancedExpressionControl
     Private Function ValidateDataType(ByVal exprCol As ExpressionColumn) As Boolean
 
         Select Case exprCol.DataType
-            Case Enums.DataTypeEnum.Boolean
+            Case Enums.DataTypeEnum.DT_BOOL
                 Convert.ToBoolean(SharedMethods.EmptyToNull(exprCol.Expression))
-            Case Enums.DataTypeEnum.Date, Enums.DataTypeEnum.DBDate, Enums.DataTypeEnum.DBTimeStamp
+            Case Enums.DataTypeEnum.DT_DATE, Enums.DataTypeEnum.DT_DBDATE, Enums.DataTypeEnum.DT_DBTIMESTAMP
                 Convert.ToDateTime(SharedMethods.EmptyToNull(exprCol.Expression))
-            Case Enums.DataTypeEnum.Byte
+            Case Enums.DataTypeEnum.DT_UI1
                 Convert.ToByte(SharedMethods.EmptyToNull(exprCol.Expression))
-            Case Enums.DataTypeEnum.Int16
+            Case Enums.DataTypeEnum.DT_I2
                 Convert.ToInt16(SharedMethods.EmptyToNull(exprCol.Expression))
-            Case Enums.DataTypeEnum.Int32
+            Case Enums.DataTypeEnum.DT_I4
                 Convert.ToInt32(SharedMethods.EmptyToNull(exprCol.Expression))
-            Case Enums.DataTypeEnum.Int64
+            Case Enums.DataTypeEnum.DT_I8
                 Convert.ToInt64(SharedMethods.EmptyToNull(exprCol.Expression))
-            Case Enums.DataTypeEnum.WChar
+            Case Enums.DataTypeEnum.DT_UI2
                 Convert.ToChar(SharedMethods.EmptyToNull(exprCol.Expression))
-            Case Enums.DataTypeEnum.UInt32
+            Case Enums.DataTypeEnum.DT_UI4
                 Convert.ToUInt32(SharedMethods.EmptyToNull(exprCol.Expression))
-            Case Enums.DataTypeEnum.UInt64
+            Case Enums.DataTypeEnum.DT_UI8
                 Convert.ToUInt64(SharedMethods.EmptyToNull(exprCol.Expression))
-            Case Enums.DataTypeEnum.String, Enums.DataTypeEnum.WString
+            Case Enums.DataTypeEnum.DT_STR, Enums.DataTypeEnum.DT_WSTR
                 Convert.ToString(SharedMethods.EmptyToNull(exprCol.Expression))
-            Case Enums.DataTypeEnum.Numeric, Enums.DataTypeEnum.Decimal
+            Case Enums.DataTypeEnum.DT_NUMERIC, Enums.DataTypeEnum.DT_DECIMAL
                 Convert.ToDecimal(SharedMethods.EmptyToNull(exprCol.Expression))
-            Case Enums.DataTypeEnum.Single
+            Case Enums.DataTypeEnum.DT_R4
                 Convert.ToSingle(SharedMethods.EmptyToNull(exprCol.Expression))
-            Case Enums.DataTypeEnum.Double
+            Case Enums.DataTypeEnum.DT_R8
                 Convert.ToDouble(SharedMethods.EmptyToNull(exprCol.Expression))
 
                 'NOTE: These are not coded until they are tested and integrated into the Data Buffer Reader
-            Case Enums.DataTypeEnum.UInt16
-            Case Enums.DataTypeEnum.UInt8
-            Case Enums.DataTypeEnum.VarNumeric
-            Case Enums.DataTypeEnum.Currency
-            Case Enums.DataTypeEnum.SignedDBDate
-            Case Enums.DataTypeEnum.SignedDBTimeStamp
-            Case Enums.DataTypeEnum.SignedDBTime
-            Case Enums.DataTypeEnum.DBFileTime
-            Case Enums.DataTypeEnum.DBUTCDate
-            Case Enums.DataTypeEnum.DBUTCTimeStamp
+            Case Enums.DataTypeEnum.DT_UI2
+            Case Enums.DataTypeEnum.DT_I1
+            Case Enums.DataTypeEnum.DT_BYTES
+            Case Enums.DataTypeEnum.DT_CY
+            Case Enums.DataTypeEnum.DT_DBTIME
+            Case Enums.DataTypeEnum.DT_DBTIMESTAMP2
+            Case Enums.DataTypeEnum.DT_DBTIME2
+            Case Enums.DataTypeEnum.DT_FILETIME
+            Case Enums.DataTypeEnum.DT_GUID
+            Case Enums.DataTypeEnum.DT_DBTIMESTAMPOFFSET
         End Select
         Return True
     End Function
@@ -618,10 +618,10 @@ Partial Public Class AdvancedExpressionControl
 
         row.DataType = CType(item.EditValue, Enums.DataTypeEnum)
         ' String columns get the default code page, and Date columns get a scale of 0.
-        If CInt(item.EditValue) = Enums.DataTypeEnum.String Then
+        If CInt(item.EditValue) = Enums.DataTypeEnum.DT_STR Then
             ''Lets try to set some good code page here.
             row.CodePage = SharedMethods.GetDefaultCodePage()
-        ElseIf CInt(item.EditValue) = Enums.DataTypeEnum.Date Then
+        ElseIf CInt(item.EditValue) = Enums.DataTypeEnum.DT_DATE Then
             row.Scale = 0
         End If
 
@@ -664,9 +664,9 @@ Partial Public Class AdvancedExpressionControl
         '' If the action is changed it needs to change the properties of the underlying DTS port.
 
         Try
-            ' In Task mode the same column picks a task action; otherwise it picks the target
+            ' In ExpressionTask mode the same column picks a task action; otherwise it picks the target
             ' pipeline column.
-            If Me.ExpressionMode = ExpressionMode.Task Then
+            If Me.ExpressionMode = ExpressionMode.ExpressionTask Then
                 OnActionChanged_Task(sender)
             Else
                 OnActionChanged_Transform(sender)
@@ -682,9 +682,9 @@ Partial Public Class AdvancedExpressionControl
 
             Dim row As ExpressionColumn = GetCurrentRow()
             Dim item As LookUpEdit = CType(sender, LookUpEdit)
-            ' This editor is the variable-name picker in Task mode and the data-type picker
+            ' This editor is the variable-name picker in ExpressionTask mode and the data-type picker
             ' otherwise.
-            If Me.ExpressionMode = ExpressionMode.Task Then
+            If Me.ExpressionMode = ExpressionMode.ExpressionTask Then
                 OnVariableNameChanged(row, item)
 
             Else

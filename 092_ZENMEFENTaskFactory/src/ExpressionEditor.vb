@@ -123,8 +123,8 @@ Public Class ExpressionEditor
 
             ' The function tree is built once per form instance and never in simple mode.
             If Not Me.flagFunctionsLoaded AndAlso Not Me.SimpleMode = True Then
-                Dim lookUnbounded As Boolean = (Me._parent.ExpressionMode = ExpressionMode.ClickToAddColumn)
-                Dim isConfigurable As Boolean = Not (Me._parent.ExpressionMode = ExpressionMode.OleDBSourceFilter)
+                Dim lookUnbounded As Boolean = (Me._parent.ExpressionMode = ExpressionMode.Aggregator)
+                Dim isConfigurable As Boolean = Not (Me._parent.ExpressionMode = ExpressionMode.ExpressionTask)
                 FunctionBrowser1.LoadUI(lookUnbounded, isConfigurable)
                 Me.flagFunctionsLoaded = True
             End If
@@ -375,8 +375,8 @@ Public Class ExpressionEditor
     End Sub
 
     Private Function GetNodeText(ByVal nd As System.Windows.Forms.TreeNode) As String
-        If Not Me.CurrentExpressionColumn Is Nothing AndAlso Me.CurrentExpressionColumn.ExpressionMode = ExpressionMode.TFPackageExpression Then
-            If Me.CurrentExpressionColumn.ColumnAction = ColActions.AddVariable OrElse Me.CurrentExpressionColumn.ColumnAction = ColActions.ModifyVariable Then
+        If Not Me.CurrentExpressionColumn Is Nothing AndAlso Me.CurrentExpressionColumn.ExpressionMode = ExpressionMode.ExpressionTask Then
+            If Me.CurrentExpressionColumn.ColumnAction = enumExpressionTaskAction.ReplacePlaceholder OrElse Me.CurrentExpressionColumn.ColumnAction = enumExpressionTaskAction.SetVarFromValueAndPlaceholder Then
                 ' For add/modify variable actions in package-expression mode, the "@", "[" and "]"
                 ' are trimmed from both ends and the name is wrapped in braces, e.g. "@[User::X]"
                 ' becomes "{{User::X}}".

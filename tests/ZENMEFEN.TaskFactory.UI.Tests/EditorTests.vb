@@ -7,6 +7,13 @@ Imports Microsoft.SqlServer.Dts.Pipeline.Design
 ''' </summary>
 Public Class EditorTests
 
+    Shared Sub New()
+        ' The expression editors compile their expressions on OK; Mono's VB code provider runs "vbnc", which stubs/vbnc
+        ' hands on to the SDK's compiler.
+        Dim shim = IO.Path.GetFullPath(IO.Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "..", "stubs", "vbnc"))
+        Environment.SetEnvironmentVariable("PATH", shim & IO.Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+    End Sub
+
     ''' <summary>Creates the component in a data flow, as the designer does when it is dropped on the surface.</summary>
     Private Shared Function AddComponent(ByVal componentType As Type) As IDTSComponentMetaData100
         Dim pipe As New MainPipeClass()
@@ -128,6 +135,64 @@ Public Class EditorTests
         Assert.Equal(before, component.CustomPropertyCollection("KeyColumnName").Value)
     End Sub
 
+    <Fact>
+    Public Sub ConditionalSplitEditorSavesTheDefaultOutputNameAndKeepsTheConditionOutput()
+        Dim componentType = GetType(ZENMEFEN.TaskFactory.AdvancedConditionalSplitTransform.AdvancedConditionalSplitTransform)
+        Dim component = AddComponent(componentType)
+        Dim always = component.OutputCollection.New()
+        always.Name = "Always"
+        always.SynchronousInputID = component.InputCollection(0).ID
+        always.ExclusionGroup = 1
+        For Each setting In {({"Expression", "1 = 1"}), ({"FriendlyExpression", "1 = 1"}), ({"LastError", ""})}
+            Dim expression = always.CustomPropertyCollection.New()
+            expression.Name = setting(0)
+            expression.Value = setting(1)
+        Next
+        Dim editor = EditorFor(componentType)
+        editor.Initialize(component, Nothing)
+        Dim messages As String = Nothing
+
+        Dim saved = RunEditor(editor,
+            Sub(form)
+                Find(Of Control)(form, "DefaultOutputNameTextbox").Text = "Other Rows"
+                Find(Of DevExpress.XtraEditors.CheckEdit)(form, "SendRowsMatchingOutputCheckbox").Checked = True
+                Find(Of DevExpress.XtraEditors.SimpleButton)(form, "OKButton").PerformClick()
+            End Sub, messages)
+
+        Assert.True(saved, messages)
+        Assert.Equal("Other Rows", component.OutputCollection(0).Name)
+        Assert.Equal(True, component.CustomPropertyCollection("SendRowsToAllMatchingOutputs").Value)
+        Assert.Equal("1 = 1", component.OutputCollection("Always").CustomPropertyCollection("FriendlyExpression").Value)
+    End Sub
+
+    <Fact>
+    Public Sub DerivedColumnEditorSavesAChangedExpressionAndTheWarningLimit()
+        Dim componentType = GetType(ZENMEFEN.TaskFactory.AdvancedDerivedColumnTransform.AdvancedDerivedColumnTransform)
+        Dim component = AddComponent(componentType)
+        Dim label = component.OutputCollection(0).OutputColumnCollection.New()
+        label.Name = "Label"
+        label.SetDataTypeProperties(Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_WSTR, 50, 0, 0, 0)
+        For Each setting In {({"Expression", "'A'"}), ({"FriendlyExpression", "'A'"}), ({"LastError", ""})}
+            Dim expression = label.CustomPropertyCollection.New()
+            expression.Name = setting(0)
+            expression.Value = setting(1)
+        Next
+        Dim editor = EditorFor(componentType)
+        editor.Initialize(component, Nothing)
+        Dim messages As String = Nothing
+
+        Dim saved = RunEditor(editor,
+            Sub(form)
+                Find(Of ZENMEFEN.TaskFactory.AdvancedExpressionControl)(form, "AdvancedExpressionControl1").GetRowData(0).Expression = "'B'"
+                Find(Of NumericUpDown)(form, "upDownMaxWarnings").Value = 7
+                Find(Of DevExpress.XtraEditors.SimpleButton)(form, "OKButton").PerformClick()
+            End Sub, messages)
+
+        Assert.True(saved, messages)
+        Assert.Equal("'B'", component.OutputCollection(0).OutputColumnCollection("Label").CustomPropertyCollection("FriendlyExpression").Value)
+        Assert.Equal(7D, Convert.ToDecimal(component.CustomPropertyCollection("MaxWarnings").Value))
+    End Sub
+
     ''' <summary>The designer's services: the package's connections and variables.</summary>
     Private NotInheritable Class Services
         Implements IServiceProvider
@@ -141,6 +206,29 @@ Public Class EditorTests
             Return Nothing
         End Function
     End Class
+
+    <Fact>
+    Public Sub ExpressionTaskEditorSavesAChangedValueIntoTheTasksVariableColumns()
+        Dim package As New Package()
+        package.Variables.Add("Greeting", False, "User", "Hello")
+        Dim host = DirectCast(package.Executables.Add(GetType(ZENMEFEN.TaskFactory.ExpressionTask.ExpressionTask).AssemblyQualifiedName), TaskHost)
+        Dim row As New ZENMEFEN.TaskFactory.ExpressionColumn() With {.Name = "User::Greeting", .Expression = "Hello",
+            .ColumnAction = ZENMEFEN.TaskFactory.enumExpressionTaskAction.SetVarFromDirectValue, .DataType = ZENMEFEN.TaskFactory.Enums.DataTypeEnum.DT_WSTR}
+        host.Properties("VariableColumns").SetValue(host, ZENMEFEN.TaskFactory.ExpressionBaseUtil.SerializeVariableColumnsToXml(New List(Of ZENMEFEN.TaskFactory.ExpressionColumn) From {row}))
+        Dim editor As New ZENMEFEN.TaskFactory.ExpressionTask.UI.ExpressionTaskUI()
+        editor.Initialize(host, New Services(package))
+        Dim messages As String = Nothing
+
+        Dim saved = RunForm(DirectCast(editor.GetView(), Form),
+            Sub(form)
+                Find(Of ZENMEFEN.TaskFactory.AdvancedExpressionControl)(form, "AdvancedExpressionControl1").GetRowData(0).Expression = "Goodbye"
+                Find(Of DevExpress.XtraEditors.SimpleButton)(form, "OKButton").PerformClick()
+            End Sub, messages)
+
+        Assert.True(saved, messages)
+        Dim columns = ZENMEFEN.TaskFactory.ExpressionBaseUtil.DeSerializeVariableColumnsFromXml(CStr(host.Properties("VariableColumns").GetValue(host)), ZENMEFEN.TaskFactory.ExpressionMode.ExpressionTask)
+        Assert.Equal("Goodbye", columns.Single().Expression)
+    End Sub
 
     <Fact>
     Public Sub PgpEditorSavesTheVerifyActionAndItsFilesIntoTheTask()

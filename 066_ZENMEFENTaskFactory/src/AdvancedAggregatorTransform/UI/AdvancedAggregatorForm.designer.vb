@@ -59,7 +59,7 @@ Partial Class AdvancedAggregatorForm
         Me.AdvancedExpressionControl1.DisableAddNew = False
         Me.AdvancedExpressionControl1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.AdvancedExpressionControl1.EnableSimpleView = False
-        Me.AdvancedExpressionControl1.ExpressionMode = ZENMEFEN.TaskFactory.UI.ExpressionMode.DerivedColumn
+        Me.AdvancedExpressionControl1.ExpressionMode = ZENMEFEN.TaskFactory.ExpressionMode.DerivedColumn
         Me.AdvancedExpressionControl1.Location = New System.Drawing.Point(0, 59)
         Me.AdvancedExpressionControl1.Name = "AdvancedExpressionControl1"
         Me.AdvancedExpressionControl1.Size = New System.Drawing.Size(774, 405)

@@ -97,7 +97,7 @@ Namespace AdvancedAggregatorTransform.UI
                 Me.TaskNameLabel.Text = "Advanced Aggregator Transform"
                 Me.TaskDescriptionLabel.Text = "Perform data aggregation using our highly flexible expression engine."
 
-                Me.IconPictureBox.Image = ZENMEFEN.TaskFactory.Images.aggregator
+                Me.IconPictureBox.Image = ZENMEFEN.TaskFactory.My.Resources.aggregator
             Catch ex As Exception
 
             End Try

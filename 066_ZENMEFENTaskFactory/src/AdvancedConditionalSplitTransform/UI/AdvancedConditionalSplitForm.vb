@@ -88,7 +88,7 @@ Namespace AdvancedConditionalSplitTransform.UI
                 Me.TaskNameLabel.Text = "Advanced Conditional Split"
                 Me.TaskDescriptionLabel.Text = "Perform conditional splits using our highly flexible expression engine."
 
-                Me.IconPictureBox.Image = ZENMEFEN.TaskFactory.Images.conditional_split
+                Me.IconPictureBox.Image = ZENMEFEN.TaskFactory.My.Resources.conditional_split
             Catch ex As Exception
 
             End Try

@@ -29,7 +29,7 @@ Partial Class AdvancedDerivedColumnForm
     <DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(AdvancedDerivedColumnForm))
-        Me.AdvancedExpressionControl1 = New ZENMEFEN.TaskFactory.AdvancedDerivedColumnTransform.UI.AdvancedExpressionControl()
+        Me.AdvancedExpressionControl1 = New ZENMEFEN.TaskFactory.AdvancedExpressionControl()
         CType(Me.PanelControl1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.PanelControl1.SuspendLayout()
         CType(Me.IconPictureBox, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -63,7 +63,7 @@ Partial Class AdvancedDerivedColumnForm
         Me.AdvancedExpressionControl1.DisableAddNew = False
         Me.AdvancedExpressionControl1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.AdvancedExpressionControl1.EnableSimpleView = False
-        Me.AdvancedExpressionControl1.ExpressionMode = ZENMEFEN.TaskFactory.UIHelper.ExpressionMode.VariableExpression
+        Me.AdvancedExpressionControl1.ExpressionMode = ZENMEFEN.TaskFactory.ExpressionMode.DerivedColumn
         Me.AdvancedExpressionControl1.Location = New System.Drawing.Point(0, 59)
         Me.AdvancedExpressionControl1.Name = "AdvancedExpressionControl1"
         Me.AdvancedExpressionControl1.Size = New System.Drawing.Size(803, 444)

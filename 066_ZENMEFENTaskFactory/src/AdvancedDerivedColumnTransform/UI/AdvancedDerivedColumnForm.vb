@@ -67,7 +67,7 @@ Public Class AdvancedDerivedColumnForm
     Public Sub LoadUI()
         ' This mode matches the ExpressionMode set on the control in the designer.
         Me.AdvancedExpressionControl1.LoadUI(_connections, _variables, Nothing, _metaData, _serviceProvider,
-                                             _componentWrapper, ZENMEFEN.TaskFactory.UIHelper.ExpressionMode.VariableExpression)
+                                             _componentWrapper, ZENMEFEN.TaskFactory.ExpressionMode.DerivedColumn)
     End Sub
 
 

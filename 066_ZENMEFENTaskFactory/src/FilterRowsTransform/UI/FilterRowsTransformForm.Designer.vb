@@ -26,7 +26,7 @@ Namespace FilterRowsTransform.UI
 	  <System.Diagnostics.DebuggerStepThrough()> _
 	  Private Sub InitializeComponent()
 			Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FilterRowsTransformForm))
-			Me.AdvancedExpressionControl1 = New ZENMEFEN.TaskFactory.FilterRowsTransform.UI.AdvancedExpressionControl()
+			Me.AdvancedExpressionControl1 = New ZENMEFEN.TaskFactory.AdvancedExpressionControl()
 			CType(Me.PanelControl1, System.ComponentModel.ISupportInitialize).BeginInit()
 			Me.PanelControl1.SuspendLayout()
 			CType(Me.IconPictureBox, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -71,7 +71,7 @@ Namespace FilterRowsTransform.UI
 			Me.AdvancedExpressionControl1.DisableAddNew = False
 			Me.AdvancedExpressionControl1.Dock = System.Windows.Forms.DockStyle.Fill
 			Me.AdvancedExpressionControl1.EnableSimpleView = False
-			Me.AdvancedExpressionControl1.ExpressionMode = ZENMEFEN.TaskFactory.FilterRowsTransform.UI.ExpressionMode.Expression
+			Me.AdvancedExpressionControl1.ExpressionMode = ZENMEFEN.TaskFactory.ExpressionMode.FilterRows
 			Me.AdvancedExpressionControl1.Location = New System.Drawing.Point(0, 59)
 			Me.AdvancedExpressionControl1.Name = "AdvancedExpressionControl1"
 			Me.AdvancedExpressionControl1.Size = New System.Drawing.Size(774, 405)

@@ -55,7 +55,7 @@ Namespace FilterRowsTransform.UI
 
       Public Sub LoadUI()
          ' Expression mode matches the control's designer setting.
-         Me.AdvancedExpressionControl1.LoadUI(Me._connections, Me._variables, Nothing, Me._metaData, Me._serviceProvider, Me._managedComponentWrapper, ExpressionMode.Expression)
+         Me.AdvancedExpressionControl1.LoadUI(Me._connections, Me._variables, Nothing, Me._metaData, Me._serviceProvider, Me._managedComponentWrapper, ExpressionMode.FilterRows)
       End Sub
 
       Private Sub AdvancedExpressionControl1_OnCancelClicked(sender As Object, e As EventArgs) Handles AdvancedExpressionControl1.OnCancelClicked

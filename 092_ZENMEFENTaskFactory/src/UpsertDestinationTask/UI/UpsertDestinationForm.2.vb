@@ -89,7 +89,7 @@ Partial Public Class UpsertDestinationForm
         Catch ex As Exception
             ' Any failure is shown as an information message and the form is still constructed.
             ' Every loading step after the failing one is skipped.
-            Me.MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         Finally
             mIsLoading = False
 
@@ -145,7 +145,7 @@ Partial Public Class UpsertDestinationForm
 
         ' Columns from every matching input are appended one after another, and names are not
         ' checked for duplicates.
-        For Each inp As IDTSVirtualInput100 In mMetaData.InputCollection.Cast(Of IDTSInput100).Where(Function(input) input.ErrorOrTruncationOperation = ErrorTruncOperationType.Copy).Select(Function(input) input.GetVirtualInput)
+        For Each inp As IDTSVirtualInput100 In mMetaData.InputCollection.Cast(Of IDTSInput100).Where(Function(input) input.ErrorOrTruncationOperation = "Copy").Select(Function(input) input.GetVirtualInput)
 
             For Each column As IDTSVirtualInputColumn100 In inp.VirtualInputColumnCollection
 

@@ -106,7 +106,7 @@ Namespace UpsertDestinationTask.UI
 
             ' This needs a selected access mode. In variable mode the table name comes from the
             ' variable's current value, replacing the one read from DESTINATION_TABLE_NAME.
-            If CInt(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value) = CInt(Enums.TableAccessMode.Variable) Then
+            If CInt(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value) = CInt(Enums.UpsertAccessModeEnum.TableFromVariable) Then
                 'load the variable and destination table
                 Dim variableProperty As IDTSCustomProperty100 = mMetaData.CustomPropertyCollection("OpenRowsetVariable")
                 If variableProperty IsNot Nothing AndAlso variableProperty.Value IsNot Nothing Then
@@ -233,7 +233,7 @@ Namespace UpsertDestinationTask.UI
         Private Function GetSelectedConnectionManager() As ConnectionManager
             ' The connection manager is looked up by the combo box's display text, so an item must
             ' be selected.
-            Return GetSelectedConnectionManager(cboDestinationConnectionManager.SelectedItem.ToString, mConnections)
+            Return MyBase.GetSelectedConnectionManager(cboDestinationConnectionManager.SelectedItem.ToString, mConnections)
 
         End Function
 
@@ -319,7 +319,7 @@ Namespace UpsertDestinationTask.UI
             End If
 
             If mPreviousSelectedDestinationTableName IsNot Nothing Then
-                If CInt(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value) = CInt(Enums.TableAccessMode.Direct) Then
+                If CInt(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value) = CInt(Enums.UpsertAccessModeEnum.Table) Then
                     If cboDestinationTableName.SelectedItem IsNot Nothing Then
                         If cboDestinationTableName.SelectedItem.ToString <> mPreviousSelectedDestinationTableName Then
                             mColumnMappings = Nothing
@@ -396,9 +396,9 @@ Namespace UpsertDestinationTask.UI
                 Dim updateMethod As Enums.UpsertUpdateMethod = CInt(DirectCast(UpdateMethodComboBox.SelectedItem, ListItem).Value)
 
                 Dim updateMappings As List(Of ColumnMapping) = Nothing
-                ' With a pass-through query no match columns are marked, so updateMappings stays
+                ' With Bulk Update no match columns are marked, so updateMappings stays
                 ' Nothing.
-                If updateMethod <> Enums.UpsertUpdateMethod.PassThroughQuery Then
+                If updateMethod <> Enums.UpsertUpdateMethod.BulkUpdate Then
                     'if they are using a update statement then here
                     updateMappings = GetUpdateMethodColumnMappings()
                 End If
@@ -457,7 +457,7 @@ Namespace UpsertDestinationTask.UI
                             AddOrUpdateColumnProperty(colMapping.IsKey, inputCol, "IsKeyColumn", "Is Column A Key Column")
                             AddOrUpdateColumnProperty(colMapping.IsDestinationIdentity, inputCol, "IsIdentityColumn", "Is Column An Identity Column")
 
-                            If updateMethod <> Enums.UpsertUpdateMethod.PassThroughQuery AndAlso updateMappings IsNot Nothing Then
+                            If updateMethod <> Enums.UpsertUpdateMethod.BulkUpdate AndAlso updateMappings IsNot Nothing Then
                                 'Mark the key column for updates if a update statement is being used.
                                 For Each updatemap As ColumnMapping In updateMappings
                                     ' Update match columns are matched by input column name, and
@@ -488,9 +488,9 @@ Namespace UpsertDestinationTask.UI
                 'Remove all the metadata columns that are no longer needed and its corresponding mapped input column
                 RemoveMappedInputColumnsNotInUse(virtualInput, input)
 
-                ' Single-input modes must have a key whenever updates are used. MultipleInputs
+                ' Single-input modes must have a key whenever updates are used. Row Flag Compare
                 ' only warns, because rows can then be told apart by the row flag column.
-                If CInt(DirectCast(UpsertMethodCombobox.SelectedItem, ListItem).Value) <> Enums.UpsertUpsertMethod.MultipleInputs Then
+                If CInt(DirectCast(UpsertMethodCombobox.SelectedItem, ListItem).Value) <> Enums.UpsertMethod.RowFlagCompare Then
                     If keyPresent = False And isUsingUpdate = True Then
                         Throw New Exception("The mappings do not have a key selected for the destination table. A key must be selected.")
                     End If
@@ -588,21 +588,21 @@ Namespace UpsertDestinationTask.UI
 #Region "Private Methods 2"
 
         ''' <summary>
-        ''' ColumnGrid returns every checked node in TreeList1.Nodes. ColumnDefinitons and
-        ''' TableVariable return exactly one pair, taken from the two combo boxes, which must both
+        ''' ColumnCompare returns every checked node in TreeList1.Nodes. TimestampCompare and
+        ''' LastUpdateCompare return exactly one pair, taken from the two combo boxes, which must both
         ''' have a selection. Any other method returns an empty list.
         ''' </summary>
         Private Function GetUpdateMethodColumnMappings() As List(Of ColumnMapping)
             Dim returnList As New List(Of ColumnMapping)
             Dim selectedMethod As Enums.UpsertUpdateMethod = CInt(DirectCast(UpdateMethodComboBox.SelectedItem, ListItem).Value)
 
-            If selectedMethod = Enums.UpsertUpdateMethod.ColumnGrid Then
+            If selectedMethod = Enums.UpsertUpdateMethod.ColumnCompare Then
                 For Each node As TreeListNode In TreeList1.Nodes
                     If node.Checked Then
                         returnList.Add(New ColumnMapping With {.InputColumn = node("InputColumn").ToString, .DestinationColumn = node("DestinationColumn").ToString})
                     End If
                 Next
-            ElseIf selectedMethod = Enums.UpsertUpdateMethod.ColumnDefinitons Or selectedMethod = Enums.UpsertUpdateMethod.TableVariable Then
+            ElseIf selectedMethod = Enums.UpsertUpdateMethod.TimestampCompare Or selectedMethod = Enums.UpsertUpdateMethod.LastUpdateCompare Then
                 Dim oUpsertUpdateMapping As New ColumnMapping With {.InputColumn = SourceUpdateMethodColumnComboBox.SelectedItem.ToString, .DestinationColumn = DestinationUpdateMethodColumnComboBox.SelectedItem.ToString}
                 returnList.Add(oUpsertUpdateMapping)
 

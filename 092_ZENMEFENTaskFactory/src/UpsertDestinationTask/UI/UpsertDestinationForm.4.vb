@@ -51,7 +51,7 @@ Namespace UpsertDestinationTask.UI
             Dim lUpdateMethod As Enums.UpsertUpdateMethod = CInt(DirectCast(UpdateMethodComboBox.SelectedItem, ListItem).Value)
 
             Dim lUpdateMethodColumnMappings As List(Of ColumnMapping) = GetUpdateMethodColumnMappings()
-            If lUpdateMethod = Enums.UpsertUpdateMethod.LastUpdated Then
+            If lUpdateMethod = Enums.UpsertUpdateMethod.LastUpdateCompare Then
 
                 ' Both selections are checked first, so SelectedItem is never Nothing by the time
                 ' the ElseIf reads it.
@@ -66,7 +66,7 @@ Namespace UpsertDestinationTask.UI
                     Return False
                 End If
 
-            ElseIf lUpdateMethod = Enums.UpsertUpdateMethod.Timestamp Then
+            ElseIf lUpdateMethod = Enums.UpsertUpdateMethod.TimestampCompare Then
 
                 If SourceUpdateMethodColumnComboBox.SelectedIndex = -1 OrElse DestinationUpdateMethodColumnComboBox.SelectedIndex = -1 Then
                     MessageHandler.ShowMessage("Please select the source and destination 'Timestamp' columns in the Update Methods tab.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
@@ -77,7 +77,7 @@ Namespace UpsertDestinationTask.UI
                     XtraTabControl1.SelectedTabPage = GeneralTabPage
                     Return False
                 End If
-            ElseIf lUpdateMethod = Enums.UpsertUpdateMethod.Full AndAlso lUpdateMethodColumnMappings.Count = 0 Then
+            ElseIf lUpdateMethod = Enums.UpsertUpdateMethod.ColumnCompare AndAlso lUpdateMethodColumnMappings.Count = 0 Then
                 MessageHandler.ShowMessage("Please select the columns that you would like to compare as part of the update process or change the Update Method to Bulk Update.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 XtraTabControl1.SelectedTabPage = UpdateMethodTabPage
                 Return False
@@ -86,7 +86,7 @@ Namespace UpsertDestinationTask.UI
 
             Dim lUpsertMethod As Enums.UpsertMethod = CInt(DirectCast(UpsertMethodCombobox.SelectedItem, ListItem).Value)
 
-            If lUpsertMethod = Enums.UpsertMethod.RowFlag Then
+            If lUpsertMethod = Enums.UpsertMethod.RowFlagCompare Then
 
                 ' The Row Flag Column select  one condition
                 If RowFlagColumnCombobox.SelectedItem.ToString = SELECT_ROW_FLAG_COLUMN Then
@@ -166,7 +166,7 @@ Namespace UpsertDestinationTask.UI
 
             Dim lAccessMode As Enums.UpsertAccessModeEnum = CInt(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value)
 
-            If lAccessMode = Enums.UpsertAccessModeEnum.UpsertFromVariable AndAlso TableVariableCombobox.SelectedItem.ToString = SelectNewVariable Then
+            If lAccessMode = Enums.UpsertAccessModeEnum.TableFromVariable AndAlso TableVariableCombobox.SelectedItem.ToString = SelectNewVariable Then
                 MessageHandler.ShowMessage("You must select a variable.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 Return False
             End If
@@ -212,7 +212,7 @@ Namespace UpsertDestinationTask.UI
             mDesignTimeComponent.SetComponentProperty("AccessMode", lAccessMode)
             ' The variable name is written only in variable mode, so the earlier value stays
             ' otherwise.
-            If lAccessMode = Enums.UpsertAccessModeEnum.UpsertFromVariable Then
+            If lAccessMode = Enums.UpsertAccessModeEnum.TableFromVariable Then
                 mDesignTimeComponent.SetComponentProperty("OpenRowsetVariable", TableVariableCombobox.SelectedItem)
             End If
             mDesignTimeComponent.SetComponentProperty("Use Custom Temp Table", UseCustomTempTableCheckbox.Checked)
@@ -229,7 +229,7 @@ Namespace UpsertDestinationTask.UI
             ' the Error Handling combo shows. The combo's choice is applied only in the other
             ' modes. The row flag properties are also written only here, so switching to another
             ' mode leaves their earlier values on the component.
-            If lUpsertMethod = Enums.UpsertMethod.RowFlag Then
+            If lUpsertMethod = Enums.UpsertMethod.RowFlagCompare Then
                 ' Handle the row flag column values
                 mMetaData.InputCollection(0).ErrorRowDisposition = DTSRowDisposition.RD_RedirectRow
                 mDesignTimeComponent.SetComponentProperty("ROW_FLAG_COLUMN", RowFlagColumnCombobox.SelectedItem)
@@ -307,11 +307,11 @@ Namespace UpsertDestinationTask.UI
                 LoadListViewWithColumns()
                 If mExternalColumnsCopy IsNot Nothing Then
                     ' Only DateTime columns are offered as the post-update column.
-                    LoadColumnsFromMetaDataForType(mExternalColumnsCopy, PostUpdateColumnComboBox, mSelectedPostUpdateColumn, GetType(DateTime))
+                    LoadColumnsFromMetaDataForType(mExternalColumnsCopy, PostUpdateColumnComboBox, mSelectedPostUpdateColumn, {GetType(DateTime)})
                 End If
 
-                ' The action checkboxes and tab visibility apply only to the DML upsert method.
-                If CInt(DirectCast(UpsertMethodCombobox.SelectedItem, ListItem).Value) = Enums.UpsertMethod.DML Then
+                ' The action checkboxes and tab visibility apply only to the Standard upsert method.
+                If CInt(DirectCast(UpsertMethodCombobox.SelectedItem, ListItem).Value) = Enums.UpsertMethod.Standard Then
                     EnableDMLChecksAndTabsBasedOnSelections()
                 End If
             End If

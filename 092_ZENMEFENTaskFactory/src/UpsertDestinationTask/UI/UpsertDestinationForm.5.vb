@@ -192,10 +192,10 @@ Namespace UpsertDestinationTask.UI
                 Dim selectedUpdateMethod As Enums.UpsertUpdateMethod = CType(DirectCast(UpdateMethodComboBox.SelectedItem, ListItem).Value, Enums.UpsertUpdateMethod)
 
                 Select Case selectedUpdateMethod
-                    Case Enums.UpsertUpdateMethod.UpdateAll
+                    Case Enums.UpsertUpdateMethod.BulkUpdate
                         UpdateGroupControl.Visible = False
                         UpdateRowCountVariableComboBox.Enabled = False
-                    Case Enums.UpsertUpdateMethod.CompareSelectedColumns
+                    Case Enums.UpsertUpdateMethod.ColumnCompare
                         UpdateGroupControl.Text = "Select columns to be used for update comparison."
                         TreeList1.Tag = "Only rows in the destination where the selected source column values do not match the destination columns values will be updated."
                         UpdateGroupControl.Visible = True
@@ -210,7 +210,7 @@ Namespace UpsertDestinationTask.UI
                         TreeList1.ForceInitialize()
 
                         CheckSelectedColumnMappings(mColumnUpdateMappings)
-                    Case Enums.UpsertUpdateMethod.LastUpdated
+                    Case Enums.UpsertUpdateMethod.LastUpdateCompare
                         UpdateGroupControl.Text = "Select the 'Last Updated' column in the source and destination"
                         UpdateGroupControl.Visible = True
                         UpdateRowCountVariableComboBox.Enabled = True
@@ -233,7 +233,7 @@ Namespace UpsertDestinationTask.UI
                         ' DateTime maps to.
                         LoadUpdateMethodDestinationColumnIntoComboBox(destinationColumnName, {GetType(DateTime)})
 
-                    Case Enums.UpsertUpdateMethod.Timestamp
+                    Case Enums.UpsertUpdateMethod.TimestampCompare
                         UpdateGroupControl.Text = "Select the Timestamp column in the source and destination"
                         UpdateGroupControl.Visible = True
                         UpdateRowCountVariableComboBox.Enabled = True
@@ -287,12 +287,12 @@ Namespace UpsertDestinationTask.UI
             Dim typeName As String = String.Empty
             Dim purpose As String = String.Empty
 
-            If updateMethod = Enums.UpsertUpdateMethod.LastUpdated Then
+            If updateMethod = Enums.UpsertUpdateMethod.LastUpdateCompare Then
                 Dim typeArray = {DataType.DT_DATE, DataType.DT_DBDATE, DataType.DT_DBTIME, DataType.DT_DBTIME2, DataType.DT_DBTIMESTAMP, DataType.DT_DBTIMESTAMP2}
                 types.AddRange(typeArray)
                 typeName = "Date or DateTime"
                 purpose = "Last Update"
-            ElseIf updateMethod = Enums.UpsertUpdateMethod.Timestamp Then
+            ElseIf updateMethod = Enums.UpsertUpdateMethod.TimestampCompare Then
                 Dim typeArray = {DataType.DT_BYTES, DataType.DT_I4, DataType.DT_I8}
                 types.AddRange(typeArray)
                 typeName = "Integer or Byte"
@@ -376,7 +376,7 @@ Namespace UpsertDestinationTask.UI
         ''' </summary>
         Private Sub DeleteMethodComboBox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeleteMethodComboBox.SelectedIndexChanged
             Try
-                If CInt(DirectCast(DeleteMethodComboBox.SelectedItem, ListItem).Value) = Enums.UpsertDeleteMethod.UpdateRowFlag Then
+                If CInt(DirectCast(DeleteMethodComboBox.SelectedItem, ListItem).Value) = Enums.UpsertDeleteMethod.MarkRowsAsDeleted Then
                     DeleteMethodUpdateRowPanel.Visible = True
                     LoadDestinationColumnsIntoComboBox(DeleteRowUpdateColumnComboBox, mExternalColumnsCopy, False, True)
                 Else
@@ -435,7 +435,7 @@ Namespace UpsertDestinationTask.UI
         ''' </summary>
         Private Sub TableAccessModeCombobox_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TableAccessModeCombobox.SelectedIndexChanged
             Try
-                If CInt(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value) = Enums.TableAccessMode.TableName Then
+                If CInt(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value) = Enums.UpsertAccessModeEnum.Table Then
                     cboDestinationTableName.Visible = True
                     TableVariableCombobox.Visible = False
                     lblDestinationTableName.Text = "Destination Table Name:"
@@ -551,7 +551,7 @@ Namespace UpsertDestinationTask.UI
 
             Dim rowFlagInfo As RowFlagColumnSettings = Nothing
 
-            If CInt(DirectCast(UpsertMethodCombobox.SelectedItem, ListItem).Value) = Enums.UpsertMethod.UseRowFlagColumn Then
+            If CInt(DirectCast(UpsertMethodCombobox.SelectedItem, ListItem).Value) = Enums.UpsertMethod.RowFlagCompare Then
                 If RowFlagColumnCombobox.SelectedItem IsNot Nothing AndAlso RowFlagColumnCombobox.SelectedItem.ToString() <> SELECT_ROW_FLAG_COLUMN Then
                     rowFlagInfo = New RowFlagColumnSettings
                     rowFlagInfo.RowFlagColumn = RowFlagColumnCombobox.SelectedItem.ToString()

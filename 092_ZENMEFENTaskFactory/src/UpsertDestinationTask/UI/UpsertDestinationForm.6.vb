@@ -43,7 +43,7 @@ Namespace UpsertDestinationTask.UI
                     Exit Sub
                 End If
 
-                If CInt(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value) = TableAccessMode.FromVariable Then
+                If CInt(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value) = Enums.UpsertAccessModeEnum.TableFromVariable Then
                     If TableVariableCombobox.SelectedItem.ToString = SelectNewVariable Then
                         MessageHandler.ShowMessage("You must select a variable for the destination table.", _
                         "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
