@@ -57,7 +57,7 @@ namespace GarbeNix.DataGeneration.Tests
             return new DataGenerationColumn(table) { Name = name, InternalDataType = type, OrdinalPosition = ordinal, DataGenerator = generator };
         }
 
-        [Fact(Skip = "Mono has no WPF: the data sources' CreateEditor returns a WPF control, so their types don't load here.")]
+        [Fact]
         public void FillsTargetTableFromSequentialStaticGridAndRandomSources()
         {
             var sequential = new SequentialNumberDataSource { Seed = 10, Increment = 5 };

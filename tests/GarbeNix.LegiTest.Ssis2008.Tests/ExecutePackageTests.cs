@@ -7,9 +7,8 @@ namespace GarbeNix.LegiTest.Ssis2008.Tests
 {
     public class ExecutePackageTests
     {
-        // What an Execute Package step does for an SSIS 2008 package: run the held package through the 2008 action
-        // provider. (The step finds the provider by composition, which can't load the WPF-bound assemblies under
-        // Mono, so the provider is made here.)
+        // What an Execute Package step does for an SSIS 2008 package: the holder finds the 2008 action provider by
+        // composition and runs the held package through it.
         [Fact]
         public void SmallPackageRunsThroughTheSsis2008Provider()
         {
@@ -17,8 +16,8 @@ namespace GarbeNix.LegiTest.Ssis2008.Tests
             {
                 package.Executables.Add("STOCK:SEQUENCE");
                 var holder = new PackageHolder(package, null, SqlServerVersion.Sql2008);
-                ISsisActionProvider actionProvider = new SsisActionProvider();
-                Assert.Equal(holder.PackageVersion, actionProvider.Version);
+                ISsisActionProvider actionProvider = holder.GetActionProvider();
+                Assert.IsType<SsisActionProvider>(actionProvider);
 
                 Assert.True(actionProvider.Execute(holder, out var messages));
                 Assert.Equal(string.Empty, messages);
