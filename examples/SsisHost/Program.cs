@@ -21,9 +21,13 @@ namespace SsisHost
     {
         private const string Usage =
             "SsisHost run-task <assembly path> <task class> [Property=value | Namespace::Variable=value | connection:<Name>:<CreationName>=<connection string> ...]\n" +
-            "SsisHost run-component <assembly path> <component class> <input.csv> [CustomProperty=value | Column.CustomProperty=value ...]\n" +
+            "SsisHost run-component <assembly path> <component class> <input.csv> [CustomProperty=value | Column.CustomProperty=value | connection:<RuntimeConnection>:<CreationName>=<connection string> ...]\n" +
             "SsisHost run-connection <assembly path> <connection manager class> [Property=value ...]\n" +
-            "SsisHost open-editor <UITypeName> [<assembly path> <task, component or connection manager class>]\n" +
+            "SsisHost open-editor <UITypeName> [<assembly path> <task, component or connection manager class> [setting ... @step ...]]\n" +
+            "(open-editor settings, made before the editor opens: Property=value | connection:<Name>:<CreationName>=<connection string>\n" +
+            " | column:<Name>=<DataType> (an upstream column on the component's input); a task's Property=connection:<Name> takes that\n" +
+            " connection's ID. Steps play the user once the editor shows:\n" +
+            " @Control=text sets a control's text, @Button clicks it; the boxes that come up are printed and closed.)\n" +
             "(CSV: header row = column names, read as DT_WSTR; an empty unquoted field is NULL.\n" +
             " Editor assemblies are looked up in the assembly path's folder, the current folder and SSISHOST_PATH.)";
 
@@ -39,7 +43,7 @@ namespace SsisHost
                 if (command == "run-task" && args.Length >= 3) return RunTask(args[1], args[2], args.Skip(3).ToArray());
                 if (command == "run-component" && args.Length >= 4) return RunComponent(args[1], args[2], args[3], args.Skip(4).ToArray());
                 if (command == "run-connection" && args.Length >= 3) return RunConnection(args[1], args[2], args.Skip(3).ToArray());
-                if (command == "open-editor" && (args.Length == 2 || args.Length == 4)) return OpenEditor(args[1], args.Length == 4 ? args[2] : null, args.Length == 4 ? args[3] : null);
+                if (command == "open-editor" && args.Length != 3 && args.Length >= 2) return OpenEditor(args[1], args.Length >= 4 ? args[2] : null, args.Length >= 4 ? args[3] : null, args.Skip(4).ToArray());
                 Console.WriteLine(Usage);
                 return 2;
             }
@@ -70,6 +74,17 @@ namespace SsisHost
             return file == null ? null : Assembly.LoadFrom(Path.GetFullPath(file));
         }
 
+        /// <summary>Adds the package connection that a connection:&lt;Name&gt;:&lt;CreationName&gt;=&lt;connection string&gt; setting names.</summary>
+        private static bool AddConnection(Package package, KeyValuePair<string, string> s)
+        {
+            if (!s.Key.StartsWith("connection:", StringComparison.OrdinalIgnoreCase)) return false;
+            var parts = s.Key.Split(':');
+            var cm = package.Connections.Add(string.Join(":", parts.Skip(2)));
+            cm.Name = parts[1];
+            cm.ConnectionString = s.Value;
+            return true;
+        }
+
         private static KeyValuePair<string, string> Setting(string arg)
         {
             int eq = arg.IndexOf('=');
@@ -86,14 +101,8 @@ namespace SsisHost
             var host = (TaskHost)package.Executables.Add(type.AssemblyQualifiedName);
             foreach (var s in settings.Select(Setting))
             {
-                if (s.Key.StartsWith("connection:", StringComparison.OrdinalIgnoreCase))
-                {
-                    var parts = s.Key.Split(':');
-                    var cm = package.Connections.Add(parts[2]);
-                    cm.Name = parts[1];
-                    cm.ConnectionString = s.Value;
-                }
-                else if (s.Key.Contains("::"))
+                if (AddConnection(package, s)) continue;
+                if (s.Key.Contains("::"))
                 {
                     int sep = s.Key.IndexOf("::", StringComparison.Ordinal);
                     package.Variables.Add(s.Key.Substring(sep + 2), false, s.Key.Substring(0, sep), s.Value);
@@ -162,10 +171,25 @@ namespace SsisHost
                 pipe.PathCollection.New().AttachPathAndPropagateNotifications(sourceOutput, input);
                 var virtualInput = input.GetVirtualInput();
                 foreach (IDTSVirtualInputColumn100 column in virtualInput.VirtualInputColumnCollection)
-                    wrapper.SetUsageType(input.ID, virtualInput, column.LineageID, DTSUsageType.UT_READWRITE);
+                {
+                    // A component that takes read-only columns only refuses read-write ones: then read-only.
+                    try { wrapper.SetUsageType(input.ID, virtualInput, column.LineageID, DTSUsageType.UT_READWRITE); }
+                    catch (Exception) { wrapper.SetUsageType(input.ID, virtualInput, column.LineageID, DTSUsageType.UT_READONLY); }
+                }
             }
             foreach (var s in settings.Select(Setting))
             {
+                if (s.Key.StartsWith("connection:", StringComparison.OrdinalIgnoreCase))
+                {
+                    // connection:<runtime connection>:<connection type or class>=<connection string>
+                    var parts = s.Key.Split(new[] { ':' }, 3);
+                    var cm = package.Connections.Add(string.Join(":", parts.Skip(2)));
+                    cm.ConnectionString = s.Value;
+                    var runtime = component.RuntimeConnectionCollection[parts[1]];
+                    runtime.ConnectionManager = DtsConvert.GetExtendedInterface(cm);
+                    runtime.ConnectionManagerID = cm.ID;
+                    continue;
+                }
                 int dot = s.Key.IndexOf('.');
                 if (dot < 0) { wrapper.SetComponentProperty(s.Key, s.Value); continue; }
                 var properties = input.InputColumnCollection[s.Key.Substring(0, dot)].CustomPropertyCollection;
@@ -246,7 +270,7 @@ namespace SsisHost
 
         // ---- open-editor ----
 
-        private static int OpenEditor(string uiTypeName, string assemblyPath, string className)
+        private static int OpenEditor(string uiTypeName, string assemblyPath, string className, string[] args)
         {
             Type target = assemblyPath != null ? LoadType(assemblyPath, className) : null;
             int comma = uiTypeName.IndexOf(',');
@@ -259,14 +283,24 @@ namespace SsisHost
 
             var package = new Package();
             var services = new Services(package);
+            var steps = args.Where(a => a.StartsWith("@")).Select(a => a.Substring(1)).ToList();
+            var settings = args.Where(a => !a.StartsWith("@")).Select(Setting).Where(s => !AddConnection(package, s)).ToList();
+            var columns = settings.Where(s => s.Key.StartsWith("column:")).ToList();
+            settings = settings.Except(columns).ToList();
             System.Windows.Forms.Application.Idle += ReportOpenForms;
+            using (steps.Count > 0 ? PlayUser(steps) : null)
             switch (editor)
             {
                 case IDtsTaskUI taskUI:
-                    taskUI.Initialize((TaskHost)package.Executables.Add(target.AssemblyQualifiedName), services);
+                    var host = (TaskHost)package.Executables.Add(target.AssemblyQualifiedName);
+                    foreach (var s in settings)
+                        host.Properties[s.Key].SetValue(host, s.Value.StartsWith("connection:") ? package.Connections[s.Value.Substring(11)].ID : s.Value);
+                    taskUI.Initialize(host, services);
                     var view = taskUI.GetView();
                     var form = view as Form ?? new Form { Text = uiTypeName, Controls = { view } };
                     Console.WriteLine("Editor closed: " + form.ShowDialog());
+                    var taskProperties = host.InnerObject.GetType().GetProperties().Select(p => p.Name).ToList();
+                    foreach (DtsProperty p in host.Properties) if (taskProperties.Contains(p.Name)) Console.WriteLine("  " + p.Name + " = " + p.GetValue(host));
                     return 0;
                 case IDtsComponentUI componentUI:
                     var pipe = new MainPipeClass { Events = new ConsoleEvents(), VariableDispenser = package.VariableDispenser };
@@ -274,16 +308,39 @@ namespace SsisHost
                     if (target != null)
                     {
                         component.ComponentClassID = target.AssemblyQualifiedName;
-                        component.Instantiate().ProvideComponentProperties();
+                        var wrapper = component.Instantiate();
+                        wrapper.ProvideComponentProperties();
                         component.Name = target.Name;
+                        if (columns.Count > 0)
+                        {
+                            // The upstream output: one column of the given data type for each column: setting.
+                            var source = pipe.ComponentMetaDataCollection.New();
+                            source.Name = "Upstream";
+                            var output = source.OutputCollection.New();
+                            output.Name = "Upstream Output";
+                            foreach (var c in columns)
+                            {
+                                var column = output.OutputColumnCollection.New();
+                                column.Name = c.Key.Substring("column:".Length);
+                                var type = (DataType)Enum.Parse(typeof(DataType), c.Value);
+                                column.SetDataTypeProperties(type, type == DataType.DT_WSTR || type == DataType.DT_STR ? 4000 : 0, 0, 0, type == DataType.DT_STR ? 1252 : 0);
+                            }
+                            pipe.PathCollection.New().AttachPathAndPropagateNotifications(output, component.InputCollection[0]);
+                        }
+                        foreach (var s in settings) wrapper.SetComponentProperty(s.Key, s.Value);
                     }
                     componentUI.Initialize(component, services);
                     Console.WriteLine("Editor closed: " + componentUI.Edit(null, package.Variables, package.Connections));
+                    foreach (IDTSCustomProperty100 p in component.CustomPropertyCollection) Console.WriteLine("  " + p.Name + " = " + p.Value);
+                    foreach (IDTSOutput100 o in component.OutputCollection)
+                        Console.WriteLine("  " + o.Name + ": " + string.Join(", ", o.OutputColumnCollection.Cast<IDTSOutputColumn100>().Select(c => c.Name + " " + c.DataType)));
                     return 0;
                 case IDtsConnectionManagerUI connectionUI:
                     var cm = package.Connections.Add(target.AssemblyQualifiedName);
+                    foreach (var s in settings) cm.Properties[s.Key].SetValue(cm, s.Value);
                     connectionUI.Initialize(cm, services);
                     Console.WriteLine("Editor closed: " + connectionUI.New(null, package.Connections, null));
+                    Console.WriteLine("  ConnectionString = " + cm.ConnectionString);
                     return 0;
                 default:
                     throw new ArgumentException(editor.GetType().FullName + " is no IDtsTaskUI, IDtsComponentUI or IDtsConnectionManagerUI.");
@@ -296,6 +353,65 @@ namespace SsisHost
             System.Windows.Forms.Application.Idle -= ReportOpenForms;
             foreach (Form f in System.Windows.Forms.Application.OpenForms) Console.WriteLine("Editor open: " + f.GetType().FullName + " \"" + f.Text + "\"");
         }
+
+        /// <summary>
+        /// Plays the user on the editor, the first form that opens: prints and closes any other box (a message, an error),
+        /// then sets the controls' texts and clicks the buttons the steps name, in order; closes the editor if the steps left it open.
+        /// </summary>
+        private static IDisposable PlayUser(List<string> steps)
+        {
+            Form editor = null;
+            int ticks = 0, acted = -1;
+            var timer = new System.Windows.Forms.Timer { Interval = 200 };
+            timer.Tick += (s, e) =>
+            {
+                ticks++;
+                bool boxOpen = false;
+                foreach (Form f in System.Windows.Forms.Application.OpenForms.Cast<Form>().ToList())
+                {
+                    // A form that was shown and hidden before the dialog (a loading window) is not the editor.
+                    if (editor == null) { if (f.Visible && f.Modal) editor = f; else continue; }
+                    else if (f != editor && f.Visible)
+                    {
+                        // Mono draws a message box's text: it holds it in a field of its own.
+                        var message = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance)?.GetValue(f);
+                        Console.WriteLine("Box \"" + f.Text + "\": " + (message ?? TextOf(f)));
+                        f.Close();
+                        boxOpen = true;
+                    }
+                }
+                if (editor == null || boxOpen) return;
+                if (acted < 0)
+                {
+                    acted = ticks;
+                    editor.BeginInvoke(new MethodInvoker(() => Act(editor, steps)));
+                }
+                else if (ticks - acted > 25 && editor.Visible)
+                {
+                    Console.WriteLine("Editor left open: closed");
+                    editor.Close();
+                }
+            };
+            timer.Start();
+            return timer;
+        }
+
+        private static void Act(Form editor, List<string> steps)
+        {
+            foreach (var step in steps)
+            {
+                int eq = step.IndexOf('=');
+                string name = eq < 0 ? step : step.Substring(0, eq);
+                var control = editor.Controls.Find(name, true).FirstOrDefault();
+                if (control == null) { Console.WriteLine("No control " + name); return; }
+                if (eq >= 0) control.Text = step.Substring(eq + 1);
+                else if (control is IButtonControl button) button.PerformClick();
+                Console.WriteLine((eq < 0 ? "Clicked " : "Set ") + name + (eq < 0 ? string.Empty : " = " + control.Text));
+            }
+        }
+
+        private static string TextOf(Control control) =>
+            string.Join(" ", new[] { control is Form ? null : control.Text }.Concat(control.Controls.Cast<Control>().Select(TextOf)).Where(t => !string.IsNullOrWhiteSpace(t)));
 
         /// <summary>The designer services the editors ask for: connections and variables of the package.</summary>
         private sealed class Services : IServiceProvider

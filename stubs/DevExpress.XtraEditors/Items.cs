@@ -225,18 +225,18 @@ namespace DevExpress.XtraEditors.Controls
 
     public class CheckedListBoxItemCollection : NotifyingList<CheckedListBoxItem>
     {
-        public int Add(object value) => Add(value as CheckedListBoxItem ?? new CheckedListBoxItem(value));
-        public int Add(object value, string description) => Add(new CheckedListBoxItem(value, description));
-        public int Add(object value, bool isChecked) => Add(new CheckedListBoxItem(value, isChecked));
-        public int Add(object value, System.Windows.Forms.CheckState checkState) => Add(new CheckedListBoxItem(value, checkState));
-        public int Add(object value, string description, System.Windows.Forms.CheckState checkState, bool enabled) => Add(new CheckedListBoxItem(value, description, checkState) { Enabled = enabled });
+        public int Add(object value) => base.Add(value as CheckedListBoxItem ?? new CheckedListBoxItem(value));
+        public int Add(object value, string description) => base.Add(new CheckedListBoxItem(value, description));
+        public int Add(object value, bool isChecked) => base.Add(new CheckedListBoxItem(value, isChecked));
+        public int Add(object value, System.Windows.Forms.CheckState checkState) => base.Add(new CheckedListBoxItem(value, checkState));
+        public int Add(object value, string description, System.Windows.Forms.CheckState checkState, bool enabled) => base.Add(new CheckedListBoxItem(value, description, checkState) { Enabled = enabled });
     }
 
     public class ImageListBoxItemCollection : NotifyingList<ImageListBoxItem>
     {
-        public int Add(object value) => Add(value as ImageListBoxItem ?? new ImageListBoxItem(value));
-        public int Add(object value, int imageIndex) => Add(new ImageListBoxItem(value, imageIndex));
-        public int Add(object value, string description, int imageIndex) => Add(new ImageListBoxItem(value, description, imageIndex));
+        public int Add(object value) => base.Add(value as ImageListBoxItem ?? new ImageListBoxItem(value));
+        public int Add(object value, int imageIndex) => base.Add(new ImageListBoxItem(value, imageIndex));
+        public int Add(object value, string description, int imageIndex) => base.Add(new ImageListBoxItem(value, description, imageIndex));
     }
 
     public class ImageListBoxItem : ListBoxItem

@@ -18,22 +18,6 @@ using Xunit;
 
 namespace LicenseManager.Tests
 {
-    /// <summary>
-    /// Runs where WPF is: under Mono no object can implement IExtendedDialogProvider (its
-    /// ApplyOwner&lt;T&gt; is constrained to WPF's Window, which Mono lacks, and Mono crashes setting
-    /// up such a type), so the view model can't be built there.
-    /// </summary>
-    public sealed class WpfFactAttribute : FactAttribute
-    {
-        public WpfFactAttribute()
-        {
-            if (Type.GetType("Mono.Runtime") != null)
-            {
-                Skip = "Needs WPF: Mono can't build the IExtendedDialogProvider that the view model takes.";
-            }
-        }
-    }
-
     public class LicenseManagerViewModelTests
     {
         private static readonly Uri ClosedService = new Uri("http://127.0.0.1:" + FreePort() + "/api/appservice.asmx");
@@ -43,7 +27,7 @@ namespace LicenseManager.Tests
             ClientLicenseManager.CreateInstance(new LocalConstants(), true);
         }
 
-        [WpfFact]
+        [Fact]
         public void LoadListsTheInstalledLicences()
         {
             var dialogs = new RecordingDialogs();
@@ -56,7 +40,7 @@ namespace LicenseManager.Tests
             Assert.Empty(dialogs.Shown);
         }
 
-        [WpfFact]
+        [Fact]
         public void DeactivatingAKeyThatIsNotValidReportsTheError()
         {
             var dialogs = new RecordingDialogs();

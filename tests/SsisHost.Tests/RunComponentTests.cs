@@ -32,5 +32,30 @@ namespace SsisHost.Tests
             // The licence manager refuses here: its own message, or the product's "not registered" one.
             Assert.Matches("Stopped: .*(license manager|not registered)", output.ToString());
         }
+
+        /// <summary>A connection given on the command line is handed to the component's runtime connection.</summary>
+        [Fact]
+        public void RuntimeConnection_IsHandedToTheComponent()
+        {
+            string csv = Path.GetTempFileName();
+            File.WriteAllText(csv, "Name\nAnn\n");
+            var output = new StringWriter();
+            var console = Console.Out;
+            Console.SetOut(output);
+            try
+            {
+                string assembly = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ZENMEFEN.TaskFactory140.dll");
+                Program.Main(new[] { "run-component", assembly, "ZENMEFEN.TaskFactory.AdvancedLookupCacheTransform.AdvancedLookupCacheTransform", csv, "connection:ConnectionManager:AdvancedLookupCache=" });
+            }
+            finally
+            {
+                Console.SetOut(console);
+                File.Delete(csv);
+            }
+
+            // Without the connection, AcquireConnections stops with 0xC020801B; with it, the licence check is reached.
+            Assert.DoesNotContain("0xC020801B", output.ToString());
+            Assert.Matches("Stopped: .*(license manager|not registered)", output.ToString());
+        }
     }
 }

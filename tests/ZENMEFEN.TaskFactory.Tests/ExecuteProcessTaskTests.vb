@@ -1,6 +1,9 @@
 Imports System.Reflection
 Imports ZENMEFEN.TaskFactory.AdvancedExecuteProcessTask
 
+' This test changes PATH, which the expression tests read to find vbnc: the classes run one at a time.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The Advanced Execute Process task starts "cmd.exe /C command". Test data points it at this
 ''' machine: a folder put first on the PATH holds an executable script of that name that runs the

@@ -6,8 +6,6 @@ using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using GarbeNix.TaskFactory.Components.UI.TFClasses;
 using Microsoft.SqlServer.Dts.Runtime.Design;
 using Microsoft.SqlServer.Dts.Pipeline.Design;
-using GarbeNix.TaskFactory.Components.UI.Sources.Dynamics.Views;
-using TaskFactory.Components;
 namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
 {
     /// <summary>

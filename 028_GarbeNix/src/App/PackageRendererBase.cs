@@ -369,7 +369,7 @@ namespace App
 				{
 					// Expanded containers first paint a white body with rounded left corners; the
 					// right-rounded bordered body is drawn after the header.
-					graphics.RenderRoundedRect(rectangle, null, Brushes.White, leftCornersRounded: true, rightCornersRounded: false, radius: this.CornerRadius, alpha: true);
+					graphics.RenderRoundedRect(rectangle, null, Brushes.White, true, false, this.CornerRadius, true);
 				}
 
 				// Radius is capped at half the width so the two header arcs never overlap; a zero
@@ -436,7 +436,7 @@ namespace App
 					graphics.DrawLine(pen, rectangle.Left + this.PenWidth, rectangle.Top + headerHeight, rectangle.Right - this.PenWidth, rectangle.Top + headerHeight);
 
 					// Rect without title
-					graphics.RenderRoundedRect(rectangle, pen, fillBrush, leftCornersRounded: false, rightCornersRounded: true, radius: this.CornerRadius, alpha: true);
+					graphics.RenderRoundedRect(rectangle, pen, fillBrush, false, true, this.CornerRadius, true);
 				}
 
 				// Icon

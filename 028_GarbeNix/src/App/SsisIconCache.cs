@@ -14,6 +14,7 @@ namespace App
     using System.IO;
     using System.Linq;
     using System.Reflection;
+    using PackageIconResources = GarbeNix.Common.Providers.Ssis2017.Properties.Images;
 
     [Localizable(false)]
     internal static class SsisIconCache
@@ -29,7 +30,7 @@ namespace App
         {
             // May be null when that assembly cannot be loaded; flat icons are then skipped and
             // only the library icons are used.
-            SsisGraphAssembly = AssemblyResolver.LoadVisualStudioAssembly("Microsoft.SqlServer.IntegrationServices.Graph", new Version(11, 0));
+            SsisGraphAssembly = GarbeNix.Common.Providers.Ssis2017.DependencyManager.RetrieveVisualStudioPrivateAssembly("Microsoft.SqlServer.IntegrationServices.Graph", new Version(11, 0));
             TaskImageCache = new Dictionary<string, Tuple<Image, Image>>(StringComparer.OrdinalIgnoreCase);
             ComponentImageCache = new Dictionary<string, Tuple<Image, Image>>(StringComparer.OrdinalIgnoreCase);
             CreationNameMappings = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
@@ -49,7 +50,7 @@ namespace App
             CreationNameMappings["{5918251B-2970-45A4-AB5F-01C3C588FE5A}"] = "SSIS.Pipeline.3";
 
             // Added after the fixed entries, so a task info with the same id replaces them.
-            PackageLoader.DtsApplication.TaskInfos.OfType<TaskInfo>().Each(taskInfo =>
+            new Application().TaskInfos.OfType<TaskInfo>().Each(taskInfo =>
                 CreationNameMappings[taskInfo.ID] = taskInfo.CreationName);
         }
 

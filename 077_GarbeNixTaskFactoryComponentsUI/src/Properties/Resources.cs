@@ -25,5 +25,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Properties
         }
 
         internal static CultureInfo Culture { get; set; }
+
+        /// <summary>The Dynamics CRM destination editor's header image (DynamicsDestinationForm).</summary>
+        internal static System.Drawing.Bitmap DynamicsDestination => (System.Drawing.Bitmap)ResourceManager.GetObject("DynamicsDestination", Culture);
     }
 }

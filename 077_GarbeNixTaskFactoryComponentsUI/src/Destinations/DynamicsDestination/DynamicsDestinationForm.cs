@@ -11,7 +11,6 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.DynamicsDestination
     using DevExpress.XtraEditors.Repository;
     using DevExpress.XtraGrid.Views.Grid;
 
-    using global::TF.TaskFactory.Core;
 
     using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
     using Microsoft.SqlServer.Dts.Runtime;
@@ -769,7 +768,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.DynamicsDestination
 
                 // Setting DialogResult to OK closes the dialog, and only after every property and
                 // mapping has been written.
-                this.DialogResult = DialogResult.OK;
+                this.DialogResult = System.Windows.Forms.DialogResult.OK;
             }
             catch (Exception ex)
             {

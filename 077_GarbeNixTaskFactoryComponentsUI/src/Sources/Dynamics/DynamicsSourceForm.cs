@@ -143,7 +143,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                     }
 
                     e.Painter.DrawObject(ei);
-                    DrawCheckBox(e.Graphics, mCheckEdit, r, IsAllSelected(GridView1));
+                    ZENMEFEN.TaskFactory.ControlsHelper.DrawCheckBox(e.Graphics, mCheckEdit, r, IsAllSelected(GridView1));
                     e.Handled = true;
                 }
             }
@@ -891,11 +891,11 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                 // filter.
                 if (string.IsNullOrEmpty(filterXml) || ( filterXml == "<filter type=\"and\"></filter>"))
                 {
-                    mMetaData.CustomPropertyCollection["FetchMode"].Value = GarbeNix.TaskFactory.Components.Sources.Dynamics.DynamicsSource.FetchModeEnum.FetchXmlColumnsOnly;
+                    mMetaData.CustomPropertyCollection["FetchMode"].Value = GarbeNix.TaskFactory.Components.Sources.Dynamics.DynamicsSource.FetchModeEnum.EntityName;
                 }
                 else
                 {
-                    mMetaData.CustomPropertyCollection["FetchMode"].Value = GarbeNix.TaskFactory.Components.Sources.Dynamics.DynamicsSource.FetchModeEnum.FetchXmlWithFilter;
+                    mMetaData.CustomPropertyCollection["FetchMode"].Value = GarbeNix.TaskFactory.Components.Sources.Dynamics.DynamicsSource.FetchModeEnum.Query;
                 }
 
                 mMetaData.CustomPropertyCollection["FilterQuery"].Value = FilterControl1.FilterString;

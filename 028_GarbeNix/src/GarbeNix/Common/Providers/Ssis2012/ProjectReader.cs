@@ -14,12 +14,12 @@ using Microsoft.DataTransformationServices.Project.ComponentModel;
 using Microsoft.DataTransformationServices.Project.Serialization;
 using Microsoft.DataWarehouse.VsIntegration.Shell.Project.Configuration;
 using Microsoft.SqlServer.Dts.Runtime;
-using GarbeNix.Common.Providers.Ssis2012.Serialization;
+using GarbeNix.Common.Providers.Ssis2017.Serialization;
 using GarbeNix.Common.Sql.Exceptions;
 using GarbeNix.CarbonFramework.Providers;
 using GarbeNix.UI.Activities;
-using ConnectionManager = GarbeNix.Common.Providers.Ssis2012.Serialization.ConnectionManager;
-using Parameter = GarbeNix.Common.Providers.Ssis2012.Serialization.Parameter;
+using ConnectionManager = GarbeNix.Common.Providers.Ssis2017.Serialization.ConnectionManager;
+using Parameter = GarbeNix.Common.Providers.Ssis2017.Serialization.Parameter;
 
 namespace GarbeNix.Common.Providers.Ssis2012
 {
@@ -456,7 +456,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
                 // The first load ran with no events, so nothing was captured. A second load with a
                 // collecting events object gathers the messages, and the original exception is
                 // kept as the inner exception of the CrawlerException.
-                PackageLoader.DtsEvents events = new PackageLoader.DtsEvents();
+                Ssis2017.PackageLoader.DtsEvents events = new Ssis2017.PackageLoader.DtsEvents();
                 try
                 {
                     package.LoadFromXML(packageXml, events);

@@ -15,6 +15,8 @@ namespace GarbeNix.Common.Providers.Ssis2012
   using GarbeNix.Common.Sql.Interface;
   using GarbeNix.Common.Sql.Models;
   using GarbeNix.UI.Sql.Properties;
+  using GarbeNix.Common.Providers.Ssis.Helpers;
+  using GarbeNix.Common.Providers.Ssis2017.Models;
   using Wrappers;
 
   /// <summary>
@@ -58,7 +60,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
         {
           // Any exception thrown while setting up the assembly resolver counts as "not supported",
           // so this getter never throws.
-          AssemblyResolver.Initialize();
+          Ssis2017.DependencyManager.Initialize();
           return true;
         }
         catch
@@ -159,12 +161,12 @@ namespace GarbeNix.Common.Providers.Ssis2012
               integrationServices.Name + CatalogPathSeparator + catalog.Name,
               catalog.Name,
               0,
-              FileSystemObjectType.Catalog,
+              FileSystemObjectType.SsisCatalog,
               DateTime.MinValue,
               DateTime.MinValue,
               true,
               Enumerable.Empty<FileSystemObject>(),
-              PackageLocation.SSIS)
+              PackageLocation.SsisCatalog)
             {
               ConnectionString = integrationServicesConnectionString,
               SqlServerVersion = catalogVersion,
@@ -241,12 +243,12 @@ namespace GarbeNix.Common.Providers.Ssis2012
             catalogObject.FullPath + CatalogPathSeparator + catalogFolder.Name,
             catalogFolder.Name,
             0,
-            FileSystemObjectType.CatalogFolder,
+            FileSystemObjectType.SsisCatalogFolder,
             DateTime.MinValue,
             DateTime.MinValue,
             true,
             Enumerable.Empty<FileSystemObject>(),
-            PackageLocation.SSIS) 
+            PackageLocation.SsisCatalog) 
           { 
             ConnectionString = integrationServicesConnectionString, 
             SqlServerVersion = sqlServerVersion, 
@@ -292,7 +294,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             project.LastDeployedTime.LocalDateTime,
             true,
             Enumerable.Empty<FileSystemObject>(),
-            PackageLocation.SSIS) 
+            PackageLocation.SsisCatalog) 
           { 
             ConnectionString = integrationServicesConnectionString, 
             SqlServerVersion = sqlServerVersion, 
@@ -333,12 +335,12 @@ namespace GarbeNix.Common.Providers.Ssis2012
             projectInfoObject.FullPath + CatalogPathSeparator + packageInfo.Name,
             packageInfo.Name,
             0,
-            FileSystemObjectType.PackageInfo,
+            FileSystemObjectType.SsisPackageInCatalog,
             DateTime.MinValue,
             projectInfo.LastDeployedTime.LocalDateTime,
             false,
             Enumerable.Empty<FileSystemObject>(),
-            PackageLocation.SSIS) 
+            PackageLocation.SsisCatalog) 
           { 
             ConnectionString = integrationServicesConnectionString, 
             SqlServerVersion = sqlServerVersion, 
@@ -682,7 +684,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
 
         // Catalog Contents -> Catalog Folders
         // We just need Catalog to find the folders
-        case FileSystemObjectType.Catalog:
+        case FileSystemObjectType.SsisCatalog:
           // The node's own stored connection string is passed on, so new children inherit it
           // rather than the one FindCatalog built.
           PopulateCatalogFolders(catalog, fileSystemObject, catalogVersion, fileSystemObject.ConnectionString);
@@ -690,7 +692,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
 
         // Catalog Folder Contents -> Catalog Projects
         // We could just need catalog.Folders.FirstOrDefault(), but if we need to find child projects the full path is really the only way to go
-        case FileSystemObjectType.CatalogFolder:
+        case FileSystemObjectType.SsisCatalogFolder:
           PopulateFolderProjects(FindFolder(catalog, locationWrapper), fileSystemObject, catalogVersion, fileSystemObject.ConnectionString);
           return;
 
@@ -713,7 +715,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
     /// <returns></returns>
     /// <exception cref="System.ArgumentNullException">locationWrapper</exception>
     /// <remarks>Note that this will ignore the passed in folder name. Kind of a faux-overload.</remarks>
-    public static Catalog FindCatalog(SsisCatalogPackageLocationWrapper locationWrapper, int timeoutInSeconds)
+    public static Catalog FindCatalog(SsisCatalogPackageLocationWrapper locationWrapper, int timeoutInSeconds = 0)
     {
       // The folder and project names in the wrapper are ignored. Only the instance and catalog
       // name are used.
@@ -888,7 +890,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
     /// <returns>
     /// The package together with the names of the project's connection managers.
     /// </returns>
-    internal PackageContext LoadPackageWithConnections(string catalogServerName, string catalogName,
+    internal SsisCatalogPackageResult LoadPackageWithConnections(string catalogServerName, string catalogName,
       string catalogFolderName, string catalogProjectName, string packageName, string projectPassword, int connectTimeoutInSeconds, IDTSEvents packageEvents)
     {
       // Only the package name is checked here. The other names are validated in LoadProject.
@@ -915,7 +917,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
 
         // A package is loaded only if it is not already open. The load's return value is not used;
         // the package is read back through the Package property below.
-        if (package.State != PackageItemState.Opened)
+        if (package.State != PackageItemState.Loaded)
         {
           // Load the Package
           var loadedPackage = package.LoadPackage(packageEvents);
@@ -936,7 +938,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
         // project.
         connectionManagerNames.AddRange(project.ConnectionManagerItems.Select(item => item.StreamName));
 
-        return new PackageContext(ssisPackage, connectionManagerNames);
+        return new SsisCatalogPackageResult(ssisPackage, connectionManagerNames);
       }
     }
 
@@ -955,7 +957,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
     /// <returns>
     /// The package together with the names of the project's connection managers.
     /// </returns>
-    internal PackageContext LoadPackageWithConnections(string catalogServerName, string catalogName,
+    internal SsisCatalogPackageResult LoadPackageWithConnections(string catalogServerName, string catalogName,
       string catalogFolderName, string catalogProjectName, string packageName, string projectPassword, int connectTimeoutInSeconds, IDTSEvents packageEvents, out object associatedProject)
     {
             // Unlike the overload above, this one does not dispose the project. It is handed out
@@ -994,7 +996,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
 
             // A package is loaded only if it is not already open, and it is read back through the
             // Package property.
-            if (package.State != PackageItemState.Opened)
+            if (package.State != PackageItemState.Loaded)
             {
                 // Load the Package
                 var loadedPackage = package.LoadPackage(packageEvents);
@@ -1013,7 +1015,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             // it stays null.
             associatedProject = project;
 
-            return new PackageContext(ssisPackage, connectionManagerNames);
+            return new SsisCatalogPackageResult(ssisPackage, connectionManagerNames);
         }
 
     /// <summary>
@@ -1077,7 +1079,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
       var projectStream = new MemoryStream(projectBytes);
       // The stream is left undisposed because the opened project goes on using it after this
       // method returns. The caller owns the returned project and must dispose it.
-      var packageProject = Project.OpenProject(projectStream, Project.AccessMode.ReadOnly, projectPassword, null);
+      var packageProject = Project.OpenProject(projectStream, Project.AccessMode.Read, projectPassword, null);
 
       // The protection level is forced after opening, so any later save uses the user-key level.
       packageProject.ProtectionLevel = CommonProtectionLevel;
@@ -1145,7 +1147,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
       var projectStream = new MemoryStream(projectBytes);
 
       // Open Project File from CatalogProject.GetProjectBytes()
-      using (var projectFile = Project.OpenProject(projectStream, Project.AccessMode.ReadOnly, projectPassword, null))
+      using (var projectFile = Project.OpenProject(projectStream, Project.AccessMode.Read, projectPassword, null))
       {
         // The project is switched to offline mode before its parameters are read.
         if (!projectFile.OfflineMode)

@@ -298,7 +298,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
                                         DateTime.MinValue,
                                         false,
                                         Enumerable.Empty<FileSystemObject>(),
-                                        PackageLocation.SsisDeploymentModel)
+                                        PackageLocation.SsisProject)
                                         {
                                             SqlServerVersion = SqlServerVersion,
                                             IsSqlServerVersionKnown = SqlServerVersion != SqlServerVersion.Unknown,

@@ -12,7 +12,6 @@ using System.Xml;
 using System.Xml.Linq;
 using App;
 using log4net;
-using Microsoft.DataTransformationServices.VsIntegration;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime;
 using Microsoft.SqlServer.Management.IntegrationServices;
@@ -29,6 +28,8 @@ using GarbeNix.Common.Providers.Ssis;
 using GarbeNix.UI.Activities;
 using GarbeNix.UI.Helper;
 using GarbeNix.UI.Sql.Properties;
+using PackageCrypto;
+using GarbeNix.Common.Providers.Ssis2017;
 
 namespace GarbeNix.Common.Providers.Ssis2012
 {
@@ -101,11 +102,10 @@ namespace GarbeNix.Common.Providers.Ssis2012
             {
                 switch (fileSystemObject.SsisLocationType)
                 {
-                    case FileSystemObjectType.DtsxPackage:
-                    case FileSystemObjectType.DtsxOrExecutableTemplate:
+                    case FileSystemObjectType.File:
                         Log.InfoFormat("Adding file child '{0}'", fileSystemObject.FullPath);
 
-                        if (fileSystemObject.Location == PackageLocation.SsisCatalog)
+                        if (fileSystemObject.Location == PackageLocation.CompiledProject)
                         {
                             AddCompiledProjectChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
                             break;
@@ -116,12 +116,12 @@ namespace GarbeNix.Common.Providers.Ssis2012
                         // from any location, or to EncryptSensitiveWithPassword only for SQL
                         // Server and package store locations, because && binds tighter than ||.
                         var mustUseProjectPassword = string.IsNullOrEmpty(fileSystemObject.Password);
-                        var forCatalog = filterProvider is SsisBrowseFilterProvider;
+                        var forCatalog = filterProvider is SsisBrowseSkeletonFilterProvider;
                         var mustUsePackagePassword = false;
                         if (!forCatalog && mustUseProjectPassword)
                         {
                             var foreFileStorageOrFile = fileSystemObject.Location == PackageLocation.SqlServer ||
-                                                        fileSystemObject.Location == PackageLocation.SsisPackageStore;
+                                                        fileSystemObject.Location == PackageLocation.SqlPackageStore;
                             mustUsePackagePassword = (fileSystemObject.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptAllWithPassword ||
                                                      fileSystemObject.PackageProtectionLevel == SsisPackageProtectionLevel.EncryptSensitiveWithPassword && foreFileStorageOrFile);
                         }
@@ -177,15 +177,15 @@ namespace GarbeNix.Common.Providers.Ssis2012
                                             {
                                                 switch (fileSystemObject.Location)
                                                 {
-                                                    case PackageLocation.None:
+                                                    case PackageLocation.Unknown:
                                                     case PackageLocation.FileSystem:
-                                                    case PackageLocation.Project:
+                                                    case PackageLocation.SsisProject:
                                                         packageObject.Properties.Set("PackageLocation", "file:" + fileSystemObject.FullPath);
                                                         break;
 
                                                     case PackageLocation.SqlServer:
-                                                    case PackageLocation.SsisPackageStore:
-                                                    case PackageLocation.SqlServerFileSystem:
+                                                    case PackageLocation.SqlPackageStore:
+                                                    case PackageLocation.SsisServer:
                                                         packageObject.Properties.Set("PackageLocation", "sql:" + fileSystemObject.FullPath);
                                                         break;
                                                 }
@@ -209,7 +209,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
                                 if (dtsException.ErrorCode == -1073659849)
                                 {
                                     currentMessageNode.Add(
-                                        SsisReaderResources.SsisReader_The_package_could_not_be_loaded_because_the_package_password_was_incorrect_,
+                                        Strings.SsisReader_The_package_could_not_be_loaded_because_the_package_password_was_incorrect_,
                                         StatusMessageType.Error);
                                 }
                                 else
@@ -236,13 +236,13 @@ namespace GarbeNix.Common.Providers.Ssis2012
                         AddFolderChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
                         break;
 
-                    case FileSystemObjectType.Catalog:
+                    case FileSystemObjectType.SsisCatalog:
                         Log.InfoFormat("Adding catalog child '{0}'", fileSystemObject.FullPath);
 
                         AddCatalogChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
                         break;
 
-                    case FileSystemObjectType.CatalogFolder:
+                    case FileSystemObjectType.SsisCatalogFolder:
                         Log.InfoFormat("Adding catalog folder child '{0}'", fileSystemObject.FullPath);
 
                         AddCatalogFolderChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
@@ -254,13 +254,13 @@ namespace GarbeNix.Common.Providers.Ssis2012
                         AddCatalogProjectChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
                         break;
 
-                    case FileSystemObjectType.Project:
+                    case FileSystemObjectType.SsisProject:
                         Log.InfoFormat("Adding project child '{0}'", fileSystemObject.FullPath);
 
                         AddProjectChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
                         break;
 
-                    case FileSystemObjectType.Solution:
+                    case FileSystemObjectType.SsisSolution:
                         Log.InfoFormat("Adding solution child '{0}'", fileSystemObject.FullPath);
 
                         AddSolutionChild(fileSystemObject, parent, variables, currentMessageNode, filterProvider);
@@ -289,7 +289,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             var designerFileInfo = new FileInfo(designerFile);
 
             var designerFso = new FileSystemObject(designerFileInfo.FullName, designerFileInfo.Name, designerFileInfo.Length,
-                FileSystemObjectType.DtsxPackage, designerFileInfo.CreationTime, designerFileInfo.LastWriteTime, false);
+                FileSystemObjectType.File, designerFileInfo.CreationTime, designerFileInfo.LastWriteTime, false);
 
             // The password is looked up by the package's full path, not the designer file's path.
             // The lookup ignores case because the dictionary was built with OrdinalIgnoreCase.
@@ -342,12 +342,12 @@ namespace GarbeNix.Common.Providers.Ssis2012
                 return;
             }
 
-            var message = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, SsisReaderResources.SsisReader_Reading_project___0_____, fileSystemObject.Name), StatusMessageType.InProgress);
+            var message = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_project___0_____, fileSystemObject.Name), StatusMessageType.Info);
             // The project is opened from an in-memory copy of the file, so the file is not held
             // open while the project is read. An empty password is passed as null.
             using (var project = Project.OpenProject(
                     new MemoryStream(File.ReadAllBytes(fileSystemObject.FullPath)),
-                    Project.AccessMode.Core,
+                    Project.AccessMode.Default,
                     string.IsNullOrEmpty(fileSystemObject.Password) ? null : fileSystemObject.Password,
                     null))
             {
@@ -384,7 +384,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             ResetPackageCount(fileSystemObject);
             ResetExecutableTemplateCount(fileSystemObject);
 
-            var message = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, SsisReaderResources.SsisReader_Reading_project___0_____, fileSystemObject.Name), StatusMessageType.InProgress);
+            var message = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_project___0_____, fileSystemObject.Name), StatusMessageType.Info);
             var packagePasswords = new Dictionary<string, string>();
 
             // Child passwords are keyed by full path, and a later child with the same path
@@ -478,9 +478,9 @@ namespace GarbeNix.Common.Providers.Ssis2012
             ResetExecutableTemplateCount(fileSystemObject);
 
             var message = currentMessageNode.Add(
-                string.Format(CultureInfo.CurrentCulture, SsisReaderResources.SsisReader_Reading_solution___0_____,
+                string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_solution___0_____,
                     fileSystemObject.Name),
-                StatusMessageType.InProgress);
+                StatusMessageType.Info);
 
             var carbonObject = new CarbonObject(fileSystemObject.Name, "Carbon.Virtual.Ssis.Solution");
 
@@ -506,7 +506,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             ResetPackageCount(fileSystemObject);
             ResetExecutableTemplateCount(fileSystemObject);
 
-            var message = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_folder___0_____, fileSystemObject.Name), StatusMessageType.InProgress);
+            var message = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_folder___0_____, fileSystemObject.Name), StatusMessageType.Info);
             var folderObject = new CarbonObject(fileSystemObject.Name, "Carbon.Virtual.Ssis.Folder");
 
             folderObject.Properties.Set("FullPath", fileSystemObject.FullPath);
@@ -514,7 +514,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             // Only children from the supported SQL Server version, or with an unknown version, are
             // read. Sub-folders always pass, and browse mode accepts everything.
             var test = new Func<FileSystemObject, bool>(x => Version.Contains(x.SqlServerVersion) || x.SqlServerVersion == SqlServerVersion.Unknown);
-            if (filterProvider is SsisBrowseFilterProvider)
+            if (filterProvider is SsisBrowseSkeletonFilterProvider)
             {
                 test = x => true;
             }
@@ -556,7 +556,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             var message =
                 currentMessageNode.Add(
                 string.Format(CultureInfo.CurrentCulture, readingFormatString, fileSystemObject.Name),
-                    StatusMessageType.InProgress);
+                    StatusMessageType.Info);
 
             var carbonObject = new CarbonObject(fileSystemObject.Name, objectTypeName);
 
@@ -570,7 +570,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
 
             // Unlike folders, instance children with version None are also accepted.
             fileSystemObject.Children
-                .Where(x => Version.Contains(x.SqlServerVersion) || x.SqlServerVersion == SqlServerVersion.Unknown || x.SqlServerVersion == SqlServerVersion.None)
+                .Where(x => Version.Contains(x.SqlServerVersion) || x.SqlServerVersion == SqlServerVersion.Unknown || x.SqlServerVersion == SqlServerVersion.UnknownDueToPasswordEncryption)
                 .Each(x => AddChild(x, carbonObject, variables, message, filterProvider));
         }
 
@@ -588,7 +588,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             var message =
                 currentMessageNode.Add(
                     string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_project___0_____,
-                        fileSystemObject.Name), StatusMessageType.InProgress);
+                        fileSystemObject.Name), StatusMessageType.Info);
             var carbonObject = new CarbonObject(fileSystemObject.Name, typeof(Project));
 
             parent.Add(carbonObject);
@@ -613,7 +613,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             var message =
                 currentMessageNode.Add(
                     string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_folder___0_____,
-                        fileSystemObject.Name), StatusMessageType.InProgress);
+                        fileSystemObject.Name), StatusMessageType.Info);
             var carbonObject = new CarbonObject(fileSystemObject.Name, typeof(CatalogFolder));
             var wrapper = SsisCatalogPackageLocationWrapper.Create(fileSystemObject);
 
@@ -640,7 +640,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             ResetPackageCount(fileSystemObject);
             ResetExecutableTemplateCount(fileSystemObject);
 
-            var message = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_catalog___0_____, fileSystemObject.Name), StatusMessageType.InProgress);
+            var message = currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_catalog___0_____, fileSystemObject.Name), StatusMessageType.Info);
             var carbonObject = new CarbonObject(fileSystemObject.Name, typeof(Catalog));
             var wrapper = SsisCatalogPackageLocationWrapper.Create(fileSystemObject);
 
@@ -698,7 +698,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             obj.Properties.Set("Completed", operation.Completed);
             obj.Properties.Set("Id", operation.Id);
             obj.Properties.Set("ObjectName", operation.ObjectName);
-            obj.Properties.Set("OperationType", operation.OperationType);
+            obj.Properties.SetEnum("OperationType", operation.OperationType);
             obj.Properties.SetEnum("Status", operation.Status);
             obj.Properties.Set("StoppedByName", operation.StoppedByName);
             obj.Properties.Set("Urn", operation.Urn);
@@ -814,7 +814,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
 
             foreach (var packageItem in project.PackageItems)
             {
-                if (filterProvider is SsisBrowseFilterProvider)
+                if (filterProvider is SsisBrowseSkeletonFilterProvider)
                 {
                     var packageCarbonObject = Create(GetObjectName(packageItem.StreamName));
                     var fullPath = getFullPath(packageItem.StreamName);
@@ -890,7 +890,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             _currentParentPackagesRead = 0;
             // Only package files that are direct children count toward the total. Templates and
             // nested folders are not counted.
-            _currentParentPackagesCount = fileSystemObject.Children.Count(x => { return (x.SsisLocationType == FileSystemObjectType.DtsxOrExecutableTemplate || x.SsisLocationType == FileSystemObjectType.DtsxPackage) && SsisSourceProviderBase.IsPackage(x); });
+            _currentParentPackagesCount = fileSystemObject.Children.Count(x => { return x.SsisLocationType == FileSystemObjectType.File && SsisSourceProviderBase.IsPackage(x); });
         }
 
         [SuppressMessage("Microsoft.Performance", "CA1822:MarkMembersAsStatic",
@@ -920,7 +920,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
 
             try
             {
-                SetFilterProvider(new SsisBrowseFilterProvider(Enumerable.Empty<string>()));
+                SetFilterProvider(new SsisBrowseSkeletonFilterProvider(Enumerable.Empty<string>()));
                 _skipFinalTransform = true;
                 _objectsToRead = fileSystemObjects.ToList();
 
@@ -996,14 +996,14 @@ namespace GarbeNix.Common.Providers.Ssis2012
                 _packagesRead++;
                 _currentParentPackagesRead++;
 
-                currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_package___0_____1__of__2_____, packageName, _currentParentPackagesRead, _currentParentPackagesCount), StatusMessageType.Details);
+                currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_package___0_____1__of__2_____, packageName, _currentParentPackagesRead, _currentParentPackagesCount), StatusMessageType.Progress);
             }
             else
             {
                 _executableTemplatesRead++;
                 _currentExecutableTemplatesRead++;
 
-                currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_template___0_____1__of__2_____, packageName, _currentExecutableTemplatesRead, _currentExecutableTemplatesCount), StatusMessageType.Details);
+                currentMessageNode.Add(string.Format(CultureInfo.CurrentCulture, Strings.SsisReader_Reading_template___0_____1__of__2_____, packageName, _currentExecutableTemplatesRead, _currentExecutableTemplatesCount), StatusMessageType.Progress);
             }
 
             var carbonObject = Create(packageName);
@@ -1108,7 +1108,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             var items = new List<SsisItem>();
             var taskLookup = new Dictionary<Guid, SsisItem>();
 
-            SsisTreeBuilder.Traverse(sequence, items, taskLookup, PackageLoader.DtsApplication);
+            SsisTreeBuilder.Traverse(sequence, items, taskLookup, new Application());
 
             // The tree is traversed before this check so that items and taskLookup are filled
             // either way. With no layout XML, no image is rendered and no data-flow info is
@@ -1214,11 +1214,11 @@ namespace GarbeNix.Common.Providers.Ssis2012
             AddEventsProviderChildren(packageObject, package, allVariables, context, filterProvider);
             AddIDTSSequenceChildren(packageObject, package, allVariables, context, filterProvider);
             SsisTaskCatalog.LoadDesignTimeProperties(packageObject);
-            packageObject.AddIfNotNull(DtsObjectConverters.ConvertCertificate(package.CertificateObject));
+            packageObject.AddIfNotNull(CarbonObjectMapper.MapCertificate(package.CertificateObject));
 
             if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(Configurations).FullName))
             {
-                packageObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<Configuration>(package.Configurations, "Configurations", DtsObjectConverters.ConvertConfiguration, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+                packageObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<Configuration>(package.Configurations, "Configurations", CarbonObjectMapper.MapConfiguration, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
             }
 
             if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(Parameters).FullName))
@@ -1233,7 +1233,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
 
             if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(ExtendedProperties).FullName))
             {
-                packageObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<ExtendedProperty>(package.ExtendedProperties, "ExtendedProperties", DtsObjectConverters.ConvertExtendedProperty, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+                packageObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<ExtendedProperty>(package.ExtendedProperties, "ExtendedProperties", CarbonObjectMapper.MapExtendedProperty, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
             }
 
             if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(LogProvider).FullName))
@@ -1243,7 +1243,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
 
             if (filterProvider == null || filterProvider.ShouldIncludeObject(typeof(PackageUpgradeOptions).FullName))
             {
-                packageObject.AddIfNotNull(DtsObjectConverters.ConvertPackageUpgradeOptions(package.PackageUpgradeOptions));
+                packageObject.AddIfNotNull(CarbonObjectMapper.MapPackageUpgradeOptions(package.PackageUpgradeOptions));
             }
         }
 
@@ -1266,7 +1266,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             }
         }
 
-        private static PropertyExpressionSet GetExpressionCollection(IDTSPropertiesProvider expressionableObject, IFilterProvider filterProvider)
+        private static Expressions GetExpressionCollection(IDTSPropertiesProvider expressionableObject, IFilterProvider filterProvider)
         {
             if (expressionableObject == null)
             {
@@ -1277,13 +1277,13 @@ namespace GarbeNix.Common.Providers.Ssis2012
             // null on to CreateObjectTree.
             if (filterProvider != null)
             {
-                if (!filterProvider.ShouldIncludeObject(typeof(PropertyExpressionSet).FullName))
+                if (!filterProvider.ShouldIncludeObject(typeof(Expressions).FullName))
                 {
                     return null;
                 }
             }
 
-            var expressionCollection = new PropertyExpressionSet();
+            var expressionCollection = new Expressions();
             var propertyEnumerator = expressionableObject.Properties.GetEnumerator();
 
             // A property goes into the set only when the object reports a non-null expression for
@@ -1295,7 +1295,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
 
                 if (expressionString != null)
                 {
-                    expressionCollection.Add(new DtsNameItem { Expression = expressionString, Property = property.Name });
+                    expressionCollection.Add(new PropertyExpression { Expression = expressionString, Property = property.Name });
                 }
             }
 
@@ -1347,7 +1347,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             // The key is a fresh Guid on every call, so executables are never keyed by their SSIS
             // id. Two executables with the same id both stay in the tree.
             parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<Executable>(dtsSequence.Executables, "Executables", x => Create(x, allVariables, context, filterProvider), x => Guid.NewGuid().ToString(), filterProvider));
-            parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<PrecedenceConstraint>(dtsSequence.PrecedenceConstraints, "PrecendenceConstraints", DtsObjectConverters.ConvertPrecedenceConstraint, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+            parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<PrecedenceConstraint>(dtsSequence.PrecedenceConstraints, "PrecendenceConstraints", CarbonObjectMapper.MapPrecedenceConstraint, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
         }
 
         private static void AddEventsProviderChildren(ICarbonObject parent, EventsProvider eventsProvider,
@@ -1388,7 +1388,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
                 return registry;
             },
             x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
-            parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<EventInfo>(eventsProvider.EventInfos, "EventInfos", DtsObjectConverters.ConvertEventInfo, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+            parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<EventInfo>(eventsProvider.EventInfos, "EventInfos", CarbonObjectMapper.MapEventInfo, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 
             // For the same reason DisableEventHandlers is recorded only when the events provider
             // does not implement IDTSPropertiesProvider.
@@ -1404,7 +1404,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             var loopObject = CreateObject(forEachLoop, allVariables, context, filterProvider);
 
             loopObject.AddIfNotNull(CreateObject(forEachLoop.ForEachEnumerator, allVariables, context, filterProvider));
-            loopObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<ForEachVariableMapping>(forEachLoop.VariableMappings, "VariableMappings", DtsObjectConverters.ConvertForEachVariableMapping, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+            loopObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<ForEachVariableMapping>(forEachLoop.VariableMappings, "VariableMappings", CarbonObjectMapper.MapForEachVariableMapping, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
             return loopObject;
         }
 
@@ -1530,8 +1530,8 @@ namespace GarbeNix.Common.Providers.Ssis2012
         {
             var expressionableObject = container as IDTSPropertiesProvider;
 
-            parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<DtsNameItem>(GetExpressionCollection(expressionableObject, filterProvider), "Expressions", DtsObjectConverters.ConvertPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
-            parent.AddIfNotNull(DtsObjectConverters.ConvertLoggingOptions(container.LoggingOptions, filterProvider));
+            parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<PropertyExpression>(GetExpressionCollection(expressionableObject, filterProvider), "Expressions", CarbonObjectMapper.MapPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+            parent.AddIfNotNull(CarbonObjectMapper.MapLoggingOptions(container.LoggingOptions, filterProvider));
             var allVariableCarbonObject = new CarbonObject("Variables", typeof(Microsoft.SqlServer.Dts.Runtime.Variables));
 
             // Variables whose ID is already in the set were listed by an enclosing container and
@@ -1544,7 +1544,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             }
 
             parent.Add(allVariableCarbonObject);
-            parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<LogEntryInfo>(container.LogEntryInfos, "LogEntryInfos", DtsObjectConverters.ConvertLogEntryInfo, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+            parent.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<LogEntryInfo>(container.LogEntryInfos, "LogEntryInfos", CarbonObjectMapper.MapLogEntryInfo, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 
             // Containers that expose IDTSPropertiesProvider skip the scalar container properties
             // set below. Only containers without it get LocaleID, Disable, the force-execution
@@ -1607,12 +1607,12 @@ namespace GarbeNix.Common.Providers.Ssis2012
                 AddIDTSSequenceChildren(tempObject, dtsSequence, existingVariables, context, filterProvider);
 
             if (forObject is LogProvider logProvider)
-                tempObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<DtsNameItem>(GetExpressionCollection(logProvider, filterProvider), "Expressions", DtsObjectConverters.ConvertPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+                tempObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<PropertyExpression>(GetExpressionCollection(logProvider, filterProvider), "Expressions", CarbonObjectMapper.MapPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
             else if (forObject is ConnectionManager connectionManager)
-                tempObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<DtsNameItem>(GetExpressionCollection(connectionManager, filterProvider), "Expressions", DtsObjectConverters.ConvertPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+                tempObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<PropertyExpression>(GetExpressionCollection(connectionManager, filterProvider), "Expressions", CarbonObjectMapper.MapPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 
             if (forObject is ForEachEnumeratorHost enumeratorHost)
-                tempObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<DtsNameItem>(GetExpressionCollection(enumeratorHost, filterProvider), "Expressions", DtsObjectConverters.ConvertPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
+                tempObject.AddIfNotNull(SsisTaskCatalog.CreateObjectTree<PropertyExpression>(GetExpressionCollection(enumeratorHost, filterProvider), "Expressions", CarbonObjectMapper.MapPropertyExpression, x => x.ID.ToString(CultureInfo.InvariantCulture), filterProvider));
 
             return tempObject;
         }

@@ -153,12 +153,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics.UI
 			DynamicsConnection.ServerTypeEnum serverType = (DynamicsConnection.ServerTypeEnum)ServerTypeLookupEdit.EditValue;
 			switch (version)
 			{
-				case DynamicsConnection.VersionEnum.CRM2011:
+				case DynamicsConnection.VersionEnum.Crm4:
                     {
-						// The CRM2011 branch reloads the server type list with the extra arguments
+						// The Crm4 branch reloads the server type list with the extra arguments
 						// { 3 } and true; the newer versions pass null and true.
 						LoadEnumIntoLookupEdit(ServerTypeLookupEdit, typeof(DynamicsConnection.ServerTypeEnum), "Select Server Type", new int[] { 3 }, true);
-						if (serverType == DynamicsConnection.ServerTypeEnum.CRMOnlineDeveloper)
+						if (serverType == DynamicsConnection.ServerTypeEnum.Live)
 						{
 							// The server type used here is the one read before the list was
 							// reloaded.
@@ -167,13 +167,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics.UI
 						break;
 					}
 
-				case DynamicsConnection.VersionEnum.CRM2015:
-                case DynamicsConnection.VersionEnum.CRM2016:
-                case DynamicsConnection.VersionEnum.CRM:
-                case DynamicsConnection.VersionEnum.CRM365:
+				case DynamicsConnection.VersionEnum.Crm2015:
+                case DynamicsConnection.VersionEnum.Crm2016:
+                case DynamicsConnection.VersionEnum.Crm2013:
+                case DynamicsConnection.VersionEnum.Crm2011:
                     {
 						LoadEnumIntoLookupEdit(ServerTypeLookupEdit, typeof(DynamicsConnection.ServerTypeEnum), "Select Server Type", null, true);
-						if (serverType == DynamicsConnection.ServerTypeEnum.CRMOnlineDeveloper)
+						if (serverType == DynamicsConnection.ServerTypeEnum.Live)
 						{
 							// the developer plan uses dev.crm.dynamics.com for these versions so update the URL accordingly
 							ServerURLTextbox.Text = "dev.crm.dynamics.com";
@@ -326,32 +326,32 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics.UI
 			{
 				return;
 			}
-			// Preset hosts for the newer versions: the developer server type gets
-			// "dev.crm.dynamics.com" and CRMOnlineGCCHigh gets "disco.crm.dynamics.com". Other
+			// Preset hosts for the newer versions: the Live server type gets
+			// "dev.crm.dynamics.com" and Office365 gets "disco.crm.dynamics.com". Other
 			// server types leave the URL as typed.
 			DynamicsConnection.ServerTypeEnum serverType = (DynamicsConnection.ServerTypeEnum)ServerTypeLookupEdit.EditValue;
 			DynamicsConnection.VersionEnum version = (DynamicsConnection.VersionEnum)VersionLookupEdit.EditValue;
 			switch (version)
 			{
-                case DynamicsConnection.VersionEnum.CRM:
-                case DynamicsConnection.VersionEnum.CRM2015:
-                case DynamicsConnection.VersionEnum.CRM2016:
-                case DynamicsConnection.VersionEnum.CRM365:
+                case DynamicsConnection.VersionEnum.Crm2013:
+                case DynamicsConnection.VersionEnum.Crm2015:
+                case DynamicsConnection.VersionEnum.Crm2016:
+                case DynamicsConnection.VersionEnum.Crm2011:
                     {
-						if (serverType == DynamicsConnection.ServerTypeEnum.CRMOnlineDeveloper)
+						if (serverType == DynamicsConnection.ServerTypeEnum.Live)
 						{
 							ServerURLTextbox.Text = "dev.crm.dynamics.com";
 						}
-						else if (serverType == DynamicsConnection.ServerTypeEnum.CRMOnlineGCCHigh)
+						else if (serverType == DynamicsConnection.ServerTypeEnum.Office365)
 						{
 							ServerURLTextbox.Text = "disco.crm.dynamics.com";
 						}
 						break;
 					}
-				case DynamicsConnection.VersionEnum.CRM2011:
+				case DynamicsConnection.VersionEnum.Crm4:
 					{
 						DynamicsConnection.ServerTypeEnum newServerType = (DynamicsConnection.ServerTypeEnum)ServerTypeLookupEdit.EditValue;
-						if (newServerType == DynamicsConnection.ServerTypeEnum.CRMOnlineDeveloper)
+						if (newServerType == DynamicsConnection.ServerTypeEnum.Live)
 						{
 							ServerURLTextbox.Text = "crm.dynamics.com";
 						}
@@ -383,29 +383,29 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics.UI
 			DynamicsConnection.ServerTypeEnum serverType = (DynamicsConnection.ServerTypeEnum)ServerTypeLookupEdit.EditValue;
 			switch ((DynamicsConnection.VersionEnum)VersionLookupEdit.EditValue)
 			{
-				case DynamicsConnection.VersionEnum.CRM2011:
+				case DynamicsConnection.VersionEnum.Crm4:
 					{
-						// For CRM2011, "crm.dynamics.com" is the host preset for the developer
+						// For Crm4, "crm.dynamics.com" is the host preset for the Live
 						// server type. If that host is left in place with another server type, a
 						// hint to check the URL replaces the raw error.
-						if (ServerURLTextbox.Text.Trim() == "crm.dynamics.com" && serverType != DynamicsConnection.ServerTypeEnum.CRMOnlineDeveloper)
+						if (ServerURLTextbox.Text.Trim() == "crm.dynamics.com" && serverType != DynamicsConnection.ServerTypeEnum.Live)
 						{
 							errorMessage = ConnectionExceptionCheckServerUrlString;
 						}
 
 						break;
 					}
-				case DynamicsConnection.VersionEnum.CRM2015:
-				case DynamicsConnection.VersionEnum.CRM2016:
-				case DynamicsConnection.VersionEnum.CRM:
-				case DynamicsConnection.VersionEnum.CRM365:
+				case DynamicsConnection.VersionEnum.Crm2015:
+				case DynamicsConnection.VersionEnum.Crm2016:
+				case DynamicsConnection.VersionEnum.Crm2013:
+				case DynamicsConnection.VersionEnum.Crm2011:
                     {
 						// Same rule for the newer versions, with two preset hosts. For example,
-						// with version CRM2016, URL "dev.crm.dynamics.com" and server type
-						// CRMOnlineGCCHigh, the URL hint is shown instead of the exception text.
+						// with version Crm2016, URL "dev.crm.dynamics.com" and server type
+						// Office365, the URL hint is shown instead of the exception text.
 						// Surrounding spaces in the URL are ignored by Trim.
-						if ((ServerURLTextbox.Text.Trim() == "dev.crm.dynamics.com" && serverType != DynamicsConnection.ServerTypeEnum.CRMOnlineDeveloper)
-							|| (ServerURLTextbox.Text.Trim() == "disco.crm.dynamics.com" && serverType != DynamicsConnection.ServerTypeEnum.CRMOnlineGCCHigh))
+						if ((ServerURLTextbox.Text.Trim() == "dev.crm.dynamics.com" && serverType != DynamicsConnection.ServerTypeEnum.Live)
+							|| (ServerURLTextbox.Text.Trim() == "disco.crm.dynamics.com" && serverType != DynamicsConnection.ServerTypeEnum.Office365))
 						{
 							errorMessage = ConnectionExceptionCheckServerUrlString;
 						}
