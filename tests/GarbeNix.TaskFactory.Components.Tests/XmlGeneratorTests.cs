@@ -1,3 +1,4 @@
+using System.Linq;
 using System.Text;
 using System.Xml.Linq;
 using GarbeNix.TaskFactory.Components.Transforms.Xml;
@@ -31,6 +32,34 @@ namespace GarbeNix.TaskFactory.Components.Tests
             Assert.Collection(customers.Elements("Customer"),
                 c => { Assert.Equal("1", (string)c.Attribute("Id")); Assert.Equal("alpha", (string)c.Element("Name")); },
                 c => { Assert.Equal("2", (string)c.Attribute("Id")); Assert.Equal("beta", (string)c.Element("Name")); });
+        }
+
+        [Fact]
+        public void RowsOfASecondInputAreMergedUnderTheirParentRows()
+        {
+            var h = new Harness(typeof(XmlTransform));
+            h.Attach(0, ("Id", DataType.DT_I4, 0), ("Name", DataType.DT_WSTR, 50));
+            // Attaching the first input added "Input 1", a free slot for the second path.
+            h.Attach(1, ("CustomerId", DataType.DT_I4, 0), ("Item", DataType.DT_WSTR, 50));
+            var id = h.UseColumn(0, "Id");
+            var name = h.UseColumn(0, "Name");
+            h.UseColumn(1, "CustomerId").CustomPropertyCollection["ParentColumn"].Value = "Input0.#" + id.LineageID;
+            var item = h.UseColumn(1, "Item");
+            h.SetProperty("XSD",
+                "<Customers><Customer><TFMappingGroup>Input0</TFMappingGroup><Name>#" + name.LineageID + "</Name>" +
+                "<Order><TFMappingGroup>Input 1</TFMappingGroup><Item>#" + item.LineageID + "</Item></Order></Customer></Customers>");
+
+            h.Wrapper.PreExecute();
+            var output = h.Prime(0);
+            h.Send(0, new object[] { 1, "alpha" }, new object[] { 2, "beta" });
+            Assert.Equal(0, output.RowCount);
+            h.Send(1, new object[] { 2, "pen" }, new object[] { 1, "ink" }, new object[] { 2, "pad" });
+
+            Assert.Equal(1, output.RowCount);
+            var customers = XDocument.Parse(Encoding.UTF8.GetString((byte[])output.GetValue(0, 0)).TrimStart('\uFEFF')).Root;
+            Assert.Collection(customers.Elements("Customer"),
+                c => { Assert.Equal("alpha", (string)c.Element("Name")); Assert.Equal(new[] { "ink" }, c.Elements("Order").Select(o => (string)o.Element("Item"))); },
+                c => { Assert.Equal("beta", (string)c.Element("Name")); Assert.Equal(new[] { "pen", "pad" }, c.Elements("Order").Select(o => (string)o.Element("Item"))); });
         }
     }
 }
