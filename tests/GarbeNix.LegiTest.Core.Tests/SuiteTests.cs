@@ -1,5 +1,10 @@
 using System;
 using System.ComponentModel;
+using System.Xml.Linq;
+using GarbeNix.Common.Serialization;
+using GarbeNix.LegiTest.Core.Actions;
+using GarbeNix.LegiTest.Core.Assertions;
+using GarbeNix.LegiTest.Core.Assets;
 using GarbeNix.LegiTest.Core.Schema;
 using Xunit;
 
@@ -14,6 +19,35 @@ namespace GarbeNix.LegiTest.Core.Tests
             var ex = Record.Exception(() => new TestSuite());
             Assert.NotNull(ex);
             Assert.True(ex is LicenseException || ex is InvalidOperationException, ex.GetType().FullName);
+        }
+
+        [Fact]
+        public void QueryAssetActionAndAssertionReadBackFromTheirSuiteXml()
+        {
+            // The elements below a test, written by their own writers (as Test/TestGroup.ToXElement call them) and read
+            // into instances made as the element catalog makes them. The group and test themselves can't be made under
+            // Mono: their constructors parse WPF geometries.
+            var query = new QueryAsset { Query = "SELECT COUNT(*) FROM Orders" };
+            var action = new ExecuteQueryScalarAction { QueryAssetUniqueId = query.UniqueId, TargetResourceKey = "count", Timeout = 60, ExpectedType = typeof(long) };
+            var assertion = new ScalarComparisonAssertion { ResourceKey = "count", ComparisonValue = "3", ComparisonType = ScalarComparisonType.Integer };
+
+            var queryCopy = ReadBack(query, new QueryAsset());
+            var actionCopy = ReadBack(action, new ExecuteQueryScalarAction());
+            var assertionCopy = ReadBack(assertion, new ScalarComparisonAssertion());
+
+            Assert.Equal(new object[] { query.UniqueId, "SELECT COUNT(*) FROM Orders" }, new object[] { queryCopy.UniqueId, queryCopy.Query });
+            Assert.Equal(new object[] { query.UniqueId, "count", 60, typeof(long) },
+                new object[] { actionCopy.QueryAssetUniqueId, actionCopy.TargetResourceKey, actionCopy.Timeout, actionCopy.ExpectedType });
+            Assert.Equal(new object[] { "count", "3", ScalarComparisonType.Integer },
+                new object[] { assertionCopy.ResourceKey, assertionCopy.ComparisonValue, assertionCopy.ComparisonType });
+        }
+
+        private static T ReadBack<T>(T element, T copy) where T : IXElementSerializable
+        {
+            var xml = element.ToXElement().ToString();
+            copy.FromXElement(XElement.Parse(xml));
+            Assert.Equal(xml, copy.ToXElement().ToString());
+            return copy;
         }
     }
 }
