@@ -303,7 +303,11 @@ namespace SsisHost
                     foreach (DtsProperty p in host.Properties) if (taskProperties.Contains(p.Name)) Console.WriteLine("  " + p.Name + " = " + p.GetValue(host));
                     return 0;
                 case IDtsComponentUI componentUI:
-                    var pipe = new MainPipeClass { Events = new ConsoleEvents(), VariableDispenser = package.VariableDispenser };
+                    // The data flow task that holds the component; the designer hands its editor over as a service.
+                    services.DataFlow = (TaskHost)package.Executables.Add("STOCK:PipelineTask");
+                    var pipe = (MainPipeClass)services.DataFlow.InnerObject;
+                    pipe.Events = new ConsoleEvents();
+                    pipe.VariableDispenser = package.VariableDispenser;
                     var component = pipe.ComponentMetaDataCollection.New();
                     if (target != null)
                     {
@@ -425,7 +429,15 @@ namespace SsisHost
                     { typeof(IDtsVariableService), new DtsVariableService() },
                 };
             }
-            public object GetService(Type serviceType) => _services.TryGetValue(serviceType, out var s) ? s : null;
+            public TaskHost DataFlow { get; set; }
+            public object GetService(Type serviceType) =>
+                serviceType == typeof(Microsoft.SqlServer.Dts.Design.IDtsPipelineEnvironmentService) && DataFlow != null ? new PipelineEnvironment { PipelineTaskHost = DataFlow }
+                : _services.TryGetValue(serviceType, out var s) ? s : null;
+        }
+
+        private sealed class PipelineEnvironment : Microsoft.SqlServer.Dts.Design.IDtsPipelineEnvironmentService
+        {
+            public TaskHost PipelineTaskHost { get; set; }
         }
     }
 

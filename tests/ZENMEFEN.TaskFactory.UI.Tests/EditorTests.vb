@@ -259,4 +259,57 @@ Public Class EditorTests
         Assert.Equal("User::Verified", host.Properties("ResultsVariable").GetValue(host))
     End Sub
 
+    <Fact>
+    Public Sub AddressParseEditorSavesTheAddressColumnAndTheOutputCase()
+        Dim componentType = GetType(ZENMEFEN.TaskFactory.AddressParseTransform.AddressParseTransform)
+        Dim pipe As New MainPipeClass()
+        Dim upstream = pipe.ComponentMetaDataCollection.New().OutputCollection.New()
+        Dim address = upstream.OutputColumnCollection.New()
+        address.Name = "FullAddress"
+        address.SetDataTypeProperties(Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_WSTR, 200, 0, 0, 0)
+        Dim component = pipe.ComponentMetaDataCollection.New()
+        component.ComponentClassID = componentType.AssemblyQualifiedName
+        component.Instantiate().ProvideComponentProperties()
+        pipe.PathCollection.New().AttachPathAndPropagateNotifications(upstream, component.InputCollection(0))
+        Dim editor = EditorFor(componentType)
+        editor.Initialize(component, Nothing)
+        Dim messages As String = Nothing
+
+        Dim saved = RunEditor(editor,
+            Sub(form)
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "ColumnsSourceComboBox").EditValue = "SingleColumn"
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "Address1SourceComboBox").EditValue = "FullAddress"
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "OutputCaseComboBox").EditValue = "UpperCase"
+                Find(Of DevExpress.XtraEditors.SimpleButton)(form, "SaveButton").PerformClick()
+            End Sub, messages)
+
+        Assert.True(saved, messages)
+        Assert.Equal("FullAddress", component.CustomPropertyCollection("Address1Source").Value)
+        Assert.Equal(ZENMEFEN.TaskFactory.Enums.AddressParseCaseOutput.UpperCase, component.CustomPropertyCollection("OutputCase").Value)
+        Assert.Equal("FullAddress", component.InputCollection(0).InputColumnCollection(0).Name)
+    End Sub
+
+    <Fact>
+    Public Sub AdvancedEmailEditorSavesTheRecipientAndMailConnectionAndKeepsTheSubject()
+        Dim package As New Package()
+        package.Connections.Add("EmailConnectionManager").Name = "Mail"
+        Dim host = DirectCast(package.Executables.Add(GetType(ZENMEFEN.TaskFactory.AdvancedEmailTask.AdvancedEmailTask).AssemblyQualifiedName), TaskHost)
+        host.Properties("Subject").SetValue(host, "Report")
+        Dim editor As New ZENMEFEN.TaskFactory.AdvancedEmailTask.UI.AdvancedEmailUI()
+        editor.Initialize(host, New Services(package))
+        Dim messages As String = Nothing
+
+        Dim saved = RunForm(DirectCast(editor.GetView(), Form),
+            Sub(form)
+                Find(Of DevExpress.XtraEditors.TextEdit)(form, "SendToTextbox").Text = "ann@example.org"
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "MailConnectionComboBox").SelectedItem = "Mail"
+                Find(Of DevExpress.XtraEditors.SimpleButton)(form, "SaveButton").PerformClick()
+            End Sub, messages)
+
+        Assert.True(saved, messages)
+        Assert.Equal("ann@example.org", host.Properties("SendTo").GetValue(host))
+        Assert.Equal("Mail", host.Properties("MailConnection").GetValue(host))
+        Assert.Equal("Report", host.Properties("Subject").GetValue(host))
+    End Sub
+
 End Class
