@@ -1,7 +1,8 @@
 // Stand-in for the DevExpress.XtraEditors container and plain controls (DevExpress.XtraEditors assembly),
-// each derived from the nearest stock control: XtraForm (Form), XtraUserControl (UserControl), LabelControl
-// (Label), SimpleButton (Button), GroupControl (GroupBox), PanelControl (Panel), SplitContainerControl
-// (SplitContainer), ListBoxControl/ImageListBoxControl (ListBox), CheckedListBoxControl (CheckedListBox).
+// each derived from the nearest stock control: XtraForm (Form), XtraUserControl (UserControl), SimpleButton
+// (Button), GroupControl (GroupBox), PanelControl (Panel), SplitContainerControl (SplitContainer),
+// ListBoxControl/ImageListBoxControl (ListBox), CheckedListBoxControl (CheckedListBox); LabelControl is a
+// BaseControl that paints its own text.
 using System;
 using System.ComponentModel;
 using System.Drawing;
@@ -48,27 +49,25 @@ namespace DevExpress.XtraEditors
         public static DialogResult Show(IWin32Window owner, string text, string caption, MessageBoxButtons buttons, MessageBoxIcon icon, MessageBoxDefaultButton defaultButton) => MessageBox.Show(owner, text, caption, buttons, icon, defaultButton);
     }
 
-    public class LabelControl : Label
+    /// <summary>A text label painted by itself (a BaseControl, as the DevExpress label is), in the Appearance font and colours.</summary>
+    public class LabelControl : BaseControl
     {
-        private readonly ToolTipState _tips;
         private LabelAutoSizeMode _autoSizeMode = LabelAutoSizeMode.Default;
+        private BorderStyles _borderStyle = BorderStyles.Default;
+        private ContentAlignment _textAlign = ContentAlignment.TopLeft;
+        private bool _autoEllipsis;
 
         public LabelControl()
         {
-            _tips = new ToolTipState(this);
+            SetStyle(ControlStyles.UserPaint | ControlStyles.AllPaintingInWmPaint | ControlStyles.ResizeRedraw | ControlStyles.SupportsTransparentBackColor, true);
+            SetStyle(ControlStyles.Selectable, false);
+            TabStop = false;
             AutoSize = true;
             Appearance.Changed += (s, e) => ApplyAppearance();
         }
 
         public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
         public bool AllowHtmlString { get; set; }
-        public DefaultBoolean AllowHtmlTextInToolTip { get; set; }
-        public string ToolTip { get => _tips.ToolTip; set => _tips.ToolTip = value; }
-        public SuperToolTip SuperTip { get => _tips.SuperTip; set => _tips.SuperTip = value; }
-        public ToolTipController ToolTipController { get => _tips.Controller; set => _tips.Controller = value; }
-        public string ToolTipTitle { get => _tips.Title; set => _tips.Title = value; }
-        public ToolTipIconType ToolTipIconType { get => _tips.IconType; set => _tips.IconType = value; }
         public bool LineVisible { get; set; }
 
         /// <summary>None: fixed size; Horizontal/Default: grows with the text; Vertical: fixed width, wraps.</summary>
@@ -82,17 +81,77 @@ namespace DevExpress.XtraEditors
             }
         }
 
-        public new BorderStyles BorderStyle
+        public BorderStyles BorderStyle
         {
-            get => base.BorderStyle == System.Windows.Forms.BorderStyle.None ? BorderStyles.NoBorder : BorderStyles.Simple;
-            set => base.BorderStyle = value == BorderStyles.NoBorder || value == BorderStyles.Default ? System.Windows.Forms.BorderStyle.None : value == BorderStyles.Style3D ? System.Windows.Forms.BorderStyle.Fixed3D : System.Windows.Forms.BorderStyle.FixedSingle;
+            get => _borderStyle;
+            set { _borderStyle = value; AdjustSize(); Invalidate(); }
+        }
+
+        private int BorderWidth => _borderStyle == BorderStyles.NoBorder || _borderStyle == BorderStyles.Default ? 0 : _borderStyle == BorderStyles.Style3D ? 2 : 1;
+
+        private TextFormatFlags TextFlags
+        {
+            get
+            {
+                int col = ((int)Math.Log((int)_textAlign, 2)) % 4, row = ((int)Math.Log((int)_textAlign, 2)) / 4;
+                var flags = TextFormatFlags.NoPadding
+                    | (col == 1 ? TextFormatFlags.HorizontalCenter : col == 2 ? TextFormatFlags.Right : TextFormatFlags.Left)
+                    | (row == 1 ? TextFormatFlags.VerticalCenter : row == 2 ? TextFormatFlags.Bottom : TextFormatFlags.Top);
+                if (!AutoSize) flags |= TextFormatFlags.WordBreak;
+                if (_autoEllipsis) flags |= TextFormatFlags.EndEllipsis;
+                return flags;
+            }
+        }
+
+        public override Size GetPreferredSize(Size proposedSize)
+        {
+            var text = TextRenderer.MeasureText(string.IsNullOrEmpty(Text) ? " " : Text, Font, new Size(int.MaxValue, int.MaxValue), TextFlags);
+            if (string.IsNullOrEmpty(Text)) text.Width = 0;
+            int border = 2 * BorderWidth;
+            return new Size(text.Width + Padding.Horizontal + border, text.Height + Padding.Vertical + border);
+        }
+
+        /// <summary>While it grows with the text the label keeps its preferred size (along the sides its dock leaves free).</summary>
+        protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified)
+        {
+            if (AutoSize)
+            {
+                var size = GetPreferredSize(Size.Empty);
+                if (Dock == DockStyle.None || Dock == DockStyle.Left || Dock == DockStyle.Right) width = size.Width;
+                if (Dock == DockStyle.None || Dock == DockStyle.Top || Dock == DockStyle.Bottom) height = size.Height;
+            }
+            base.SetBoundsCore(x, y, width, height, specified);
+        }
+
+        private void AdjustSize()
+        {
+            if (AutoSize) SetBoundsCore(Left, Top, Width, Height, BoundsSpecified.Size);
+        }
+
+        protected override void OnAutoSizeChanged(EventArgs e) { base.OnAutoSizeChanged(e); AdjustSize(); Invalidate(); }
+        protected override void OnTextChanged(EventArgs e) { base.OnTextChanged(e); AdjustSize(); Invalidate(); }
+        protected override void OnFontChanged(EventArgs e) { base.OnFontChanged(e); AdjustSize(); Invalidate(); }
+        protected override void OnPaddingChanged(EventArgs e) { base.OnPaddingChanged(e); AdjustSize(); Invalidate(); }
+        protected override void OnDockChanged(EventArgs e) { base.OnDockChanged(e); AdjustSize(); }
+
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            base.OnPaint(e);
+            var bounds = ClientRectangle;
+            if (BorderWidth == 2) ControlPaint.DrawBorder3D(e.Graphics, bounds, Border3DStyle.Sunken);
+            else if (BorderWidth == 1) ControlPaint.DrawBorder(e.Graphics, bounds, Appearance.Options.UseBorderColor && !Appearance.BorderColor.IsEmpty ? Appearance.BorderColor : SystemColors.ControlDark, ButtonBorderStyle.Solid);
+            bounds.Inflate(-BorderWidth, -BorderWidth);
+            bounds = new Rectangle(bounds.X + Padding.Left, bounds.Y + Padding.Top, bounds.Width - Padding.Horizontal, bounds.Height - Padding.Vertical);
+            TextRenderer.DrawText(e.Graphics, Text, Font, bounds, Enabled ? ForeColor : SystemColors.GrayText, TextFlags);
         }
 
         private void ApplyAppearance()
         {
             Appearance.ApplyTo(this);
-            if (Appearance.Options.UseTextOptions) TextAlign = Appearance.TextOptions.ToContentAlignment(TextAlign);
-            AutoEllipsis = Appearance.TextOptions.Trimming == Trimming.EllipsisCharacter || Appearance.TextOptions.Trimming == Trimming.EllipsisWord;
+            if (Appearance.Options.UseTextOptions) _textAlign = Appearance.TextOptions.ToContentAlignment(_textAlign);
+            _autoEllipsis = Appearance.TextOptions.Trimming == Trimming.EllipsisCharacter || Appearance.TextOptions.Trimming == Trimming.EllipsisWord;
+            AdjustSize();
+            Invalidate();
         }
     }
 
