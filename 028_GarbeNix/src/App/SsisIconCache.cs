@@ -4,7 +4,6 @@ namespace App
     using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
     using Microsoft.SqlServer.Dts.Runtime;
     using GarbeNix.Common.Helper;
-    using GarbeNix.Common.Providers.Ssis2012;
     using GarbeNix.UI.Helper;
     using System;
     using System.Collections.Generic;

@@ -32,7 +32,7 @@ namespace SSIS2008Provider.Parser
 
 			ComponentId = component.ID;
 			Name = component.Name;
-			Icon = ComponentIconLoader.GetComponentIcon(component, application);
+			Icon = App.SsisIconCache.GetComponentIcon(component, application);
 		}
 
 		/// <summary>

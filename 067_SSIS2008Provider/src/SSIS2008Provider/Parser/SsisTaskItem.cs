@@ -15,7 +15,7 @@ namespace SSIS2008Provider.Parser
         public SsisTaskItem(IList<SsisItem> owningList, object baseItem, Application application)
             : base(owningList)
         {
-            Icon = ComponentIconLoader.ExtractIcon(baseItem, application);
+            Icon = App.SsisIconCache.GetTaskIcon(baseItem, application);
             IDTSName idtsName = baseItem as IDTSName;
             if (null != idtsName)
             {   
