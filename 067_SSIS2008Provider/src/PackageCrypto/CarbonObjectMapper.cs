@@ -4,6 +4,7 @@ using System.Security.Cryptography.X509Certificates;
 using Microsoft.SqlServer.Dts.Runtime;
 using GarbeNix.CarbonFramework;
 using App;
+using GarbeNix.Common.Providers.Ssis2017;
 
 namespace PackageCrypto
 {

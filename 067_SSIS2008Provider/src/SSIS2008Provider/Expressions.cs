@@ -6,7 +6,7 @@ namespace SSIS2008Provider
     /// The property expressions of one object, in the order they were read (filtered out of a tree by
     /// its type name, SSIS2008Provider.Expressions).
     /// </summary>
-    internal class Expressions : List<PackageCrypto.PropertyExpression>
+    internal class Expressions : List<GarbeNix.Common.Providers.Ssis2017.PropertyExpression>
     {
     }
 }
