@@ -753,14 +753,25 @@ namespace DevExpress.XtraEditors
 
         protected override void UpdateInnerControl(object value)
         {
-            _selectedIndex = Properties.Items.GetItemIndexByValue(value);
-            for (int i = 0; i < _buttons.Count; i++) _buttons[i].Checked = i == _selectedIndex;
+            int index = Properties.Items.GetItemIndexByValue(value);
+            for (int i = 0; i < _buttons.Count; i++) _buttons[i].Checked = i == index;
+            SetSelectedIndex(index);
         }
 
         protected override void OnEditValueChanged()
         {
-            _selectedIndex = Properties.Items.GetItemIndexByValue(EditValue);
+            SetSelectedIndex(Properties.Items.GetItemIndexByValue(EditValue));
             base.OnEditValueChanged();
+        }
+
+        /// <summary>
+        /// SelectedIndexChanged comes only when the index changes: a value set before its item is added leaves the
+        /// index at -1 (no event), and adding the item then selects it (the event, with the index of the value).
+        /// </summary>
+        private void SetSelectedIndex(int index)
+        {
+            if (index == _selectedIndex) return;
+            _selectedIndex = index;
             SelectedIndexChanged?.Invoke(this, EventArgs.Empty);
         }
 

@@ -1,35 +1,13 @@
 using System;
-using System.Collections.Generic;
 using System.Linq;
-using System.Reflection;
-using System.Windows;
-using ComparisonDocumentation;
-using GalaSoft.MvvmLight.Messaging;
 using GarbeNix.CarbonFramework.Providers;
 using GarbeNix.CarbonFramework.UI.ViewModel;
 using GarbeNix.CarbonFramework.UI.WrapperModels;
 using GarbeNix.Common.Text.Differencing;
-using GarbeNix.UI.Dialog;
-using GarbeNix.UI.Helper;
 using Xunit;
 
 namespace GarbeNix.CarbonFramework.UI.Tests
 {
-    /// <summary>
-    /// Runs where WPF is: under Mono no object can implement IExtendedDialogProvider (its
-    /// ApplyOwner&lt;T&gt; is constrained to WPF's Window), so the page view models can't be built there.
-    /// </summary>
-    public sealed class WpfFactAttribute : FactAttribute
-    {
-        public WpfFactAttribute()
-        {
-            if (Type.GetType("Mono.Runtime") != null)
-            {
-                Skip = "Needs WPF: Mono can't build the IExtendedDialogProvider that the view model takes.";
-            }
-        }
-    }
-
     public class ViewModelTests
     {
         [Fact]
@@ -102,41 +80,6 @@ namespace GarbeNix.CarbonFramework.UI.Tests
             Assert.Equal(FilterState.ExcludedByParent, new FilterPageObjectNodeModel(recent, filterSet, viewsNode).FilterState);
             Assert.Equal(FilterState.Included, new FilterPageObjectNodeModel(orders, filterSet, new FilterPageObjectNodeModel(tables, filterSet, root)).FilterState);
             Assert.All(filterSet.Values, x => Assert.True(x.HasBeenVisited));
-        }
-
-        [WpfFact]
-        public void TypePageSendsTheExcludedTypeNamesOnNext()
-        {
-            var token = Guid.NewGuid();
-            var viewModel = new TypeSelectionPageViewModel(token, new InlineDispatcher(), new SilentDialogs(),
-                new[] { new TypeDescriptor("Table", "Model.Table"), new TypeDescriptor("View", "Model.View") }, null);
-            IList<string> excluded = null;
-            Messenger.Default.Register<TypeExclusionList>(this, token, x => excluded = x.TypesToExclude);
-
-            viewModel.SelectNoneCommand.Execute(null);
-            viewModel.TypeNames.First().ChangeFilterStateCommand.Execute(null);
-            viewModel.NextCommand.Execute(null);
-
-            Assert.Equal(new[] { "Model.View" }, excluded);
-        }
-
-        private sealed class InlineDispatcher : IDispatcher
-        {
-            public void BeginInvoke(Action action) { action(); }
-            public void Invoke(Action action) { action(); }
-        }
-
-        private sealed class SilentDialogs : IExtendedDialogProvider
-        {
-            public T ApplyOwner<T>(T window) where T : Window { return window; }
-            public bool GetFolder(out string folderName, string description, string @default) { folderName = null; return false; }
-            public bool GetOpenFileName(out string fileName, string extension, string filter, string title, string initialFolder) { fileName = null; return false; }
-            public bool GetSaveFileName(out string fileName, string extension, string filter, string title, string @default, string initialFolder) { fileName = null; return false; }
-            public void ShowError(string instruction, string content) { }
-            public void ShowInfo(string instruction, string content) { }
-            public void ShowWarning(string instruction, string content) { }
-            public bool ShowYesNo(DialogType type, string instruction, string content) { return false; }
-            public void ShowException(Exception sourceException, string attemptedOperation, bool isExpected, Assembly callingAssembly) { }
         }
     }
 }

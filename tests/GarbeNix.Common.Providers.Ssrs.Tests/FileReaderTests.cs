@@ -1,10 +1,13 @@
 using System;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
 using GarbeNix.Common.Messages;
 using GarbeNix.Common.Providers.Ssrs;
+using GarbeNix.Common.ResourceLocations;
 using GarbeNix.UI.Activities;
 using Xunit;
 
@@ -21,20 +24,41 @@ namespace GarbeNix.Common.Providers.Ssrs.Tests
             return node.Any(x => x.MessageType == StatusMessageType.Error || HasError(x));
         }
 
-        // FileReader starts the shell per report ("<rdl path>" "<name>") and takes the report node only from a temp
-        // file whose path the shell prints with exit code 0. Here the shell stops at its licence step (exit code 1,
-        // nothing on standard output), so the report is left out without an error and no temp file is read.
+        // SsrsReader's file reader starts the shell per report ("<rdl path>" "<name>") from beside the provider's assembly,
+        // where the provider's own build puts it (this project does not reference the shell), and takes the report node
+        // only from a temp file whose path the shell prints with exit code 0. The shell starts and stops at its licence
+        // step (exit code 1, the licence manager's message on standard error), so the report is left out without an
+        // error; a shell that is not found would be logged as an error for the path.
         [Fact]
-        public void ReportIsLeftOutWhenTheShellFails()
+        public void ReaderStartsTheShellBesideTheProviderWhichRefusesTheLicence()
         {
+            var report = Path.Combine(Dir, "Reports", "Sales.rdl");
+            var location = (FileLocation)Location.CreateLocation(ResourceLocationType.SsrsFileLocation);
+            location.Path = report;
+            var reader = new SsrsReader(location, null, WellKnownRegister.Providers.Ssrs.UniqueId);
+            var fileReader = (FileReader)typeof(SsrsReader).GetField("_fileReader", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(reader);
+            var shell = (string)typeof(SsrsReader).GetMethod("GetPathToSsrsProviderShell", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(reader, null);
             var parent = new CarbonObject("Reports", typeof(Directory));
             var message = new ActivityMessageNode("Test", StatusMessageType.Info);
 
-            new FileReader(() => Shell).ProcessFileLocation(parent, Path.Combine(Dir, "Reports", "Sales.rdl"), null, message, new DummyReferenceResolver());
+            fileReader.ProcessFileLocation(parent, report, null, message, new DummyReferenceResolver());
 
-            Assert.True(File.Exists(Shell));
             Assert.Empty(parent);
             Assert.False(HasError(message));
+            var mono = Type.GetType("Mono.Runtime") != null;
+            var arguments = "\"" + report + "\" \"Sales\"";
+            var info = new ProcessStartInfo(mono ? "mono" : shell, mono ? "\"" + shell + "\" " + arguments : arguments)
+            {
+                UseShellExecute = false,
+                RedirectStandardError = true
+            };
+            using (var process = Process.Start(info))
+            {
+                var error = process.StandardError.ReadToEnd();
+                process.WaitForExit();
+                Assert.Equal(1, process.ExitCode);
+                Assert.Contains("starting the license manager", error);
+            }
         }
 
         // A report project lists its items; each is read on its own (data sources and shared data sets need no shell),

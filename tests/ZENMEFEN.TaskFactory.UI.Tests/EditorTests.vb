@@ -46,7 +46,9 @@ Public Class EditorTests
         Return Run(Function() view.ShowDialog() = DialogResult.OK, userPart, messages)
     End Function
 
-    Private Shared Function Run(ByVal showEditor As Func(Of Boolean), ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
+    ''' <summary>The editor is the first form of editorType that opens (a BaseForm unless told).</summary>
+    Private Shared Function Run(ByVal showEditor As Func(Of Boolean), ByVal userPart As Action(Of Form), ByRef messages As String, Optional ByVal editorType As Type = Nothing) As Boolean
+        editorType = If(editorType, GetType(ZENMEFEN.TaskFactory.BaseForm))
         Dim seen As New List(Of String)
         Dim ticks As Integer = 0
         Dim acted As Boolean = False
@@ -57,7 +59,7 @@ Public Class EditorTests
                     ticks += 1
                     Dim othersOpen = False
                     For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
-                        If editorForm Is Nothing AndAlso TypeOf open Is ZENMEFEN.TaskFactory.BaseForm Then
+                        If editorForm Is Nothing AndAlso editorType.IsInstanceOfType(open) Then
                             editorForm = open
                         ElseIf open IsNot editorForm Then
                             seen.Add(open.Text & ": " & AllText(open))
@@ -257,6 +259,92 @@ Public Class EditorTests
         Assert.Equal("data.txt", host.Properties("SourceFile").GetValue(host))
         Assert.Equal("pubring.gpg", host.Properties("PublicKeyRing").GetValue(host))
         Assert.Equal("User::Verified", host.Properties("ResultsVariable").GetValue(host))
+    End Sub
+
+    <Fact>
+    Public Sub AddressParseEditorSavesTheAddressColumnAndTheOutputCase()
+        Dim componentType = GetType(ZENMEFEN.TaskFactory.AddressParseTransform.AddressParseTransform)
+        Dim pipe As New MainPipeClass()
+        Dim upstream = pipe.ComponentMetaDataCollection.New().OutputCollection.New()
+        Dim address = upstream.OutputColumnCollection.New()
+        address.Name = "FullAddress"
+        address.SetDataTypeProperties(Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_WSTR, 200, 0, 0, 0)
+        Dim component = pipe.ComponentMetaDataCollection.New()
+        component.ComponentClassID = componentType.AssemblyQualifiedName
+        component.Instantiate().ProvideComponentProperties()
+        pipe.PathCollection.New().AttachPathAndPropagateNotifications(upstream, component.InputCollection(0))
+        Dim editor = EditorFor(componentType)
+        editor.Initialize(component, Nothing)
+        Dim messages As String = Nothing
+
+        Dim saved = RunEditor(editor,
+            Sub(form)
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "ColumnsSourceComboBox").EditValue = "SingleColumn"
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "Address1SourceComboBox").EditValue = "FullAddress"
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "OutputCaseComboBox").EditValue = "UpperCase"
+                Find(Of DevExpress.XtraEditors.SimpleButton)(form, "SaveButton").PerformClick()
+            End Sub, messages)
+
+        Assert.True(saved, messages)
+        Assert.Equal("FullAddress", component.CustomPropertyCollection("Address1Source").Value)
+        Assert.Equal(ZENMEFEN.TaskFactory.Enums.AddressParseCaseOutput.UpperCase, component.CustomPropertyCollection("OutputCase").Value)
+        ' The transform validates only once every upstream column is an input and the output list is recorded.
+        Assert.Equal("FullAddress", component.InputCollection(0).InputColumnCollection(0).Name)
+        Assert.NotNull(component.CustomPropertyCollection("OutputColumns").Value)
+    End Sub
+
+    <Fact>
+    Public Sub AdvancedEmailEditorSavesTheRecipientAndTheSmtpConnectionAndKeepsTheSubject()
+        Dim package As New Package()
+        Dim mail = package.Connections.Add("EmailConnectionManager")
+        mail.Name = "Mail"
+        DirectCast(mail.InnerObject, ZENMEFEN.TaskFactory.EmailConnectionManager.EmailConnectionManager).MailAccountType = ZENMEFEN.TaskFactory.Enums.MailAccountTypeEnum.SMTP__For_Sending_Emails
+        Dim host = DirectCast(package.Executables.Add(GetType(ZENMEFEN.TaskFactory.AdvancedEmailTask.AdvancedEmailTask).AssemblyQualifiedName), TaskHost)
+        host.Properties("Subject").SetValue(host, "Report")
+        Dim editor As New ZENMEFEN.TaskFactory.AdvancedEmailTask.UI.AdvancedEmailUI()
+        editor.Initialize(host, New Services(package))
+        Dim messages As String = Nothing
+
+        Dim saved = RunForm(DirectCast(editor.GetView(), Form),
+            Sub(form)
+                Find(Of DevExpress.XtraEditors.TextEdit)(form, "SendToTextbox").Text = "ann@example.org"
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "EmailConnectionManagerComboBox").SelectedItem = "Mail"
+                Find(Of DevExpress.XtraEditors.SimpleButton)(form, "OKButton").PerformClick()
+            End Sub, messages)
+
+        Assert.True(saved, messages)
+        Assert.Equal("ann@example.org", host.Properties("SendTo").GetValue(host))
+        Assert.Equal("Mail", host.Properties("MailConnection").GetValue(host))
+        Assert.Equal("Report", host.Properties("Subject").GetValue(host))
+    End Sub
+
+    <Fact>
+    Public Sub SftpConnectionEditorShowsThePasswordBoxWhileByPasswordIsChecked()
+        Dim package As New Package()
+        Dim manager = package.Connections.Add(GetType(ZENMEFEN.TaskFactory.SFTPConnectionManager.SFTPConnectionManager).AssemblyQualifiedName)
+        ' A connection type that offers key files too, so that By Password is the saved choice and not forced.
+        manager.Properties("ConnectionType").SetValue(manager, ZENMEFEN.TaskFactory.Enums.ConnectionTypeEnum.SFTP__SSH_FTP_LEGACY)
+        manager.Properties("AuthenticationMode").SetValue(manager, ZENMEFEN.TaskFactory.Enums.SFTPAuthenticationMode.ByPassword)
+        manager.Properties("Host").SetValue(manager, "127.0.0.1")
+        Dim editor As New ZENMEFEN.TaskFactory.SFTPConnectionManager.UI.SFTPConnectionManagerUI()
+        editor.Initialize(manager, New Services(package))
+        Dim messages As String = Nothing
+        Dim shown As New Dictionary(Of String, Boolean)
+        Dim checkedIndex As Integer = -2
+
+        Run(Function() editor.[New](Nothing, package.Connections, Nothing),
+            Sub(form)
+                For Each name In {"PasswordTextbox", "PrivateKeyTextbox", "PassphraseTextbox"}
+                    shown(name) = Find(Of Control)(form, name).Visible
+                Next
+                checkedIndex = Find(Of DevExpress.XtraEditors.RadioGroup)(form, "AuthenticationModeRadio").SelectedIndex
+                form.Close()
+            End Sub, messages, GetType(ZENMEFEN.TaskFactory.SFTPConnectionManager.UI.SFTPConnectionManagerForm))
+
+        Assert.Equal(0, checkedIndex)
+        Assert.True(shown("PasswordTextbox"), messages)
+        Assert.False(shown("PrivateKeyTextbox"))
+        Assert.False(shown("PassphraseTextbox"))
     End Sub
 
 End Class
