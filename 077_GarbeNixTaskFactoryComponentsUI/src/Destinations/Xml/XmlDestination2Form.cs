@@ -41,23 +41,23 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Xml
             LoadEnumIntoComboBox(GuidSortAlgorithmComboBox, typeof(GuidColumnComparer.GuidSortAlgorithm));
             LoadEnumIntoComboBox(NewLineHandlingComboBox, typeof(XmlNewLineHandling));
 
-            LoadInputColumns();
+            LoadInputColumns(InputColumnsListBox, _metaData);
             LoadCustomProperties();
         }
 
         /// <summary>Lists each input's columns as the XSD maps them: "#" and the lineage ID, then the column.</summary>
-        private void LoadInputColumns()
+        internal static void LoadInputColumns(ListBoxControl listBox, IDTSComponentMetaData100 metaData)
         {
-            foreach (IDTSInput100 input in _metaData.InputCollection)
+            foreach (IDTSInput100 input in metaData.InputCollection)
             {
                 foreach (IDTSVirtualInputColumn100 column in input.GetVirtualInput().VirtualInputColumnCollection)
                 {
-                    InputColumnsListBox.Items.Add(string.Format("#{0} {1}.{2}", column.LineageID, input.Name, column.Name));
+                    listBox.Items.Add(string.Format("#{0} {1}.{2}", column.LineageID, input.Name, column.Name));
                 }
             }
         }
 
-        private static void LoadEnumIntoComboBox(ComboBoxEdit comboBox, Type enumType)
+        internal static void LoadEnumIntoComboBox(ComboBoxEdit comboBox, Type enumType)
         {
             comboBox.Properties.TextEditStyle = TextEditStyles.DisableTextEditor;
             comboBox.Properties.Items.AddRange(Enum.GetValues(enumType));
@@ -65,9 +65,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Xml
         }
 
         /// <summary>Enum properties may hold the enum or its number (as from a saved package).</summary>
-        private object EnumValue(ComboBoxEdit comboBox, string propertyName)
+        internal static object EnumValue(ComboBoxEdit comboBox, IDTSComponentMetaData100 metaData, string propertyName)
         {
-            return Enum.ToObject((Type)comboBox.Tag, Convert.ToInt32(_metaData.CustomPropertyCollection[propertyName].Value));
+            return Enum.ToObject((Type)comboBox.Tag, Convert.ToInt32(metaData.CustomPropertyCollection[propertyName].Value));
         }
 
         private void LoadCustomProperties()
@@ -77,9 +77,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Xml
             LoadFileConnectionManagers(ConnectionComboBox, _connections, connectionManager != null ? connectionManager.Name : string.Empty, false);
 
             XsdMemoEdit.Text = Convert.ToString(_metaData.CustomPropertyCollection["XSD"].Value);
-            OutputEncodingComboBox.SelectedItem = EnumValue(OutputEncodingComboBox, "Output Encoding");
-            GuidSortAlgorithmComboBox.SelectedItem = EnumValue(GuidSortAlgorithmComboBox, "Guid Sort Algorithm");
-            NewLineHandlingComboBox.SelectedItem = EnumValue(NewLineHandlingComboBox, "New Line Handling");
+            OutputEncodingComboBox.SelectedItem = EnumValue(OutputEncodingComboBox, _metaData, "Output Encoding");
+            GuidSortAlgorithmComboBox.SelectedItem = EnumValue(GuidSortAlgorithmComboBox, _metaData, "Guid Sort Algorithm");
+            NewLineHandlingComboBox.SelectedItem = EnumValue(NewLineHandlingComboBox, _metaData, "New Line Handling");
             PrettyFormattingCheckEdit.Checked = Convert.ToBoolean(_metaData.CustomPropertyCollection["Use Pretty Formatting"].Value);
             CheckCharactersCheckEdit.Checked = Convert.ToBoolean(_metaData.CustomPropertyCollection["Check Characters"].Value);
             OmitXmlDeclarationCheckEdit.Checked = Convert.ToBoolean(_metaData.CustomPropertyCollection["Omit Xml Declaration"].Value);
@@ -142,7 +142,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Xml
                 _metaData.CustomPropertyCollection["Omit Xml Declaration"].Value = OmitXmlDeclarationCheckEdit.Checked;
                 _metaData.CustomPropertyCollection["New Line On Attributes"].Value = NewLineOnAttributesCheckEdit.Checked;
 
-                SetMappedColumnsAsInputs(XsdMemoEdit.Text);
+                SetMappedColumnsAsInputs(_metaData, _designTimeComponent, XsdMemoEdit.Text);
 
                 DialogResult = DialogResult.OK;
                 Close();
@@ -157,10 +157,10 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Xml
         /// The columns the XSD maps ("#" and the lineage ID, as the writer reads them) become read-only
         /// columns of the input that has them; the inputs' other columns are dropped.
         /// </summary>
-        private void SetMappedColumnsAsInputs(string xsd)
+        internal static void SetMappedColumnsAsInputs(IDTSComponentMetaData100 metaData, CManagedComponentWrapper designTimeComponent, string xsd)
         {
             var mapped = Regex.Matches(xsd, "#([0-9]+)").Cast<Match>().Select(m => Convert.ToInt32(m.Groups[1].Value)).ToList();
-            foreach (IDTSInput100 input in _metaData.InputCollection)
+            foreach (IDTSInput100 input in metaData.InputCollection)
             {
                 var virtualInput = input.GetVirtualInput();
                 var inputLineageIds = input.InputColumnCollection.Cast<IDTSInputColumn100>().Select(c => c.LineageID).ToList();
@@ -169,7 +169,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Xml
                     bool isMapped = mapped.Contains(column.LineageID);
                     if (isMapped != inputLineageIds.Contains(column.LineageID))
                     {
-                        _designTimeComponent.SetUsageType(input.ID, virtualInput, column.LineageID, isMapped ? DTSUsageType.UT_READONLY : DTSUsageType.UT_IGNORED);
+                        designTimeComponent.SetUsageType(input.ID, virtualInput, column.LineageID, isMapped ? DTSUsageType.UT_READONLY : DTSUsageType.UT_IGNORED);
                     }
                 }
             }

@@ -2,15 +2,13 @@
 
 using System;
 using System.Linq;
-using System.Text.RegularExpressions;
 using System.Windows.Forms;
-using DevExpress.XtraEditors;
-using DevExpress.XtraEditors.Controls;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime;
 
 using GarbeNix.TaskFactory.Components.Destinations.Xml;
 using GarbeNix.TaskFactory.Components.Transforms.Xml;
+using GarbeNix.TaskFactory.Components.UI.Destinations.Xml;
 
 #endregion
 
@@ -33,44 +31,19 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.Xml
             _metaData = metaData;
             _designTimeComponent = _metaData.Instantiate();
 
-            LoadEnumIntoComboBox(OutputEncodingComboBox, typeof(XmlTransform.OutputEncoding));
-            LoadEnumIntoComboBox(NewLineHandlingComboBox, typeof(XmlNewLineHandling));
+            XmlDestination2Form.LoadEnumIntoComboBox(OutputEncodingComboBox, typeof(XmlTransform.OutputEncoding));
+            XmlDestination2Form.LoadEnumIntoComboBox(NewLineHandlingComboBox, typeof(XmlNewLineHandling));
 
-            LoadInputColumns();
+            XmlDestination2Form.LoadInputColumns(InputColumnsListBox, _metaData);
             LoadCustomProperties();
-        }
-
-        /// <summary>Lists each input's columns as the XSD maps them: "#" and the lineage ID, then the column.</summary>
-        private void LoadInputColumns()
-        {
-            foreach (IDTSInput100 input in _metaData.InputCollection)
-            {
-                foreach (IDTSVirtualInputColumn100 column in input.GetVirtualInput().VirtualInputColumnCollection)
-                {
-                    InputColumnsListBox.Items.Add(string.Format("#{0} {1}.{2}", column.LineageID, input.Name, column.Name));
-                }
-            }
-        }
-
-        private static void LoadEnumIntoComboBox(ComboBoxEdit comboBox, Type enumType)
-        {
-            comboBox.Properties.TextEditStyle = TextEditStyles.DisableTextEditor;
-            comboBox.Properties.Items.AddRange(Enum.GetValues(enumType));
-            comboBox.Tag = enumType;
-        }
-
-        /// <summary>Enum properties may hold the enum or its number (as from a saved package).</summary>
-        private object EnumValue(ComboBoxEdit comboBox, string propertyName)
-        {
-            return Enum.ToObject((Type)comboBox.Tag, Convert.ToInt32(_metaData.CustomPropertyCollection[propertyName].Value));
         }
 
         private void LoadCustomProperties()
         {
             RootElementTextEdit.Text = Convert.ToString(_metaData.CustomPropertyCollection["RootElementName"].Value);
             XsdMemoEdit.Text = Convert.ToString(_metaData.CustomPropertyCollection["XSD"].Value);
-            OutputEncodingComboBox.SelectedItem = EnumValue(OutputEncodingComboBox, "Output Encoding");
-            NewLineHandlingComboBox.SelectedItem = EnumValue(NewLineHandlingComboBox, "New Line Handling");
+            OutputEncodingComboBox.SelectedItem = XmlDestination2Form.EnumValue(OutputEncodingComboBox, _metaData, "Output Encoding");
+            NewLineHandlingComboBox.SelectedItem = XmlDestination2Form.EnumValue(NewLineHandlingComboBox, _metaData, "New Line Handling");
             PrettyFormattingCheckEdit.Checked = Convert.ToBoolean(_metaData.CustomPropertyCollection["Use Pretty Formatting"].Value);
             CheckCharactersCheckEdit.Checked = Convert.ToBoolean(_metaData.CustomPropertyCollection["Check Characters"].Value);
             OmitXmlDeclarationCheckEdit.Checked = Convert.ToBoolean(_metaData.CustomPropertyCollection["Omit Xml Declaration"].Value);
@@ -102,7 +75,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.Xml
                 _metaData.CustomPropertyCollection["Use Variable For Temporary File Location"].Value = UseVariableCheckEdit.Checked;
                 _metaData.CustomPropertyCollection["Temporary File Location"].Value = TemporaryFileLocationTextEdit.Text;
 
-                SetMappedColumnsAsInputs(XsdMemoEdit.Text);
+                XmlDestination2Form.SetMappedColumnsAsInputs(_metaData, _designTimeComponent, XsdMemoEdit.Text);
 
                 DialogResult = DialogResult.OK;
                 Close();
@@ -110,28 +83,6 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.Xml
             catch (Exception ex)
             {
                 MessageBox.Show(ex.ToString());
-            }
-        }
-
-        /// <summary>
-        /// The columns the XSD maps ("#" and the lineage ID, as the writer reads them) become read-only
-        /// columns of the input that has them; the inputs' other columns are dropped.
-        /// </summary>
-        private void SetMappedColumnsAsInputs(string xsd)
-        {
-            var mapped = Regex.Matches(xsd, "#([0-9]+)").Cast<Match>().Select(m => Convert.ToInt32(m.Groups[1].Value)).ToList();
-            foreach (IDTSInput100 input in _metaData.InputCollection)
-            {
-                var virtualInput = input.GetVirtualInput();
-                var inputLineageIds = input.InputColumnCollection.Cast<IDTSInputColumn100>().Select(c => c.LineageID).ToList();
-                foreach (IDTSVirtualInputColumn100 column in virtualInput.VirtualInputColumnCollection)
-                {
-                    bool isMapped = mapped.Contains(column.LineageID);
-                    if (isMapped != inputLineageIds.Contains(column.LineageID))
-                    {
-                        _designTimeComponent.SetUsageType(input.ID, virtualInput, column.LineageID, isMapped ? DTSUsageType.UT_READONLY : DTSUsageType.UT_IGNORED);
-                    }
-                }
             }
         }
 
