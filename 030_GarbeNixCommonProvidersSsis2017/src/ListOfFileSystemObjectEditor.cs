@@ -33,8 +33,8 @@ namespace GarbeNix.Common.Providers.Ssis2017
         {
             if (value == null) throw new ArgumentNullException("value");
 
-            // The root element is named Objects; Deserialize reads only its direct
-            // FileSystemObject children, so these two methods must stay in step.
+            // The root element is named Objects; Deserialize reads each of its direct
+            // children as one item, whatever name ConvertToXElement gives it.
             XElement xml = new XElement("Objects");
             foreach (var item in value)
             {
@@ -51,9 +51,9 @@ namespace GarbeNix.Common.Providers.Ssis2017
         /// <returns>A new instance of <see cref="IList{FileSystemObject}" /> with all serialized settings applied.</returns>
         public IList<FileSystemObject> Deserialize(string value)
         {
-            // Throws on a null string or on malformed XML. A root with no FileSystemObject
-            // children gives an empty list.
-            return XElement.Parse(value).Elements("FileSystemObject").Select(x => FileSystemObject.ConvertFromXElement(x)).ToList();
+            // Throws on a null string or on malformed XML. A root with no children gives an
+            // empty list.
+            return XElement.Parse(value).Elements().Select(x => FileSystemObject.ConvertFromXElement(x)).ToList();
         }
 
         /// <summary>

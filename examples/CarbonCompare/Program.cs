@@ -4,29 +4,34 @@ using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.UI;
 using GarbeNix.CarbonFramework.UI.ViewModel;
 using GarbeNix.Common.Helper;
+using GarbeNix.UI.Activities;
 
 namespace CarbonCompare
 {
     /// <summary>
     /// The comparison program. A results file given on the command line (one that "Save results…" wrote) opens as it
     /// was saved; otherwise the NewCompareScenario wizard asks for a new comparison. The wizard is WinForms and opens
-    /// before any WPF type is loaded; the comparison window that follows is WPF.
+    /// before any WPF type is loaded; the comparison window that follows is WPF. The program's one ActivityManager
+    /// runs the activities that the window starts (documentation generation).
     /// </summary>
     public static class Program
     {
         [STAThread]
         public static void Main(string[] args)
         {
-            if (args.Length > 0)
+            using (new ActivityManager())
             {
-                OpenResults(args[0]);
-                return;
-            }
+                if (args.Length > 0)
+                {
+                    OpenResults(args[0]);
+                    return;
+                }
 
-            var manifest = AskForComparison();
-            if (manifest != null)
-            {
-                Compare(manifest);
+                var manifest = AskForComparison();
+                if (manifest != null)
+                {
+                    Compare(manifest);
+                }
             }
         }
 

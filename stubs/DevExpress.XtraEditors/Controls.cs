@@ -105,6 +105,9 @@ namespace DevExpress.XtraEditors
 
         public override Size GetPreferredSize(Size proposedSize)
         {
+            // A label of a disposed form, or one that finalizers lay out at shutdown, may have lost its font: it keeps its size.
+            var form = FindForm();
+            if (IsDisposed || Disposing || Environment.HasShutdownStarted || (form != null && (form.IsDisposed || form.Disposing))) return Size;
             var text = TextRenderer.MeasureText(string.IsNullOrEmpty(Text) ? " " : Text, Font, new Size(int.MaxValue, int.MaxValue), TextFlags);
             if (string.IsNullOrEmpty(Text)) text.Width = 0;
             int border = 2 * BorderWidth;

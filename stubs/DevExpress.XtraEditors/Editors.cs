@@ -85,6 +85,16 @@ namespace DevExpress.XtraEditors
             for (int i = 0; i < parts.Length; i++) { Controls.Add(parts[i]); Controls.SetChildIndex(parts[i], i); }
         }
 
+        /// <summary>
+        /// Mono's multiline TextBox takes back the height last set on it when its handle is created, so the memo docks it
+        /// again once its controls are created.
+        /// </summary>
+        protected override void OnCreateControl()
+        {
+            base.OnCreateControl();
+            PerformLayout();
+        }
+
         public override string EditorTypeName => "MemoEdit";
         public new RepositoryItemMemoEdit Properties => (RepositoryItemMemoEdit)base.Properties;
         protected override Control CreateInnerControl() => new TextBoxMaskBox { Multiline = true, AcceptsReturn = true, ScrollBars = ScrollBars.Vertical, WordWrap = true };
@@ -744,11 +754,21 @@ namespace DevExpress.XtraEditors
                 int index = i;
                 var rb = new RadioButton { Text = item.Description, Enabled = item.Enabled && !p.ReadOnly, Dock = DockStyle.Fill, AutoSize = false };
                 rb.CheckedChanged += (s, e) => { if (rb.Checked && !IsSyncing) ChangeEditValue(p.Items[index].Value, false); };
+                item.EnabledChanged -= OnItemEnabledChanged;
+                item.EnabledChanged += OnItemEnabledChanged;
                 _buttons.Add(rb);
                 _panel.Controls.Add(rb, i % columns, i / columns);
             }
             _panel.ResumeLayout();
             UpdateInnerControl(EditValue);
+        }
+
+        /// <summary>An item's Enabled reaches its button at once.</summary>
+        private void OnItemEnabledChanged(object sender, EventArgs e)
+        {
+            var item = (RadioGroupItem)sender;
+            int i = Properties.Items.IndexOf(item);
+            if (i >= 0 && i < _buttons.Count) _buttons[i].Enabled = item.Enabled && !Properties.ReadOnly;
         }
 
         protected override void UpdateInnerControl(object value)

@@ -180,7 +180,13 @@ namespace DevExpress.XtraEditors.Controls
         public RadioGroupItem(object value, string description, bool enabled) : this(value, description) { Enabled = enabled; }
         public object Value { get; set; }
         public string Description { get; set; }
-        public bool Enabled { get; set; } = true;
+        private bool _enabled = true;
+        internal event EventHandler EnabledChanged;
+        public bool Enabled
+        {
+            get => _enabled;
+            set { if (_enabled != value) { _enabled = value; EnabledChanged?.Invoke(this, EventArgs.Empty); } }
+        }
         public object Tag { get; set; }
         public override string ToString() => Description;
     }

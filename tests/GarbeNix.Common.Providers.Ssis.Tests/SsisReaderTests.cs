@@ -100,5 +100,18 @@ namespace GarbeNix.Common.Providers.Ssis.Tests
                 File.Delete(ispac);
             }
         }
+
+        [Fact]
+        public void SavedPackageListComesBackThroughItsEditor()
+        {
+            // A comparison manifest keeps each side's packages as the editor's Serialize text.
+            var editor = new ListOfFileSystemObjectEditor();
+            var text = editor.Serialize(new[] { FileObject(DataFile("Orders.dtsx")), FileObject(DataFile("Invoices2012.dtsx")) });
+
+            var packages = editor.Deserialize(text);
+
+            Assert.Equal(new[] { "Orders.dtsx", "Invoices2012.dtsx" }, packages.Select(x => x.Name));
+            Assert.Equal(new[] { DataFile("Orders.dtsx"), DataFile("Invoices2012.dtsx") }, packages.Select(x => x.FullPath));
+        }
     }
 }

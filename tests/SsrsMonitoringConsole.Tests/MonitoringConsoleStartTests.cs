@@ -11,8 +11,8 @@ namespace SsrsMonitoringConsole.Tests
 {
     /// <summary>
     /// The console's start under Mono, which has no WPF: App and MainWindow don't load, so the test makes what
-    /// they make, in their order (App loads the profile; the window's XAML creates the tab view models, its
-    /// code-behind the MainWindowViewModel, whose LoadedCommand runs when the window loads).
+    /// they make, in their order (App loads the profile; each tab view's XAML creates its own view model, the
+    /// window's code-behind the MainWindowViewModel, whose LoadedCommand runs when the window loads).
     /// </summary>
     public class MonitoringConsoleStartTests
     {
