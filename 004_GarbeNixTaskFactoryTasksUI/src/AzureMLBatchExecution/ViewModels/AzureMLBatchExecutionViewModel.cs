@@ -183,8 +183,8 @@ namespace GarbeNix.TaskFactory.Tasks.UI.AzureMLBatchExecution.ViewModels
                     return;
                 }
                 _taskHost.Properties["BaseWebServiceUrl"].SetValue(_taskHost, _baseWebServiceUrl);
-                // Validate has rejected a null selection, but a placeholder entry passes and
-                // stores its empty ID.
+                // Validate has rejected a null selection and the placeholder entries, so a
+                // non-empty ID is stored.
                 _taskHost.Properties["ConnectionManagerId"].SetValue(_taskHost, SelectedConnectionManager.ID);
                 _taskHost.Properties["InputFile"].SetValue(_taskHost, _inputFile);
                 _taskHost.Properties["JobTimeout"].SetValue(_taskHost, _jobTimeout);
@@ -213,7 +213,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI.AzureMLBatchExecution.ViewModels
         {
             var errors = string.Empty;
 
-            if (SelectedConnectionManager == null)
+            if (SelectedConnectionManager == null || string.IsNullOrEmpty(SelectedConnectionManager.ID))
             {
                 errors += "A connection manager must be selected.\n";
             }
