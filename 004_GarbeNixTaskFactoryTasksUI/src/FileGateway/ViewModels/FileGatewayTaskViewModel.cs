@@ -74,7 +74,8 @@ namespace GarbeNix.TaskFactory.Tasks.UI.FileGateway.ViewModels
             foreach (ColumnDefinition item in Columns)
             {
 
-                item.PropertyChanged += (sender, args) => { OnColumnsChanged(); };
+                item.PropertyChanged -= OnColumnPropertyChanged;
+                item.PropertyChanged += OnColumnPropertyChanged;
             }
 
 
@@ -82,6 +83,11 @@ namespace GarbeNix.TaskFactory.Tasks.UI.FileGateway.ViewModels
             {
                 ColumnsChanged();
             }
+        }
+
+        private void OnColumnPropertyChanged(object sender, PropertyChangedEventArgs args)
+        {
+            OnColumnsChanged();
         }
 
         #region load properties
