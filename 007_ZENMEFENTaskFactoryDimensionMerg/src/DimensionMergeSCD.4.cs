@@ -77,18 +77,17 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                         // step 2, check for a non-null effective date vs. a null effective date; because the null effective date sorts to first, just need to check the first non-null row with it
                         if (nullEffectiveDateRow != null && kvp.Count > 0)
                         {
-                            // This is a direct cast, unlike the effective-date read above, so an
-                            // expiry value held as DateTimeOffset would throw here and be reported
-                            // through ProcessException.
-                            DateTime? nullEffectiveDateExpiryDate = (DateTime?)nullEffectiveDateRow[_runtimeInputColumnScd2ExpiryDate.ExistingDimensionBufferIndex];
+                            // The expiry is normalised like the effective-date read above, so a
+                            // DateTimeOffset value is converted as in step 1.
+                            DateTime? nullEffectiveDateExpiryDate = GetDateTimeOrConvertDateTimeOffset(nullEffectiveDateRow[_runtimeInputColumnScd2ExpiryDate.ExistingDimensionBufferIndex]);
                             // kvp keeps its rows in ascending effective date order, so Values[0]
                             // is the earliest dated version. Only that version can follow the
                             // undated one, so one comparison is enough.
                             object[] nextNonNullExpiryDateRow = kvp.Values[0]; // notice no loop here
 
-                            // The cast to non-nullable DateTime is safe in practice, because only
-                            // rows whose effective date converted to a value were added to kvp.
-                            DateTime? nextNonNullExpiryDateRowScd2EffectiveDate = (DateTime)nextNonNullExpiryDateRow[_runtimeInputColumnScd2EffectiveDate.ExistingDimensionBufferIndex];
+                            // The normalised key is used, because only rows whose effective date
+                            // converted to a value were added to kvp.
+                            DateTime? nextNonNullExpiryDateRowScd2EffectiveDate = kvp.Keys[0];
 
                             // The undated row counts as valid from the start of time. A null
                             // expiry on it is left unchecked here, so only an expiry on or after
@@ -110,10 +109,10 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                             object[] thisExpiryDateRow = kvp.Values[i];
                             object[] nextNonNullEffectiveDateRow = kvp.Values[i + 1];
 
-                            // As in step 2, both values are cast straight to DateTime?. A
-                            // DateTimeOffset value here would throw and end in the catch below.
-                            DateTime? thisRowExpiryDateObj = (DateTime?)thisExpiryDateRow[_runtimeInputColumnScd2ExpiryDate.ExistingDimensionBufferIndex];
-                            DateTime? nextRowEffectiveDateObj = (DateTime?)nextNonNullEffectiveDateRow[_runtimeInputColumnScd2EffectiveDate.ExistingDimensionBufferIndex];
+                            // Both values are normalised to DateTime?, so DateTimeOffset values
+                            // are converted as in step 1.
+                            DateTime? thisRowExpiryDateObj = GetDateTimeOrConvertDateTimeOffset(thisExpiryDateRow[_runtimeInputColumnScd2ExpiryDate.ExistingDimensionBufferIndex]);
+                            DateTime? nextRowEffectiveDateObj = GetDateTimeOrConvertDateTimeOffset(nextNonNullEffectiveDateRow[_runtimeInputColumnScd2EffectiveDate.ExistingDimensionBufferIndex]);
 
                             // check for bad row data
                             if (thisRowExpiryDateObj == null)
