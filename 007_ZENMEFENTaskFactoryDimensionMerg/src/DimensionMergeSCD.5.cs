@@ -140,6 +140,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                                         // Row didn't have a surrogate key, and we have been told to send such rows to Invalid input.
                                         if (Debugger.IsAttached) { Debugger.Break(); }
                                         ProcessCache_SendOtherInputToInvalidInput(key, inputType, otherInputRow, "Surrogate Key not supplied");
+                                        return;
                                     }
                                 }
                             }
