@@ -380,7 +380,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                             _validationWarningsOrErrors.Add(new WarningOrError(true, SCDColumnType.SCD2EffectiveDate.Name + " is not a date type."));
                             ValidationStatusSet(DTSValidationStatus.VS_ISBROKEN);
                         }
-                        else if (ivicScd2EffectiveDateColumn != null && scd2ExpiryDateColumn != null && DataTypeComparer.CompareDataTypes(ivicScd2EffectiveDateColumn, ivicScd2ExpiryDateColumn, DataTypeComparer.CompareDataTypesStrictness.Strict, ref dataTypeComparerSummary) != 0)
+                        else if (ivicScd2EffectiveDateColumn != null && scd2ExpiryDateColumn != null && ivicScd2ExpiryDateColumn != null && DataTypeComparer.CompareDataTypes(ivicScd2EffectiveDateColumn, ivicScd2ExpiryDateColumn, DataTypeComparer.CompareDataTypesStrictness.Strict, ref dataTypeComparerSummary) != 0)
                         {
                             _validationWarningsOrErrors.Add(new WarningOrError(true, SCDColumnType.SCD2EffectiveDate.Name + " column " + scd2EffectiveDateColumn.ExistingDimensionColumnName + " and " + SCDColumnType.SCD2ExpiryDate.Name + " column " + scd2ExpiryDateColumn.ExistingDimensionColumnName + " are different data types: " + dataTypeComparerSummary));
                             ValidationStatusSet(DTSValidationStatus.VS_ISBROKEN);
