@@ -880,7 +880,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
 
                 // Auditing Output
                 mapping = SSISUtility.CustomProperty.Load(_componentMetaData, PROPNAME_LINEAGE_AUDIT_OUT, "", ref somethingNotFound);
-                _outputColumnDefinitionList_Audit = UpgradeOutputDefinitions(mapping, SCDColumnTypeGroup.Used, OutputColumnDefinitionList.ActionIfNotAttachedType.NoAction);
+                _outputColumnDefinitionList_Audit = UpgradeOutputDefinitions(mapping, SCDColumnTypeGroup.Auditing, OutputColumnDefinitionList.ActionIfNotAttachedType.NoAction);
 
                 // Statistics Output
                 mapping = SSISUtility.CustomProperty.Load(_componentMetaData, PROPNAME_LINEAGE_STATISTICS_OUT, "", ref somethingNotFound);
