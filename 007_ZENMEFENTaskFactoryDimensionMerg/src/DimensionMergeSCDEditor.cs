@@ -219,8 +219,8 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
     #region Event handlers
     void DimensionMergeSCDEditor_Load(object sender, EventArgs e)
     {
-      // Any failure during loading is swallowed. The finally block still hides the loading
-      // indicator, but the later steps, such as starting the validation thread, may not have run.
+      // Any failure during loading is reported. The finally block still hides the loading
+      // indicator, and the catch block ends loading and starts the validation thread if needed.
       try
       {
         BaseForm.ShowLoading("DevExpress.XtraGrid", string.Empty);
@@ -271,8 +271,17 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
         IconPictureBox.Image = (Image)global::ZENMEFEN.TaskFactory.DimensionMerge.Properties.Resources.ResourceManager.GetObject("SCDMergeTransform_small");
 
       }
-      catch
+      catch (Exception ex)
       {
+        _loading = false;
+        if (_validationThread == null)
+        {
+          _validationThread = new ValidationThread(_configurationBeingEdited, _variables);
+          _validationThread.StartThread();
+          _validationThread.ValidateAsynchronously();
+          tmrValidate.Enabled = true;
+        }
+        MessageBox.Show("Error: " + ex.Message, "DimensionMergeSCD - Error", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1);
       }
       finally
       {
@@ -284,8 +293,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
     void DimensionMergeSCDEditor_FormClosing(object sender, FormClosingEventArgs e)
     {
       tmrValidate.Enabled = false;
-      // This assumes Load got as far as creating _validationThread. If Load failed before that
-      // point, _validationThread is null here.
+      // Load creates _validationThread, in its catch block too when a loading step failed.
       _validationThread.StopThread();
     }
 
