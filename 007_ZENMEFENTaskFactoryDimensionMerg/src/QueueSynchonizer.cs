@@ -508,7 +508,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
             {
                 var result = new StringBuilder(100);
 
-                foreach (var prop in typeof(TQueueValue).GetProperties())
+                foreach (var prop in typeof(TQueueValue).GetProperties().Where(p => p.GetIndexParameters().Length == 0))
                 {
                     result.AppendFormat("{0}={1}.", prop.Name, prop.GetValue(value, null));
                 }
