@@ -452,9 +452,20 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.AzureML.ViewModels
             SaveConnectionManager(SelectedConnectionManager.Connection, "AZURESTORAGECONNECTION", _metaData);
             // Connections are acquired before ReinitializeMetaData and released afterwards; null
             // passes no transaction.
-            _designTimeComponent.AcquireConnections(null);
-            _designTimeComponent.ReinitializeMetaData();
-            _designTimeComponent.ReleaseConnections();
+            try
+            {
+                _designTimeComponent.AcquireConnections(null);
+                _designTimeComponent.ReinitializeMetaData();
+            }
+            catch (Exception ex)
+            {
+                _dialogService.ShowErrorMessage(ex.Message, "Error Occurred");
+                return;
+            }
+            finally
+            {
+                _designTimeComponent.ReleaseConnections();
+            }
             var cols = CreateColumnMappingsFromMetadata(_metaData);
             // The list is replaced through the setter so the grid rebinds. Earlier checkbox
             // choices are lost.
