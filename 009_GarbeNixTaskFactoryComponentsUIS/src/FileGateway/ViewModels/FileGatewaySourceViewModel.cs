@@ -337,12 +337,15 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels {
         /// </summary>
         public void ChooseFile(string currentPath) {
             string file = ChooseFilePath(currentPath);
+            if (file == null) {
+                return;
+            }
             FilePath = file;
             SetupInitialColumns(file);
         }
 
         /// <summary>
-        /// If the dialog is cancelled, the current path is returned unchanged. The dialog opens in
+        /// If the dialog is cancelled, null is returned and nothing changes. The dialog opens in
         /// the current file's folder, or in the Personal folder when no path has been set yet.
         /// </summary>
         private string ChooseFilePath(string currentPath, bool checkIfFileExists = true) {
@@ -352,7 +355,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels {
             }
             string file = _dialogService.OpenFileDialog(GetFileDialogFilter(), defaultPath, checkIfFileExists);
             if (string.IsNullOrEmpty(file)) {
-                return currentPath;
+                return null;
             }
 
             return file;
@@ -367,9 +370,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels {
         }
 
         /// <summary>
-        /// Existing columns are cleared only once the file is confirmed to exist, and they are not
-        /// added to _deletedColumns. Their metadata is still cleaned up on save by the
-        /// unlink-and-relink in SaveOutputColumns. Each header becomes a DT_WSTR column of length
+        /// Existing columns are cleared only once the file is confirmed to exist, and they are
+        /// added to _deletedColumns so that their metadata is removed on save by
+        /// RemoveDeletedColumns. Each header becomes a DT_WSTR column of length
         /// 50. Carriage returns are stripped so that CRLF line endings do not leak into the last
         /// header name.
         /// </summary>
@@ -378,6 +381,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels {
                 if (!File.Exists(file)) {
                     return;
                 }
+                _deletedColumns.AddRange(Columns);
                 Columns.Clear();
                 using (IFileReader reader = FileGatewayFactory.GetFileReader(FileType, FilePath, FileFormatSettings)) {
                     foreach (string columnHeackName in reader.GetColumnHeaderNames) {
