@@ -136,7 +136,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Hadoop.ViewModels
 
             // This runs even when earlier checks failed, so the format settings' messages are
             // appended to the same report.
-            validationErrors += SettingsViewModel.Validate();
+            if (SettingsViewModel != null)
+                validationErrors += SettingsViewModel.Validate();
 
             return validationErrors;
         }
@@ -158,8 +159,10 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Hadoop.ViewModels
                 // Metadata is written only after validation succeeds, so a failed Save leaves the
                 // component unchanged.
                 _metaData.CustomPropertyCollection["File Name"].Value = FileName;                
+                _metaData.CustomPropertyCollection["File Type"].Value = (int)FileType;
                 SaveConnectionManager(SelectedConnectionManager.Connection, "HADOOPCONNECTION", _metaData);
-                SettingsViewModel.Save();
+                if (SettingsViewModel != null)
+                    SettingsViewModel.Save();
 
                 // Closing is raised only after every write succeeds; an exception shows an error
                 // and keeps the dialog open.
