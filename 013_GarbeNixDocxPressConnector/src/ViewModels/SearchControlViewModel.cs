@@ -498,10 +498,9 @@ namespace GarbeNix.DocxPressConnector.ViewModels
             else
             {
                 SearchPending = false;
-                // When no search is active the index is set to -1. Any request still in flight
-                // then carries an index that cannot match, and its result is ignored. The next
-                // search increments from -1 to 0.
-                _pendingSearchIndex = -1;
+                // When no search is active the index is advanced. Any request still in flight
+                // then carries an index that cannot match, and its result is ignored.
+                ++_pendingSearchIndex;
             }
         }
 
@@ -535,7 +534,7 @@ namespace GarbeNix.DocxPressConnector.ViewModels
             else
             {
                 SearchPending = false;
-                _pendingSearchIndex = -1;
+                ++_pendingSearchIndex;
             }
         }
 
