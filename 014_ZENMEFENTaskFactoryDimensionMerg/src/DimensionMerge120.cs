@@ -402,6 +402,10 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                     _entriesByKey.Add(key, entry);
                     _keysByArrivalOrder.Add(entry.ArrivalOrder, entry.Key);
 
+                    if (_deletedKeysInArrivalOrder.ContainsKey(key))
+                    {
+                        PurgeDeletedKeysInArrivalOrder();
+                    }
                     _keysInArrivalOrder.Add(entry.Key);
                 }
                 catch (Exception ex)
@@ -435,10 +439,9 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                         generatedValue = entry.Value;
                         _entriesByKey.Remove(entry.Key);
                         _keysByArrivalOrder.Remove(entry.ArrivalOrder);
-                        // Hashtable.Add throws on a duplicate, which can only happen here if the
-                        // key was removed, added again and removed again before a purge; that
-                        // surfaces as ApplicationException.
-                        _deletedKeysInArrivalOrder.Add(entry.Key, true);
+                        // Setting by key marks the key as removed even if it is already pending
+                        // a purge.
+                        _deletedKeysInArrivalOrder[entry.Key] = true;
                     }
                     catch (Exception ex)
                     {
