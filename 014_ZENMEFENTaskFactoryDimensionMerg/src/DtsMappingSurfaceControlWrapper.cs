@@ -255,17 +255,22 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
 
         public void RemoveAllMappings()
         {
-            // Connections are removed from the front, one at a time. Each removal is first offered
-            // to BeforeMappingDeleted, and a cancelled removal leaves the count unchanged.
-            while (_controlMappingSurface.Connections.Count > 0)
+            // Connections are removed one at a time. Each removal is first offered to
+            // BeforeMappingDeleted, and a cancelled connection is kept and skipped.
+            int index = 0;
+            while (_controlMappingSurface.Connections.Count > index)
             {
                 BeforeMappingEventArgs args = new BeforeMappingEventArgs(
-                    _firstTableColumns[(string)((SurfaceConnection)_controlMappingSurface.Connections[0]).SourceConnectorObject],
-                    _secondTableColumns[(string)((SurfaceConnection)_controlMappingSurface.Connections[0]).DestinationConnectorObject]);
+                    _firstTableColumns[(string)((SurfaceConnection)_controlMappingSurface.Connections[index]).SourceConnectorObject],
+                    _secondTableColumns[(string)((SurfaceConnection)_controlMappingSurface.Connections[index]).DestinationConnectorObject]);
                 RaiseBeforeMappingDeletedEvent(ref args);
                 if (!args.Cancelled)
                 {
-                    _controlMappingSurface.Connections.RemoveAt(0);
+                    _controlMappingSurface.Connections.RemoveAt(index);
+                }
+                else
+                {
+                    index++;
                 }
             }
         }
@@ -275,7 +280,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
             BeforeMappingEventArgs args = new BeforeMappingEventArgs(
                 _firstTableColumns[firstTableColumnName],
                 _secondTableColumns[secondTableColumnName]);
-            RaiseBeforeMappingDeletedEvent(ref args);
+            RaiseBeforeMappingCreatedEvent(ref args);
             if (!args.Cancelled)
             {
                 _controlMappingSurface.AddConnector(firstTableColumnName, secondTableColumnName);
@@ -454,7 +459,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                 {
                     // DragEventArgs carries screen coordinates. The hit test needs client
                     // coordinates of the grid.
-                    Point location = _controlMappingSurface.FirstMovableGridControl.PointToClient(new Point(e.X, e.Y));
+                    Point location = _controlMappingSurface.FirstMovableGridControl.GridControl.PointToClient(new Point(e.X, e.Y));
                     HitTestInfo hitTest = _controlMappingSurface.FirstMovableGridControl.GridControl.HitTest(location.X, location.Y);
                     if (hitTest.RowIndex >= 0)
                     {
@@ -474,8 +479,8 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                         // if cannot remove source, don't allow deleting of destination requests from event.
                         foreach (DtsSurfaceConnection connection in _controlMappingSurface.Connections)
                         {
-                            if (connection.SourceConnectorControl == _controlMappingSurface.FirstMovableGridControl &&
-                                (string)((SurfaceConnection)connection).SourceConnectorObject == source)
+                            if (connection.DestinationConnectorControl == _controlMappingSurface.SecondMovableGridControl &&
+                                (string)((SurfaceConnection)connection).DestinationConnectorObject == source)
                             {
                                 RaiseBeforeMappingDeletedEvent(ref args);
                                 if (!args.Cancelled)
@@ -495,8 +500,8 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                         {
                             foreach (DtsSurfaceConnection connection in _controlMappingSurface.Connections)
                             {
-                                if (connection.DestinationConnectorControl == _controlMappingSurface.FirstMovableGridControl &&
-                                (string)((SurfaceConnection)connection).DestinationConnectorObject == destination)
+                                if (connection.SourceConnectorControl == _controlMappingSurface.FirstMovableGridControl &&
+                                (string)((SurfaceConnection)connection).SourceConnectorObject == destination)
                                 {
                                     RaiseBeforeMappingDeletedEvent(ref args);
                                     if (!args.Cancelled)
@@ -610,7 +615,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                 if (e.Effect == DragDropEffects.Link)
                 {
                     // Convert screen coordinates to the grid's client area before hit testing.
-                    Point location = _controlMappingSurface.SecondMovableGridControl.PointToClient(new Point(e.X, e.Y));
+                    Point location = _controlMappingSurface.SecondMovableGridControl.GridControl.PointToClient(new Point(e.X, e.Y));
                     HitTestInfo hitTest = _controlMappingSurface.SecondMovableGridControl.GridControl.HitTest(location.X, location.Y);
                     if (hitTest.RowIndex >= 0)
                     {
