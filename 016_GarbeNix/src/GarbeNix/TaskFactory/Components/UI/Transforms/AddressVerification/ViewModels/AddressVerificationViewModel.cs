@@ -34,6 +34,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
         private InputColumn firmNameSourceColumn;
         private InputColumn stateSourceColumn;
         private InputColumn zipCodeSourceColumn;
+        private bool address2SourceColumnResolved;
+        private bool firmNameSourceColumnResolved;
         private readonly IDTSComponentMetaData100 metaData;
         private readonly CManagedComponentWrapper wrapper;
         private List<ListItem> columnBehaviors;
@@ -300,18 +302,20 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
         {
             get
             {
-                if (address2SourceColumn != null)
+                if (address2SourceColumn != null || address2SourceColumnResolved)
                     return address2SourceColumn;
 
-                // A null backing field is treated as "not yet resolved". If the user sets it to
-                // null, the next read falls back to the lineage id loaded at startup.
+                // The saved lineage id is resolved once. After that, or after the user sets a
+                // value (including null), the backing field is returned as is.
                 address2SourceColumn = InputColumnsForAddressData.FirstOrDefault(c => c.LineageID == address2LineageId);
+                address2SourceColumnResolved = true;
 
                 return address2SourceColumn;
             }
 
             set
             {
+                address2SourceColumnResolved = true;
                 address2SourceColumn = value;
                 RaisePropertyChanged(() => Address2SourceColumn);
             }
@@ -414,16 +418,18 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
         {
             get
             {
-                if (firmNameSourceColumn != null)
+                if (firmNameSourceColumn != null || firmNameSourceColumnResolved)
                     return firmNameSourceColumn;
 
                 firmNameSourceColumn = InputColumnsForAddressData.FirstOrDefault(c => c.LineageID == firmNameLineageId);
+                firmNameSourceColumnResolved = true;
 
                 return firmNameSourceColumn;
             }
 
             set
             {
+                firmNameSourceColumnResolved = true;
                 firmNameSourceColumn = value;
                 RaisePropertyChanged(() => FirmNameSourceColumn);
             }
