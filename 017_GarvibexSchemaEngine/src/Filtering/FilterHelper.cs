@@ -145,6 +145,7 @@ namespace Garvibex.SchemaEngine.Filtering
                         return objectSubClass == Enumerations.DatabaseObjectSubClass.EventNotification
                                 || objectSubClass == Enumerations.DatabaseObjectSubClass.ServiceMessageType
                                 || objectSubClass == Enumerations.DatabaseObjectSubClass.Service
+                                || objectSubClass == Enumerations.DatabaseObjectSubClass.ServiceQueue
                                 || objectSubClass == Enumerations.DatabaseObjectSubClass.ServiceContract;
 
                 // Unlike AllClrProgrammableObjects, this group also takes in Assembly itself and
