@@ -188,8 +188,7 @@ namespace Garvibex.SchemaEngine.Filtering
                 throw new ArgumentNullException("reader");
             }
 
-            // A missing name attribute leaves the name null, and Equals and GetHashCode then fail
-            // on that instance.
+            // A missing name attribute leaves the name null.
             _name = reader["name"];
 
             var inheritance = reader["inheritance"];
@@ -233,12 +232,12 @@ namespace Garvibex.SchemaEngine.Filtering
             {
                 return false;
             }
-            return _name.Equals(((RootFilter)obj)._name, StringComparison.OrdinalIgnoreCase);
+            return string.Equals(_name, ((RootFilter)obj)._name, StringComparison.OrdinalIgnoreCase);
         }
 
         public override int GetHashCode()
         {
-            return StringComparer.OrdinalIgnoreCase.GetHashCode(_name);
+            return _name == null ? 0 : StringComparer.OrdinalIgnoreCase.GetHashCode(_name);
         }
 
         #endregion
