@@ -277,9 +277,9 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 					{
 						SysTable parentTable = pEntry as SysTable;
 						SysEntry parentRule = Container.GetClassedObject(DatabaseObjectClass.ObjectOrColumn, _ruleObjectID);
-						if (parentRule is SysDefault)
+						if (parentRule is SysRule)
 						{
-							SysDefault ruleEntry = parentRule as SysDefault;
+							SysRule ruleEntry = parentRule as SysRule;
 							string columnName = Container.GetColumnName(_objectID, _columnID);
 							if (!string.IsNullOrEmpty(columnName))
 							{
@@ -531,7 +531,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			StringBuilder sql = new StringBuilder(128);
 			if (serverVersion == DatabaseServerVersion.SqlServer2000)
 			{
-				sql.Append("SELECT * FROM [sysusers] ");
+				sql.Append("SELECT * FROM [master].[dbo].[sysdatabases] ");
 				sql.Append("WHERE ");
 				sql.Append("[name] = '");
 				sql.Append(_name.EscapeSqlQuotes());
