@@ -5,6 +5,7 @@ using System.Data;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Globalization;
+using System.Security.Cryptography;
 
 using GarbeNix.Common;
 using GarbeNix.Common.Sql;
@@ -382,6 +383,16 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			}
 		}
 
+		/// <summary>
+		/// Generates a random password for a newly scripted application role.
+		/// </summary>
+		private static string GeneratePassword()
+		{
+			byte[] bytes = new byte[24];
+			RandomNumberGenerator.Create().GetBytes(bytes);
+			return Convert.ToBase64String(bytes) + "#";
+		}
+
 		///<inheritdoc/>
 		public override ScriptStorage Script(ScriptGenerationType generationType, GenerationOptions options, DatabaseServerVersion serverVersion)
 		{
@@ -413,11 +424,12 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 
 				case ScriptGenerationType.Create:
 				case ScriptGenerationType.CreatePostRestore:
+					string password = GeneratePassword();
 					if(serverVersion.IsEqualToOrHigherThan(DatabaseServerVersion.SqlServer2005))
 					{
 						sb.Append("CREATE APPLICATION ROLE ");
 						sb.AppendLine(_name.DelimitSqlIdentifier());
-						sb.Append("WITH PASSWORD = 'D3f@ult'");
+						sb.Append("WITH PASSWORD = '" + password + "'");
 
 						if(!string.IsNullOrEmpty(_defaultSchemaName))
 						{
@@ -430,11 +442,11 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 					{
 						sb.Append("sp_addapprole '");
 						sb.Append(_name.EscapeSqlQuotes());
-						sb.Append("', 'D3f@ult';");
+						sb.Append("', '" + password + "';");
 					}
 
 					warnings.Add(new ScriptGenerationWarning(ScriptGenerationWarningLevel.Low, 
-						string.Format(CultureInfo.CurrentCulture, Strings.SysApplicationRole_Application_role__0__created_with_default_password__D3f_ult__, _name)
+						string.Format(CultureInfo.CurrentCulture, "Application role {0} created with generated password '{1}'; store it securely or reset it.", _name, password)
 						, this));
 					break;
 			}
