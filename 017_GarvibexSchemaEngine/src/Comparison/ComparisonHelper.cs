@@ -83,6 +83,7 @@ namespace Garvibex.SchemaEngine.Comparison
         /// <returns>true if bytes are identical otherwise false</returns>
         internal static bool CompareBytes(byte[] leftBytes, byte[] rightBytes)
         {
+            if (leftBytes == null || rightBytes == null) { return leftBytes == rightBytes; }
             // first compare lengths
             if (leftBytes.Length != rightBytes.Length) { return false; }
             // if all characters are the same, then the bytes are the same

@@ -289,13 +289,11 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 					}
 				}
 
-				// LoadFrom needs a file path, which is why the bytes go to a temp file first. The
+				// The bytes are read back from the temp file and loaded from memory, so each call
+				// gets its own assembly even when one with the same identity is already loaded. The
 				// loaded assembly stays in the current application domain for the life of the
 				// process.
-				var reflected = Assembly.LoadFrom(tempFile);
-
-				// Reflect the assembly
-				Reflect(reflected);
+				var reflected = Assembly.Load(System.IO.File.ReadAllBytes(tempFile));
 
 				// And tidy up
 				try
@@ -306,6 +304,9 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 				catch
 				{
 				}
+
+				// Reflect the assembly
+				Reflect(reflected);
 			}
 		}
 
@@ -600,7 +601,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 
 				// Both strings read "System.Byte[]"; this field only flags that the content
 				// differs and holds no values to show.
-				results.Add(new SchemaDifferenceField("Content", "content", _content.ToString(), oAssembly._content.ToString(), FieldDifferenceType.MainEntry));
+				results.Add(new SchemaDifferenceField("Content", "content", (_content ?? new byte[0]).ToString(), (oAssembly._content ?? new byte[0]).ToString(), FieldDifferenceType.MainEntry));
 				boolIdentical = false;
 			}
 
