@@ -76,7 +76,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
         public override string ObjectQualifiedName
         {
             // Gives the form assembly.class with each part delimited, for example
-            // [MyAsm].[MyNs.MyClass] style names built from the simple type name.
+            // [MyAsm].[MyNs.MyClass] style names built from the full type name.
             get { return Assembly.Name.DelimitSqlIdentifier() + "." + _name.DelimitSqlIdentifier(); }
         }
 
@@ -87,9 +87,9 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
         /// </summary>
         /// <param name="typeInfo">The type information.</param>
         public SysAssemblyClass(Type typeInfo, SysAssembly assembly)
-            : base(typeInfo.Name, assembly)
+            : base(typeInfo.FullName, assembly)
         {
-            _name = typeInfo.Name;
+            _name = typeInfo.FullName;
 
             // Iterate over the types methods
             foreach (MethodInfo typeMethodInfo in typeInfo.GetMethods().Where(mi => !mi.IsSpecialName))
