@@ -464,6 +464,21 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 					SysAssemblyDDLTriggerEvent localDDLTriggerEvent = _assemblyDDLTriggerEvents[indx];
 					SysAssemblyDDLTriggerEvent remoteDDLTriggerEvent = castEntry._assemblyDDLTriggerEvents[indx];
 					
+					if(localDDLTriggerEvent.EventType != remoteDDLTriggerEvent.EventType)
+					{
+						if(returnFieldDiffs == null)
+						{
+							returnFieldDiffs = new List<SchemaDifferenceField>();
+						}
+						returnFieldDiffs.Add(new SchemaDifferenceField(
+								"EventType (SubObject " + indx.ToString() + ")", 
+								"type (SubObject " + indx.ToString() + ")",
+								localDDLTriggerEvent.EventType.ToString(), 
+								remoteDDLTriggerEvent.EventType.ToString(), 
+								FieldDifferenceType.SubEntry));
+						returnValue = false;
+					}
+					
 					if(localDDLTriggerEvent.IsFirst != remoteDDLTriggerEvent.IsFirst)
 					{
 						if(returnFieldDiffs == null)
@@ -725,6 +740,25 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 							StringExtensions.DelimitSqlIdentifier(_name));
 					sqlBuilder.AppendLine("ON DATABASE");
 					
+                    // WITH EXECUTE AS OWNER|<principal name>
+					if(_executeAsPrincipalID > 0)
+					{
+						SysEntry relatedObject = this.Container.GetClassedObject(
+								DatabaseObjectClass.DatabasePrincipal, _executeAsPrincipalID);
+						if(relatedObject is SysDatabasePrincipal)
+						{
+							SysDatabasePrincipal relatedPrincipal = relatedObject 
+									as SysDatabasePrincipal;
+							
+							sqlBuilder.Append("WITH EXECUTE AS ");
+							sqlBuilder.AppendLine(StringExtensions.DelimitSqlIdentifier(relatedPrincipal.Name));
+						}
+					}
+					else if(_executeAsPrincipalID == -2)
+					{
+						sqlBuilder.AppendLine("WITH EXECUTE AS OWNER");
+					}
+
 					sqlBuilder.Append("AFTER ");
 					bool isFirstEntry = true;
 					
@@ -769,25 +803,6 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 					}
 
 					sqlBuilder.AppendLine();
-
-                    // WITH EXECUTE AS OWNER|<principal name>
-					if(_executeAsPrincipalID > 0)
-					{
-						SysEntry relatedObject = this.Container.GetClassedObject(
-								DatabaseObjectClass.DatabasePrincipal, _executeAsPrincipalID);
-						if(relatedObject is SysDatabasePrincipal)
-						{
-							SysDatabasePrincipal relatedPrincipal = relatedObject 
-									as SysDatabasePrincipal;
-							
-							sqlBuilder.Append("WITH EXECUTE AS ");
-							sqlBuilder.AppendLine(StringExtensions.DelimitSqlIdentifier(relatedPrincipal.Name));
-						}
-					}
-					else if(_executeAsPrincipalID == -2)
-					{
-						sqlBuilder.AppendLine("WITH EXECUTE AS OWNER");
-					}
 
                     // AS EXTERNAL NAME <assembly name>.<class name>.<method name>
 					SysEntry assemblyObject = this.Container.GetClassedObject(
