@@ -417,6 +417,18 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 					SysAssemblyDMLTriggerEvent sub = this._assemblyDMLTriggerEvents[i];
 					SysAssemblyDMLTriggerEvent subT = o._assemblyDMLTriggerEvents[i];
 					
+					if (sub.EventType != subT.EventType)
+					{
+						if (resultList == null)
+							resultList = new List<SchemaDifferenceField>();
+						resultList.Add(new SchemaDifferenceField(
+							"EventType (SubObject " + i.ToString() + ")",
+							"type (SubObject " + i.ToString() + ")",
+							sub.EventType.ToString(),
+							subT.EventType.ToString(), FieldDifferenceType.SubEntry));
+						resultValue = false;
+					}
+					
 					if (sub.IsFirst != subT.IsFirst)
 					{
 						if (resultList == null)
@@ -623,6 +635,23 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 						resultString.AppendLine(ObjectQualifiedName);
 						resultString.Append("ON ");
 						resultString.AppendLine(owner.ObjectQualifiedName);
+
+						// EXECUTE AS Options
+						if (_executeAsPrincipalID > 0)
+						{
+							SysEntry execAs = Container.GetClassedObject(
+								DatabaseObjectClass.DatabasePrincipal, _executeAsPrincipalID);
+							if (execAs is SysDatabasePrincipal)
+							{
+								SysDatabasePrincipal princ = execAs as SysDatabasePrincipal;
+								resultString.Append("WITH EXECUTE AS ");
+								resultString.AppendLine(princ.Name.DelimitSqlIdentifier());
+							}
+						}
+						else if (_executeAsPrincipalID == -2)	// Owner
+						{
+							resultString.AppendLine("WITH EXECUTE AS OWNER");
+						}
 						resultString.Append((_isInsteadOfTrigger) ? "INSTEAD OF " : "AFTER ");
 						bool atFirst = true;
 						foreach (SysAssemblyDMLTriggerEvent evt in _assemblyDMLTriggerEvents)
@@ -656,23 +685,6 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 							}
 						}
 						resultString.AppendLine();
-
-						// EXECUTE AS Options
-						if (_executeAsPrincipalID > 0)
-						{
-							SysEntry execAs = Container.GetClassedObject(
-								DatabaseObjectClass.DatabasePrincipal, _executeAsPrincipalID);
-							if (execAs is SysDatabasePrincipal)
-							{
-								SysDatabasePrincipal princ = execAs as SysDatabasePrincipal;
-								resultString.Append("WITH EXECUTE AS ");
-								resultString.AppendLine(princ.Name.DelimitSqlIdentifier());
-							}
-						}
-						else if (_executeAsPrincipalID == -2)	// Owner
-						{
-							resultString.AppendLine("WITH EXECUTE AS OWNER");
-						}
 
 						SysEntry _assembly = Container.GetClassedObject(
 							DatabaseObjectClass.Assembly, _assemblyID);
