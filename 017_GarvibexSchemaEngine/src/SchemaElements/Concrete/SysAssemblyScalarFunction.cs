@@ -575,7 +575,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                                 returnParameter = parameter;
                             }
                         }
-                        sqlBuilder.AppendLine(")");
+                        sqlBuilder.AppendLine(isFirstParameter ? " ()" : ")");
                     }
 
                     if (returnParameter != null)
