@@ -593,7 +593,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                                     if (!isFirstColumn)
                                         sb.Append(", ");
                                     isFirstColumn = false;
-                                    sb.Append(columnName);
+                                    sb.Append(columnName.DelimitSqlIdentifier());
                                     sb.Append(column.IsDescending ? " DESC" : " ASC");
                                 }
                             }
