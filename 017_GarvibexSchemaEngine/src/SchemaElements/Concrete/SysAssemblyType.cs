@@ -98,20 +98,25 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                     rawContent.Write(desiredAssembly.Content);
                 }
 
-                // Load that into an assembly
-                Assembly assembly = Assembly.LoadFrom(tempFilePath);
-
-                // Reflect on that assembly
-                Reflect(assembly);
-
-                // Dispose of the temporary file now that we have the assembly loaded into memory
                 try
                 {
-                    File.Delete(tempFilePath);
+                    // Load that into an assembly
+                    Assembly assembly = Assembly.Load(File.ReadAllBytes(tempFilePath));
+
+                    // Reflect on that assembly
+                    Reflect(assembly);
                 }
-                catch
+                finally
                 {
-                    // Swallow any exceptions (access denied, etc...) here because they really don't matter
+                    // Dispose of the temporary file now that we have the assembly loaded into memory
+                    try
+                    {
+                        File.Delete(tempFilePath);
+                    }
+                    catch
+                    {
+                        // Swallow any exceptions (access denied, etc...) here because they really don't matter
+                    }
                 }
             }
 
