@@ -258,7 +258,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
             if (!ComparisonHelper.CompareBytes(this._sid, compateTo._sid))
             {
                 if (diffs == null) { diffs = new List<SchemaDifferenceField>(); }
-                diffs.Add(new SchemaDifferenceField("Sid", "sid", this._sid.ToString(), compateTo._sid.ToString(), FieldDifferenceType.MainEntry));
+                diffs.Add(new SchemaDifferenceField("Sid", "sid", this._sid == null ? string.Empty : BitConverter.ToString(this._sid), compateTo._sid == null ? string.Empty : BitConverter.ToString(compateTo._sid), FieldDifferenceType.MainEntry));
                 retVal = false;
             }
             if (!ComparisonHelper.CompareString(this._stringSid, compateTo._stringSid, options.UseCaseSensitiveMatching))
