@@ -340,7 +340,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 				{
 					list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 				}
-				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("Sid", "sid", this._sid.ToString(), sysCertificate._sid.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("Sid", "sid", (this._sid == null) ? string.Empty : System.BitConverter.ToString(this._sid), (sysCertificate._sid == null) ? string.Empty : System.BitConverter.ToString(sysCertificate._sid), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
 				result = false;
 			}
 			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(this._stringSid, sysCertificate._stringSid, options.UseCaseSensitiveMatching))
