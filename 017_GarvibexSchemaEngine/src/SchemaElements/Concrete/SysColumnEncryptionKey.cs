@@ -228,7 +228,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                         {
                             list = new List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
                         }
-                        list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("EncryptedValue (SubObject " + i.ToString(System.Globalization.CultureInfo.CurrentCulture) + ")", "encrypted_value (SubObject " + i.ToString(System.Globalization.CultureInfo.CurrentCulture) + ")", o.EncryptedValue.ToString(), t.EncryptedValue.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.SubEntry));
+                        list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("EncryptedValue (SubObject " + i.ToString(System.Globalization.CultureInfo.CurrentCulture) + ")", "encrypted_value (SubObject " + i.ToString(System.Globalization.CultureInfo.CurrentCulture) + ")", (o.EncryptedValue == null) ? null : o.EncryptedValue.ToString(), (t.EncryptedValue == null) ? null : t.EncryptedValue.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.SubEntry));
                         flag = false;
                     }
 
