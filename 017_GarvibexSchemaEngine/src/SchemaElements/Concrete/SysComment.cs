@@ -56,9 +56,9 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                 // exhausted.
                 if (dataReader.GetInt32(0) != objectId)
                     return (false);
-                // Unlike the first row, fragments here are not null-checked, so a null text column
-                // in a later row throws.
-                _text += dataReader.GetString(2);
+                // As with the first row, a null text column in a later row is skipped.
+                if (!dataReader.IsDBNull(2))
+                    _text += dataReader.GetString(2);
             }
 
             return (true);
