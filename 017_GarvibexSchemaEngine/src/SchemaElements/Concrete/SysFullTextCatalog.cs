@@ -514,16 +514,20 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                     // rebuilding the indexes, so this is now required.
                     if (this._isAccentSensitivityOn)
                     {
-                        retVal.AppendLine("REBUILD WITH ACCENT_SENSITIVITY = ON");
+                        retVal.AppendLine("REBUILD WITH ACCENT_SENSITIVITY = ON;");
                     }
                     else
                     {
-                        retVal.AppendLine("REBUILD WITH ACCENT_SENSITIVITY = OFF");
+                        retVal.AppendLine("REBUILD WITH ACCENT_SENSITIVITY = OFF;");
                     }
 
                     // now make it default if required...
                     if (this._isDefault)
-                        retVal.Append("AS DEFAULT;");
+                    {
+                        retVal.Append("ALTER FULLTEXT CATALOG ");
+                        retVal.Append(this._name.DelimitSqlIdentifier());
+                        retVal.Append(" AS DEFAULT;");
+                    }
 
                     break;
 
