@@ -225,6 +225,14 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                         _differences.Add(new SchemaDifferenceField("PropertyDescription (SubObject " + i.ToString() + ")", "property_description (SubObject " + i.ToString() + ")", _baseEntry.PropertyDescription, _compareEntry.PropertyDescription, FieldDifferenceType.SubEntry));
                         _equal = false;
                     }
+
+                    if (!ComparisonHelper.CompareString(_baseEntry.PropertyName, _compareEntry.PropertyName, options.UseCaseSensitiveMatching))
+                    {
+                        if (_differences == null)
+                            _differences = new List<SchemaDifferenceField>();
+                        _differences.Add(new SchemaDifferenceField("PropertyName (SubObject " + i.ToString() + ")", "property_name (SubObject " + i.ToString() + ")", _baseEntry.PropertyName, _compareEntry.PropertyName, FieldDifferenceType.SubEntry));
+                        _equal = false;
+                    }
                 }
             }
 
