@@ -481,6 +481,9 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
             _statisticsNorecompute = SourceObject.StatisticsNorecompute;
             _dataCompression = SourceObject.DataCompression;
             _isUserIndex = SourceObject.IsUserIndex;
+            IsColumnStore = SourceObject.IsColumnStore;
+            IsMemoryOptimized = SourceObject.IsMemoryOptimized;
+            BucketCount = SourceObject.BucketCount;
             for (var i = 0; i < SourceObject.IndexColumns.Count; i++)
             {
                 _indexColumns.Add(new SysIndexColumn(SourceObject.IndexColumns[i]));
@@ -733,7 +736,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                 matches = false;
             }
 
-            if (options.IgnorePageRowLockAllowances == false && _hasFilter != sysindex._hasFilter)
+            if (_hasFilter != sysindex._hasFilter)
             {
                 if (retVal == null)
                 {
@@ -744,7 +747,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                 matches = false;
             }
 
-            if (options.IgnorePageRowLockAllowances == false && ComparisonHelper.CompareString(_filterDefinition, sysindex._filterDefinition, options.UseCaseSensitiveMatching) == false)
+            if (ComparisonHelper.CompareString(_filterDefinition, sysindex._filterDefinition, options.UseCaseSensitiveMatching) == false)
             {
                 if (retVal == null)
                 {
@@ -833,10 +836,10 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                     var ourPartitionedColumns = new List<SysIndexColumn>();
                     var theirPartitionedColumns = new List<SysIndexColumn>();
                     foreach (var sic in _indexColumns)
-                        if (sic.IsIncludedColumn)
+                        if (sic.PartitionOrdinal > 0)
                             ourPartitionedColumns.Add(sic);
                     foreach (var sic in sysindex._indexColumns)
-                        if (sic.IsIncludedColumn)
+                        if (sic.PartitionOrdinal > 0)
                             theirPartitionedColumns.Add(sic);
 
                     if (ourPartitionedColumns.Count != theirPartitionedColumns.Count)
