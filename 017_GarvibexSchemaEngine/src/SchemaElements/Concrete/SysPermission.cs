@@ -129,6 +129,9 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete {
 		internal override SysEntry GetObjectByEquivalentInternal(SchemaContainer container, ComparisonOptions options) {
 			var target = (this.ObjectMinorId > 0) ? this.Container.GetMinorIdObject(this.PropertyClass, this.ObjectMajorId, this.ObjectMinorId) : this.Container.GetClassedObject(this.PropertyClass, this.ObjectMajorId);
 			var grantee = this.Container.GetClassedObject(DatabaseObjectClass.DatabasePrincipal, this._granteePrincipalID);
+			if (target == null || grantee == null) {
+				return null;
+			}
 
 			var equivalentTarget = target.GetObjectByEquivalent(container, options);
 			var equivalentGrantee = grantee.GetObjectByEquivalent(container, options);
