@@ -463,6 +463,16 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                         sb.Append(this._scopeBatch.EscapeSqlQuotes());
                         sb.AppendLine("',");
                     }
+                    else if (this._scopeObjectID != 0)
+                    {
+                        SysEntry moduleEntry = this.Container.GetClassedObject(DatabaseObjectClass.ObjectOrColumn, this._scopeObjectID);
+                        if (moduleEntry != null)
+                        {
+                            sb.Append("                     @module_or_batch = N'");
+                            sb.Append(moduleEntry.ObjectQualifiedName.EscapeSqlQuotes());
+                            sb.AppendLine("',");
+                        }
+                    }
                     if (string.IsNullOrEmpty(this._parameters) == false)
                     {
                         sb.Append("                     @params          = N'");
