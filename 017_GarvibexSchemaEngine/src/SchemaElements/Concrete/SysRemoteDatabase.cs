@@ -59,7 +59,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 						// Quotes are doubled because the location sits inside N'...', which itself
 						// sits inside the @sql literal. A location of a'b ends up as N''a''''b''
 						// in the script text.
-						remoteScript.Append("SET @sql = 'ALTER DATABASE [' + DB_NAME() + '] SET REMOTE_DATA_ARCHIVE = ON (SERVER = N''").Append(dataSource.Location.Replace("'", "''")).Append("''");
+						remoteScript.Append("SET @sql = 'ALTER DATABASE [' + DB_NAME() + '] SET REMOTE_DATA_ARCHIVE = ON (SERVER = N''").Append(dataSource.Location.Replace("'", "''''")).Append("''");
 						if (this.FederatedServiceAccount)
 						{
 							remoteScript.Append(", FEDERATED_SERVICE_ACCOUNT = ON");
@@ -342,7 +342,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 		#region Abstract method overrides
 		public override bool IsTransactable(DatabaseServerVersion ServerVersion)
 		{
-			return true;
+			return false;
 		}
 		#endregion
 
