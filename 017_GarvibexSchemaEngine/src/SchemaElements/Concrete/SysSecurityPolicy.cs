@@ -51,10 +51,9 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 					for (int i = 0; i < SecurityPredicates.Count; i++)
 					{
 						SysSecurityPredicate pred = SecurityPredicates[i];
-						// isLast is based on list position, not on emitted predicates. If the last
-						// predicate's target is missing, the previous clause keeps a trailing
-						// comma.
-						bool isLast = i >= SecurityPredicates.Count - 1;
+						// isLast is true when no later predicate has a resolvable target, so the
+						// last emitted clause never keeps a trailing comma.
+						bool isLast = !SecurityPredicates.Skip(i + 1).Any(p => this.Container.GetClassedObject(DatabaseObjectClass.ObjectOrColumn, p.TargetObjectId) != null);
 						SysEntry targetObject = this.Container.GetClassedObject(DatabaseObjectClass.ObjectOrColumn, pred.TargetObjectId);
 
 						// Predicates whose target cannot be resolved are skipped without a
@@ -419,8 +418,8 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 		{
 			get
 			{
-				// The parent is resolved from the policy's own ObjectId.
-				return this.Container.GetClassedObject(DatabaseObjectClass.ObjectOrColumn, this.ObjectId);
+				// A security policy has no parent object.
+				return null;
 			}
 		}
 
@@ -465,7 +464,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 		{
 			get
 			{
-				return 0;
+				return this.SchemaId;
 			}
 		}
 
