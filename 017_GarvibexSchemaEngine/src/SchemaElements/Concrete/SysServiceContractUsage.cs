@@ -61,6 +61,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
         public SysServiceContractUsage(SysServiceContractUsage SourceObject)
         {
             _serviceContractID = SourceObject.ServiceContractID;
+            _isValid = SourceObject._isValid;
         }
         /// <summary>
         /// Initializes a new instance of this class from a DataReader.
