@@ -509,13 +509,13 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                 diffFields.Add(new SchemaDifferenceField("TessellationScheme", "tessellation_scheme", _tessellationScheme, otherObject._tessellationScheme, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
                 returnFlag = false;
             }
-            if (!options.IgnorePageRowLockAllowances && this._hasFilter != otherObject._hasFilter)
+            if (this._hasFilter != otherObject._hasFilter)
             {
                 if (diffFields == null) { diffFields = new List<SchemaDifferenceField>(); }
                 diffFields.Add(new SchemaDifferenceField("HasFilter", "has_filter", _hasFilter.ToString(), otherObject._hasFilter.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
                 returnFlag = false;
             }
-            if (!options.IgnorePageRowLockAllowances && !ComparisonHelper.CompareString(this._filterDefinition, otherObject._filterDefinition, options.UseCaseSensitiveMatching))
+            if (!ComparisonHelper.CompareString(this._filterDefinition, otherObject._filterDefinition, options.UseCaseSensitiveMatching))
             {
                 if (diffFields == null) { diffFields = new List<SchemaDifferenceField>(); }
                 diffFields.Add(new SchemaDifferenceField("FilterDefinition", "filter_definition", _filterDefinition, otherObject._filterDefinition, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
@@ -804,16 +804,16 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                                 strSql.AppendLine("WITH (");
                                 strSql.AppendLine("  BOUNDING_BOX = (");
                                 strSql.Append("    XMIN = ");
-                                strSql.Append(this._boundingBoxXmin);
+                                strSql.Append(this._boundingBoxXmin.ToString(System.Globalization.CultureInfo.InvariantCulture));
                                 strSql.AppendLine(",");
                                 strSql.Append("    YMIN = ");
-                                strSql.Append(this._boundingBoxYmin);
+                                strSql.Append(this._boundingBoxYmin.ToString(System.Globalization.CultureInfo.InvariantCulture));
                                 strSql.AppendLine(",");
                                 strSql.Append("    XMAX = ");
-                                strSql.Append(this._boundingBoxXmax);
+                                strSql.Append(this._boundingBoxXmax.ToString(System.Globalization.CultureInfo.InvariantCulture));
                                 strSql.AppendLine(",");
                                 strSql.Append("    YMAX = ");
-                                strSql.Append(this._boundingBoxYmax);
+                                strSql.Append(this._boundingBoxYmax.ToString(System.Globalization.CultureInfo.InvariantCulture));
                                 strSql.AppendLine("),");
                                 break;
 
