@@ -451,7 +451,6 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 				MyResult = false;
 			}
 
-			if (!options.IgnorePageRowLockAllowances)
 			{
 				if (this._hasFilter != MySource._hasFilter)
 				{
