@@ -317,8 +317,13 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete {
             switch (generationType) {
                 case Garvibex.SchemaEngine.Enumerations.ScriptGenerationType.Drop:
                 case Garvibex.SchemaEngine.Enumerations.ScriptGenerationType.DropPostCreate:
-                    ScriptBuilder.Append("DROP SYMMETRIC KEY ");
-                    ScriptBuilder.Append(_name.DelimitSqlIdentifier());
+                    if ((String.Equals(_name, "##MS_DatabaseMasterKey##", StringComparison.OrdinalIgnoreCase) == true)) {
+                        ScriptBuilder.Append("DROP MASTER KEY");
+                    }
+                    else {
+                        ScriptBuilder.Append("DROP SYMMETRIC KEY ");
+                        ScriptBuilder.Append(_name.DelimitSqlIdentifier());
+                    }
                     break;
                     
                 case Garvibex.SchemaEngine.Enumerations.ScriptGenerationType.Create:
