@@ -166,6 +166,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			_ruleObjectID=SourceObject.RuleObjectID;
 			_isTableType=SourceObject.IsTableType;
 			_typeTableObjectID=SourceObject.TypeTableObjectID;
+			_isMemoryOptimized=SourceObject.IsMemoryOptimized;
 		} // End of constructor
 		private SysType(IDataReader DataReader)
 		{
@@ -213,7 +214,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			}
 			if (typeName.Equals("datetimeoffset", StringComparison.OrdinalIgnoreCase))
 			{
-				return typeof (TimeSpan);
+				return typeof (DateTimeOffset);
 			}
 			if (typeName.Equals("decimal", StringComparison.OrdinalIgnoreCase) ||
 				typeName.Equals("money", StringComparison.OrdinalIgnoreCase) ||
