@@ -518,7 +518,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			}
 
 
-            if (!options.IgnorePageRowLockAllowances && _hasFilter != s._hasFilter)
+            if (_hasFilter != s._hasFilter)
 			{
 				if (fields == null) { fields = new List<SchemaDifferenceField>(); }
 				fields.Add(new SchemaDifferenceField("HasFilter", "has_filter", _hasFilter.ToString(), s._hasFilter.ToString(), FieldDifferenceType.MainEntry));
@@ -526,7 +526,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			}
 
 
-            if (!options.IgnorePageRowLockAllowances && !ComparisonHelper.CompareString(_filterDefinition, s._filterDefinition, options.UseCaseSensitiveMatching))
+            if (!ComparisonHelper.CompareString(_filterDefinition, s._filterDefinition, options.UseCaseSensitiveMatching))
 			{
 				if (fields == null) { fields = new List<SchemaDifferenceField>(); }
 				fields.Add(new SchemaDifferenceField("FilterDefinition", "filter_definition", _filterDefinition, s._filterDefinition, FieldDifferenceType.MainEntry));
@@ -819,7 +819,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 							builder.Append("ALTER INDEX ");
 							builder.AppendLine(_name.DelimitSqlIdentifier());
 							builder.Append("ON ");
-							builder.Append(parentEntry.ObjectQualifiedName);
+							builder.Append(this.Container.GetQualifiedObjectName(_objectID));
 							builder.Append(_isDisabled ? " DISABLE;" : " REBUILD;");
 							results.Add(builder.ToString());
 						}
@@ -895,7 +895,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 						builder.Append("ALTER INDEX ");
 						builder.AppendLine(_name.DelimitSqlIdentifier());
 						builder.Append("ON ");
-						builder.Append(parentEntryIndex.ObjectQualifiedName);
+						builder.Append(this.Container.GetQualifiedObjectName(_objectID));
 						builder.Append(" DISABLE;");
 						results.Add(builder.ToString());
 					}
