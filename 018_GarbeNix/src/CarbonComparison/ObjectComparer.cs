@@ -41,12 +41,12 @@ namespace CarbonComparison
             if (createPair == null)
                 throw new ArgumentNullException("createPair");
             
-            // The same predicate filters both sides and always receives leftObject as its object
-            // argument, for right-side properties too; a null predicate fails only once the result
+            // The same predicate filters both sides and receives the object that owns each
+            // property as its object argument; a null predicate fails only once the result
             // is enumerated.
             return ComparePropertiesWith(
                 leftObject.Properties.Where(property => predicate(leftObject, property)),
-                rightObject.Properties.Where(property => predicate(leftObject, property)), 
+                rightObject.Properties.Where(property => predicate(rightObject, property)), 
                 property => property.PropertyKey,
                 createPair
                 );
