@@ -283,9 +283,9 @@ namespace GarbeNix.CarbonFramework
 
         public IEnumerable<ICarbonObject> SelectDescendents(IFilterProvider filterProvider)
         {
-            // A node is yielded here when the filter is null or when ShouldInclude returns false.
+            // A node is yielded here when the filter is null or when ShouldInclude returns true.
             // Children are always visited, whatever happens to their parent.
-            if (filterProvider == null || !filterProvider.ShouldInclude(this))
+            if (filterProvider == null || filterProvider.ShouldInclude(this))
             {
                 yield return this;
             }
