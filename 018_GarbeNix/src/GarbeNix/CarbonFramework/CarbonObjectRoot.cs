@@ -83,11 +83,12 @@ namespace GarbeNix.CarbonFramework
 			if (_index != null)
 				return;
 
-			_index = new Dictionary<string, ICarbonObject>();
-			// Dictionary.Add throws if two descendants generate the same key, which leaves a
-			// partly filled index behind.
+			var index = new Dictionary<string, ICarbonObject>();
+			// Dictionary.Add throws if two descendants generate the same key, in which case the
+			// index is left unset.
 			foreach (var item in GetAllDescendents())
-				_index.Add(identificationProvider.GenerateKey(item), item);
+				index.Add(identificationProvider.GenerateKey(item), item);
+			_index = index;
 		}
 	}
 }
