@@ -111,7 +111,7 @@ namespace GarbeNix.CarbonFramework
         public override int GetHashCode()
         {
             // The hash uses the type key and value, matching Equals, which ignores the key.
-            return _typeNameKey ^ Value.GetHashCode();
+            return _typeNameKey ^ (Value != null ? Value.GetHashCode() : 0);
         }
         #endregion
     }
