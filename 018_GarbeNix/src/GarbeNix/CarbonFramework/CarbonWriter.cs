@@ -260,7 +260,7 @@ namespace GarbeNix.CarbonFramework
                 Add(current.ObjectName);
                 Add(current.ObjectType);
 
-                // References are only collected when Properties is non-null;
+                // Properties and references are each collected when non-null;
                 // WritePatchReferenceSet must then find each reference string in the table, or it
                 // throws.
                 if (current.Properties != null)
@@ -271,7 +271,10 @@ namespace GarbeNix.CarbonFramework
                         Add(property.TypeName);
                         Add(property.Value);
                     }
+                }
 
+                if (current.References != null)
+                {
                     foreach (CarbonPatchReference reference in current.References)
                     {
                         Add(reference.ReferenceKey);
