@@ -160,15 +160,15 @@ namespace GarbeNix.CarbonFramework.ExpressionEval
                         string leftValue = left(item);
                         string rightValue = right(item);
                         // When the right operand resolves to null, IndexOf and StartsWith throw
-                        // ArgumentNullException. Only the left side is checked for null.
-                        return leftValue != null && !(leftValue.IndexOf(rightValue, StringComparison.OrdinalIgnoreCase) < 0);
+                        // ArgumentNullException. Both sides are checked for null.
+                        return leftValue != null && rightValue != null && !(leftValue.IndexOf(rightValue, StringComparison.OrdinalIgnoreCase) < 0);
                     };
                 case ".startswith(":
                     return item =>
                     {
                         string leftValue = left(item);
                         string rightValue = right(item);
-                        return leftValue != null && leftValue.StartsWith(rightValue, StringComparison.OrdinalIgnoreCase);
+                        return leftValue != null && rightValue != null && leftValue.StartsWith(rightValue, StringComparison.OrdinalIgnoreCase);
                     };
             }
 
@@ -339,7 +339,13 @@ namespace GarbeNix.CarbonFramework.ExpressionEval
                 // A new Regex is built on every call because the pattern comes from the item. Each
                 // evaluation pays the construction cost, and a bad pattern throws here at
                 // selection time rather than when the selector is built.
-                var regEx = new Regex(variableValueGetter(item), RegexOptions.IgnoreCase);
+                var pattern = variableValueGetter(item);
+                if (pattern == null)
+                {
+                    return false;
+                }
+
+                var regEx = new Regex(pattern, RegexOptions.IgnoreCase);
                 return value != null && regEx.IsMatch(value);
             };
         }
