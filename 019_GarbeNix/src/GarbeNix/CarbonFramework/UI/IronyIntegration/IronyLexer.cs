@@ -144,12 +144,12 @@ namespace GarbeNix.CarbonFramework.UI.IronyIntegration
 
         try
         {
-          // If the scanner throws here, token keeps its previous value.
+          // If the scanner throws here, token is cleared and lexing ends.
           token = scanner.VsReadToken(ref lexicalState);
         }
         catch (IndexOutOfRangeException)
         {
-          // Do nowt (doh)
+          token = null;
         }
       }
 
