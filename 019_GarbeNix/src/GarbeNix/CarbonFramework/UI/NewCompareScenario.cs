@@ -205,6 +205,14 @@ namespace GarbeNix.CarbonFramework.UI
 
 				// Values are saved into the option group before validation, so the provider checks
 				// what was actually typed.
+				if (_sourceProvider == null) {
+					ErrorDialog.Show(Strings.NewCompareScenario_Validation_Error,
+					                 Strings.NewCompareScenario_Select_the_source_for_the_left_hand_side_of_the_comparison,
+					                 Application.ProductName,
+					                 this);
+					e.Allow = false;
+					return;
+				}
 				_leftHandPropertyGrid.SaveValues();
 				// validate the left hand side params.
 				var validationResult = _sourceProvider.ValidateEnteredParameters(_compareSourceGroup);
@@ -246,6 +254,14 @@ namespace GarbeNix.CarbonFramework.UI
 					return;
 				}
 
+				if (_targetProvider == null) {
+					ErrorDialog.Show(Strings.NewCompareScenario_Validation_Error,
+					                 Strings.NewCompareScenario_Select_the_source_for_the_right_hand_side_of_the_comparison,
+					                 Application.ProductName,
+					                 this);
+					e.Allow = false;
+					return;
+				}
 				_rightHandPropertyGrid.SaveValues();
 				// validate the right hand side params.
 				var validationResults = _targetProvider.ValidateEnteredParameters(_compareTargetGroup);
