@@ -169,7 +169,7 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
 			UpdateFilter = new RelayCommand(RunUpdateFilter, () => !IsBusy);
 			// Export writes the last result manifest; before a comparison completes
 			// _resultManifest is still null.
-			ExportResults = new RelayCommand<string>(x => _resultManifest.SaveContentTo(x), x => !IsBusy);
+			ExportResults = new RelayCommand<string>(x => _resultManifest.SaveContentTo(x), x => !IsBusy && _resultManifest != null);
 			FilterObjectTypeForProvider = new RelayCommand<ICarbonObjectWrapper>(AddObjectTypeForProviderFilter);
 			FilterObjectTypeForSession = new RelayCommand<ICarbonObjectWrapper>(AddObjectTypeForSessionFilter);
 			FilterPropertyOnAllObjectTypesForProvider = new RelayCommand<ICarbonObjectWrapper>(AddPropertyOnAllObjectTypesForProviderFilter);
@@ -528,7 +528,7 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
 		/// </summary>
 		public Visibility SelectedNodePropertyCommandVisibility
 		{
-			get { return _selectedProperty == null ? Visibility.Visible : Visibility.Collapsed; }
+			get { return _selectedProperty != null ? Visibility.Visible : Visibility.Collapsed; }
 		}
 
 		/// <summary>
