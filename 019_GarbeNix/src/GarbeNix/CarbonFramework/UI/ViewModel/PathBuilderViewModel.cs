@@ -1166,9 +1166,12 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
                     case ObjectSelectorMode.ObjectType:
                         // For ObjectType mode the selector is taken to end in a closing bracket,
                         // so the filter is inserted just before that last character and joins the
-                        // type test with " && ". On an empty selector, sb.Length - 1 is -1 and
-                        // Insert throws.
-                        sb.Insert(sb.Length - 1, " && " + CurrentPropertyFilter);
+                        // type test with " && ". An empty selector is left as it is.
+                        if (sb.Length > 0)
+                        {
+                            sb.Insert(sb.Length - 1, " && " + CurrentPropertyFilter);
+                        }
+
                         break;
                     default:
                         break;
