@@ -133,6 +133,9 @@ namespace AddressVerification
         public string PrimaryLowRange { get; set; }
         public char RecordType { get; set; }
         public char SecondaryEvenOddCode { get; set; }
+        public string SecondaryHighRange { get; set; }
+        public string SecondaryLowRange { get; set; }
+        public string SecondaryUnit { get; set; }
         public string StreetName { get; set; }
         public string Suffix { get; set; }
         public string UpdateKeyNumber { get; set; }
