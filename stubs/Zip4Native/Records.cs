@@ -164,6 +164,7 @@ namespace AddressVerification
         public char FourteenthCharacter { get; set; }
         public char FifteenthCharacter { get; set; }
         public char SixteenthCharacter { get; set; }
+        public char SeventeenthCharacter { get; set; }
         public char EighteenthCharacter { get; set; }
         public char NineteenthCharacter { get; set; }
         public char TwentiethCharacter { get; set; }

@@ -43,8 +43,8 @@ namespace GarbeNix.Common.AddressVerification
         /// </summary>
         internal static VerificationFooter FromResponseFlags(AddressResponseFlags returnCode)
         {
-            // StreetNameChanged and AddressStandardized both read ThirteenthCharacter, so they can
-            // never both be true; the seventeenth character is read by no flag.
+            // Each flag reads the character at its own position, from the first to the
+            // twenty-sixth.
             return new VerificationFooter
             {
                 ZipCodeCorrected = returnCode.FirstCharacter == 'A',
@@ -60,10 +60,10 @@ namespace GarbeNix.Common.AddressVerification
                 NonPoBoxDualAddress = returnCode.EleventhCharacter == 'K',
                 AddressComponentChanged = returnCode.TwelfthCharacter == 'L',
                 StreetNameChanged = returnCode.ThirteenthCharacter == 'M',
-                AddressStandardized = returnCode.ThirteenthCharacter == 'N',
-                MultipleResponseCanBeBrokenUsingTheLowestZip4 = returnCode.FourteenthCharacter == 'O',
-                BetterAddressExists = returnCode.FifteenthCharacter == 'P',
-                UniqueZipCodeMatch = returnCode.SixteenthCharacter == 'Q',
+                AddressStandardized = returnCode.FourteenthCharacter == 'N',
+                MultipleResponseCanBeBrokenUsingTheLowestZip4 = returnCode.FifteenthCharacter == 'O',
+                BetterAddressExists = returnCode.SixteenthCharacter == 'P',
+                UniqueZipCodeMatch = returnCode.SeventeenthCharacter == 'Q',
                 NoMatchDueToEws = returnCode.EighteenthCharacter == 'R',
                 IncorrectSecondaryNumber = returnCode.NineteenthCharacter == 'S',
                 MultipleResponseDueToMagnetStreetSyndrome = returnCode.TwentiethCharacter == 'T',
