@@ -33,9 +33,8 @@ namespace GarbeNix.Common.AddressVerification
         public AmsConfiguration GetConfiguration(string amsPath, string dpvPath, string lacsLinkPath, string suitelinkPath, string systemPath)
         {
             var returnCode = _pInvoke.VerifyAddress(amsPath, dpvPath, lacsLinkPath, systemPath, suitelinkPath);
-            // Zero or a negative code is treated as failure here, while Open treats a positive
-            // code as failure.
-            if(returnCode <= 0)
+            // A positive code is treated as failure here, as in Open.
+            if(returnCode > 0)
                 return null;
             var dpvKey = GetDpvKey();
             var llkKey = GetLlkKey();
