@@ -210,7 +210,7 @@ namespace GarbeNix.Common.Providers.Ssas.Helpers
                     bracketStack.Pop();
                 }
             }
-            else if (peek != exclusion)
+            else if (peek != exclusion && peek != '[')
             {
                 bracketStack.Push(c);
             }
@@ -229,9 +229,9 @@ namespace GarbeNix.Common.Providers.Ssas.Helpers
         {
             output.Append(c);
 
-            // A doubled closer, such as "]]" inside a bracketed name, is an escape and closes
+            // A doubled "]" inside a bracketed name is an escape and closes
             // nothing.
-            if (reader.Peek() == c)
+            if (c == ']' && reader.Peek() == c)
             {
                 reader.Read();
             }

@@ -246,7 +246,7 @@ namespace GarbeNix.Common.Providers.Ssas2012
 
             // A quote of the other kind inside an open string is plain text and does not start a
             // new string.
-            if (peek != exclusion)
+            if (peek != exclusion && peek != '[')
             {
                 bracketStack.Push(c);
             }
