@@ -267,9 +267,9 @@ namespace GarbeNix.Common.Providers.Ssas2012
 
             // A doubled closer such as ]] is an escaped bracket inside an identifier and does not
             // close anything.
-            if (reader.Peek() == c)
+            if (c == ']' && reader.Peek() == c)
             {
-                reader.Read();
+                output.Append(reader.Read());
                 return;
             }
 
