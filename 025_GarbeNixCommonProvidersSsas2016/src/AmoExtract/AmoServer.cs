@@ -7,6 +7,7 @@ using System.Collections.Generic;
 using System.Data.Common;
 using System.Globalization;
 using System.Linq;
+using System.Text.RegularExpressions;
 
 namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
 {
@@ -58,9 +59,9 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
         {
             // Remove password, if it exists.
             var connectionString = originalObject.ConnectionString;
-            if (connectionString.IndexOf("password=", StringComparison.OrdinalIgnoreCase) >= 0)
+            if (Regex.IsMatch(connectionString, @"password\s*=", RegexOptions.IgnoreCase))
                 connectionString = CleanConnectionString(connectionString, "password");
-            else if (connectionString.IndexOf("pwd=", StringComparison.OrdinalIgnoreCase) >= 0)
+            else if (Regex.IsMatch(connectionString, @"pwd\s*=", RegexOptions.IgnoreCase))
                 connectionString = CleanConnectionString(connectionString, "pwd");
 
             Extract(() => ReadConnectionString(connectionString, carbonObject, filterProvider));
