@@ -26,7 +26,7 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
             IFilterProvider filterProvider)
         {
             CreateProperty(carbonObject, "ColumnOriginName", () => originalObject.ColumnOrigin.Name, filterProvider);
-            CreateDeferredReference(() => originalObject.ColumnOrigin, "SortByColumn", "Direct", carbonObject, referenceResolver);
+            CreateDeferredReference(() => originalObject.ColumnOrigin, "ColumnOrigin", "Direct", carbonObject, referenceResolver);
         }
 
         private static void ReadSortByColumn(Ssas.CalculatedTableColumn originalObject,
