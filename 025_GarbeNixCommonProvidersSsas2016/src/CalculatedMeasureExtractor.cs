@@ -201,7 +201,7 @@ namespace GarbeNix.Common.Providers.Ssas2016 {
                 } else {
                     reader.Read();
                 }
-            } else if(check != exclusion) {
+            } else if(check != exclusion && check != '[') {
                 bracketStack.Push(c);
             }
         }
@@ -218,10 +218,10 @@ namespace GarbeNix.Common.Providers.Ssas2016 {
         private static void PopMatchingOpener(Stack<char> bracketStack, char c, StringBuilderBufferReader reader, StringBuilder output) {
             output.Append(c);
 
-            // A doubled closer such as "]]" is an escaped bracket inside an identifier, so both
+            // A doubled "]]" is an escaped bracket inside an identifier, so both
             // are consumed and the stack is left unchanged. A closer that does not match the top
             // of the stack is kept as text and ignored.
-            if(reader.Peek() == c) {
+            if(c == ']' && reader.Peek() == c) {
                 reader.Read();
             } else if(bracketStack.Count > 0 && bracketStack.Peek() == Openers[c]) {
                 bracketStack.Pop();
