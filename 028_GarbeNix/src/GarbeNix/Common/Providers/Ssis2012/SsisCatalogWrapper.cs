@@ -427,15 +427,19 @@ namespace GarbeNix.Common.Providers.Ssis2012
 
       // No event listener is passed. The returned context's package is saved while its project is
       // still in memory.
+      object associatedProject;
       var result = LoadPackageWithConnections(catalogServerName, catalogName, catalogFolderName, catalogProjectName,
-        packageName, projectPassword, connectTimeoutInSeconds, null);
+        packageName, projectPassword, connectTimeoutInSeconds, null, out associatedProject);
 
       // Save the Package as an XML string
       string xml;
-      // The protection level is set just before saving, so the exported XML always uses the
-      // user-key protection level, whatever the deployed package had.
-      result.Package.ProtectionLevel = CommonProtectionLevel;
-      result.Package.SaveToXML(out xml, null);
+      using (associatedProject as Project)
+      {
+        // The protection level is set just before saving, so the exported XML always uses the
+        // user-key protection level, whatever the deployed package had.
+        result.Package.ProtectionLevel = CommonProtectionLevel;
+        result.Package.SaveToXML(out xml, null);
+      }
       return xml;
     }
 
@@ -509,6 +513,8 @@ namespace GarbeNix.Common.Providers.Ssis2012
         throw new ArgumentException("The package name must not be null, empty, or whitespace.", "packageName");
       }
 
+      // The project is left open, so that the returned package stays usable.
+      object associatedProject;
       return LoadPackageWithConnections(
         catalogServerName,
         catalogName,
@@ -517,7 +523,8 @@ namespace GarbeNix.Common.Providers.Ssis2012
         packageName,
         projectPassword,
         connectTimeoutInSeconds,
-        null).Package;
+        null,
+        out associatedProject).Package;
     }
 
     /// <summary>
