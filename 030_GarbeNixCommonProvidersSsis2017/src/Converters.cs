@@ -128,13 +128,14 @@ namespace GarbeNix.Common.Providers.Ssis2017
       for (int i = 0; i < eventInfo.ParameterCount; i++)
       {
         // Each parameter gets its own object named by its position, e.g. "Parameter0",
-        // "Parameter1"; the loop only fills these objects and does not add them to the result.
+        // "Parameter1"; each filled object is added to the result as a child.
         var eventInfoParameter = new CarbonObject("Parameter" + i, "EventInfoParameters");
         eventInfoParameter.Properties.Set("Name", eventInfo.ParameterNames[i]);
         // The type code is stored as its enum name text, tagged with typeof(TypeCode) so readers
         // know which enum it came from.
         eventInfoParameter.Properties.Set(new CarbonProperty("TypeCode", typeof(TypeCode), eventInfo.ParameterTypes[i].ToString()));
         eventInfoParameter.Properties.Set("Description", eventInfo.ParameterDescriptions[i]);
+        result.AddIfNotNull(eventInfoParameter);
       }
 
       return result;
