@@ -78,10 +78,9 @@ namespace GarbeNix.Common.Providers.Ssis2017
 				// otherwise managed
 				else
 				{
-					// A managed creation name is an assembly-qualified type name, so the first
-					// token before a comma or space is the type name; if no such token exists, the
-					// display name is used instead.
-					string name    = pipelineInfo.CreationName.Split( new[] {',', ' '} ).FirstOrDefault( x => !String.IsNullOrWhiteSpace(x) ) ?? pipelineInfo.Name;
+					// A managed component is named by its display name; only when that is empty is
+					// the first token of the assembly-qualified creation name used instead.
+					string name    = !String.IsNullOrWhiteSpace( pipelineInfo.Name ) ? pipelineInfo.Name : pipelineInfo.CreationName.Split( new[] {',', ' '} ).FirstOrDefault( x => !String.IsNullOrWhiteSpace(x) ) ?? pipelineInfo.Name;
 					string version = ExtractManagedVersionNumber( pipelineInfo.CreationName );
 
 					return new ComponentInfo( name, version );
