@@ -33,11 +33,17 @@ namespace GarbeNix.Common.Providers.Ssis2017.Serialization {
                 if(reader.LocalName == "Property") {
                     var name = reader.GetAttribute("Name", XmlNamespaces.Ssis);
                     // ReadString leaves the reader on the end tag, which ReadEndElement then
-                    // consumes.
+                    // consumes; a self-closing Property has no end tag and is stepped past instead.
+                    bool isEmptyProperty = reader.IsEmptyElement;
                     var value = reader.ReadString();
 
                     Add(name, value);
-                    reader.ReadEndElement();
+                    if(isEmptyProperty) {
+                        reader.Read();
+                    }
+                    else {
+                        reader.ReadEndElement();
+                    }
                 }
                 else {
                     reader.Skip();
