@@ -582,8 +582,8 @@ namespace GarbeNix.Common.Providers.Ssis2017
 
         /// <summary>
         /// Opens the project, finds the package whose stream name matches packageName ignoring
-        /// case, and loads it if it is not yet loaded. The project is disposed when this method
-        /// returns, but the returned result still holds the package object. The result also carries
+        /// case, and loads it if it is not yet loaded. The project is left open so that the package
+        /// in the returned result stays usable. The result also carries
         /// the stream names of the project's connection managers, not their display names.
         /// </summary>
         internal SsisCatalogPackageResult LoadPackageObjectFromSsisCatalog(
@@ -593,7 +593,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
             if (string.IsNullOrWhiteSpace(packageName)) { throw new ArgumentException("The package name must not be null, empty, or whitespace.", "packageName"); }
 
             // Retrieve the project information
-            using (var project = LoadProject(catalogServerName, catalogName, catalogFolderName, catalogProjectName, projectPassword, timeoutInSeconds) as Microsoft.SqlServer.Dts.Runtime.Project)
+            var project = LoadProject(catalogServerName, catalogName, catalogFolderName, catalogProjectName, projectPassword, timeoutInSeconds) as Microsoft.SqlServer.Dts.Runtime.Project;
             {
                 // Search for the package
                 var packageItem = project?.PackageItems?.FirstOrDefault(x => string.Compare(x.StreamName, packageName, StringComparison.OrdinalIgnoreCase) == 0);
@@ -616,8 +616,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
                 if (package == null) { throw new SsisCatalogPackageNotFoundException(string.Format(
                     System.Globalization.CultureInfo.CurrentCulture, Strings.SsisCatalogWrapper_The_package___0___could_not_be_found_within_project___1____folder___2____server___3___, packageName, catalogProjectName, catalogFolderName, catalogServerName)); }
 
-                // These names are captured before the project is disposed at the end of the using
-                // block.
+                // These names are captured while the project is open.
                 List<string> projectConnectionManagerNames = new List<string>();
                 projectConnectionManagerNames.AddRange(project.ConnectionManagerItems.Select(x => x.StreamName));
 
