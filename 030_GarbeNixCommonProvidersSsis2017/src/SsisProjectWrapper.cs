@@ -105,9 +105,9 @@ namespace GarbeNix.Common.Providers.Ssis2017
             }
 
             var stream = new MemoryStream(File.ReadAllBytes(compiledSsisProjectFilePath));
-            // The project is disposed on return, so the returned package outlives the project it
-            // was loaded from.
-            using (var project = string.IsNullOrEmpty(projectPassword) ? Project.OpenProject(stream) : Project.OpenProject(stream, projectPassword))
+            // The project is left open on return, so the returned package stays usable with the
+            // project it was loaded from.
+            var project = string.IsNullOrEmpty(projectPassword) ? Project.OpenProject(stream) : Project.OpenProject(stream, projectPassword);
             {
                 
                 // Offline mode is switched on before anything is read, so that loading does not
