@@ -278,9 +278,9 @@ namespace GarbeNix.Common.Providers.Ssis2017
                 case DTSProtectionLevel.EncryptSensitiveWithUserKey:
                     return SsisPackageProtectionLevel.EncryptSensitiveWithUserKey;
                 case DTSProtectionLevel.EncryptSensitiveWithPassword:
-                    // Password-encrypted sensitive data is reported as the user-key level; callers
-                    // cannot tell these two levels apart.
-                    return SsisPackageProtectionLevel.EncryptSensitiveWithUserKey;
+                    // Password-encrypted sensitive data is reported as its own level, distinct
+                    // from the user-key level.
+                    return SsisPackageProtectionLevel.EncryptSensitiveWithPassword;
                 case DTSProtectionLevel.EncryptAllWithPassword:
                     return SsisPackageProtectionLevel.EncryptAllWithPassword;
                 case DTSProtectionLevel.EncryptAllWithUserKey:
