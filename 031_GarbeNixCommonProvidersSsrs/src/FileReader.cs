@@ -86,8 +86,8 @@ namespace GarbeNix.Common.Providers.Ssrs
             }
 
             // Any failure for this path is logged under message and swallowed, so one bad file in
-            // a project or folder does not stop the rest. Failures inside ProcessDirectory end the
-            // whole folder walk at that point, though.
+            // a project or folder does not stop the rest. Failures while enumerating folders inside
+            // ProcessDirectory end the whole folder walk at that point, though.
             try
             {
                 // A path that is neither an existing file nor an existing folder is skipped
@@ -157,7 +157,7 @@ namespace GarbeNix.Common.Providers.Ssrs
 
                         if (_knownExtensions.TryGetValue(extension, out extensionData))
                         {
-                            extensionData.Processor(directory, file.FullName, preFilterProvider, extensionData.DataType, message, referenceResolver);
+                            ProcessFileLocation(directory, file.FullName, preFilterProvider, message, referenceResolver);
                         }
                     }
                 }
