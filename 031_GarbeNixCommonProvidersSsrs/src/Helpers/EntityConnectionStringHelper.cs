@@ -60,7 +60,8 @@ namespace GarbeNix.Common.Providers.Ssrs.Helpers {
             builder.DataSource = String.IsNullOrWhiteSpace(connectToServerMessage.Instance)
                 ? connectToServerMessage.Server
                 : connectToServerMessage.Server + "\\" + connectToServerMessage.Instance;
-            builder.InitialCatalog = connectToServerMessage.Database;
+            if(!String.IsNullOrWhiteSpace(connectToServerMessage.Database))
+                builder.InitialCatalog = connectToServerMessage.Database;
             builder.IntegratedSecurity = connectToServerMessage.IsWindowsAuthentication;
             // MARS lets Entity Framework keep one reader open while it runs further queries on the
             // same connection.
@@ -74,8 +75,8 @@ namespace GarbeNix.Common.Providers.Ssrs.Helpers {
                 builder.UserID = String.Empty;
                 builder.Password = String.Empty;
             } else {
-                builder.UserID = connectToServerMessage.UserName;
-                builder.Password = connectToServerMessage.Password;
+                builder.UserID = connectToServerMessage.UserName ?? String.Empty;
+                builder.Password = connectToServerMessage.Password ?? String.Empty;
             }
 
             // Return the constructed string.
