@@ -69,11 +69,11 @@ namespace GarbeNix.Common.Providers.Ssrs.Helpers {
                 TransferMode = TransferMode.Buffered,
                 UseDefaultWebProxy = true
             };
-            // These reader quotas are the WCF defaults; MaxStringContentLength at 8192 limits any
-            // single string element in a response, despite the very large message size.
+            // The string and array reader quotas match the very large message size, so large
+            // string elements and byte arrays in a response can be read.
             basicHttpBinding.ReaderQuotas.MaxDepth = 32;
-            basicHttpBinding.ReaderQuotas.MaxStringContentLength = 8192;
-            basicHttpBinding.ReaderQuotas.MaxArrayLength = 16384;
+            basicHttpBinding.ReaderQuotas.MaxStringContentLength = Int32.MaxValue - 1;
+            basicHttpBinding.ReaderQuotas.MaxArrayLength = Int32.MaxValue - 1;
             basicHttpBinding.ReaderQuotas.MaxBytesPerRead = 4096;
             basicHttpBinding.ReaderQuotas.MaxNameTableCharCount = 16384;
             // This repeats the mode given to the constructor, so both places must change together.
@@ -162,10 +162,10 @@ namespace GarbeNix.Common.Providers.Ssrs.Helpers {
                 UseDefaultWebProxy = true
             };
             // These are the same reader quotas as the management client, including the
-            // 8192-character string limit.
+            // large string and array limits.
             basicHttpBinding.ReaderQuotas.MaxDepth = 32;
-            basicHttpBinding.ReaderQuotas.MaxStringContentLength = 8192;
-            basicHttpBinding.ReaderQuotas.MaxArrayLength = 16384;
+            basicHttpBinding.ReaderQuotas.MaxStringContentLength = Int32.MaxValue - 1;
+            basicHttpBinding.ReaderQuotas.MaxArrayLength = Int32.MaxValue - 1;
             basicHttpBinding.ReaderQuotas.MaxBytesPerRead = 4096;
             basicHttpBinding.ReaderQuotas.MaxNameTableCharCount = 16384;
             // As in CreateNewClient, this repeats the security mode given to the constructor.
