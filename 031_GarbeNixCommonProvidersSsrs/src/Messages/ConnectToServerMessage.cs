@@ -93,10 +93,9 @@ namespace GarbeNix.Common.Providers.Ssrs.Messages {
                 return builder.ConnectionString;
 
             // Otherwise setup the credentials.
-            builder.UserID = this.UserName;
-            // Assigning a null UserName or Password to the builder resets that key instead of
-            // storing a value.
-            builder.Password = this.Password;
+            builder.UserID = this.UserName ?? String.Empty;
+            // A null UserName or Password is passed to the builder as an empty value.
+            builder.Password = this.Password ?? String.Empty;
 
             // Now return the corrected results.
             return builder.ConnectionString;
