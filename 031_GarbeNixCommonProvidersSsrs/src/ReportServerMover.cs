@@ -181,8 +181,8 @@ namespace GarbeNix.Common.Providers.Ssrs
 		{
 			try
 			{
-				// If the target folder is missing and cannot be created, nothing is written, but
-				// the "Copied" information warning below is still added.
+				// If the target folder is missing and cannot be created, nothing is written and
+				// the item is recorded as a failed item.
 				if (EnsureValidPath(targetClient, validatedPaths, item.Key.TargetPath, item.Key.CreatePath, isSharepoint ))
 				{
 					switch (item.Key.ItemType)
@@ -213,6 +213,18 @@ namespace GarbeNix.Common.Providers.Ssrs
 							// handler and is recorded as a failed item.
 							throw new ArgumentOutOfRangeException("item", Strings.The_item_s_Key_Item_Type_is_invalid);
 					}
+				}
+				else
+				{
+					warnings.Add(new ReportItemWarning
+					{
+						Severity = "Failure",
+						Message = string.Format(System.Globalization.CultureInfo.CurrentCulture, Strings.Failed_to_copy_XXX_to_YYY, item.Key.Name, item.Key.TargetPath),
+						ObjectName = item.Key.Name,
+						ObjectType = item.Key.ItemType.ToString()
+					});
+					failedItems.Add(item.Key);
+					return;
 				}
 
 				warnings.Add(new ReportItemWarning
@@ -257,6 +269,17 @@ namespace GarbeNix.Common.Providers.Ssrs
 				failedItems.Add(item.Key);
 			}
 			catch (WebException exception)
+			{
+				warnings.Add(new ReportItemWarning
+				{
+					Severity = "Failure",
+					Message = string.Format(System.Globalization.CultureInfo.CurrentCulture, Strings.Failed_to_copy_XXX_to_YYY, item.Key.Name, exception.Message),
+					ObjectName = item.Key.Name,
+					ObjectType = item.Key.ItemType.ToString()
+				});
+				failedItems.Add(item.Key);
+			}
+			catch (FaultException exception)
 			{
 				warnings.Add(new ReportItemWarning
 				{
