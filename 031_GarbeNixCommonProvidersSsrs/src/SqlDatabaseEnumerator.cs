@@ -92,8 +92,8 @@ namespace GarbeNix.Common.Providers.Ssrs
                             list[i].IsDisabled = string.IsNullOrEmpty(s) || string.Compare(s, DbViewName, StringComparison.OrdinalIgnoreCase) != 0;
                         }
 
-                        // The results are added only after every lookup succeeds, so any listed
-                        // exception leaves the result empty rather than partial.
+                        // The results are added only after every lookup succeeds, so any
+                        // exception leaves no partial result.
                         databases.AddRange(list);
                     }
                 }
@@ -112,13 +112,14 @@ namespace GarbeNix.Common.Providers.Ssrs
             }
             catch (SqlException)
             {
+                throw;
             }
             catch (TimeoutException)
             {
             }
 
-            // An empty sequence means either no databases or a failure that was swallowed above;
-            // callers cannot tell them apart.
+            // SQL Server errors propagate to the caller; an empty sequence otherwise means either
+            // no databases or an argument failure that was swallowed above.
             return databases.AsEnumerable();
         }
     }
