@@ -36,6 +36,7 @@ namespace GarbeNix.Common.Providers.Ssrs
             var majorMinorVersions = new List<Version>()
             {
                 new Version(14, 0), //sql 2017
+                new Version(13, 0), //sql 2016
                 new Version(12, 0), //sql 2014
                 new Version(11, 0), //sql 2012
                 new Version(10, 0), //sql 2008-2008 r2
