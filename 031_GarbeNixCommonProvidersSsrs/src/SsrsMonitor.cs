@@ -29,7 +29,7 @@ namespace GarbeNix.Common.Providers.Ssrs
         private readonly SsrsMonitoringProfile _profile;
 
         private readonly OrderedObservableDictionary<String, ReportMetadata> _reportAverages;
-        private readonly SqlServerReportServer2010 _reportDb;
+        private SqlServerReportServer2010 _reportDb;
         private volatile Boolean _isCurrentlyLoadingData;
         private volatile Boolean _isMonitoring;
         private Timer _pollingTimer;
@@ -67,8 +67,8 @@ namespace GarbeNix.Common.Providers.Ssrs
                 new OrderedObservableDictionary<String, ReportMetadata>(
                     StringComparer.OrdinalIgnoreCase);
 
-            // The report database connection is created once from the profile's settings at
-            // construction.
+            // The report database connection is created from the profile's settings at
+            // construction and rebuilt when the profile changes.
             _reportDb = new SqlServerReportServer2010(_profile.ConnectToServerMessage);
             // This subscription drives the restart on every profile property change.
             _profile.PropertyChanged += ProfileOnPropertyChanged;
@@ -228,6 +228,8 @@ namespace GarbeNix.Common.Providers.Ssrs
             if (sender == null || e == null) return;
 
             StopMonitoring(true);
+            if (_profile.ConnectToServerMessage != null)
+                _reportDb = new SqlServerReportServer2010(_profile.ConnectToServerMessage);
             StartMonitoring();
         }
 
@@ -597,7 +599,11 @@ namespace GarbeNix.Common.Providers.Ssrs
             // not touch other managed objects.
             if (isDisposing)
             {
-                if (_pollingTimer != null) _pollingTimer.Dispose();
+                _profile.PropertyChanged -= ProfileOnPropertyChanged;
+                var timer = _pollingTimer;
+                if (timer != null)
+                    using (var callbacksDone = new ManualResetEvent(false))
+                        if (timer.Dispose(callbacksDone)) callbacksDone.WaitOne();
                 if (_isCurrentlyLoadingDataLock != null) _isCurrentlyLoadingDataLock.Dispose();
                 if (_isMonitoringLock != null) _isMonitoringLock.Dispose();
                 if (_reportAverages != null) _reportAverages.Dispose();
