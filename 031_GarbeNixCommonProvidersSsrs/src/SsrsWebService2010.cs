@@ -359,8 +359,12 @@ namespace GarbeNix.Common.Providers.Ssrs {
 			if (this._isDisposed)
 				return;
 
-			if (isDisposing)
-				this._client?.Close();
+			if (isDisposing) {
+				if (this._client?.State == CommunicationState.Faulted)
+					this._client.Abort();
+				else
+					this._client?.Close();
+			}
 
 			this._isDisposed = true;
 		}
