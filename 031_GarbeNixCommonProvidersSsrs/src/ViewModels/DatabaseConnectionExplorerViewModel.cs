@@ -552,9 +552,18 @@ namespace GarbeNix.Common.Providers.Ssrs.ViewModels
                         {
                             if (args.Error != null)
                             {
-                                // The exception is rethrown on the UI thread, so IsBusy stays true
-                                // when the search fails.
-                                throw args.Error;
+                                // A failed search is reported through the messenger and clears IsBusy.
+                                Messenger.Default.Send(
+                                    new ErrorEncounteredMessage
+                                        {
+                                            Exception = args.Error,
+                                            Message = args.Error.Message,
+                                            Severity = "Error",
+                                            StackTrace = args.Error.StackTrace,
+                                            Title = "Error"
+                                        }, InstanceId);
+                                IsBusy = false;
+                                return;
                             }
 
                             var result = args.Result as IEnumerable<DatabaseServer>;
@@ -634,7 +643,17 @@ namespace GarbeNix.Common.Providers.Ssrs.ViewModels
                         {
                             if (args.Error != null)
                             {
-                                throw args.Error;
+                                Messenger.Default.Send(
+                                    new ErrorEncounteredMessage
+                                        {
+                                            Exception = args.Error,
+                                            Message = args.Error.Message,
+                                            Severity = "Error",
+                                            StackTrace = args.Error.StackTrace,
+                                            Title = "Error"
+                                        }, InstanceId);
+                                IsBusy = false;
+                                return;
                             }
 
                             var result = args.Result as IEnumerable<Database>;
