@@ -100,9 +100,10 @@ namespace GarbeNix.Common.Providers.Ssrs.ViewModels
             Task<IEnumerable<ReportItemWarning>>.Factory.StartNew(() => _reportMover.CopyReports(reportsToBeCopied))
                 .ContinueWith(returnValue =>
                 {
-                    // Reading Result rethrows any copy failure as an AggregateException inside the
-                    // continuation, and IsBusy is then never reset.
-                    Messenger.Default.Send(new FinishedProcessingMessage {Warnings = returnValue.Result}, InstanceId);
+                    // A copy failure is reported as error warnings instead of reading Result.
+                    Messenger.Default.Send(new FinishedProcessingMessage {Warnings = returnValue.IsFaulted
+                        ? returnValue.Exception.InnerExceptions.Select(e => new ReportItemWarning {Message = e.Message, Severity = "Error"}).ToList()
+                        : returnValue.Result}, InstanceId);
                     IsBusy = false;
                 }, schedulerUiThread);
         }
@@ -185,10 +186,8 @@ namespace GarbeNix.Common.Providers.Ssrs.ViewModels
                     ItemDependencies = impactedItems;
                 }
 
-                // This sends without InstanceId, unlike the registration in the constructor.
-                // Selection therefore depends on how the messenger matches an unscoped message
-                // against that token.
-                Messenger.Default.Send(new SelectAllItemsMessage());
+                // This sends with InstanceId, matching the registration in the constructor.
+                Messenger.Default.Send(new SelectAllItemsMessage(), InstanceId);
 
                 IsBusy = false;
             }
@@ -209,8 +208,8 @@ namespace GarbeNix.Common.Providers.Ssrs.ViewModels
                         Severity = "Error"
                     }));
 
-                // Sent without InstanceId, unlike the message in CopyReports.
-                Messenger.Default.Send(new FinishedProcessingMessage {Warnings = warnings});
+                // Sent with InstanceId, like the message in CopyReports.
+                Messenger.Default.Send(new FinishedProcessingMessage {Warnings = warnings}, InstanceId);
 
                 IsBusy = false;
             }
