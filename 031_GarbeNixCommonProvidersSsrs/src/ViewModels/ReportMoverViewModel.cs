@@ -506,13 +506,13 @@ namespace GarbeNix.Common.Providers.Ssrs.ViewModels
 
         private bool DeployReportsCanExecute()
         {
-            if (SelectedItems.Count == 0)
+            if (SelectedItems.Count == 0 || LeftWebserver == null || RightWebserver == null)
             {
                 return false;
             }
 
-            // Deploying needs at least one selected item and a destination with a non-blank report
-            // path.
+            // Deploying needs at least one selected item, both servers selected and a destination
+            // with a non-blank report path.
             return !string.IsNullOrWhiteSpace(DestinationReportMetadata?.ReportPath);
         }
 
