@@ -261,9 +261,8 @@ namespace GarbeNix.Common.Providers.Ssrs.ViewModels
             switch (propertyChangedEventArgs.PropertyName)
             {
                 // Changing a row count clears the matching loaded flag so the list is queried
-                // again at the new size. The new count is then written to the profile. This also
-                // runs when LoadDashboard restores the saved counts, so restoring a value saves
-                // the profile and may start a query.
+                // again at the new size. The new count is then written to the profile.
+                // LoadDashboard restores the saved counts without running this handler.
                 case "ActiveUsersTopSelectedValue":
                     _isMostActiveUsersLoaded = false;
                     ListMostActiveUsers();
@@ -532,9 +531,11 @@ namespace GarbeNix.Common.Providers.Ssrs.ViewModels
             var savedActiveUsersTopSelectedValue = SsrsMonitoringConsoleProfileManager.SsrsMonitoringConsoleProfile.ActiveUsersTopSelectedValue;
             var savedFrequentReportsTopSelectedValue = SsrsMonitoringConsoleProfileManager.SsrsMonitoringConsoleProfile.FrequentReportsTopSelectedValue;
             var savedLongestRunningReportsTopSelectedValue = SsrsMonitoringConsoleProfileManager.SsrsMonitoringConsoleProfile.LongestRunningReportsTopSelectedValue;
+            PropertyChanged -= OnPropertyChanged;
             ActiveUsersTopSelectedValue = FindNumberOfItemsOption(savedActiveUsersTopSelectedValue);
             FrequentReportsTopSelectedValue = FindNumberOfItemsOption(savedFrequentReportsTopSelectedValue);
             LongestRunningReportsTopSelectedValue = FindNumberOfItemsOption(savedLongestRunningReportsTopSelectedValue);
+            PropertyChanged += OnPropertyChanged;
             bool savedSettings = false;
             // A negative saved count marks a value that was never set. It is replaced with the
             // default of 25, which matches FindNumberOfItemsOption, and the profile is saved only
@@ -559,7 +560,7 @@ namespace GarbeNix.Common.Providers.Ssrs.ViewModels
                 SsrsMonitoringConsoleProfileManager.Save();
             }
             // The loaded flags are cleared after the row counts are restored. This way the three
-            // lists below always query again for the new connection, even if restoring the counts
+            // lists below always query again for the new connection, even if an earlier load
             // already marked them as loaded.
             _isMostActiveUsersLoaded = false;
             _isMostFrequentReportsLoaded = false;
