@@ -335,7 +335,7 @@ namespace GarbeNix.Common.Providers.Ssrs.ViewModels
                         // broadcast.
                         if (SelectedWebserver == null || (SelectedWebserver != null && IsSuccessful))
                         {
-                            Save(SsrsMonitoringConsoleProfileManager.SsrsMonitoringConsoleProfile.ReportWebServices);
+                            Save(Webservers);
                             Messenger.Default.Send(
                                 new ConnectToWebServiceMessage 
                                     { ControlState = ControlState.Opened, Webserver = SelectedWebserver },
