@@ -29,11 +29,11 @@ namespace GarbeNix.Common.Providers.Ssrs
         private readonly Dictionary<SsrsItemType, SsrsWebConverter> webConverters = new Dictionary<SsrsItemType, SsrsWebConverter>();
         private readonly Func<string> pathToSsrsProviderShell;
         /// <summary>
-        /// Static and never cleared: these sets collect shared item paths from every report read by
-        /// any instance, and are compared without regard to case.
+        /// Per instance and cleared at the start of each location walk: these sets collect shared item
+        /// paths from the reports read during that walk, and are compared without regard to case.
         /// </summary>
-        private static HashSet<string> sharedDateSourcePathReferences = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
-        private static HashSet<string> sharedDatesetPathReferences = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
+        private HashSet<string> sharedDateSourcePathReferences = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
+        private HashSet<string> sharedDatesetPathReferences = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
 
         /// <summary>
         /// Initializes a new instance of the <see cref="WebReader"/> class.
@@ -84,9 +84,14 @@ namespace GarbeNix.Common.Providers.Ssrs
 
                 File.WriteAllBytes(temporaryFile, data);
 
-                // On success the temporary RDL copy is not deleted here. Only the failure path
+                // On success the temporary RDL copy is deleted here. The failure path also
                 // removes it.
                 reportCarbon = ProcessRdl(item.Path, item.Name, temporaryFile, messageNode);
+
+                if (File.Exists(temporaryFile))
+                {
+                    File.Delete(temporaryFile);
+                }
             }
             catch (Exception)
             {
@@ -275,6 +280,8 @@ namespace GarbeNix.Common.Providers.Ssrs
             ActivityMessageNode message)
         {
             var itemsToBeProcessed = new Queue<Tuple<SsrsCatalogItem, ICarbonObject>>();
+            sharedDateSourcePathReferences.Clear();
+            sharedDatesetPathReferences.Clear();
 
             // The credential test uses a separate service instance, and its result picks how the
             // real connection is built.
@@ -309,9 +316,8 @@ namespace GarbeNix.Common.Providers.Ssrs
                 // items that were read from the scanned location, plus this branch.
                 carbonObject.Add(externalReferenceCarbon);
 
-                // These sets are static, so references collected by earlier calls and by other
-                // instances are also resolved here. Nothing in this class ever clears them, so
-                // each later scan again looks up every path added so far.
+                // These sets hold only the references collected during this call, because they
+                // are cleared when the call starts.
                 foreach (var dataSourceReference in sharedDateSourcePathReferences)
                 {
                     var outerPath = @"//[type()==""Carbon.Virtual.Microsoft.ReportingServices.SharedDataSource"" && @Path == ""{0}""]";
@@ -324,7 +330,10 @@ namespace GarbeNix.Common.Providers.Ssrs
                     {
                         var datasourceCarbonObject = GetOrCreatePathBasedOnReferencePath(externalReferenceCarbon, dataSourceReference);
                         var dataSourceCatalogItem = webService.ProcessPath(dataSourceReference);
-                        itemsToBeProcessed.Enqueue(new Tuple<SsrsCatalogItem, ICarbonObject>(dataSourceCatalogItem, datasourceCarbonObject));
+                        if (dataSourceCatalogItem != null)
+                        {
+                            itemsToBeProcessed.Enqueue(new Tuple<SsrsCatalogItem, ICarbonObject>(dataSourceCatalogItem, datasourceCarbonObject));
+                        }
                     }
                 }
 
@@ -337,13 +346,15 @@ namespace GarbeNix.Common.Providers.Ssrs
                     {
                         var sharedDataSetCarbonObject = GetOrCreatePathBasedOnReferencePath(externalReferenceCarbon, sharedDataSetReference);
                         var sharedDataSetCatalogItem = webService.ProcessPath(sharedDataSetReference);
-                        itemsToBeProcessed.Enqueue(new Tuple<SsrsCatalogItem, ICarbonObject>(sharedDataSetCatalogItem, sharedDataSetCarbonObject));
+                        if (sharedDataSetCatalogItem != null)
+                        {
+                            itemsToBeProcessed.Enqueue(new Tuple<SsrsCatalogItem, ICarbonObject>(sharedDataSetCatalogItem, sharedDataSetCarbonObject));
+                        }
                     }
                 }
 
                 // This second pass drains only the external items queued above. References found
-                // by reports met in this pass are added to the sets but are not resolved until a
-                // later call.
+                // by reports met in this pass are added to the sets but are not resolved.
                 while (itemsToBeProcessed.Count > 0)
                 {
                     ICarbonObject newCarbon;
