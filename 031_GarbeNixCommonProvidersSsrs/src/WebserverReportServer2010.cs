@@ -178,7 +178,8 @@ namespace GarbeNix.Common.Providers.Ssrs
 
             // The Ntlm change below alters this client's binding only, so it lasts just for this
             // test.
-            using (ReportingService2010SoapClient client = HttpClientFactory.CreateNewClient(_webserverUri))
+            ReportingService2010SoapClient client = HttpClientFactory.CreateNewClient(_webserverUri);
+            try
             {
                 while (tryConnection)
                 {
@@ -222,6 +223,9 @@ namespace GarbeNix.Common.Providers.Ssrs
                         if (!switchAuthentication &&
                             binding != null)
                         {
+                            client.Abort();
+                            client = HttpClientFactory.CreateNewClient(_webserverUri);
+                            binding = (BasicHttpBinding)client.Endpoint.Binding;
                             binding.Security.Transport.ClientCredentialType = HttpClientCredentialType.Ntlm;
                             binding.Security.Transport.ProxyCredentialType = HttpProxyCredentialType.Ntlm;
 
@@ -238,6 +242,17 @@ namespace GarbeNix.Common.Providers.Ssrs
                         webServiceResult.ExceptionMessage = ex.Message;
                         webServiceResult.IsErrorPresent = true;
                     }
+                }
+            }
+            finally
+            {
+                if (client.State == CommunicationState.Faulted)
+                {
+                    client.Abort();
+                }
+                else
+                {
+                    client.Close();
                 }
             }
             // An unchanged result, with IsErrorPresent false, means the service answered.
