@@ -261,8 +261,8 @@ namespace GarbeNix.DataGeneration.CustomDataTypes
         /// </param>
         public string ToString(IFormatProvider provider)
         {
-            // This throws NullReferenceException when Value is null.
-            return Value.ToString(provider);
+            // A null value returns null here, not an empty string.
+            return Value == null ? null : Value.ToString(provider);
         }
         /// <summary>
         /// Converts the value of the current object to an object of the specified type that has an equivalent value, using the specified culture-specific formatting information.
