@@ -228,8 +228,13 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 
 			char value;
 			Boolean resultsAreValid;
+			if (!IsIncludeNonPrintableCharacters && MinValue < MaxValue && !HasPrintableCharacterInRange())
+			{
+				throw new InvalidOperationException("The range contains only non-printable characters, but non-printable characters are excluded.");
+			}
+
 			// Redraws until it gets a character that is allowed. If every code in [Min, Max) is a
-			// control character and those are excluded, for example 0 to 31, the loop never ends.
+			// control character and those are excluded, for example 0 to 31, no value can be drawn.
 			do
 			{
 				// max is non inclusive
@@ -246,6 +251,18 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 			// Each value is stored as the character itself, not its numeric code, which matches
 			// the Char parsing in FromXElement.
 			return new XElement("AsciiCharSettings", new object[] { Id.ToXAttribute("Id"), IsIncludeNonPrintableCharacters.ToXAttribute("IsIncludeNonPrintableCharacters"), IsIncludeNullValues.ToXAttribute("IsIncludeNullValues"), IsNullable.ToXAttribute("IsNullable"), IsUseExplicitValue.ToXAttribute("IsUseExplicitValue"), new XElement("ExplicitValue") { Value = ((ExplicitValue != null) && (ExplicitValue.Value != null)) ? ExplicitValue.Value.ToString() : string.Empty }, new XElement("MaxValue") { Value = MaxValue.ToString() }, new XElement("MinValue") { Value = MinValue.ToString() } });
+		}
+
+		private bool HasPrintableCharacterInRange()
+		{
+			for (int code = MinValue; code < MaxValue; code++)
+			{
+				if (!Char.IsControl((char)code))
+				{
+					return true;
+				}
+			}
+			return false;
 		}
 
 		#region Validation
