@@ -211,10 +211,10 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 
             // The length is capped at 5000 and the upper bound is made inclusive. For example, min
             // 3 and max 10 gives 3..10, while min = max = 8000 gives 5000. If MinLength is greater
-            // than the capped maximum, Random.Next throws.
+            // than the capped maximum, it is lowered to it.
             var length = MinLength == MaxLength
                 ? MaxLength > 5000 ? 5000 : MaxLength
-                : Random.Next(MinLength, (MaxLength > 5000 ? 5000 : MaxLength) + 1);
+                : Random.Next(Math.Min(MinLength, MaxLength > 5000 ? 5000 : MaxLength), (MaxLength > 5000 ? 5000 : MaxLength) + 1);
 
             var output = new char[length];
 
