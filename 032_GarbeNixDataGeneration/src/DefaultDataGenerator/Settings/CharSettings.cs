@@ -250,18 +250,34 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
                 return MaxValue;
             }
 
-            UnicodeCategory category;
             char result;
+            var hasCandidate = false;
+            for ( var candidate = ( int ) MinValue; candidate <= MaxValue && !hasCandidate; candidate++ )
+            {
+                hasCandidate = IsAcceptableCharacter( ( char ) candidate );
+            }
+
+            if ( !hasCandidate )
+            {
+                throw new InvalidOperationException( "The range contains no character that can be generated." );
+            }
+
             do
             {
-                // Random.Next excludes its upper bound, so MaxValue itself is never produced here;
-                // for MinValue 'a' and MaxValue 'd' the candidates are 'a' to 'c'.
-                result = ( char ) Random.Next( MinValue, MaxValue );
-                category = char.GetUnicodeCategory( result );
-            } while ( category == UnicodeCategory.OtherNotAssigned || category == UnicodeCategory.PrivateUse ||
-                      category == UnicodeCategory.Surrogate || category == UnicodeCategory.Control || category == UnicodeCategory.Format );
+                // Random.Next excludes its upper bound, so one is added to include MaxValue itself;
+                // for MinValue 'a' and MaxValue 'd' the candidates are 'a' to 'd'.
+                result = ( char ) Random.Next( MinValue, MaxValue + 1 );
+            } while ( !IsAcceptableCharacter( result ) );
 
             return result;
+        }
+
+        private bool IsAcceptableCharacter( char value )
+        {
+            var category = char.GetUnicodeCategory( value );
+            return category != UnicodeCategory.OtherNotAssigned && category != UnicodeCategory.PrivateUse &&
+                   category != UnicodeCategory.Surrogate &&
+                   ( IsIncludeNonPrintableCharacters || ( category != UnicodeCategory.Control && category != UnicodeCategory.Format ) );
         }
 
         public override XElement ToXElement()
