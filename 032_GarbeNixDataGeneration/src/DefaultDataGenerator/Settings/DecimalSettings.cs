@@ -219,17 +219,22 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
                     num = Math.Pow(10, DataGenerationColumn.NumericPrecision);
                 else
                     num = Math.Pow(10, DataGenerationColumn.NumericPrecision - DataGenerationColumn.NumericScale);
+                // One unit of the last decimal place, for example 0.01 for scale 2.
+                Decimal step = DataGenerationColumn.NumericScale > 0 ? new Decimal(1, 0, 0, false, (Byte)Math.Min(DataGenerationColumn.NumericScale, 28)) : Decimal.One;
                 // All digits are fractional, as in precision 2 and scale 2, so the range falls
-                // back to zero through one.
+                // back to zero through one step below one.
                 if (Math.Abs(num - 1) < Double.Epsilon)
                 {
-                    tempMax = Decimal.One;
+                    tempMax = Decimal.One - step;
                     tempMin = Decimal.Zero;
                 }
                 else
                 {
-                    tempMax = new Decimal(num - (DataGenerationColumn.NumericScale > 0 ? Math.Pow(10, DataGenerationColumn.NumericScale*-1) : 1));
-                    tempMin = new Decimal(num*-1 + (DataGenerationColumn.NumericScale > 0 ? Math.Pow(10, DataGenerationColumn.NumericScale*-1) : 1));
+                    // Computed in decimal; beyond what decimal can hold its limit is used, and the
+                    // fraction is dropped when it would not fit exactly.
+                    Int32 digits = DataGenerationColumn.NumericScale < 1 ? DataGenerationColumn.NumericPrecision : DataGenerationColumn.NumericPrecision - DataGenerationColumn.NumericScale;
+                    tempMax = num >= (Double)Decimal.MaxValue ? Decimal.MaxValue : new Decimal(num) - (digits + DataGenerationColumn.NumericScale > 28 ? Decimal.One : step);
+                    tempMin = -tempMax;
                 }
 
                 // Keeps the narrower of the digit range and the configured bounds.
