@@ -292,9 +292,9 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
                 }
             }
             
-            // Random.Next excludes its upper bound, so MaxValue itself is never produced; with 0
-            // and 255 the result is 0..254, and equal bounds always return that value.
-            return (byte) Random.Next(realMinVal, realMaxVal);
+            // Random.Next excludes its upper bound, so one is added to include MaxValue; with 0
+            // and 255 the result is 0..255, and equal bounds always return that value.
+            return (byte) Random.Next(realMinVal, realMaxVal + 1);
         }
 
         /// <summary>
