@@ -280,22 +280,40 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
             // min value is char.MinValue
             const char lowerLimit = char.MinValue;
 
+            // A range holding only rejected categories yields its lower bound instead of drawing.
+            var rangeStart = MinValue ?? lowerLimit;
+            var rangeEnd = MaxValue ?? upperLimit;
+            var hasAcceptableValue = false;
+            for (var i = (int) rangeStart; i <= rangeEnd && !hasAcceptableValue; i++)
+            {
+                hasAcceptableValue = !IsRejectedCategory(char.GetUnicodeCategory((char) i));
+            }
+
+            if (!hasAcceptableValue)
+            {
+                return rangeStart;
+            }
+
             UnicodeCategory charCategory;
             char charValue;
             do
             {
-                // The upper bound is excluded, so MaxValue itself is never generated; a range
-                // holding only rejected categories makes this loop never end.
-                charValue = (char) Random.Next(MinValue ?? lowerLimit, MaxValue ?? upperLimit);
+                // Random.Next excludes its upper bound, so one is added to include MaxValue itself.
+                charValue = (char) Random.Next(MinValue ?? lowerLimit, (MaxValue ?? upperLimit) + 1);
                 // Unassigned, private-use, surrogate, control and format characters are redrawn so
                 // the output is a printable single code unit.
                 charCategory = char.GetUnicodeCategory(charValue);
-            } while ((charCategory == UnicodeCategory.OtherNotAssigned) ||
-                     (charCategory == UnicodeCategory.PrivateUse) ||
-                     (charCategory == UnicodeCategory.Surrogate) ||
-                     (charCategory == UnicodeCategory.Control) ||
-                     (charCategory == UnicodeCategory.Format));
+            } while (IsRejectedCategory(charCategory));
             return charValue;
+        }
+
+        private static bool IsRejectedCategory(UnicodeCategory charCategory)
+        {
+            return (charCategory == UnicodeCategory.OtherNotAssigned) ||
+                   (charCategory == UnicodeCategory.PrivateUse) ||
+                   (charCategory == UnicodeCategory.Surrogate) ||
+                   (charCategory == UnicodeCategory.Control) ||
+                   (charCategory == UnicodeCategory.Format);
         }
 
         /// <summary>
