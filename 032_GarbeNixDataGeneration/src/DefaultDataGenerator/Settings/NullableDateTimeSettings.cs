@@ -248,7 +248,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 			var max = MaxValue ?? DateTime.MaxValue;
 			if (maxValue != null
 				&& !string.IsNullOrWhiteSpace(maxValue.Value)
-				&& DateTime.TryParse(maxValue.Value, CultureInfo.InvariantCulture, DateTimeStyles.None, out max))
+				&& DateTime.TryParse(maxValue.Value, CultureInfo.InvariantCulture, DateTimeStyles.AssumeUniversal, out max))
 			{
 				MaxValue = max;
 			}
@@ -259,7 +259,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 			var min = MinValue ?? DateTime.MinValue;
 			if (minValue != null
 				&& !string.IsNullOrWhiteSpace(minValue.Value)
-				&& DateTime.TryParse(minValue.Value, CultureInfo.InvariantCulture, DateTimeStyles.None, out min))
+				&& DateTime.TryParse(minValue.Value, CultureInfo.InvariantCulture, DateTimeStyles.AssumeUniversal, out min))
 			{
 				MinValue = min;
 			}
