@@ -259,6 +259,10 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 			{
 				MinValue = min;
 			}
+			else if (minValue != null && string.IsNullOrWhiteSpace(minValue.Value))
+			{
+				MinValue = null;
+			}
 		}
 
 		/// <summary>
@@ -321,11 +325,15 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 					? Math.Pow(10.0, DataGenerationColumn.NumericPrecision)
 					: Math.Pow(10.0, DataGenerationColumn.NumericPrecision - DataGenerationColumn.NumericScale);
 
+				var step = DataGenerationColumn.NumericScale > 0
+					? new decimal(1, 0, 0, false, (byte)Math.Min(DataGenerationColumn.NumericScale, 28))
+					: decimal.One;
+
 				// A bound of exactly 1 means no integer digits, e.g. precision 2, scale 2, so the
-				// range is fixed to 0 to 1.
+				// range is fixed to 0 to one unit of the last decimal place below 1.
 				if (Math.Abs(maxed - 1.0) < double.Epsilon)
 				{
-					max = decimal.One;
+					max = decimal.One - step;
 					min = decimal.Zero;
 				}
 				else
@@ -333,8 +341,14 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 					// One unit of the last decimal place is subtracted to get the largest storable
 					// value; for precision 5, scale 2, max = 1000 - 0.01 = 999.99 and min =
 					// -999.99. With scale 0 and precision 3, max = 999 and min = -999.
-					max = new decimal(maxed - (DataGenerationColumn.NumericScale > 0 ? Math.Pow(10.0, DataGenerationColumn.NumericScale * -1.0) : 1.0));
-					min = new decimal(maxed * -1 + (DataGenerationColumn.NumericScale > 0 ? Math.Pow(10.0, DataGenerationColumn.NumericScale * -1.0) : 1.0));
+					// The bound is computed in decimal; beyond what decimal can hold the decimal
+					// limit is used, and the fraction is dropped when it would not fit exactly.
+					var digits = DataGenerationColumn.NumericScale < 1
+						? DataGenerationColumn.NumericPrecision
+						: DataGenerationColumn.NumericPrecision - DataGenerationColumn.NumericScale;
+					var whole = digits >= 29 ? decimal.MaxValue : PowerOfTen(Convert.ToInt32(digits)) - decimal.One;
+					max = digits >= 29 || digits + DataGenerationColumn.NumericScale > 28 ? whole : whole + (decimal.One - step);
+					min = -max;
 				}
 
 				if (MaxValue != null)
@@ -379,6 +393,22 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 				: Random.NextByte(0, (byte)DataGenerationColumn.NumericScale);
 
 			return Random.NextDecimal(localMin, localMax, scale);
+		}
+
+		/// <summary>
+		/// Computes ten to the given non-negative power as a decimal.
+		/// </summary>
+		/// <param name="exponent">The power of ten.</param>
+		/// <returns>Ten to the power of <paramref name="exponent" />.</returns>
+		private static decimal PowerOfTen(int exponent)
+		{
+			var result = decimal.One;
+			for (var i = 0; i < exponent; i++)
+			{
+				result *= 10m;
+			}
+
+			return result;
 		}
 
 		/// <summary>
