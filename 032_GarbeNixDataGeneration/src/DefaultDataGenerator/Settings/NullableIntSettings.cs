@@ -171,6 +171,8 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
             if ((minValue != null && !string.IsNullOrWhiteSpace(minValue.Value)) &&
                 int.TryParse(minValue.Value, out minTarget))
                 MinValue = minTarget;
+            else if (minValue != null && string.IsNullOrWhiteSpace(minValue.Value))
+                MinValue = null;
         }
 
         /// <summary>
@@ -229,13 +231,17 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
                         : mainMinValue;
             }
 
+            if (calcMinValue > calcMaxValue)
+                calcMinValue = calcMaxValue;
+
             // With Random.Next the upper bound is exclusive, so calcMaxValue itself is never
             // returned, and calcMinValue must not exceed calcMaxValue.
             return Random.Next(calcMinValue, calcMaxValue);
         }
 
         /// <summary>
-        /// Writes null values as empty elements, which FromXElement skips when it reads them back;
+        /// Writes null values as empty elements; FromXElement reads an empty MinValue back as null
+        /// and skips the other empty elements;
         /// numbers use the invariant culture so any locale can load them.
         /// </summary>
         public override XElement ToXElement()
