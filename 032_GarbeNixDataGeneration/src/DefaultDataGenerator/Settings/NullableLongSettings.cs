@@ -171,6 +171,8 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
             if ((minValue != null && !string.IsNullOrWhiteSpace(minValue.Value)) &&
                 long.TryParse(minValue.Value, out minTarget))
                 MinValue = minTarget;
+            else if (minValue != null && string.IsNullOrWhiteSpace(minValue.Value))
+                MinValue = null;
         }
 
         /// <summary>
@@ -228,12 +230,16 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
                         : mainMinValue;
             }
 
+            if (calcMinValue > calcMaxValue)
+                calcMinValue = calcMaxValue;
+
             // Whether the upper bound is inclusive depends on NextLong.
             return Random.NextLong(calcMinValue, calcMaxValue);
         }
 
         /// <summary>
-        /// Writes null values as empty elements, which FromXElement skips when it reads them back;
+        /// Writes null values as empty elements; FromXElement reads an empty MinValue back as null
+        /// and skips the other empty elements;
         /// numbers use the invariant culture so any locale can load them.
         /// </summary>
         public override XElement ToXElement()
