@@ -152,12 +152,14 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 
 		public override object Clone()
 		{
-			// Nullable flags are copied, but IsAscii and IsIncludeNonPrintableCharacters are not.
+			// Nullable flags and both character options are copied.
 			return new StringSettings
 			{
 				ExplicitValue = ExplicitValue, 
                 IsIncludeNullValues = IsIncludeNullValues,
 				IsNullable = IsNullable,
+				IsAscii = IsAscii,
+				IsIncludeNonPrintableCharacters = IsIncludeNonPrintableCharacters,
 				IsUseExplicitValue = IsUseExplicitValue, 
                 MaxLength = MaxLength, 
                 MinLength = MinLength
@@ -246,9 +248,9 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 			else
 			{
 				// Next's upper bound is exclusive, hence the +1; e.g. lengths 3..10 give
-				// Random.Next(3, 11). If MinLength exceeds 5000, Next receives a lower bound above
-				// its upper bound.
-				length = Random.Next(MinLength, (MaxLength > 5000 ? 5000 : MaxLength) + 1);
+				// Random.Next(3, 11). The lower bound is clamped to the capped maximum.
+				var cappedMaxLength = MaxLength > 5000 ? 5000 : MaxLength;
+				length = Random.Next(Math.Min(MinLength, cappedMaxLength), cappedMaxLength + 1);
 			}
             var result = new char[length];
             var minNumericValue = IsAscii ? 0 : 0x00; //Min value
