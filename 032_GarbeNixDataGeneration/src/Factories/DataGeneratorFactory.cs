@@ -97,7 +97,7 @@ namespace GarbeNix.DataGeneration.Factories
                 return;
             }
 
-            foreach (var dataGenerator in Entries)
+            foreach (var dataGenerator in Entries ?? Enumerable.Empty<IDataGenerator>())
             {
                 // Each generator must load its outputs before the factory counts as initialized;
                 // if one throws, IsInitialized stays false and the next call tries all of them
