@@ -177,9 +177,9 @@ namespace GarbeNix.DataGeneration
                     }
 
                     item.Key.IsProcessed = true;
-                    // This loop runs even for tables that reuse existing data, so DataGenerators
-                    // must not be null here either.
-                    foreach ( var externalDataSource in item.Key.DataGenerators )
+                    // This loop runs even for tables that reuse existing data, so a null
+                    // DataGenerators list is treated as empty here.
+                    foreach ( var externalDataSource in item.Key.DataGenerators ?? Enumerable.Empty<IDataGenerator>() )
                     {
                         // This is the last table that uses this data generator so release its data
                         if ( !dataGeneratorCount.ContainsKey( externalDataSource ) || ( dataGeneratorCount[externalDataSource] > item.Value ) )
@@ -299,11 +299,11 @@ namespace GarbeNix.DataGeneration
             }
 
             // A result below zero means neither this table nor any ancestor is in the list, so
-            // nothing is inserted. The Contains check compares the table and its level together,
-            // so the same table with a different level is not seen as a duplicate.
+            // nothing is inserted. The duplicate check compares the table only, so a table already
+            // in the list at any level is not added again.
             var index = GetGreatestParentIndex( table, orderedTables );
             var thisTableKVP = new KeyValuePair<IDataGenerationTable, int>( table, leafLevel );
-            if ( index < 0 || orderedTables.Contains( thisTableKVP ) )
+            if ( index < 0 || orderedTables.Any( x => object.Equals( x.Key, table ) ) )
             {
                 return;
             }
@@ -332,8 +332,8 @@ namespace GarbeNix.DataGeneration
             // The currently available Data Generation Tables; tables will be removed as processed.
             var dataGenerationTables = new List<IDataGenerationTable>( dataGenerationSolution.Tables );
 
-            // Start with the tables that have no foreign keys.
-            var orderedDataGenerationTables = dataGenerationTables.Where( x => ( x.ForeignKeys == null ) || ( !x.ForeignKeys.Any() ) ).OrderBy( x => x.QualifiedTableName ).ToList();
+            // Start with the tables that have no foreign keys to other tables in the solution.
+            var orderedDataGenerationTables = dataGenerationTables.Where( x => ( x.ForeignKeys == null ) || ( !x.ForeignKeys.Any( fk => ( fk != null ) && ( fk.ParentColumn != null ) && ( fk.ParentColumn.ParentTable != null ) && !ReferenceEquals( fk.ParentColumn.ParentTable, x ) && dataGenerationTables.Contains( fk.ParentColumn.ParentTable ) ) ) ).OrderBy( x => x.QualifiedTableName ).ToList();
 
             // These roots are the first level.
             var orderedTablesWithLevels = orderedDataGenerationTables.Select( dataGenerationTable => new KeyValuePair<IDataGenerationTable, int>( dataGenerationTable, 1 ) ).ToList();
@@ -408,18 +408,18 @@ namespace GarbeNix.DataGeneration
                 // scale 2 gives "###", the separator, then "##".
                 if ( dataGenerationColumn.NumericPrecision == dataGenerationColumn.NumericScale )
                 {
-                    // The separator comes from the current culture, but the value below is
-                    // formatted with the invariant culture. The two can differ.
-                    format = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator + new string( '#', dataGenerationColumn.NumericScale );
+                    // The invariant separator is used because the value below is formatted with
+                    // the invariant culture.
+                    format = "." + new string( '#', dataGenerationColumn.NumericScale );
                 }
                 else
                 {
-                    format = new string( '#', dataGenerationColumn.NumericPrecision - dataGenerationColumn.NumericScale ) + CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator + new string( '#', dataGenerationColumn.NumericScale );
+                    format = new string( '#', dataGenerationColumn.NumericPrecision - dataGenerationColumn.NumericScale ) + "." + new string( '#', dataGenerationColumn.NumericScale );
                 }
             }
             else
             {
-                format = "N0";
+                format = "0";
             }
 
             // ReSharper disable once PossibleNullReferenceException
@@ -429,7 +429,7 @@ namespace GarbeNix.DataGeneration
                 var data = (decimal?)internalValue;
                 if ( data != null )
                 {
-                    // Zero is written out explicitly, as "0.00" style or "N0" becomes "N0". This
+                    // Zero is written out explicitly, in "0.00" style or as "0". This
                     // is because "#" placeholders print nothing for a zero value.
                     var val = data.Value == decimal.Zero ? format.Replace( '#', '0' ) : data.Value.ToString( format, CultureInfo.InvariantCulture );
                     // If the format still produces an empty string, the zero-filled pattern is
