@@ -151,7 +151,9 @@ namespace GarbeNix.DataGeneration.GeneratorInterfaces
                         if (DataSource.Outputs.Any())
                         {
                             var outputsInDataSource =
-                                DataSource.Outputs.Select(src => src.Settings.DataType.FullName).ToList();
+                                DataSource.Outputs.Where(
+                                    src => src.Settings != null && src.Settings.DataType != null)
+                                    .Select(src => src.Settings.DataType.FullName).ToList();
                             // Only one of the two generators is set at a time: a new one comes
                             // from Next and an edited one from EditSource. Outputs without
                             // settings or a type are left out of the comparison.
