@@ -282,7 +282,7 @@ namespace GarbeNix.DataGeneration.Helpers
                 return maxValue;
             }
 
-            var range = (ulong)Math.Abs(maxValue - minValue);
+            var range = unchecked((ulong)maxValue - (ulong)minValue);
 
             byte[] buffer = new byte[8];
             ulong result;
@@ -301,9 +301,9 @@ namespace GarbeNix.DataGeneration.Helpers
                 remainder = ulong.MaxValue % range;
             } while (result > ulong.MaxValue - remainder);
 
-            // The sum is computed as a double, which carries only 53 bits of precision, so large
-            // tick or long values are rounded before the cast back to long.
-            return (long)((double)minValue + (result % range));
+            // The sum is computed in unsigned 64-bit arithmetic, which wraps back to the exact
+            // long value within the range.
+            return unchecked((long)((ulong)minValue + (result % range)));
         }
 
         /// <summary>
