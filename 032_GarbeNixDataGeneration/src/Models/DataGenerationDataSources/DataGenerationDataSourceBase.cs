@@ -198,8 +198,9 @@ namespace GarbeNix.DataGeneration.Models.DataGenerationDataSources
         {
             if (_backup != null)
             {
-                // FromXElement adds outputs only when no output of that name exists, so outputs
-                // already present keep their current state rather than being replaced.
+                // FromXElement adds outputs only when no output of that name exists, so the current
+                // outputs are cleared first and rebuilt from the snapshot.
+                Outputs.Clear();
                 FromXElement(_backup);
             }
 
