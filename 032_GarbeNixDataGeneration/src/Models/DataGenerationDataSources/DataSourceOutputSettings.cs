@@ -40,7 +40,7 @@ namespace GarbeNix.DataGeneration.Models.DataGenerationDataSources
     {
       return new XElement(ElementName
         , Id.ToXAttribute("Id")
-        , DataType.FullName.ToXAttribute("dataType")
+        , (DataType == null ? String.Empty : DataType.FullName).ToXAttribute("dataType")
         , IsNullable.ToXAttribute("isNullable"));
     }
 
@@ -140,9 +140,8 @@ namespace GarbeNix.DataGeneration.Models.DataGenerationDataSources
 
     public object Clone()
     {
-      // The copy is built with the default constructor, so it starts with no data type, IsNullable
-      // false and no column.
-      return new DataSourceOutputSettings();
+      // The copy carries the data type and nullability, and starts with no column.
+      return new DataSourceOutputSettings(DataType, IsNullable);
     }
 
     /// <summary>
