@@ -232,11 +232,10 @@ namespace GarbeNix.DataGeneration.Models.DataGenerationDataSources
                 throw new ArgumentNullException("element");
             }
 
-            // Values are read as Int64, so fractional seeds, increments or limits saved as doubles
-            // are parsed with that integer parser.
-            element.ParseChildAttribute(SeedAttributeName, XAttributeParsers.Int64(x => Seed = x));
-            element.ParseChildAttribute(IncrementAttributeName, XAttributeParsers.Int64(x => Increment = x));
-            element.ParseChildAttribute(LimitAttributeName, XAttributeParsers.Int64(x => Limit = x));
+            // Values are read as doubles, matching how ToXElement writes them.
+            element.ParseChildAttribute(SeedAttributeName, XAttributeParsers.Double(x => Seed = x));
+            element.ParseChildAttribute(IncrementAttributeName, XAttributeParsers.Double(x => Increment = x));
+            element.ParseChildAttribute(LimitAttributeName, XAttributeParsers.Double(x => Limit = x));
         }
 
         public override void GenerateNextRow()
