@@ -152,9 +152,9 @@ namespace GarbeNix.DataGeneration.Models
                 }
 
                 _selectedDataSource = value;
-                // The notification name differs from the property name. Bindings that listen for
-                // "SelectedDataSource" will not refresh.
-                RaisePropertyChanged("SelectedDataSourceBase");
+                // The notification name matches the property name. Bindings that listen for
+                // "SelectedDataSource" refresh.
+                RaisePropertyChanged("SelectedDataSource");
             }
         }
 
@@ -198,8 +198,8 @@ namespace GarbeNix.DataGeneration.Models
                 }
 
                 _tables = value;
-                // Notifies with "SelectedTables", not "Tables".
-                RaisePropertyChanged("SelectedTables");
+                // Notifies with "Tables".
+                RaisePropertyChanged("Tables");
             }
         }
 
