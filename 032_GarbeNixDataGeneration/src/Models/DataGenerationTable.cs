@@ -104,6 +104,11 @@ namespace GarbeNix.DataGeneration.Models
                     IsColumnOutputsError = Columns.Any(x => x.CanIncludeInDataGeneration && x.IsIncludedInDataGeneration && (x.DataGeneratorOutput == null));
                     break;
 
+                case "IsIncludedInDataGeneration":
+                    IsColumnOutputsError = Columns.Any(x => x.CanIncludeInDataGeneration && x.IsIncludedInDataGeneration && (x.DataGeneratorOutput == null));
+                    DetermineIfInvalidColumnSettingsError();
+                    break;
+
                 case "IsSupportedDataType":
                     DetermineIfTableSchemaIsNotSupported();
                     break;
