@@ -36,7 +36,7 @@ namespace GarbeNix.DataGeneration.Profiling
         }
 
         public CharacterDistributionProber() 
-            : base(Convert.ToDouble, UniqueTypeId, ProberName)
+            : base(c => (Double)c, UniqueTypeId, ProberName)
         {
         }
         
