@@ -178,7 +178,7 @@ namespace GarbeNix.DataGeneration.Profiling
 
             // Dividing by the shared divisor keeps the proportions and makes the total smaller,
             // for example 4, 8, 12 become 1, 2, 3.
-            var divisor = _items.Values.Aggregate(GetGreatestCommonDivisor);
+            var divisor = _items.Count == 0 ? 1 : _items.Values.Aggregate(GetGreatestCommonDivisor);
 
             var index = 0;
             _totalWeight = 0;
