@@ -48,10 +48,10 @@ namespace App.Support
                 throw new ArgumentNullException("document");
             }
 
-            // A fresh list on each call, but _currentPage keeps the previous call's page, so on a
-            // repeated call the first topic can be added to a page outside the returned list
-            // unless it forces a new page.
+            // A fresh list and no current page on each call, so the first topic always opens a
+            // page in the returned list.
             this._pages = new List<DocumentPage>();
+            this._currentPage = null;
 
             // An empty topic list yields an empty page list.
             for (var index = 0; index < document.TopicList.Count; index++)
