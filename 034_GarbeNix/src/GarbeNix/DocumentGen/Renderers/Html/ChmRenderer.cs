@@ -188,7 +188,7 @@ namespace GarbeNix.DocumentGen.Renderers.Html {
                 projectFileWriter.WriteLine("Language=0x409 English (United States)");
                 projectFileWriter.WriteLine("Title=" + RenderState.Document.Title);
                 projectFileWriter.WriteLine();
-                projectFileWriter.WriteLine("[INFOTYPES]");
+                projectFileWriter.WriteLine("[FILES]");
                 projectFileWriter.WriteLine();
                 // The help compiler expects backslashes, so URL-style separators in file names are
                 // converted.
