@@ -154,8 +154,10 @@ namespace GarbeNix.DocumentGen.Renderers.Html {
                 // up to depth 1. This assumes at least one topic was written; with an empty list
                 // these closing tags have no matching openers.
                 tocWriter.WriteLine("</li>");
-                tocWriter.WriteLine(new String(' ', (currentDepth - 1) * 2) + "</ul>");
-                tocWriter.WriteLine(new String(' ', (currentDepth - 1) * 2) + "</li>");
+                if (currentDepth > 1) {
+                    tocWriter.WriteLine(new String(' ', (currentDepth - 1) * 2) + "</ul>");
+                    tocWriter.WriteLine(new String(' ', (currentDepth - 1) * 2) + "</li>");
+                }
                 for (Int32 i = currentDepth - 1; i > 1; i--) {
                     tocWriter.WriteLine(new String(' ', (i - 1) * 2) + "</ul>");
                     tocWriter.WriteLine(new String(' ', (i - 1) * 2) + "</li>");
