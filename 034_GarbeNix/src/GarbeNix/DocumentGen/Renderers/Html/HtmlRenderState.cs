@@ -182,7 +182,7 @@ namespace GarbeNix.DocumentGen.Renderers.Html
 
 			// The page name is captured before any image is written. WriteImage uses it to name
 			// image files, and the index restarts at zero, so each page numbers its images from 1.
-			_currentDocumentPageFileName = this.GetDocumentPageFileName(documentPageObject);
+			_currentDocumentPageFileName = (this.GetRelativePath(documentPageObject) + this.GetDocumentPageFileName(documentPageObject)).Replace('\\', '/');
 			_currentDocumentPageImageIndex = 0;
 
 			var directory = Path.GetDirectoryName(path);
@@ -267,6 +267,11 @@ namespace GarbeNix.DocumentGen.Renderers.Html
 			// front of it.
 			var imagePath = string.Format(CultureInfo.InvariantCulture, "images/{0}.{1}.png", name, _currentDocumentPageImageIndex);
 			var filePath = options.Path + imagePath;
+			var imageDirectory = Path.GetDirectoryName(filePath);
+			if (imageDirectory != null && !Directory.Exists(imageDirectory))
+			{
+				Directory.CreateDirectory(imageDirectory);
+			}
 
 			// Every image is saved as PNG whatever its original format, matching the extension in
 			// the name.
