@@ -593,13 +593,19 @@ namespace GarbeNix.DocumentGen.Renderers.Html
             }
 
             // Close an item ending at the last index depth.
-            this.RenderState.CurrentPageWriter.WriteLine("</li>");
+            if (!afterFirst)
+            {
+                this.RenderState.CurrentPageWriter.WriteLine("</li>");
+            }
 
             // Close the final list, ending at the last index depth.
-            this.RenderState.CurrentPageWriter.WriteLine(new string(' ', (indexDepth - 1) * 2) + "</ul>");
+            if (indexDepth > 1)
+            {
+                this.RenderState.CurrentPageWriter.WriteLine(new string(' ', (indexDepth - 1) * 2) + "</ul>");
 
-            // Close an item ending at the last index depth.
-            this.RenderState.CurrentPageWriter.WriteLine(new string(' ', (indexDepth - 1) * 2) + "</li>");
+                // Close an item ending at the last index depth.
+                this.RenderState.CurrentPageWriter.WriteLine(new string(' ', (indexDepth - 1) * 2) + "</li>");
+            }
 
             // Unwinds the remaining levels down to depth 1. The outer root list itself is closed
             // in PostRender for the table of contents.
