@@ -99,7 +99,7 @@ namespace GarbeNix.DocumentGen.Renderers.OpenXml {
         var lvl = new Level { LevelIndex = i };
         lvl.AppendChild(new StartNumberingValue { Val = 1 });
         lvl.AppendChild(new NumberingFormat { Val = NumberFormatValues.Decimal });
-        lvl.AppendChild(new LevelText { Val = "%1." });
+        lvl.AppendChild(new LevelText { Val = "%" + (i + 1).ToString(CultureInfo.InvariantCulture) + "." });
         lvl.AppendChild(new LevelJustification { Val = LevelJustificationValues.Left });
         var pPr = new PreviousParagraphProperties();
         pPr.AppendChild(new Indentation { Start = (360 + (360 * i)).ToString(CultureInfo.InvariantCulture), Hanging = "360" });
