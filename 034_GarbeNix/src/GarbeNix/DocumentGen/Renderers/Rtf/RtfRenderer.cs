@@ -56,6 +56,12 @@ namespace GarbeNix.DocumentGen.Renderers.Rtf
         #endregion
 
         #region Instance Members
+
+        /// <summary>
+        /// The list style and item counter of each enclosing list while a nested list is rendered.
+        /// </summary>
+        private readonly Stack<KeyValuePair<ListStyle, int>> enclosingListStates = new Stack<KeyValuePair<ListStyle, int>>();
+
         /// <summary>
         /// Initializes a new instance of the <see cref="RtfRenderer"/> class.
         /// </summary>
@@ -157,7 +163,9 @@ namespace GarbeNix.DocumentGen.Renderers.Rtf
                 RenderState.CurrentDocumentWriter.WriteLine(@"\par ");
             }
 
-            RenderState.CurrentListStyle = ListStyle.None;
+            var enclosingState = enclosingListStates.Pop();
+            RenderState.CurrentListStyle = enclosingState.Key;
+            RenderState.CurrentListItem = enclosingState.Value;
             RenderState.CurrentListLevel--;
         }
 
@@ -342,6 +350,7 @@ namespace GarbeNix.DocumentGen.Renderers.Rtf
                 throw new ArgumentNullException("listObject");
             }
 
+            enclosingListStates.Push(new KeyValuePair<ListStyle, int>(RenderState.CurrentListStyle, RenderState.CurrentListItem));
             RenderState.CurrentListStyle = listObject.Style;
             RenderState.CurrentListItem = 0;
             RenderState.CurrentListLevel++;
@@ -765,7 +774,7 @@ namespace GarbeNix.DocumentGen.Renderers.Rtf
                 }
                 else if (ch > 127)
                 {
-                    result.Append(String.Format(CultureInfo.InvariantCulture, @"\'{0:x2}", (byte) ch));
+                    result.Append(String.Format(CultureInfo.InvariantCulture, @"\u{0}?", (short) ch));
                 }
                 else
                 {
