@@ -70,9 +70,12 @@ namespace GarbeNix.LegiTest.CodeGeneration
                     GeneratedSource = sw.ToString();
                 }
 
-                foreach (object error in results.Errors)
+                foreach (CompilerError error in results.Errors)
                 {
-                    Errors.Add(error.ToString());
+                    if (!error.IsWarning)
+                    {
+                        Errors.Add(error.ToString());
+                    }
                 }
 
                 // Output is set only when no compiler error was recorded; otherwise it stays null.
