@@ -183,8 +183,8 @@ namespace GarbeNix.LegiTest.CodeGeneration
             // expression cannot hold a Guid directly. The result is pushed before the mismatch
             // check below, so a failed Throws is still recorded.
             yield return new CodeExpressionStatement(new CodeMethodInvokeExpression(TestStateTracker.FieldReference, "PushAssertResult", new CodeObjectCreateExpression(typeof(Guid), new CodePrimitiveExpression(elementId.ToString("D"))),
-                GetAssertName(sourceElementName, assertTitle), new CodeVariableReferenceExpression("actualtype"),
-                new CodeVariableReferenceExpression("expectedTypes"), new CodeVariableReferenceExpression("succeeded")));
+                GetAssertName(sourceElementName, assertTitle), new CodeVariableReferenceExpression("expectedTypes"),
+                new CodeVariableReferenceExpression("actualtype"), new CodeVariableReferenceExpression("succeeded")));
             yield return new CodeSnippetStatement(String.Empty);
 
             // Comparing to false with ValueEquality stands in for a logical not, which CodeDom has
