@@ -115,9 +115,9 @@ namespace GarbeNix.LegiTest.CodeGeneration
             // separator, so "Bad total" yields "Bad total" followed by the two blank-line breaks.
             if (!string.IsNullOrWhiteSpace(message))
             {
-                // Braces in a user message become part of the format string, so the generated
-                // string.Format call will read them as placeholders.
-                errorMessage = message + errorMessage;    
+                // Braces in a user message are doubled, so the generated string.Format call
+                // keeps them as literal text.
+                errorMessage = message.Replace("{", "{{").Replace("}", "}}") + errorMessage;    
             }
             
             var errorMessageCodePrimitive = new CodePrimitiveExpression(errorMessage);
