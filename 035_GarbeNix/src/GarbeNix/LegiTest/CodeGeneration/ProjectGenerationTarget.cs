@@ -104,10 +104,13 @@ namespace GarbeNix.LegiTest.CodeGeneration
                                                  }
 
                                                  // Write the user file
-                                                 using (var writer = new StreamWriter(fullpath, false, Encoding.UTF8))
+                                                 if (!File.Exists(fullpath))
                                                  {
-                                                     var userType = suite.GenerationTarget.CreateUserTestClass(type.Name);
-                                                     EmitClass(ns, userType, provider, writer, codegenopt, true);
+                                                     using (var writer = new StreamWriter(fullpath, false, Encoding.UTF8))
+                                                     {
+                                                         var userType = suite.GenerationTarget.CreateUserTestClass(type.Name);
+                                                         EmitClass(ns, userType, provider, writer, codegenopt, true);
+                                                     }
                                                  }
                                              }
                                          }
@@ -151,10 +154,11 @@ namespace GarbeNix.LegiTest.CodeGeneration
             bool usingAliasesWritten = false;
             bool lastLineIsUsing = false;
             var longUsingsFirst = usings.OrderByDescending(x => x.Length).ToList();
+            string pendingLines = null;
 
             foreach (var inputLine in emittable.Split(new[] { Environment.NewLine }, StringSplitOptions.None))
             {
-                var tempInputLine = inputLine;
+                var tempInputLine = pendingLines == null ? inputLine : pendingLines + Environment.NewLine + inputLine;
 
                 if (!usingAliasesWritten)
                 {
@@ -184,10 +188,23 @@ namespace GarbeNix.LegiTest.CodeGeneration
                 if (usingAliasesWritten)
                 {
                     // Outside of string literals, strip the imported namespace prefixes and redundant syntax.
-                    tempInputLine = ReplaceKeywords(tempInputLine, code => SimplifyDeclaration(code, longUsingsFirst));
+                    var replaced = ReplaceKeywords(tempInputLine, code => SimplifyDeclaration(code, longUsingsFirst));
+                    if (replaced == null)
+                    {
+                        // string literal continues on the next line
+                        pendingLines = tempInputLine;
+                        continue;
+                    }
+                    pendingLines = null;
+                    tempInputLine = replaced;
                 }
 
                 output.AppendLine(tempInputLine);
+            }
+
+            if (pendingLines != null)
+            {
+                output.AppendLine(pendingLines);
             }
         }
 
@@ -348,6 +365,11 @@ namespace GarbeNix.LegiTest.CodeGeneration
                             break;
                     }
                 }
+            }
+
+            if (inString)
+            {
+                return null;
             }
 
             var append = f(sa.ToString());
