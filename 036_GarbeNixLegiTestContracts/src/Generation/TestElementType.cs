@@ -13,8 +13,8 @@ namespace GarbeNix.LegiTest.Contracts.Generation
         Test,
         Step,
         /// <summary>
-        /// Implicitly 3, the same bits as Test and Step combined.
+        /// A distinct bit, not shared with Test or Step.
         /// </summary>
-        Data
+        Data = 4
     }
 }
