@@ -143,7 +143,7 @@ namespace GarbeNix.LegiTest.Core.Actions
 				{
 					// Both set-aside statements belong to the true branch, so they run together
 					// and only when the target already exists.
-					yield return new CodeConditionStatement(targetExists, new CodeExpressionStatement(setAsideDestination), new CodeExpressionStatement(deleteSetAside));
+					yield return new CodeConditionStatement(Strict ? (CodeExpression)targetExists : new CodeBinaryOperatorExpression(sourceExists, CodeBinaryOperatorType.BooleanAnd, targetExists), new CodeExpressionStatement(setAsideDestination), new CodeExpressionStatement(deleteSetAside));
 				}
 
 
