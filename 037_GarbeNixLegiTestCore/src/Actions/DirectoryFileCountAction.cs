@@ -161,7 +161,7 @@ namespace GarbeNix.LegiTest.Core.Actions
                 "GetFiles",
                 this.GetParameterExpression(() => this.Target),
                 this.GetParameterExpression(() => this.Pattern),
-                new CodePrimitiveExpression(searchOption));
+                new CodeFieldReferenceExpression(new CodeTypeReferenceExpression(typeof(SearchOption)), searchOption.ToString()));
 
             // store the resulting file count under the given key
             yield return context.TestResources.Store(this.TargetResourceKey, new CodePropertyReferenceExpression(getFilesCall, "Length"));
