@@ -214,7 +214,8 @@ namespace GarbeNix.LegiTest.Core.Actions
             {
                 // The resource is described as an Int64 labelled "Integer", matching the cast used
                 // when it is stored.
-                yield return new TestResource(this, TargetResourceKey, typeof(Int64).FullName, "Integer");
+                if (!String.IsNullOrEmpty(TargetResourceKey))
+                    yield return new TestResource(this, TargetResourceKey, typeof(Int64).FullName, "Integer");
             }
         }
 
