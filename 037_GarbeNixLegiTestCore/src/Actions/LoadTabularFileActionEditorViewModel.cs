@@ -102,6 +102,10 @@ namespace GarbeNix.LegiTest.Core.Actions
             {
                 _dialogProvider.ShowError("Load Tabular Data File Failed", string.Format(CultureInfo.CurrentCulture, "Could not load the tabular data file. Error was '{0}'", ex.Message));
             }
+            catch (InvalidDataException ex)
+            {
+                _dialogProvider.ShowError("Load Tabular Data File Failed", string.Format(CultureInfo.CurrentCulture, "Could not load the tabular data file. Error was '{0}'", ex.Message));
+            }
 
             // Re-select the earlier path, ignoring case, if the new list still holds it; otherwise
             // this sets null and writes it to the step.
