@@ -119,6 +119,7 @@ namespace GarbeNix.LegiTest.Core.Actions
             // Fields are set directly here so that restoring state does not count as a user edit
             // and trigger a commit.
             _targetResourceKey = action.TargetResourceKey;
+            RaisePropertyChanged("TargetResourceKey");
 
             var asset = ExtractConnectionAsset(action);
 
@@ -128,6 +129,7 @@ namespace GarbeNix.LegiTest.Core.Actions
             }
 
             _connectionDescriptivePath = asset.GetDescriptivePath();
+            RaisePropertyChanged("ConnectionDescriptivePath");
 
             // Loads the table list for the saved connection, then picks the saved table name from
             // it ignoring case, so the stored spelling need not match the server's.
