@@ -176,7 +176,7 @@ namespace GarbeNix.LegiTest.Core.Actions
                 new CodeBinaryOperatorExpression(variable, CodeBinaryOperatorType.IdentityInequality, new CodePrimitiveExpression(null)),
                 new CodeStatement[]
                 {
-                    context.TestResources.Store(this.TargetResourceKey, new CodePropertyReferenceExpression(variable, "Value"))
+                    context.TestResources.Store(this.TargetResourceKey, new CodePropertyReferenceExpression(variable, "InnerText"))
                 },
                 this.FailIfNodeNotFound ? container.GenerationTarget.AssertEmitter.Fail(this.UniqueId, this.Name, "Node Found", string.Format(CultureInfo.CurrentCulture, Strings.XPathExtractAction_Could_not_find_the_XPath___0___in_the_supplied_XML_, this.Path)).ToArray()
                     : new CodeStatement[] { context.TestResources.Store(this.TargetResourceKey, new CodePrimitiveExpression(null)) });
