@@ -107,17 +107,20 @@ namespace App.Validation
 
             // check assertions
             index = test.Assertions.IndexOf(x => x == element);
-            // Assertions are added only when the element is itself an assertion; for a teardown
-            // step or an element found nowhere, assertions are skipped.
+            // When the element is itself an assertion, only the assertions before it are added;
+            // otherwise all assertions are added.
             if (index >= 0)
             {
                 elements.AddRange(test.Assertions.Take(index));
                 return elements;
             }
 
+            // add all assertions
+            elements.AddRange(test.Assertions);
+
             // check teardown steps
             index = test.TeardownSteps.IndexOf(x => x == element);
-            // An element found nowhere gets every step before assertions plus all teardown steps.
+            // An element found nowhere gets every step and assertion plus all teardown steps.
             elements.AddRange(index >= 0 ? test.TeardownSteps.Take(index) : test.TeardownSteps);
             return elements;
         }
