@@ -126,6 +126,10 @@ namespace GarbeNix.LegiTest.Core.Assertions
                                                                   try
                                                                   {
                                                                       TypeDescriptor.GetConverter(type).ConvertFromString(value);
+                                                                      if (value.Length == 0 && (type == typeof(DateTime) || type == typeof(Guid)))
+                                                                      {
+                                                                          errors.Add(String.Format(CultureInfo.CurrentCulture, Strings.ScalarComparisonAssertion_ValidateParameters_Could_not_interpret_source_value___0___as_type___1__, value, type));
+                                                                      }
                                                                   }
                                                                   catch (InvalidCastException)
                                                                   {
