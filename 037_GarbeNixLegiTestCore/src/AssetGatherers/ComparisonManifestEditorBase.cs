@@ -168,6 +168,8 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
             this.Page = ComparisonManifestEditorPage.MainEdit;
 
             // Clear old values.
+            this.SelectedLeftColumn = null;
+            this.SelectedRightColumn = null;
             this.SelectedValueComparisonType = default(ValueComparisonType?);
             this.AvailableValueComparisonTypes.Clear();
             this.SelectedAggregationType = default(AggregationType?);
@@ -1009,14 +1011,15 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
                     this.SelectedRightColumn.ColumnName);
 
             // In edit mode the entry is replaced at the selected mapping's position in Manifest,
-            // and the same position is used in the view list. The selection still holds the old
-            // instance afterwards.
+            // and the same position is used in the view list. The selection then moves to the new
+            // instance.
             if (this.InEditMode)
             {
                 var index = this.Manifest.AggregateComparisonColumnMappings.IndexOf(this.SelectedAggregateComparisonColumnMapping);
 
                 this.Manifest.AggregateComparisonColumnMappings[index] = newEntry;
                 this.AggregateComparisonColumnMappings[index] = newEntry;
+                this.SelectedAggregateComparisonColumnMapping = newEntry;
             }
             else
             {
@@ -1088,6 +1091,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
 
                 this.Manifest.ComparisonColumnMappings[index] = newEntry;
                 this.ComparisonColumnMappings[index] = newEntry;
+                this.SelectedComparisonColumnMapping = newEntry;
             }
             else
             {
@@ -1128,6 +1132,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
 
                 this.Manifest.KeyColumnMappings[index] = newEntry;
                 this.KeyColumnMappings[index] = newEntry;
+                this.SelectedKeyColumnMapping = newEntry;
             }
             else
             {
