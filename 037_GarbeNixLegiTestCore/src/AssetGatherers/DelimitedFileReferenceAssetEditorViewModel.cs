@@ -239,10 +239,11 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
                     this.ApplyColumnNames();
                     
                     // Replacing FileInformation drops any encoding, culture or empty-as-null
-                    // choice stored on the previous instance. DetectFormatsTaskContinuation sets
-                    // encoding and culture again after this.
+                    // choice stored on the previous instance. Empty-as-null is copied back below,
+                    // and DetectFormatsTaskContinuation sets encoding and culture again after this.
                     this._asset.FileInformation = DelimitedFileSourceInformation.FromDelimitedFileInformation(this._selectedFormat, this.FileName);
                     this._asset.FileInformation.FileContent = this.FileContent;
+                    this._asset.FileInformation.TreatEmptyAsNull = this._treatEmptyAsNull;
                 }
                 else
                 {
