@@ -367,6 +367,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
             // follow.
             _asset.FileInformation = FixedWidthFileSourceInformation.FromFlatFileInformation(_detectedFormat, FileName);
             _asset.FileInformation.FileContent = FileContent;
+            _asset.FileInformation.TreatEmptyAsNull = _treatEmptyAsNull;
             // Re-selecting culture and encoding after the replacement pushes them into the new
             // FileInformation, since each setter writes to the asset before its equality check.
             SelectedCulture = Cultures.FirstOrDefault(x => string.Equals(x.Item.DisplayName, CultureInfo.InvariantCulture.DisplayName)); //need standard culture - atm otherwise defaults to the first one found...
