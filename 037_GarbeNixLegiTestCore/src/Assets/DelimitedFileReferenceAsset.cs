@@ -33,8 +33,9 @@ namespace GarbeNix.LegiTest.Core.Assets
         {
             base.ReadAssetContent(stream);
             // The file name is taken from the stored format, so it follows the content that was
-            // just read. It becomes null when no format was stored.
-            FileName = this.FileInformation?.FileName;
+            // just read. It keeps the metadata value when no format was stored.
+            if (this.FileInformation != null)
+                FileName = this.FileInformation.FileName;
         }
 
         protected override void ReadAssetMetadata(XElement element)
