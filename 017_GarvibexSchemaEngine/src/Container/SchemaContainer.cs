@@ -1636,8 +1636,8 @@ namespace Garvibex.SchemaEngine.Container
       Dictionary<int, System.Reflection.Assembly> assemblyCache = new Dictionary<int, System.Reflection.Assembly>();
       foreach (SysAssembly assembly in Assemblies)
       {
-        // Assembly.LoadFrom needs a file path, so each assembly's bytes are written to a new
-        // temporary file first.
+        // Each assembly's bytes are written to a new temporary file and loaded back from memory,
+        // so each call gets its own assembly even when one with the same identity is loaded.
         string tempFile = Path.GetTempFileName();
         using (FileStream fs = new FileStream(tempFile, FileMode.Create))
         {
@@ -1646,14 +1646,10 @@ namespace Garvibex.SchemaEngine.Container
             bw.Write(assembly.Content);
           }
         }
-        System.Reflection.Assembly sqlAssembly = System.Reflection.Assembly.LoadFrom(tempFile);
-        assembly.Reflect(sqlAssembly);
-        // Two assemblies with the same AssemblyID make Dictionary.Add throw ArgumentException.
-        assemblyCache.Add(assembly.AssemblyID, sqlAssembly);
+        System.Reflection.Assembly sqlAssembly = System.Reflection.Assembly.Load(File.ReadAllBytes(tempFile));
         try
         {
-          // A failed delete is ignored, for example when the loaded assembly still holds the file,
-          // and the temporary file is left behind.
+          // A failed delete is ignored, and the temporary file is left behind.
           File.Delete(tempFile);
         }
         catch (IOException)
@@ -1665,6 +1661,9 @@ namespace Garvibex.SchemaEngine.Container
         catch (UnauthorizedAccessException)
         {
         }
+        assembly.Reflect(sqlAssembly);
+        // Two assemblies with the same AssemblyID make Dictionary.Add throw ArgumentException.
+        assemblyCache.Add(assembly.AssemblyID, sqlAssembly);
       }
 
       foreach (SysAssemblyType assemblyType in AssemblyUserDefinedTypes)
