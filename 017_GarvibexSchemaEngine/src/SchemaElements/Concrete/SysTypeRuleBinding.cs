@@ -340,8 +340,11 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                             if (userType.IsUserDefined)
                             {
                                 sb.Append("sp_unbindrule '");
-                                sb.Append(userType.ObjectSchemaName.DelimitSqlIdentifier().EscapeSqlQuotes());
-                                sb.Append(".");
+                                if (serverVersion.IsHigherThan(DatabaseServerVersion.SqlServer2000))
+                                {
+                                    sb.Append(userType.ObjectSchemaName.DelimitSqlIdentifier().EscapeSqlQuotes());
+                                    sb.Append(".");
+                                }
                                 sb.Append(userType.Name.DelimitSqlIdentifier().EscapeSqlQuotes());
                                 sb.Append("'");
                             }
