@@ -92,6 +92,7 @@ namespace Garvibex.SchemaEngine.SchemaElements
 		protected string DropScript(DatabaseServerVersion serverVersion)
 		{
 			SysEntry parent = ParentObject;
+			if (parent is SysColumn) parent = parent.ParentObject;
 			string parentName = parent != null ? parent.ObjectQualifiedName : string.Empty;
 			return VersionHelper.IsEqualToOrHigherThan(serverVersion, DatabaseServerVersion.SqlServer2005)
 				? "DROP INDEX " + Name.DelimitSqlIdentifier() + " ON " + parentName
