@@ -126,7 +126,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
             if (!ComparisonHelper.CompareBytes(this._content, typedEntry._content))
             {
                 if (localDifferences == null) { localDifferences = new List<SchemaDifferenceField>(); }
-                localDifferences.Add(new SchemaDifferenceField("Content", "content", this._content.ToString(), typedEntry._content.ToString(), FieldDifferenceType.MainEntry));
+                localDifferences.Add(new SchemaDifferenceField("Content", "content", (this._content ?? new byte[0]).ToString(), (typedEntry._content ?? new byte[0]).ToString(), FieldDifferenceType.MainEntry));
                 success = false;
             }
         
