@@ -654,7 +654,7 @@ const string versionPattern = @"\.(\d+)$";
 Match m = Regex.Match(pipelineInfo.CreationName, versionPattern, RegexOptions.IgnoreCase);
 var name = m.Success
 ? Regex.Replace(pipelineInfo.CreationName, versionPattern, string.Empty, RegexOptions.IgnoreCase)
-: pipelineInfo.CreationName.Split(new [] {',', ' '})
+: !string.IsNullOrWhiteSpace(pipelineInfo.Name) ? pipelineInfo.Name : pipelineInfo.CreationName.Split(new [] {',', ' '})
 .FirstOrDefault(x => !string.IsNullOrWhiteSpace(x))
 ?? pipelineInfo.Name;
 var version = m.Success
