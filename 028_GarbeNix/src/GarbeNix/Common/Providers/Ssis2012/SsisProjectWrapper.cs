@@ -119,11 +119,11 @@ namespace GarbeNix.Common.Providers.Ssis2012
             var sourceAsBytes = File.ReadAllBytes(compiledSsisProjectFilePath);
             var sourceAsStreamForProject = new MemoryStream(sourceAsBytes);
 
-            // The project is disposed on return, so the caller receives a package whose project is
-            // already closed; the out-parameter overload keeps the project alive.
-            using (var project = string.IsNullOrEmpty(projectPassword)
+            // The project is left open on return, so the returned package stays usable with the
+            // project it was loaded from.
+            var project = string.IsNullOrEmpty(projectPassword)
                 ? Project.OpenProject(sourceAsStreamForProject)
-                : Project.OpenProject(sourceAsStreamForProject, projectPassword))
+                : Project.OpenProject(sourceAsStreamForProject, projectPassword);
             {
                 // Offline mode keeps the engine from trying to connect to the project's connection
                 // managers while the project is opened just for reading.
