@@ -90,8 +90,8 @@ namespace GarbeNix.Common.Providers.Ssrs.Models
 
             if (!IsWindowsAuthentication)
             {
-                builder.UserID = UserName;
-                builder.Password = Password;
+                builder.UserID = UserName ?? string.Empty;
+                builder.Password = Password ?? string.Empty;
             }
 
             return builder.ConnectionString;
