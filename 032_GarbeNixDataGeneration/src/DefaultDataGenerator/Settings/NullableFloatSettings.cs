@@ -212,12 +212,16 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 
             var xMinValue = element.Element("MinValue");
             var minValue = MinValue ?? float.MinValue;
-            // As with the maximum, an empty MinValue element keeps the current minimum.
+            // An empty MinValue element, which ToXElement writes for a null minimum, restores null.
             if (xMinValue != null && !string.IsNullOrWhiteSpace(xMinValue.Value) &&
                 float.TryParse(xMinValue.Value, NumberStyles.Float | NumberStyles.AllowThousands,
                     CultureInfo.InvariantCulture, out minValue))
             {
                 MinValue = minValue;
+            }
+            else if (xMinValue != null && string.IsNullOrWhiteSpace(xMinValue.Value))
+            {
+                MinValue = null;
             }
         }
 
@@ -296,8 +300,8 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
             XName name = "NullableFloatSettings";
             var xMaxValue = new XElement("MaxValue");
             var maxValue = MaxValue;
-            // A null bound is written as an empty element, and FromXElement skips empty elements
-            // when it loads.
+            // A null bound is written as an empty element; FromXElement reads an empty MinValue
+            // back as null and skips an empty MaxValue.
             xMaxValue.Value = maxValue != null ? maxValue.Value.ToString(CultureInfo.InvariantCulture) : string.Empty;
             var xMinValue = new XElement("MinValue");
             var minValue = MinValue;
