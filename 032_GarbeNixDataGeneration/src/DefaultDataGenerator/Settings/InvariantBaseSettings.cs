@@ -207,9 +207,11 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
                     ;
             }
 
+            if (minValue > maxValue)
+                minValue = maxValue;
+
             // The upper bound is exclusive. For example, min 1 and max 10 yield values 1 through
-            // 9. Random.Next throws if min is greater than max, and returns min when they are
-            // equal.
+            // 9. Random.Next returns min when they are equal.
             return Random.Next(minValue, maxValue);
         }
 
@@ -398,6 +400,9 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
                     : (long) DataGenerationColumn.NumericMinLimit
                     ;
             }
+
+            if (minValue > maxValue)
+                minValue = maxValue;
 
             // NextLong comes from the helper library. Whether its upper bound is exclusive, like
             // Random.Next, is decided there.
