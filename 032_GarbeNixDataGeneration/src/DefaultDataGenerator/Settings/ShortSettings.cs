@@ -212,7 +212,9 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 				max = MaxValue > DataGenerationColumn.NumericMaxLimit ? (short) DataGenerationColumn.NumericMaxLimit : MaxValue;
 				min = MinValue < DataGenerationColumn.NumericMinLimit ? (short) DataGenerationColumn.NumericMinLimit : MinValue;
 			}
-			// NextShort receives min and max as given, even when min is larger than max.
+			if (min > max)
+				min = max;
+
 			return Random.NextShort(min, max);
 		}
 
