@@ -170,6 +170,8 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
             if ((minValue != null && !string.IsNullOrWhiteSpace(minValue.Value)) &&
                 short.TryParse(minValue.Value, out minTarget))
                 MinValue = minTarget;
+            else if (minValue != null && string.IsNullOrWhiteSpace(minValue.Value))
+                MinValue = null;
         }
 
         /// <summary>
@@ -229,12 +231,16 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
                         : mainMinValue;
             }
 
+            if (calcMinValue > calcMaxValue)
+                calcMinValue = calcMaxValue;
+
             // Whether the upper bound is inclusive depends on NextShort.
             return Random.NextShort(calcMinValue, calcMaxValue);
         }
 
         /// <summary>
-        /// Writes null values as empty elements, which FromXElement skips when it reads them back;
+        /// Writes null values as empty elements; FromXElement reads an empty MinValue back as null
+        /// and skips the other empty elements;
         /// numbers use the invariant culture so any locale can load them.
         /// </summary>
         public override XElement ToXElement()
