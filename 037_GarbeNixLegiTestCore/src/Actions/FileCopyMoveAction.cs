@@ -140,12 +140,11 @@ namespace GarbeNix.LegiTest.Core.Actions
                 CodeMethodInvokeExpression moveCall2     = new CodeMethodInvokeExpression(fileExpression, "Move", sourcePath, targetPath);
 
                 // With Overwrite off, no clearing step is emitted, so the generated File.Move
-                // throws if the target already exists. With Overwrite on, the clearing step is
-                // guarded only by the target's existence, so an existing target is removed even
-                // when Strict is off and the source turns out to be missing.
+                // throws if the target already exists. With Overwrite on, the clearing step runs
+                // when the target exists and, with Strict off, only when the source exists too.
                 if (this.Overwrite)
                 {
-                    CodeConditionStatement overwriteBlock = new CodeConditionStatement(targetFileExistanceCheck,
+                    CodeConditionStatement overwriteBlock = new CodeConditionStatement(this.Strict ? (CodeExpression)targetFileExistanceCheck : new CodeBinaryOperatorExpression(fileExistanceCheck, CodeBinaryOperatorType.BooleanAnd, targetFileExistanceCheck),
                                                                                         new CodeExpressionStatement(moveCall1),
                                                                                         new CodeExpressionStatement(deleteCall1));
 
