@@ -30,13 +30,14 @@ namespace GarbeNix.LegiTest.Core.Assets
 
         /// <summary>
         /// After the serialized content is read, FileName is taken from it, replacing the value
-        /// read from metadata; it becomes null if no content was stored.
+        /// read from metadata; it keeps the metadata value if no content was stored.
         /// </summary>
         protected override void ReadAssetContent(System.IO.Stream stream)
         {
             base.ReadAssetContent(stream);
 
-            FileName = this.FileInformation?.FileName;
+            if (this.FileInformation != null)
+                FileName = this.FileInformation.FileName;
         }
 
         protected override void ReadAssetMetadata(XElement element)
