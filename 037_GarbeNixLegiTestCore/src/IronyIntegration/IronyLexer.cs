@@ -128,6 +128,7 @@ namespace GarbeNix.LegiTest.Core.IronyIntegration
 					}
 					catch (IndexOutOfRangeException)
 					{
+						token = null;
 					}
 				}
 			}
