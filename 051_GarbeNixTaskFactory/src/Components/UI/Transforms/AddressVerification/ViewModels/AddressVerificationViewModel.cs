@@ -45,6 +45,11 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
         private InputColumn _address2SourceColumn;
 
         /// <summary>
+        /// Set once the address2 source column is resolved or set
+        /// </summary>
+        private bool _address2SourceColumnResolved;
+
+        /// <summary>
         /// The address source column
         /// </summary>
         private InputColumn _addressSourceColumn;
@@ -58,6 +63,11 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
         /// The firm name source column
         /// </summary>
         private InputColumn _firmNameSourceColumn;
+
+        /// <summary>
+        /// Set once the firm name source column is resolved or set
+        /// </summary>
+        private bool _firmNameSourceColumnResolved;
 
         /// <summary>
         /// The state source column
@@ -493,14 +503,15 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
         {
             get
             {
-                if (_address2SourceColumn == null)
+                if (_address2SourceColumn == null && !_address2SourceColumnResolved)
                 {
                     // The selection is resolved lazily from the stored lineage ID, and only among
                     // string columns. A stored ID that matches no such column yields null, which
-                    // Validate reports. Because the lookup runs whenever the field is null,
-                    // assigning null is replaced by the stored selection on the next read. The
-                    // same applies to the other source column properties below.
+                    // Validate reports. The optional Address2 and firm name columns are resolved
+                    // once, so a null the user sets stays null; the other source column properties
+                    // below look up again whenever their field is null.
                     _address2SourceColumn = InputColumnsForAddressData.FirstOrDefault(x => x.LineageID == _address2SourceColumnLineageId);
+                    _address2SourceColumnResolved = true;
                 }
 
                 return _address2SourceColumn;
@@ -508,6 +519,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
 
             set
             {
+                _address2SourceColumnResolved = true;
                 _address2SourceColumn = value;
                 RaisePropertyChanged(() => Address2SourceColumn);
             }
@@ -646,9 +658,10 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
         {
             get
             {
-                if (_firmNameSourceColumn == null)
+                if (_firmNameSourceColumn == null && !_firmNameSourceColumnResolved)
                 {
                     _firmNameSourceColumn = InputColumnsForAddressData.FirstOrDefault(x => x.LineageID == _firmNameSourceColumnLineageId);
+                    _firmNameSourceColumnResolved = true;
                 }
 
                 return _firmNameSourceColumn;
@@ -656,6 +669,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
 
             set
             {
+                _firmNameSourceColumnResolved = true;
                 _firmNameSourceColumn = value;
                 RaisePropertyChanged(() => FirmNameSourceColumn);
             }
