@@ -70,6 +70,7 @@ namespace GarbeNix.UI.Sql
                 }
                 catch (EndpointNotFoundException e)
                 {
+                    client.Abort();
                     result.ErrorMessage = "Couldn't reach the web service.  Message returned from engine: " + e.Message;
                     result.ExceptionMessage = e.Message;
                     result.IsErrorPresent = true;
@@ -82,6 +83,7 @@ namespace GarbeNix.UI.Sql
                 }
                 catch (CommunicationException e)
                 {
+                    client.Abort();
                     result.ErrorMessage = "There was an error communicating with the web service.  Message returned from engine: " + e.Message;
                     result.ExceptionMessage = e.Message;
                     result.IsErrorPresent = true;
