@@ -83,6 +83,7 @@ namespace PackageCrypto
                 ((ICarbonObject)parameter).Properties.Set("Name", configuration.ParameterNames[i]);
                 ((ICarbonObject)parameter).Properties.Set(new CarbonProperty("TypeCode", typeof(System.TypeCode), configuration.ParameterTypes[i].ToString()));
                 ((ICarbonObject)parameter).Properties.Set("Description", configuration.ParameterDescriptions[i]);
+                carbonObject.Add(parameter);
             }
 
             return carbonObject;
