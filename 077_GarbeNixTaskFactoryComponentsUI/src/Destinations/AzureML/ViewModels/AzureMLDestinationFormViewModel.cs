@@ -340,9 +340,20 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.AzureML.ViewModels
             SaveConnectionManager(SelectedConnectionManager.Connection, "AZURESTORAGECONNECTION", _metaData);
 
             // Connections are acquired only around reinitialization and released straight after.
-            _designTimeComponent.AcquireConnections(null);
-            _designTimeComponent.ReinitializeMetaData();
-            _designTimeComponent.ReleaseConnections();
+            try
+            {
+                _designTimeComponent.AcquireConnections(null);
+                _designTimeComponent.ReinitializeMetaData();
+            }
+            catch (Exception ex)
+            {
+                _dialogService.ShowErrorMessage(ex.Message, "Error Occurred");
+                return;
+            }
+            finally
+            {
+                _designTimeComponent.ReleaseConnections();
+            }
             var columnMappingsFromMetadata = CreateColumnMappingsFromMetadata(_metaData);
             // Mappings are carried over by external column name, because the IDs change. For
             // example, if "age" was mapped to lineage 12 before, it stays mapped to 12 if "age"
