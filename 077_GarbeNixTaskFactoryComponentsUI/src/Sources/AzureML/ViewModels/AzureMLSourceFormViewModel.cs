@@ -322,10 +322,21 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.AzureML.ViewModels
             SaveConnectionManager(SelectedConnectionManager.Connection, "AZURESTORAGECONNECTION", _metaData);
 
             //Reinitialize the metadata for the component
-            _designTimeComponent.AcquireConnections(null);
             // Connections are acquired before the metadata is rebuilt and released afterwards.
-            _designTimeComponent.ReinitializeMetaData();
-            _designTimeComponent.ReleaseConnections();
+            try
+            {
+                _designTimeComponent.AcquireConnections(null);
+                _designTimeComponent.ReinitializeMetaData();
+            }
+            catch (Exception ex)
+            {
+                _dialogService.ShowErrorMessage(ex.Message, "Error Occurred");
+                return;
+            }
+            finally
+            {
+                _designTimeComponent.ReleaseConnections();
+            }
 
             //Match up the source columns (again) with the new metadata.
             var columns = CreateColumnMappingsFromMetadata(_metaData);
