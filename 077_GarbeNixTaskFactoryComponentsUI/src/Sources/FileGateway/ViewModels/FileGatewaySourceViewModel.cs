@@ -353,8 +353,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
         public void ChooseFile(string currentPath)
         {
             var file = ChooseFilePath(currentPath);
-            // When the dialog is cancelled, ChooseFilePath returns currentPath. The columns are
-            // therefore still rebuilt from the current file whenever that file exists.
+            // When the dialog is cancelled, ChooseFilePath returns null and the columns are kept.
+            if (file == null)
+                return;
             FilePath = file;
             SetupInitialColumns(file);
         }
@@ -371,9 +372,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
 
             var path = _dialogService.OpenFileDialog(GetFileDialogFilter(), initialFolderPath, checkIfFileExists);
 
-            // A cancelled dialog returns an empty path, so the current path is kept.
+            // A cancelled dialog returns an empty path, so null is returned and nothing changes.
             if (string.IsNullOrEmpty(path))
-                return currentPath;
+                return null;
 
             return path;
         }
@@ -401,7 +402,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
                 }
 
                 // The columns are cleared before the reader is opened. If reading the headers
-                // throws, the list stays empty and only the message below is shown.
+                // throws, the list stays empty and only the message below is shown. The cleared
+                // columns are removed from the metadata on save.
+                _deletedColumns.AddRange(Columns);
                 Columns.Clear();
 
                 using (IFileReader reader = FileGatewayFactory.GetFileReader(FileType, FilePath, FileFormatSettings))
