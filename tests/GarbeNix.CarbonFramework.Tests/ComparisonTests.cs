@@ -66,5 +66,16 @@ namespace GarbeNix.CarbonFramework.Tests
             Assert.Empty(result.Single(x => x.ObjectName == "Tables"));
             Assert.Equal(PairState.Equal, result.State);
         }
+
+        [Fact]
+        public void SelectDescendentsReturnsTheObjectsTheFilterAccepts()
+        {
+            var filter = new FilterProvider(Guid.Empty, false);
+            filter.AddObjectFilter("View", false);
+
+            var selected = Database(10, true, false).SelectDescendents(filter).Select(x => x.ObjectName);
+
+            Assert.Equal(new[] { "Sales", "Tables", "Orders", "Views" }, selected);
+        }
     }
 }

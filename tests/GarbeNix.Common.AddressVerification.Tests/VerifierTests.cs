@@ -38,5 +38,21 @@ namespace GarbeNix.Common.AddressVerification.Tests
                 Directory.Delete(folder, true);
             }
         }
+
+        [Fact]
+        public void GetConfigurationWithoutDatabaseReturnsNull()
+        {
+            var folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName;
+            var verifier = Verifier.GetInstance(folder);
+            try
+            {
+                Assert.Null(verifier.GetConfiguration(Path.Combine(folder, "ams"), Path.Combine(folder, "dpv"), Path.Combine(folder, "lacslink"), Path.Combine(folder, "suitelink"), folder));
+            }
+            finally
+            {
+                verifier.Dispose();
+                Directory.Delete(folder, true);
+            }
+        }
     }
 }

@@ -1,6 +1,9 @@
 extern alias Ssas2016;
 using System;
+using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
+using System.Text;
 using GarbeNix.CarbonFramework;
 using GarbeNix.CarbonFramework.Providers;
 using GarbeNix.Common.Messages;
@@ -134,6 +137,32 @@ namespace GarbeNix.Common.Providers.Ssas.Tests
             Assert.NotNull(Child(model, "Tables", "Ledger", "Columns", "Account"));
             Assert.Equal("SUM(Ledger[Amount])", Child(model, "Tables", "Ledger", "Measures", "Balance").Properties.Single(p => p.PropertyKey == "Expression").Value);
             Assert.NotNull(Child(tree, "Databases", "Sales", "Cubes", "SalesCube"));
+        }
+
+        // The 2016 provider masks the password of the server's connection string, also where a space stands before the equals sign.
+        [Fact]
+        public void ServerPasswordIsMaskedInTheConnectionString()
+        {
+            var server = new Server();
+            server.Connect("Data Source=SsasPassword;User ID=reader;Password = Secret1");
+
+            var connectionString = Read(server, null, Amo2016.AmoServer.Read).Properties.GetString("ConnectionString");
+
+            Assert.DoesNotContain("Secret1", connectionString);
+            Assert.Contains("****", connectionString);
+        }
+
+        // A calculated measure whose expression names a member with an apostrophe and ends in nested calls: the scan of
+        // the cube script splits off its properties and stops at the semicolon. (The path lookup that follows the scan
+        // begins at the licence check, so the scan is called itself.)
+        [Fact]
+        public void CalculatedMeasureScriptSplitsIntoExpressionAndProperties()
+        {
+            var scan = typeof(CalculatedMeasureExtractor).GetMethod("ScanForwardToEndOfMemberExpression", BindingFlags.NonPublic | BindingFlags.Static);
+
+            var segments = (IEnumerable<string>)scan.Invoke(null, new object[] { new StringBuilder("ROUND(ABS([Measures].[Bob's Amount])), FORMAT_STRING = \"#,0\"; CREATE MEMBER x"), 0 });
+
+            Assert.Equal(new[] { "ROUND(ABS([Measures].[Bob's Amount]))", " FORMAT_STRING = \"#,0\"" }, segments.ToArray());
         }
 
         // The editor's check: an on-premises server needs only its name; Azure without integrated sign-in also needs a user.

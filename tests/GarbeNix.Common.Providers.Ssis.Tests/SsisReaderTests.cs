@@ -60,6 +60,21 @@ namespace GarbeNix.Common.Providers.Ssis.Tests
             }
         }
 
+        // An event's parameters are read into the tree under the event.
+        [Fact]
+        public void EventParametersAreReadUnderTheirEvent()
+        {
+            using (var package = PackageLoader.LoadPackage(FileObject(DataFile("Orders.dtsx")), 0))
+            {
+                package.EventInfos.Add("OnRowsLoaded", "Rows loaded", true, new[] { "RowCount" }, new[] { TypeCode.Int32 }, new[] { "Rows written" });
+
+                var tree = ReadPackage(package).GetAllDescendents().ToList();
+
+                var parameter = tree.Single(x => x.ObjectName == "OnRowsLoaded").Single();
+                Assert.Equal("RowCount", parameter.Properties.GetString("Name"));
+            }
+        }
+
         [Fact]
         public void PackageVersionComesFromTheFormatVersionOrAnEncryptedRoot()
         {
@@ -99,6 +114,19 @@ namespace GarbeNix.Common.Providers.Ssis.Tests
             {
                 File.Delete(ispac);
             }
+        }
+
+        // A manifest property written as an empty, self-closing element is read as an empty value.
+        [Fact]
+        public void ManifestWithAnEmptyPropertyIsRead()
+        {
+            var xml = File.ReadAllText(DataFile("Project.manifest")).Replace("<SSIS:Property SSIS:Name=\"Name\">Sales</SSIS:Property>",
+                "<SSIS:Property SSIS:Name=\"Name\">Sales</SSIS:Property><SSIS:Property SSIS:Name=\"Description\" />");
+
+            var manifest = (ProjectManifest)new XmlSerializer(typeof(ProjectManifest)).Deserialize(new StringReader(xml));
+
+            Assert.Equal("", manifest.Properties["Description"]);
+            Assert.Equal("1", manifest.Properties["VersionMajor"]);
         }
 
         [Fact]

@@ -80,5 +80,30 @@ namespace GarbeNix.Common.Providers.Ssrs.Tests
             Assert.Equal(2, project.Count());
             Assert.True(HasError(message));
         }
+
+        // A folder walk logs a file that fails (a data source without a name) and goes on with the rest of the tree.
+        [Fact]
+        public void FolderWalkGoesOnPastAFileThatFails()
+        {
+            var folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
+            Directory.CreateDirectory(Path.Combine(folder, "Shared"));
+            File.Copy(Path.Combine(Dir, "Reports", "Project", "Unnamed.rds"), Path.Combine(folder, "Unnamed.rds"));
+            File.Copy(Path.Combine(Dir, "Reports", "Project", "SalesDb.rds"), Path.Combine(folder, "Shared", "SalesDb.rds"));
+            var parent = new CarbonObject("Reports", typeof(Directory));
+            var message = new ActivityMessageNode("Test", StatusMessageType.Info);
+
+            try
+            {
+                new FileReader(() => Shell).ProcessFileLocation(parent, folder, null, message, new DummyReferenceResolver());
+            }
+            finally
+            {
+                Directory.Delete(folder, true);
+            }
+
+            var shared = parent.Single().Single(x => x.ObjectName == "Shared");
+            Assert.Equal("SalesDb", shared.Single().ObjectName);
+            Assert.True(HasError(message));
+        }
     }
 }

@@ -7,6 +7,8 @@ using System.Xml.Linq;
 using GarbeNix.DataGeneration;
 using GarbeNix.DataGeneration.Contracts;
 using GarbeNix.DataGeneration.DataSources;
+using GarbeNix.DataGeneration.DefaultDataGenerator;
+using GarbeNix.DataGeneration.DefaultDataGenerator.Settings;
 using GarbeNix.DataGeneration.EventArguments;
 using GarbeNix.DataGeneration.Models;
 using GarbeNix.DataGeneration.Models.DataGenerationDataSources;
@@ -92,6 +94,48 @@ namespace GarbeNix.DataGeneration.Tests
             Assert.Equal(new object[] { 10, 15, 20, 25, 30 }, target.Rows.Select(r => r[0]));
             Assert.Equal(new object[] { "Ann", "Bob", "Ann", "Bob", "Ann" }, target.Rows.Select(r => r[1]));
             Assert.All(target.Rows, r => Assert.IsType<int>(r[2]));
+        }
+
+        [Fact]
+        public void StoresAGeneratedZeroInAWholeNumberDecimalColumn()
+        {
+            var random = new RandomDataGenerator();
+            var table = new DataGenerationTable { SchemaName = "dbo", TableName = "Prices", NumberOfRowsToGenerate = 1, BatchSize = 1 };
+            var amount = Column(table, "Amount", typeof(decimal), 1, random);
+            amount.NumericPrecision = 10;
+            amount.DataGeneratorOutput = new DefaultDataGeneratorOutput("Amount", new DecimalSettings { IsUseExplicitValue = true, ExplicitValue = 0m });
+            random.Outputs.Add(amount.DataGeneratorOutput);
+            table.AddColumns(new IDataGenerationColumn[] { amount });
+
+            var target = new RecordingTarget();
+            var args = new object[] { table, target, "Data Source=127.0.0.1", 1L, 0L };
+            typeof(GenerateDataEngine).GetMethod("PopulateDataTable", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(new GenerateDataEngine(new DataGenerationSolution()), args);
+
+            Assert.Equal(0m, target.Rows.Single()[0]);
+        }
+
+        [Fact]
+        public void GeneratesValuesForADecimalColumnOfThirtyEightDigits()
+        {
+            var column = new DataGenerationColumn { Name = "Total", InternalDataType = typeof(decimal), NumericPrecision = 38 };
+            var settings = new DecimalSettings { DataGenerationColumn = column };
+
+            Assert.InRange(settings.GenerateTypeOutput(), 0m, decimal.MaxValue);
+        }
+
+        [Fact]
+        public void OrdersATableWhoseOnlyForeignKeyReferencesItself()
+        {
+            var employees = new DataGenerationTable { SchemaName = "dbo", TableName = "Employee" };
+            var id = new DataGenerationColumn(employees) { Name = "Id", InternalDataType = typeof(int), OrdinalPosition = 1 };
+            var manager = new DataGenerationColumn(employees) { Name = "ManagerId", InternalDataType = typeof(int), OrdinalPosition = 2 };
+            employees.AddColumns(new IDataGenerationColumn[] { id, manager });
+            employees.AddForeignKey(new DataGenerationForeignKey("FK_Employee_Manager", id, null, manager, 0));
+
+            var ordered = (IList<KeyValuePair<IDataGenerationTable, int>>)typeof(GenerateDataEngine).GetMethod("CreateFlatListOfDataTablesFromRootToLeaves", BindingFlags.NonPublic | BindingFlags.Static)
+                .Invoke(null, new object[] { new DataGenerationSolution { Tables = new[] { employees } } });
+
+            Assert.Equal(new IDataGenerationTable[] { employees }, ordered.Select(x => x.Key));
         }
     }
 }

@@ -37,5 +37,28 @@ namespace GarbeNix.DataGeneration.Tests
             Assert.Equal(4d, prober.Mean);
             Assert.Equal(Math.Sqrt(8d / 3d), prober.StandardDeviation, 10);
         }
+
+        [Fact]
+        public void ProfilesACharacterColumn()
+        {
+            var data = new DataTable();
+            data.Columns.Add("Grade", typeof(char));
+            data.Rows.Add('A');
+            data.Rows.Add('C');
+
+            var prober = new CharacterDistributionProber();
+            var proberSet = new ProberSet<char>(new IProber<char>[] { prober }, 0);
+            using (var reader = data.CreateDataReader())
+            {
+                while (reader.Read())
+                {
+                    proberSet.Probe(reader);
+                }
+            }
+
+            Assert.Equal(2, prober.Count);
+            Assert.Equal(65d, prober.Minimum);
+            Assert.Equal(67d, prober.Maximum);
+        }
     }
 }

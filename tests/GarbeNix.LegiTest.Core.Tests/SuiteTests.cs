@@ -1,5 +1,6 @@
 using System;
 using System.ComponentModel;
+using System.IO;
 using System.Xml.Linq;
 using GarbeNix.Common.Serialization;
 using GarbeNix.LegiTest.Core.Actions;
@@ -40,6 +41,21 @@ namespace GarbeNix.LegiTest.Core.Tests
                 new object[] { actionCopy.QueryAssetUniqueId, actionCopy.TargetResourceKey, actionCopy.Timeout, actionCopy.ExpectedType });
             Assert.Equal(new object[] { "count", "3", ScalarComparisonType.Integer },
                 new object[] { assertionCopy.ResourceKey, assertionCopy.ComparisonValue, assertionCopy.ComparisonType });
+        }
+
+        [Fact]
+        public void FileReferenceWithoutAFormatKeepsItsFileName()
+        {
+            // A delimited file reference saved before any format was detected: its content holds no format.
+            var asset = new DelimitedFileReferenceAsset { FileName = @"C:\data\orders.csv" };
+            var content = new MemoryStream();
+            asset.WriteContent(content);
+
+            var copy = new DelimitedFileReferenceAsset();
+            copy.FromXElement(XElement.Parse(asset.ToXElement().ToString()));
+            copy.ReadContent(new MemoryStream(content.ToArray()));
+
+            Assert.Equal(@"C:\data\orders.csv", copy.FileName);
         }
 
         private static T ReadBack<T>(T element, T copy) where T : IXElementSerializable

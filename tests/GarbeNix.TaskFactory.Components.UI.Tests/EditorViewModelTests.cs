@@ -2,9 +2,11 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
+using GarbeNix.TaskFactory.Components.Sources.FileGateway;
 using GarbeNix.TaskFactory.Components.Sources.Rest;
 using GarbeNix.TaskFactory.Components.Transforms.UnpackData;
 using GarbeNix.TaskFactory.Components.UI;
+using GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels;
 using GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels;
 using GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels;
 using GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager;
@@ -38,10 +40,11 @@ namespace GarbeNix.TaskFactory.Components.UI.Tests
         private class Dialogs : ITfDialogService
         {
             public readonly List<string> Messages = new List<string>();
+            public string FileToOpen = string.Empty;
             public DialogResult ShowMessage(string message, string title) { Messages.Add(title + ": " + message); return DialogResult.OK; }
             public DialogResult ShowMessage(string message, string title, MessageBoxButtons buttons) => ShowMessage(message, title);
             public void ShowErrorMessage(string message, string title) => ShowMessage(message, title);
-            public string OpenFileDialog(string filter, string initialDirectory, bool checkIfFileExists = true) => string.Empty;
+            public string OpenFileDialog(string filter, string initialDirectory, bool checkIfFileExists = true) => FileToOpen;
         }
 
         private class Services : IServiceProvider
@@ -92,6 +95,22 @@ namespace GarbeNix.TaskFactory.Components.UI.Tests
 
             Assert.Empty(saved);
             Assert.Contains("Validation Failed: API Endpoint cannot be empty.", dialogs.Messages.Single());
+        }
+
+        [Fact]
+        public void FileGatewaySourceEditorKeepsTheEditedColumnsWhenTheFileChooserIsCancelled()
+        {
+            string csv = System.IO.Path.GetTempFileName();
+            System.IO.File.WriteAllText(csv, "Id,Name\n1,Ann\n");
+            var dialogs = new Dialogs { FileToOpen = csv };
+            var editor = new FileGatewaySourceViewModel(NewComponent(typeof(FileGatewaySource)), new Services(), dialogs);
+            editor.ChooseFile(string.Empty);
+            editor.Columns.First().OutputColumnName = "CustomerId";
+
+            dialogs.FileToOpen = string.Empty;
+            editor.ChooseFile(editor.FilePath);
+
+            Assert.Equal(new[] { "CustomerId", "Name" }, editor.Columns.Select(c => c.OutputColumnName));
         }
 
         [Fact]

@@ -118,6 +118,47 @@ namespace Garvibex.SchemaEngine.Tests
             Assert.Equal("CREATE PROCEDURE [dbo].[p] AS SELECT 1",
                 GenerationHelper.FixDefinableObjectName("create procedure [x].[old] AS SELECT 1", "[dbo].[p]"));
         }
+
+        [Fact]
+        public void PropertyListsDifferingInPropertyNameAreNotEqual()
+        {
+            var guid = Guid.NewGuid();
+            var left = new SysFullTextPropertyList { Name = "pl" };
+            left.FullTextPropertyListEntrys.Add(new SysFullTextPropertyListEntry { PropertyName = "Title", PropertySetGuid = guid, PropertyIntID = 2, PropertyDescription = "d" });
+            var right = new SysFullTextPropertyList { Name = "pl" };
+            right.FullTextPropertyListEntrys.Add(new SysFullTextPropertyListEntry { PropertyName = "Author", PropertySetGuid = guid, PropertyIntID = 2, PropertyDescription = "d" });
+
+            IList<SchemaDifferenceField> fields;
+            Assert.False(left.IsEqualTo(right, new ComparisonOptions(), new List<SchemaDifference>(), out fields));
+            Assert.Equal(new[] { "PropertyName (SubObject 0)" }, fields.Select(f => f.FieldName));
+        }
+
+        [Fact]
+        public void StatisticsWithDifferentFiltersDifferWhenLockAllowancesAreIgnored()
+        {
+            var left = new SysStatistics { Name = "st", HasFilter = true, FilterDefinition = "([a]>(1))" };
+            var right = new SysStatistics { Name = "st", HasFilter = true, FilterDefinition = "([a]>(2))" };
+
+            IList<SchemaDifferenceField> fields;
+            Assert.False(left.IsEqualTo(right, new ComparisonOptions { IgnorePageRowLockAllowances = true }, new List<SchemaDifference>(), out fields));
+            Assert.Equal(new[] { "FilterDefinition" }, fields.Select(f => f.FieldName));
+        }
+
+        [Fact]
+        public void DefaultCatalogRebuildMakesItDefaultInItsOwnStatement()
+        {
+            var catalog = new SysFullTextCatalog { Name = "ftc", IsDefault = true, IsAccentSensitivityOn = true };
+
+            var sql = string.Concat(catalog.Script(ScriptGenerationType.FullTextCatalogRebuild, new GenerationOptions(), DatabaseServerVersion.SqlServer2016).Scripts);
+
+            Assert.Equal("ALTER FULLTEXT CATALOG [ftc]" + Environment.NewLine + "REBUILD WITH ACCENT_SENSITIVITY = ON;" + Environment.NewLine + "ALTER FULLTEXT CATALOG [ftc] AS DEFAULT;", sql);
+        }
+
+        [Fact]
+        public void DateTimeOffsetTypeMapsToDateTimeOffset()
+        {
+            Assert.Equal(typeof(DateTimeOffset), new SysType { Name = "datetimeoffset" }.GetNetType());
+        }
     
         [Fact]
         public void SavedFilterLoadsBackAndSelectsEntriesByName()
@@ -137,6 +178,49 @@ namespace Garvibex.SchemaEngine.Tests
             {
                 File.Delete(file);
             }
+        }
+
+        [Fact]
+        public void ServiceBrokerGroupTakesInQueues()
+        {
+            Assert.True(new ObjectTypeGroupFilterPredicate(DatabaseObjectSubClassGroup.AllServiceBrokerObjects, FilterObjectTypeGroupMatchType.BelongsTo)
+                .PredicateMatches(new SysServiceQueue()));
+        }
+
+        [Fact]
+        public void UnnamedFilterGoesIntoASet()
+        {
+            var filters = new HashSet<RootFilter> { new RootFilter() };
+            Assert.Contains(new RootFilter(), filters);
+        }
+
+        [Fact]
+        public void ModuleTextSkipsANullFragment()
+        {
+            var rows = new System.Data.DataTable();
+            rows.Columns.Add("object_id", typeof(int));
+            rows.Columns.Add("encrypted", typeof(bool));
+            rows.Columns.Add("text", typeof(string));
+            rows.Rows.Add(7, false, "CREATE VIEW v ");
+            rows.Rows.Add(7, false, DBNull.Value);
+            rows.Rows.Add(7, false, "AS SELECT 1");
+            using (var reader = rows.CreateDataReader())
+            {
+                reader.Read();
+                var comment = new SysComment();
+                Assert.True(comment.FromDataReader(reader));
+                Assert.Equal("CREATE VIEW v AS SELECT 1", comment.Text);
+            }
+        }
+
+        [Fact]
+        public void KeyWithoutSidDiffersFromKeyWithSid()
+        {
+            var left = new SysAsymmetricKey { Name = "k", Thumbprint = new byte[] { 1 }, PublicKey = new byte[] { 2 } };
+            var right = new SysAsymmetricKey { Name = "k", Thumbprint = new byte[] { 1 }, PublicKey = new byte[] { 2 }, Sid = new byte[] { 0xAB } };
+            IList<SchemaDifferenceField> fields;
+            Assert.False(left.IsEqualTo(right, new ComparisonOptions { IgnoreObjectPrincipals = true }, new List<SchemaDifference>(), out fields));
+            Assert.Equal("AB", fields.Single(f => f.FieldName == "Sid").RightValue);
         }
     }
 }

@@ -51,5 +51,20 @@ namespace SsrsMonitoringConsole.Tests
             Assert.Equal(other.WebserverUri.ToString(), SsrsMonitoringConsoleProfileManager.SsrsMonitoringConsoleProfile.LastUsedRightWebService);
             Messenger.Default.Unregister(this);
         }
+
+        // Deploy needs both servers: with the source server cleared it is disabled, not run against a null server.
+        [Fact]
+        public void DeployIsDisabledWhileNoSourceServerIsSelected()
+        {
+            SsrsMonitoringConsoleProfileManager.SsrsMonitoringConsoleProfile = new SsrsMonitoringConsoleProfile();
+            var mover = new ReportMoverViewModel
+            {
+                RightWebserver = new Webserver { Alias = "Target", WebserverUri = new Uri("http://localhost:2/ReportServer/ReportService2010.asmx") },
+                DestinationReportMetadata = new ReportMetadata { ReportName = "Sales", ReportPath = "/Sales" }
+            };
+            mover.SelectedItems.Add(new ReportMetadata { ReportName = "Orders", ReportPath = "/Orders" });
+
+            Assert.False(mover.DeployReportsCommand.CanExecute(null));
+        }
     }
 }

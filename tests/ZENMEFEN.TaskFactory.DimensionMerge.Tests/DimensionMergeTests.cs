@@ -62,13 +62,14 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge.Tests
             _component.InputCollection.Cast<IDTSInput100>().Single(i => i.Name == SSISUtility.EnumEx.GetName(type));
 
         /// <summary>Types the columns and includes every column on every output, as the editor's Finish does.</summary>
-        private void Configure(Dictionary<string, Config.SCDColumnType> types, bool memoryOptimized = false)
+        private void Configure(Dictionary<string, Config.SCDColumnType> types, bool memoryOptimized = false, Action<Config> adjust = null)
         {
             var config = new Config(_component);
             config.ReadProperties((IDTSVariableDispenser100)null);
             config.MemoryOptimized = memoryOptimized;
             foreach (Config.InputColumnDefinition icd in config.InputColumnDefinitions)
                 icd.SCDColumnType = types[icd.ExistingDimensionColumnName];
+            adjust?.Invoke(config);
             config.ReinitializeMetaData(null);
             foreach (Config.Output_Type type in new[] { Config.Output_Type.Unchanged, Config.Output_Type.Deleted })
                 foreach (var definition in config.GetOutputColumnDefinitionList(type))
@@ -168,6 +169,48 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge.Tests
             var invalid = outputs["Invalid Input"].Single();
             Assert.Equal("Anne", invalid["Name"]);
             Assert.StartsWith("Duplicate Business Key", (string)invalid["Invalid Input Error Description"]);
+        }
+
+        [Fact]
+        public void RoutesANewRowWithoutItsMappedSurrogateKeyToInvalidInputOnly()
+        {
+            foreach (var output in new[] { _existing, _source })
+            {
+                var sk = output.OutputColumnCollection.New();
+                sk.Name = "SK";
+                sk.SetDataTypeProperties(DataType.DT_I4, 0, 0, 0, 0);
+            }
+            _wrapper.ReinitializeMetaData();
+            Configure(new Dictionary<string, Config.SCDColumnType>
+            {
+                { "BK", Config.SCDColumnType.BusinessKey }, { "Name", Config.SCDColumnType.SCD1 }, { "City", Config.SCDColumnType.SCD1 },
+                { "Eff", Config.SCDColumnType.NotUsed }, { "Exp", Config.SCDColumnType.NotUsed }, { "SK", Config.SCDColumnType.SurrogateKey },
+            }, adjust: config => config.InputColumnDefinitions.GetItemByExistingDimension("SK").AllowNulls = true);
+
+            var outputs = Run(
+                new[] { new object[] { 1, "Ann", "Oslo", null, null, 100 } },
+                new[] { new object[] { 1, "Ann", "Oslo", 100 }, new object[] { 2, "Bob", "Rome", null } });
+
+            Assert.Empty(outputs["New"]);
+            var invalid = outputs["Invalid Input"].Single();
+            Assert.Equal(2, invalid["BK"]);
+            Assert.Equal("Surrogate Key not supplied", invalid["Invalid Input Error Description"]);
+        }
+
+        [Fact]
+        public void ValidatesWhenTheExpiryColumnIsGoneUpstream()
+        {
+            Configure(new Dictionary<string, Config.SCDColumnType>
+            {
+                { "BK", Config.SCDColumnType.BusinessKey }, { "Name", Config.SCDColumnType.SCD1 }, { "City", Config.SCDColumnType.SCD2 },
+                { "Eff", Config.SCDColumnType.SCD2EffectiveDate }, { "Exp", Config.SCDColumnType.SCD2ExpiryDate },
+            });
+            _existing.OutputColumnCollection.RemoveObjectByID(_existing.OutputColumnCollection["Exp"].ID);
+
+            var config = new Config(_component);
+            config.ReadProperties((IDTSVariableDispenser100)null);
+
+            Assert.NotEqual(DTSValidationStatus.VS_ISVALID, config.Validate((IDTSVariableDispenser100)null));
         }
 
         [Fact]
