@@ -23,14 +23,21 @@ namespace GarbeNix.CarbonFramework.UI.Tests
         {
             var testFolder = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar);
             var programFolder = Path.GetFullPath(Path.Combine(testFolder, "..", "..", "..", "..", "examples", "CarbonCompare", "bin", Path.GetFileName(testFolder)));
+            // Mono shares one file's image, with the references it has resolved, between domains: the program folder's
+            // domain loads a copy of this assembly, or the other tests here would then resolve the program folder's assemblies.
+            var copyFolder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+            var copy = Path.Combine(copyFolder, Path.GetFileName(typeof(ProgramFolder).Assembly.Location));
+            Directory.CreateDirectory(copyFolder);
+            File.Copy(typeof(ProgramFolder).Assembly.Location, copy);
             var domain = AppDomain.CreateDomain("CarbonCompare", null, new AppDomainSetup { ApplicationBase = programFolder });
             try
             {
-                return call((ProgramFolder)domain.CreateInstanceFromAndUnwrap(typeof(ProgramFolder).Assembly.Location, typeof(ProgramFolder).FullName));
+                return call((ProgramFolder)domain.CreateInstanceFromAndUnwrap(copy, typeof(ProgramFolder).FullName));
             }
             finally
             {
                 AppDomain.Unload(domain);
+                Directory.Delete(copyFolder, true);
             }
         }
 
