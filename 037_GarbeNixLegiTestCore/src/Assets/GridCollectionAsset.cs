@@ -314,6 +314,7 @@ namespace GarbeNix.LegiTest.Core.Assets
         protected override void ReadValue(byte[] array)
         {
             _loadedData = array;
+            _loadedValue = null;
             _dataIsDirty = false;
         }
 
