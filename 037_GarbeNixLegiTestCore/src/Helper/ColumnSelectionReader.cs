@@ -18,6 +18,7 @@ namespace GarbeNix.LegiTest.Core.Helper
         /// outward ordinal i, e.g. excluding column 1 of four gives [0, 2, 3].
         /// </summary>
         private readonly List<int> includedFieldIdx;
+        private readonly Func<string, Boolean> shouldExcludePredicate;
         private bool _disposed;
 
         ///<summary>
@@ -38,12 +39,18 @@ namespace GarbeNix.LegiTest.Core.Helper
             this.innerReader = innerReader;
             this.includedFieldIdx = new List<int>();
 
-            Func<string, Boolean> shouldExcludePredicate = CreateExclusionPredicate(excludedColumns);
-            // The field list is fixed here from the inner reader's current result set; a later
-            // NextResult keeps this mapping.
-            for (var index = 0; index < innerReader.FieldCount; index++)
+            this.shouldExcludePredicate = CreateExclusionPredicate(excludedColumns);
+            // The field list is built here from the inner reader's current result set; a later
+            // NextResult rebuilds this mapping.
+            MapIncludedFields();
+        }
+
+        private void MapIncludedFields()
+        {
+            this.includedFieldIdx.Clear();
+            for (var index = 0; index < this.innerReader.FieldCount; index++)
             {
-                var columnName = innerReader.GetName(index);
+                var columnName = this.innerReader.GetName(index);
                 if (false == shouldExcludePredicate(columnName))
                 {
                     this.includedFieldIdx.Add(index);
@@ -152,11 +159,27 @@ namespace GarbeNix.LegiTest.Core.Helper
         public void Close() { this.innerReader.Close(); }
 
         /// <summary>
-        /// The schema table comes from the inner reader and still lists the excluded columns.
+        /// The schema table comes from the inner reader, limited to the included columns.
         /// </summary>
-        public DataTable GetSchemaTable() { return this.innerReader.GetSchemaTable(); }
+        public DataTable GetSchemaTable()
+        {
+            DataTable schema = this.innerReader.GetSchemaTable();
+            if (schema == null) return null;
+            DataTable result = schema.Clone();
+            for (int i = 0; i < this.includedFieldIdx.Count; i++)
+            {
+                result.ImportRow(schema.Rows[this.includedFieldIdx[i]]);
+                if (result.Columns.Contains("ColumnOrdinal")) result.Rows[i]["ColumnOrdinal"] = i;
+            }
+            return result;
+        }
 
-        public bool NextResult() { return this.innerReader.NextResult(); }
+        public bool NextResult()
+        {
+            bool hasResult = this.innerReader.NextResult();
+            if (hasResult) MapIncludedFields();
+            return hasResult;
+        }
 
         public bool Read() { return this.innerReader.Read(); }
 
