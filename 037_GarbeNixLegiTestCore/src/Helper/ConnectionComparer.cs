@@ -33,9 +33,10 @@ namespace GarbeNix.LegiTest.Core.Helper
                 return false;
             }
 
-            // Compare hash codes to determine
+            // Compare the string data to determine
             // if they are equal or not.
-            return GetHashCode(x) == GetHashCode(y);
+            return string.Equals(x.ConnectionString, y.ConnectionString, StringComparison.Ordinal)
+                && string.Equals(x.ProviderInvariantName, y.ProviderInvariantName, StringComparison.Ordinal);
         }
 
         /// <summary>
