@@ -223,11 +223,15 @@ namespace GarbeNix.LegiTest.Core.Helper
                 else if (IntegratedSecurityKeys.Any(x => x.Equals(pair.Key, StringComparison.OrdinalIgnoreCase)))
                 {
                     bool value;
-                    // Only "true" or "false" in any case is accepted here. Values such as "SSPI"
-                    // or "yes" fail to parse and leave IntegratedSecurity false.
+                    // Only "true", "false" or "SSPI" in any case is accepted here. Values such as
+                    // "yes" fail to parse and leave IntegratedSecurity false.
                     if (bool.TryParse(pair.Value.ToString(), out value))
                     {
                         this.IntegratedSecurity = value;
+                    }
+                    else if (pair.Value.ToString().Trim().Equals("sspi", StringComparison.OrdinalIgnoreCase))
+                    {
+                        this.IntegratedSecurity = true;
                     }
                 }
                 else if (UserIdKeys.Any(x => x.Equals(pair.Key, StringComparison.OrdinalIgnoreCase)))
