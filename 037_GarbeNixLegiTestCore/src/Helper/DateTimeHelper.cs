@@ -23,7 +23,7 @@ namespace GarbeNix.LegiTest.Core.Helper
             DateTime result;
             // Text without a zone is read as UTC using invariant culture. Null, empty or
             // unparsable input returns MinValue.
-            if (!DateTime.TryParse(value, DateTimeFormatInfo.InvariantInfo, DateTimeStyles.AssumeUniversal, out result))
+            if (!DateTime.TryParse(value, DateTimeFormatInfo.InvariantInfo, DateTimeStyles.AssumeUniversal | DateTimeStyles.AdjustToUniversal, out result))
             {
                 return DateTime.MinValue;
             }
