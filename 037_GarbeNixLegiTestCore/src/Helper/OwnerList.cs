@@ -51,9 +51,11 @@ namespace GarbeNix.LegiTest.Core.Helper
             _assignOwner = assignOwner;
             _clearOwner = clearOwner;
 
-            // The handler is attached only after base(steps) has copied the initial items. Those
-            // items get no owner, no unique name and no rename listener.
+            // The handler is attached only after base(steps) has copied the initial items, so those
+            // items get their owner, unique name and rename listener here.
             CollectionChanged += OnCollectionChanged;
+            this.ToList().Each(AssignOwner);
+            this.OfType<INotifyPropertyChanged>().Each(x => { x.PropertyChanged += OnChildPropertyChanged; } );
         }
 
         private void OnCollectionChanged(object sender, NotifyCollectionChangedEventArgs args)
@@ -93,8 +95,7 @@ namespace GarbeNix.LegiTest.Core.Helper
 					args.NewItems.OfType<INotifyPropertyChanged>().Each(x => { x.PropertyChanged += OnChildPropertyChanged; } );
                     break;
                 case NotifyCollectionChangedAction.Reset:
-                    // Clear raises Reset without OldItems, so children removed that way keep their
-                    // owner and their listener.
+                    // Clear raises Reset without OldItems; ClearItems releases those children itself.
                     if (args.OldItems == null)
                     {
                         break;
@@ -144,6 +145,14 @@ namespace GarbeNix.LegiTest.Core.Helper
                 // broadcast name change to the world
                 ElementNameChanged.Raise(this, new ElementNameChangedEventArgs<T>(child));
             }
+        }
+
+        protected override void ClearItems()
+        {
+            var oldItems = this.ToList();
+            base.ClearItems();
+            oldItems.Each(_clearOwner);
+            oldItems.OfType<INotifyPropertyChanged>().Each(x => { x.PropertyChanged -= OnChildPropertyChanged; } );
         }
 
         private void AssignOwner(T component)
