@@ -98,9 +98,9 @@ namespace GarbeNix.LegiTest.Core.Helper.PrettyPrint
                 {
                     quoted = !quoted;
                 }
-                // A single quote inside a double-quoted string toggles inLiteral, and while it is
-                // set a double quote does not end the string.
-                if (c == '\'' && quoted)
+                // A single quote outside a double-quoted string toggles inLiteral, and while it is
+                // set a double quote does not start a string.
+                if (c == '\'' && !quoted)
                 {
                     inLiteral = !inLiteral;
                 }
