@@ -9,7 +9,7 @@ namespace GarbeNix.LegiTest.Core.Helper
     public class TestResourceEqualityComparer : IEqualityComparer<GarbeNix.LegiTest.Contracts.Core.ITestResource>
     {
         /// <summary>
-        /// Tests for equality.  Returns true if the hash codes of both resources match, false otherwise.
+        /// Tests for equality.  Returns true if the identifying fields of both resources match, false otherwise.
         /// </summary>
         public bool Equals(GarbeNix.LegiTest.Contracts.Core.ITestResource x, GarbeNix.LegiTest.Contracts.Core.ITestResource y)
         {
@@ -23,9 +23,16 @@ namespace GarbeNix.LegiTest.Core.Helper
                 return false;
             }
 
-            // Equality rests only on the combined hash, so two different resources whose XOR
-            // hashes collide are treated as equal.
-            return GetHashCode(x) == GetHashCode(y);
+            // Equality compares each field that contributes to the hash.
+            return object.Equals(x.ResourceKey, y.ResourceKey)
+                   && object.Equals(x.TypeName, y.TypeName)
+                   && object.Equals(x.TypeFriendlyName, y.TypeFriendlyName)
+                   && object.Equals(UniqueIdOf(x), UniqueIdOf(y));
+        }
+
+        private static object UniqueIdOf(GarbeNix.LegiTest.Contracts.Core.ITestResource obj)
+        {
+            return obj.EmittingElement == null ? null : (object)((Contracts.Core.INamedComponent)obj.EmittingElement).UniqueId;
         }
 
         /// <summary>
