@@ -81,19 +81,19 @@ namespace GarbeNix.LegiTest.Core.Helper
             // is cut, e.g. "T, A, Version=1.0" gives "T, A".
             if (cultureIndex <= 0)
             {
-                return assemblyQualifiedName.Substring(0, versionIndex);
+                return StripVersionFromAssemblyQualifiedName(assemblyQualifiedName.Substring(0, versionIndex));
             }
 
             // Version in the middle: the text between it and the next comma is removed, e.g. "T,
             // A, Version=1.0, Culture=neutral" gives "T, A, Culture=neutral".
             if (versionIndex > 0)
             {
-                return assemblyQualifiedName.Substring(0, versionIndex) + assemblyQualifiedName.Substring(cultureIndex);
+                return StripVersionFromAssemblyQualifiedName(assemblyQualifiedName.Substring(0, versionIndex) + assemblyQualifiedName.Substring(cultureIndex));
             }
 
             // Version at index 0: the string starts with the version, so only the text after the
             // next comma is kept, trimmed.
-            return assemblyQualifiedName.Substring(cultureIndex + 1).Trim();
+            return StripVersionFromAssemblyQualifiedName(assemblyQualifiedName.Substring(cultureIndex + 1).Trim());
         }
 
         /// <summary>
