@@ -151,6 +151,7 @@ namespace GarbeNix.LegiTest.Core.Options
 				_assetEditorInstance.SetAsset(_testSuite, _selectedItem);
 				
 				OkCommand.RaiseCanExecuteChanged();
+				DeleteCommand.RaiseCanExecuteChanged();
 				RaisePropertyChanged( SelectedItemPropertyName );
 			}
 		}
