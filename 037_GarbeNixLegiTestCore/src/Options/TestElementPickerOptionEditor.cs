@@ -189,10 +189,10 @@ namespace GarbeNix.LegiTest.Core.Options
                 // is valid to be seen
                 if (element != null)
                 {
-                    // An ITestElement is kept or removed as a whole and is never recursed into. So
-                    // an allowed element keeps all of its children, and a disallowed one drops
-                    // them even if they are allowed.
+                    // An allowed ITestElement is kept and its children are trimmed in turn. A
+                    // disallowed one is removed with its children, even if they are allowed.
                     if (!uniqueIds.Contains(element.UniqueId)) parent.Children.Remove(item);
+                    else TrimTreeItems(item, uniqueIds);
                 }
                 else
                 {
