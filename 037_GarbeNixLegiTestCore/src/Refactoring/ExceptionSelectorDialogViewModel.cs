@@ -85,6 +85,7 @@ namespace GarbeNix.LegiTest.Core.Refactoring
 				}
 				_includeDerivedTypes = value;
 				RaisePropertyChanged("IncludeDerivedTypes");
+				OkCommand.RaiseCanExecuteChanged();
 			}
 		}
 
@@ -216,7 +217,7 @@ namespace GarbeNix.LegiTest.Core.Refactoring
 		{
 			var assemblies = AppDomain.CurrentDomain.GetAssemblies()
 				.Where(x => TypeHelper.LegiTestExceptionAssemblyNamePrefixes.Any(y => x.GetName().Name.StartsWith(y, StringComparison.OrdinalIgnoreCase))).ToList();
-			assemblies.AddRange(ElementManager.TestExceptions.Select(x => x.Assembly));
+			assemblies.AddRange(ElementManager.TestExceptions.Select(x => x.Assembly).Except(assemblies).ToList());
 			var exceptionType = typeof(Exception);
 			var derivedTypes = new List<TreeItem>();
 			if (assemblies.Any())
