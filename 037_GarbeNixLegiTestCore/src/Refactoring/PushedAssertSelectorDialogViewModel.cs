@@ -417,9 +417,11 @@ namespace GarbeNix.LegiTest.Core.Refactoring
             var items = this._apiClient.GetPushedAssertTree(this.SelectedRootObject.TestObjectUniqueId)
                             .ToList();
 
-            // An empty result keeps the previous tree shown, even though the root has changed.
+            // An empty result clears the previous tree, since it belongs to another root.
             if (!items.Any())
             {
+                this.RootItems.Clear();
+                this.SelectedItem = null;
                 return;
             }
 
