@@ -49,6 +49,7 @@ namespace GarbeNix.LegiTest.Core.Schema
 		private readonly ObservableCollection<ITestSuiteParameter> _parameters;
         private readonly ObservableCollection<ITestSuiteParameterMapping> _mappings;
         private IDictionary<string, object> _resources;
+        private bool _expandingParameterValues;
 
 		#region ITestSuiteParameterSet Members
 
@@ -385,17 +386,29 @@ namespace GarbeNix.LegiTest.Core.Schema
                 // there.
                 var testValues = _resources ??
                                  new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
-                foreach (var parameter in Parameters)
+                var expandValues = !_expandingParameterValues;
+                _expandingParameterValues = true;
+                try
                 {
-                    object val;
-                    // Each parameter value is expanded on its own before it is converted. A
-                    // parameter whose value names itself, directly or through other parameters,
-                    // would keep recursing. A value that fails to convert is left out of the
-                    // Liquid hash, so its tag renders the way Liquid renders a missing variable.
-                    if (!TestSuiteParameter.ConvertValue(ExpandParametersAndEnvironmentVariables(parameter.Value),
-                                                         parameter.Type, out val)) continue;
+                    foreach (var parameter in Parameters)
+                    {
+                        object val;
+                        // Each parameter value is expanded on its own before it is converted. Within
+                        // that nested expansion the raw values are used, so a parameter whose value
+                        // names itself does not recurse. A value that fails to convert is left out of the
+                        // Liquid hash, so its tag renders the way Liquid renders a missing variable.
+                        if (!TestSuiteParameter.ConvertValue(expandValues ? ExpandParametersAndEnvironmentVariables(parameter.Value) : parameter.Value,
+                                                             parameter.Type, out val)) continue;
 
-                    testValues[parameter.Name] = val;
+                        testValues[parameter.Name] = val;
+                    }
+                }
+                finally
+                {
+                    if (expandValues)
+                    {
+                        _expandingParameterValues = false;
+                    }
                 }
 
                 // The original text is kept so that invalid Liquid syntax leaves the value
