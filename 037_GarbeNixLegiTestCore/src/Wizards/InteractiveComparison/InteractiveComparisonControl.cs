@@ -52,8 +52,8 @@ namespace GarbeNix.LegiTest.Core.Wizards.InteractiveComparison
             // view model exist fills in the columns.
             SetConverterColumns();
 
-            // A null factory list leaves both menus empty. Each call adds items without clearing,
-            // so calling CreateViewModel again appends a second set of entries.
+            // A null factory list leaves both menus empty. Each call clears earlier items first,
+            // so calling CreateViewModel again replaces the entries.
             CreateCategorizedMenuItems(RadContextMenu.GetContextMenu(ActualMenuButton), info?.ConnectionFactories, ViewModel.AddActualConnection);
             CreateCategorizedMenuItems(RadContextMenu.GetContextMenu(ExpectedMenuButton), info?.ConnectionFactories, ViewModel.AddExpectedConnection);
 
@@ -61,6 +61,7 @@ namespace GarbeNix.LegiTest.Core.Wizards.InteractiveComparison
 
         private static void CreateCategorizedMenuItems(ItemsControl menu, System.Collections.Generic.IEnumerable<IElementFactory<ITestAsset>> factories, Action<IGridDataProvider> addAction)
         {
+            menu?.Items.Clear();
             if (factories == null)
             {
                 return;
