@@ -823,10 +823,10 @@ namespace GarbeNix.LegiTest.Core.Wizards.InteractiveComparison
                 var aggregatesOutOfTolerance = FormatResultLine(Strings.InteractiveComparisonControlViewModel_CreateView_Aggregates_out_of_tolerance, pair.AggregatesOutOfTolerance, IgnoreAggregatesOutOfTolerance);
 
                 ResultsText = $"{expectedOnlyText}\n{actualOnlyText}\n{rowsDifferText}\n{aggregatesOutOfTolerance}";
-                // The pass flag sums all four counts whether or not they are ignored. For example,
-                // 2 ignored expected-only rows still give a failed result. The ignore flags only
-                // change the wording of each line.
-                IsPassedComparison = (pair.ExpectedOnlyRows + pair.ActualOnlyRows + pair.DifferentRows + pair.AggregatesOutOfTolerance) == 0;
+                // The pass flag sums only the counts that are not ignored. For example,
+                // 2 ignored expected-only rows alone still give a passed result. The ignore flags
+                // also change the wording of each line.
+                IsPassedComparison = ((IgnoreExpectedOnlyRows ? 0 : pair.ExpectedOnlyRows) + (IgnoreActualOnlyRows ? 0 : pair.ActualOnlyRows) + (IgnoreDifferentRows ? 0 : pair.DifferentRows) + (IgnoreAggregatesOutOfTolerance ? 0 : pair.AggregatesOutOfTolerance)) == 0;
                 IsPassedComparisonVisible = true;
                 CanAutoMapComparisonColumns = ComparisonColumnMappings.Count == 0;
             }
