@@ -647,7 +647,7 @@ namespace GarbeNix.LegiTest.Core.Wizards
         public ScalarComparisonAssertion CreateScalarComparison()
         {
             var assertValueType = DetermineSelectedAssertValueType();
-            var selectedResource = SelectedDefaultValueResource == null ? null : SelectedDefaultValueResource.Item as ITestResource;
+            var selectedResource = SelectedComparisonResource == null ? null : SelectedComparisonResource.Item as ITestResource;
             var selectedResourceKey = selectedResource == null ? String.Empty : selectedResource.ResourceKey;
 
             // The comparison always reads its value from a resource, and the comparison type is
@@ -926,6 +926,9 @@ namespace GarbeNix.LegiTest.Core.Wizards
                     }
                     else
                     {
+                        // The previous root's tree is cleared, since its assertions belong to another root.
+                        ServerTree.Clear();
+                        SelectedServerTreeItem = null;
                         Dispatch(() =>
                         {
                             ServerMessage = Strings.ReadHistoricalResultsTestWizardControlViewModel_FetchRootObjectsFromServerTask_No_assertions_available_from_LegiTest_Server_;
