@@ -100,13 +100,15 @@ namespace GarbeNix.LegiTest.DataComparison.Comparison
                 return;
             }
 
-            // Only NotEqual increments the count, but the key and value descriptions below are
-            // attempted for any two-sided pair. The value description adds nothing when no mapped
+            // Only NotEqual increments the count, and the key and value descriptions below are
+            // attempted only for such pairs. The value description adds nothing when no mapped
             // column compares NotEqual.
-            if (result == ValueComparisonResult.NotEqual)
+            if (result != ValueComparisonResult.NotEqual)
             {
-                DifferentRows++;
+                return;
             }
+
+            DifferentRows++;
 
             // Row number -1 suppresses the "Row n:" prefix, so different-row key descriptions list
             // key values only.
