@@ -324,10 +324,10 @@ namespace GarbeNix.LegiTest.Online.ClientApi
 
         public TestAssertModel ReadHistoricalResult(Guid uniqueId, DateTime fromUtc, DateTime toUtc)
         {
-            // The run offset is filled from placeholder {0}, so it receives the same value as the
-            // object id; the tick bounds fill {1} and {2}.
-            return ReadHistoricalResult("testObjects/{0}/asserts?numberOfRunsAgo={0}&earliestEndTimeTicks={1}&latestEndTimeTicks={2}",
-                uniqueId, fromUtc.Ticks, toUtc.Ticks);
+            // The run offset fills placeholder {1} with 0, the most recent run; the tick bounds
+            // fill {2} and {3}.
+            return ReadHistoricalResult("testObjects/{0}/asserts?numberOfRunsAgo={1}&earliestEndTimeTicks={2}&latestEndTimeTicks={3}",
+                uniqueId, 0, fromUtc.Ticks, toUtc.Ticks);
         }
 
         public IEnumerable<TestAnnotationTypeModel> GetAllAnnotationTypes()
