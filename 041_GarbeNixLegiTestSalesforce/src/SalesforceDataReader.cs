@@ -369,14 +369,13 @@ namespace GarbeNix.LegiTest.Salesforce
 			if (columnName.Length > 1)
 			{
 				var ns = fieldElement.NamespaceURI;
-				var index = 1;
+				var index = columnName.Length == 3 && !fieldElement.LocalName.Equals(columnName[0], StringComparison.OrdinalIgnoreCase) ? 2 : 1;
 				var element = fieldElement;
 				do
 				{
 					element = GetElementItem(element, columnName[index], ns);
-					// A missing child falls back to the root element, so the next name piece is
-					// looked up from the root again.
-					if (element == null) { element = fieldElement; }
+					// A missing child means the column has no value in this record.
+					if (element == null) { return null; }
 					index++;
 				} while (index < columnName.Length);
 
@@ -463,12 +462,12 @@ namespace GarbeNix.LegiTest.Salesforce
 
 	public float GetFloat(int i)
 	{
-		return Convert.ToSingle(GetValueFromIndex(i), CultureInfo.CurrentCulture);
+		return Convert.ToSingle(GetValueFromIndex(i), CultureInfo.InvariantCulture);
 	}
 
 	public double GetDouble(int i)
 	{
-		return Convert.ToDouble(GetValueFromIndex(i), CultureInfo.CurrentCulture);
+		return Convert.ToDouble(GetValueFromIndex(i), CultureInfo.InvariantCulture);
 	}
 
 	public string GetString(int i)
@@ -478,12 +477,12 @@ namespace GarbeNix.LegiTest.Salesforce
 
 	public decimal GetDecimal(int i)
 	{
-		return Convert.ToDecimal(GetValueFromIndex(i), CultureInfo.CurrentCulture);
+		return Convert.ToDecimal(GetValueFromIndex(i), CultureInfo.InvariantCulture);
 	}
 
 	public DateTime GetDateTime(int i)
 	{
-		return Convert.ToDateTime(GetValueFromIndex(i), CultureInfo.CurrentCulture);
+		return Convert.ToDateTime(GetValueFromIndex(i), CultureInfo.InvariantCulture);
 	}
 
 	public IDataReader GetData(int i)
@@ -522,11 +521,10 @@ namespace GarbeNix.LegiTest.Salesforce
 
 			if (column.Equals(default(KeyValuePair<string, int>))) { return null; }
 
-			var index = column.Value;
+			var index = GetFieldIndex(column.Value);
 
-			// The column ordinal is used directly as the element position and does not go through
-			// the field index map.
-			return GetValueFromSalesForceField(_currentRecord.Any[index], pieces);
+			// The column ordinal is mapped to the element position through the field index map.
+			return index != -1 ? GetValueFromSalesForceField(_currentRecord.Any[index], pieces) : null;
 		}
 	}
 
