@@ -138,10 +138,11 @@ namespace GarbeNix.LegiTest.Salesforce
                 QueryResult queryResult = service.Query(queryDetails.Query, queryDetails.IncludeDeleted, queryDetails.BatchSize);
 
                 // Go based on query statement to determine result.  There is no way to hit record count on a SOQL aggregate query.
-                if (Regex.IsMatch(queryDetails.Query, AggregateFunctionsExpression, RegexOptions.IgnoreCase))
+                if (Regex.IsMatch(queryDetails.Query, AggregateFunctionsExpression, RegexOptions.IgnoreCase)
+                    && (queryResult.records == null || queryResult.records.Length == 0))
                 {
-                    // For an aggregate query the record count is the only value returned, so the
-                    // computed aggregate in the first column is never read on this path.
+                    // When an aggregate query returns no records (as with COUNT()), the record
+                    // count is the only value returned.
                     return queryResult.size;
                 }
 
