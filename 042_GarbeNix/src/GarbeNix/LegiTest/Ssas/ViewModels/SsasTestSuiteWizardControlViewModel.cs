@@ -89,9 +89,10 @@ namespace GarbeNix.LegiTest.Ssas.ViewModels
         private void ValidateOptions(
             Action onComplete)
         {
-            // Only these three flags are checked. With all three off the wizard stays on the
+            // Every test kind flag is checked. With all of them off the wizard stays on the
             // options step.
-            if (!GenerateAttributeCountTests && !GenerateAttributeMemberTests && !GenerateMeasureTests)
+            if (!GenerateAttributeCountTests && !GenerateAttributeMemberTests && !GenerateMeasureTests &&
+                !GenerateTableRowCountTests && !GenerateColumnCountTests && !GenerateColumnMemberTests)
             {
                 DialogProvider.ShowError(Strings.SsasTestSuiteWizardControlViewModel_ValidateOptions_No_test_types_selected, Strings.SsasTestSuiteWizardControlViewModel_ValidateOptions_Please_select_at_least_one_test_type_for_which_to_generate_tests);
                 return;
