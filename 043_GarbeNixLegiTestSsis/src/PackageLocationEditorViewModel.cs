@@ -420,7 +420,8 @@ namespace GarbeNix.LegiTest.Ssis
                 // "prod", so "C:\a\prod\p.ispac\x.dtsx" becomes "C:\a\dev\p.ispac\x.dtsx".
                 if (!string.Equals(RootLocation.FullPath, fullPath, StringComparison.OrdinalIgnoreCase))
                 {
-                    var replacedFullPath = RootLocation.FullPath;
+                    var mappedRootPath = RootLocation.FullPath;
+                    var replacedFullPath = mappedRootPath;
 
                     while (replacedFullPath.Length > 0 && fullPath.Length > 0)
                     {
@@ -447,7 +448,15 @@ namespace GarbeNix.LegiTest.Ssis
                     // The replacement is ordinal and covers every occurrence of the middle, not
                     // just the first, so a short middle such as one character can also alter other
                     // parts of an item path.
-                    processString = x => x.Replace(replacedFullPath, fullPath);
+                    // When the mapped middle is empty, the whole mapped root path is replaced instead.
+                    if (replacedFullPath.Length > 0)
+                    {
+                        processString = x => x.Replace(replacedFullPath, fullPath);
+                    }
+                    else if (mappedRootPath.Length > 0)
+                    {
+                        processString = x => x.Replace(mappedRootPath, originalSource);
+                    }
                 }
 
                 // Every item gets the root's connection string and full path as read before the
