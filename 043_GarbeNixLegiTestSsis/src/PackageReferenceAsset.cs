@@ -345,7 +345,7 @@ namespace GarbeNix.LegiTest.Ssis
             ssis2008Asset.ConnectionString = ConnectionString;
             // The location is cloned so the new asset does not share a mutable object with the
             // removed one.
-            ssis2008Asset.Location = Location.ImmediateMemberClone();
+            ssis2008Asset.Location = Location == null ? null : Location.ImmediateMemberClone();
             ssis2008Asset.IsEnabled = IsEnabled;
             ssis2008Asset.Name = Name;
 
