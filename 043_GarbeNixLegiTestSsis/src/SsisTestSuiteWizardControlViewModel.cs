@@ -117,10 +117,10 @@ namespace GarbeNix.LegiTest.Ssis
 
             var selectedItems = ItemsRequiringPasswords.Where(x => !String.IsNullOrWhiteSpace(x.Password)).ToList();
 
-            // This blocks only when every selectable item needs a password and none was entered.
+            // This blocks only when every selected item needs a password and none was entered.
             // If some items have no protection, the step can go ahead with those items alone.
             if (!selectedItems.Any() &&
-                ItemsRequiringPasswords.Count == RootItems.SelectMany(x => x.Flatten(i => i.Children)).Count(x => x.IsSelectable))
+                ItemsRequiringPasswords.Count == RootItems.SelectMany(x => x.Flatten(i => i.Children)).Count(x => x.IsSelectable && x.IsSelected))
             {
                 DialogProvider.ShowError(Strings.SsisTestSuiteWizardControlViewModel_OnPasswordsEntered_No_passwords_entered,
                                          Strings.SsisTestSuiteWizardControlViewModel_OnPasswordsEntered_Please_enter_the_password_for_at_least_one_package_);
