@@ -83,7 +83,7 @@ namespace GarbeNix.LegiTest.VsExtension.Helper
 
             // The height can never go below the element's MinHeight; for example, a height of 100
             // with a drag of -80 and MinHeight 40 gives 40.
-            current.Height = Math.Max(current.MinHeight, args.VerticalChange + current.Height);
+            current.Height = Math.Max(current.MinHeight, args.VerticalChange + (double.IsNaN(current.Height) ? current.ActualHeight : current.Height));
 
             _internalChange = false;
         }
