@@ -517,9 +517,11 @@ namespace GarbeNix.LegiTest.VsExtension.Views
 
             RaiseInstantiableComponentSelectionChanged(new InstantiableComponentSelectionChangedEventArgs(_viewModel.TestSuite, added, removed));
 
-            // _selectedItems only grows here; removed entries are reported but never taken out of
-            // the list.
-            _selectedItems.AddRange(added.Select(x => new Tuple<ListBox, IInstantiableComponent>(sourceList, x)));        
+            // Removed entries are reported above and then taken out of the list, which keeps only
+            // the items still selected in the source list, so that list is cleared when another
+            // list is used.
+            _selectedItems.Clear();
+            _selectedItems.AddRange((sourceList?.SelectedItems.OfType<IInstantiableComponent>() ?? added).Select(x => new Tuple<ListBox, IInstantiableComponent>(sourceList, x)));        
 
             // A deselection-only change adds nothing, so the view model falls back to the last
             // item still selected in the source list, or null when the list is null or empty.
@@ -1010,7 +1012,7 @@ namespace GarbeNix.LegiTest.VsExtension.Views
                 var data = _lastItem.DataContext as Contracts.Core.INamedComponent;
                 if (data != null)
                 {
-                    data.EditingName = true;
+                    data.EditingName = false;
                 }
 
                 _lastEditedItem = null;
