@@ -542,7 +542,7 @@ namespace GarbeNix.LegiTest.VsExtension
             }
 
             // Copy the content of the files that are still marked for copying
-            itemCandidates.Where(x => x.ShouldCopyContent).Each(candidate1 => File.Copy(candidate1.SourceFileName, candidate1.TargetFileName, true));
+            itemCandidates.Where(x => x.ShouldCopyContent && !string.Equals(x.SourceFileName, x.TargetFileName, StringComparison.OrdinalIgnoreCase)).Each(candidate1 => File.Copy(candidate1.SourceFileName, candidate1.TargetFileName, true));
         }
 
         private static string GetTargetFilepath(string sourceFilepath, string targetFolder)
