@@ -446,7 +446,7 @@ namespace GarbeNix.SqlEditor.Categorization
             TokenIdentifierList.Add("SECRET", "SR");
             TokenIdentifierList.Add("ENCRYPTION", "EC");
             TokenIdentifierList.Add("ALGORITHM", "AR");
-            TokenIdentifierList.Add("VALIDATION", "VL");
+            TokenIdentifierList.Add("VALIDATION", "VD");
             TokenIdentifierList.Add("FAN_IN", "FI");
             TokenIdentifierList.Add("FILEGROUP", "FG");
             // PATH is given p9 and PROPERTY is given P9. These are different codes only under a
@@ -458,7 +458,7 @@ namespace GarbeNix.SqlEditor.Categorization
             TokenIdentifierList.Add("INCREMENTAL", "IM");
             TokenIdentifierList.Add("POPULATION", "PP");
             TokenIdentifierList.Add("STOP", "SP");
-            TokenIdentifierList.Add("PAUSE", "PU");
+            TokenIdentifierList.Add("PAUSE", "PZ");
             TokenIdentifierList.Add("RESUME", "RU");
             TokenIdentifierList.Add("SYSTEM", "SY");
             TokenIdentifierList.Add("INCLUDE", "IC");
