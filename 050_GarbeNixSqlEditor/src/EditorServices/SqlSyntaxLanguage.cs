@@ -98,7 +98,7 @@ namespace GarbeNix.SqlEditor.EditorServices
                                   CanMatchSquareBraces = true,
                                   CanMatchCurlyBraces = false,
                                   CanMatchParentheses = true,
-                                  OpenSquareBraceTokenId = (int)TSqlTokenType.RightSquareBracket,
+                                  OpenSquareBraceTokenId = (int)TSqlTokenType.LeftSquareBracket,
                                   CloseSquareBraceTokenId = (int)TSqlTokenType.RightSquareBracket,
                                   OpenParenthesisTokenId = (int)TSqlTokenType.LeftParenthesis,
                                   CloseParenthesisTokenId = (int)TSqlTokenType.RightParenthesis,

@@ -77,7 +77,8 @@ namespace GarbeNix.SqlEditor
         RightParenthesis = SqlTokenId.CloseParenthesis,
         Set = SqlTokenId.Maximum + 1,
         NoCount = SqlTokenId.Maximum + 2,
-        RightSquareBracket = SqlTokenId.Maximum + 3
+        RightSquareBracket = SqlTokenId.Maximum + 3,
+        LeftSquareBracket = SqlTokenId.Maximum + 4
     }
 
     /// <summary>Editor lexer ids of the region comments that open and close a named fold.</summary>
