@@ -736,13 +736,13 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
                 {
                     // This Select is deferred, so the flags are only set when the caller
                     // enumerates the results, and they are set again on every enumeration. Items
-                    // with no SysEntry tag, such as snippets or virtual tables, are always flagged
+                    // with no SysEntry tag, such as snippets or virtual tables, are never flagged
                     // high priority.
                     results = results.Select(x =>
                     {
                         SysEntry entry = x.Tag as SysEntry;
 
-                        x.IsHighPriority = entry == null || objectIds.Contains(entry.ObjectMajorId);
+                        x.IsHighPriority = entry != null && objectIds.Contains(entry.ObjectMajorId);
 
                         return x;
                     });
