@@ -141,6 +141,8 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion {
                 IList<StaticCodeCompletionListEntity> staticValues,
                 RecursiveTokenStore rts
             ) {
+                _memberListEntries.Clear();
+                _replacementRange = null;
                 _seedMemberListFor(editor, completionTypes, staticValues, rts);
                 this._showMemberList(editor.ActiveView, false);
         }
@@ -799,7 +801,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion {
                         } else if (startsWithFilter[0] == '[' && !startsWithFilter.Contains("]")) {
                             startsWithFilter = startsWithFilter.Substring(1);
                             delimitedIdentifierChar = '[';
-                        } else if (startsWithFilter[0] == '\"' && !startsWithFilter.Contains("\"")) {
+                        } else if (startsWithFilter[0] == '\"' && startsWithFilter.IndexOf('\"', 1) < 0) {
                             startsWithFilter = startsWithFilter.Substring(1);
                             delimitedIdentifierChar = '\"';
                         }
