@@ -162,13 +162,14 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.ParameterInfo
 
             return editor.Attempt(() =>
             {
-                // Both lookups run, and the bracketless lookup opens last when it finds a match.
-                // The result reports only whether that second lookup found a session.
+                // The bracketed lookup runs first, and the bracketless lookup runs only when it finds nothing.
+                // The result reports whether either lookup found a session.
                 var session = _handleParameterInfo(editor);
                 if (session != null)
                 {
                     session.Open(editor.ActiveView, session.TextRange);
                     _updateParameterInfoDisplay(editor);
+                    return true;
                 }
 
                 session = _checkParamterInfoObject(editor, editor.TokenStoreProvider.GetTokenStore(editor.CaretOffset));
