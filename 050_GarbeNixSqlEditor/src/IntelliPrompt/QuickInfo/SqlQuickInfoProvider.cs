@@ -330,7 +330,8 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.QuickInfo
             bool usedSubqueryColumnAliasListClauseOrder = rtsParent != null && rtsParent.WordType == TokenWordType.SubQueryColumnAliasListClause;
             if (rts.WordType == TokenWordType.Alias && !usedSubqueryColumnAliasListClauseOrder)
             {
-                _getAliasToolTip(rts, null, null, context.Editor);
+                content = _getAliasToolTip(rts, null, null, context.Editor);
+                return true;
             }
             else
             {
