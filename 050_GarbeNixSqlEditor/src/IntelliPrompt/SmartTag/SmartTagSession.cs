@@ -195,10 +195,11 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.SmartTag
                         var pBounds = bounds.Value;
 
                         // Expand the placement rectangle to include the parameter info popup bounds
+                        var bottom = Math.Max(placementRect.Bottom, pBounds.Bottom);
                         placementRect.Y = Math.Min(placementRect.Top, pBounds.Top);
                         // Example: tag spanning 100-120 and parameter info spanning 80-100 give Y
                         // 80 and Height 40, so the tag goes below or above both.
-                        placementRect.Height = Math.Max(placementRect.Bottom, pBounds.Bottom) - placementRect.Y;
+                        placementRect.Height = bottom - placementRect.Y;
                     }
                 }
             }
