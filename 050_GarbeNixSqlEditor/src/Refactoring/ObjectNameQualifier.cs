@@ -79,9 +79,9 @@ namespace GarbeNix.SqlEditor.Refactoring
                             int[] textOffsetLengths;
                             var textParts = ts.Text.SplitToSqlIdentifierParts(out textOffsetLengths);
                             string modifiedIdentifier = textParts[0].DelimitSqlIdentifier(change.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary);
-                            // The loop runs over the parts between the first and the last two, so
-                            // a CLR member call is resolved without its trailing member parts.
-                            for (int j = 1; j < (textParts.Length - 2); j++) // Only add the first two parts as we are dealing with a CLR object
+                            // The loop runs over the parts between the first and the last, so
+                            // a CLR member call is resolved without its trailing member part.
+                            for (int j = 1; j < (textParts.Length - 1); j++) // Only add the first two parts as we are dealing with a CLR object
                             {
                                 modifiedIdentifier += "." + textParts[j].DelimitSqlIdentifier(change.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary);
                             }
@@ -93,9 +93,9 @@ namespace GarbeNix.SqlEditor.Refactoring
                                 if(clrEntry != null)                            // If we have a clr entry, we just want to replace it
                                 {
                                     entry = clrEntry;
-                                    // The range is narrowed to end before the trailing parts so
+                                    // The range is narrowed to end before the trailing member part so
                                     // only the object portion is replaced.
-                                    ts = new TokenStorage(ts.Text, new TextRange(ts.Range.StartOffset, ts.Range.StartOffset + textOffsetLengths[textParts.Length - 2] - 1), ts.WordType);
+                                    ts = new TokenStorage(ts.Text, new TextRange(ts.Range.StartOffset, ts.Range.StartOffset + textOffsetLengths[textParts.Length - 1] - 1), ts.WordType);
                                 }
                             }
                         }
