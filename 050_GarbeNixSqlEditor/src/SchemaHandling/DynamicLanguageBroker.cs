@@ -1038,7 +1038,29 @@ namespace GarbeNix.SqlEditor.SchemaHandling
             var cn = new CredentialNeededEventArgs(server, databaseName);
             CredentialNeeded.Raise(this, cn);
             if (cn.Cancel)
+            {
+                // During a refresh, a cancelled prompt moves on to the next saved source.
+                bool resume;
+                lock (_lockObject)
+                    resume = _loading && _loadingDictionary.Count == 0;
+
+                if (!resume)
+                    return;
+
+                if (_reloadableExtensionSources.Count > 0)
+                {
+                    PairedEntry<string, string> next = _reloadableExtensionSources[0];
+                    _reloadableExtensionSources.RemoveAt(0);
+                    ExtendSchemaCoverage(next.Entry, next.AssociatedEntry, onComplete);
+                }
+                else
+                {
+                    Loading = false;
+                    onComplete.Raise();
+                }
+
                 return;
+            }
 
             // Credentials from the handler replace those of the primary connection; integrated
             // security is always copied from the primary connection.
@@ -1129,7 +1151,8 @@ namespace GarbeNix.SqlEditor.SchemaHandling
                 // serverName is the linked server name passed by the caller (empty for the primary
                 // server), so any non-empty linked name that differs from the primary server's
                 // name marks the load as being on another server.
-                otherServerFlag = !string.Equals(_containers[0].ServerName, serverName, StringComparison.OrdinalIgnoreCase);
+                otherServerFlag = !string.IsNullOrEmpty(serverName) &&
+                    !string.Equals(_containers[0].ServerName, serverName, StringComparison.OrdinalIgnoreCase);
 
                 // Test first for another other server flag
                 if (otherServerFlag)
@@ -1320,7 +1343,11 @@ namespace GarbeNix.SqlEditor.SchemaHandling
             {
                 // Synonyms in the other containers get a fresh cache built against this
                 // container's qualification settings, since they can point into it.
-                foreach (SchemaContainer ss in _containers.Where(ss => ss != icd.Container))
+                List<SchemaContainer> others;
+                lock (_lockObject)
+                    others = _containers.Where(ss => ss != icd.Container).ToList();
+
+                foreach (SchemaContainer ss in others)
                 {
                     foreach (SysSynonym ssn in ss.Synonyms)
                         ssn.Tag = new IntelliPromptCache(ssn, icd.QualificationSettings, CompletionOptions, this);
