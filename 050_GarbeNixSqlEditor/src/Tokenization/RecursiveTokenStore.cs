@@ -304,7 +304,7 @@ namespace GarbeNix.SqlEditor.Tokenization
 
                 if (rts.WordType == TokenWordType.ReservedWord)
                 {
-                    if (rts.Text.Equals("OUTPUT"))
+                    if (string.Equals(rts.Text, "OUTPUT", System.StringComparison.OrdinalIgnoreCase))
                     {
                         // Adding to dataStoreList while iterating over it is only valid because
                         // each branch breaks right after the add.
@@ -332,7 +332,7 @@ namespace GarbeNix.SqlEditor.Tokenization
                             }
                         }
                     }
-                    else if (!rts.Text.Equals("AS"))
+                    else if (!string.Equals(rts.Text, "AS", System.StringComparison.OrdinalIgnoreCase))
                         break;
                 }
             }
@@ -775,7 +775,7 @@ namespace GarbeNix.SqlEditor.Tokenization
                             if (store.WordType == TokenWordType.ReservedWord && isFunction)
                             {
                                 // If not at start of sub-collection, then this is end of param list
-                                if (store.Range.StartOffset != startOffset)
+                                if (storeList.Count != 0)
                                 {
                                     i--;
                                     endOffset = store.Range.EndOffset;
