@@ -1016,6 +1016,7 @@ namespace GarbeNix.SqlEditor.Tokenization
             // A star is appended so the split treats the qualifier as object parts and the star as
             // the column part: "dbo.t." yields table t, schema dbo.
             DataStore.SplitToColumns(columnText + "*", out table, out schema, out server, out database, out column);
+            int startCount = columns.Count;
             foreach (RecursiveTokenStore child in childTokens)
             {
                 if (child.DataStoreList != null)
@@ -1032,7 +1033,7 @@ namespace GarbeNix.SqlEditor.Tokenization
                 }
                 // The first token whose sources match ends the search, so when two sources match
                 // only the first is used.
-                if (columns.Count > 0) break;
+                if (columns.Count > startCount) break;
             }
         }
 
@@ -1057,6 +1058,7 @@ namespace GarbeNix.SqlEditor.Tokenization
                 }
                 if (keyword.Equals("OUTPUT", StringComparison.OrdinalIgnoreCase))
                 {
+                    int startCount = columns.Count;
                     foreach (RecursiveTokenStore child in childTokens)
                     {
                         if (child.DataStoreList != null)
@@ -1080,7 +1082,7 @@ namespace GarbeNix.SqlEditor.Tokenization
                                 }
                             }
                         }
-                        if (columns.Count > 0) break;
+                        if (columns.Count > startCount) break;
                     }
                 }
             }
@@ -1707,13 +1709,13 @@ namespace GarbeNix.SqlEditor.Tokenization
                     string.Equals(rtsTwoNext.Text, "AS", StringComparison.OrdinalIgnoreCase) &&
                     rtsThreeNext.WordType == TokenWordType.CteSubQuery)
                 {
-                    // "name (list) AS (...)": a CteSource store on the body is added first and
-                    // kept off AssociatedDataStore, then the Cte store on the list, so the list
+                    // "name (list) AS (...)": the Cte store on the list is added first, then a
+                    // CteSource store on the body that is kept off AssociatedDataStore, so the list
                     // store is the one associated.
                     _setAssociatedDataStore(rts,
-                        new DataStore(string.Empty, text, false, DataStoreType.CteSource, rtsThreeNext, null));
-                    _setAssociatedDataStore(rts,
                         new DataStore(string.Empty, text, false, DataStoreType.Cte, rtsNext, null));
+                    _setAssociatedDataStore(rts,
+                        new DataStore(string.Empty, text, false, DataStoreType.CteSource, rtsThreeNext, null));
                     string name = text.RemoveEnclosingDelimiters();
                     if (workData.CteNames.Add(name))
                     {
@@ -2077,7 +2079,7 @@ namespace GarbeNix.SqlEditor.Tokenization
         private static void _setAssociatedDataStore(RecursiveTokenStore tokenStore, DataStore associatedDataStore)
         {
             // CteSource stores are only listed, so the token's associated store stays the Cte
-            // store added after it.
+            // store added before it.
             if (associatedDataStore.StoreType != DataStoreType.CteSource)
                 tokenStore.AssociatedDataStore = associatedDataStore;
             if (tokenStore.DataStoreList == null) tokenStore.DataStoreList = new List<DataStore>();
