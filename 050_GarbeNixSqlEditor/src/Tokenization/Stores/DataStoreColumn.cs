@@ -251,7 +251,7 @@ namespace GarbeNix.SqlEditor.Tokenization.Stores
                 additionalSourceRange,
                 store)
             {
-                _originalName = column.OriginalNameIsInheritable ? column._originalName : column.ColumnName
+                _originalName = column.OriginalNameIsInheritable ? column.OriginalName : column.ColumnName
             };
 
             return newColumn;
