@@ -437,6 +437,11 @@ namespace GarbeNix.SqlEditor.Tokenization
                     parenCount--;
                     sbTypeName.Append(")");
                     prevParen = false;
+
+                    if (i >= tokenStore.Count - 1 && !string.IsNullOrEmpty(typeName) && sbTypeName.Length > 0)
+                    {
+                        columns.Add(new EntityColumn(typeName, sbTypeName.ToString(), columnName));
+                    }
                 }
                 else if (tc.WordType == TokenWordType.Punctuation)
                 {
@@ -461,8 +466,8 @@ namespace GarbeNix.SqlEditor.Tokenization
                     prevParen = false;
 
                     // The last column has no trailing comma, so it is added when the final token
-                    // is reached. If the final token is a closing parenthesis, this branch is not
-                    // reached and the last column is not added.
+                    // is reached. A final closing parenthesis is handled the same way in its own
+                    // branch.
                     if (i >= tokenStore.Count - 1 && !string.IsNullOrEmpty(typeName) && sbTypeName.Length > 0)
                     {
                         columns.Add(new EntityColumn(typeName, sbTypeName.ToString(), columnName));
