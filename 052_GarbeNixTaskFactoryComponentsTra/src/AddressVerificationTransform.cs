@@ -365,6 +365,10 @@ namespace GarbeNix.TaskFactory.Components.Transforms.AddressVerification
 
                     throw new PipelineComponentHResultException(errorMessage, UnspecifiedErrorCode);
                 }
+                catch (PipelineComponentHResultException)
+                {
+                    throw;
+                }
                 catch (Exception err)
                 {
                     // The input's error row disposition governs exceptions raised while processing
@@ -1126,7 +1130,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.AddressVerification
         /// </summary>
         private void AddMultipleAddressInfo(VerficationResult result)
         {
-            if (result?.AddressRecords == null)
+            if (result?.AddressRecords == null || _multipleAddressBuffer == null)
                 return;
 
             foreach (AddressRecord multipleAddress in result.AddressRecords)
