@@ -138,6 +138,27 @@ namespace GarbeNix.TaskFactory.Components.CacheWriters
 
         internal Dictionary<string, QueueWrapper> InputQueues { get { return _inputQueues; } }
 
+        private List<ColumnComparers.InputKey> GetRelationKeys(DataRelation relation)
+        {
+            var keys = new List<ColumnComparers.InputKey>();
+
+            for (int i = 0; i < relation.ParentColumns.Length; i++)
+            {
+                DataColumn parentColumn = relation.ParentColumns[i];
+                DataColumn childColumn = relation.ChildColumns[i];
+
+                keys.Add(new ColumnComparers.InputKey
+                {
+                    QueueKeyIndex = i,
+                    ChildColumnIndex = childColumn.Ordinal,
+                    ColumnIndex = parentColumn.Ordinal,
+                    Comparer = ColumnComparers.ColumnComparerFactory.CreateComparer(parentColumn.DataType.Name, childColumn.DataType.Name, parentColumn.Ordinal, childColumn.Ordinal, _guidSortAlgorithm)
+                });
+            }
+
+            return keys;
+        }
+
         /// <summary>
         /// Rows must arrive sorted by the parent key. A change of key between consecutive rows is
         /// what marks the earlier rows as complete.
@@ -155,12 +176,11 @@ namespace GarbeNix.TaskFactory.Components.CacheWriters
 
 
             List<ColumnComparers.InputKey> inputKeys = queue.Keys;
-            // A leaf input has no keys of its own, so it borrows the keys of its first parent
-            // table.
+            // A leaf input has no keys of its own, so it uses the keys of its first parent
+            // relation.
             if (inputKeys == null && tableDef.ParentRelations.Count > 0)
             {
-                var parentName = tableDef.ParentRelations[0].ParentTable.TableName;
-                inputKeys = GetInputKeys(parentName);
+                inputKeys = GetRelationKeys(tableDef.ParentRelations[0]);
             }
 
             bool isLeafLevel = queue.IsLeafLevel;
@@ -343,7 +363,7 @@ namespace GarbeNix.TaskFactory.Components.CacheWriters
                 return false;
 
             // The keys come from the queue's first parent relation only.
-            List<ColumnComparers.InputKey> inputKeys = _inputQueues[queue.TableDefinition.ParentRelations[0].ParentTable.TableName].Keys;
+            List<ColumnComparers.InputKey> inputKeys = GetRelationKeys(queue.TableDefinition.ParentRelations[0]);
 
             //We have items in the rows queue still to send to the queue destinations
             while (queue.ReadyToSendQueue.Any())
