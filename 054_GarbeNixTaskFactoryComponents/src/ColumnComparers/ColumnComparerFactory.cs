@@ -184,6 +184,11 @@ namespace GarbeNix.TaskFactory.Components.ColumnComparers
                 return new IntColumnComparer(sourceColumnIndex, targetColumnIndex, typeName);
             }
 
+            if (typeName.Equals("int16", StringComparison.OrdinalIgnoreCase))
+            {
+                return new ShortColumnComparer(sourceColumnIndex, targetColumnIndex, typeName);
+            }
+
             if (typeName.Equals("long", StringComparison.OrdinalIgnoreCase) || typeName.Equals("int64", StringComparison.OrdinalIgnoreCase))
             {
                 return new LongColumnComparer(sourceColumnIndex, targetColumnIndex, typeName);
@@ -200,7 +205,7 @@ namespace GarbeNix.TaskFactory.Components.ColumnComparers
                 return new StringColumnComparer(sourceColumnIndex, targetColumnIndex, typeName);
             }
 
-            // Names not listed above, including "int16", "single" and "timespan", throw even when
+            // Names not listed above, including "single" and "timespan", throw even when
             // both columns have the same type.
             throw new InvalidOperationException("Could not find a ColumnComparer object for the type " + typeName);
         }
