@@ -811,7 +811,7 @@ namespace GarbeNix.TaskFactory.Components{
                 }
                 // m.Value is used as a pattern; only "$" is escaped, so the replacement also hits
                 // every other occurrence of the same token.
-                value = Regex.Replace(value, m.Value.Replace("$", "\\$"), val);
+                value = Regex.Replace(value, m.Value.Replace("$", "\\$"), match => val);
     
             }
 
