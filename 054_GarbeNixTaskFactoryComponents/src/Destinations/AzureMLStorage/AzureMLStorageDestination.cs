@@ -197,6 +197,10 @@ namespace GarbeNix.TaskFactory.Components.Destinations.AzureMLStorage
                         // input column without an external column.
                         connectionsColumn.ExternalMetadataColumnID = outputColumn.ID;
                     }
+                    else
+                    {
+                        connectionsColumn.ExternalMetadataColumnID = 0;
+                    }
                 }
             }
             base.ReinitializeMetaData();
