@@ -85,7 +85,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.AzureMLStorage
             // for an interim reply.
             httpWebRequest.ServicePoint.Expect100Continue = false;
 
-            return XmlReader.Create(new StreamReader(httpWebRequest.GetResponse().GetResponseStream()));
+            return XmlReader.Create(new StreamReader(httpWebRequest.GetResponse().GetResponseStream()), new XmlReaderSettings { CloseInput = true });
             
         }
 
