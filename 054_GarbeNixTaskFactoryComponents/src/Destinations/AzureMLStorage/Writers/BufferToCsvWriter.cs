@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
+using System.Globalization;
 
 namespace GarbeNix.TaskFactory.Components.Destinations.AzureMLStorage.Writers
 {
@@ -65,9 +66,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.AzureMLStorage.Writers
                     }
                     else
                     {
-                        // Non-string values are written with the current culture's formatting, so
-                        // decimal separators follow the machine's culture.
-                        sb.Append(buffer[column.BufferIndex]);
+                        // Non-string values are written with invariant culture formatting, so
+                        // decimal separators do not depend on the machine's culture.
+                        sb.Append(Convert.ToString(buffer[column.BufferIndex], CultureInfo.InvariantCulture));
                     }
                 }                
                 sb.Append(Environment.NewLine);
