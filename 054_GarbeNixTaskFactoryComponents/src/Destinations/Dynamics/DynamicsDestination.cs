@@ -522,6 +522,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Dynamics
                         {
                             switch (errorDisposition)
                             {
+                                case DTSRowDisposition.RD_IgnoreFailure:
                                 case DTSRowDisposition.RD_RedirectRow:
                                     // A placeholder action with ErrorCode 1 keeps one result per
                                     // row in the batch. Without it, ProcessActionResults would be
@@ -622,8 +623,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Dynamics
                                     }
 
                                     // The code 1 is passed to DirectErrorRow below. Successful
-                                    // CRM4 rows also reach that call, with -1, when redirection is
-                                    // on.
+                                    // CRM4 rows keep -1 and do not reach that call.
                                     errorCode = 1;
 
                                     break;
@@ -652,7 +652,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Dynamics
                             }
                         }
 
-                        if (errorDisposition == DTSRowDisposition.RD_RedirectRow)
+                        if (errorDisposition == DTSRowDisposition.RD_RedirectRow && errorCode != -1)
                         {
                             buffer.DirectErrorRow(output.ID, errorCode, -1);
                         }
