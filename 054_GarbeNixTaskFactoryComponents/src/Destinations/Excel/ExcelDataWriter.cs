@@ -39,6 +39,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
         private readonly bool _createTable;
         private readonly string _excelTableName;
         private int _numDataRows;
+        private int _tableStartRow;
         private Dictionary<int, uint> _filterMappings;
 
         [NonSerialized]
@@ -173,6 +174,24 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
             // only read until FinishDocument swaps the two.
             _replacementPart = _workbookPart.AddNewPart<WorksheetPart>();
             _replacementPartId = _workbookPart.GetIdOfPart(_replacementPart);
+            // The copied sheet elements refer to the original part's relationships by id, so the
+            // replacement part gets the same relationships. Original tables are not carried over
+            // when a new table takes their place.
+            foreach (var idPart in _worksheetPart.Parts.ToList())
+            {
+                if (!createTable || !(idPart.OpenXmlPart is TableDefinitionPart))
+                {
+                    _replacementPart.AddPart(idPart.OpenXmlPart, idPart.RelationshipId);
+                }
+            }
+            foreach (var rel in _worksheetPart.ExternalRelationships.ToList())
+            {
+                _replacementPart.AddExternalRelationship(rel.RelationshipType, rel.Uri, rel.Id);
+            }
+            foreach (var rel in _worksheetPart.HyperlinkRelationships.ToList())
+            {
+                _replacementPart.AddHyperlinkRelationship(rel.Uri, rel.IsExternal, rel.Id);
+            }
             _newTablePartId = string.Empty;
             if (createTable)
             {
@@ -423,15 +442,16 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
                     if (_excelReader.ElementType == typeof(Row) && _excelReader.IsStartElement)
                     {
                         var rowToWrite = (Row)_excelReader.LoadCurrentElement();
-                        // Counts the existing rows, so the header or first new row goes at count +
-                        // 1. For example, 5 existing rows put the header at row 6. This relies on
-                        // the existing rows being numbered from 1 without gaps.
-                        _numDataRows++;
+                        // Tracks the highest existing row number, so the header or first new row
+                        // goes directly below it. For example, a last existing row 5 puts the
+                        // header at row 6.
+                        _numDataRows = rowToWrite.RowIndex != null ? Math.Max(_numDataRows, (int)rowToWrite.RowIndex.Value) : _numDataRows + 1;
                         _excelWriter.WriteElement(rowToWrite);
                     }
                 }
             }
 			
+			_tableStartRow = GetRowIndex(_numDataRows + 1);
 			//Write Row 1 - Header row
             if (_columnsInFirstRow)
             {
@@ -602,8 +622,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
 			// so the rebuilt sheet takes the original's place. The writer must be closed before
 			// this point so the part holds a complete worksheet.
 			originalSheet.Id.Value = _replacementPartId;
-			// Deleting the original part also removes its child parts, so only parts added under
-			// the replacement part survive the swap.
+			// Deleting the original part also removes its child parts that the replacement part
+			// does not reference.
 			_workbookPart.DeletePart(_worksheetPart);
 			
 			if (!_createTable)
@@ -612,7 +632,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
             }
 
             //Add tables if specified. Tables require sheet have headers, and header will be implied from column names. Also puts autofilters in header.
-            var reference = GetColumnId(_startColumn) + _startRow + ":" + GetColumnId(_columns.Count()) + GetRowIndex(_numDataRows);
+            var reference = GetColumnId(GetColumnIndex(_columns.Min(c => c.ColumnIndex))) + _tableStartRow + ":" + GetColumnId(GetColumnIndex(_columns.Max(c => c.ColumnIndex))) + GetRowIndex(_numDataRows);
 
             // With startColumn 1, startRow 1, three columns and a header plus 10 rows, the
             // reference is "A1:C11".
@@ -626,8 +646,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
 			GetPostSheetDataProperties(ref _existingSheetData);
 
 			// This order follows the worksheet schema sequence, and writing these in another order
-			// yields a sheet Excel rejects. TableParts is written by WriteTableParts, not copied
-			// from the original.
+			// yields a sheet Excel rejects. TableParts is written by WriteTableParts.
 			WriteExistingSheetElement(_existingSheetData.SheetCalculationProperties);
 			WriteExistingSheetElement(_existingSheetData.SheetProtection);
 			WriteExistingSheetElement(_existingSheetData.ProtectedRanges);
@@ -668,6 +687,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
             
             if (!_createTable)
             {
+                WriteExistingSheetElement(_existingSheetData.TableParts);
                 return;
             }
 
@@ -805,6 +825,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
             int startingCol = (_startColumn <= 0) ? 1 : _startColumn;
 	        r.Spans = new ListValue<StringValue>() { InnerText = string.Format(CultureInfo.InvariantCulture, "{0}:{1}", startingCol, numCols) };
 
+	        var values = columns.Select(c => GetValueFromBuffer(buffer, c.BufferIndex)).ToList();
+	        int valueIndex = 0;
+
 	        excelWriter.WriteStartElement(r);
 
             foreach (ExcelColumnInfo column in columns)
@@ -816,7 +839,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
                     styleIndex = filterMappings[column.ColumnIndex];
                 }
 
-                WriteCell(excelWriter, GetValueFromBuffer(buffer, column.BufferIndex), GetColumnIndex(column.ColumnIndex), numDataRows, styleIndex);
+                WriteCell(excelWriter, values[valueIndex++], GetColumnIndex(column.ColumnIndex), numDataRows, styleIndex);
 
             }
 
