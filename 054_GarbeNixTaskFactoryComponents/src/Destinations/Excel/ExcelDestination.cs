@@ -417,9 +417,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
 
         protected override void ProcessBuffer(Int32 inputId, PipelineBuffer buffer)
         {
-            // A buffer flagged EndOfRowset is not passed to the writer. The document is finished
+            // An empty buffer flagged EndOfRowset is not passed to the writer. The document is finished
             // in FinalizeInput.
-            if (buffer.EndOfRowset)
+            if (buffer.EndOfRowset && buffer.RowCount == 0)
                 return;
 
             var wrapper = new PipelineBufferWrapper(buffer);
