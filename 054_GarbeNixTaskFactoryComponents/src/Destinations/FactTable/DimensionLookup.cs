@@ -90,7 +90,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
         {
             // The hash depends only on these strings, so it is stable across runs and stays the
             // same when IDs change. Null parts concatenate as empty.
-            byte[] bytes = Encoding.UTF8.GetBytes(this.DimensionTableAlias + this.DimensionTableAlias +
+            byte[] bytes = Encoding.UTF8.GetBytes(this.DimensionTableName + this.DimensionTableAlias +
                                                   column.ColumnName + column.Alias);
             // SHA-1 gives 20 bytes, so the result is always 40 uppercase hex characters.
             SHA1Managed sha1 = new SHA1Managed();
