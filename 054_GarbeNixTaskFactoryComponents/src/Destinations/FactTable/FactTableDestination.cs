@@ -277,9 +277,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
         /// </summary>
         protected override void ProcessBuffer(int inputId, PipelineBuffer buffer)
         {
-            // A buffer flagged EndOfRowset goes only to the else branch, which drops the temp
-            // table if the controller supports it. None of the per-buffer steps run for that call.
-            if (!buffer.EndOfRowset)
+            // A buffer flagged EndOfRowset still has its rows processed, and then the temp table
+            // is dropped if the controller supports it.
+            if (!buffer.EndOfRowset || buffer.RowCount > 0)
             {
                 // The before script runs before any rows of this buffer reach the temp table. A
                 // SqlException from it fails the component only when the matching flag is set;
@@ -337,7 +337,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
 
                 ExecuteAfterScript();
             }
-            else
+
+            if (buffer.EndOfRowset)
             {
                 (_factTableController as IDoesCleanupTempTable)?.CleanupTempTable();
             }
@@ -595,7 +596,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
                     if (inputCol != null)
                     {
                         string template = $"[{inputCol.UpstreamComponentName}].[{inputCol.Name}]";
-                        lookup.LookupCriteria = lookup.LookupCriteria.Replace(m.Groups[0].Value, template);
+                        lookup.LookupCriteria = Regex.Replace(lookup.LookupCriteria, Regex.Escape(m.Groups[0].Value) + @"(?!\d)", _ => template);
                     }
                 }
             }
