@@ -128,11 +128,11 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.LookupUpdateBui
 
         /// <summary>
         /// Rewrites between(x, y) into between x and y, turning # delimiters into single quotes;
-        /// the greedy groups mean two betweens on one line are captured as one match.
+        /// the lazy groups keep each between on a line as its own match.
         /// </summary>
         internal string FixBetweenStatementInFilterCriteria(string filterCriteria)
         {
-            var regEx = new Regex("between\\((.*),\\s?(.*)\\)", RegexOptions.IgnoreCase);
+            var regEx = new Regex("between\\((.*?),\\s?(.*?)\\)", RegexOptions.IgnoreCase);
             foreach (Match match in regEx.Matches(filterCriteria))
             {
                 string initialValue = match.Groups[0].Value;
@@ -191,7 +191,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.LookupUpdateBui
                 }
             }
 
-            var colRegEx = new Regex(@"\[([a-zA-Z0-9\-_\s\.\$]+)\]\s+(=|<>|LIKE|BETWEEN|NOT BETWEEN|<=|>=|<|>|IS NULL|IS NOT NULL)\s?", RegexOptions.IgnoreCase);
+            var colRegEx = new Regex(@"(?<!\.)\[([a-zA-Z0-9\-_\s\.\$]+)\]\s+(=|<>|LIKE|BETWEEN|NOT BETWEEN|<=|>=|<|>|IS NULL|IS NOT NULL)\s?", RegexOptions.IgnoreCase);
             colMatches = colRegEx.Matches(lookupCriteria);
             var tempColumns = new List<string>();
             if (colMatches.Count > 0)
