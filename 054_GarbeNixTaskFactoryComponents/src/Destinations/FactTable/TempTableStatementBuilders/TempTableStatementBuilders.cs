@@ -246,7 +246,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.TempTableStatem
                     sqlServerDataType = "money";
                     break;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_DATE: //DataType - DateTime
-                    sqlServerDataType = "date";
+                    sqlServerDataType = "datetime";
                     break;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_DBDATE:
                     sqlServerDataType = "date";
@@ -297,7 +297,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.TempTableStatem
                     sqlServerDataType = "real";
                     break;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_R8: //DataType - real (float - in .net)
-                    sqlServerDataType = "real";
+                    sqlServerDataType = "float";
                     break;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_WSTR: //DataType - String
                     sqlServerDataType = "nvarchar(" + columnInfo.Length + ")";
