@@ -527,7 +527,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Marketo
             var input = ComponentMetaData.InputCollection.New();
             input.Name = "Marketo Destination Input";
             input.HasSideEffects = true;
-            input.ErrorRowDisposition = DTSRowDisposition.RD_NotUsed;
+            input.ErrorRowDisposition = DTSRowDisposition.RD_FailComponent;
             input.ExternalMetadataColumnCollection.IsUsed = true;
 
             // The error output is created first so it stays at index 0.
@@ -821,6 +821,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Marketo
 
                             break;
 
+                        case DTSRowDisposition.RD_NotUsed:
                         case DTSRowDisposition.RD_FailComponent:
                             {
                                 // The row number is 1-based.
