@@ -76,7 +76,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
         /// </summary>
         private object GetColumnValue(int columnIndex)
         {
-            var bufferColumnIndex = _bufferColumns[columnIndex];
+            var bufferColumnIndex = columnIndex;
             var dataType = _buffer.GetColumnInfo(bufferColumnIndex).DataType;
             // Long text and binary columns cannot be read as plain values, so they go through the
             // blob reader.
@@ -129,7 +129,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 // An int column converts to true for any nonzero value.
                 return _buffer.GetInt32(bufferColumnIndex) != 0;
             }
-            return Convert.ToBoolean(GetValue(bufferColumnIndex));
+            return Convert.ToBoolean(GetColumnValue(bufferColumnIndex));
         }
 
         /// <summary>
