@@ -45,14 +45,15 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
         internal string CreateTempTableName(string tableName)
         {
-            var tempTableName = string.Format("tmpups_{0}_{1}", GetTableWithoutSchema(tableName), _tableGuid.Replace("-", ""));
+            var tableWithoutSchema = GetTableWithoutSchema(tableName);
+            var tempTableName = string.Format("tmpups_{0}_{1}", tableWithoutSchema.Length > 14 ? tableWithoutSchema.Substring(0, 14) : tableWithoutSchema, _tableGuid.Replace("-", ""));
 
             if (tempTableName.Length > 30)
             {
                 // Oracle identifiers (before 12.2) are limited to 30 characters, so the name is
                 // cut there. Example: "tmpups_ORDERS_" plus 32 hex digits is 46 characters and
-                // keeps only the first 30, which leaves just 16 of the 32 GUID digits to keep
-                // names distinct.
+                // keeps only the first 30, which leaves 16 of the 32 GUID digits. The table part
+                // is cut to 14 characters, so at least 8 GUID digits remain.
                 tempTableName = tempTableName.Substring(0, 30);
             }
 
@@ -75,7 +76,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             if (rowFlagColumnSettings != null)
                 statement = "delete from {1} c where exists (select b.* from {0} a inner join {1} b on {2} where {3})";
             else
-                statement = "delete b from {0} a inner join {1} b on {2}";
+                statement = "delete from {1} b where exists (select 1 from {0} a where {2})";
 
 
             // loop through each column mapping
@@ -470,10 +471,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                             }
                             else
                             {
-                                // As with keys, NVL(x,'') stays NULL in Oracle. A change between a
-                                // null and a non-null text value makes this comparison unknown and
-                                // is not detected.
-                                whereColumnStatement = string.Format("nvl(a.{0}, '') <> nvl(b.{0}, '')", mapping.DestinationColumn);
+                                // As with keys, NVL(x,'') stays NULL in Oracle, so a change between
+                                // a null and a non-null text value is tested explicitly.
+                                whereColumnStatement = string.Format("a.{0} <> b.{0} or a.{0} is null and b.{0} is not null or a.{0} is not null and b.{0} is null", mapping.DestinationColumn);
                             }
                         }
                         else
@@ -574,6 +574,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             try
             {
 
+                Common.GetCommand(mConnectionManager, string.Format("truncate TABLE {0}", _tempTableName), mConn).ExecuteNonQuery();
                 sqlText = string.Format("drop TABLE {0}", _tempTableName);
                 DeleteTempTableStatement = sqlText;
                 Common.GetCommand(mConnectionManager, sqlText, mConn).ExecuteNonQuery();
@@ -598,7 +599,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                                              "join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) " +
                                              "where c.constraint_type = 'U' " +
                                              "and c.table_name = '{0}' " +
-                                             "and c.owner = '{1}'",
+                                             "and c.owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA'))",
                 tableWithoutOwner.ToUpper().Replace("'", "''"), tableOwner.ToUpper().Replace("'", "''"));
 
             var pkKeySql = string.Format("select cc.owner, cc.constraint_name, cc.column_name, cc.position " +
@@ -607,7 +608,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                                          "where c.constraint_type = 'P' " +
                                          "and c.status = 'ENABLED' " +
                                          "and c.table_name = '{0}' " +
-                                         "and c.owner = '{1}'",
+                                         "and c.owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA'))",
                 tableWithoutOwner.ToUpper().Replace("'", "''"), tableOwner.ToUpper().Replace("'", "''"));
 
             var dt = GetDataTableFromBulkCopyWrapper(uniqueKeySql);
@@ -661,8 +662,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                                                  "join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) " +
                                                  "where c.constraint_type = 'U' " +
                                                  "and c.table_name = '{0}' " +
-                                                 "and c.owner = '{1}' " +
-                                                 "order by cc.position",
+                                                 "and c.owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA')) " +
+                                                 "order by cc.constraint_name, cc.position",
                     tableWithoutOwner.ToUpper().Replace("'", "''"), tableOwner.ToUpper().Replace("'", "''"));
 
                 OnFireInformation(0, string.Empty, string.Format("Query To Get Unique Constraints: {0}", uniqueKeySql));
@@ -670,8 +671,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
                 var constraintName = string.Empty;
                 var ixUnions = string.Empty;
-                // Rows are ordered by position only, not by constraint, so rows from two unique
-                // constraints can interleave. The name-change test assumes they arrive grouped.
+                // Rows are ordered by constraint and then position, so each constraint's rows
+                // arrive grouped for the name-change test.
                 if (uniqueConstraintsDt.Rows.Count > 0)
                 {
                     foreach (DataRow r in uniqueConstraintsDt.Rows)
@@ -688,9 +689,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
                             // The index name is cut at 30 characters for the Oracle identifier
                             // limit. Substring(0, 30) needs at least 30 characters; because the
-                            // 32-digit GUID is appended, a constraint name of any length gets
-                            // there.
-                            var ixName = string.Format("{0}_{1}", r["constraint_name"].ToString(), _tableGuid.ToString().Replace("-", "")).Substring(0, 30);
+                            // 32-digit GUID is appended, the name always gets there.
+                            var ixName = string.Format("ix{0}_{1}", IndexRebuilds.Count, _tableGuid.ToString().Replace("-", "")).Substring(0, 30);
                             constraintName = r["constraint_name"].ToString();
                             // The drop is queued before the create, so IndexRebuilds lists the
                             // drop statement ahead of the create for each index.
@@ -746,7 +746,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                                            "where c.constraint_type = 'P' " +
                                            "and c.status = 'ENABLED' " +
                                            "and c.table_name = '{0}' " +
-                                           "and c.owner = '{1}' " +
+                                           "and c.owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA')) " +
                                            "order by cc.position",
                     tableWithoutOwner.ToUpper().Replace("'", "''"), tableOwner.ToUpper().Replace("'", "''"));
 
@@ -777,10 +777,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                                 Common.GetCommand(mConnectionManager, pkStatement, mConn).ExecuteNonQuery();
                             }
 
-                            // This is the same 30-character cut as for unique indexes. With a long
-                            // constraint name the GUID part may be cut off entirely, so two
-                            // helpers on the same table can produce the same name.
-                            var pkName = string.Format("{0}_{1}", r["constraint_name"].ToString(), _tableGuid.ToString().Replace("-", "")).Substring(0, 30);
+                            // This is the same 30-character cut as for unique indexes.
+                            var pkName = string.Format("pk_{0}", _tableGuid.ToString().Replace("-", "")).Substring(0, 30);
 
                             constraintName = r["constraint_name"].ToString();
                             pkStatement = string.Format("alter table {1} add constraint {0} primary key (", pkName, TempTableName);
@@ -828,8 +826,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             }
             else
             {
-                // With no owner, the metadata queries filter on owner = '', which Oracle treats as
-                // NULL, so no rows match.
+                // With no owner, the metadata queries fall back to the session's current schema.
                 tableOwner = string.Empty;
                 tableWithoutOwner = tableName.Replace(" ", "_");
             }
@@ -859,7 +856,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
             GetTableAndOwner(tableName, out tableWithoutOwner, out tableOwner);
 
-            var cmd = Common.GetCommand(mConnectionManager, string.Format("select * from all_tab_columns where table_name = '{0}' and owner = '{1}'",
+            var cmd = Common.GetCommand(mConnectionManager, string.Format("select * from all_tab_columns where table_name = '{0}' and owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA'))",
                 tableWithoutOwner.ToUpper().Replace("'", "''"), tableOwner.ToUpper().Replace("'", "''")), mConn);
             cmd.CommandType = CommandType.Text;
             var helper = new BulkCopyWrapper(mConn);
@@ -1087,9 +1084,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 case "NVARCHAR2":
                     if (!Convert.IsDBNull(dr["DATA_LENGTH"]))
                     {
-                        // NVARCHAR2 lengths cannot use CHAR or BYTE qualifiers, so only the raw
-                        // DATA_LENGTH is written.
-                        return string.Format(returnString, dr["DATA_LENGTH"]);
+                        // NVARCHAR2 lengths cannot use CHAR or BYTE qualifiers, so only the
+                        // CHAR_LENGTH is written.
+                        return string.Format(returnString, dr["CHAR_LENGTH"]);
                     }
                     break;
                 case "DECIMAL":
