@@ -26,7 +26,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
     [System.Runtime.InteropServices.ComVisible(false)]
     [DtsPipelineComponent(
          ComponentType = ComponentType.DestinationAdapter
-        , CurrentVersion = 3
+        , CurrentVersion = 4
         , LocalizationType = typeof(OracleUpsertDestination)
         , UITypeName = "GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert.OracleUpsertUI, GarbeNix.TaskFactory.Components120.UI, Version=1.0.0.0, Culture=neutral, PublicKeyToken=47acf905d0337c39"
         , IconResource = "GarbeNix.TaskFactory.Components.Resources.OracleDestination.ico"
