@@ -323,36 +323,32 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Rest
 
                     if (virtualInputColumn != null)
                     {
-                        inputColumn = SetUsageType(ComponentMetaData.InputCollection[0].ID, virtualInput, lineageId, DTSUsageType.UT_READONLY);
+                        inputColumn = SetUsageType(ComponentMetaData.InputCollection[0].ID, virtualInput, virtualInputColumn.LineageID, DTSUsageType.UT_READONLY);
                     }
                 }
 
-                // Matching ID and name (ignoring case) ends the loop and returns the value as
-                // rebuilt so far.
+                // Matching ID and name (ignoring case) leaves this reference as it is.
                 if (inputColumn != null && inputColumn.LineageID == lineageId && string.Compare(inputColumn.Name, columnName, StringComparison.OrdinalIgnoreCase) == 0)
                 {
-                    //Just return the original value unless something else is found to be wrong with it
-                    return columnRenamedPropertyValue;
+                    //Keep the original reference unless something else is found to be wrong with it
+                    continue;
                 }
 
-                if (inputColumn != null && inputColumn.LineageID == lineageId && string.Compare(inputColumn.Name, columnName, StringComparison.OrdinalIgnoreCase) != 0)
+                if (inputColumn != null)
                 {
-                    // The matched text is used as a regex pattern, so $ and | are escaped. A
-                    // renamed column is rewritten, e.g. "{{#57|CustId}}" becomes
-                    // "{{#57|CustomerId}}".
-                    columnRenamedPropertyValue = Regex.Replace(
-                        columnRenamedPropertyValue,
-                        columnReferenceMatch.Value.Replace("$", @"\$").Replace("|", @"\|"),
-                        string.Format(CultureInfo.InvariantCulture, "{{{{#{0}|{1}}}}}", lineageId, inputColumn.Name)
+                    // The matched text is replaced as literal text. A renamed column is
+                    // rewritten, e.g. "{{#57|CustId}}" becomes "{{#57|CustomerId}}".
+                    columnRenamedPropertyValue = columnRenamedPropertyValue.Replace(
+                        columnReferenceMatch.Value,
+                        string.Format(CultureInfo.InvariantCulture, "{{{{#{0}|{1}}}}}", inputColumn.LineageID, inputColumn.Name)
                     );
                 }
                 else
                 {
                     // An unresolved reference keeps its ID and is marked, e.g.
                     // "{{#57|COULD_NOT_FIND_COLUMN_CustId}}".
-                    columnRenamedPropertyValue = Regex.Replace(
-                        columnRenamedPropertyValue,
-                        columnReferenceMatch.Value.Replace("$", @"\$").Replace("|", @"\|"),
+                    columnRenamedPropertyValue = columnRenamedPropertyValue.Replace(
+                        columnReferenceMatch.Value,
                         string.Format(CultureInfo.InvariantCulture, "{{{{#{0}|COULD_NOT_FIND_COLUMN_{1}}}}}", lineageId, columnName)
                     );
                 }
