@@ -213,7 +213,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Rest
 
             // Header order is kept. A null replacement value becomes an empty string so every
             // header still carries a value.
-            foreach (var header in _headers)
+            foreach (var header in _headers ?? Enumerable.Empty<Header>())
             {
                 string value;
                 try
@@ -260,11 +260,10 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Rest
 
                     string replacement = urlEncode ? HttpUtility.UrlEncode(valueFromBuffer.ToString()) : valueFromBuffer.ToString();
 
-                    // The matched token is used as a regex pattern, so $ and | are escaped; other
-                    // characters allowed in the name, such as . or [ ], stay unescaped. Every
+                    // The matched token and the replacement are both used as literal text. Every
                     // occurrence of the token is replaced, so a repeated token is filled in one
                     // pass.
-                    value = Regex.Replace(value, match.Value.Replace("$", @"\$").Replace("|", @"\|"), replacement);
+                    value = value.Replace(match.Value, replacement);
                 }
             }
 
