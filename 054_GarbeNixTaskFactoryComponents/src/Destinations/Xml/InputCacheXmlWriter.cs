@@ -517,12 +517,12 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
 
 
             // A container opened before the first group stays open while any child is a group,
-            // leaving FinishWriter to close it; otherwise it is closed here and every tracked
+            // leaving FinishWriter to close it; otherwise it is closed here and its tracked
             // entry is cleared so FinishWriter does not close it again.
             if (startElementWritten && !DoesElementAnyChildElementsHaveGroupMapping(el) && _beforeFirstGroupMappingElements.ContainsKey(el))
             {
                 _writer.WriteEndElement();
-                foreach (var kvp in _beforeFirstGroupMappingElements.ToList())
+                foreach (var kvp in _beforeFirstGroupMappingElements.Where(x => x.Key == el).ToList())
                 {
                     _beforeFirstGroupMappingElements[kvp.Key] = false;
                 }
