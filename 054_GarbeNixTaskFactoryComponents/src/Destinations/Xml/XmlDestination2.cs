@@ -164,14 +164,14 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
         {
             var lookup = new Dictionary<string, object>();
             // Matches tokens such as "@@User::Name" or "@@$Package::Name,format"; group 1 holds
-            // the "namespace::name" part. The same variable used twice in the XSD makes Add throw
-            // on the duplicate key.
+            // the "namespace::name" part. The same variable used twice in the XSD keeps a single
+            // entry.
             var regex = new Regex("@@([\\$a-zA-Z0-9_]+::[a-zA-Z0-9_]+)(,([a-zA-Z]+))?");
             foreach (var match in regex.Matches(xsd))
             {
                 var variable = ((Match)match).Groups[1].Value;
                 var variableInfo = GetVariable(variable);
-                lookup.Add(variable, variableInfo.Value);
+                lookup[variable] = variableInfo.Value;
             }
             return lookup;
         }
@@ -382,7 +382,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
         {
             foreach (XElement xElement in element.Elements())
             {
-                string mappedColumn = xElement.Value;
+                string mappedColumn = string.Concat(xElement.Nodes().OfType<XText>().Select(t => t.Value));
 
                 int lineage;
                 // Only mappings that parse as numbers, with "#" removed, are treated as lineage
