@@ -119,7 +119,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
 
             // replace only whole variable references, so a longer variable name that starts
             // with the same text (e.g. "@MyTimeVariable::MyTime" next to "@MyTime") stays intact.
-            value = Regex.Replace(value, match.Value.Replace("$", "\\$") + @"(?![a-zA-Z0-9_:])", variableValue);
+            value = Regex.Replace(value, match.Value.Replace("$", "\\$") + @"(?![a-zA-Z0-9_:])", variableValue.Replace("$", "$$"));
          }
 
          return value;
@@ -128,7 +128,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
       /// <summary>
       /// Builds the paged fetch XML. The count comes from BatchSize, and the page and paging-cookie
       /// values stay as the literal "{0}" and "{1}". They are filled later with string.Format, so
-      /// any other brace in the entity name or the query text would be read as a format item.
+      /// any other brace in the entity name would be read as a format item; query text braces are doubled.
       /// Example: BatchSize 500 and entity "account" give count='500' page='{0}'
       /// paging-cookie='{1}'.
       /// </summary>
@@ -153,7 +153,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
          // the entity element, with variable references replaced.
          if (FetchMode == FetchModeEnum.Query)
          {
-            attributes.Append(ReplaceVariables(FetchXML));
+            attributes.Append(ReplaceVariables(FetchXML).Replace("{", "{{").Replace("}", "}}"));
          }
 
          var fetchXml = string.Format(@"<fetch mapping='logical' count='{0}' page='{1}' paging-cookie='{2}'><entity name='{3}'>{4}</entity></fetch>",
@@ -433,7 +433,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
                            // When a field element has no text, its attributes are checked instead.
                            // The element name plus the attribute name is fixed up into a column
                            // name. If that name is an output column and the attribute has a value,
-                           // the value is written into the element's own column.
+                           // the value is written into that column.
                            if (!string.IsNullOrEmpty(field.InnerText))
                            {
                               SetBufferValue(buffer, colIndex, column, field.InnerText);
@@ -443,10 +443,11 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
                               foreach (XmlAttribute a in field.Attributes)
                               {
                                  string name = DynamicsConnection.FixAttributeName(field.Name + a.Name);
+                                 int attributeIndex;
                                  // See if we are an output column
-                                 if (outputColumnIndexes.ContainsKey(name) && !string.IsNullOrEmpty(a.Value))
+                                 if (outputColumnIndexes.TryGetValue(name, out attributeIndex) && !string.IsNullOrEmpty(a.Value))
                                  {
-                                    SetBufferValue(buffer, colIndex, column, a.Value);
+                                    SetBufferValue(buffer, attributeIndex, outColumns[attributeIndex], a.Value);
                                  }
                               }
                            }
@@ -456,6 +457,10 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
                         {
                            bool cancel;
                            ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, new object[] { string.Format(@"Failed to process row. Last column was '{0}'. Exception was '{1}'.", column.Name, ex.Message) });
+                           if (column.ErrorRowDisposition == DTSRowDisposition.RD_FailComponent)
+                           {
+                              throw;
+                           }
                         }
                      }
                   }
@@ -529,9 +534,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
                buffer[colIndex] = Convert.ToDouble(value, _mCultureInfo);
                break;
             case DataType.DT_BOOL:
-               buffer[colIndex] = value.Equals("1")
-                                     ? (object)1
-                                     : (object)value.ToLower().Equals("true");
+               buffer[colIndex] = value.Equals("1") || value.ToLower().Equals("true");
                break;
             case DataType.DT_DECIMAL:
             case DataType.DT_NUMERIC:
