@@ -112,6 +112,15 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
                     builder.Insert(match.Index, match.Value.ToUpper());
                     cleanedFormatCode = builder.ToString();
                 }
+                else if ((match.Value == "h" || match.Value == "hh") && !cleanedFormatCode.Contains("tt"))
+                {
+                    var builder = new StringBuilder(cleanedFormatCode);
+                    builder.Remove(match.Index, match.Length);
+
+                    // H - 24-hour clock when no AM/PM marker is present
+                    builder.Insert(match.Index, match.Value.ToUpper());
+                    cleanedFormatCode = builder.ToString();
+                }
                 index++;
             }
 
@@ -157,11 +166,11 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
                 case 19:
                     return "h:mm:ss tt";
                 case 20:
-                    return "h:mm";
+                    return "H:mm";
                 case 21:
-                    return "h:mm:ss";
+                    return "H:mm:ss";
                 case 22:
-                    return "M/d/yyyy h:mm";
+                    return "M/d/yyyy H:mm";
             }
 
             return "";
