@@ -235,7 +235,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
                     {
                         DataType = null,
                         CellValue = new CellValue(String.Empty),
-                        CellMetaIndex = ConvertColumnNameToIndex(columnName)
+                        CellMetaIndex = (uint)(currentCount + 1)
                     };
                     currentCount++;
                 }
