@@ -704,7 +704,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
                                 // Set the data
                                 SetErrorRowBuffer(errorBuffer, _columns, _reader);
                                 // Set the description
-                                errorBuffer[_descriptionBufferIndex] = errorDescription;
+                                errorBuffer[_descriptionBufferIndex] = errorDescription.Length > 1024 ? errorDescription.Substring(0, 1024) : errorDescription;
                                 // The failing column's ID is passed as the error column, so
                                 // downstream error handling can tell which cell caused the
                                 // redirect.
@@ -761,7 +761,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
                 buffer.SetNull(bufferIndex);
                 return;
             }
-            if (dt != DataType.DT_WSTR || dt != DataType.DT_STR)
+            if (dt != DataType.DT_WSTR && dt != DataType.DT_STR)
             {
                 // Empty or blank text is written as null instead of being passed to a converter,
                 // which would throw on an empty string for most numeric and date types.
@@ -832,11 +832,13 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
                     break;
                 case DataType.DT_BYTES:
                 case DataType.DT_NTEXT:
-                case DataType.DT_TEXT:
                 case DataType.DT_IMAGE:
-                    // Blob columns always receive the text as UTF-16 bytes, including binary and
+                    // These blob columns receive the text as UTF-16 bytes, including binary and
                     // image types; for example "AB" becomes four bytes.
                     buffer.AddBlobData(bufferIndex, Encoding.Unicode.GetBytes(Convert.ToString(value)));
+                    break;
+                case DataType.DT_TEXT:
+                    buffer.AddBlobData(bufferIndex, Encoding.GetEncoding(GetCodePage(bufferIndex)).GetBytes(Convert.ToString(value)));
                     break;
                 case DataType.DT_DBTIMESTAMPOFFSET:
                     // The offset is taken from the local time zone of the converted DateTime,
@@ -856,6 +858,20 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
                     buffer[bufferIndex] = value;
                     break;
             }
+        }
+
+        private int GetCodePage(int bufferIndex)
+        {
+            IDTSOutput100 output = ComponentMetaData.OutputCollection[0];
+            foreach (IDTSOutputColumn100 col in output.OutputColumnCollection)
+            {
+                if (BufferManager.FindColumnByLineageID(output.Buffer, col.LineageID) == bufferIndex)
+                {
+                    return col.CodePage;
+                }
+            }
+
+            return 0;
         }
 
         #endregion
