@@ -64,9 +64,9 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
 
             foreach (var c in cellLetters)
             {
-                // Base-26 with no zero digit, so A=1, Z=26, AA=27 and AE=1*26+5=31. Only uppercase
-                // maps correctly, although the pattern also accepts lowercase letters.
-                returnValue = ((int)(c) - 'A' + 1) + 26 * returnValue;
+                // Base-26 with no zero digit, so A=1, Z=26, AA=27 and AE=1*26+5=31. Lowercase
+                // letters, which the pattern also accepts, map as their uppercase forms.
+                returnValue = ((int)(char.ToUpperInvariant(c)) - 'A' + 1) + 26 * returnValue;
             }
 
             return returnValue;
