@@ -190,8 +190,9 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
             IDTSOutputColumn100 outputColumn = ComponentMetaData.OutputCollection.GetObjectByID(iID).OutputColumnCollection.New();
             outputColumn.Name = "NewColumn";
             outputColumn.SetDataTypeProperties(DataType.DT_WSTR, 50, 0, 0, 0);
+            outputColumn.ExternalMetadataColumnID = newColumn.ID;
 
-            IDTSCustomProperty100 customProp = outputColumn.CustomPropertyCollection.New();
+            IDTSCustomProperty100 customProp = newColumn.CustomPropertyCollection.New();
             customProp.Name = "Index";
             // Index is zero-based and equals the new external column's position. For example, a
             // third column added to an output gets Index 2.
@@ -360,9 +361,9 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
                 errorColumnIndex = GetErrorDescriptionBufferIndex(buffers[2]);
             }
             var validReceiver = new PipelineBufferWrapper(buffer);            
-            // Passes the valid output's ErrorRowDisposition, which SetupComponent sets to
-            // RD_IgnoreFailure, along with the error output's ID.
-            BufferOutputReceiver bufferReceiver = new BufferOutputReceiver(validReceiver, errorReceiver, invalidReceiver, errorColumnIndex, ComponentMetaData.OutputCollection[2].ID, ComponentMetaData.OutputCollection[0].ErrorRowDisposition, _columnInfos);
+            // Passes the valid output's ErrorRowDisposition and the Invalid Row Disposition
+            // property, along with the error output's ID.
+            BufferOutputReceiver bufferReceiver = new BufferOutputReceiver(validReceiver, errorReceiver, invalidReceiver, errorColumnIndex, ComponentMetaData.OutputCollection[2].ID, ComponentMetaData.OutputCollection[0].ErrorRowDisposition, InvalidRowDisposition, _columnInfos);
             IFileGateway fileRowBatchValidator = GetFileGateway();
             fileRowBatchValidator.ValidateRows(bufferReceiver);
             // Close runs only when ValidateRows returns normally.
