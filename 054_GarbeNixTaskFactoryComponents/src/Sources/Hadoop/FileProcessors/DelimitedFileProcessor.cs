@@ -59,7 +59,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
                 }
                 catch (MalformedDelimitedException)
                 {
-                    //We're okay in disregarding this, we just stop processing the file once I can't parse a line
+                    //A line that cannot be parsed ends the file and is passed on to the caller
+                    throw;
                 }
             }
         }
@@ -77,7 +78,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
             }
             catch (Exception)
             {
-                //Don't do anything- eats errors as everything errors if one error occurs
+                //Errors on a line are passed on to the caller
+                throw;
             }
         }
 
@@ -94,10 +96,34 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
                 case DataType.DT_R8:
                     buffer[index] = Convert.ToDouble(value, _mCultureInfo);
                     break;
+                case DataType.DT_R4:
+                    buffer[index] = Convert.ToSingle(value, _mCultureInfo);
+                    break;
+                case DataType.DT_I1:
+                    buffer[index] = Convert.ToSByte(value, _mCultureInfo);
+                    break;
+                case DataType.DT_I2:
+                    buffer[index] = Convert.ToInt16(value, _mCultureInfo);
+                    break;
+                case DataType.DT_I8:
+                    buffer[index] = Convert.ToInt64(value, _mCultureInfo);
+                    break;
+                case DataType.DT_UI1:
+                    buffer[index] = Convert.ToByte(value, _mCultureInfo);
+                    break;
+                case DataType.DT_UI2:
+                    buffer[index] = Convert.ToUInt16(value, _mCultureInfo);
+                    break;
+                case DataType.DT_UI4:
+                    buffer[index] = Convert.ToUInt32(value, _mCultureInfo);
+                    break;
+                case DataType.DT_UI8:
+                    buffer[index] = Convert.ToUInt64(value, _mCultureInfo);
+                    break;
                 case DataType.DT_BOOL:
-                    // "1" is stored as the integer 1 rather than a bool; any other value is true
+                    // "1" is stored as true; any other value is true
                     // only for "true" in any case, so "yes" or "0" become false.
-                    buffer[index] = value.Equals("1") ? (object)1 : value.ToLower().Equals("true");
+                    buffer[index] = value.Equals("1") ? (object)true : value.ToLower().Equals("true");
                     break;
                 case DataType.DT_DECIMAL:
                 case DataType.DT_NUMERIC:
@@ -118,14 +144,15 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
                     break;
                 default:
                     // Values of any other type are written as the raw string, and text too long
-                    // for the column is dropped, leaving that column unset.
+                    // for the column raises an error.
                     try
                     {
                         buffer[index] = value;
                     }
                     catch (DoesNotFitBufferException)
                     {
-                        //Not sure if there is anything else we can/should do at this point.  Do not think this is an error case that we need to consider
+                        //Text too long for the column is passed on to the caller
+                        throw;
                     }
                     break;
             }
