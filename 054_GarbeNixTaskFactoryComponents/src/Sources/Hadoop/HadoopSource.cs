@@ -208,7 +208,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop
         }
 
         /// <summary>
-        /// Checks both delimiters, but not the text qualifier, although SetupForExecute needs one
+        /// Checks both delimiters and the text qualifier, since SetupForExecute needs one
         /// character for each of the three.
         /// </summary>
         public override DTSValidationStatus Validate()
@@ -254,6 +254,12 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop
             {
                 bool cancel = false;
                 base.ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, new object[] { "Column Separator property has not been defined." });
+                return DTSValidationStatus.VS_NEEDSNEWMETADATA;
+            }
+            if (ComponentBase.GetCustomPropertyValueInCollection<string>(output.CustomPropertyCollection, Constants.QuotedTextCharacter, string.Empty) == string.Empty)
+            {
+                bool cancel = false;
+                base.ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, new object[] { "Text Qualifier property has not been defined." });
                 return DTSValidationStatus.VS_NEEDSNEWMETADATA;
             }
             if (ComponentBase.GetCustomPropertyValueInCollection<string>(base.ComponentMetaData.CustomPropertyCollection, Constants.FileName, string.Empty) == string.Empty)
