@@ -161,9 +161,9 @@ namespace GarbeNix.TaskFactory.Components.Sources.Marketo
             string pagingTokenVaarible = MetadataHelpers.GetCustomPropertyValueInCollection(ComponentMetaData.CustomPropertyCollection, "Paging Token Variable", string.Empty);
             if (!string.IsNullOrEmpty(pagingTokenVaarible))
             {
-                // Convert.ToDateTime throws when the variable does not hold a date. The "Z" is
-                // written literally, and no time-zone conversion happens here.
-                _pagingTokenValue = Convert.ToDateTime(GetVariableValue(pagingTokenVaarible)).ToString("yyyy-MM-ddTHH:mm:ssZ");
+                // Convert.ToDateTime throws when the variable does not hold a date. The value is
+                // converted to UTC before the literal "Z" is written.
+                _pagingTokenValue = Convert.ToDateTime(GetVariableValue(pagingTokenVaarible)).ToUniversalTime().ToString("yyyy-MM-ddTHH:mm:ssZ");
                 _pagingTokenEndpoint = MetadataHelpers.GetCustomPropertyValueInCollection(ComponentMetaData.CustomPropertyCollection, "Paging Token Endpoint", string.Empty);
             }
 
