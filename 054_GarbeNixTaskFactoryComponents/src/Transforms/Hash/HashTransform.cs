@@ -125,33 +125,33 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Hash
                 {
                     { DataType.DT_BOOL, (buffer, index) => buffer.GetBoolean(index).ToString() },
                     { DataType.DT_BYTES, (buffer, index) => buffer.GetBytes(index) },
-                    { DataType.DT_CY, (buffer, index) => buffer.GetDecimal(index).ToString() },
-                    { DataType.DT_DBTIMESTAMPOFFSET, (buffer, index) => buffer.GetDateTimeOffset(index).ToString(DateTimeOffsetFormat) },
-                    { DataType.DT_DBDATE, (buffer, index) => buffer.GetDate(index).ToString(DateTimeFormat) },
-                    { DataType.DT_DBTIMESTAMP2, (buffer, index) => buffer.GetDateTime(index).ToString(DateTimeFormat) },
+                    { DataType.DT_CY, (buffer, index) => buffer.GetDecimal(index).ToString(CultureInfo.InvariantCulture) },
+                    { DataType.DT_DBTIMESTAMPOFFSET, (buffer, index) => buffer.GetDateTimeOffset(index).ToString(DateTimeOffsetFormat, CultureInfo.InvariantCulture) },
+                    { DataType.DT_DBDATE, (buffer, index) => buffer.GetDate(index).ToString(DateTimeFormat, CultureInfo.InvariantCulture) },
+                    { DataType.DT_DBTIMESTAMP2, (buffer, index) => buffer.GetDateTime(index).ToString(DateTimeFormat, CultureInfo.InvariantCulture) },
                     { DataType.DT_DBTIME, (buffer, index) => buffer.GetTime(index).ToString() },
                     { DataType.DT_DBTIME2, (buffer, index) => buffer.GetTime(index).ToString() },
-                    { DataType.DT_DATE, (buffer, index) => buffer.GetDateTime(index).ToString(DateTimeFormat) },
-                    { DataType.DT_DBTIMESTAMP, (buffer, index) => buffer.GetDateTime(index).ToString(DateTimeFormat) },
-                    { DataType.DT_DECIMAL, (buffer, index) => buffer.GetDecimal(index).ToString() },
-                    { DataType.DT_FILETIME, (buffer, index) => buffer.GetDateTime(index).ToString(DateTimeFormat) },
+                    { DataType.DT_DATE, (buffer, index) => buffer.GetDateTime(index).ToString(DateTimeFormat, CultureInfo.InvariantCulture) },
+                    { DataType.DT_DBTIMESTAMP, (buffer, index) => buffer.GetDateTime(index).ToString(DateTimeFormat, CultureInfo.InvariantCulture) },
+                    { DataType.DT_DECIMAL, (buffer, index) => buffer.GetDecimal(index).ToString(CultureInfo.InvariantCulture) },
+                    { DataType.DT_FILETIME, (buffer, index) => buffer.GetDateTime(index).ToString(DateTimeFormat, CultureInfo.InvariantCulture) },
                     { DataType.DT_GUID, (buffer, index) => buffer.GetGuid(index).ToString() },
-                    { DataType.DT_I1, (buffer, index) => buffer.GetSByte(index).ToString() },
-                    { DataType.DT_I2, (buffer, index) => buffer.GetInt16(index).ToString() },
-                    { DataType.DT_I4, (buffer, index) => buffer.GetInt32(index).ToString() },
-                    { DataType.DT_I8, (buffer, index) => buffer.GetInt64(index).ToString() },
+                    { DataType.DT_I1, (buffer, index) => buffer.GetSByte(index).ToString(CultureInfo.InvariantCulture) },
+                    { DataType.DT_I2, (buffer, index) => buffer.GetInt16(index).ToString(CultureInfo.InvariantCulture) },
+                    { DataType.DT_I4, (buffer, index) => buffer.GetInt32(index).ToString(CultureInfo.InvariantCulture) },
+                    { DataType.DT_I8, (buffer, index) => buffer.GetInt64(index).ToString(CultureInfo.InvariantCulture) },
                     { DataType.DT_IMAGE, (buffer, index) => buffer.GetBlobData(index, 0, (int)buffer.GetBlobLength(index)) },
-                    { DataType.DT_NUMERIC, (buffer, index) => buffer.GetDecimal(index).ToString() },
+                    { DataType.DT_NUMERIC, (buffer, index) => buffer.GetDecimal(index).ToString(CultureInfo.InvariantCulture) },
                     { DataType.DT_NTEXT, (buffer, index) => buffer.GetString(index).ToString() },
                     { DataType.DT_STR, (buffer, index) => buffer.GetString(index).ToString() },
                     { DataType.DT_TEXT, (buffer, index) => buffer.GetString(index).ToString() },
                     { DataType.DT_WSTR, (buffer, index) => buffer.GetString(index).ToString() },
-                    { DataType.DT_R4, (buffer, index) => buffer.GetSingle(index).ToString() },
-                    { DataType.DT_R8, (buffer, index) => buffer.GetDouble(index).ToString() },
-                    { DataType.DT_UI1, (buffer, index) => buffer.GetByte(index).ToString() },
-                    { DataType.DT_UI2, (buffer, index) => buffer.GetUInt16(index).ToString() },
-                    { DataType.DT_UI4, (buffer, index) => buffer.GetUInt32(index).ToString() },
-                    { DataType.DT_UI8, (buffer, index) => buffer.GetUInt64(index).ToString() },
+                    { DataType.DT_R4, (buffer, index) => buffer.GetSingle(index).ToString(CultureInfo.InvariantCulture) },
+                    { DataType.DT_R8, (buffer, index) => buffer.GetDouble(index).ToString(CultureInfo.InvariantCulture) },
+                    { DataType.DT_UI1, (buffer, index) => buffer.GetByte(index).ToString(CultureInfo.InvariantCulture) },
+                    { DataType.DT_UI2, (buffer, index) => buffer.GetUInt16(index).ToString(CultureInfo.InvariantCulture) },
+                    { DataType.DT_UI4, (buffer, index) => buffer.GetUInt32(index).ToString(CultureInfo.InvariantCulture) },
+                    { DataType.DT_UI8, (buffer, index) => buffer.GetUInt64(index).ToString(CultureInfo.InvariantCulture) },
                     { DataType.DT_EMPTY, (buffer, index) => string.Empty },
                     { DataType.DT_NULL, (buffer, index) => string.Empty }
                 };
@@ -262,8 +262,8 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Hash
 
         protected override void ProcessBuffer(PipelineBuffer buffer)
         {
-            // The final call marks end of rowset and carries no rows to hash.
-            if(buffer.EndOfRowset) return;
+            // The final call marks end of rowset and may carry no rows to hash.
+            if(buffer.EndOfRowset && buffer.RowCount == 0) return;
 
             while (buffer.NextRow())
             {
