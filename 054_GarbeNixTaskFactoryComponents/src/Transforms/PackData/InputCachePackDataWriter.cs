@@ -104,7 +104,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
             {
                 if (sourceRow[column.Ordinal] == DBNull.Value)
                 {
-                    rowBuffer.SetNull(column.Ordinal);
+                    rowBuffer.SetNull(Convert.ToInt32(column.Caption));
                 }
                 else
                 {
