@@ -132,6 +132,19 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
             return _inputQueues[name].Keys;
         }
 
+        /// <summary>
+        /// The parent table's key list holds the keys of all its child relations in turn; this
+        /// returns the part that belongs to the given relation.
+        /// </summary>
+        private List<InputKey> GetRelationKeys(DataRelation relation)
+        {
+            IEnumerable<DataRelation> siblingRelations = relation.ParentTable.ChildRelations.Cast<DataRelation>();
+            return GetInputKeys(relation.ParentTable.TableName)
+                .Skip(siblingRelations.TakeWhile(r => r != relation).Sum(r => r.ParentColumns.Length))
+                .Take(relation.ParentColumns.Length)
+                .ToList();
+        }
+
         internal Dictionary<string, QueueWrapper> InputQueues
         {
             get { return _inputQueues; }
@@ -158,12 +171,10 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
 
             List<InputKey> keys = wrapper.Keys;
 
-            // A table without its own keys uses the keys of its first parent relation's table
-            // only.
+            // A table without its own keys uses the keys of its first parent relation only.
             if (keys == null && currentDefinition.ParentRelations.Count > 0)
             {
-                string parentName = currentDefinition.ParentRelations[0].ParentTable.TableName;
-                keys = GetInputKeys(parentName);
+                keys = GetRelationKeys(currentDefinition.ParentRelations[0]);
             }
 
             bool leafLevel = wrapper.IsLeafLevel;
@@ -187,13 +198,13 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
                     {
                          // Leaf tables compare the child-side key columns, while parent tables
                          // compare their own key columns.
-                         sendToPack = keys.Any(inputKey => dr[inputKey.ChildColumnIndex] != _previousRows[currentDefinition.TableName][inputKey.ChildColumnIndex]);
+                         sendToPack = keys.Any(inputKey => !object.Equals(dr[inputKey.ChildColumnIndex], _previousRows[currentDefinition.TableName][inputKey.ChildColumnIndex]));
 
                     }
                     else
                     {
                         sendToPack = keys.Any(
-                            inputKey => dr[inputKey.ColumnIndex] != _previousRows[currentDefinition.TableName][inputKey.ColumnIndex]);
+                            inputKey => !object.Equals(dr[inputKey.ColumnIndex], _previousRows[currentDefinition.TableName][inputKey.ColumnIndex]));
                     }
                 }
 
@@ -330,6 +341,11 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
                         var childQueue = _inputQueues[relation.ChildTable.TableName];
                         WriteQueueData(childQueue, dr);
                     }
+
+                    if (!queue.ReadyToSendQueue.Any())
+                    {
+                        WaitForRows(queue);
+                    }
                 }
 
                 _writer.Write(_cacheProvider);
@@ -344,8 +360,9 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
                     WaitForRows(queue);
                 }
 
-                // Child rows are matched using the key list of the parent table's queue.
-                List<InputKey> keys = _inputQueues[queue.TableDefinition.ParentRelations[0].ParentTable.TableName].Keys;
+                // Child rows are matched using the keys of their own relation in the parent
+                // table's queue.
+                List<InputKey> keys = GetRelationKeys(queue.TableDefinition.ParentRelations[0]);
 
                 while (queue.ReadyToSendQueue.Any())
                 {
@@ -365,9 +382,9 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
                             foreach (DataRelation relation in queue.TableDefinition.ChildRelations.OfType<DataRelation>())
                             {
                                 QueueWrapper childQueue = _inputQueues[relation.ChildTable.TableName];
-                                // A child queue is visited only if it already has ready rows; this
-                                // path does not wait.
-                                if (childQueue.ReadyToSendQueue.Any())
+                                // A child queue is visited while it has ready rows or its input
+                                // is still open; the call waits for rows in the second case.
+                                if (childQueue.ReadyToSendQueue.Any() || !childQueue.IsEof)
                                 {
                                     WriteQueueData(childQueue, childDataRow);
                                 }
@@ -420,8 +437,8 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
         }
 
         /// <summary>
-        /// With one key this returns that comparer's result; with several keys the results are
-        /// added together.
+        /// With one key this returns that comparer's result; with several keys the first
+        /// non-zero result is returned.
         /// </summary>
         private static int CheckForRowMatch(List<InputKey> keys, DataRow parentDataRow, DataRow currentRow)
         {
@@ -429,7 +446,11 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
             for (int i = 0; i < keys.Count; i++)
             {
                 // ComparisonGreater will be > 0, ComparisonEqual = 0, ComparisonLessThen will be < 0
-                compareResult += keys[i].Comparer.Compare(parentDataRow, currentRow);
+                compareResult = keys[i].Comparer.Compare(parentDataRow, currentRow);
+                if (compareResult != 0)
+                {
+                    break;
+                }
             }
 
             return compareResult;
