@@ -130,9 +130,9 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData.Configuration
             {
                 char colDelimiter;
 
-                // This check does not unescape first, unlike the row delimiter check below and
-                // GetUnpacker, so an escape such as \t is reported as not a single character here.
-                if(!Char.TryParse(colDelimiterProperty.Value.ToString(), out colDelimiter))
+                // This check unescapes first, like the row delimiter check below and
+                // GetUnpacker, so an escape such as \t counts as a single character here.
+                if(!Char.TryParse(System.Text.RegularExpressions.Regex.Unescape(colDelimiterProperty.Value.ToString()), out colDelimiter))
                 {
                     errorMessage += "Column delimiter should be a single character (e.g. | or , ) or escape character (e.g. T)";                    
                 }
