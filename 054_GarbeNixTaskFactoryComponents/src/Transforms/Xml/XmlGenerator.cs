@@ -178,7 +178,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Xml
 
             var rootEl = root;
 
-            _writer.WriteStartElement(rootEl.Name.LocalName);
+            _writer.WriteStartElement(rootEl.Name.LocalName, rootEl.Name.NamespaceName);
 
             ProcessElementAttributes(root);
 
@@ -239,6 +239,10 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Xml
                             _writer.WriteEndAttribute();
                         }
                     }
+                }
+                else if (attr.Name.Namespace == XNamespace.Xmlns)
+                {
+                    _writer.WriteAttributeString("xmlns", attr.Name.LocalName, XNamespace.Xmlns.NamespaceName, attr.Value);
                 }
                 else
                 {
