@@ -94,9 +94,8 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Xml
                     var xsd = GetCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection, "XSD").Value.ToString();
                     if (!string.IsNullOrEmpty(xsd))
                     {
-                        // The stored schema text is read back as ASCII bytes, so any character
-                        // outside that range does not survive this step.
-                        var memoryStream = new MemoryStream(Encoding.ASCII.GetBytes(xsd));
+                        // The stored schema text is read back as UTF-8 bytes.
+                        var memoryStream = new MemoryStream(Encoding.UTF8.GetBytes(xsd));
                         var upgradedXml = string.Empty;
 
                         XmlSchema schema;
@@ -320,11 +319,14 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Xml
             foreach (XElement child in element.Elements())
             {
                 // Setting Value replaces all content of the child, including nested elements, so
-                // the recursion below only runs if the child still has elements.
-                child.Value = string.Empty;
+                // it is only cleared when the child has no nested elements; otherwise we recurse.
                 if (child.HasElements)
                 {
                     RemoveChildElementMappings(child);
+                }
+                else
+                {
+                    child.Value = string.Empty;
                 }
 
             }
