@@ -153,6 +153,9 @@ namespace GarbeNix.TaskFactory.Components.ColumnComparers
             if(type.Equals(@"double", StringComparison.OrdinalIgnoreCase))
                 return new DoubleColumnComparer(sourceColumnIndex, targetColumnIndex, type);
 
+            if(type.Equals(@"int16", StringComparison.OrdinalIgnoreCase))
+                return new ShortColumnComparer(sourceColumnIndex, targetColumnIndex, type);
+
             if(type.Equals(@"int", StringComparison.OrdinalIgnoreCase) || type.Equals(@"int32", StringComparison.OrdinalIgnoreCase))
                 return new IntColumnComparer(sourceColumnIndex, targetColumnIndex, type);
 
