@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
+using System.Globalization;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
 
 namespace GarbeNix.TaskFactory.Components.Destinations.AzureMLStorage.Writers
@@ -60,17 +61,19 @@ namespace GarbeNix.TaskFactory.Components.Destinations.AzureMLStorage.Writers
                     }
 
                     // Only the four text types are wrapped in quotes. Quote characters inside the
-                    // value are not escaped.
+                    // value are doubled.
                     if (column.DataType == DataType.DT_WSTR
                         || column.DataType == DataType.DT_STR
                         || column.DataType == DataType.DT_TEXT
                         || column.DataType == DataType.DT_NTEXT)
                     {
-                        sb.AppendFormat("\"{0}\"", buffer[column.BufferIndex]);
+                        sb.AppendFormat("\"{0}\"", Convert.ToString(buffer[column.BufferIndex]).Replace("\"", "\"\""));
                         continue;
                     }
 
-                    sb.Append(buffer[column.BufferIndex]);
+                    // Other values are written with invariant culture formatting, so decimal
+                    // separators do not depend on the machine's culture.
+                    sb.Append(Convert.ToString(buffer[column.BufferIndex], CultureInfo.InvariantCulture));
                 }
 
                 sb.Append(Environment.NewLine);
