@@ -528,12 +528,12 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Dynamics
                         }
                         catch (Exception ex)
                         {
-                            // When building the request fails under redirect, a placeholder action
-                            // is queued so the batch still has one entry per row. With any other
-                            // disposition except fail, no entry is queued and the row-to-action
-                            // pairing shifts.
+                            // When building the request fails under redirect or ignore, a placeholder
+                            // action is queued so the batch still has one entry per row. Under fail,
+                            // the exception is rethrown.
                             switch (errorResponse)
                             {
+                                case DTSRowDisposition.RD_IgnoreFailure:
                                 case DTSRowDisposition.RD_RedirectRow:
                                     _actions.AddAction(new ExecuteMultipleAction(null, "id")
                                     {
@@ -659,10 +659,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Dynamics
                             }
                         }
 
-                        // Every row goes through DirectErrorRow under redirect. errorCode stays -1
-                        // on success and is 1 after a failure. Because this runs after DirectRow,
-                        // the call order matters.
-                        if (errorResponse == DTSRowDisposition.RD_RedirectRow)
+                        // Only failed rows go through DirectErrorRow under redirect. errorCode stays
+                        // -1 on success and is 1 after a failure.
+                        if (errorResponse == DTSRowDisposition.RD_RedirectRow && errorCode != -1)
                         {
                             buffer.DirectErrorRow(defaultOutput.ID, errorCode, -1);
                         }
