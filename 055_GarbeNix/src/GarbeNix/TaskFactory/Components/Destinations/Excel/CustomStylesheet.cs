@@ -105,8 +105,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
             cellStyleFormats1.Count = UInt32Value.FromUInt32((uint)cellStyleFormats1.ChildElements.Count);
 
             // Custom number format ids start at 164 because lower ids are reserved for built-in
-            // formats.
-            uint numberingFormatIndex = 164;
+            // formats, and after the highest id already in the existing workbook.
+            uint numberingFormatIndex = Math.Max(164U, (existing?.Stylesheet?.NumberingFormats?.Elements<NumberingFormat>().Select(n => n.NumberFormatId?.Value ?? 0U).DefaultIfEmpty(0U).Max() ?? 0U) + 1U);
 
             NumberingFormats numberingFormats = new NumberingFormats();
             CellFormats cellFormats1 = new CellFormats();
@@ -150,7 +150,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
             }
 
             // Formats copied from the existing workbook keep their own ids and get no matching
-            // cell format. They can share an id with one of the formats numbered from 164 above.
+            // cell format. The formats numbered above start after their highest id.
             if (existing?.Stylesheet?.NumberingFormats != null)
             {
                 foreach (OpenXmlElement element in existing.Stylesheet.NumberingFormats)
