@@ -107,6 +107,11 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
         private int _numDataRows;
 
         /// <summary>
+        /// The row number of the first row written (the header, if any), where a table starts.
+        /// </summary>
+        private int _tableStartRow;
+
+        /// <summary>
         /// Dictionary of the column indexes and style ids.
         /// </summary>
         private Dictionary<int, UInt32> _filterMappings;
@@ -269,6 +274,25 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
 			// in FinishDocument, so the original is read while the new one is being written.
 			_replacementWorksheetPart= _workbookPart.AddNewPart<WorksheetPart>();
             _replacementPartId      = _workbookPart.GetIdOfPart(_replacementWorksheetPart);
+            // The original relationships are shared with the replacement part under the same ids,
+            // so copied elements that refer to them stay valid. When a new table is created, it
+            // takes the place of the original tables.
+            foreach(var idPart in _originalWorksheetPart.Parts)
+            {
+                if(createTable && idPart.OpenXmlPart is TableDefinitionPart)
+                {
+                    continue;
+                }
+                _replacementWorksheetPart.AddPart(idPart.OpenXmlPart, idPart.RelationshipId);
+            }
+            foreach(var rel in _originalWorksheetPart.HyperlinkRelationships)
+            {
+                _replacementWorksheetPart.AddHyperlinkRelationship(rel.Uri, rel.IsExternal, rel.Id);
+            }
+            foreach(var rel in _originalWorksheetPart.ExternalRelationships)
+            {
+                _replacementWorksheetPart.AddExternalRelationship(rel.RelationshipType, rel.Uri, rel.Id);
+            }
             _newTablePartId         = string.Empty;
 
             if(createTable)
@@ -648,7 +672,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
                         if(_reader.IsStartElement)
                         {
                             Row r = (Row)_reader.LoadCurrentElement();
-                            _numDataRows++;
+                            // The last existing row number is kept, so new rows follow it even
+                            // when the existing rows have gaps.
+                            _numDataRows = r.RowIndex != null ? Math.Max(_numDataRows, (int)r.RowIndex.Value) : _numDataRows + 1;
                             _writer.WriteElement(r);
                         }
                     }
@@ -657,6 +683,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
 
             // The header row takes the next row number, so in Append mode it is written below the
             // existing rows, not at the top.
+            _tableStartRow = RowNumberWithOffset(_numDataRows + 1);
             if(_columnsInFirstRow)
             {
                 _row.RowIndex = (uint)RowNumberWithOffset(_numDataRows+1);
@@ -835,11 +862,12 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
 
             if(_createTable)
             {
-                // The range starts at the configured start cell and ends at the last written row.
-                // For example, a start of column 2, row 3, with 4 columns and 10 data rows plus
-                // the header gives "B3:D13" when the row offset is 2.
+                // The range runs from the first written row and column to the last. For example,
+                // a start of column 2, row 3, with 4 columns and 10 data rows plus the header
+                // gives "B3:E13" when the row offset is 2.
                 string rangeValues = string.Format("{0}{1}:{2}{3}",
-                    GetExcelColumnName(_startColumn), _startRow, GetExcelColumnName(_columns.Count()), RowNumberWithOffset(_numDataRows));
+                    GetExcelColumnName(ColumnNumberWithOffset(_columns.Min(c => c.ColumnIndex))), _tableStartRow,
+                    GetExcelColumnName(ColumnNumberWithOffset(_columns.Max(c => c.ColumnIndex))), RowNumberWithOffset(_numDataRows));
 
                 CreateExcelTable(_tableDefinitionPart, _excelTableName, rangeValues, _columns, _addAutoFilters);
             }
@@ -892,6 +920,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
         {
             if(!_createTable)
             {
+                WriteElement(_sheet.TableParts);
                 return;
             }
 
@@ -1031,8 +1060,11 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
             _row.Spans = new ListValue<StringValue>()
                 { InnerText = string.Format(CultureInfo.InvariantCulture, "{0}:{1}", startSpan, bufferColumnCount) };
 
+            var values = columns.Select(col => GetValueFromBuffer(buffer, col.BufferIndex)).ToList();
+
             writer.WriteStartElement(_row);
 
+            int valueIndex = 0;
             foreach(ExcelColumnInfo col in columns)
             {
                 uint? index = null;
@@ -1041,7 +1073,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
                     index = filterMappings[col.ColumnIndex];
                 }
 
-                WriteCell(writer, GetValueFromBuffer(buffer, col.BufferIndex), ColumnNumberWithOffset(col.ColumnIndex), zeroRow, index);
+                WriteCell(writer, values[valueIndex++], ColumnNumberWithOffset(col.ColumnIndex), zeroRow, index);
             }
 
             writer.WriteEndElement();
