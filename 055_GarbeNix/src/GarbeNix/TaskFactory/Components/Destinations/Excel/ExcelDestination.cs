@@ -453,9 +453,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
         /// </summary>
         protected override void ProcessBuffer(int inputId, Microsoft.SqlServer.Dts.Pipeline.PipelineBuffer buffer)
         {
-            // The final buffer carries no rows, so it is skipped; completion is handled in
+            // A final buffer that carries no rows is skipped; completion is handled in
             // FinalizeInput.
-            if (buffer.EndOfRowset)
+            if (buffer.EndOfRowset && buffer.RowCount == 0)
             {
                 return;
             }
