@@ -503,7 +503,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
                             // that appears twice is rewritten on the first match and the later
                             // match finds nothing left to replace. A column whose lineage ID is
                             // not in the input leaves its #token in place.
-                            lookup.LookupCriteria = lookup.LookupCriteria.Replace(match.Groups[0].Value, linkText);
+                            lookup.LookupCriteria = Regex.Replace(lookup.LookupCriteria, Regex.Escape(match.Groups[0].Value) + @"(?!\d)", m => linkText);
                         }
 
                     }
@@ -852,7 +852,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
         /// </summary>
         protected override void ProcessBuffer(int inputId, PipelineBuffer buffer)
         {
-            if (!buffer.EndOfRowset)
+            // A final buffer that still holds rows has them processed before the cleanup below.
+            if (!buffer.EndOfRowset || buffer.RowCount > 0)
             {
                 this.RunBeforeScript();
 
@@ -916,7 +917,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
                 _dataController.TruncateTempTable();
                 this.RunAfterScript();
             }
-            else
+
+            if (buffer.EndOfRowset)
             {
                 // At end of rowset, temp table cleanup happens only for controllers that implement
                 // IDoesCleanupTempTable. For all others nothing is done.
