@@ -151,10 +151,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.LookupUpdateBui
         internal string NormalizeBetweenClauses(string lookupCriteria)
         {
 
-            // The greedy groups span to the last comma and last closing parenthesis on the line.
-            // For example, between(#2020-01-01#, #2021-01-01#) becomes between '2020-01-01' and
-            // '2021-01-01'.
-            var regex = new Regex(@"between\((.*),\s?(.*)\)", RegexOptions.IgnoreCase);
+            // The lazy groups keep each between on a line as its own match. For example,
+            // between(#2020-01-01#, #2021-01-01#) becomes between '2020-01-01' and '2021-01-01'.
+            var regex = new Regex(@"between\((.*?),\s?(.*?)\)", RegexOptions.IgnoreCase);
 
             foreach(Match m in regex.Matches(lookupCriteria))
             {
@@ -209,9 +208,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.LookupUpdateBui
                 }
             }
 
-            // This step has to run after the qualified rewrite. Otherwise the bare "[col] op"
-            // pattern would also catch the already rewritten a.[col] references.
-            var regexForLeftColums = new Regex(@"\[([a-zA-Z0-9\-_\s\.\$]+)\]\s+(=|<>|LIKE|BETWEEN|NOT BETWEEN|<=|>=|<|>|IS NULL|IS NOT NULL)\s?",
+            // The bare "[col] op" pattern skips references that follow a dot, so the already
+            // rewritten a.[col] references are not caught again.
+            var regexForLeftColums = new Regex(@"(?<!\.)\[([a-zA-Z0-9\-_\s\.\$]+)\]\s+(=|<>|LIKE|BETWEEN|NOT BETWEEN|<=|>=|<|>|IS NULL|IS NOT NULL)\s?",
                 RegexOptions.IgnoreCase);
             matches = regexForLeftColums.Matches(lookupCriteria);
             var visitedMatches = new List<string>();
