@@ -320,7 +320,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.TempTableStatem
                     output = "money";
                     break;
                 case Wrapper.DataType.DT_DATE:
-                    output = "date";
+                    output = "datetime";
                     break;
                 case Wrapper.DataType.DT_DBDATE:
                     output = "date";
@@ -372,7 +372,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.TempTableStatem
                     output = "real";
                     break;
                 case Wrapper.DataType.DT_R8:
-                    output = "real";
+                    output = "float";
                     break;
                 case Wrapper.DataType.DT_WSTR:
                     output = "nvarchar(" + column.Length + ")";
