@@ -613,7 +613,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Marketo
             var input = ComponentMetaData.InputCollection.New();
             input.Name = "Marketo Destination Input";
             input.HasSideEffects = true;
-            input.ErrorRowDisposition = DTSRowDisposition.RD_NotUsed;
+            input.ErrorRowDisposition = DTSRowDisposition.RD_FailComponent;
             input.ExternalMetadataColumnCollection.IsUsed = true;
 
             //error output
@@ -915,6 +915,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Marketo
                                 }
                             }
                             break;
+                        case DTSRowDisposition.RD_NotUsed:
                         case DTSRowDisposition.RD_FailComponent:
                             // Reported row numbers are 1-based.
                             throw new Exception(string.Format(CultureInfo.InvariantCulture, "Row # {0} failed with error {1}", buffer.CurrentRow + 1, StatusReason));
