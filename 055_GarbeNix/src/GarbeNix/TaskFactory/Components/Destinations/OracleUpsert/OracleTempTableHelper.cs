@@ -72,13 +72,13 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
         {
             string text = string.Format("tmpups_{0}_{1}", new object[]
             {
-                GetTableWithoutSchema(tableName),
+                GetTableWithoutSchema(tableName).Length > 14 ? GetTableWithoutSchema(tableName).Substring(0, 14) : GetTableWithoutSchema(tableName),
                 _tableGuid.Replace("-", "")
             });
             // Oracle identifiers here are limited to 30 characters. For "SALES.ORDERS",
             // "tmpups_ORDERS_" is 14 characters, and adding the 32 hex characters gives 46, which
             // is cut to 30. That keeps only the first 16 hex characters. Longer table names keep
-            // fewer.
+            // fewer, but the table part is cut to 14 characters so at least 8 remain.
             if (text.Length > 30)
             {
                 text = text.Substring(0, 30);
@@ -108,7 +108,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             }
             else
             {
-                text2 = "delete b from {0} a inner join {1} b on {2}";
+                text2 = "delete from {1} b where exists (select 1 from {0} a where {2})";
             }
             foreach (ColumnMapping addMapping in columnMappings)
             {
@@ -515,7 +515,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                             }
                             else
                             {
-                                text2 = string.Format("nvl(a.{0}, '') <> nvl(b.{0}, '')", current.DestinationColumn);
+                                text2 = string.Format("a.{0} <> b.{0} or a.{0} is null and b.{0} is not null or a.{0} is not null and b.{0} is null", current.DestinationColumn);
                             }
                         }
                         else
@@ -618,6 +618,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             string cmdText = string.Empty;
             try
             {
+                cmdText = string.Format("truncate TABLE {0}", this._tempTableName);
+                Common.GetCommand(this.mConnectionManager, cmdText, mConn, 0).ExecuteNonQuery();
                 cmdText = string.Format("drop TABLE {0}", this._tempTableName);
                 this.DeleteTempTableStatement = cmdText;
                 DbCommand command = Common.GetCommand(this.mConnectionManager, cmdText, mConn, 0);
@@ -636,10 +638,10 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             string tableWithoutOwner = string.Empty;
             GetTableAndOwner(tableName, out tableWithoutOwner, out owner);
 
-            string statement = string.Format("select cc.owner, cc.constraint_name, cc.column_name, cc.position from all_constraints c join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) where c.constraint_type = 'U' and c.table_name = '{0}' and c.owner = '{1}'",
+            string statement = string.Format("select cc.owner, cc.constraint_name, cc.column_name, cc.position from all_constraints c join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) where c.constraint_type = 'U' and c.table_name = '{0}' and c.owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA'))",
             tableWithoutOwner.ToUpper().Replace("'", "''"), owner.ToUpper().Replace("'", "''"));
 
-            string statement2 = string.Format("select cc.owner, cc.constraint_name, cc.column_name, cc.position from all_constraints c join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) where c.constraint_type = 'P' and c.status = 'ENABLED' and c.table_name = '{0}' and c.owner = '{1}'",
+            string statement2 = string.Format("select cc.owner, cc.constraint_name, cc.column_name, cc.position from all_constraints c join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) where c.constraint_type = 'P' and c.status = 'ENABLED' and c.table_name = '{0}' and c.owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA'))",
             tableWithoutOwner.ToUpper().Replace("'", "''"), owner.ToUpper().Replace("'", "''"));
 
             // The primary-key query runs only when no unique constraint is found. Either one is
@@ -680,7 +682,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 string tableWithoutOwner = string.Empty;
                 GetTableAndOwner(tableName, out tableWithoutOwner, out owner);
 
-                string statement = string.Format("select cc.owner, cc.constraint_name, cc.column_name, cc.position from all_constraints c join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) where c.constraint_type = 'U' and c.table_name = '{0}' and c.owner = '{1}' order by cc.position",
+                string statement = string.Format("select cc.owner, cc.constraint_name, cc.column_name, cc.position from all_constraints c join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) where c.constraint_type = 'U' and c.table_name = '{0}' and c.owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA')) order by cc.constraint_name, cc.position",
                     tableWithoutOwner.ToUpper().Replace("'", "''"), owner.ToUpper().Replace("'", "''"));
 
                 OnFireInformation(0, string.Empty, string.Format("Query To Get Unique Constraints: {0}", statement));
@@ -689,7 +691,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
                 string lastConstraintName = string.Empty;
                 string cmdText = string.Empty;
-                // Rows arrive sorted by column position. A new statement begins whenever
+                // Rows arrive sorted by constraint name and column position. A new statement begins whenever
                 // constraint_name differs from the previous row's, and the statement still pending
                 // is executed first.
                 if (schemaTable.Rows.Count > 0)
@@ -705,12 +707,12 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                                 int num = Common.GetCommand(mConnectionManager, cmdText, mConn, 0).ExecuteNonQuery();
                             }
 
-                            // The copied name is the source constraint name plus the 32 hex GUID
-                            // characters, cut to 30 characters. For SYS_C001234, that is
-                            // "SYS_C001234_" plus the first 18 hex characters. The combined length
-                            // is always over 30, so the Substring call does not throw.
-                            string ConstraintName = string.Format("{0}_{1}"
-                                , c["constraint_name"].ToString(),
+                            // The copied name is "ix", a running number and the 32 hex GUID
+                            // characters, cut to 30 characters, so it never equals the source
+                            // constraint's index name. The combined length is always over 30, so
+                            // the Substring call does not throw.
+                            string ConstraintName = string.Format("ix{0}_{1}"
+                                , IndexRebuilds.Count,
                                 _tableGuid.ToString().Replace("-", "")).Substring(0, 30);
 
                             lastConstraintName = c["constraint_name"].ToString();
@@ -760,7 +762,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 string tableWithoutOwner = string.Empty;
                 GetTableAndOwner(tableName, out tableWithoutOwner, out owner);
 
-                string statement = string.Format("select cc.owner, cc.constraint_name, cc.column_name, cc.position from all_constraints c join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) where c.constraint_type = 'P' and c.status = 'ENABLED' and c.table_name = '{0}' and c.owner = '{1}' order by cc.position",
+                string statement = string.Format("select cc.owner, cc.constraint_name, cc.column_name, cc.position from all_constraints c join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) where c.constraint_type = 'P' and c.status = 'ENABLED' and c.table_name = '{0}' and c.owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA')) order by cc.position",
                     tableWithoutOwner.ToUpper().Replace("'", "''"), owner.ToUpper().Replace("'", "''"));
 
                 OnFireInformation(0, string.Empty, string.Format("Query To Get Primary Key Constraints: {0}", statement));
@@ -782,14 +784,13 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                                 int num = Common.GetCommand(mConnectionManager, cmdText, mConn, 0).ExecuteNonQuery();
                             }
 
-                            string ConstraintName = string.Format("{0}_{1}"
-                                , c["constraint_name"].ToString(),
-                                _tableGuid.ToString().Replace("-", "")).Substring(0, 30);
+                            string ConstraintName = string.Format("pk_{0}"
+                                , _tableGuid.ToString().Replace("-", "")).Substring(0, 30);
 
                             lastConstraintName = c["constraint_name"].ToString();
 
                             // The copy is added as a primary-key constraint on the temp table,
-                            // named the same way as the unique-index copies.
+                            // named "pk_" and the GUID characters, cut to 30 characters.
                             cmdText = string.Format("alter table {1} add constraint {0} primary key ("
                                 , ConstraintName, TempTableName);
                         }
@@ -860,7 +861,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             // The dictionary stores unquoted names in upper case, so the table and owner are
             // upper-cased before they are compared.
             DbCommand cmd = Common.GetCommand(mConnectionManager
-                                            , string.Format("select * from all_tab_columns where table_name = '{0}' and owner = '{1}'",
+                                            , string.Format("select * from all_tab_columns where table_name = '{0}' and owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA'))",
                                             tableWithoutOwner.ToUpper().Replace("'", "''"), owner.ToUpper().Replace("'", "''")), mConn, 0);
 
             cmd.CommandType = CommandType.Text;
@@ -1092,7 +1093,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 case "NVARCHAR2":
                     if (!Convert.IsDBNull(dr["DATA_LENGTH"]))
                     {
-                        return string.Format(text, dr["DATA_LENGTH"]);
+                        return string.Format(text, dr["CHAR_LENGTH"]);
                     }
                     break;
                 case "DECIMAL":
