@@ -22,7 +22,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
     /// </summary>
     [DtsPipelineComponent(DisplayName = "TF Oracle Upsert Destination",
                             ComponentType = ComponentType.DestinationAdapter,
-                            CurrentVersion = 3,
+                            CurrentVersion = 4,
                             IconResource = "GarbeNix.TaskFactory.Components.Resources.OracleDestination.ico",
                             UITypeName = "GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert.OracleUpsertUI, GarbeNix.TaskFactory.Components140.UI, Version=1.0.0.0, Culture=neutral, PublicKeyToken=47acf905d0337c39",
                             LocalizationType = typeof(OracleUpsertDestination))]
@@ -1670,8 +1670,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                                                                                     string.Empty,
                                                                                     true);
                 }
-                // The attribute's CurrentVersion is 3, so a package already at version 3 never
-                // reaches this block, because the outer check skips equal versions.
+                // The attribute's CurrentVersion is 4, so a package saved at version 3 before this
+                // property existed gets it here; one that already has it keeps it.
                 if (metadataVersion <= 3)
                 {
                     var rebuildIndexesProperty = this.CreateCustomProperty("Rebuild Temp Table Indexes",
