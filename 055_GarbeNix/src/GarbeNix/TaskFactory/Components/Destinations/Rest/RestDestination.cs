@@ -290,7 +290,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Rest
         public override void ReinitializeMetaData()
         {
             ComponentMetaData.CustomPropertyCollection["End Point"].Value = FixDataFlowValueReferences(EndPoint);
-            ComponentMetaData.CustomPropertyCollection["Post Body"].Value = FixDataFlowValueReferences(this.PostBody);
+            ComponentMetaData.CustomPropertyCollection["Post Body"].Value = FixDataFlowValueReferences(GetCustomPropertyValueInCollection(
+                ComponentMetaData.CustomPropertyCollection, "Post Body", string.Empty));
             ComponentMetaData.CustomPropertyCollection["Headers"].Value = FixDataFlowValueReferences(Headers);
             base.ReinitializeMetaData();
         }
@@ -358,9 +359,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Rest
 
                     if (virtInputColumn != null)
                     {
-                        // The virtual column was found by name, but SetUsageType is still passed
-                        // the lineage ID taken from the reference text.
-                        inputColumn = SetUsageType(ComponentMetaData.InputCollection[0].ID, virtInput, id,
+                        // The virtual column was found by name, so SetUsageType is passed that
+                        // column's lineage ID.
+                        inputColumn = SetUsageType(ComponentMetaData.InputCollection[0].ID, virtInput, virtInputColumn.LineageID,
                             DTSUsageType.UT_READONLY);
                     }
 
@@ -376,29 +377,19 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Rest
 
                 if (inputColumn != null)
                 {
-                    // When the ID resolves but the column was renamed, the stored name is
-                    // rewritten. For example, {{#42|OldName}} becomes {{#42|NewName}}, and the ID
-                    // is kept.
-                    if (inputColumn.LineageID == id)
-                    {
-                        if (string.Compare(inputColumn.Name, columnName, StringComparison.OrdinalIgnoreCase) != 0)
-                        {
-                            // match.Value is used as a regex pattern, so '$' and '|' are escaped
-                            // before it is passed in. Without this, '|' would split the pattern
-                            // into alternatives and '$' would act as an end anchor. Other
-                            // metacharacters the name may contain, such as '.', '[' and ']', are
-                            // left unescaped.
-                            returnValue = Regex.Replace(returnValue, match.Value.Replace("$", @"\$").Replace("|", @"\|"),
-                                string.Format(CultureInfo.InvariantCulture, "{{{{#{0}|{1}}}}}", id, inputColumn.Name));
-                            continue;
-                        }
-                    }
+                    // When the column was renamed, or found by name under a new lineage ID, the
+                    // reference is rewritten with the column's current ID and name. For example,
+                    // {{#42|OldName}} becomes {{#42|NewName}}. match.Value is replaced as literal
+                    // text, so characters the name may contain, such as '$', '|', '.', '[' and
+                    // ']', need no escaping.
+                    returnValue = returnValue.Replace(match.Value,
+                        string.Format(CultureInfo.InvariantCulture, "{{{{#{0}|{1}}}}}", inputColumn.LineageID, inputColumn.Name));
+                    continue;
                 }
 
-                // A reference is marked COULD_NOT_FIND_COLUMN_ in two cases: nothing resolves, or
-                // the column was found only by name under a different lineage ID. Validate then
-                // reports it as missing on the next pass, because that name no longer exists.
-                returnValue = Regex.Replace(returnValue, match.Value.Replace("$", @"\$").Replace("|", @"\|"),
+                // A reference that does not resolve is marked COULD_NOT_FIND_COLUMN_. Validate
+                // then reports it as missing on the next pass, because that name no longer exists.
+                returnValue = returnValue.Replace(match.Value,
                     string.Format(CultureInfo.InvariantCulture, "{{{{#{0}|COULD_NOT_FIND_COLUMN_{1}}}}}", id, columnName));
             }
 
