@@ -271,11 +271,11 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Rest
 
                 var value = GetValueFromBuffer(bufferWrapper, bufferIndex) ?? string.Empty;
                 var retVal = encode ? HttpUtility.UrlEncode(value.ToString()) : value.ToString();
-                // The matched text is used as a regex pattern, so '$' and '|' are escaped. Other
-                // metacharacters allowed in the label, such as '.', '[' and ']', are not escaped.
-                // The column value is used as the replacement, so a '$' in the data is read as a
-                // substitution token.
-                input = Regex.Replace(input, m.Value.Replace("$", @"\$").Replace("|", @"\|"), retVal);
+                // The matched text is replaced as literal text, so characters allowed in the
+                // label, such as '$', '|', '.', '[' and ']', need no escaping.
+                // The column value is used as the replacement as it is, so a '$' in the data is
+                // kept as written.
+                input = input.Replace(m.Value, retVal);
             }
 
             return input;
