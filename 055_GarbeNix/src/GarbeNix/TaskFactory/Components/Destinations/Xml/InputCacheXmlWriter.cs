@@ -477,18 +477,15 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
                     return;
                 }
             }
-            // Outside a group, a recorded parent is closed here. All entries are then marked
-            // closed so CloseWrittenStructure does not close them again.
+            // Outside a group, a recorded parent is closed here. Its entry is then marked
+            // closed so CloseWrittenStructure does not close it again.
             if (elementHasNoChildrenWithAttributesCauseRequired &&
                 !XSubTreeContainsStructure(xElement))
             {
                 if (_writtenStructure.ContainsKey(xElement))
                 {
                     output.WriteEndElement();
-                    foreach (KeyValuePair<XElement, bool> t in _writtenStructure.ToList())
-                    {
-                        _writtenStructure[t.Key] = false;
-                    }
+                    _writtenStructure[xElement] = false;
                 }
             }
         }
