@@ -186,13 +186,14 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
             var variables = new Dictionary<string, object>();
 
             // This matches tokens such as "@@User::Count,Int32". Group 1 captures "User::Count",
-            // and the optional ",Type" suffix is not used here. Each name may occur only once,
-            // because Dictionary.Add throws on a repeat.
+            // and the optional ",Type" suffix is not used here. A name that occurs more than once
+            // is read only once.
             var regex = new Regex(@"@@([\$a-zA-Z0-9_]+::[a-zA-Z0-9_]+)(,([a-zA-Z]+))?");
 
             foreach (Match match in regex.Matches(xsd))
             {
                 var variableName = match.Groups[1].Value;
+                if (variables.ContainsKey(variableName)) continue;
                 var variable = GetVariable(variableName);
                 variables.Add(variableName, variable.Value);
             }
@@ -426,7 +427,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
                 {
                     var element = enumerator.Current;
 
-                    var mappingName = element.Value;
+                    var mappingName = string.Concat(element.Nodes().OfType<XText>().Select(t => t.Value));
 
                     if (!string.IsNullOrEmpty(mappingName))
                     {
