@@ -227,7 +227,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
                 XmlDocument doc = new XmlDocument();
                 doc.XmlResolver = null;
 
-                if (this.GetChanges == true)
+                if (this.GetChanges == true && this.QueryType == DynamicsQueryType.Entity)
                 {
                     xml = this.crmConnection.ExecuteChangeTrackingRequest(this.TargetEntity, this.changesAttributes, currentPage, this.BatchSize, GetChangesToken());
                 }
@@ -278,15 +278,14 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
                                         {
                                             foreach (XmlAttribute attr in field.Attributes)
                                             {
-                                                // The map lookup is only a gate, because the value
-                                                // is still written to the field's own column at
-                                                // outputIndex, not to the column named by
-                                                // lookupName.
+                                                // Each attribute value is written to the column
+                                                // named by lookupName.
                                                 string lookupName = DynamicsConnection.FixAttributeName(field.Name + attr.Name);
-                                                if (map.ContainsKey(lookupName))
+                                                int lookupIndex;
+                                                if (map.TryGetValue(lookupName, out lookupIndex))
                                                     if (!string.IsNullOrEmpty(attr.Value))
                                                     {
-                                                        AssignValue(output, outputIndex, column, attr.Value);
+                                                        AssignValue(output, lookupIndex, outputColumns[lookupIndex], attr.Value);
                                                     }
                                             }
                                         }
@@ -297,6 +296,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
                                         ErrorSupport.FireErrorWithArgs(UnexpectedException, out cancel, string.Format(CultureInfo.InvariantCulture,
                                             "Failed to process row. Last column was '{0}'. Exception was '{1}'.",
                                             column.Name, ex.Message));
+                                        if (column.ErrorRowDisposition == DTSRowDisposition.RD_FailComponent)
+                                            throw;
                                     }
                                 }
                             }
@@ -308,7 +309,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
                         else
                         {
                             currentPage++;
-                            if (this.GetChanges == true)
+                            if (this.GetChanges == true && this.QueryType == DynamicsQueryType.Entity)
                             {
                                 // The token and cookie come back unescaped from the response, so
                                 // they are XML-escaped before being embedded in the next request
@@ -339,7 +340,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
 
                     // After the last page, the final data-token is written back so the next run
                     // only reads changes made after this one.
-                    if (this.GetChanges == true)
+                    if (this.GetChanges == true && this.QueryType == DynamicsQueryType.Entity)
                     {
                         string changesToken = SecurityElement.Escape(doc.DocumentElement.Attributes["data-token"].Value);
                         if (!string.IsNullOrEmpty(ChangesTokenVariable))
@@ -606,7 +607,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
                 return source;
 
             var reg = new Regex(@"@(([\$a-zA-Z0-9_]+::)?[a-zA-Z0-9_]+)");
-            foreach (Match match in reg.Matches(source))
+            foreach (Match match in reg.Matches(source).Cast<Match>().Reverse())
             {
                 string varName = match.Groups[1].Value;
 
@@ -615,9 +616,9 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
                 {
                     replacedValue = (isChangesToken ? Convert.ToDateTime(replacedValue, CultureInfo.CurrentCulture).ToUniversalTime().ToString("yyyy-MM-ddTHH:mm:ssZ") : Convert.ToDateTime(replacedValue, CultureInfo.CurrentCulture).ToString("yyyy-MM-ddTHH:mm:ssZ"));
                 }
-                // The match is used as a regex pattern, so a '$' in a namespace is escaped first;
-                // every occurrence of the same reference is replaced at once.
-                source = Regex.Replace(source, match.Value.Replace("$", @"\$"), replacedValue);
+                // Each reference is replaced at its own position, last first, so the positions of
+                // earlier matches stay valid.
+                source = source.Remove(match.Index, match.Length).Insert(match.Index, replacedValue);
             }
 
             return source;
@@ -671,7 +672,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
             if (FetchMode == FetchModeEnum.Query)
             {
                 string evaluatedQuery = this.ReplaceVariableReferences(QueryXml, true);
-                fetch.Append(evaluatedQuery);
+                fetch.Append(evaluatedQuery.Replace("{", "{{").Replace("}", "}}"));
             }
 
             return string.Format(CultureInfo.InvariantCulture, FETCH_BASE, this.BatchSize, "{0}", "{1}", this.TargetEntity, fetch);
@@ -720,9 +721,9 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
                     break;
 
                 case RuntimeWrapper.DataType.DT_BOOL:
-                    // A "1" is stored as the integer 1; any other value is true only when it reads
+                    // A "1" is stored as true; any other value is true only when it reads
                     // "true", ignoring case.
-                    output[outputIndex] = currentValue.Equals("1") ? (object)1 : (object)currentValue.ToLower(CultureInfo.CurrentCulture).Equals("true");
+                    output[outputIndex] = currentValue.Equals("1") || currentValue.ToLower(CultureInfo.CurrentCulture).Equals("true");
                     break;
 
                 case RuntimeWrapper.DataType.DT_DECIMAL:
