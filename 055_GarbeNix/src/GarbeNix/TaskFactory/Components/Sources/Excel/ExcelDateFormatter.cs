@@ -107,6 +107,10 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
 
                     format = sb.ToString();
                 }
+                else if ((match.Value == "h" || match.Value == "hh") && !format.Contains("tt"))
+                {
+                    format = format.Remove(match.Index, match.Length).Insert(match.Index, match.Value.ToUpper());
+                }
 
                 count++;
             }
@@ -155,11 +159,11 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
                 case 19:
                     return "h:mm:ss tt";
                 case 20:
-                    return "h:mm";
+                    return "H:mm";
                 case 21:
-                    return "h:mm:ss";
+                    return "H:mm:ss";
                 case 22:
-                    return "M/d/yyyy h:mm";
+                    return "M/d/yyyy H:mm";
             }
 
             return "";
