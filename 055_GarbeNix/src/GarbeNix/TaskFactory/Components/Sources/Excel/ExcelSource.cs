@@ -428,7 +428,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
 
             IDTSOutputColumn100 errorColumn = ComponentMetaData.OutputCollection[1].OutputColumnCollection.New();
             errorColumn.Name = "ErrorDescription";
-            // Error messages longer than 1024 characters do not fit this column.
+            // Error messages longer than 1024 characters are cut to fit this column.
             errorColumn.SetDataTypeProperties(DataType.DT_WSTR, 1024, 0, 0, 0);
         }
 
@@ -686,7 +686,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
 
                             // _errorColumnIndex is found in SetupForExecute. If that lookup
                             // failed, it is still -1 here.
-                            errorBuffer[_errorColumnIndex] = errorMessage;
+                            errorBuffer[_errorColumnIndex] = errorMessage.Length > 1024 ? errorMessage.Substring(0, 1024) : errorMessage;
                             // The error code is the fixed ErrorOutputErrorCode. The column ID
                             // tells downstream which column caused the redirect.
                             errorBuffer.SetErrorInfo(
@@ -746,11 +746,13 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
             {
                 case DataType.DT_BYTES:
                 case DataType.DT_IMAGE:
-                // Blob types are all stored as UTF-16 bytes of the invariant text. For example,
+                // These blob types are stored as UTF-16 bytes of the invariant text. For example,
                 // "AB" becomes 4 bytes.
                 case DataType.DT_NTEXT:     // Be forgiving if it seems to be unicode
-                case DataType.DT_TEXT:
                     buffer.AddBlobData(bufferIndex, Encoding.Unicode.GetBytes(Convert.ToString(value, CultureInfo.InvariantCulture)));
+                    break;
+                case DataType.DT_TEXT:
+                    buffer.AddBlobData(bufferIndex, Encoding.GetEncoding(GetCodePage(bufferIndex)).GetBytes(Convert.ToString(value, CultureInfo.InvariantCulture)));
                     break;
                 case DataType.DT_BOOL:
                     // Numeric, date and boolean conversions use the locale from LocaleID. The same
@@ -829,6 +831,20 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
                     buffer[bufferIndex] = value;
                     break;
             }
+        }
+
+        private int GetCodePage(int bufferIndex)
+        {
+            IDTSOutput100 output = ComponentMetaData.OutputCollection[0];
+            foreach (IDTSOutputColumn100 col in output.OutputColumnCollection)
+            {
+                if (BufferManager.FindColumnByLineageID(output.Buffer, col.LineageID) == bufferIndex)
+                {
+                    return col.CodePage;
+                }
+            }
+
+            return 0;
         }
 
         protected override void FinalizeInput(int inputId)
