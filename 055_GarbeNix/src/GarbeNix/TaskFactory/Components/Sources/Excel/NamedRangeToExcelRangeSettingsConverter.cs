@@ -52,7 +52,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
             var sum = 0;
             for (var i = 0; i < columnName.Length; i++)
             {
-                sum = (columnName[i] - 64) + (26 * sum);
+                sum = (char.ToUpperInvariant(columnName[i]) - 64) + (26 * sum);
             }
 
             return sum;
