@@ -4,6 +4,7 @@ using System.Linq;
 using System.Text;
 using Microsoft.SqlServer.Dts.Pipeline;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
+using GarbeNix.TaskFactory.FileGateway;
 using GarbeNix.TaskFactory.FileGateway.OutputReceivers;
 
 namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
@@ -23,6 +24,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
         private readonly int _errorOutputId;
 
         private readonly DTSRowDisposition _errorDisposition;
+        private readonly DTSRowDisposition _invalidDisposition;
 
         private readonly IEnumerable<ColumnInfo> _columns;
 
@@ -30,7 +32,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
         /// Only buffer and columns are checked for null. The indexes and disposition are kept
         /// exactly as passed.
         /// </summary>
-        public BufferOutputReceiver(IPipelineBufferWrapper buffer, IPipelineBufferWrapper errorBuffer, IPipelineBufferWrapper invalidBuffer, int errorDescriptionBufferIndex, int errorOutputId, DTSRowDisposition errorDisposition, IEnumerable<ColumnInfo> columns)
+        public BufferOutputReceiver(IPipelineBufferWrapper buffer, IPipelineBufferWrapper errorBuffer, IPipelineBufferWrapper invalidBuffer, int errorDescriptionBufferIndex, int errorOutputId, DTSRowDisposition errorDisposition, DTSRowDisposition invalidDisposition, IEnumerable<ColumnInfo> columns)
         {
             if (buffer == null)
                 throw new ArgumentNullException("buffer");
@@ -46,6 +48,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
             _errorOutputId = errorOutputId;
 
             _errorDisposition = errorDisposition;
+            _invalidDisposition = invalidDisposition;
 
             _columns = columns;
         }
@@ -66,7 +69,11 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
         /// <param name="row">The rows</param>
         public void ReceiveInvalidRow(ICollection<KeyValuePair<string, object>> row)
         {
-            // Invalid rows are dropped when no invalid output was supplied.
+            // A fail disposition stops the component. Otherwise invalid rows are dropped when no
+            // invalid output was supplied.
+            if (_invalidDisposition == DTSRowDisposition.RD_FailComponent)
+                throw new RowValidationFailedException(row);
+
             if (_invalidBuffer != null)
                 WriteDataToBuffer(_invalidBuffer, row);
         }
@@ -164,8 +171,9 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
         {
             if (string.IsNullOrEmpty(value))
             {
-                if (dtsDataType != Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_WSTR ||
-                    dtsDataType != Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_STR)
+                if (value == null ||
+                    (dtsDataType != Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_WSTR &&
+                    dtsDataType != Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_STR))
                 {
                     buffer.SetNull(bufferIndex);
                     return;
