@@ -169,8 +169,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
             ComponentMetaData.OutputCollection.New();
             ComponentMetaData.OutputCollection[0].Name = "File Gateway Source Valid Output";
             ComponentMetaData.OutputCollection[0].ExternalMetadataColumnCollection.IsUsed = true;
-            // Row failures on this output are not handled through this setting. Routing is done by
-            // the receiver in PrimeOutput.
+            // Row failures on this output are routed by the receiver in PrimeOutput, which is given
+            // this setting.
             ComponentMetaData.OutputCollection[0].ErrorRowDisposition = DTSRowDisposition.RD_IgnoreFailure;
 
 
@@ -246,9 +246,9 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
 
         /// <summary>
         /// Every new column is added in pairs: one external metadata column and one matching output
-        /// column, both DT_WSTR of length 50. The output column's "Index" property is the new
-        /// external column's zero-based position, counted after it was added. For example, adding
-        /// to a collection that already has 3 columns gives Index 3.
+        /// column, both DT_WSTR of length 50. The external column's "Index" property is its
+        /// zero-based position, counted after it was added. For example, adding to a collection
+        /// that already has 3 columns gives Index 3.
         /// </summary>
         public override IDTSExternalMetadataColumn100 InsertExternalMetadataColumnAt(int iID, int iExternalMetadataColumnIndex, string strName, string strDescription)
         {
@@ -261,9 +261,10 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
 
             IDTSOutputColumn100 column = ComponentMetaData.OutputCollection.GetObjectByID(iID).OutputColumnCollection.New();
             column.Name = "NewColumn";
+            column.ExternalMetadataColumnID = externalMetadataColumn.ID;
             column.SetDataTypeProperties(Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_WSTR, 50, 0, 0, 0);
 
-            var prop = column.CustomPropertyCollection.New();
+            var prop = externalMetadataColumn.CustomPropertyCollection.New();
             prop.Name = "Index";
             prop.Value = ComponentMetaData.OutputCollection.GetObjectByID(iID).ExternalMetadataColumnCollection.Count - 1;
 
@@ -479,8 +480,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
 
             // The error and invalid buffers stay null when their outputs are not attached. The
             // description index stays -1 when there is no error buffer. The receiver also gets the
-            // valid output's ErrorRowDisposition and the error output's ID, so it can decide how
-            // to route rows.
+            // valid output's ErrorRowDisposition, the Invalid Row Disposition setting and the error
+            // output's ID, so it can decide how to route rows.
             BufferOutputReceiver outputReceiver = new BufferOutputReceiver(
                     new PipelineBufferWrapper(primaryBuffer),
                     errorBuffer,
@@ -488,6 +489,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
                     DescriptionColumnIndex,
                     ComponentMetaData.OutputCollection[2].ID,
                     ComponentMetaData.OutputCollection[0].ErrorRowDisposition,
+                    InvalidRowDisposition,
                     _columnMapping
                     );
 
