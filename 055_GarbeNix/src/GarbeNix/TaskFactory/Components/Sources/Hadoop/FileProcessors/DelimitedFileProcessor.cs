@@ -58,8 +58,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
 
                 try
                 {
-                    // A MalformedDelimitedException ends the whole loop silently. Rows before the
-                    // bad record are kept, and the rest of the file is skipped.
+                    // A MalformedDelimitedException ends the whole loop and is passed to the
+                    // caller. Rows before the bad record are kept.
                     while (reader.ReadNextRecord())
                     {
                         ProcessRow(reader, buffer, fieldCount);
@@ -68,6 +68,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
                 }
                 catch (MalformedDelimitedException)
                 {
+                    throw;
                 }
             }
         }
@@ -77,8 +78,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
             try
             {
                 // The row is added before any field is filled. If a conversion throws partway
-                // through, the row stays in the buffer with the remaining fields unset, and the
-                // error is swallowed.
+                // through, the error is passed to the caller.
                 buffer.AddRow();
 
                 for (var i = 0; i < fieldCount; i++)
@@ -88,6 +88,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
             }
             catch (Exception)
             {
+                throw;
             }
         }
 
@@ -102,12 +103,12 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
 
                     try
                     {
-                        // Text too long for the column is dropped and the field is left unset,
-                        // instead of being truncated or failing the row.
+                        // Text too long for the column fails the row instead of being dropped.
                         buffer[bufferIndex] = data;
                     }
                     catch (DoesNotFitBufferException)
                     {
+                        throw;
                     }
 
                     return;
@@ -120,10 +121,26 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
 
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_R8:
                     buffer[bufferIndex] = (Convert.ToDouble(data, _culture)); return;
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_R4:
+                    buffer[bufferIndex] = (Convert.ToSingle(data, _culture)); return;
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_I1:
+                    buffer[bufferIndex] = (Convert.ToSByte(data, _culture)); return;
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_I2:
+                    buffer[bufferIndex] = (Convert.ToInt16(data, _culture)); return;
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_I8:
+                    buffer[bufferIndex] = (Convert.ToInt64(data, _culture)); return;
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_UI1:
+                    buffer[bufferIndex] = (Convert.ToByte(data, _culture)); return;
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_UI2:
+                    buffer[bufferIndex] = (Convert.ToUInt16(data, _culture)); return;
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_UI4:
+                    buffer[bufferIndex] = (Convert.ToUInt32(data, _culture)); return;
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_UI8:
+                    buffer[bufferIndex] = (Convert.ToUInt64(data, _culture)); return;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_BOOL:
-                    // "1" stores the boxed int 1, while anything else stores a bool, true only for
+                    // "1" stores true, while anything else stores a bool, true only for
                     // "true" in any case. Values such as "yes" become false.
-                    buffer[bufferIndex] = data.Equals("1") ? (object)1 : data.ToLower().Equals("true"); return;
+                    buffer[bufferIndex] = data.Equals("1") || data.ToLower().Equals("true"); return;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_DECIMAL:
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_NUMERIC:
                     // NumberStyles.Any accepts currency symbols, thousands separators and
@@ -147,6 +164,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
                         }
                         catch (DoesNotFitBufferException)
                         {
+                            throw;
                         }
                         return;
             }
