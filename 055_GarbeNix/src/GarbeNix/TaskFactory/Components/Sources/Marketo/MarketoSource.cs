@@ -196,9 +196,9 @@ namespace GarbeNix.TaskFactory.Components.Sources.Marketo
 
             if (!string.IsNullOrEmpty(pagingTokenVariable))
             {
-                // Convert.ToDateTime throws when the variable does not hold a date; the Z is
-                // literal text, so the local value is not converted to UTC.
-                _pagingToken   = Convert.ToDateTime(GetVariableValue(pagingTokenVariable)).ToString("yyyy-MM-ddTHH:mm:ssZ");
+                // Convert.ToDateTime throws when the variable does not hold a date; the value is
+                // converted to UTC so that the literal Z suffix is accurate.
+                _pagingToken   = Convert.ToDateTime(GetVariableValue(pagingTokenVariable)).ToUniversalTime().ToString("yyyy-MM-ddTHH:mm:ssZ");
                 _tokenEndPoint = MetadataHelpers.GetCustomPropertyValueInCollection(ComponentMetaData.CustomPropertyCollection,
                                                                                       "Paging Token Endpoint", string.Empty);
             }
