@@ -979,8 +979,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
         private void DeserializeAndSetCustomHeaders(string serializedHeaders)
         {
             // This matches variable references of the form Namespace::Name, with an optional
-            // ",word" suffix. Matching header values are replaced by that variable's value; any
-            // other value is sent literally.
+            // ",word" suffix. Each matching reference within a header value is replaced by that
+            // variable's value; any other text is sent literally.
             var regex = new Regex("([\\$a-zA-Z0-9_]+::[a-zA-Z0-9_]+)(,([a-zA-Z]+))?");
             this._headers = ListToXmlSerializer.DeserializeListObject<Header>(serializedHeaders);
             var headers = new List<Header>();
@@ -989,12 +989,13 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 string headerValue;
                 try
                 {
-                    headerValue = regex.IsMatch(tempHeader.Value) ? this.GetVariableValue(tempHeader.Value).ToString() : tempHeader.Value;
+                    headerValue = regex.Replace(tempHeader.Value, m => this.GetVariableValue(m.Value).ToString());
                 }
                 catch (Exception ex)
                 {
-                    this.ErrorSupport.FireWarningWithArgs(GeneralError, ex.Message);
-                    continue;
+                    bool cancel;
+                    this.ErrorSupport.FireErrorWithArgs(GeneralError, out cancel, ex.Message);
+                    throw new PipelineComponentHResultException(GeneralError);
                 }
 
                 headers.Add(new Header(tempHeader.Name, headerValue));
