@@ -503,7 +503,6 @@ namespace GarbeNix.TaskFactory.Components.Sources.Twitter
                         // On rate limit, rows from earlier pages are kept and the loop ends with a
                         // warning, not an error, so the rows read so far still reach the end of
                         // the rowset.
-                        buffer.RemoveRow();
 
                         ComponentMetaData.FireWarning(0, ComponentMetaData.Name, "Twitter returned an error of 'Too Many Requests' which means the rate limit for the API used was reached. The Number Of Seconds Between Round Trips should be increased to prevent this from occurring.", string.Empty, 0);
                     
