@@ -110,33 +110,33 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Hash
             {
                 { DataType.DT_BOOL, (boundBuffer, bufferColumnIndex)=> { return boundBuffer.GetBoolean(bufferColumnIndex).ToString(); } },
                 { DataType.DT_BYTES, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetBytes(bufferColumnIndex); } },
-                { DataType.DT_CY, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDecimal(bufferColumnIndex).ToString(); } },
-                { DataType.DT_DBTIMESTAMPOFFSET, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDateTimeOffset(bufferColumnIndex).ToString(CompleateISO8601DateWTimeZone); } },
-                { DataType.DT_DBDATE, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDate(bufferColumnIndex).ToString(CompleateISO8601Date); } },
-                { DataType.DT_DBTIMESTAMP2, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDateTime(bufferColumnIndex).ToString(CompleateISO8601Date); } },
+                { DataType.DT_CY, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDecimal(bufferColumnIndex).ToString(CultureInfo.InvariantCulture); } },
+                { DataType.DT_DBTIMESTAMPOFFSET, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDateTimeOffset(bufferColumnIndex).ToString(CompleateISO8601DateWTimeZone, CultureInfo.InvariantCulture); } },
+                { DataType.DT_DBDATE, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDate(bufferColumnIndex).ToString(CompleateISO8601Date, CultureInfo.InvariantCulture); } },
+                { DataType.DT_DBTIMESTAMP2, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDateTime(bufferColumnIndex).ToString(CompleateISO8601Date, CultureInfo.InvariantCulture); } },
                 { DataType.DT_DBTIME, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetTime(bufferColumnIndex).ToString(); } },
                 { DataType.DT_DBTIME2, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetTime(bufferColumnIndex).ToString(); } },
-                { DataType.DT_DATE, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDateTime(bufferColumnIndex).ToString(CompleateISO8601Date); } },
-                { DataType.DT_DBTIMESTAMP, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDateTime(bufferColumnIndex).ToString(CompleateISO8601Date); } },
-                { DataType.DT_DECIMAL, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDecimal(bufferColumnIndex).ToString(); } },
-                { DataType.DT_FILETIME, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDateTime(bufferColumnIndex).ToString(CompleateISO8601Date); } },
+                { DataType.DT_DATE, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDateTime(bufferColumnIndex).ToString(CompleateISO8601Date, CultureInfo.InvariantCulture); } },
+                { DataType.DT_DBTIMESTAMP, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDateTime(bufferColumnIndex).ToString(CompleateISO8601Date, CultureInfo.InvariantCulture); } },
+                { DataType.DT_DECIMAL, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDecimal(bufferColumnIndex).ToString(CultureInfo.InvariantCulture); } },
+                { DataType.DT_FILETIME, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDateTime(bufferColumnIndex).ToString(CompleateISO8601Date, CultureInfo.InvariantCulture); } },
                 { DataType.DT_GUID, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetGuid(bufferColumnIndex).ToString(); } },
-                { DataType.DT_I1, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetSByte(bufferColumnIndex).ToString(); } },
-                { DataType.DT_I2, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetInt16(bufferColumnIndex).ToString(); } },
-                { DataType.DT_I4, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetInt32(bufferColumnIndex).ToString(); } },
-                { DataType.DT_I8, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetInt64(bufferColumnIndex).ToString(); } },
+                { DataType.DT_I1, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetSByte(bufferColumnIndex).ToString(CultureInfo.InvariantCulture); } },
+                { DataType.DT_I2, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetInt16(bufferColumnIndex).ToString(CultureInfo.InvariantCulture); } },
+                { DataType.DT_I4, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetInt32(bufferColumnIndex).ToString(CultureInfo.InvariantCulture); } },
+                { DataType.DT_I8, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetInt64(bufferColumnIndex).ToString(CultureInfo.InvariantCulture); } },
                 { DataType.DT_IMAGE, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetBlobData(bufferColumnIndex, 0, (int)boundBuffer.GetBlobLength(bufferColumnIndex)); } },
-                { DataType.DT_NUMERIC, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDecimal(bufferColumnIndex).ToString(); } },
+                { DataType.DT_NUMERIC, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDecimal(bufferColumnIndex).ToString(CultureInfo.InvariantCulture); } },
                 { DataType.DT_NTEXT, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetString(bufferColumnIndex).ToString(); } },
                 { DataType.DT_TEXT, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetString(bufferColumnIndex).ToString(); } },
                 { DataType.DT_STR, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetString(bufferColumnIndex).ToString(); } },
                 { DataType.DT_WSTR, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetString(bufferColumnIndex).ToString(); } },
-                { DataType.DT_R4, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetSingle(bufferColumnIndex).ToString(); } },
-                { DataType.DT_R8, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDouble(bufferColumnIndex).ToString(); } },
-                { DataType.DT_UI1, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetByte(bufferColumnIndex).ToString(); } },
-                { DataType.DT_UI2, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetUInt16(bufferColumnIndex).ToString(); } },
-                { DataType.DT_UI4, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetUInt32(bufferColumnIndex).ToString(); } },
-                { DataType.DT_UI8, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetUInt64(bufferColumnIndex).ToString(); } },
+                { DataType.DT_R4, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetSingle(bufferColumnIndex).ToString(CultureInfo.InvariantCulture); } },
+                { DataType.DT_R8, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetDouble(bufferColumnIndex).ToString(CultureInfo.InvariantCulture); } },
+                { DataType.DT_UI1, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetByte(bufferColumnIndex).ToString(CultureInfo.InvariantCulture); } },
+                { DataType.DT_UI2, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetUInt16(bufferColumnIndex).ToString(CultureInfo.InvariantCulture); } },
+                { DataType.DT_UI4, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetUInt32(bufferColumnIndex).ToString(CultureInfo.InvariantCulture); } },
+                { DataType.DT_UI8, (boundBuffer,bufferColumnIndex) => {return boundBuffer.GetUInt64(bufferColumnIndex).ToString(CultureInfo.InvariantCulture); } },
                 { DataType.DT_EMPTY, (boundBuffer,bufferColumnIndex) => { return string.Empty; } },
                 { DataType.DT_NULL, (boundBuffer,bufferColumnIndex) => { return string.Empty; } },
 
@@ -227,8 +227,8 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Hash
         }
         protected override void ProcessBuffer(PipelineBuffer buffer)
         {
-            // The end-of-rowset buffer is skipped without reading any rows.
-            if (buffer.EndOfRowset)
+            // An end-of-rowset buffer that holds no rows is skipped.
+            if (buffer.EndOfRowset && buffer.RowCount == 0)
             {
                 return;
             }
@@ -307,8 +307,8 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Hash
                                         {
                                             // Numbers, dates and GUIDs are hashed as the strings
                                             // that ValueRetriever builds. Numeric values use
-                                            // ToString() with the current culture, so a different
-                                            // culture can change the hash.
+                                            // ToString() with the invariant culture, so the
+                                            // machine culture does not change the hash.
                                             ByteArray.Append(ref bytesToHash, ref count, value.ToString(), System.Text.Encoding.UTF8);
                                             if (_debugMode)
                                             {
