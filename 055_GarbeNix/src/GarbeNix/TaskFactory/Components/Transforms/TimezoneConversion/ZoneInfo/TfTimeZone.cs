@@ -100,7 +100,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.TimezoneConversion.ZoneInfo
                 {
                     var zoneShifts = new Dictionary<DateTime, ZoneTransition>();
                     // The empty list is stored before it is filled. The callers read the entry
-                    // outside this lock and only after this method has returned.
+                    // under this lock and only after this method has returned.
                     shiftsByYear.Add(year, new List<ZoneTransition>());
                     for (int i = zoneRuleslist.Count - 1; i >= 0; --i)
                     {
@@ -196,7 +196,8 @@ namespace GarbeNix.TaskFactory.Components.Transforms.TimezoneConversion.ZoneInfo
             if (allowPreGenerated)
             {
                 UpdateZoneShifts(datetime.Year);
-                var list = shiftsByYear[datetime.Year];
+                List<ZoneTransition> list;
+                lock (shiftsByYear) { list = shiftsByYear[datetime.Year]; }
                 // The first cached transition that lies after the point supplies its offsets. If
                 // none lies after it, or the year has no transitions, the slower exact lookup
                 // below decides.
@@ -246,7 +247,8 @@ namespace GarbeNix.TaskFactory.Components.Transforms.TimezoneConversion.ZoneInfo
             if (allowPreGeneratedTimes)
             {
                 UpdateZoneShifts(datetime.Year);
-                var list = shiftsByYear[datetime.Year];
+                List<ZoneTransition> list;
+                lock (shiftsByYear) { list = shiftsByYear[datetime.Year]; }
                 if (list.Count() > 0)
                 {
                     foreach (var item in list)
@@ -314,7 +316,6 @@ namespace GarbeNix.TaskFactory.Components.Transforms.TimezoneConversion.ZoneInfo
                     // whole offset. This makes -00:30 print as "-00:30", not "+00:-30".
                     string hhmm = string.Format("{0:00}:{1:00}", Math.Abs(offset.Hours), Math.Abs(offset.Minutes));
                     hhmm = (offset >= TimeSpan.Zero ? "+" : "-") + hhmm;
-                    format = format.Replace("#F", string.Format(info.Rule.Format.Replace("%s", "{0}"), info.Abbreviation == "-" ? "" : info.Abbreviation));
                     if (datetime.Kind == DateTimeKind.Utc)
                     {
                         // A UTC value is always marked "Z", whatever the zone.
@@ -324,6 +325,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.TimezoneConversion.ZoneInfo
                     {
                         format = format.Replace("K", hhmm).Replace("zzz", hhmm);
                     }
+                    format = format.Replace("#F", "'" + string.Format(info.Rule.Format.Replace("%s", "{0}"), info.Abbreviation == "-" ? "" : info.Abbreviation) + "'");
                     return datetime.ToString(format);
                 }
                 return datetime.ToString(format);
