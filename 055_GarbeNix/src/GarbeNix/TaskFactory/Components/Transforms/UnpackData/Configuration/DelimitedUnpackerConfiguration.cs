@@ -183,10 +183,9 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData.Configuration
             else
             {
                 char ignore;
-                // The column delimiter is checked without unescaping. GetUnpacker unescapes it, so
-                // an escape sequence such as \t fails here even though GetUnpacker would accept
-                // it.
-                if (!char.TryParse(delimiterProperty.Value.ToString(), out ignore))
+                // The column delimiter is unescaped before the check, as GetUnpacker does, so an
+                // escape sequence such as \t passes as one character.
+                if (!char.TryParse(Regex.Unescape(delimiterProperty.Value.ToString()), out ignore))
                 {
                     builder += "Column delimiter should be a single character (e.g. | or , ) or escape character (e.g. T)";
                 }
