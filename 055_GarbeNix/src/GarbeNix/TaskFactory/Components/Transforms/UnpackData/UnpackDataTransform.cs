@@ -392,7 +392,11 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData
                                 if (this.unpackedOutputBuffer.GetColumnInfo(this.bufferIndexes[kvp.Key]).DataType == DataType.DT_NTEXT ||
                                     this.unpackedOutputBuffer.GetColumnInfo(this.bufferIndexes[kvp.Key]).DataType == DataType.DT_TEXT)
                                 {
-                                    this.unpackedOutputBuffer.AddBlobData(this.bufferIndexes[kvp.Key], System.Text.Encoding.Unicode.GetBytes(kvp.Value.ToString()));
+                                    BufferColumn blobColumnInfo = this.unpackedOutputBuffer.GetColumnInfo(this.bufferIndexes[kvp.Key]);
+                                    System.Text.Encoding blobEncoding = blobColumnInfo.DataType == DataType.DT_TEXT
+                                        ? System.Text.Encoding.GetEncoding(blobColumnInfo.CodePage)
+                                        : System.Text.Encoding.Unicode;
+                                    this.unpackedOutputBuffer.AddBlobData(this.bufferIndexes[kvp.Key], blobEncoding.GetBytes(kvp.Value.ToString()));
                                     continue;
                                 }
                                 else
@@ -427,6 +431,11 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData
                         {
                             // if we fail to process a single column, remove the whole row from the output buffer and let the error rows take over
                             this.unpackedOutputBuffer.RemoveRow();
+
+                            if (errorDisposition != DTSRowDisposition.RD_IgnoreFailure)
+                            {
+                                throw;
+                            }
 
                             HandleErrorRow(buffer, ex);
                         }
