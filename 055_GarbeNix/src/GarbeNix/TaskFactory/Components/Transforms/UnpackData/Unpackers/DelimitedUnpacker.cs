@@ -118,8 +118,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers
             try
             {
                 // Any exception, for example a row shorter than a configured index, ends the loop
-                // early. The row then keeps only the columns added before the failure, and no
-                // error is raised.
+                // early and is passed on to the caller.
                 foreach (var pair in columnIndexes)
                 {
                     ret.Add(pair.Key, reader[pair.Value]);
@@ -127,6 +126,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers
             }
             catch (Exception)
             {
+                throw;
             }
 
             return ret;
