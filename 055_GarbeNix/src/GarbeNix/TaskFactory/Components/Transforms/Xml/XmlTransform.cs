@@ -143,8 +143,8 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Xml
         }
 
         /// <summary>
-        /// Removes the first "TFMappingAttribute" child at each level and sets every remaining
-        /// child's value to an empty string, recursing into children that have elements.
+        /// Removes the first "TFMappingAttribute" child at each level and sets the value of every
+        /// remaining child without elements to an empty string, recursing into the others.
         /// </summary>
         private void SetEmptyValueForAllElements(XElement element)
         {
@@ -155,11 +155,12 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Xml
             }
             foreach (var node in element.Elements())
             {
-                // Setting Value replaces any child elements. This is why HasElements is read after
-                // the assignment.
-                node.Value = string.Empty;
+                // Setting Value replaces any child elements, so only a node without child
+                // elements is emptied; the others are walked instead.
                 if(node.HasElements)
                     SetEmptyValueForAllElements(node);
+                else
+                    node.Value = string.Empty;
             }
         }
 
@@ -609,8 +610,8 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Xml
 
                     if (!string.IsNullOrEmpty(xsd))
                     {
-                        // The stored XSD is read as ASCII bytes.
-                        var memoryStream = new MemoryStream(Encoding.ASCII.GetBytes(xsd));
+                        // The stored XSD is read as UTF-8 bytes.
+                        var memoryStream = new MemoryStream(Encoding.UTF8.GetBytes(xsd));
                         var newXsd = string.Empty;
 
                         XmlSchema schema;
