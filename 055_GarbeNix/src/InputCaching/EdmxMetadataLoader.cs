@@ -80,7 +80,7 @@ namespace InputCaching
 
         private static XmlReader GetFileEdmxReader(string url)
         {
-            return XmlReader.Create(new System.IO.StreamReader(System.IO.File.OpenRead(url)));
+            return XmlReader.Create(new System.IO.StreamReader(System.IO.File.OpenRead(url)), new XmlReaderSettings { CloseInput = true });
         }
 
         private static XmlReader GetHttpEdmxReader(string url)
@@ -95,7 +95,7 @@ namespace InputCaching
             // Disables the Expect 100-continue handshake for requests to this service point.
             request.ServicePoint.Expect100Continue = false;
 
-            return XmlReader.Create(new System.IO.StreamReader((request.GetResponse()).GetResponseStream()));
+            return XmlReader.Create(new System.IO.StreamReader((request.GetResponse()).GetResponseStream()), new XmlReaderSettings { CloseInput = true });
         }
 
         /// <summary>
@@ -117,9 +117,9 @@ namespace InputCaching
                 case "Edm.Boolean":   // EDM.BOOLEAN:
                     return DataType.DT_BOOL;
 
-                // Both signed and unsigned bytes map to a signed one-byte integer, so Edm.Byte
-                // values above 127 do not fit.
+                // Unsigned bytes map to an unsigned one-byte integer, signed bytes to a signed one.
                 case "Edm.Byte":  // EDM.BYTE:
+                    return DataType.DT_UI1;
                 case "Edm.SByte":   // EDM.SBYTE:
                     return DataType.DT_I1;
                 case "Edm.DateTime":  // EDM.DATETIME:
