@@ -17,6 +17,7 @@ namespace InputCaching
         internal readonly Dictionary<string, TableNode> tableQueues;
         internal readonly Dictionary<string, DataRow> lastRows;
         private Dictionary<string, List<DataRow>> _currentChilds = new Dictionary<string, List<DataRow>>();
+        private readonly Dictionary<string, List<InputKey>> _relationKeys = new Dictionary<string, List<InputKey>>();
         internal IInputCacheDataProvider dataProvider;
 
         private readonly GuidColumnComparer.GuidSortAlgorithm _guidSortAlgorithm;
@@ -83,6 +84,7 @@ namespace InputCaching
                 List<InputKey> keys = new List<InputKey>();
                 foreach(DataRelation relation in table.ChildRelations.Cast<DataRelation>())
                 {
+                    List<InputKey> relationKeys = new List<InputKey>();
                     for(int i = 0; i < relation.ParentColumns.Count(); i++)
                     {
                         DataColumn parentColumn = relation.ParentColumns[i];
@@ -97,8 +99,11 @@ namespace InputCaching
                             parentColumn.Ordinal, childColumn.Ordinal, _guidSortAlgorithm)
                         });
 
+                        relationKeys.Add(keys[keys.Count - 1]);
+
                         tableQueues[table.TableName].IsLeafLevel = false;
                     }
+                    _relationKeys[relation.RelationName] = relationKeys;
                 }
 
                 tableQueues[table.TableName].Keys = keys;
@@ -159,14 +164,13 @@ namespace InputCaching
 
             List<InputKey> keys = queue.Keys;
 
-            // A table without its own keys borrows the keys of its first parent, so its rows are
-            // grouped by the parent key values.
+            // A table without its own keys borrows the keys of its first parent relation, so its
+            // rows are grouped by the parent key values.
             if (keys == null)
             {
                 if (tableDefinition.ParentRelations.Count > 0)
                 {
-                    string parentTable = tableDefinition.ParentRelations[0].ParentTable.TableName;
-                    keys = GetInputKeys(parentTable);
+                    keys = _relationKeys[tableDefinition.ParentRelations[0].RelationName];
                 }
             }
 
@@ -372,9 +376,9 @@ namespace InputCaching
                 return false;
             }
 
-            // Keys are built on the parent table in InitializeKeys, so the child side reads them
-            // through its first parent relation.
-            List<InputKey> keys = tableQueues[queue.TableDefinition.ParentRelations[0].ParentTable.TableName].Keys;
+            // Keys are built per relation in InitializeKeys, so the child side reads those of its
+            // first parent relation.
+            List<InputKey> keys = _relationKeys[queue.TableDefinition.ParentRelations[0].RelationName];
 
             while (queue.ReadyRows.Any())
             {
