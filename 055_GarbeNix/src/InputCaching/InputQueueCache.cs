@@ -123,6 +123,19 @@ namespace InputCaching
             return definition == null ? null : definition.Keys;
         }
 
+        /// <summary>
+        /// The parent table's key list holds the keys of all its child relations in turn; this
+        /// returns the part that belongs to the given relation.
+        /// </summary>
+        private List<InputKey> GetRelationKeys(DataRelation relation)
+        {
+            var siblingRelations = relation.ParentTable.ChildRelations.Cast<DataRelation>();
+            return GetKeys(relation.ParentTable.TableName)
+                .Skip(siblingRelations.TakeWhile(r => r != relation).Sum(r => r.ParentColumns.Length))
+                .Take(relation.ParentColumns.Length)
+                .ToList();
+        }
+
         internal Dictionary<string, TableNode> Queues
         {
             get { return QueueMap; }
@@ -155,14 +168,13 @@ namespace InputCaching
             }
 
             // A table with no child relations has no keys of its own, so it borrows the keys of
-            // its first parent table for grouping.
+            // its first parent relation for grouping.
             var keys = inputCacheDef.Keys;
             if (keys == null)
             {
                 if (inputCacheTable.ParentRelations.Count > 0)
                 {
-                    var parentCacheTable = inputCacheTable.ParentRelations[0].ParentTable.TableName;
-                    keys = GetKeys(parentCacheTable);
+                    keys = GetRelationKeys(inputCacheTable.ParentRelations[0]);
                 }
             }
 
@@ -187,11 +199,11 @@ namespace InputCaching
                         // Leaf tables carry the parent key in their child columns, so they are
                         // grouped by the child ordinals; inner tables are grouped by their own
                         // parent-key ordinals.
-                        isNewParent = keys.Any(k => row[k.ChildColumnIndex] != LastRows[inputCacheTable.TableName][k.ChildColumnIndex]);
+                        isNewParent = keys.Any(k => !Equals(row[k.ChildColumnIndex], LastRows[inputCacheTable.TableName][k.ChildColumnIndex]));
                     }
                     else
                     {
-                        isNewParent = keys.Any(k => row[k.ColumnIndex] != LastRows[inputCacheTable.TableName][k.ColumnIndex]);
+                        isNewParent = keys.Any(k => !Equals(row[k.ColumnIndex], LastRows[inputCacheTable.TableName][k.ColumnIndex]));
                     }
                 }
 
@@ -334,6 +346,12 @@ namespace InputCaching
                         var child = QueueMap[childRelation.ChildTable.TableName];
                         WriteQueue(child, currentObj);
                     }
+
+                    // Wait for more data
+                    if (!inputCacheDefinition.ReadyRows.Any())
+                    {
+                        WaitForNewData(inputCacheDefinition);
+                    }
                 }
 
                 //Flush out queues
@@ -354,9 +372,9 @@ namespace InputCaching
                         }
                     }
 
-                    // Child rows are matched with the keys stored on the parent table, as only
-                    // tables with child relations get keys.
-                    var keys = QueueMap[inputCacheDefinition.TableDefinition.ParentRelations[0].ParentTable.TableName].Keys;
+                    // Child rows are matched with the keys of their own relation, stored on the
+                    // parent table, as only tables with child relations get keys.
+                    var keys = GetRelationKeys(inputCacheDefinition.TableDefinition.ParentRelations[0]);
 
                     //Move rows from the ready queue to the data provider
                     while (inputCacheDefinition.ReadyRows.Any())
@@ -379,9 +397,9 @@ namespace InputCaching
                             foreach (var childRelation in inputCacheDefinition.TableDefinition.ChildRelations.OfType<DataRelation>())
                             {
                                 var child = QueueMap[childRelation.ChildTable.TableName];
-                                // Only children with ready rows are visited, so this nested level
-                                // does not block waiting for a child input.
-                                if (child.ReadyRows.Any())
+                                // A child is visited while it has ready rows or its input is
+                                // still open; in the second case the call waits for its rows.
+                                if (child.ReadyRows.Any() || !child.IsEof)
                                 {
                                     WriteQueue(child, readRow);
                                 }
@@ -423,7 +441,7 @@ namespace InputCaching
             }
         }
         /// <summary>
-        /// Adds the result of every key's comparer into a single value; zero is taken as a match
+        /// Returns the first non-zero result of the keys' comparers; zero is taken as a match
         /// and the sign decides between waiting and skipping.
         /// </summary>
         private static int CompareObjects(List<InputKey> keys, DataRow obj1, DataRow obj2)
@@ -431,7 +449,8 @@ namespace InputCaching
             var compare = 0;
             for (var i = 0; i < keys.Count; i++)
             {
-                compare += keys[i].Comparer.Compare(obj1, obj2);
+                compare = keys[i].Comparer.Compare(obj1, obj2);
+                if (compare != 0) return compare;
             }
 
             return compare;
