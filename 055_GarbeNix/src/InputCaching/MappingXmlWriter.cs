@@ -156,7 +156,7 @@ namespace InputCaching
             {
                 XElement refNode = targetNode;
 
-                writer.WriteStartElement(refNode.Name.LocalName);
+                writer.WriteStartElement(refNode.Name.LocalName, refNode.Name.NamespaceName);
                 writeAttributes(targetNode);
                 foreach (var e in targetNode.Elements())
                 {
@@ -210,7 +210,10 @@ namespace InputCaching
                 }
                 else
                 {
-                    writer.WriteStartAttribute(atr.Name.LocalName);
+                    if (atr.Name.Namespace == XNamespace.Xmlns)
+                        writer.WriteStartAttribute("xmlns", atr.Name.LocalName, XNamespace.Xmlns.NamespaceName);
+                    else
+                        writer.WriteStartAttribute(atr.Name.LocalName);
                     writer.WriteString(atr.Value);
                     writer.WriteEndAttribute();
                 }
