@@ -656,7 +656,7 @@ namespace InputCaching
         public bool Read()
         {
             bool result = false;
-            if (!(m_CurrentBuffer.EndOfRowset))
+            if (!(m_CurrentBuffer.EndOfRowset) || m_CurrentBuffer.RowCount > 0)
             {
                 result = m_CurrentBuffer.NextRow();
 
@@ -668,7 +668,7 @@ namespace InputCaching
                         // A flag equal to Prefix marks an update. When keys are not enabled, the
                         // row goes to the error output with code 1000, and the message is written
                         // first if an error column index was supplied.
-                        if (((object) m_CurrentBuffer[m_FlagColumnID]).ToString() == m_System.Prefix)
+                        if (Convert.ToString((object) m_CurrentBuffer[m_FlagColumnID]) == m_System.Prefix)
                         {
                             //This case deals with clear updates.
                             if (m_System.IsEnabled == false)
@@ -683,7 +683,7 @@ namespace InputCaching
 
                         // A flag equal to Format marks a delete, which is handled the same way
                         // with code 1100.
-                        if (((object) m_CurrentBuffer[m_FlagColumnID]).ToString() == m_System.Format)
+                        if (Convert.ToString((object) m_CurrentBuffer[m_FlagColumnID]) == m_System.Format)
                         {
                             //This case deals with clear deletes.
                             if (m_System.IsEnabled == false)
@@ -698,7 +698,7 @@ namespace InputCaching
 
                         // Only a flag equal to Suffix is sent to the normal output here. Flag
                         // values that match none of the three are not directed.
-                        if (((object) m_CurrentBuffer[m_FlagColumnID]).ToString() == m_System.Suffix)
+                        if (Convert.ToString((object) m_CurrentBuffer[m_FlagColumnID]) == m_System.Suffix)
                         {
                             m_CurrentBuffer.DirectRow(m_RowsToProcess);
                         }
