@@ -161,6 +161,7 @@ namespace InputCaching
                         nodeQueue.Enqueue(n.Value);
                         m_Remaining[n.Value] = -1;
                         m_RowsCache.Remove(n.Value);
+                        CurrentRow[n.Value] = null;
                     }
                 }
             }
