@@ -197,9 +197,9 @@ namespace InputCaching
     {
       bool returnValue = false;
 
-      // Once the buffer reports end of rowset there are no more rows, so the bulk copy is told the
-      // data is finished.
-      if (_buffer.EndOfRowset == true) return returnValue;
+      // Once the buffer reports end of rowset and holds no rows, there is nothing left, so the bulk
+      // copy is told the data is finished.
+      if (_buffer.EndOfRowset == true && _buffer.RowCount == 0) return returnValue;
 
       // NextRow moves the buffer to the next row and returns false once the rows in this buffer
       // are used up.
