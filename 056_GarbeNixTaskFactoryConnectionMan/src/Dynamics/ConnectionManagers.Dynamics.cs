@@ -484,7 +484,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
         private void ConnectToHostedServer()
         {
-            _discoService.Url = FormatURL(string.Format("{0}/mscrmservices/2007/SPLA/CrmDiscoveryService.asmx", ServerHost), "http");
+            _discoService.Url = FormatURL(string.Format("{0}/mscrmservices/2007/SPLA/CrmDiscoveryService.asmx", ServerHost), "https");
             var request = new RetrieveOrganizationsRequest
             {
                 UserId = ServerUser,
@@ -2435,6 +2435,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 ProxyPort = Convert.ToInt32(PropertyPersister.GetValueFromConnectionString<int>(_connectionString, "ProxyPort", ProxyPort));
                 ProxyUser = PropertyPersister.GetValueFromConnectionString(_connectionString, "ProxyUser", ProxyUser);
                 ProxyPassword = PropertyPersister.GetValueFromConnectionString(_connectionString, "ProxyPassword", ProxyPassword);
+                CRMVersion = (VersionEnum)PropertyPersister.GetValueFromConnectionString<int>(_connectionString, "CRMVersion", (int)CRMVersion);
             }
             else
             {
