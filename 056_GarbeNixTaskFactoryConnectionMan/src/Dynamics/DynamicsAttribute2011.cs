@@ -49,6 +49,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				case AttributeTypeCode.Decimal:
 				{
 					m_type = DataType.DT_DECIMAL;
+					if (attr is DecimalAttributeMetadata)
+					{
+						m_scale = ((DecimalAttributeMetadata)attr).Precision.GetValueOrDefault();
+					}
 					break;
 				}
 				case AttributeTypeCode.Double:
