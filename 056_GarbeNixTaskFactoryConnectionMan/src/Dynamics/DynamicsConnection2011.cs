@@ -517,8 +517,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         public ExecuteMultipleAction GetUpdateActionForMultipleExecute(IDynamicsEntity entity,
             bool detectDuplicate)
         {
-            // Returns null when the record has no fields besides its key. In that case the
-            // child-request loop below is not guarded against the null action.
+            // Returns null when the record has no fields besides its key and no child requests.
+            // If only child requests remain, the first one becomes the action's request.
             ExecuteMultipleAction action = null;
             var cache = _connection.GetOrCreateEntityDictionary()[entity.Name];
             // The key must already be set on the incoming entity; an update never looks the record
@@ -560,7 +560,17 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 OrganizationRequest r = this.GetCustomUpdate(item, entity, primaryKey);
                 if (r != null )
                 {
-                    action.ChildRequests.Add(r);
+                    if (action == null)
+                    {
+                        action = new ExecuteMultipleAction(r, "");
+                        action.Entity = entity;
+                        action.Action = "Update";
+                        action.Id = primaryKey;
+                    }
+                    else
+                    {
+                        action.ChildRequests.Add(r);
+                    }
                 }
             }
 
@@ -632,6 +642,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 ExecuteMultipleCollection updateCollection = new ExecuteMultipleCollection();
                 // This list is never read.
                 List<int> refreshRequest = new List<int>();
+                Dictionary<ExecuteMultipleAction, ExecuteMultipleAction> originalActions = new Dictionary<ExecuteMultipleAction, ExecuteMultipleAction>();
 
                 //Iterate through existing requests looking for errors that we can potentially fix though an update
                 foreach (System.Collections.Generic.KeyValuePair<int, ExecuteMultipleAction> pair in actions.GetActions())
@@ -681,11 +692,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                             var updateAction = this.GetUpdateActionForMultipleExecute(updateEntity, detectDuplicateRecords);
                             updateAction.Id = primaryKey;
                             updateAction.Entity = updateEntity;
-                            // The original action takes the matched id so the loop after the
-                            // second batch can find it through GetActionById.
+                            // The original action takes the matched id of the record it updates.
                             action.Id = primaryKey;
                             action.Action = "Update";
                             updateCollection.AddAction(updateAction);
+                            originalActions[updateAction] = action;
                         }
                     }
                 }
@@ -697,9 +708,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 foreach (System.Collections.Generic.KeyValuePair<int, ExecuteMultipleAction> pair in updateCollection.GetActions())
                 {
                     ExecuteMultipleAction updateAction = pair.Value;
-                    // Lookup is by record id. Two rows that match the same existing record share
-                    // one id, so the first one found receives both updates' results.
-                    ExecuteMultipleAction origAction = actions.GetActionById(updateAction.Id);
+                    // Each update result goes back to the row that queued it, even when two rows
+                    // match the same existing record.
+                    ExecuteMultipleAction origAction = originalActions[updateAction];
                     origAction.Entity = updateAction.Entity;
                     origAction.ErrorCode = updateAction.ErrorCode;
                     // Error code and message are overwritten, so a successful update clears the
@@ -762,15 +773,17 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 OrganizationRequest currentRequest = orgRequestCollection[response.RequestIndex];
                 if (null != currentRequest)
                 {
-                    // Requests are matched by reference. A child request matches no action, so its
-                    // default pair has a null Value and is skipped.
-                    var current = actions.GetActions().FirstOrDefault(a => a.Value.Request == currentRequest);
+                    // Requests are matched by reference. A child request is matched to the action
+                    // that owns it, so its fault is kept on that action.
+                    var current = actions.GetActions().FirstOrDefault(a => a.Value.Request == currentRequest
+                        || a.Value.ChildRequests.Cast<OrganizationRequest>().Contains(currentRequest));
                     ExecuteMultipleAction action = current.Value;
                     if (action != null)
                     {
-                        // Any response with results sets the id from FieldToReturn. For "id" on a
-                        // Create, that is the new record's id.
-                        if (response.Response != null && response.Response.Results.Count > 0)
+                        // Only the action's own request sets the id from FieldToReturn. For "id" on
+                        // a Create, that is the new record's id.
+                        if (action.Request == currentRequest && !string.IsNullOrEmpty(action.FieldToReturn)
+                            && response.Response != null && response.Response.Results.Count > 0)
                         {
                             action.Id = new Guid(response.Response[action.FieldToReturn].ToString());
                         }
@@ -2573,10 +2586,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
             if (isCreateAction)
             {
-                // When the create path returns null, setting Entity on it throws.
+                // When the create path returns null, null is returned, as on the update path.
                 var action = this.GetCreateActionForMultipleExecute(entity, detectDuplicateRecords, entity.PrimaryKey);
-                action.Entity = entity;
-                action.Action = "Insert";
+                if (action != null)
+                {
+                    action.Entity = entity;
+                    action.Action = "Insert";
+                }
                 return action;
             }
             else
