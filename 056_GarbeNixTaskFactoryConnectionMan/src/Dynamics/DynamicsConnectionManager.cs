@@ -68,6 +68,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             conn.ServerUser = ServerUser;
             conn.OrganizationName = OrganizationName;
             conn.CRMVersion = CRMVersion;
+            conn.ReuseSameConnection = ReuseSameConnection;
 
             // Proxy settings are copied only when UseProxy is set, so stored proxy values never
             // reach the connection otherwise.
