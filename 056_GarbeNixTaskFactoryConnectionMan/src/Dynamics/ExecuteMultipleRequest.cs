@@ -5,23 +5,27 @@ using System.Linq;
 namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 {
     /// <summary>
-    /// Actions are keyed by insertion order: the key is the count at the time of adding, so with
-    /// three actions the next key is 3.
+    /// Actions are keyed by insertion order: the key is one more than the highest key in use, so
+    /// with three actions keyed 0 to 2 the next key is 3.
     /// </summary>
     public class ExecuteMultipleCollection
     {
         public void AddAction(ExecuteMultipleAction action)
         {
-            // After Remove, Count can equal a key still in use, so a later add with that key
-            // throws.
-            _actions.Add(_actions.Count, action);
+            // The next key follows the highest key in use, so it stays unique after Remove.
+            _actions.Add(NextKey(), action);
+        }
+
+        private int NextKey()
+        {
+            return _actions.Count == 0 ? 0 : _actions.Keys.Max() + 1;
         }
 
         public void AddActions(List<ExecuteMultipleAction> actions)
         {
             foreach (ExecuteMultipleAction action in actions)
             {
-                _actions.Add(_actions.Count, action);
+                _actions.Add(NextKey(), action);
             }
         }
 
