@@ -19,7 +19,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Hadoop
 		#region Fields
 
 		/// <summary>
-		/// It is cached after the first acquire and is never cleared, because ReleaseConnection
+		/// It is cached after the first successful acquire and is never cleared, because ReleaseConnection
 		/// does nothing.
 		/// </summary>
 		private IHadoopConnection _connection;
@@ -44,10 +44,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Hadoop
 			}
 			connection = new HadoopConnection();
 			// new Uri throws when ServerHost is null or not an absolute URI. Connect returns false
-			// when it finds no home directory, but that result is not checked here, so the
-			// connection is still cached.
-			connection.Connect(new Uri(ServerHost),UserName);
-			_connection = connection;
+			// when it finds no home directory; only a connection that connected is cached.
+			if (connection.Connect(new Uri(ServerHost),UserName))
+			{
+				_connection = connection;
+			}
 			return connection;
 		}
 
