@@ -108,7 +108,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             }
 
             string url = this.RestAuthenticationUrl;
-            url = url.Replace("{UserName}", userName).Replace("{Password}", password);
+            url = url.Replace("{UserName}", userName == null ? null : Uri.EscapeDataString(userName)).Replace("{Password}", password == null ? null : Uri.EscapeDataString(password));
             // Masks the password so error messages that echo the URL do not reveal it.
             string displayUrl = this.RestAuthenticationUrl.Replace("{UserName}", userName).Replace("{Password}", "*****");
             string results = base.GetApiWebRequestString(WebRequestMethod.Get, url);
