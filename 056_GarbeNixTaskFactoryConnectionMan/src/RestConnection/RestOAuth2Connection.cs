@@ -46,9 +46,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
 
             var qs = string.Join("&", queryPieces.ToArray());
 
-            // If the URL already holds one pair, "&" joins the new pairs to it: "api?a=1" plus b=2
+            // If the URL already holds pairs, "&" joins the new pairs to them: "api?a=1" plus b=2
             // gives "api?a=1&b=2".
-            if (!string.IsNullOrEmpty(qs) && queryPieces.Count > 0 && !url.Contains("&") && url.Contains("="))
+            if (!string.IsNullOrEmpty(qs) && queryPieces.Count > 0 && !url.EndsWith("?", StringComparison.Ordinal) && !url.EndsWith("&", StringComparison.Ordinal))
                 qs = "&" + qs;
 
             return url + qs;
