@@ -38,8 +38,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
 
             var qs = string.Join("&", queryPieces.ToArray());
 
-            // Joins new pairs to a single existing pair: "api?a=1" plus b=2 gives "api?a=1&b=2".
-            if (!string.IsNullOrEmpty(qs) && queryPieces.Count > 0 && !url.Contains("&") && url.Contains("="))
+            // Joins new pairs to existing pairs: "api?a=1" plus b=2 gives "api?a=1&b=2".
+            if (!string.IsNullOrEmpty(qs) && queryPieces.Count > 0 && !url.EndsWith("?") && !url.EndsWith("&") && url.Contains("="))
                 qs = "&" + qs;
 
             return url + qs;
@@ -63,15 +63,15 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
         }
 
         /// <summary>
-        /// This value hides the base property and is never passed to it. Code that holds the object
-        /// as the base type sees the base value, not this one.
+        /// This value hides the base property and is passed on to it when set. Code that holds the object
+        /// as the base type sees the base value.
         /// </summary>
         private Enums.ApiReturnFormat _apiReturnFormat = Enums.ApiReturnFormat.Json;
 
         public new Enums.ApiReturnFormat ApiReturnFormat
         {
             get { return _apiReturnFormat; }
-            set { _apiReturnFormat = value; }
+            set { _apiReturnFormat = value; base.ApiReturnFormat = value; }
         }
 
         /// <summary>
