@@ -92,7 +92,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.QueryCo
                 var sql1 = GetBetweenStatementWithFix(sql, regEx, indexes[i, 0], indexes[i, 1], replacements[i]);
                 if (!string.IsNullOrEmpty(sql1))
                 {
-                    sql = regEx.Replace(sql, sql1);
+                    sql = regEx.Replace(sql, m => string.Format(replacements[i], m.Groups[indexes[i, 0]].Value, m.Groups[indexes[i, 1]].Value));
                 }
             }
 
@@ -175,7 +175,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.QueryCo
                                 compositeFilterDescriptor.LogicalOperator = logicalOperator;
                             }
 
-                            list.Add(new FilterDescriptor(columnName, filterOperator, filterValue));
+                            if (!string.IsNullOrEmpty(columnName))
+                            {
+                                list.Add(new FilterDescriptor(columnName, filterOperator, filterValue));
+                            }
                             columnName = string.Empty;
                             filterValue = string.Empty;
 
@@ -196,7 +199,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.QueryCo
                     else if (state == ')') // )
                     {
                         // Create filter
-                        list.Add(new FilterDescriptor(columnName, filterOperator, filterValue));
+                        if (!string.IsNullOrEmpty(columnName))
+                        {
+                            list.Add(new FilterDescriptor(columnName, filterOperator, filterValue));
+                        }
+                        columnName = string.Empty;
+                        filterValue = string.Empty;
                         filterTokenHit = TokenUndefined;
                         // A group of two or more conditions becomes a composite using the most
                         // recent AND or OR. A single condition is added flat.
