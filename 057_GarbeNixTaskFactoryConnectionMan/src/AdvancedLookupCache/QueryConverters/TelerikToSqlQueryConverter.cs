@@ -38,57 +38,61 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.QueryCo
             // "Name StartsWith ab)" becomes "Name  LIKE 'ab%')".
             const string pattern = @"{0}\s(.+?)(?=\))";
 
-            // The method returns after the first operator name found in this order, so only that
-            // operator is rewritten.
+            // Every operator name found is rewritten, in this order.
             if (data.Contains("StartsWith"))
             {
                 var reg = string.Format(pattern, "StartsWith");
-                return Regex.Replace(data, reg, " LIKE '$1%'");
+                data = Regex.Replace(data, reg, m => " LIKE '" + EscapeValue(m) + "%'");
             }
 
             if (data.Contains("EndsWith"))
             {
                 var reg = string.Format(pattern, "EndsWith");
-                return Regex.Replace(data, reg, " LIKE '%$1'");
+                data = Regex.Replace(data, reg, m => " LIKE '%" + EscapeValue(m) + "'");
             }
 
             if (data.Contains("Contains"))
             {
                 var reg = string.Format(pattern, "Contains");
-                return Regex.Replace(data, reg, " LIKE '%$1%'");
+                data = Regex.Replace(data, reg, m => " LIKE '%" + EscapeValue(m) + "%'");
             }
 
             if (data.Contains("DoesNotContain"))
             {
                 var reg = string.Format(pattern, "DoesNotContain");
-                return Regex.Replace(data, reg, " NOT LIKE '%$1%'");
+                data = Regex.Replace(data, reg, m => " NOT LIKE '%" + EscapeValue(m) + "%'");
             }
 
             if (data.Contains("IsEmpty"))
             {
                 var reg = string.Format(pattern, "IsEmpty");
-                return Regex.Replace(data, reg, " = ''");
+                data = Regex.Replace(data, reg, " = ''");
             }
 
             if (data.Contains("IsNotEmpty"))
             {
                 var reg = string.Format(pattern, "IsNotEmpty");
-                return Regex.Replace(data, reg, " <> ''");
+                data = Regex.Replace(data, reg, " <> ''");
             }
 
             if (data.Contains("IsNull"))
             {
                 var reg = string.Format(pattern, "IsNull");
-                return Regex.Replace(data, reg, " Is Null");
+                data = Regex.Replace(data, reg, " Is Null");
             }
 
             if (data.Contains("IsNotNull"))
             {
                 var reg = string.Format(pattern, "IsNotNull");
-                return Regex.Replace(data, reg, " Is Not Null");
+                data = Regex.Replace(data, reg, " Is Not Null");
             }
 
             return data;
+        }
+
+        private static string EscapeValue(Match match)
+        {
+            return match.Groups[1].Value.Replace("'", "''");
         }
     }
 }
