@@ -181,6 +181,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.ViewMod
                 _dialogService.ShowMessage(string.Format(CultureInfo.InvariantCulture,
                     "An error occurred loading properties. Error was '{0}'", ex.Message),
                     "Error loading properties");
+                if (_columns == null)
+                    _columns = new ObservableCollection<AdvancedLookupColumn>();
             }
         }
 
