@@ -169,7 +169,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.Views
             if (valueEditor != null)
             {
                 valueEditor.DisplayMemberPath = "ParameterName";
-                valueEditor.SelectedValue = "Value";
+                valueEditor.SelectedValuePath = "Value";
                 valueEditor.ItemsSource = _viewModel.InputParametersForFilter;               
             }
         }
