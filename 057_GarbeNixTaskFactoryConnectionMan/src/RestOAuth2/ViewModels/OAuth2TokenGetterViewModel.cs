@@ -350,14 +350,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.ViewModels
         }
         
         /// <summary>
-        /// "{ApiKey}" and "{ApiSecret}" are substituted literally and case-sensitively, without
-        /// URL-encoding, so key or secret characters reserved in URLs reach the request unescaped.
+        /// "{ApiKey}" and "{ApiSecret}" are substituted case-sensitively and URL-encoded, so key
+        /// or secret characters reserved in URLs reach the request escaped.
         /// </summary>
         public Uri GetAuthorizationUrl()
         {
             return new Uri(AuthorizationRequestUrl
-                                .Replace("{ApiKey}", AppKey)
-                                .Replace("{ApiSecret}", AppSecret)
+                                .Replace("{ApiKey}", Uri.EscapeDataString(AppKey))
+                                .Replace("{ApiSecret}", Uri.EscapeDataString(AppSecret))
                 );
         } 
 
@@ -365,10 +365,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.ViewModels
         {
             // string.Format with only a format string treats braces left after substitution as
             // format items; any brace not matching a placeholder here makes this throw
-            // FormatException.
+            // FormatException. Key and secret are URL-encoded; the grant code is inserted as it
+            // came in the redirect's query string, where it is already encoded.
             var queryParameters = string.Format(AccessTokenRequestUrlQueryParameters
-                                        .Replace("{ApiKey}", AppKey)
-                                        .Replace("{ApiSecret}", AppSecret)
+                                        .Replace("{ApiKey}", Uri.EscapeDataString(AppKey))
+                                        .Replace("{ApiSecret}", Uri.EscapeDataString(AppSecret))
                                         .Replace("{GrantCode}", code));
 
             HttpWebRequest request;
