@@ -244,13 +244,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.ViewModels
         }
 
         /// <summary>
-        /// Fills the {ApiKey}, {ApiSecret} and {RefreshToken} placeholders with trimmed values. All
-        /// three properties must be non-null or Trim throws. For example, "client_id={ApiKey}" with
-        /// key " abc " becomes "client_id=abc".
+        /// Fills the {ApiKey}, {ApiSecret} and {RefreshToken} placeholders with trimmed, URL-encoded
+        /// values. All three properties must be non-null or Trim throws. For example,
+        /// "client_id={ApiKey}" with key " a+b " becomes "client_id=a%2Bb".
         /// </summary>
         string ReplacePlaceholders(string refreshTokenRequestParameters)
         {
-            return refreshTokenRequestParameters.Replace("{ApiKey}", this.ApiKey.Trim()).Replace("{ApiSecret}", this.ApiSecret.Trim()).Replace("{RefreshToken}", this.RefreshToken.Trim());
+            return refreshTokenRequestParameters.Replace("{ApiKey}", Uri.EscapeDataString(this.ApiKey.Trim())).Replace("{ApiSecret}", Uri.EscapeDataString(this.ApiSecret.Trim())).Replace("{RefreshToken}", Uri.EscapeDataString(this.RefreshToken.Trim()));
         }
 
         /// <summary>
@@ -293,19 +293,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.ViewModels
         }
 
         /// <summary>
-        /// Replacing this editor raises no change notification, so a view bound to it is not told
+        /// Replacing this editor raises a change notification, so a view bound to it is told
         /// when a token message swaps it.
         /// </summary>
         public OAuthHeaderEditorViewModel RefreshTokenHeadersViewModel
         {
             get { return this._refreshTokenHeaderEditorViewModel; }
-            set { this._refreshTokenHeaderEditorViewModel = value; }
+            set { this._refreshTokenHeaderEditorViewModel = value; RaisePropertyChanged(() => RefreshTokenHeadersViewModel); }
         }
 
         public OAuthHeaderEditorViewModel HeadersViewModel
         {
             get { return this._headerEditorViewModel; }
-            set { this._headerEditorViewModel = value; }
+            set { this._headerEditorViewModel = value; RaisePropertyChanged(() => HeadersViewModel); }
         }
 
         public ProxyEditorViewModel ProxyEditorViewModel
