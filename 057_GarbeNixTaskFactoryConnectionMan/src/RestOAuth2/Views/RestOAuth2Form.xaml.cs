@@ -92,8 +92,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
         }
 
         /// <summary>
-        /// Each parameter name is used as a case-insensitive regular expression, not a literal, so
-        /// regex characters in a name change what matches. Parameters run in list order, and a
+        /// Each parameter name is matched as case-insensitive literal text, so regex characters in
+        /// a name match themselves. Parameters run in list order, and a
         /// later one can rewrite text inserted by an earlier one. Parameters with a null or empty
         /// value are skipped, leaving their placeholders in the text.
         /// </summary>
@@ -105,8 +105,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
                 if (!string.IsNullOrEmpty(param.Value))
                 {
                     // With a parameter named "{Tenant}" and value "abc", the text "x/{tenant}/y"
-                    // would need the braces to parse as a regex; names are not escaped here.
-                    var reg = new Regex(param.Name, RegexOptions.IgnoreCase);
+                    // becomes "x/abc/y"; names are escaped so they match literally.
+                    var reg = new Regex(Regex.Escape(param.Name), RegexOptions.IgnoreCase);
                     returnVal = reg.Replace(returnVal, param.Value);
                 }    
             }
