@@ -451,15 +451,26 @@ namespace A
 				executeMultipleAction.Action = "Upsert";
 				executeMultipleAction.Id = new Guid?(id);
 			}
-			// Each special attribute present on the entity becomes a child request. Children run
-			// in the same batch, straight after the upsert, against the same id.
+			// Each special attribute present on the entity becomes a child request, or the main
+			// request when no upsert was built. Children run in the same batch, straight after
+			// the upsert, against the same id.
 			foreach (string attributeName in Dynamics2011Service.SpecialAttributes)
 			{
 				OrganizationRequest organizationRequest2 = this.CreateSpecialAttributeRequest(attributeName, entity, id);
 				bool flag4 = organizationRequest2 != null;
 				if (flag4)
 				{
-					executeMultipleAction.ChildRequests.Add(organizationRequest2);
+					if (executeMultipleAction == null)
+					{
+						executeMultipleAction = new ExecuteMultipleAction(organizationRequest2, "");
+						executeMultipleAction.Entity = entity;
+						executeMultipleAction.Action = "Upsert";
+						executeMultipleAction.Id = new Guid?(id);
+					}
+					else
+					{
+						executeMultipleAction.ChildRequests.Add(organizationRequest2);
+					}
 				}
 			}
 			return executeMultipleAction;
@@ -477,8 +488,9 @@ namespace A
 			}
 			else
 			{
-				// primaryKey is passed so that the entity can be built around its key. A record
-				// with no attributes yields no action, and null is returned.
+				// primaryKey names the key attribute left out of the entity, so the server
+				// assigns the new id. A record with no attributes yields no action, and null is
+				// returned.
 				Entity crmEntity = (Entity)entity.CreateEntityWithProperties(primaryKey);
 				this.FixReferenceLogicalNames(crmEntity);
 				bool flag2 = crmEntity.Attributes.Count > 0;
@@ -486,7 +498,7 @@ namespace A
 				{
 					OrganizationRequest organizationRequest = new OrganizationRequest
 					{
-						RequestName = "Update"
+						RequestName = "Create"
 					};
 					organizationRequest["Target"] = crmEntity;
 					bool flag3 = bypassPlugins;
@@ -516,6 +528,7 @@ namespace A
 		{
 			this.ExecuteMultiple(ref actions);
 			ExecuteMultipleCollection executeMultipleCollection = new ExecuteMultipleCollection();
+			System.Collections.Generic.Dictionary<ExecuteMultipleAction, ExecuteMultipleAction> originalActions = new System.Collections.Generic.Dictionary<ExecuteMultipleAction, ExecuteMultipleAction>();
 			foreach (System.Collections.Generic.KeyValuePair<int, ExecuteMultipleAction> keyValuePair in actions.GetActions())
 			{
 				bool flag = string.IsNullOrEmpty(keyValuePair.Value.ErrorMessage);
@@ -564,11 +577,11 @@ namespace A
 						ExecuteMultipleAction executeMultipleAction = this.CreateUpsertAction(dynamicsEntity, updateDuplicates);
 						executeMultipleAction.Id = new Guid?(guid);
 						executeMultipleAction.Entity = dynamicsEntity;
-						// The original action takes the same id so that the loop below can find it
-						// again through that id.
+						// The original action takes the id of the record it updates.
 						keyValuePair.Value.Id = new Guid?(guid);
 						keyValuePair.Value.Action = "Upsert";
 						executeMultipleCollection.AddAction(executeMultipleAction);
+						originalActions[executeMultipleAction] = keyValuePair.Value;
 					}
 				}
 			}
@@ -576,9 +589,9 @@ namespace A
 			this.ExecuteMultiple(ref executeMultipleCollection);
 			foreach (System.Collections.Generic.KeyValuePair<int, ExecuteMultipleAction> keyValuePair2 in executeMultipleCollection.GetActions())
 			{
-				// The original action is looked up by the id assigned above. Its entity and error
-				// fields are then replaced with the retry's outcome.
-				ExecuteMultipleAction executeMultipleAction2 = actions.GetActionById(keyValuePair2.Value.Id);
+				// The retry's outcome goes back to the action that queued it, even when two rows
+				// match the same existing record. Its entity and error fields are replaced.
+				ExecuteMultipleAction executeMultipleAction2 = originalActions[keyValuePair2.Value];
 				executeMultipleAction2.Entity = keyValuePair2.Value.Entity;
 				executeMultipleAction2.ErrorCode = keyValuePair2.Value.ErrorCode;
 				executeMultipleAction2.ErrorMessage = keyValuePair2.Value.ErrorMessage;
@@ -622,17 +635,17 @@ namespace A
 				bool flag2 = sentRequest != null;
 				if (flag2)
 				{
-					// The owning action is found by reference equality on its Request object. A
-					// child request matches no action, so FirstOrDefault yields a default pair
-					// whose Value is null, and that response is skipped.
-					ExecuteMultipleAction executeMultipleAction = actions.GetActions().FirstOrDefault((System.Collections.Generic.KeyValuePair<int, ExecuteMultipleAction> action) => action.Value.Request == (object)sentRequest).Value;
+					// The owning action is found by reference equality on its Request object or
+					// one of its child requests. A request that matches no action yields a default
+					// pair whose Value is null, and that response is skipped.
+					ExecuteMultipleAction executeMultipleAction = actions.GetActions().FirstOrDefault((System.Collections.Generic.KeyValuePair<int, ExecuteMultipleAction> action) => action.Value.Request == (object)sentRequest || action.Value.ChildRequests.Cast<object>().Contains(sentRequest)).Value;
 					bool flag3 = executeMultipleAction != null;
 					if (flag3)
 					{
 						bool flag4 = executeMultipleResponseItem.Response != null;
 						if (flag4)
 						{
-							bool flag5 = executeMultipleResponseItem.Response.Results.Count > 0;
+							bool flag5 = executeMultipleResponseItem.Response.Results.Count > 0 && !string.IsNullOrEmpty(executeMultipleAction.FieldToReturn);
 							if (flag5)
 							{
 								// FieldToReturn names the response key that holds the record id,
@@ -674,7 +687,7 @@ namespace A
 				{
 					OrganizationRequest organizationRequest = new OrganizationRequest
 					{
-						RequestName = "Update"
+						RequestName = "Create"
 					};
 					organizationRequest["Target"] = crmEntity;
 					bool flag3 = bypassPlugins;
@@ -1428,7 +1441,7 @@ namespace A
 				}
 				else
 				{
-					entityListWriter.Builder.Insert(0, text).Append("</NewOrUpdatedContent>");
+					entityListWriter.Builder.Insert(0, text).Append("</content>");
 					// The built XML goes through the connection's post-processing together with
 					// the requested attributes.
 					result = this.connection._FillActivityPartyAttributes(entityListWriter.Builder.ToString(), entityListWriter.Attributes, 10);
@@ -2225,8 +2238,11 @@ namespace A
 			if (flag)
 			{
 				ExecuteMultipleAction executeMultipleAction = this.CreateInsertAction(entity, updateDuplicates, entity.PrimaryKey);
-				executeMultipleAction.Entity = entity;
-				executeMultipleAction.Action = "Start";
+				if (executeMultipleAction != null)
+				{
+					executeMultipleAction.Entity = entity;
+					executeMultipleAction.Action = "Start";
+				}
 				result = executeMultipleAction;
 			}
 			else
