@@ -84,7 +84,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.AzureStorage
                 }
 
                 //updates the block id for the block
-                string blockId = Convert.ToBase64String(Encoding.ASCII.GetBytes(string.Format(CultureInfo.InvariantCulture, "{0:D4}", new object[] { this.blockNumber.ToString("D4") })));
+                string blockId = Convert.ToBase64String(Encoding.ASCII.GetBytes(string.Format(CultureInfo.InvariantCulture, "{0}", new object[] { this.blockNumber.ToString("D10", CultureInfo.InvariantCulture) })));
                 this.blockIdList.Add(blockId);
 
                 //reads the block size amount of data from the stream
