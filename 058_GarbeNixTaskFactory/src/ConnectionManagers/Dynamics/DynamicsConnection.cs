@@ -1887,7 +1887,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             if (metadata.dRelationship == null)
             {
                 string fetchXML = string.Format(CultureInfo.InvariantCulture,
-                    "<fetch mapping='logical' page='{0}' returntotalrecordcount='{1}' paging-cookie='{2}'><entity name='{3}' /></fetch>",
+                    "<fetch mapping='logical' count='{0}' page='{{0}}' returntotalrecordcount='{1}' paging-cookie='{{1}}{2}'><entity name='{3}' /></fetch>",
                     2000, "true", string.Empty, parentTable);
 
                 metadata.dRelationship = _Fetch(fetchXML);
@@ -1897,20 +1897,15 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         }
 
         /// <summary>
-        /// Shares the dRelationship cache with the unfiltered overload, so whichever call runs
-        /// first decides the cached rows for that entity.
+        /// Fetches fresh rows for each filter and leaves the dRelationship cache of the unfiltered
+        /// overload untouched.
         /// </summary>
         private Hashtable[] _GetRelationship2011(string parentTable, string filter)
         {
             DynamicsEntityMetadata metadata = _GetEntityMetadata()[parentTable];
-            if (metadata.dRelationship == null)
-            {
-                string fetchXML = string.Format("<unreadable:56256>", 2000, "true", string.Empty, parentTable, filter);
+            string fetchXML = string.Format("<unreadable:56256>", 2000, "true", string.Empty, parentTable, filter);
 
-                metadata.dRelationship = _Fetch(fetchXML);
-            }
-
-            return metadata.dRelationship;
+            return _Fetch(fetchXML);
         }
 
         /// <summary>
@@ -1972,8 +1967,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             XmlDocument document = new XmlDocument { XmlResolver = null };
             document.LoadXml(fetchResult);
             string filter = _BuildActivityIdFilter(document);
-            // The parties are read through the metadata-cached relationship fetch. A first call
-            // caches the rows, and later calls return them regardless of the filter passed.
+            // The parties are read through a relationship fetch limited by the filter passed,
+            // so each call gets the rows for its own activity ids.
             Hashtable[] parties = _GetRelationship2011("<unreadable:56643>", filter);
             if (parties == null)
             {
