@@ -395,13 +395,13 @@ Namespace SalesForceSource
                 Dim ns As String = fieldElement.NamespaceURI
                 item = fieldElement
                 ' Segment 0 is the element itself, so the walk starts at segment 1. A segment that
-                ' is not found resets the walk to the top element instead of stopping. For
+                ' is not found means the record holds no value for the column. For
                 ' example, {"Account", "Owner", "Name"} walks Account, then Owner, then Name.
                 Dim i As Integer = 1
                 Do
                     item = GetElementItem(item, columnName(i), ns)
                     If item Is Nothing Then
-                        item = fieldElement
+                        Return Nothing
                     End If
                     i += 1
                 Loop While i < columnName.Length
