@@ -225,6 +225,7 @@ namespace GarbeNix.TaskFactory.Components.CacheWriters
                         inputsToRefresh.Enqueue(treeNode.Value);
                         _rowPointer[treeNode.Value] = -1;
                         _rowData.Remove(treeNode.Value);
+                        CurrentRow[treeNode.Value] = null;
                     }
                 }
             }
