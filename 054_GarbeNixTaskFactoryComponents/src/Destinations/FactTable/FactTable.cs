@@ -354,7 +354,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
         public bool Read()
         {
             bool foundRow = false;
-            if (!_buffer.EndOfRowset)
+            if (!_buffer.EndOfRowset || _buffer.RowCount > 0)
             {
                 foundRow = _buffer.NextRow();
 
