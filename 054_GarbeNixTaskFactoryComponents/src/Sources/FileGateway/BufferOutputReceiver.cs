@@ -6,6 +6,7 @@ using System.Text;
 using Microsoft.SqlServer.Dts.Pipeline;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
+using GarbeNix.TaskFactory.FileGateway;
 using GarbeNix.TaskFactory.FileGateway.OutputReceivers;
 
 namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
@@ -21,6 +22,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
 	    private readonly int _errorDescriptionBufferIndex;
 		private readonly int _errorOutputId;
 		private readonly DTSRowDisposition _errorDisposition;
+		private readonly DTSRowDisposition _invalidDisposition;
 		private readonly IEnumerable<ColumnInfo> _columns;
 
 	    /// <summary>
@@ -33,6 +35,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
         /// <exception cref="ArgumentNullException"></exception>
 	    /// <param name="errorOutputId"></param>
 	    /// <param name="errorDisposition"></param>
+	    /// <param name="invalidDisposition"></param>
 	    /// <param name="columns"></param>
 	    public BufferOutputReceiver(IPipelineBufferWrapper buffer, 
 			IPipelineBufferWrapper errorBuffer,
@@ -40,6 +43,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
 			int errorDescriptionBufferIndex,
             int errorOutputId,
 			DTSRowDisposition errorDisposition, 
+			DTSRowDisposition invalidDisposition,
 			IEnumerable<ColumnInfo> columns)
 		{
 			if (buffer == null) throw new ArgumentNullException("buffer");
@@ -50,6 +54,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
 			_errorDescriptionBufferIndex = errorDescriptionBufferIndex;
 			_errorOutputId = errorOutputId;
 			_errorDisposition = errorDisposition;
+			_invalidDisposition = invalidDisposition;
 			_columns = columns;
 		}
 
@@ -68,6 +73,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
 	    /// <param name="row"></param>
 	    public void ReceiveInvalidRow(ICollection<KeyValuePair<string, object>> row)
 	    {
+		    if (_invalidDisposition == DTSRowDisposition.RD_FailComponent)
+			    throw new RowValidationFailedException(row);
 		    if (_invalidBuffer != null)
 			    AddRowToBuffer(_invalidBuffer, row);
 	    }
