@@ -351,9 +351,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
         private void SetConnectionHeaders(string headers)
         {
             // This pattern matches a variable reference such as "User::Token" or "$Package::Id",
-            // optionally followed by a comma and a word. The whole header value is then passed to
-            // GetVariableValue, not just the matched part. This means a value that merely contains
-            // such a reference somewhere is also treated as a variable.
+            // optionally followed by a comma and a word. Each matching reference within a header
+            // value is replaced by that variable's value; any other text is sent literally.
             var variableRegex = new Regex(@"([\$a-zA-Z0-9_]+::[a-zA-Z0-9_]+)(,([a-zA-Z]+))?");
 
             _headers = ListToXmlSerializer.DeserializeListObject<Header>(headers);
@@ -366,14 +365,15 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
 
                 try
                 {
-                    // If the variable lookup fails, a warning is raised and that header is
-                    // dropped, instead of being sent with its raw, unresolved text.
-                    val = variableRegex.IsMatch(header.Value) ? GetVariableValue(header.Value).ToString() : header.Value;
+                    // If the variable lookup fails, an error is raised and the component fails,
+                    // instead of sending requests without that header.
+                    val = variableRegex.Replace(header.Value, m => GetVariableValue(m.Value).ToString());
                 }
                 catch (Exception ex)
                 {
-                    ErrorSupport.FireWarningWithArgs(-1073548540,ex.Message);
-                    continue;
+                    bool cancel;
+                    ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, ex.Message);
+                    throw new PipelineComponentHResultException(-1073548540);
                 }
 
                 headersWithValuesSubstituted.Add(new Header(header.Name, val));
