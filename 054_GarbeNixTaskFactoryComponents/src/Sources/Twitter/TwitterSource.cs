@@ -459,9 +459,6 @@ namespace GarbeNix.TaskFactory.Components.Sources.Twitter
                     // from earlier pages are kept.
                     if (ex.Message.Contains(TooManyRequestsErrorCode))
                     {
-                        // This removes a row from the buffer before the loop stops early.
-                        buffer.RemoveRow();
-
                         ComponentMetaData.FireWarning(0, ComponentMetaData.Name,
                             "Twitter returned an error of 'Too Many Requests' which means the rate limit for the API used was reached. The Number Of Seconds Between Round Trips should be increased to prevent this from occurring.", string.Empty, 0);
                         
