@@ -72,7 +72,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers
 
         /// <summary>
         /// If reading a field throws (for example, a record with fewer fields than an index), the
-        /// fields read so far are returned and the rest are left out of the row.
+        /// exception is passed on to the caller.
         /// </summary>
         private Dictionary<string, object> ProcessSingleLine(DelimitedReader reader)
         {
@@ -87,7 +87,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData.Unpackers
             }
             catch (Exception)
             {
-
+                throw;
             }
 
             return dictionary;
