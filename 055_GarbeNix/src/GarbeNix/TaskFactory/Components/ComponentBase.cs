@@ -914,7 +914,7 @@ namespace GarbeNix.TaskFactory.Components
 				// such as "$Package::X" must be escaped or it would anchor to end of text. Replace
 				// also substitutes every later occurrence of the same token, so repeated matches
 				// for it find nothing left to change.
-				value = Regex.Replace(value, variable.Value.Replace("$", "\\$"), variableValue);
+				value = Regex.Replace(value, variable.Value.Replace("$", "\\$"), match => variableValue);
 			}
 
 			return value;
