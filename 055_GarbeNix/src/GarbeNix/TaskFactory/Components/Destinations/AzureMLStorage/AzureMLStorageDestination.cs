@@ -215,13 +215,17 @@ namespace GarbeNix.TaskFactory.Components.Destinations.AzureMLStorage
             {
                 foreach (var mapping in columnMappings)
                 {
-                    // Restores saved mappings by name; a mapping whose name no longer exists in
-                    // the metadata is dropped silently.
+                    // Restores saved mappings by name; an input column whose name no longer exists
+                    // in the metadata is unmapped silently.
                     var inputColumn = ComponentMetaData.InputCollection[0].InputColumnCollection.GetInputColumnByLineageID(mapping.Key);
                     var metaDataColumn = GetExternalMetadataColumnByName(mapping.Value);
                     if (metaDataColumn != null)
                     {
                         inputColumn.ExternalMetadataColumnID = metaDataColumn.ID;
+                    }
+                    else
+                    {
+                        inputColumn.ExternalMetadataColumnID = 0;
                     }
                 }
             }
