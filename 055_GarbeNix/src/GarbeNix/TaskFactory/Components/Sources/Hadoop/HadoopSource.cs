@@ -340,6 +340,13 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop
                 return DTSValidationStatus.VS_NEEDSNEWMETADATA;
             }
 
+            if (GetCustomPropertyValueInCollection(output.CustomPropertyCollection, "Quoted Text Character", string.Empty) == string.Empty)
+            {
+                bool cancel = false;
+                this.ErrorSupport.FireErrorWithArgs(unchecked((int)-1073548540), out cancel, "Text Qualifier property has not been defined.");
+                return DTSValidationStatus.VS_NEEDSNEWMETADATA;
+            }
+
             if (GetCustomPropertyValueInCollection(this.ComponentMetaData.CustomPropertyCollection, "File Name", string.Empty) == string.Empty)
             {
                 bool cancel = false;
@@ -386,8 +393,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop
             // _cultureInfo.
             var lineProcessor = new DelimitedFileProcessor(_columns, _columnDelimiter, _rowDelimiter, _quotedCharacter, _containsHeaders);
 
-            // Malformed input stops reading without an error, and any rows already added still
-            // flow on.
+            // Malformed input or a value that does not convert stops reading with an error.
             lineProcessor.ProcessFile(fileStream, buffer);
 
 
