@@ -205,6 +205,7 @@ namespace InputCaching
                         q.Enqueue(child.Value);
                         rowPositions[child.Value] = -1;
                         childRowsCache.Remove(child.Value);
+                        CurrentRows[child.Value] = null;
                     }
                 }
             }
