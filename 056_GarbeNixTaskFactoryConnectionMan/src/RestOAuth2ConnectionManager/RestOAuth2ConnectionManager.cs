@@ -399,13 +399,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuth2ConnectionManager
         }
 
         /// <summary>
-        /// Substitutes {ApiKey}, {ApiSecret} and {RefreshToken} in either the URL or the parameter
-        /// string; a null input throws.
+        /// Substitutes {ApiKey}, {ApiSecret} and {RefreshToken}, URL-encoded, in either the URL or
+        /// the parameter string; a null input throws.
         /// </summary>
         private string ReplacePlaceholders(string refreshTokenRequestParameters)
         {
 
-            return refreshTokenRequestParameters.Replace("{ApiKey}", this.ApiKey).Replace("{ApiSecret}", GetApiSecret()).Replace("{RefreshToken}", RefreshToken);
+            return refreshTokenRequestParameters.Replace("{ApiKey}", this.ApiKey == null ? null : Uri.EscapeDataString(this.ApiKey)).Replace("{ApiSecret}", GetApiSecret() == null ? null : Uri.EscapeDataString(GetApiSecret())).Replace("{RefreshToken}", RefreshToken == null ? null : Uri.EscapeDataString(RefreshToken));
         }
 
         /// <summary>
