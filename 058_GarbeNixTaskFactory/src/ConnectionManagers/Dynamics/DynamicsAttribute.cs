@@ -53,6 +53,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                     break;
                 case AttributeTypeCode.Decimal:
                     attributeDataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_DECIMAL;
+                    if (attribute is DecimalAttributeMetadata)
+                    {
+                        attributeScale = ((DecimalAttributeMetadata)attribute).Precision.GetValueOrDefault();
+                    }
                     break;
                 case AttributeTypeCode.Double:
                     attributeDataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_R8;
