@@ -4,7 +4,7 @@ using System.Linq;
 namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 {
     /// <summary>
-    /// Actions are keyed by insertion order: the key equals the count at the time of adding,
+    /// Actions are keyed by insertion order: the key is one more than the highest key in use,
     /// starting at 0.
     /// </summary>
     public class ExecuteMultipleCollection
@@ -21,16 +21,20 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
         public void AddAction(ExecuteMultipleAction action)
         {
-            // After Remove, a later add can reuse a key still in use and throw, since keys are the
-            // count rather than the highest key plus one.
-            actions.Add(actions.Count, action);
+            // The next key follows the highest key in use, so it stays unique after Remove.
+            actions.Add(NextKey(), action);
+        }
+
+        private int NextKey()
+        {
+            return actions.Count == 0 ? 0 : actions.Keys.Max() + 1;
         }
 
         public void AddActions(List<ExecuteMultipleAction> actions)
         {
             foreach (ExecuteMultipleAction action in actions)
             {
-                this.actions.Add(this.actions.Count, action);
+                this.actions.Add(NextKey(), action);
             }
         }
 
