@@ -31,7 +31,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Hadoop
     public class HadoopConnectionManager : ConnectionManagerBase, IDTSComponentPersist
     { 
         /// <summary>
-        /// One connection is created lazily and then reused for the lifetime of this manager.
+        /// One connection is created lazily and, once it has connected, reused for the lifetime
+        /// of this manager.
         /// </summary>
         private IHadoopConnection _connection;
         private string _serverHost;
@@ -58,11 +59,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Hadoop
 
  
             connection = new HadoopConnection();
-            // ServerHost must be an absolute URI, or the Uri constructor throws. The result of
-            // Connect is not checked, so a failed connection is still cached and returned.
+            // ServerHost must be an absolute URI, or the Uri constructor throws. Only a connection
+            // that connected is cached, so a failed one is tried again on the next acquire.
             var success = connection.Connect(new Uri(ServerHost), UserName);
 
-            _connection = connection;
+            if (success) _connection = connection;
             return connection;
         }
 
