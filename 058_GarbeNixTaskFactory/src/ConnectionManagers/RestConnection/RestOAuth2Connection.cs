@@ -48,9 +48,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             var allParamsAsString = string.Join("&", queryStringParameters.ToArray());
             if (!string.IsNullOrEmpty(allParamsAsString))
             {
-                // An "&" is added in front only when the URL has no "&" yet. If the URL already
-                // has one, the pairs are appended with no separator, so "a?x=1&y=2" plus q=3 gives
-                // "a?x=1&y=2q=3".
+                // An "&" is added in front when the URL has no "&" yet, or has one that is not at
+                // its end, so "a?x=1&y=2" plus q=3 gives "a?x=1&y=2&q=3".
                 if (queryStringParameters.Count > 0)
                 {
                     if (!url.Contains("&"))
@@ -59,6 +58,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
                         {
                             allParamsAsString = "&" + allParamsAsString;
                         }
+                    }
+                    else if (!url.EndsWith("&"))
+                    {
+                        allParamsAsString = "&" + allParamsAsString;
                     }
                 }
             }
