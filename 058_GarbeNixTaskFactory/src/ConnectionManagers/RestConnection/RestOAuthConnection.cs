@@ -53,6 +53,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
                         result = "&" + result;
                     }
                 }
+                // A URL that already holds several pairs is joined with "&" too, unless it ends
+                // in one: "a?x=1&y=2" plus q=3 gives "a?x=1&y=2&q=3".
+                else if (parametersList.Count > 0 && !url.EndsWith(@"&"))
+                {
+                    result = "&" + result;
+                }
             }
 
             return url + result;
