@@ -350,15 +350,16 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuth2ConnectionManager
         }
 
         /// <summary>
-        /// Placeholder substitution is case-sensitive and replaces every occurrence. A null ApiKey,
-        /// secret or refresh token removes the placeholder instead of failing.
+        /// Placeholder substitution is case-sensitive, replaces every occurrence and URL-encodes
+        /// the values. A null ApiKey, secret or refresh token removes the placeholder instead of
+        /// failing.
         /// </summary>
         private string ParseParam(string url)
         {
             return url
-                    .Replace("$apiKey$", ApiKey)
-                    .Replace("$apiSecret$", GetApiSecret())
-                    .Replace("$refreshToken$", RefreshToken);
+                    .Replace("$apiKey$", ApiKey == null ? null : Uri.EscapeDataString(ApiKey))
+                    .Replace("$apiSecret$", GetApiSecret() == null ? null : Uri.EscapeDataString(GetApiSecret()))
+                    .Replace("$refreshToken$", RefreshToken == null ? null : Uri.EscapeDataString(RefreshToken));
         }
 
 
