@@ -890,7 +890,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Marketo.ViewModels
             {
                 sinceDate = Convert.ToDateTime(sDate);
             }
-            var parameters = new List<EndpointParameterWithValue> { new EndpointParameterWithValue("sinceDatetime", sinceDate.ToString("yyyy-MM-ddTHH:mm:ssZ")) };
+            var parameters = new List<EndpointParameterWithValue> { new EndpointParameterWithValue("sinceDatetime", sinceDate.ToUniversalTime().ToString("yyyy-MM-ddTHH:mm:ssZ")) };
             var host = new Uri(EndPoint).Host;
             var endPoint = string.Format("https://{0}/rest/v1/activities/pagingtoken.json", host);
             var result = connection.GetStringFromEndPoint(endPoint, parameters);
