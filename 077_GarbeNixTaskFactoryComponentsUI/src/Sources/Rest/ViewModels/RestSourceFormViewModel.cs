@@ -1224,21 +1224,11 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
 
             foreach (var header in Headers)
             {
-                string value = String.Empty;
-
-                // IsMatch is not anchored, so any value containing "Scope::Name" text is looked
-                // up. The lookup compares the whole header value to variable names. For example,
-                // "User::ApiKey" takes that variable's value, and "Bearer abc" is sent unchanged.
-                if (regex.IsMatch(header.Value))
-                {
-                    // When no variable has exactly this name, or its value is null, the header is
-                    // sent with an empty value rather than the pattern text.
-                    value = _variables.Variables.FirstOrDefault(x => x.Name == header.Value)?.Value?.ToString() ?? string.Empty;
-                }
-                else
-                {
-                    value = header.Value;
-                }
+                // Each "Scope::Name" reference within the value is replaced by that variable's
+                // value. For example, "Bearer User::ApiKey" takes the variable's value after
+                // "Bearer ", and "Bearer abc" is sent unchanged. When no variable has exactly the
+                // reference's name, or its value is null, the reference becomes empty text.
+                string value = regex.Replace(header.Value, m => _variables.Variables.FirstOrDefault(x => x.Name == m.Value)?.Value?.ToString() ?? string.Empty);
 
                 uiHeaders.Add(new GarbeNix.TaskFactory.ConnectionManagers.RestConnection.Header(header.Name, value));
             }
