@@ -34,7 +34,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
 
             // The password is substituted only into the URL that is sent; displayUrl keeps the
             // {Password} placeholder so the error messages below never echo it.
-            string restAuthenticationUrl = RestAuthenticationUrl.Replace("{UserName}", userName).Replace("{Password}", password);
+            string restAuthenticationUrl = RestAuthenticationUrl.Replace("{UserName}", userName == null ? null : Uri.EscapeDataString(userName)).Replace("{Password}", password == null ? null : Uri.EscapeDataString(password));
             string displayUrl = RestAuthenticationUrl.Replace("{UserName}", userName);
             string response = GetApiWebRequestString(GarbeNix.Common.Rest.WebRequestMethod.Get, restAuthenticationUrl, null, null);
 
