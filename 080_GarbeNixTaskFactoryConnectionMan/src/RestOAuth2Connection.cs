@@ -47,10 +47,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
               url += "?";
 
             var queryStringAppend = string.Join("&", queryString.ToArray());
-            // The "&" separator is added only when the URL has a name=value pair and no "&". For
-            // example, "x?a=1&c=3" plus "b=2" gives "x?a=1&c=3b=2", with no separator between the
-            // pairs.
-            if (!string.IsNullOrEmpty(queryStringAppend) && queryString.Count > 0 && !url.Contains("&") && url.Contains("="))
+            // The "&" separator is added when the URL has a name=value pair and does not end in
+            // "?" or "&". For example, "x?a=1&c=3" plus "b=2" gives "x?a=1&c=3&b=2".
+            if (!string.IsNullOrEmpty(queryStringAppend) && queryString.Count > 0 && !url.EndsWith("?") && !url.EndsWith("&") && url.Contains("="))
               queryStringAppend = "&" + queryStringAppend;
 
             return url + queryStringAppend;
