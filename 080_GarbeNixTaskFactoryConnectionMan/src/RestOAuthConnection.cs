@@ -44,9 +44,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
               url += "?";
 
             var queryStringAppend = string.Join("&", queryString.ToArray());
-            // A separator is added only when the URL holds "=" and no "&"; a URL that already has
-            // several pairs is joined with no "&".
-            if (!string.IsNullOrEmpty(queryStringAppend) && queryString.Count > 0 && !url.Contains("&") && url.Contains("="))
+            // A separator is added when the URL holds "=" and does not end in "?" or "&", so a URL
+            // that already has several pairs is joined with "&" too.
+            if (!string.IsNullOrEmpty(queryStringAppend) && queryString.Count > 0 && !url.EndsWith("?") && !url.EndsWith("&") && url.Contains("="))
               queryStringAppend = "&" + queryStringAppend;
 
             return url + queryStringAppend;
