@@ -153,7 +153,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.Views
             if (combo != null)
             {
                 combo.DisplayMemberPath = "ParameterName";
-                combo.SelectedValue = "Value";
+                combo.SelectedValuePath = "Value";
                 combo.ItemsSource = _viewModel.InputParametersForFilter;
             }
         }
