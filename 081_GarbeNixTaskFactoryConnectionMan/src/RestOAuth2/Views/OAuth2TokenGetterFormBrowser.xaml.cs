@@ -389,9 +389,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
                 if (string.IsNullOrEmpty(parameter.Value))
                     continue;
 
-                // The key is used as a case-insensitive regular expression pattern, not as literal
-                // text.
-                var r = new System.Text.RegularExpressions.Regex(parameter.Key, System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+                // The key is matched as case-insensitive literal text, so regex characters in it
+                // match themselves.
+                var r = new System.Text.RegularExpressions.Regex(System.Text.RegularExpressions.Regex.Escape(parameter.Key), System.Text.RegularExpressions.RegexOptions.IgnoreCase);
                 replaceValue = r.Replace(replaceValue, parameter.Value);
             }
 
