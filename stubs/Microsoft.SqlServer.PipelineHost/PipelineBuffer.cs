@@ -111,7 +111,14 @@ namespace Microsoft.SqlServer.Dts.Pipeline
         public bool IsNull(int columnIndex) => Raw(columnIndex) == null;
         public void SetNull(int columnIndex) => Put(columnIndex, null);
 
-        public string GetString(int columnIndex) => Convert.ToString(Value(columnIndex));
+        /// <summary>Reads DT_STR and DT_WSTR values, and the whole text of a DT_TEXT (in its code page) or DT_NTEXT blob.</summary>
+        public string GetString(int columnIndex)
+        {
+            var info = _buffer.GetColumnInfo(columnIndex);
+            if (Value(columnIndex) is byte[] text && (info.DataType == DataType.DT_TEXT || info.DataType == DataType.DT_NTEXT))
+                return (info.DataType == DataType.DT_NTEXT ? Encoding.Unicode : Encoding.GetEncoding(info.lCodePage)).GetString(text);
+            return Convert.ToString(Value(columnIndex));
+        }
         public bool GetBoolean(int columnIndex) => Convert.ToBoolean(Value(columnIndex));
         public byte GetByte(int columnIndex) => Convert.ToByte(Value(columnIndex));
         public sbyte GetSByte(int columnIndex) => Convert.ToSByte(Value(columnIndex));
