@@ -57,6 +57,51 @@ namespace GarbeNix.TaskFactory.Components.Tests
             }
         }
 
+        [Fact]
+        public void ColumnsAddedInTheDesignerAreReadFromTheirPositions()
+        {
+            var file = Path.GetTempFileName();
+            File.WriteAllText(file, "Name,Amount\r\nSmith,25\r\nLee,40\r\n");
+            try
+            {
+                var h = new Harness(typeof(FileGatewaySource));
+                h.SetProperty("Source File", file);
+                var stream = new MemoryStream();
+                new XmlSerializer(typeof(CsvFileReaderSettings)).Serialize(new XmlTextWriter(stream, Encoding.UTF8), new CsvFileReaderSettings());
+                h.SetProperty("File Reader Settings", new UTF8Encoding().GetString(stream.ToArray()));
+                h.SetProperty("Row Validation Rules", new CompositeFilterDescriptorCollection { new FilterDescriptor("Amount", FilterOperator.IsGreaterThan, 10) }
+                    .GetXDocument<DynamicCollectionWrapper<string, object>>().ToString());
+                var outputs = h.Component.OutputCollection;
+                foreach (var name in new[] { "Name", "Amount" })
+                {
+                    // The advanced editor adds a column pair, then renames it and sets its type.
+                    var external = h.Wrapper.InsertExternalMetadataColumnAt(outputs[0].ID, 0, name, string.Empty);
+                    external.Name = name;
+                    var column = outputs[0].OutputColumnCollection[outputs[0].OutputColumnCollection.Count - 1];
+                    column.Name = name;
+                    if (name == "Amount")
+                    {
+                        external.DataType = DataType.DT_I4;
+                        column.SetDataTypeProperties(DataType.DT_I4, 0, 0, 0, 0);
+                    }
+                }
+
+                h.Wrapper.PreExecute();
+                var buffers = new[] { 0, 1, 2 }.Select(i => h.Pipe.BufferManager.CreateBuffer(outputs[i].Buffer, h.Component)).ToArray();
+                h.Wrapper.PrimeOutput(3, new[] { outputs[0].ID, outputs[1].ID, outputs[2].ID }, buffers);
+
+                Assert.Equal(2, buffers[0].RowCount);
+                Assert.Equal("Smith", buffers[0].GetValue(0, 0));
+                Assert.Equal(25, buffers[0].GetValue(0, 1));
+                Assert.Equal("Lee", buffers[0].GetValue(1, 0));
+                Assert.Equal(40, buffers[0].GetValue(1, 1));
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
         /// <summary>An output column with its external column, whose "Index" is the column's position in the file.</summary>
         private static void AddColumn(Harness h, int outputIndex, string name, DataType type, int length, int index)
         {

@@ -35,6 +35,27 @@ namespace GarbeNix.TaskFactory.Components.Tests
         }
 
         [Fact]
+        public void NamespacesDeclaredOnTheTemplateRootAreKept()
+        {
+            var h = new Harness(typeof(XmlTransform));
+            h.Attach(0, ("Name", DataType.DT_WSTR, 50));
+            var name = h.UseColumn(0, "Name");
+            h.SetProperty("XSD",
+                "<Customers xmlns=\"urn:customers\" xmlns:x=\"urn:extra\"><Customer><TFMappingGroup>Input0</TFMappingGroup>" +
+                "<Name>#" + name.LineageID + "</Name></Customer></Customers>");
+
+            h.Wrapper.PreExecute();
+            var output = h.Prime(0);
+            h.Send(0, new object[] { "alpha" });
+
+            XNamespace ns = "urn:customers";
+            var customers = XDocument.Parse(Encoding.UTF8.GetString((byte[])output.GetValue(0, 0)).TrimStart('\uFEFF')).Root;
+            Assert.Equal(ns + "Customers", customers.Name);
+            Assert.Equal("urn:extra", (string)customers.Attribute(XNamespace.Xmlns + "x"));
+            Assert.Equal("alpha", (string)customers.Element(ns + "Customer").Element(ns + "Name"));
+        }
+
+        [Fact]
         public void RowsOfASecondInputAreMergedUnderTheirParentRows()
         {
             var h = new Harness(typeof(XmlTransform));

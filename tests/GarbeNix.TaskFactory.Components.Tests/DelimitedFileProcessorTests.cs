@@ -1,0 +1,47 @@
+using System.IO;
+using System.Linq;
+using System.Text;
+using GarbeNix.TaskFactory.Components.Sources.Hadoop;
+using GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors;
+using GarbeNix.TaskFactory.DelimitedFileReader;
+using Microsoft.SqlServer.Dts.Pipeline;
+using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
+using Microsoft.SqlServer.Dts.Runtime.Wrapper;
+using Xunit;
+
+namespace GarbeNix.TaskFactory.Components.Tests
+{
+    /// <summary>The Hadoop source's delimited reader, fed from a file as PrimeOutput feeds it from WebHDFS.</summary>
+    public class DelimitedFileProcessorTests
+    {
+        private static IDTSBuffer100 Process(string text, params (string Name, DataType Type, int Length)[] columns)
+        {
+            var h = new Harness(typeof(HadoopSource));
+            var infos = columns.Select((c, i) =>
+            {
+                var column = h.AddOutputColumn(0, c.Name, c.Type, c.Length);
+                return new ColumnInfo(column.ID, column.Name, i, column.DataType, column.LineageID);
+            }).ToArray();
+            var rows = h.Pipe.BufferManager.CreateBuffer(h.Component.OutputCollection[0].Buffer, h.Component);
+            new DelimitedFileProcessor(infos, ',', '\n', '"', true)
+                .ProcessFile(new MemoryStream(Encoding.UTF8.GetBytes(text)), new PipelineBuffer(rows, PipelineBufferMode.Output));
+            return rows;
+        }
+
+        [Fact]
+        public void AMalformedLineFailsTheReadInsteadOfDroppingTheRest()
+        {
+            Assert.Throws<MalformedDelimitedException>(() =>
+                Process("Id,Name\n1,alpha\n2\n3,gamma\n", ("Id", DataType.DT_I4, 0), ("Name", DataType.DT_WSTR, 20)));
+        }
+
+        [Fact]
+        public void OneInABooleanColumnIsTrue()
+        {
+            var rows = Process("Id,Active\n1,1\n2,0\n", ("Id", DataType.DT_I4, 0), ("Active", DataType.DT_BOOL, 0));
+            Assert.Equal(2, rows.RowCount);
+            Assert.Equal((object)true, rows.GetValue(0, 1));
+            Assert.Equal((object)false, rows.GetValue(1, 1));
+        }
+    }
+}

@@ -1,0 +1,91 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Threading;
+using GarbeNix.TaskFactory.Components.Destinations.Rest;
+using GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager;
+using Microsoft.SqlServer.Dts.Runtime.Wrapper;
+using Microsoft.Win32;
+using Xunit;
+
+namespace GarbeNix.TaskFactory.Components.Tests
+{
+    public class RestDestinationTests
+    {
+        [Fact]
+        public void ColumnValueWithADollarSignIsPostedAsWritten()
+        {
+            Assert.Equal(new[] { "{\"price\":\"$0.99\"}" }, Post("Price", "$0.99"));
+        }
+
+        [Fact]
+        public void PlaceholderOfAColumnNameWithBracketsIsFilled()
+        {
+            Assert.Equal(new[] { "{\"price\":\"4.50\"}" }, Post("Price[USD]", "4.50"));
+        }
+
+        [Fact]
+        public void ReferenceToAColumnThatCameBackUnderANewLineageIdIsRepaired()
+        {
+            var h = new Harness(typeof(RestDestination));
+            h.Attach(0, ("CustomerId", DataType.DT_WSTR, 20));
+            var lineageId = h.SourceOutput.OutputColumnCollection[0].LineageID;
+            h.SetProperty("End Point", "http://127.0.0.1/customers/{{#" + (lineageId + 1000) + "|CustomerId}}");
+
+            h.Wrapper.ReinitializeMetaData();
+
+            Assert.Equal("http://127.0.0.1/customers/{{#" + lineageId + "|CustomerId}}",
+                h.Component.CustomPropertyCollection["End Point"].Value);
+        }
+
+        /// <summary>Sends one row through the destination, with a post body that refers to the column, and returns the bodies the endpoint got.</summary>
+        private static List<string> Post(string columnName, string value)
+        {
+            // Common.Rest picks its request type from the .NET release value, which Mono's file registry lacks.
+            using (var key = Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full"))
+            {
+                if (key.GetValue("Release") == null) key.SetValue("Release", 528040);
+            }
+            var bodies = new List<string>();
+            var probe = new TcpListener(IPAddress.Loopback, 0);
+            probe.Start();
+            var url = "http://127.0.0.1:" + ((IPEndPoint)probe.LocalEndpoint).Port + "/";
+            probe.Stop();
+            var listener = new HttpListener();
+            listener.Prefixes.Add(url);
+            listener.Start();
+            new Thread(() =>
+            {
+                while (listener.IsListening)
+                {
+                    HttpListenerContext context;
+                    try { context = listener.GetContext(); } catch (Exception) { return; }
+                    using (var reader = new StreamReader(context.Request.InputStream)) bodies.Add(reader.ReadToEnd());
+                    context.Response.Close();
+                }
+            }) { IsBackground = true }.Start();
+            try
+            {
+                var h = new Harness(typeof(RestDestination));
+                var cm = new Microsoft.SqlServer.Dts.Runtime.Package().Connections.Add(typeof(RestConnectionManager).AssemblyQualifiedName);
+                cm.ConnectionString = "ProxyPort=0";
+                h.Component.RuntimeConnectionCollection["RestConnection"].ConnectionManager = cm;
+                h.Attach(0, (columnName, DataType.DT_WSTR, 20));
+                var column = h.UseColumn(0, columnName);
+                h.SetProperty("End Point", url + "prices");
+                h.SetProperty("Post Body", "{\"price\":\"{{#" + column.LineageID + "|" + columnName + "}}\"}");
+
+                h.Wrapper.AcquireConnections(null);
+                h.Wrapper.PreExecute();
+                h.Send(0, new object[] { value });
+                return bodies;
+            }
+            finally
+            {
+                listener.Close();
+            }
+        }
+    }
+}
