@@ -475,9 +475,14 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData
                         catch (Exception ex)
                         {
                             _unpackedBuffer.RemoveRow();
-                            // Handles one failed unpacked row; the remaining rows from the same
-                            // input row are still attempted. Under RD_RedirectRow this can
-                            // redirect the same input row more than once.
+                            // Only an ignored failure is handled here, and the remaining rows from
+                            // the same input row are still attempted. Any other disposition is
+                            // handled once for the input row by the outer catch.
+                            if (_errorRowDisposition != DTSRowDisposition.RD_IgnoreFailure)
+                            {
+                                throw;
+                            }
+
                             HandleBufferException(buffer, ex);
                         }
                     }
