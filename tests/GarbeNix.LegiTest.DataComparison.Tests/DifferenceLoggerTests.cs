@@ -1,4 +1,3 @@
-using System.Data;
 using GarbeNix.Common.Sql.RowStoreGrid;
 using GarbeNix.LegiTest.DataComparison.Comparison;
 using Xunit;
@@ -7,27 +6,14 @@ namespace GarbeNix.LegiTest.DataComparison.Tests
 {
     public class DifferenceLoggerTests
     {
-        private static Grid Load(params object[][] rows)
-        {
-            var table = new DataTable();
-            table.Columns.Add("Id", typeof(int));
-            table.Columns.Add("Amount", typeof(decimal));
-            foreach (var row in rows)
-            {
-                table.Rows.Add(row);
-            }
-
-            return new GridCollection(table.CreateDataReader(), false)[0];
-        }
-
         [Fact]
         public void EqualRowsLoggedAlongsideDoNotTakeTheDifferentRowDescriptions()
         {
             var manifest = new ComparisonManifest();
             manifest.KeyColumnMappings.Add(new KeyColumnMapping(new GridSortKey(0, false, "Id"), new GridSortKey(0, false, "Id")));
             manifest.ComparisonColumnMappings.Add(new ComparisonColumnMapping(1, 1, ValueComparisonType.ExactValue, string.Empty, "Amount", "Amount"));
-            var left = Load(new object[] { 1, 10m }, new object[] { 2, 20m }, new object[] { 3, 30m });
-            var right = Load(new object[] { 1, 10m }, new object[] { 2, 20m }, new object[] { 3, 31m });
+            var left = GridComparerTests.Load(new object[] { 1, 10m }, new object[] { 2, 20m }, new object[] { 3, 30m });
+            var right = GridComparerTests.Load(new object[] { 1, 10m }, new object[] { 2, 20m }, new object[] { 3, 31m });
 
             using (var comparer = new GridComparer(manifest, left, right) { IncludeEqualRows = true })
             using (var logger = comparer.Compare(1))

@@ -11,7 +11,7 @@ namespace GarbeNix.LegiTest.DataComparison.Tests
 {
     public class GridComparerTests
     {
-        private static Grid Load(params object[][] rows)
+        internal static Grid Load(params object[][] rows)
         {
             var table = new DataTable();
             table.Columns.Add("Id", typeof(int));

@@ -23,13 +23,7 @@ namespace GarbeNix.TaskFactory.Components.Tests
             File.WriteAllText(file, "Name,Amount\r\nSmith,25\r\nLee,5\r\nRobertson,40\r\n");
             try
             {
-                var h = new Harness(typeof(FileGatewaySource));
-                h.SetProperty("Source File", file);
-                var stream = new MemoryStream();
-                new XmlSerializer(typeof(CsvFileReaderSettings)).Serialize(new XmlTextWriter(stream, Encoding.UTF8), new CsvFileReaderSettings());
-                h.SetProperty("File Reader Settings", new UTF8Encoding().GetString(stream.ToArray()));
-                h.SetProperty("Row Validation Rules", new CompositeFilterDescriptorCollection { new FilterDescriptor("Amount", FilterOperator.IsGreaterThan, 10) }
-                    .GetXDocument<DynamicCollectionWrapper<string, object>>().ToString());
+                var h = Source(file);
                 h.Component.OutputCollection[0].ErrorRowDisposition = DTSRowDisposition.RD_RedirectRow;
                 foreach (var output in new[] { 0, 1 })
                 {
@@ -64,13 +58,7 @@ namespace GarbeNix.TaskFactory.Components.Tests
             File.WriteAllText(file, "Name,Amount\r\nSmith,25\r\nLee,40\r\n");
             try
             {
-                var h = new Harness(typeof(FileGatewaySource));
-                h.SetProperty("Source File", file);
-                var stream = new MemoryStream();
-                new XmlSerializer(typeof(CsvFileReaderSettings)).Serialize(new XmlTextWriter(stream, Encoding.UTF8), new CsvFileReaderSettings());
-                h.SetProperty("File Reader Settings", new UTF8Encoding().GetString(stream.ToArray()));
-                h.SetProperty("Row Validation Rules", new CompositeFilterDescriptorCollection { new FilterDescriptor("Amount", FilterOperator.IsGreaterThan, 10) }
-                    .GetXDocument<DynamicCollectionWrapper<string, object>>().ToString());
+                var h = Source(file);
                 var outputs = h.Component.OutputCollection;
                 foreach (var name in new[] { "Name", "Amount" })
                 {
@@ -103,6 +91,19 @@ namespace GarbeNix.TaskFactory.Components.Tests
         }
 
         /// <summary>An output column with its external column, whose "Index" is the column's position in the file.</summary>
+        /// <summary>A File Gateway source reading the CSV file with default settings; rows with Amount above 10 are valid.</summary>
+        private static Harness Source(string file)
+        {
+            var h = new Harness(typeof(FileGatewaySource));
+            h.SetProperty("Source File", file);
+            var stream = new MemoryStream();
+            new XmlSerializer(typeof(CsvFileReaderSettings)).Serialize(new XmlTextWriter(stream, Encoding.UTF8), new CsvFileReaderSettings());
+            h.SetProperty("File Reader Settings", new UTF8Encoding().GetString(stream.ToArray()));
+            h.SetProperty("Row Validation Rules", new CompositeFilterDescriptorCollection { new FilterDescriptor("Amount", FilterOperator.IsGreaterThan, 10) }
+                .GetXDocument<DynamicCollectionWrapper<string, object>>().ToString());
+            return h;
+        }
+
         private static void AddColumn(Harness h, int outputIndex, string name, DataType type, int length, int index)
         {
             var output = h.Component.OutputCollection[outputIndex];

@@ -1,13 +1,9 @@
 using System;
 using System.Collections.Generic;
-using System.IO;
-using System.Net;
-using System.Net.Sockets;
-using System.Threading;
 using GarbeNix.TaskFactory.Components.Destinations.Rest;
 using GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager;
+using GarbeNix.TaskFactory.ConnectionManagers.Tests;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
-using Microsoft.Win32;
 using Xunit;
 
 namespace GarbeNix.TaskFactory.Components.Tests
@@ -43,30 +39,8 @@ namespace GarbeNix.TaskFactory.Components.Tests
         /// <summary>Sends one row through the destination, with a post body that refers to the column, and returns the bodies the endpoint got.</summary>
         private static List<string> Post(string columnName, string value)
         {
-            // Common.Rest picks its request type from the .NET release value, which Mono's file registry lacks.
-            using (var key = Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full"))
-            {
-                if (key.GetValue("Release") == null) key.SetValue("Release", 528040);
-            }
             var bodies = new List<string>();
-            var probe = new TcpListener(IPAddress.Loopback, 0);
-            probe.Start();
-            var url = "http://127.0.0.1:" + ((IPEndPoint)probe.LocalEndpoint).Port + "/";
-            probe.Stop();
-            var listener = new HttpListener();
-            listener.Prefixes.Add(url);
-            listener.Start();
-            new Thread(() =>
-            {
-                while (listener.IsListening)
-                {
-                    HttpListenerContext context;
-                    try { context = listener.GetContext(); } catch (Exception) { return; }
-                    using (var reader = new StreamReader(context.Request.InputStream)) bodies.Add(reader.ReadToEnd());
-                    context.Response.Close();
-                }
-            }) { IsBackground = true }.Start();
-            try
+            using (var server = new LocalHttpServer((request, response) => { bodies.Add(LocalHttpServer.ReadBody(request)); return null; }))
             {
                 var h = new Harness(typeof(RestDestination));
                 var cm = new Microsoft.SqlServer.Dts.Runtime.Package().Connections.Add(typeof(RestConnectionManager).AssemblyQualifiedName);
@@ -74,17 +48,13 @@ namespace GarbeNix.TaskFactory.Components.Tests
                 h.Component.RuntimeConnectionCollection["RestConnection"].ConnectionManager = cm;
                 h.Attach(0, (columnName, DataType.DT_WSTR, 20));
                 var column = h.UseColumn(0, columnName);
-                h.SetProperty("End Point", url + "prices");
+                h.SetProperty("End Point", server.BaseUrl + "prices");
                 h.SetProperty("Post Body", "{\"price\":\"{{#" + column.LineageID + "|" + columnName + "}}\"}");
 
                 h.Wrapper.AcquireConnections(null);
                 h.Wrapper.PreExecute();
                 h.Send(0, new object[] { value });
                 return bodies;
-            }
-            finally
-            {
-                listener.Close();
             }
         }
     }

@@ -1,14 +1,9 @@
-using System;
 using System.Collections.Generic;
 using System.Linq;
-using System.Net;
-using System.Net.Sockets;
-using System.Text;
-using System.Threading;
 using GarbeNix.TaskFactory.Components.Sources.Rest;
 using GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager;
+using GarbeNix.TaskFactory.ConnectionManagers.Tests;
 using Microsoft.SqlServer.Dts.Runtime.Wrapper;
-using Microsoft.Win32;
 using Xunit;
 
 namespace GarbeNix.TaskFactory.Components.Tests
@@ -18,40 +13,20 @@ namespace GarbeNix.TaskFactory.Components.Tests
         [Fact]
         public void ReadsEveryPageOfAJsonApiIntoTheOutputBuffer()
         {
-            // Common.Rest picks its request type from the .NET release value, which Mono's file registry lacks.
-            using (var key = Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full"))
-            {
-                if (key.GetValue("Release") == null) key.SetValue("Release", 528040);
-            }
             var requests = new List<string>();
-            var probe = new TcpListener(IPAddress.Loopback, 0);
-            probe.Start();
-            var url = "http://127.0.0.1:" + ((IPEndPoint)probe.LocalEndpoint).Port + "/";
-            probe.Stop();
-            var listener = new HttpListener();
-            listener.Prefixes.Add(url);
-            listener.Start();
-            new Thread(() =>
+            using (var server = new LocalHttpServer((request, response) =>
             {
-                while (listener.IsListening)
-                {
-                    HttpListenerContext context;
-                    try { context = listener.GetContext(); } catch (Exception) { return; }
-                    requests.Add(context.Request.Url.AbsolutePath + " " + context.Request.QueryString["cursor"]);
-                    var body = Encoding.UTF8.GetBytes(context.Request.QueryString["cursor"] == "p2"
-                        ? "{\"items\":[{\"id\":3,\"name\":\"c\"}],\"next\":\"done\"}"
-                        : "{\"items\":[{\"id\":1,\"name\":\"a\"},{\"id\":2,\"name\":\"b\"}],\"next\":\"p2\"}");
-                    context.Response.OutputStream.Write(body, 0, body.Length);
-                    context.Response.Close();
-                }
-            }) { IsBackground = true }.Start();
-            try
+                requests.Add(request.Url.AbsolutePath + " " + request.QueryString["cursor"]);
+                return request.QueryString["cursor"] == "p2"
+                    ? "{\"items\":[{\"id\":3,\"name\":\"c\"}],\"next\":\"done\"}"
+                    : "{\"items\":[{\"id\":1,\"name\":\"a\"},{\"id\":2,\"name\":\"b\"}],\"next\":\"p2\"}";
+            }))
             {
                 var h = new Harness(typeof(RestSource));
                 var cm = new Microsoft.SqlServer.Dts.Runtime.Package().Connections.Add(typeof(RestConnectionManager).AssemblyQualifiedName);
                 cm.ConnectionString = "ProxyPort=0";
                 h.Component.RuntimeConnectionCollection["RestConnection"].ConnectionManager = cm;
-                h.SetProperty("End Point", url + "items");
+                h.SetProperty("End Point", server.BaseUrl + "items");
                 h.SetProperty("Root Token Path", "items");
                 h.SetProperty("Result Set Cursor Token Path", "next");
                 h.SetProperty("Cursor Query String Parameter", "cursor");
@@ -68,10 +43,6 @@ namespace GarbeNix.TaskFactory.Components.Tests
                 Assert.Equal(new object[] { 1L, 2L, 3L }, new[] { 0, 1, 2 }.Select(r => buffer.GetValue(r, 0)));
                 Assert.Equal("c", buffer.GetValue(2, 1));
                 Assert.True(buffer.EndOfRowset);
-            }
-            finally
-            {
-                listener.Close();
             }
         }
     }
