@@ -115,7 +115,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             if (childNode != null)
             {
                 // The inner text is added as it is (the connection string parser keeps quotes), so
-                // a value containing a semicolon would change how the fragment parses.
+                // a value containing a semicolon would change how the fragment parses; LoadFromXML
+                // therefore takes the passwords again through LoadRawValue.
                 xpathConnectionString = string.Format("{0}={1};", childName, childNode.InnerText);
             }
             else
@@ -131,6 +132,18 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 }
             }
             return xpathConnectionString;
+        }
+
+        private string LoadRawValue(XmlElement rootElement, string childName)
+        {
+            XmlNode childNode = rootElement.SelectSingleNode(childName);
+            if (childNode == null)
+            {
+                XmlNamespaceManager nsMgr = new XmlNamespaceManager(rootElement.OwnerDocument.NameTable);
+                nsMgr.AddNamespace("DTS", Constants.DTSNamespace);
+                childNode = rootElement.SelectSingleNode(string.Format(@"DTS:{0} | DTS:Property[@DTS:Name=""{0}""]", childName), nsMgr);
+            }
+            return childNode != null ? childNode.InnerText : string.Empty;
         }
 
 
@@ -153,8 +166,15 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             connectionString += LoadValue(rootElement, "ProxyPassword");
 
             // Assigning through the property runs SetValuesFromConnectionString, which fills every
-            // setting including the passwords.
+            // setting; the passwords are then taken as written in their own elements.
             ConnectionString = connectionString;
+
+            string serverPassword = LoadRawValue(rootElement, "ServerPassword");
+            if (serverPassword.Trim().Length > 0)
+                _serverPassword = serverPassword;
+            string proxyPassword = LoadRawValue(rootElement, "ProxyPassword");
+            if (proxyPassword.Trim().Length > 0)
+                _proxyPassword = proxyPassword;
         }
 
         public override void ReleaseConnection(object connection)
