@@ -161,8 +161,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Marketo
             {
                 var data = JObject.Parse(result);
 
-                // The presence of an "error" key decides success. Its details, however, are read
-                // from the first entry of an "errors" array.
+                // The presence of an "error" key decides success. Its details are read from the
+                // first entry of an "errors" array, or from "error_description" when there is none.
                 if (data["error"] == null)
                 {
                     // This replaces any earlier token, so authenticating again switches every
@@ -171,6 +171,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Marketo
                 }
                 else
                 {
+                    if (data["errors"] == null)
+                        throw new Exception((data["error_description"] ?? data["error"]).ToString());
+
                     var errorMsg = data["errors"][0]["code"].ToString();
                     var message = data["errors"][0]["message"].ToString();
 
