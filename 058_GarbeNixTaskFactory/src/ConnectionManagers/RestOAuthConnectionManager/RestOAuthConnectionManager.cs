@@ -357,7 +357,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuthConnectionManager
                     // A missing SignatureType falls back to 0, the enum member whose value is
                     // zero.
                     this.SignatureType = (OAuth1RestConnection.SignatureTypes)(Convert.ToInt32(PropertyPersister.GetValueFromConnectionString<int>(connectionString, "SignatureType", 0)));
-                    ProxyPort = Convert.ToInt32(PropertyPersister.GetValueFromConnectionString(connectionString, "ProxyPort", ""));
+                    ProxyPort = Convert.ToInt32(PropertyPersister.GetValueFromConnectionString<int>(connectionString, "ProxyPort", 0));
                     ProxyUserName = PropertyPersister.GetValueFromConnectionString(connectionString, "ProxyUserName", "");
                     this.ProxyAuthorizationScheme = (GarbeNix.Common.Wrappers.AuthorizationScheme)PropertyPersister.GetValueFromConnectionString<int>(connectionString, "ProxyAuthorizationScheme", 0);
                     // The password is read under the same key as ProxyPasswordPropertyName, which
