@@ -646,13 +646,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
                 {
                     Dictionary<string, string> row = new Dictionary<string, string>();
 
-                    // The attributes are walked from last to first. "ows_" and "_x0020_" are
-                    // stripped, so "ows_Content_x0020_Type" becomes "ContentType". Two attributes
-                    // that reduce to the same name make Add throw.
+                    // The attributes are walked from last to first. "ows_" is stripped and
+                    // "_x0020_" becomes a space, so "ows_Content_x0020_Type" becomes "Content Type".
+                    // Two attributes that reduce to the same name make Add throw.
                     for (int i = node.Attributes.Count - 1; i >= 0; i += -1)
                     {
                         XmlAttribute att = node.Attributes[i];
-                        string columnName = att.Name.Replace("ows_", string.Empty).Replace("_x0020_", string.Empty);
+                        string columnName = att.Name.Replace("ows_", string.Empty).Replace("_x0020_", " ");
                         row.Add(columnName, att.Value);
                     }
 
@@ -719,13 +719,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
         #region Sharepoint On-line Sign-in Routine
 
         /// <summary>
-        /// Returns the first WWW-Authenticate value starting with Id. It throws when none matches,
+        /// Returns the first Set-Cookie value starting with Id. It throws when none matches,
         /// and GetValues returns null when the header is absent.
         /// </summary>
         private string MakeRequest(WebHeaderCollection headers, string Id)
         {
             string result = String.Empty;
-            const string header = "WWW-Authenticate";
+            const string header = "Set-Cookie";
             string[] values = headers.GetValues(header);
             foreach (string t in values)
             {
