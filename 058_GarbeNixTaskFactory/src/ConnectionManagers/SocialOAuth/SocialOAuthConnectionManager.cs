@@ -279,9 +279,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth
                     _Connection.Proxy = ProxyString;
                 }
                 _Connection.AuthenticationUri = this.AuthenticationUrl;
-                // The response is not used; a failed Authenticate still leaves _Connection
-                // assigned, so the next call returns that unauthenticated connection from the
-                // cache.
+                // The response is not used; a failed Authenticate clears _Connection in the
+                // catch, so the next call creates and authenticates a new connection.
                 string responseToken = _Connection.Authenticate(ApiKey, GetApiSecret(), Token, GetTokenSecret());
 
                 return _Connection;
@@ -289,6 +288,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth
             }
             catch (Exception connectionException)
             {
+                _Connection = null;
                 // Before LoadFromXML has run there is no event sink, so the failure is silent.
                 if (_infoEvents == null)
                 {
