@@ -92,11 +92,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth
                 // other parameter is appended as a query pair.
                 if (url.Contains(String.Format(Properties.Resources.TwitterParameterLookup, parameter.Name)))
                 {
-                    url = url.Replace(String.Format(Properties.Resources.TwitterParameterLookup, parameter.Name), parameter.Value.ToString());
+                    url = url.Replace(String.Format(Properties.Resources.TwitterParameterLookup, parameter.Name), Uri.EscapeDataString(parameter.Value.ToString()));
                 }
                 else
                 {
-                    addedParameters.Add(String.Format(Properties.Resources.TwitterParameterAdd, parameter.Name, parameter.Value));
+                    addedParameters.Add(String.Format(Properties.Resources.TwitterParameterAdd, parameter.Name, Uri.EscapeDataString(Convert.ToString(parameter.Value))));
                 }
             }
 
@@ -110,17 +110,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth
             var addedParametersString = String.Join(Properties.Resources.TwitterParameterAnd, addedParameters.ToArray());
             if (!String.IsNullOrEmpty(addedParametersString))
             {
-                // Only when more than one parameter is appended, the URL has no separator yet and
-                // has a '?', a separator is put in front of the joined list.
-                if (addedParameters.Count > 1)
+                // Unless the URL already ends with '?' or a separator, a separator is put in
+                // front of the joined list.
+                if (!url.EndsWith("?") && !url.EndsWith(Properties.Resources.TwitterParameterAnd))
                 {
-                    if (!url.Contains(Properties.Resources.TwitterParameterAnd))
-                    {
-                        if (url.Contains(Properties.Resources.Question))
-                        {
-                            addedParametersString = Properties.Resources.TwitterParameterAnd + addedParametersString;
-                        }
-                    }
+                    addedParametersString = Properties.Resources.TwitterParameterAnd + addedParametersString;
                 }
             }
 
