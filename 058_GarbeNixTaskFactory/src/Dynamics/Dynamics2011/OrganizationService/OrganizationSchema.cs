@@ -680,6 +680,7 @@ namespace GarbeNix.TaskFactory.Dynamics.Dynamics2011.OrganizationService
         
         private bool maxWidthFieldSpecified;
 
+        [System.Runtime.Serialization.DataMemberAttribute()]
         [System.Xml.Serialization.XmlElementAttribute(IsNullable=true)]
         public System.Nullable<bool> IsPrimaryImage
         {
@@ -706,6 +707,7 @@ namespace GarbeNix.TaskFactory.Dynamics.Dynamics2011.OrganizationService
             }
         }
         
+        [System.Runtime.Serialization.DataMemberAttribute()]
         [System.Xml.Serialization.XmlElementAttribute(IsNullable=true)]
         public System.Nullable<short> MaxHeight
         {
@@ -732,6 +734,7 @@ namespace GarbeNix.TaskFactory.Dynamics.Dynamics2011.OrganizationService
             }
         }
         
+        [System.Runtime.Serialization.DataMemberAttribute()]
         [System.Xml.Serialization.XmlElementAttribute(IsNullable=true)]
         public System.Nullable<short> MaxWidth
         {
