@@ -41,7 +41,11 @@ namespace GarbeNix.TaskFactory.Dynamics.Dynamics2011
             // Only the initial WindowsWSTrustBinding is swapped, so a binding already replaced on
             // an earlier call is kept.
             if (Endpoint.Binding is WindowsWSTrustBinding)
+            {
+                TimeSpan sendTimeout = Endpoint.Binding.SendTimeout;
                 Endpoint.Binding = CrmHelper.GetBindingElementsFromWSTrustBinding(_authentication);
+                Endpoint.Binding.SendTimeout = sendTimeout;
+            }
             
             // The cast assumes the binding is a CustomBinding by now, which holds once it has been
             // built from the authentication object.
@@ -111,9 +115,8 @@ namespace GarbeNix.TaskFactory.Dynamics.Dynamics2011
             }
             set
             {
-                // This writes to the binding set up in the constructor, so a value set before the
-                // first channel may not carry over to the binding that CreateChannel puts in its
-                // place.
+                // This writes to the current binding; a value set before the first channel is
+                // carried over to the binding that CreateChannel puts in its place.
                 Endpoint.Binding.SendTimeout = TimeSpan.FromMilliseconds(value);
             }
         }
