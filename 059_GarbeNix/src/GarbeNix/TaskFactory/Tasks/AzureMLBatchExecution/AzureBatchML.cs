@@ -128,7 +128,7 @@ namespace GarbeNix.TaskFactory.Tasks.AzureMLBatchExecution
                 request.Method = "POST";
                 // No body is written, so an explicit zero length is sent.
                 request.ContentLength = 0;
-                request.GetResponse();
+                request.GetResponse().Close();
             }
             catch (WebException e)
             {
@@ -143,11 +143,13 @@ namespace GarbeNix.TaskFactory.Tasks.AzureMLBatchExecution
                 var request = WebRequest.Create(_baseUrl + "/" + jobId + "?api-version=2.0") as HttpWebRequest;
                 request.Method = "GET";
                 request.Headers.Add("Authorization", string.Format("Bearer {0}", _apiKey));
-                var response = request.GetResponse();
-                var reader = new StreamReader(response.GetResponseStream());
-                var result = reader.ReadToEnd();
-                // Json.NET maps the status code onto BatchScoreStatusCode by name or by number.
-                return JsonConvert.DeserializeObject<BatchScoreStatus>(result);
+                using (var response = request.GetResponse())
+                using (var reader = new StreamReader(response.GetResponseStream()))
+                {
+                    var result = reader.ReadToEnd();
+                    // Json.NET maps the status code onto BatchScoreStatusCode by name or by number.
+                    return JsonConvert.DeserializeObject<BatchScoreStatus>(result);
+                }
             }
             catch (WebException e)
             {
