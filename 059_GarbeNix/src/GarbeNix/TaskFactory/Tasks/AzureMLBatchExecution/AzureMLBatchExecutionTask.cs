@@ -161,17 +161,21 @@ namespace GarbeNix.TaskFactory.Tasks.AzureMLBatchExecution
             // cleanup.
             while (!finished) 
             {
-                // Status is read before the timeout check, so on the timeout pass it still goes
-                // through the switch.
+                // Status is read before the timeout check, so a job that has ended by the timeout
+                // pass still goes through the switch.
                 var status = mlService.CheckJobStatus(jobId);
 
-                // On timeout the job is deleted, but the method still falls through and returns
-                // Success unless that same status was Failed or Cancelled.
-                if (jobTimeout > 0 && watch.ElapsedMilliseconds > jobTimeout)
+                // On timeout a job that has not yet finished, failed or been cancelled is deleted
+                // and the method returns Failure.
+                if (jobTimeout > 0 && watch.ElapsedMilliseconds > jobTimeout &&
+                    (status.StatusCode == BatchScoreStatusCode.NotStarted || status.StatusCode == BatchScoreStatusCode.Running))
                 {
                     finished = true;
+                    isTimedOut = true;
                     WriteDebugInfo(string.Format("Timed out. Deleting job {0} ...", jobId));
                     mlService.DeleteJob(jobId);
+                    this.FireError(0, "Azure ML Batch Execution", string.Format("Job {0} timed out.", jobId));
+                    return DTSExecResult.Failure;
                 }
 
                 switch (status.StatusCode)
