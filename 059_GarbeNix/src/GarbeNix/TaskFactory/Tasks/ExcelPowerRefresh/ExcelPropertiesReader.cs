@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using System.Runtime.InteropServices;
 using Microsoft.Office.Interop.Excel;
 
@@ -28,7 +29,15 @@ namespace GarbeNix.TaskFactory.Tasks.ExcelPowerRefresh
             {
                 throw new FileNotFoundException(_excelFile);
             }
-            OpenWorkbook(excelFile);
+            try
+            {
+                OpenWorkbook(excelFile);
+            }
+            catch
+            {
+                Close();
+                throw;
+            }
         }
 
         private void OpenWorkbook(string excelFile)
@@ -81,12 +90,12 @@ namespace GarbeNix.TaskFactory.Tasks.ExcelPowerRefresh
         }
 
         /// <summary>
-        /// Names sheets holding at least one pivot table; the loop casts each sheet to Worksheet.
+        /// Names sheets holding at least one pivot table; only worksheets are examined.
         /// </summary>
         public List<string> GetPowerPivotSheets()
         {
             var pivots = new List<string>();
-            foreach (Worksheet workSheet in _book.Sheets)
+            foreach (Worksheet workSheet in _book.Sheets.OfType<Worksheet>())
             {
                 var pivotsOnSheet = ((PivotTables)workSheet.PivotTables(Type.Missing)).Count;
                 if (pivotsOnSheet > 0)
