@@ -104,7 +104,7 @@ namespace GarbeNix.TaskFactory.Tasks.ExcelPowerRefresh
             if (connectionsToRefresh.Count ==0 && pivotSheetsToRefresh.Count==0)
             { 
                 connectionsToRefresh = (from Excel.WorkbookConnection connection in workbook.Connections select connection.Name).ToList();
-                pivotSheetsToRefresh.AddRange(from Excel.Worksheet sheet in workbook.Sheets
+                pivotSheetsToRefresh.AddRange(from sheet in workbook.Sheets.OfType<Excel.Worksheet>()
                                                where ((PivotTables)((Worksheet) sheet).PivotTables()).Count > 0
                                                select sheet.Name);
             }
@@ -123,7 +123,7 @@ namespace GarbeNix.TaskFactory.Tasks.ExcelPowerRefresh
         {
             
 
-            foreach (var powerPivotTables in from Worksheet sheet in workbook.Sheets
+            foreach (var powerPivotTables in from sheet in workbook.Sheets.OfType<Worksheet>()
                                              where pivotSheetsToRefresh.Contains(sheet.Name)
                                              select (PivotTables)((Worksheet) sheet).PivotTables()
                                                  into tables where tables.Count > 0 select tables)
