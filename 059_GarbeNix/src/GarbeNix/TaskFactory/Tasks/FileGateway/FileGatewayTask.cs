@@ -149,6 +149,16 @@ namespace GarbeNix.TaskFactory.Tasks.FileGateway
         {
             var columnDefinitions = GetSourceColumns(FileType, SourceFileColumnDefinitions);
             var fileGateway = GetFileGateway(FileType, SourceFilePath, columnDefinitions, FileReaderSettings, RowValidationRules);
+            if (fileGateway == null)
+            {
+                _componentEvents.FireError(
+                    0,
+                    "File Validation Failed",
+                    "Row validation is not supported for file type " + FileType + ".",
+                    string.Empty,
+                    0);
+                return false;
+            }
             try
             {
                 fileGateway.ValidateRows();
