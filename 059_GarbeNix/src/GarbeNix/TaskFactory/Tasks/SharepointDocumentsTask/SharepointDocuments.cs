@@ -70,7 +70,7 @@ namespace GarbeNix.TaskFactory.Tasks.SharepointDocumentsTask
 
             // A remote path without an extension is taken as a folder, so the local file name is
             // added, e.g. "Reports" becomes "Reports/a.xlsx".
-            if (Path.GetExtension(remoteFileUrl) == string.Empty)
+            if (string.IsNullOrEmpty(Path.GetExtension(remoteFileUrl)))
             {
                 if (!string.IsNullOrEmpty(remoteFileUrl))
                     remoteFileUrl = remoteFileUrl + "/" + Path.GetFileName(localFileToUpload);
