@@ -319,9 +319,8 @@ namespace GarbeNix.TaskFactory
             if (tableName.Contains("."))
             {
                 var parts = tableName.Split('.');
-                // Only the first two dot parts are kept, so a three-part name loses its last part;
-                // existing brackets are stripped before rewrapping.
-                return String.Format("[{0}].[{1}]", parts[0].Replace("[", "").Replace("]", ""), parts[1].Replace("[", "").Replace("]", ""));
+                // Every dot part is kept; existing brackets are stripped before rewrapping.
+                return String.Join(".", Array.ConvertAll(parts, p => String.Format("[{0}]", p.Replace("[", "").Replace("]", ""))));
             }
             return String.Format("[{0}]", tableName.Replace("[", "").Replace("]", ""));
         }
