@@ -64,9 +64,16 @@ namespace GarbeNix.TaskFactory.PrettyFormatting
             {
                 char ch = text[i];
 
-                // A double quote switches string state only when no single-quoted run inside a
-                // string is open.
-                if (ch == '"' && !inSingleApostrophe)
+                // A backslash inside a string is copied together with the character it escapes.
+                if (ch == '\\' && inDoubleApostrophe && i + 1 < text.Length)
+                {
+                    sb.Append(ch);
+                    sb.Append(text[++i]);
+                    continue;
+                }
+
+                // An unescaped double quote always switches string state.
+                if (ch == '"')
                 {
                     inDoubleApostrophe = !inDoubleApostrophe;
                 }
