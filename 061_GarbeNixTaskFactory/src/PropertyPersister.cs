@@ -287,7 +287,7 @@ namespace GarbeNix.TaskFactory
             parameter += "=";
             // Example: in "Server=x;Port=1;" the key "Port=" starts at 9, so the value starts at
             // 14 and ends at the ';' at 15, giving "1".
-            int idx = connectionString.IndexOf(parameter);
+            int idx = FindKey(connectionString, parameter);
             if (idx != -1)
             {
 
@@ -306,7 +306,7 @@ namespace GarbeNix.TaskFactory
         {
 
             parameter += "=";
-            int idx = connectionString.IndexOf(parameter);
+            int idx = FindKey(connectionString, parameter);
 
             if (idx != -1)
             {
@@ -319,6 +319,13 @@ namespace GarbeNix.TaskFactory
             }
 
             return defaultValue;
+        }
+
+        private static int FindKey(string connectionString, string parameter)
+        {
+            if (connectionString.StartsWith(parameter, StringComparison.Ordinal)) return 0;
+            int idx = connectionString.IndexOf(";" + parameter, StringComparison.Ordinal);
+            return idx == -1 ? -1 : idx + 1;
         }
 
         #endregion
