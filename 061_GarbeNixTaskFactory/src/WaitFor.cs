@@ -58,17 +58,17 @@ namespace GarbeNix.TaskFactory
                     // nothing.
                     if (isCompleted == false)
                     {
-                        // Wait releases the lock and returns either on the Pulse from the finally
-                        // block or after _timeout.
+                        // Wait releases the lock and returns either on the Pulse after the function
+                        // returns (or from the finally block) or after _timeout.
                         Monitor.Wait(sync, _timeout);
                     }
 
-                }
-                if (isCompleted == false)
-                {
-                    // This raises ThreadAbortException in the caller's thread, and the catch below
-                    // turns it into a TimeoutException.
-                    t.Abort();
+                    if (isCompleted == false)
+                    {
+                        // This raises ThreadAbortException in the caller's thread, and the catch below
+                        // turns it into a TimeoutException.
+                        t.Abort();
+                    }
                 }
                 #endregion
             };
@@ -79,7 +79,13 @@ namespace GarbeNix.TaskFactory
                 ThreadPool.QueueUserWorkItem(watchdog, Thread.CurrentThread);
 
                 // call the user's function
-                return function();
+                TResult result = function();
+                lock (sync)
+                {
+                    isCompleted = true;
+                    Monitor.Pulse(sync);
+                }
+                return result;
             }
             catch (ThreadAbortException)
             {
@@ -166,17 +172,17 @@ namespace GarbeNix.TaskFactory
                 {
                     if (isCompleted == false)
                     {
-                        // Returns on the Pulse from the finally block or after _timeout, whichever
-                        // comes first.
+                        // Returns on the Pulse after the function returns (or from the finally block)
+                        // or after _timeout, whichever comes first.
                         Monitor.Wait(sync, _timeout);
                     }
-                }
 
-                // we entered the wait and it hasn't completed
-                // abort it
-                if (isCompleted == false)
-                {
-                    t.Abort();
+                    // we entered the wait and it hasn't completed
+                    // abort it
+                    if (isCompleted == false)
+                    {
+                        t.Abort();
+                    }
                 }
                 #endregion
             };
@@ -189,6 +195,11 @@ namespace GarbeNix.TaskFactory
 
                 // call the user's function
                 function();
+                lock (sync)
+                {
+                    isCompleted = true;
+                    Monitor.Pulse(sync);
+                }
             }
             catch (ThreadAbortException)
             {
