@@ -92,6 +92,13 @@ namespace GarbeNix.TaskFactory.CompositeFilterExtensions
                 switch (error == null)
                 {
                     case true:
+                        var propertyInfo = target.LimitType.GetProperty(Name, BindingFlags.Public | BindingFlags.Instance);
+                        if (propertyInfo != null)
+                        {
+                            return new DynamicMetaObject(
+                                Expression.Convert(Expression.Property(Expression.Convert(target.Expression, target.LimitType), propertyInfo), ReturnType),
+                                BindingRestrictions.GetTypeRestriction(target.Expression, target.LimitType));
+                        }
                         return GetDynamicMetaObjectToThrowInvalidOperationException(String.Format(_propertyPathNotFound, target, Name), ReturnType);
                     default:
                         return error;
