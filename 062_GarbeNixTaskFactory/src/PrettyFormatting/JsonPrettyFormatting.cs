@@ -87,7 +87,7 @@ namespace GarbeNix.TaskFactory.PrettyFormatting
                 }
 
                 // This also handles the same logic as above, even the way we switch the foundBegin value, but it does this for the apostrophe encapsulated strings.
-                if (ch == '\'' && foundBeginQuote)
+                if (ch == '\'' && !foundBeginQuote)
                 {
                     foundBeginApostrophe = !foundBeginApostrophe;
                 }
