@@ -328,6 +328,8 @@ namespace GarbeNix.TaskFactory
             // For "A=1;B=2" and parameter "B", the value runs from just after "B=" to the next
             // ';', giving "2". When no ';' follows, the rest of the string is returned.
             int startOfParameter = connectionString.IndexOf(parameter);
+            while (startOfParameter > 0 && connectionString[startOfParameter - 1] != ';')
+                startOfParameter = connectionString.IndexOf(parameter, startOfParameter + 1);
 
             if (startOfParameter != -1)
             {
@@ -349,6 +351,8 @@ namespace GarbeNix.TaskFactory
         {
             parameter += "=";
             int startOfParameter = connectionString.IndexOf(parameter);
+            while (startOfParameter > 0 && connectionString[startOfParameter - 1] != ';')
+                startOfParameter = connectionString.IndexOf(parameter, startOfParameter + 1);
 
             if (startOfParameter != -1)
             {
