@@ -37,14 +37,17 @@ namespace GarbeNix.TaskFactory
 				// The flag check and Wait share the lock with the finally block. A completion that
 				// happens before the watcher starts waiting is therefore seen through the flag,
 				// not lost as an unheard Pulse.
+				bool timedOut;
 				lock (inAction)
 				{
 					if (!actionCompleted)
 						Monitor.Wait(inAction, timeout);
+					// If Monitor.Wait timed out (rather than being Pulsed after a completed action), actionCompleted will still be false.
+					timedOut = !actionCompleted;
+					actionCompleted = true;
 				}
 
-				// If Monitor.Wait timed out (rather than being Pulsed after a completed action), actionCompleted will still be false.
-				if (!actionCompleted)
+				if (timedOut)
 					thread.Abort();
 			};
 
@@ -53,6 +56,14 @@ namespace GarbeNix.TaskFactory
 				ThreadPool.QueueUserWorkItem(new WaitCallback(abortThread), Thread.CurrentThread);
 
 				function();
+				lock (inAction)
+				{
+					// The watcher has already committed to aborting this thread; wait here for it.
+					if (actionCompleted)
+						Monitor.Wait(inAction);
+					actionCompleted = true;
+					Monitor.Pulse(inAction);
+				}
 				return;
 			}
 			catch (ThreadAbortException)
@@ -105,14 +116,17 @@ namespace GarbeNix.TaskFactory
 			{
 				var thread = state as Thread;
 
+				bool timedOut;
 				lock (inAction)
 				{
 					if (!actionCompleted)
 						Monitor.Wait(inAction, timeout);
+					// If Monitor.Wait timed out (rather than being Pulsed after a completed action), actionCompleted will still be false.
+					timedOut = !actionCompleted;
+					actionCompleted = true;
 				}
 
-				// If Monitor.Wait timed out (rather than being Pulsed after a completed action), actionCompleted will still be false.
-				if (!actionCompleted)
+				if (timedOut)
 					thread.Abort();
 			};
 
@@ -120,7 +134,16 @@ namespace GarbeNix.TaskFactory
 			{
 				ThreadPool.QueueUserWorkItem(new WaitCallback(abortThread), Thread.CurrentThread);
 
-				return function();
+				var result = function();
+				lock (inAction)
+				{
+					// The watcher has already committed to aborting this thread; wait here for it.
+					if (actionCompleted)
+						Monitor.Wait(inAction);
+					actionCompleted = true;
+					Monitor.Pulse(inAction);
+				}
+				return result;
 			}
 			catch (ThreadAbortException)
 			{
