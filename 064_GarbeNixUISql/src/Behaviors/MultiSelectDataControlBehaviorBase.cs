@@ -140,7 +140,12 @@ namespace GarbeNix.UI.Sql.Behaviors
 
         private void SelectedItemsChanged(object sender, NotifyCollectionChangedEventArgs e)
         {
-            // Assumes the behavior is attached; AssociatedObject is null otherwise.
+            // AssociatedObject is null until the behavior is attached, so there is no grid to update.
+            if (AssociatedObject == null)
+            {
+                return;
+            }
+
             var collection = AssociatedObject.SelectedItems;
             // Reset carries no item lists, so the grid selection is simply cleared.
             if (e.Action == NotifyCollectionChangedAction.Reset)
