@@ -142,9 +142,9 @@ namespace GarbeNix.UI.Sql.Controls
             this.vistaLabel3 = new Label();
             this._passwordTextBox = new TextBox();
             this._passwordConfirmTextBox = new TextBox();
-            ((System.ComponentModel.ISupportInitialize) (this._usernameLabel)).BeginInit();
-            ((System.ComponentModel.ISupportInitialize) (this.vistaLabel2)).BeginInit();
-            ((System.ComponentModel.ISupportInitialize) (this.vistaLabel3)).BeginInit();
+            (this._usernameLabel as System.ComponentModel.ISupportInitialize)?.BeginInit();
+            (this.vistaLabel2 as System.ComponentModel.ISupportInitialize)?.BeginInit();
+            (this.vistaLabel3 as System.ComponentModel.ISupportInitialize)?.BeginInit();
             SuspendLayout();
             // 
             // _okButton
@@ -260,9 +260,9 @@ namespace GarbeNix.UI.Sql.Controls
             Name = "DatabaseConnectorChangePassword";
             Text = Properties.Strings.DatabaseConnectorChangePassword_PasswordChangeRequired;
             KeyDown += DatabaseConnectorChangePasswordKeyDown;
-            ((System.ComponentModel.ISupportInitialize) (this._usernameLabel)).EndInit();
-            ((System.ComponentModel.ISupportInitialize) (this.vistaLabel2)).EndInit();
-            ((System.ComponentModel.ISupportInitialize) (this.vistaLabel3)).EndInit();
+            (this._usernameLabel as System.ComponentModel.ISupportInitialize)?.EndInit();
+            (this.vistaLabel2 as System.ComponentModel.ISupportInitialize)?.EndInit();
+            (this.vistaLabel3 as System.ComponentModel.ISupportInitialize)?.EndInit();
             ResumeLayout(false);
             PerformLayout();
         }
