@@ -268,9 +268,9 @@ namespace GarbeNix.UI.Sql.Controls.GridViewer
         {
             get
             {
-                // This compares cells by coordinates. Row, Column, All and None selections have
-                // null corners, which compare equal, so they also report true.
-                return _topLeftCorner == _bottomRightCorner;
+                // This compares cells by coordinates. Only a Cell selection can hold a single
+                // cell, so Row, Column, All and None selections report false.
+                return ( SelectionType == GridViewerSelectionType.Cell ) && ( _topLeftCorner == _bottomRightCorner );
             }
         }
 
