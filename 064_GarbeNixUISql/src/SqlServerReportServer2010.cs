@@ -102,7 +102,9 @@ namespace GarbeNix.UI.Sql
             // keeps the binding from configuration.
             if (endpointUri.Scheme == "https")
             {
-                client.Endpoint.Binding = new BasicHttpBinding(BasicHttpSecurityMode.Transport);
+                BasicHttpBinding binding = new BasicHttpBinding(BasicHttpSecurityMode.Transport);
+                binding.Security.Transport.ClientCredentialType = HttpClientCredentialType.Windows;
+                client.Endpoint.Binding = binding;
             }
 
             if (client.ClientCredentials != null)
