@@ -25,6 +25,11 @@ namespace GarbeNix.UI.Sql.TreeView
 		/// exposed to the caller.
 		/// </summary>
 		private readonly List<string> _addedRegistrations = new List<string>();
+
+		/// <summary>
+		/// The connection string the database list was last filled from.
+		/// </summary>
+		private string _listedConnectionString;
         
 		public DatabaseRegistration()
 		{
@@ -90,15 +95,17 @@ namespace GarbeNix.UI.Sql.TreeView
                         return;
                 }
 
-                // Fills the list only once per visit, so going back and forward keeps the user's
-                // ticks.
-                if (!_targetDatabaseComboInitialised)
+                // Fills the list once per server, so going back and forward without changing the
+                // server keeps the user's ticks.
+                if (!_targetDatabaseComboInitialised || _listedConnectionString != databaseConnector1.ConnectionString)
                 {
                     var testDatabaseConnectivityResult = ConnectivityTester.TestConnection(databaseConnector1.ConnectionString);
+                    DataBasesList.Items.Clear();
 
                     foreach (var foundDatabaseName in testDatabaseConnectivityResult.FoundDatabaseNames)
                         DataBasesList.Items.Add(new ListViewItem(foundDatabaseName, 0));
 
+                    _listedConnectionString = databaseConnector1.ConnectionString;
                     _targetDatabaseComboInitialised = true;
                 }
             }
