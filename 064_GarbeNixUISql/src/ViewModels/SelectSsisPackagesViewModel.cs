@@ -2126,7 +2126,9 @@ namespace GarbeNix.UI.Sql.ViewModels
             }
             else if (SelectedPackageLocation == PackageLocation.SsisServer || SelectedPackageLocation == PackageLocation.SsisCatalog)
             {
-                message.Instance = _lastSelectedSsisCatalogMessage != null ? _lastSelectedSsisCatalogMessage.InstanceName : null;
+                message.Instance = SelectedPackageLocation == PackageLocation.SsisServer
+                    ? (_lasSelectedSsisPackageStoreMessage != null ? _lasSelectedSsisPackageStoreMessage.Instance : null)
+                    : (_lastSelectedSsisCatalogMessage != null ? _lastSelectedSsisCatalogMessage.InstanceName : null);
                 message.DatabaseName = _lastSelectedSsisCatalogMessage != null ? _lastSelectedSsisCatalogMessage.DatabaseName : null;
 
                 // not applicable, but can't be null
