@@ -235,7 +235,11 @@ namespace GarbeNix.UI.Sql.ViewModels
 					{
 						// The address may be replaced by whichever alternate path answered, so the
 						// user sees the one that worked.
-						this.WebService = t.Result.Item1;
+						if (t.Result.Item2)
+						{
+							this.WebService = t.Result.Item1;
+						}
+
 						this.IsWebServiceValidationSuccessful = t.Result.Item2;
 						this.IsWebServiceValidationFailed = !this.IsWebServiceValidationSuccessful;
 
