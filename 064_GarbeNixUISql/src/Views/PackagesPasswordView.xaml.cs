@@ -75,7 +75,7 @@ namespace GarbeNix.UI.Sql.Views
             _fileSystemObjectsRequiringPasswords = fileSystemObjectsRequiringPasswords;
 
             // The token is read at this point, before a DataContext is likely set, so it may be
-            // the empty Guid. If the bound ID changes later, this registration does not follow it.
+            // the empty Guid. It is registered again with the bound ID once the window has loaded.
             // The false argument means derived message types are not received.
             Messenger.Default.Register<PackagePasswordsPostedMessage>(
                 this,
@@ -142,6 +142,16 @@ namespace GarbeNix.UI.Sql.Views
         {
             // Loading is sent on Loaded and not in the constructor, so the view model has its
             // DataContext and InstanceId by the time the token is read.
+            Messenger.Default.Unregister<PackagePasswordsPostedMessage>(this);
+            Messenger.Default.Register<PackagePasswordsPostedMessage>(
+                this,
+                ViewModelInstanceId,
+                false,
+                message =>
+                {
+                    DialogResult = true;
+                });
+
             Messenger.Default.Send(
                 new PackagePasswordsLoadedMessage(_fileSystemObjectsRequiringPasswords, _availableSqlServerVersions),
                 ViewModelInstanceId
