@@ -1080,13 +1080,23 @@ namespace GarbeNix.Common.Collections.Generic
                 // The write lock is released before any event is raised. The lock uses
                 // NoRecursion, so a handler that started its own transaction while this thread
                 // still held the lock would throw.
+                var notifyPending = _notifyCollectionChangedEvent;
+                var resetPending = _notifyCollectionResetRequired;
+                var pendingRemovedItems = _notifyCollectionChangedEventRemovedItems;
+                var pendingAddedKeys = _notifyCollectionChangedEventAddedKeys;
+                var pendingReplacedKeys = _notifyCollectionChangedEventReplacedKeys;
+                _notifyCollectionChangedEvent = false;
+                _notifyCollectionResetRequired = false;
+                _notifyCollectionChangedEventRemovedItems = null;
+                _notifyCollectionChangedEventAddedKeys = null;
+                _notifyCollectionChangedEventReplacedKeys = null;
                 _lock.ExitWriteLock();
 
-                if (_notifyCollectionChangedEvent)
+                if (notifyPending)
                 {
                     // A Reset covers every other change recorded in the transaction, so none of
                     // them is sent on its own.
-                    if (_notifyCollectionResetRequired)
+                    if (resetPending)
                     {
                         //reset
                         var resetEvent = new NotifyKeyedCollectionChangedEventArgs<TKey, TValue>(
@@ -1097,12 +1107,12 @@ namespace GarbeNix.Common.Collections.Generic
                     else
                     {
                         //remove 
-                        if (_notifyCollectionChangedEventRemovedItems.Any())
+                        if (pendingRemovedItems.Any())
                         {
                             // Removals are sent before additions. If a key is removed and then
                             // added again, the remove event comes first.
                             List<KeyValuePair<TKey, TValue>> removedItems =
-                                _notifyCollectionChangedEventRemovedItems.ToList();
+                                pendingRemovedItems.ToList();
 
                             var removeEvent = new NotifyKeyedCollectionChangedEventArgs<TKey, TValue>(
                                 NotifyCollectionChangedAction.Remove, removedItems);
@@ -1112,12 +1122,12 @@ namespace GarbeNix.Common.Collections.Generic
                         }
 
                         //add 
-                        if (_notifyCollectionChangedEventAddedKeys.Any())
+                        if (pendingAddedKeys.Any())
                         {
                             // Keys that were added and then removed in the same transaction are no
                             // longer in _items, so they are left out here.
                             List<KeyValuePair<TKey, TValue>> addedItems =
-                                _notifyCollectionChangedEventAddedKeys.Where(item => _items.Contains(item)).
+                                pendingAddedKeys.Where(item => _items.Contains(item)).
                                     Select(item => _items[item]).ToList();
 
                             var addEvent = new NotifyKeyedCollectionChangedEventArgs<TKey, TValue>(
@@ -1128,12 +1138,12 @@ namespace GarbeNix.Common.Collections.Generic
                         }
 
                         //replace
-                        if (_notifyCollectionChangedEventReplacedKeys.Any())
+                        if (pendingReplacedKeys.Any())
                         {
                             // The replace event carries the current pairs and an empty old list,
                             // because the earlier values were not kept.
                             List<KeyValuePair<TKey, TValue>> replacedItems =
-                                _notifyCollectionChangedEventReplacedKeys
+                                pendingReplacedKeys
                                     .Where(key => _items.Contains(key))
                                     .Select(key => _items[key]).ToList();
 
@@ -1146,16 +1156,16 @@ namespace GarbeNix.Common.Collections.Generic
                     }
 
 
-                    _notifyCollectionChangedEventRemovedItems.Clear();
-                    _notifyCollectionChangedEventAddedKeys.Clear();
-                    _notifyCollectionChangedEventReplacedKeys.Clear();
+                    pendingRemovedItems.Clear();
+                    pendingAddedKeys.Clear();
+                    pendingReplacedKeys.Clear();
 
-                    // The sets are set to null here and created again by the next
-                    // BeginWriteTransaction, which means they exist only while a write transaction
-                    // is open.
-                    _notifyCollectionChangedEventRemovedItems = null;
-                    _notifyCollectionChangedEventAddedKeys = null;
-                    _notifyCollectionChangedEventReplacedKeys = null;
+                    // The fields were set to null before the write lock was released and are
+                    // created again by the next BeginWriteTransaction, which means they exist only
+                    // while a write transaction is open.
+                    pendingRemovedItems = null;
+                    pendingAddedKeys = null;
+                    pendingReplacedKeys = null;
                 }
             }
 
@@ -1238,10 +1248,6 @@ namespace GarbeNix.Common.Collections.Generic
                 }
                 return;
             }
-
-            // This path runs outside a write transaction, so the pending flag is cleared before
-            // the handlers run.
-            _notifyCollectionChangedEvent = false;
 
             if (KeyedCollectionChanged != null)
             {
