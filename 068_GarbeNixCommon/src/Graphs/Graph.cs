@@ -44,8 +44,9 @@ namespace GarbeNix.Common.Graphs
         }
 
         /// <summary>
-        /// Breadth-first walk along outgoing edges. There is no visited set, so a node reachable by
-        /// two paths gets a tree node under each parent.
+        /// Breadth-first walk along outgoing edges. Only the nodes on each path are kept, so a node
+        /// reachable by two paths gets a tree node under each parent, and an edge back to a node on
+        /// the path, which closes a cycle, is not followed.
         /// </summary>
         public TreeNode<T> CreateTree(T startNode)
         {
@@ -56,15 +57,24 @@ namespace GarbeNix.Common.Graphs
 
             TreeNode<T> root = new TreeNode<T>(startNode);
             Queue<TreeNode<T>> vertices = new Queue<TreeNode<T>>();
+            Queue<HashSet<T>> paths = new Queue<HashSet<T>>();
 
             vertices.Enqueue(root);
+            paths.Enqueue(new HashSet<T> { startNode });
 
             while (vertices.Count > 0)
             {
                 TreeNode<T> vertex = vertices.Dequeue();
+                HashSet<T> path = paths.Dequeue();
                 foreach (Relationship e in _edges.Where(edge => edge.Source.Equals(vertex.Value)))
                 {
+                    if (path.Contains(e.Sink))
+                    {
+                        continue;
+                    }
+
                     vertices.Enqueue(vertex.Add(e.Sink));
+                    paths.Enqueue(new HashSet<T>(path) { e.Sink });
                 }
             }
 
