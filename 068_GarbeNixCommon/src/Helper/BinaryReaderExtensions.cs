@@ -135,7 +135,17 @@ namespace GarbeNix.Common.Helper
             // the array is allocated.
             var length = reader.ReadInt32();
             var output = new byte[length];
-            reader.Read(output, 0, length);
+            var offset = 0;
+            while (offset < length)
+            {
+                var count = reader.Read(output, offset, length - offset);
+                if (count == 0)
+                {
+                    throw new EndOfStreamException();
+                }
+
+                offset += count;
+            }
 
             return output;
         }
