@@ -48,11 +48,12 @@ namespace GarbeNix.Common.Helper
         /// <param name="compressedBytes"> The compressed bytes. </param>
         private CompressibleString(byte[] compressedBytes)
         {
-            // These bytes are always read as the prefixed GZip layout, so they must come from a
-            // compressed instance. Text under 128 UTF-8 bytes, or that GZip could not shrink, is
-            // stored plain.
+            // The prefixed GZip layout is recognised by the GZip magic bytes after the 4-byte
+            // prefix; valid UTF-8 never holds 0x1F followed by 0x8B. Text under 128 UTF-8 bytes,
+            // or that GZip could not shrink, is stored plain.
             this._compressedBytes = compressedBytes;
-            this._compressed = true;
+            this._compressed = compressedBytes != null && compressedBytes.Length > 5
+                && compressedBytes[4] == 0x1F && compressedBytes[5] == 0x8B;
         }
 
         #endregion
