@@ -53,7 +53,11 @@ namespace GarbeNix.Common.Helper {
 				var actualLength = BitConverter.ToInt32( intSizeBytes, 0 );
 				inputStream.Position = 0;
 				var decompressedContents = new Byte[ actualLength ];
-				zipStream.Read( decompressedContents, 0, actualLength );
+				var totalRead = 0;
+				int read;
+				while( totalRead < actualLength && ( read = zipStream.Read( decompressedContents, totalRead, actualLength - totalRead ) ) > 0 ) {
+					totalRead += read;
+				}
 				return Encoding.GetString( decompressedContents );
 			}
 		}
