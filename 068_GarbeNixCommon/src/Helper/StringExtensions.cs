@@ -65,8 +65,7 @@ namespace GarbeNix.Common.Helper {
 			for( var i = 0; i < valueToSplit.Length; i++ ) {
 				if( depth > 0 && valueToSplit[ i ] == qualifiers[ 1 ] ) {
 					depth--;
-				}
-				if( valueToSplit[ i ] == qualifiers[ 0 ] ) {
+				} else if( valueToSplit[ i ] == qualifiers[ 0 ] ) {
 					depth++;
 				}
 				if( depth == 0 && valueToSplit[ i ] == delimiter ) {
