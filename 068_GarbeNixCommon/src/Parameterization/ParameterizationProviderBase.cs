@@ -265,6 +265,10 @@ namespace GarbeNix.Common.Parameterization
             {
                 // This can happen if long paths are used. Just ignore any paths that are too long.
             }
+            catch (UnauthorizedAccessException)
+            {
+                // This can happen if a sub-directory may not be accessed. Just ignore the path then.
+            }
         }
 
         /// <summary>The get xml files in path.</summary>
