@@ -30,13 +30,13 @@ namespace GarbeNix.Common.Wrappers
             {
                 return;
             }
+            this.disposed = true;
             if (disposing)
             {
-                // Handlers run before disposed is set, so a handler that calls Dispose again fires
-                // the event a second time.
+                // Handlers run after disposed is set, so a handler that calls Dispose again returns
+                // without firing the event a second time.
                 this.FireEvent();
             }
-            this.disposed = true;
         }
 
         private void FireEvent()
