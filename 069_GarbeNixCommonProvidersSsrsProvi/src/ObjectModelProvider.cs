@@ -84,6 +84,8 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
   	{  
   		private static void PreProcessCarbonObject(ref Microsoft.ReportingServices.RdlObjectModel.ReportItem originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, ref IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount, ref bool cancel)
         {
+			bool handledBySubtype = originalObject is Microsoft.ReportingServices.RdlObjectModel.Textbox || originalObject is Microsoft.ReportingServices.RdlObjectModel.Rectangle || originalObject is Microsoft.ReportingServices.RdlObjectModel.Tablix || originalObject is Microsoft.ReportingServices.RdlObjectModel.Chart || originalObject is Microsoft.ReportingServices.RdlObjectModel.Subreport;
+
 			TryConvertAndProcess<Microsoft.ReportingServices.RdlObjectModel.Textbox>(ref originalObject, carbonObject, RdlomTextbox.Read, filterProvider, ref reporter, referenceResolver, itemIndex, itemsCount);
 
 			TryConvertAndProcess<Microsoft.ReportingServices.RdlObjectModel.Rectangle>(ref originalObject, carbonObject, RdlomRectangle.Read, filterProvider, ref reporter, referenceResolver, itemIndex, itemsCount);
@@ -94,7 +96,7 @@ namespace GarbeNix.Common.Providers.SsrsProviderShell.Models
 
 			TryConvertAndProcess<Microsoft.ReportingServices.RdlObjectModel.Subreport>(ref originalObject, carbonObject, RdlomSubreport.Read, filterProvider, ref reporter, referenceResolver, itemIndex, itemsCount);
 
-			cancel = true;
+			cancel = handledBySubtype;
         }
 
   		public static ICarbonObject Read(Microsoft.ReportingServices.RdlObjectModel.ReportItem originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount)
