@@ -63,7 +63,7 @@ namespace GarbeNix.Common.Rest
         {
             return new XElement("RestColumn",
                 new XAttribute("Name", Name),
-                new XAttribute("DataType", DataType ?? typeof(string)),
+                new XAttribute("DataType", DataType != null && DataType.Assembly != typeof(string).Assembly ? DataType.AssemblyQualifiedName : (object)(DataType ?? typeof(string))),
                 new XAttribute("TokenPath", TokenPath ?? string.Empty));
         }
     }
