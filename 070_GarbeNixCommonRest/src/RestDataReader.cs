@@ -206,9 +206,9 @@ namespace GarbeNix.Common.Rest
         /// </returns>
         public bool IsDBNull(int i)
         {
-            // Checks the raw unpacked value, not the converted one from GetValue. A token that is
-            // missing from the reply is null here, and null is not DBNull.Value.
-            return GetValueFromIndex(i) == DBNull.Value;
+            // Checks the converted value from GetValue, so a missing or empty token in a
+            // non-string column reports null.
+            return GetValue(i) == DBNull.Value;
         }
 
         /// <summary>
@@ -534,8 +534,8 @@ namespace GarbeNix.Common.Rest
         /// </summary>
         private string FormatEndpointWithCursor(string url)
         {
-            // Is the cursor finished marker?
-            if (_currentCursor == _cursorFinishedValue)
+            // Is this the first page, or the cursor finished marker?
+            if (!_hasStartedRead || _currentCursor == _cursorFinishedValue)
             {
                 return url;
             }
@@ -584,14 +584,14 @@ namespace GarbeNix.Common.Rest
                 _currentCursor = _unpacker.GetSingleValue(result, _cursorValueTokenPath)?.ToString() ?? _cursorFinishedValue;
 
                 // When the same cursor comes back as last time, it is not reused; the cursor is
-                // set to empty instead.
+                // set to the finished value instead, which ends paging.
                 if (_lastCursor != _currentCursor)
                 {
                     _lastCursor = _currentCursor;
                 }
                 else
                 {
-                    _currentCursor = string.Empty;
+                    _currentCursor = _cursorFinishedValue;
                 }
             }
         }
@@ -617,15 +617,20 @@ namespace GarbeNix.Common.Rest
                 return false;
             }
 
-            if (_currentIndex == _results.Count && _currentCursor != _cursorFinishedValue)
+            // Pages with no rows are skipped until rows arrive or the cursor is finished, in
+            // which case Read returns false.
+            while (_currentIndex == _results.Count && _currentCursor != _cursorFinishedValue)
             {
                 ReadFromEndpoint();
                 _currentIndex = 0;
             }
 
-            // If a page fetched after the first comes back with no rows, this index throws
-            // ArgumentOutOfRangeException. An empty first page with a finished cursor simply makes
-            // Read return false.
+            if (_currentIndex == _results.Count)
+            {
+                _isEof = true;
+                return false;
+            }
+
             _currentRecord = _results[_currentIndex];
             _currentIndex++;
 
