@@ -138,9 +138,9 @@ namespace GarbeNix.Common.Rest.Unpackers
             using (var sr = new StringReader(CleanByteOrderMark(packedData)))
             {
                 var root = LoadDocument(sr);
-                // No namespace manager is passed here, so prefixed paths cannot be resolved in
-                // this method.
-                var element = root.XPathSelectElement(tokenPath);
+                // The stored namespace manager is passed so prefixed paths resolve as in
+                // UnpackData.
+                var element = root.XPathSelectElement(tokenPath, _nsm);
 
                 if (element != null)
                 {
