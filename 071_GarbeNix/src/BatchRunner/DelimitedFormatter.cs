@@ -42,8 +42,8 @@ namespace BatchRunner
     }
 
     /// <summary>
-    /// A cell is quoted only if it holds the delimiter, a carriage return or a line feed; embedded
-    /// quotes are doubled only then.
+    /// A cell is quoted only if it holds the delimiter, a carriage return or a line feed, or begins
+    /// with a quote; embedded quotes are doubled only then.
     /// </summary>
     private static void AppendRow( StringBuilder outputBuilder, int rc, IList<string> row, char columnDelimiter )
     {
@@ -55,7 +55,7 @@ namespace BatchRunner
         // For example, with a comma delimiter, a"b stays a"b, while a",b becomes "a"",b".
         if( str.IndexOf( '"' ) >= 0 )
         {
-          if( str.IndexOf( columnDelimiter ) >= 0 || str.IndexOf( '\r' ) >= 0 || str.IndexOf( '\n' ) >= 0 )
+          if( str[0] == '"' || str.IndexOf( columnDelimiter ) >= 0 || str.IndexOf( '\r' ) >= 0 || str.IndexOf( '\n' ) >= 0 )
           {
             outputBuilder.Append( '"' );
             outputBuilder.Append( str.Replace( "\"", "\"\"" ) );
