@@ -24,7 +24,7 @@ namespace BatchRunner
 		/// Writers take the write lock; each open enumerator holds the read lock until disposed, so
 		/// rows cannot be added during a read.
 		/// </summary>
-		readonly ReaderWriterLockSlim rwSlimLock = new ReaderWriterLockSlim();
+		readonly ReaderWriterLockSlim rwSlimLock = new ReaderWriterLockSlim(LockRecursionPolicy.SupportsRecursion);
 
 
 		public DiskGridRowStore()
@@ -48,7 +48,7 @@ namespace BatchRunner
 		public int Count { get; private set; }
 
 		/// <summary>
-		/// Rows are appended at the current stream position.
+		/// Rows are appended at the end of the stream.
 		/// </summary>
 		public void Add(IGridRow row)
 		{
@@ -56,6 +56,7 @@ namespace BatchRunner
 
 			try
 			{
+				storageStream.Seek(0, SeekOrigin.End);
 				insert(row);
 
 				Count++;
@@ -68,9 +69,10 @@ namespace BatchRunner
 
 		public void Clear()
 		{
-			// Only the count is reset; file content stays and is overwritten by later adds, since
-			// reading is bounded by Count.
+			// The count is reset and the file is emptied, so later adds start again at the
+			// beginning of the file.
 			Count = 0;
+			storageStream.SetLength(0);
 		}
 
 		public void Dispose()
@@ -146,11 +148,12 @@ namespace BatchRunner
 
 			bool _disposed;
 			int _rowsServed;
+			long _position;
 
 			GridRow current;
 
 			/// <summary>
-			/// Reset rewinds the shared stream; the read lock is held from here until Dispose, so
+			/// Reset rewinds this enumerator's read position; the read lock is held from here until Dispose, so
 			/// every enumerator must be disposed or writers block.
 			/// </summary>
 			public RowEnumerator(DiskGridRowStore rowStore)
@@ -187,7 +190,9 @@ namespace BatchRunner
 					return false;
 				}
 
+				rowStore.storageStream.Position = _position;
 				Current = GridRow.Deserialize(rowStore.bodyBufferReader, rowStore.typeHandlers);
+				_position = rowStore.storageStream.Position;
 
 				_rowsServed++;
 
@@ -196,9 +201,9 @@ namespace BatchRunner
 
 			public void Reset()
 			{
-				// Reset moves the position of the stream the store also writes to; the
+				// Reset moves this enumerator's own read position; the
 				// enumerator's own row count is not cleared.
-				rowStore.storageStream.Position = 0;
+				_position = 0;
 			}
 
 			void Dispose(bool disposing)
@@ -208,11 +213,11 @@ namespace BatchRunner
 					if (disposing)
 					{
 						_disposed = true;
-					}
 
-					// The read lock is released even from the finalizer; ReaderWriterLockSlim
-					// expects release on the acquiring thread.
-					rowStore.rwSlimLock.ExitReadLock();
+						// The read lock is released only on Dispose, not from the finalizer;
+						// ReaderWriterLockSlim expects release on the acquiring thread.
+						rowStore.rwSlimLock.ExitReadLock();
+					}
 
 					_disposed = true;
 				}
