@@ -61,15 +61,14 @@ namespace BatchRunner
             get
             {
                 // Lower case (invariant culture) the first letter to get the internal name
-                if (this.PublicFieldName.Length > 1)
+                if (this.PublicFieldName.Length > 0)
                 {
                     // "Order_Date" becomes "_order_Date". Only the first letter is lowered, using
                     // the invariant culture.
                     return "_" + this.PublicFieldName.Substring(0, 1).ToLowerInvariant() + this.PublicFieldName.Substring(1);
                 }
 
-                // A one-character name such as "X" also ends up here, because only names longer
-                // than one character pass the check above.
+                // Only an empty name ends up here; a one-character name such as "X" gives "_x".
                 return "_unknownField";
             }
         }
