@@ -16,7 +16,7 @@ namespace GarbeNix.Common.Sql.ConnectivityChecking
 	{
 		/// <summary>
 		/// Cached test status per connection, keyed by connection identity rather than raw string.
-		/// Cleared when a refresh begins, and read and written outside the lock.
+		/// Cleared when a refresh begins; read and written under the lock.
 		/// </summary>
 		private readonly Dictionary<SqlConnectionIdentity, ConnectivityTestResult>
 			_connectivityTestResults = new Dictionary<SqlConnectionIdentity, ConnectivityTestResult>();
@@ -112,9 +112,12 @@ namespace GarbeNix.Common.Sql.ConnectivityChecking
 		public void ClearConnectivityStatus(string connectionString)
 		{
 			var lcs = new SqlConnectionIdentity(connectionString);
-			if (_connectivityTestResults.ContainsKey(lcs))
+			lock (__lock)
 			{
-				_connectivityTestResults.Remove(lcs);
+				if (_connectivityTestResults.ContainsKey(lcs))
+				{
+					_connectivityTestResults.Remove(lcs);
+				}
 			}
 		}
 
@@ -126,12 +129,20 @@ namespace GarbeNix.Common.Sql.ConnectivityChecking
 			}
 			var key = new SqlConnectionIdentity(connectionString);
 			ConnectivityTestResult result;
-			return _connectivityTestResults.TryGetValue(key, out result) ? result.Status : ConnectivityTestStatus.None;
+			lock (__lock)
+			{
+				return _connectivityTestResults.TryGetValue(key, out result) ? result.Status : ConnectivityTestStatus.None;
+			}
 		}
 
 		public void SetConnectivityState(string connectionString, ConnectivityTestStatus status)
 		{
-			_connectivityTestResults[new SqlConnectionIdentity(connectionString)] = new ConnectivityTestResult(status, string.Empty, new string[]{});
+			var result = new ConnectivityTestResult(status, string.Empty, new string[]{});
+			var key = new SqlConnectionIdentity(connectionString);
+			lock (__lock)
+			{
+				_connectivityTestResults[key] = result;
+			}
 		}
 
 		private void ConnectivityCheckThread(ConnectivityCheckData ccd)
@@ -148,7 +159,10 @@ namespace GarbeNix.Common.Sql.ConnectivityChecking
 					ConnectionChecking.Raise(this, new DatabaseConnectionDetailsEventArgs(cs));
 					ConnectivityTestResult ctr = ConnectivityTester.TestConnection(cs);
 					var lcs = new SqlConnectionIdentity(cs);
-					_connectivityTestResults[lcs] = ctr;
+					lock (__lock)
+					{
+						_connectivityTestResults[lcs] = ctr;
+					}
 					ConnectionChecked.Raise(this, new DatabaseConnectionDetailsEventArgs(cs));
 				}
 
