@@ -659,10 +659,10 @@ namespace GarbeNix.Common.Sql.DataGrid
 
                         // If the string being added has a comma in it, this will create an incorrectly parsed CSV.  Need
                         // to surround the data with double quotes.
-                        if (formattedValue.Contains(","))
+                        if (formattedValue.Contains(",") || formattedValue.Contains("\"") || formattedValue.Contains("\n") || formattedValue.Contains("\r"))
                         {
                             sb.Append("\"");
-                            sb.Append(formattedValue);
+                            sb.Append(formattedValue.Replace("\"", "\"\""));
                             sb.Append("\"");
                         }
                         else
@@ -937,7 +937,7 @@ namespace GarbeNix.Common.Sql.DataGrid
             // column as the data on that page. Data rows then begin directly below it.
             int currentY = PrintRow(gridHeadings, e, printOptions, printOptions.HeaderColors, printOptions.LineColor, e.MarginBounds.Top, startX) + e.MarginBounds.Top;
 
-            e.HasMorePages = true;
+            e.HasMorePages = printState.CurrentLine < gridRows.Count || printState.NextPageStartX > 0;
             System.Collections.Generic.List<string> printData = new System.Collections.Generic.List<string>();
             while (currentY < e.MarginBounds.Bottom && printState.CurrentLine < gridRows.Count)
             {
