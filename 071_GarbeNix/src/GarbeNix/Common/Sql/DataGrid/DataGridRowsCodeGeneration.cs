@@ -51,13 +51,14 @@ namespace GarbeNix.Common.Sql.DataGrid
             // least as many entries as GridHeadings.
             for (int i = 0; i < gridHeadings.Count; i++)
             {
-                // Only spaces are replaced, so a heading containing other characters that are not
-                // valid in an identifier passes through unchanged into the generated member names.
-                string publicFieldName = gridHeadings[i].Replace(" ", "_");
+                // Characters that are not valid in an identifier are replaced with underscores, and
+                // an empty heading is given a name based on its column index.
+                string publicFieldName = ToIdentifier(gridHeadings[i], i);
 
-                // Duplicate detection compares names after the space replacement, so "A B" and
-                // "A_B" count as the same name.
-                if (!allPublicFieldNames.Contains(publicFieldName))
+                // Duplicate detection compares names after the replacement, so "A B" and "A_B"
+                // count as the same name. Without ordinals a repeated heading, such as a second
+                // empty one, counts as a duplicate too.
+                if (!allPublicFieldNames.Contains(publicFieldName) && (useOrdinals || gridHeadings.IndexOf(gridHeadings[i]) == i))
                 {
                     // field with a name of heading[i] seems to be unique.
 
@@ -333,6 +334,7 @@ namespace GarbeNix.Common.Sql.DataGrid
 
             getEnumerator.Name = "GetEnumerator";
             getEnumerator.ReturnType = new CodeTypeReference(typeof(IEnumerator));
+            getEnumerator.ImplementationTypes.Add(new CodeTypeReference(typeof(IEnumerable)));
 
             CodeMethodReturnStatement getEnumeratorReturn = new CodeMethodReturnStatement();
             getEnumeratorReturn.Expression =
@@ -768,7 +770,7 @@ namespace GarbeNix.Common.Sql.DataGrid
                                 privateFieldName),
                             new CodeMethodInvokeExpression(
                                 new CodeArgumentReferenceExpression("DataReader"),
-                                "Get" + fieldType.Name,
+                                GetReaderMethodName(fieldType),
                                 fieldIndexExpression));
 
                     else_statements.Add(dataConstructorSetField);
@@ -878,6 +880,41 @@ namespace GarbeNix.Common.Sql.DataGrid
 
 
             return dataConstructorStrong;
+        }
+
+        private static string GetReaderMethodName(Type fieldType)
+        {
+            if (fieldType == typeof(float))
+            {
+                return "GetFloat";
+            }
+            if (fieldType == typeof(object))
+            {
+                return "GetValue";
+            }
+            return "Get" + fieldType.Name;
+        }
+
+        private static string ToIdentifier(string heading, int index)
+        {
+            char[] chars = (heading ?? String.Empty).ToCharArray();
+            for (int c = 0; c < chars.Length; c++)
+            {
+                if (!char.IsLetterOrDigit(chars[c]) && chars[c] != '_')
+                {
+                    chars[c] = '_';
+                }
+            }
+            string name = new string(chars);
+            if (name.Length == 0)
+            {
+                return "UnnamedField" + index.ToString(CultureInfo.InvariantCulture);
+            }
+            if (char.IsDigit(name[0]))
+            {
+                return "_" + name;
+            }
+            return name;
         }
     }
 }
