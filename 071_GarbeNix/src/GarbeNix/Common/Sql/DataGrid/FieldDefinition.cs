@@ -30,9 +30,9 @@ namespace GarbeNix.Common.Sql.DataGrid
         {
             get
             {
-                // Names of one character fall back to "_unknownField". So two such columns end up
-                // with the same private name.
-                if (PublicFieldName.Length > 1)
+                // An empty name falls back to "_unknownField". The constructor never leaves the
+                // name empty.
+                if (PublicFieldName.Length > 0)
                 {
                     // For example, "Order_Id" becomes "_order_Id". Only the first character is
                     // lowercased.
