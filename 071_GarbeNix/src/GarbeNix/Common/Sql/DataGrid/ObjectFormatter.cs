@@ -397,7 +397,7 @@ namespace GarbeNix.Common.Sql.DataGrid
                 {
                     case DataFormatDecimal.Normal:
                         // "G20" can switch to exponent notation for very small values, so the
-                        // trailing-zero trim only acts when a '.' is present.
+                        // trailing-zero trim only acts when a '.' is present and no exponent is.
                         builder.Append(decimalValue.ToString("G20", CultureInfo.CurrentCulture));
                         fDoEndswithCheck = true;
                         break;
@@ -416,7 +416,7 @@ namespace GarbeNix.Common.Sql.DataGrid
                 {
                     // The dot is looked for literally. Cultures whose decimal separator is a comma
                     // skip the trim, which also keeps integer zeros such as "100" intact.
-                    if (builder.ToString().Contains("."))
+                    if (builder.ToString().Contains(".") && !builder.ToString().Contains("E"))
                     {
                         // One zero is kept after the point, so 2.000 ends up as "2.0" and not
                         // "2.".
@@ -458,7 +458,7 @@ namespace GarbeNix.Common.Sql.DataGrid
 
                 if (fDoEndswithCheck)
                 {
-                    if (builder.ToString().Contains("."))
+                    if (builder.ToString().Contains(".") && !builder.ToString().Contains("E"))
                     {
                         while (builder.ToString().EndsWith("0", StringComparison.Ordinal) &&
                             (!builder.ToString().EndsWith(".0", StringComparison.Ordinal)))
@@ -498,7 +498,7 @@ namespace GarbeNix.Common.Sql.DataGrid
 
                 if (fDoEndswithCheck)
                 {
-                    if (builder.ToString().Contains("."))
+                    if (builder.ToString().Contains(".") && !builder.ToString().Contains("E"))
                     {
                         while (builder.ToString().EndsWith("0", StringComparison.Ordinal) &&
                             (!builder.ToString().EndsWith(".0", StringComparison.Ordinal)))
