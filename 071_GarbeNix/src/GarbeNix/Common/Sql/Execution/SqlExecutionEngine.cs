@@ -1169,7 +1169,23 @@ namespace GarbeNix.Common.Sql.Execution
             Justification = "Collecting after OutOfMemoryException.")]
         private void ExecuteThread(BatchOutputLog executionContext)
         {
-            SqlConnectionStringBuilder connectionStringBuilder = new SqlConnectionStringBuilder(executionContext.ConnectionDetails);
+            SqlConnectionStringBuilder connectionStringBuilder;
+            try
+            {
+                connectionStringBuilder = new SqlConnectionStringBuilder(executionContext.ConnectionDetails);
+            }
+            catch (Exception ex)
+            {
+                lock (_syncLock)
+                {
+                    _failureException = ex;
+                }
+
+                ExecutionFailed.Raise(this);
+                Busy = false;
+                return;
+            }
+
             SqlConnection? connection = null;
             // True when the connection string passed to StartExecute differs from
             // _connectionDetails. In that case the finally block disposes the connection and
@@ -1249,8 +1265,14 @@ namespace GarbeNix.Common.Sql.Execution
                     databaseName = OriginalCode(databaseName, executionContext, gridsCollection, executionErrors, connection, currentBatch, batchIndex, batches, executionTime);
 
                     // Errors accumulate across batches, so once any batch has failed, the loop
-                    // stops after that batch.
-                    if (StopAfterFirstBatchError && executionErrors.Count > 0)
+                    // stops after that batch. A cancel or a timeout always stops the loop.
+                    bool stopRequested;
+                    lock (_syncLock)
+                    {
+                        stopRequested = _cancelling;
+                    }
+
+                    if (stopRequested || (StopAfterFirstBatchError && executionErrors.Count > 0))
                     {
                         break;
                     }
@@ -1531,6 +1553,7 @@ END", connection))
                         {
                             // After a cancel or a timeout, the results of this batch are not read
                             // and no end-of-batch entry is written.
+                            executionErrors.Add(new SqlExecutionError(GridResources.SqlExecutionEngine_ExecutionStopped, currentBatch.StartLineNumber));
                             return lastUsedDatabaseName;
                         }
 
@@ -2005,7 +2028,11 @@ END", connection))
                     cmd.Cancel();
                     SetExecutionStatus(SqlExecutionStatus.Idle);
 
-                    Busy = false;
+                    lock (_syncLock)
+                    {
+                        _cancelling = true;
+                    }
+
                     ExecutionTimedOut.Raise(this);
 
                     if (executionContext.TestMode)
