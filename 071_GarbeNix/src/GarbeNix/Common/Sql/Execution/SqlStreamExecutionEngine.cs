@@ -458,11 +458,11 @@ namespace GarbeNix.Common.Sql.Execution
             Justification = "Collecting after OutOfMemoryException.")]
         private void ExecuteThread(SqlFileExecutor executionContext)
         {
-            // The connection details must parse as a connection string. This happens before the
-            // try block, so a parse failure is not reported through ExecutionFailed.
-            SqlConnectionStringBuilder connectionStringBuilder = new SqlConnectionStringBuilder(executionContext.ConnectionDetails);
+            // The connection details must parse as a connection string. This happens inside the
+            // try block, so a parse failure is reported through ExecutionFailed.
+            SqlConnectionStringBuilder connectionStringBuilder = new SqlConnectionStringBuilder();
 
-            DataGridsCollection dgc = new DataGridsCollection(connectionStringBuilder.DataSource, connectionStringBuilder.InitialCatalog);
+            DataGridsCollection dgc;
 
             lock (_syncObject)
             {
@@ -473,6 +473,10 @@ namespace GarbeNix.Common.Sql.Execution
 
             try
             {
+                connectionStringBuilder.ConnectionString = executionContext.ConnectionDetails;
+
+                dgc = new DataGridsCollection(connectionStringBuilder.DataSource, connectionStringBuilder.InitialCatalog);
+
                 List<SqlExecutionError> executionErrors = new List<SqlExecutionError>();
 
                 // With System.Data.SqlClient on .NET 4.0, BeginExecuteReader needs Asynchronous
@@ -497,7 +501,7 @@ namespace GarbeNix.Common.Sql.Execution
                     // The first pass only counts batches, so BatchStarting can report a total. The
                     // file is parsed twice, so it must not change between the two passes. An empty
                     // file gives a count of 0, runs no batch and completes with no grids.
-                    using (FileStream inputStream = new FileStream(executionContext.SqlFile, FileMode.Open))
+                    using (FileStream inputStream = new FileStream(executionContext.SqlFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
                     {
                         using (StreamBatchParser parser = new StreamBatchParser(inputStream, executionContext.BatchSeparator))
                         {
@@ -511,7 +515,7 @@ namespace GarbeNix.Common.Sql.Execution
                     // Now, rewind the file and begin passing batches to the server
                     int currentBatchIndex = 0;
 
-                    using (FileStream inputStream = new FileStream(executionContext.SqlFile, FileMode.Open))
+                    using (FileStream inputStream = new FileStream(executionContext.SqlFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
                     {
                         using (StreamBatchParser parser = new StreamBatchParser(inputStream, executionContext.BatchSeparator))
                         {
