@@ -129,9 +129,8 @@ namespace GarbeNix.Common.Sql.Helper
             }
             catch (Exception)
             {
-                // Unparseable input is returned unchanged, so a malformed string that holds a
-                // password keeps it in clear text.
-                return actualValue;
+                // Unparseable input gives null, since a password in it could not be removed.
+                return null;
             }
         }
 
