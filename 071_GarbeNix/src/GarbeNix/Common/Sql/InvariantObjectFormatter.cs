@@ -37,14 +37,13 @@ namespace GarbeNix.Common.Sql
          {
             var builder = new StringBuilder(512);
             builder.Append("0x");
-            bool first = false;
+            bool first = true;
             int length = byteStream.Length;
             int lengthMinus = length - 1;
             for(int i = 0; i < length; i++)
             {
-               // Leading zero bytes are skipped, and the first non-zero byte is written without
-               // padding, so {0x00, 0x0A, 0x05} becomes "0xA05"; bytes after it always take two
-               // digits.
+               // Every byte, leading zero bytes included, takes two digits, so {0x00, 0x0A, 0x05}
+               // becomes "0x000A05".
                var piece = (byte)byteStream.GetValue(i);
                if(first)
                {
