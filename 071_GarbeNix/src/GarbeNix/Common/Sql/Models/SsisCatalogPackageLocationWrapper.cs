@@ -96,11 +96,11 @@ namespace GarbeNix.Common.Sql.Models
 			{
 				case Common.Enums.FileSystemObjectType.CatalogPackage:
 					// A package path has no project or package part, so every part after instance
-					// and catalog is a folder; index 0 makes the guards below always pass, so
-					// ProjectName and PackageName receive the instance part.
+					// and catalog is a folder; an index equal to the part count makes the guards
+					// below fail, so ProjectName and PackageName stay null.
 					maxFolders = pathParts.Length - 2;
-					projectNameIndex = 0;
-					packageNameIndex = 0;
+					projectNameIndex = pathParts.Length;
+					packageNameIndex = pathParts.Length;
 					break;
 				case Common.Enums.FileSystemObjectType.CatalogProject:
 					// Last part is the project; the parts between catalog and project are folders.
