@@ -232,6 +232,11 @@ namespace GarbeNix.Common.Sql
                 catalogConnections = null;
                 packageContents = GetPackageContent(fileSystemObject, connectTimeoutInSeconds);
             }
+
+            if (string.IsNullOrWhiteSpace(packageContents))
+            {
+                return (catalogConnections ?? Enumerable.Empty<string>()).OrderBy(x => x, StringComparer.OrdinalIgnoreCase);
+            }
             
             if (fileSystemObject.SqlServerVersion == SqlServerVersion.Unknown)
             {
@@ -874,6 +879,11 @@ namespace GarbeNix.Common.Sql
                     }
 
                     var fileInfo = new FileInfo(projectPath);
+                    if (!fileInfo.Exists)
+                    {
+                        continue;
+                    }
+
                     yield return new FileSystemObject(fileInfo.FullName, fileInfo.Name, fileInfo.Length, DetectFileSystemType(fileInfo.Extension), fileInfo.CreationTime, fileInfo.LastWriteTime, true);
                 }
             }
