@@ -29,8 +29,8 @@ namespace GarbeNix.Common.Sql.RowStoreGrid
                 _rowStore = rowStore;
                 // The read lock is held until the enumerator is disposed, so Add, which needs the
                 // write lock, waits while any enumerator is open.
-                Reset();
                 _rowStore._lock.EnterReadLock();
+                Reset();
             }
 
             ~DiskGridRowStoreEnumerator()
@@ -50,9 +50,9 @@ namespace GarbeNix.Common.Sql.RowStoreGrid
                 {
                     if (disposing)
                     {
+                        _rowStore._lock.ExitReadLock();
                         _disposed = true;
                     }
-                    _rowStore._lock.ExitReadLock();
                     _disposed = true;
                 }
             }
@@ -148,7 +148,11 @@ namespace GarbeNix.Common.Sql.RowStoreGrid
             // The list is copied so that later changes to the caller's list cannot alter the
             // handlers used to read rows back.
             _typeHandlers = new List<ITypeHandler>(handlers);
-            _add = row => row.Serialize(_writer, _typeHandlers);
+            _add = row =>
+            {
+                _storageStream.Seek(0, SeekOrigin.End);
+                row.Serialize(_writer, _typeHandlers);
+            };
         }
 
         public void Add(IGridRow row)
