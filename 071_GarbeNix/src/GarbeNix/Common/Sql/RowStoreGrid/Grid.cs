@@ -186,6 +186,7 @@ namespace GarbeNix.Common.Sql.RowStoreGrid
             }
 
             _gridRows.Clear();
+            _sortOrder.Clear();
             _typeHandlers.Clear();
             for (var i = 0; i < reader.FieldCount; i++)
             {
