@@ -87,7 +87,7 @@ namespace GarbeNix.Common.Sql
                 var offsetValue = (DateTimeOffset)value;
                 // The invariant culture keeps the month and day order and separators independent
                 // of the machine's regional settings.
-                return $"'{offsetValue.ToString(CultureInfo.InvariantCulture)}'";
+                return $"'{offsetValue.ToString("yyyy-MM-dd'T'HH:mm:ss.fffffffzzz", CultureInfo.InvariantCulture)}'";
             }
 
             if (value is TimeSpan)
