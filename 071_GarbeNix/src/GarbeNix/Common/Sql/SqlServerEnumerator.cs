@@ -73,9 +73,9 @@ namespace GarbeNix.Common.Sql
             {
                 lock (_lockObject)
                 {
-                    // This returns the live list, not a copy, so a caller enumerating it is not
-                    // protected by the lock while a search or AddServerName changes it.
-                    return _instance.Value._foundSqlServerNames;
+                    // This returns a copy taken under the lock, so a caller enumerating it is not
+                    // affected while a search or AddServerName changes the list.
+                    return _instance.Value._foundSqlServerNames.ToList();
                 }
             }
         }
@@ -137,7 +137,16 @@ namespace GarbeNix.Common.Sql
         {
             // The network browse blocks and runs outside the lock, so readers of Active and
             // Servers are not held up while it runs.
-            var rows = SqlDataSourceEnumerator.Instance.GetDataSources();
+            DataTable rows;
+            try
+            {
+                rows = SqlDataSourceEnumerator.Instance.GetDataSources();
+            }
+            catch (Exception)
+            {
+                // A failed browse finds no servers; the search still completes below.
+                rows = new DataTable();
+            }
             var actions = new List<Action>();
             lock (_lockObject)
             {
