@@ -200,7 +200,7 @@ namespace GarbeNix.Common.Sql
 				// delimiters, for example ",(5)," gives ",5,". It repeats until the length stops
 				// changing, so nested "((5))" unwraps fully.
 				output = Regex.Replace(output,
-					@"(?<=[),]\s*)\(((0x)*[0-9]+(\.[0-9]*([DE][0-9]*))*)\)(?=\s*[),])",	// Includes hex.
+					@"(?<=[),]\s*)\(((0x)*[0-9]+(\.[0-9]*([DE][0-9]*)?)*)\)(?=\s*[),])",	// Includes hex.
 					"$1",
 					RegexOptions.Compiled
 				);
@@ -219,7 +219,7 @@ namespace GarbeNix.Common.Sql
 					// For comparison, numbers lose their brackets in any position, so "(1)+(2)"
 					// gives "1+2".
 					output = Regex.Replace(output,
-						@"\(((0x)*[0-9]+(\.[0-9]*([DE][0-9]*))*)\)",		// Includes hex.
+						@"\(((0x)*[0-9]+(\.[0-9]*([DE][0-9]*)?)*)\)",		// Includes hex.
 						"$1",
 						RegexOptions.Compiled
 					);
