@@ -46,8 +46,9 @@ namespace GarbeNix.Common.Sql.TabularData
 				// the items into a new list, and later changes to the passed list are not seen.
 				if (value == null) return;
 				// Clearing the old list also empties any reference that callers still hold to it.
+				var copy = new List<TabularDataResource>(value);
 				_resources?.Clear();
-				_resources = new List<TabularDataResource>(value);
+				_resources = copy;
 			}
 		}
 
