@@ -77,7 +77,7 @@ namespace GarbeNix.Common.Sql.TabularData
         {
             get
             {
-                return _schema;
+                return _schema ?? (_schema = new TabularDataSchema());
             }
             set
             {
