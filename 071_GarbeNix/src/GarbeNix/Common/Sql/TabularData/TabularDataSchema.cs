@@ -72,6 +72,10 @@ namespace GarbeNix.Common.Sql.TabularData
                     return;
                 }
 
+                // Stores a copy, so later changes to the caller's collection do not affect the
+                // schema.
+                var copy = new List<TabularDataField>(value);
+
                 if (this._fields != null)
                 {
                     // The previous list is emptied before it is replaced, so anyone still holding
@@ -79,9 +83,7 @@ namespace GarbeNix.Common.Sql.TabularData
                     this._fields.Clear();
                 }
 
-                // Stores a copy, so later changes to the caller's collection do not affect the
-                // schema.
-                this._fields = new List<TabularDataField>(value);
+                this._fields = copy;
             }
         }
         #endregion Properties
