@@ -107,7 +107,7 @@ namespace GarbeNix.Common.Collections.Generic
                 _enqueueMethod = EnqueueMemoryThanFaster;
                 _cached = new HashSet<T>();
             }
-            _queue = new Queue<T>(items);
+            _queue = new Queue<T>(items.Distinct());
         }
 
         /// <summary>
