@@ -182,9 +182,8 @@ namespace GarbeNix.Common.Collections.Generic
         /// <returns>Location of item in the list, or the inverse of where the item should go.</returns>
         public int BinarySearch(T item)
         {
-            // Uses T's default comparer, not Comparer, so this can disagree with the list order
-            // when a custom comparer is set.
-            return _orderedItems.BinarySearch(item);
+            // Uses Comparer, so the result agrees with the list order.
+            return _orderedItems.BinarySearch(item, _comparer);
         }
 
         /// <summary>
@@ -193,9 +192,9 @@ namespace GarbeNix.Common.Collections.Generic
         /// <param name="item">The item.</param>
         public void Negate(T item)
         {
-            // Also uses the default comparer. When the item is found it is removed, and otherwise
+            // Also uses Comparer. When the item is found it is removed, and otherwise
             // it is inserted, so calling this twice undoes the first call.
-            var index = _orderedItems.BinarySearch(item);
+            var index = _orderedItems.BinarySearch(item, _comparer);
             if (index < 0)
             {
                 index = ~index;
