@@ -53,7 +53,7 @@ namespace GarbeNix.Common.Events
         /// <summary>
         /// Gets the percent complete (calculated).
         /// </summary>
-        public int PercentComplete { get { return (ItemsComplete * 100) / TotalItems; } }
+        public int PercentComplete { get { return TotalItems == 0 ? 100 : (ItemsComplete * 100) / TotalItems; } }
 
         /// <summary>
         /// Returns a string that represents the current object.
