@@ -57,7 +57,8 @@ namespace GarbeNix.Common
                         ////Access to the path or file is denied. The caller does not have the required permission.
                         return null;
                     }
-                });
+                })
+                .Where(fileSystemObject => fileSystemObject != null);
 
             // Both folder and file listings are read now, but each item is built only as the
             // result is enumerated. Subfolders always come before files.
