@@ -154,13 +154,22 @@ namespace GarbeNix.Common.Graphs {
 
             nodesToProcess.Enqueue(rootNode);
 
+            Queue<HashSet<T>> pathsToProcess = new Queue<HashSet<T>>();
+            pathsToProcess.Enqueue(new HashSet<T> { startNode });
+
             // Breadth-first walk without a visited set. A node reachable by several paths is
-            // copied once per path, and a cycle reachable from the start node makes this loop run
-            // forever.
+            // copied once per path, and a node already on the current path is added as a leaf
+            // and not walked again.
             while (nodesToProcess.Count > 0) {
                 var parentNode = nodesToProcess.Dequeue();
+                var path = pathsToProcess.Dequeue();
                 foreach (Edge edge in _edges.Where(e => e.Source.Equals(parentNode.Value))) {
-                    nodesToProcess.Enqueue(parentNode.Add(edge.Sink));
+                    var childNode = parentNode.Add(edge.Sink);
+                    if (path.Contains(edge.Sink)) {
+                        continue;
+                    }
+                    nodesToProcess.Enqueue(childNode);
+                    pathsToProcess.Enqueue(new HashSet<T>(path) { edge.Sink });
                 }
             }
 
