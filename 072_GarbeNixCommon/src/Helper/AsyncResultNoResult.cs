@@ -60,7 +60,11 @@ namespace GarbeNix.Common.Helper {
 					return _waitHandle;
 
 				var manualResetEvent = new ManualResetEvent(false);
-				_waitHandle = manualResetEvent;
+				var existing = Interlocked.CompareExchange(ref _waitHandle, manualResetEvent, null);
+				if(existing != null) {
+					manualResetEvent.Close();
+					return existing;
+				}
 
 				// Covers completion that happened before the handle existed, so a late waiter does
 				// not block forever.
