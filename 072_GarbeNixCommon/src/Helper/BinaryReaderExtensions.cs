@@ -80,7 +80,9 @@ namespace GarbeNix.Common.Helper {
 			var count = reader.ReadInt32();
 			var array = new byte[count];
 			// If the stream ends before count bytes, the tail of the array stays zero.
-			var countRead = reader.Read(array, 0, count);
+			var countRead = 0;
+			int n;
+			while(countRead < count && (n = reader.Read(array, countRead, count - countRead)) > 0) countRead += n;
 			return array;
 		}
 
