@@ -248,15 +248,17 @@ namespace GarbeNix.Common.Helper {
                     using (XmlWriter xmlWriter = XmlWriter.Create(gzipStream, settings)) {
                         if (xmlWriter.WriteState != WriteState.Error) {
                             // Argument and invalid-operation errors raised while saving are
-                            // swallowed. In that case the stream can hold partial or empty output
-                            // and the caller is not told.
+                            // passed on to the caller. In that case the stream can hold partial or
+                            // empty output.
                             try {
                                 doc.Save(xmlWriter);
                             }
 #pragma warning disable 168
                             catch (ArgumentException) {
+                                throw;
                             }
                             catch (InvalidOperationException) {
+                                throw;
                             }
 #pragma warning restore 168
                         }
@@ -273,8 +275,10 @@ namespace GarbeNix.Common.Helper {
                         }
 #pragma warning disable 168
                         catch (ArgumentException) {
+                            throw;
                         }
                         catch (InvalidOperationException) {
+                            throw;
                         }
 #pragma warning restore 168
                     }
@@ -309,8 +313,8 @@ namespace GarbeNix.Common.Helper {
             XmlWriterSettings settings = new XmlWriterSettings { CheckCharacters = false };
 
             using (XmlWriter xmlWriter = XmlWriter.Create(writer, settings)) {
-                // Errors from Save are not caught on this path, unlike the Stream overload, so
-                // they reach the caller.
+                // Errors from Save are not caught on this path, so they reach the caller, as in
+                // the Stream overload.
                 if (xmlWriter.WriteState != WriteState.Error) {
                     doc.Save(xmlWriter);
                 }
