@@ -84,6 +84,7 @@ namespace GarbeNix.Common.Wrappers
 
             _headers = (WebHeaderCollection)serializationInfo.GetValue("Headers", typeof(WebHeaderCollection));
             _contentLength = serializationInfo.GetInt64("ContentLength");
+            _uri = (Uri)serializationInfo.GetValue("RequestUri", typeof(Uri));
 
             string useIPvResult = _client.Config(string.Format(CultureInfo.InvariantCulture, "UseIPv6={0}", serializationInfo.GetBoolean("UseIPv6")));
             string useChunkedEncodingResult = _client.Config(string.Format(CultureInfo.InvariantCulture, "UseChunkedEncoding={0}", serializationInfo.GetBoolean("UseChunkedEncoding")));
@@ -133,6 +134,7 @@ namespace GarbeNix.Common.Wrappers
             }
 
             serializationInfo.AddValue("Headers", _headers, typeof(WebHeaderCollection));
+            serializationInfo.AddValue("RequestUri", _uri, typeof(Uri));
             serializationInfo.AddValue("ContentLength", ContentLength);
             serializationInfo.AddValue("ContentType", ContentType);
             serializationInfo.AddValue("UseIPv6", UseIPv6);
@@ -263,10 +265,7 @@ namespace GarbeNix.Common.Wrappers
         {
             if (!e.Accept)
             {
-                if (!IsValidSecureChannelError(e.Status))
-                {
-                    throw new Tls12CertificateStatusException(e.Status);
-                }
+                throw new Tls12CertificateStatusException(e.Status);
             }
 
             e.Accept = true;
@@ -316,6 +315,11 @@ namespace GarbeNix.Common.Wrappers
 
         private static WebProxy ConvertProxy(Proxy providedProxy)
         {
+            if (string.IsNullOrEmpty(providedProxy.Server))
+            {
+                return null;
+            }
+
             WebProxy proxy = new WebProxy(providedProxy.Server, providedProxy.Port);
 
             if (providedProxy.User.Contains("\\"))
@@ -334,13 +338,18 @@ namespace GarbeNix.Common.Wrappers
         [SuppressMessage("Microsoft.Reliability", "CA2000:Dispose objects before losing scope", Justification = "Not going to dispose object in this case")]
         private Proxy ConvertProxy(WebProxy providedProxy)
         {
+            if (providedProxy == null)
+            {
+                return new Proxy();
+            }
+
             NetworkCredential credentials = (NetworkCredential)providedProxy.Credentials;
 
             Proxy prox = new Proxy
             {
                 AuthScheme = ProxyAuthenticationScheme,
-                User = GetUserName(credentials),
-                Password = credentials.Password,
+                User = credentials != null ? GetUserName(credentials) : string.Empty,
+                Password = credentials != null ? credentials.Password : string.Empty,
                 Server = providedProxy.Address.Host,
                 Port = providedProxy.Address.Port,
             };
