@@ -47,18 +47,33 @@ namespace GarbeNix.SoftwareUpdater
                 webClient.DownloadFileCompleted += new AsyncCompletedEventHandler(WebClient_FileDownloadCompleted);
                 //And start the download.
 
-                object synclock = new object();
+                // The single slot carries any failure from the completed handler back to this thread.
+                object synclock = new object[1];
                 // The lock must be held before the download starts so the completion pulse cannot
                 // arrive before Wait and be lost, which would block forever.
                 lock (synclock)
                 {
                     // The lock object is passed as user state so the completed handler can pulse
                     // the same monitor.
-                    webClient.DownloadFileAsync(new Uri(url), localPath, synclock);
+                    SynchronizationContext previousContext = SynchronizationContext.Current;
+                    SynchronizationContext.SetSynchronizationContext(null);
+                    try
+                    {
+                        webClient.DownloadFileAsync(new Uri(url), localPath, synclock);
+                    }
+                    finally
+                    {
+                        SynchronizationContext.SetSynchronizationContext(previousContext);
+                    }
                     // Wait releases the lock while blocked, letting the completed handler take it;
                     // this blocks even if the download fails or is cancelled, since completion
                     // still fires.
                     Monitor.Wait(synclock);
+                    Exception downloadError = (Exception)((object[])synclock)[0];
+                    if (downloadError != null)
+                    {
+                        throw downloadError;
+                    }
                 }               
             }
         
@@ -69,6 +84,7 @@ namespace GarbeNix.SoftwareUpdater
             // Pulse is only valid while holding the lock on the same object the caller waits on.
             lock (e.UserState)
             {
+                ((object[])e.UserState)[0] = e.Error ?? (e.Cancelled ? new OperationCanceledException() : null);
                 Monitor.Pulse(e.UserState);
             }
         }
