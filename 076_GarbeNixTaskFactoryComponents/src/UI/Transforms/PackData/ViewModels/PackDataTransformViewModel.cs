@@ -121,7 +121,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.PackData.ViewModels
                     var itemWasAdded = false;
                     // Child columns from the same parent/child pair of inputs are grouped into a
                     // single InputMapping.
-                    var mappingObject = FindInputColumnMappingObject(parentInput.ID, input.ID);
+                    var mappingObject = result.FirstOrDefault(x => x.Parent != null && x.Child != null && x.Parent.ID == parentInput.ID && x.Child.ID == input.ID);
 
                     if (mappingObject == null)
                     {
@@ -163,8 +163,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.PackData.ViewModels
                     if (itemWasAdded)
                     {
                         // The object is added only once, on the first column that creates it.
-                        // Later columns reach it through FindInputColumnMappingObject, which
-                        // searches _mappings, not this result.
+                        // Later columns reach it through the lookup above, which searches this
+                        // result.
                         result.Add(mappingObject);
                     }
                 }
@@ -415,6 +415,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.PackData.ViewModels
 
             // Create the packed column
             CreatePackedOutputColumn(_metaData.OutputCollection[0]);
+            SetPackedOutputColumn();
         }
 
         // Loop over mappings and add them as custom props.
