@@ -175,7 +175,7 @@ namespace GarbeNix.TaskFactory.Components.UI
       if (uop.Operand is UnaryOperator)
       {
         // Only one level of nested unary operator is unwrapped. If the inner operand is not an
-        // OperandProperty, wholeArgument is null and reading PropertyName below throws.
+        // OperandProperty, wholeArgument is null and the operand is checked as criteria below.
         wholeArgument = (uop.Operand as UnaryOperator).Operand as OperandProperty;
       }
       else if (uop.Operand is BinaryOperator)
@@ -189,6 +189,8 @@ namespace GarbeNix.TaskFactory.Components.UI
       else
         wholeArgument = uop.Operand as OperandProperty;
 
+      if (wholeArgument == null)
+        return CheckForMissingFilterCriteria(uop.Operand);
       if (string.IsNullOrEmpty(wholeArgument.PropertyName))
         return true;
       else
@@ -227,10 +229,10 @@ namespace GarbeNix.TaskFactory.Components.UI
         }
         else if (currentOperand is GroupOperator)
         {
-          // Unlike the other branches, a nested group neither breaks the loop nor keeps an earlier
-          // true result. A later sibling group that returns false overwrites a true found by an
-          // earlier nested group.
-          returnValue = CheckGroupOperator(currentOperand as GroupOperator);
+          // Unlike the other branches, a nested group does not break the loop, but it keeps an
+          // earlier true result. A later sibling group that returns false does not overwrite a
+          // true found by an earlier nested group.
+          returnValue = returnValue || CheckGroupOperator(currentOperand as GroupOperator);
         }
       }
 
