@@ -250,6 +250,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.DynamicsDestination
             }
             catch (Exception ex)
             {
+                this._isLoadingDropdown = false;
                 MessageHandler.ShowErrorMessage(ex.Message, "Error");
             }
         }
@@ -501,10 +502,19 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.DynamicsDestination
         private void FillObjectComboBox()
         {
             BaseForm.ShowLoading(string.Empty, "Loading Dynamics Entities...");
-            var conn = this.GetDynamicsConnection();
-            // Connect runs outside the try, so a connection failure propagates to the caller
-            // rather than showing the "Could not load entities" message.
-            conn.Connect();
+            DynamicsConnection conn;
+            try
+            {
+                conn = this.GetDynamicsConnection();
+                // Connect runs outside the main try, so a connection failure propagates to the caller
+                // rather than showing the "Could not load entities" message.
+                conn.Connect();
+            }
+            catch
+            {
+                BaseForm.HideLoading();
+                throw;
+            }
             try
             {
                 ObjectComboBox.Properties.Items.Clear();
