@@ -197,22 +197,25 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Marketo.ViewModels
             if (!string.IsNullOrEmpty(destinationObjectName))
             {
                 // Built-in objects are rebuilt from their fixed definitions. Any other saved name
-                // is treated as a custom object and rebuilt from the stored endpoint properties,
-                // with no help URL and no delete endpoint.
+                // is treated as a custom object and rebuilt from its name and the stored describe
+                // properties, with no help URL.
                 var opportunityPropertiesToRetrieve = GetDefaultDestinationObjects().FirstOrDefault(x => x.ObjectName == destinationObjectName);
 
                 if (opportunityPropertiesToRetrieve == null)
                 {
                     opportunityPropertiesToRetrieve = new DestinationObject(
                         destinationObjectName,
-                        MetadataHelpers.GetCustomPropertyValueInCollection(_metaData.CustomPropertyCollection,
-                            "Destination Object Endpoint", string.Empty),
+                        string.Format(CultureInfo.InvariantCulture,
+                            "https://YOUR_REST_ID.mktorest.com/rest/v1/customobjects/{0}.json",
+                            destinationObjectName),
                         MetadataHelpers.GetCustomPropertyValueInCollection(_metaData.CustomPropertyCollection,
                             "Destination Object Describe Endpoint", string.Empty),
                         string.Empty,
                         MetadataHelpers.GetCustomPropertyValueInCollection(_metaData.CustomPropertyCollection,
                             "Destination Object Describe Endpoint Root Json Path", string.Empty),
-                            string.Empty);
+                            string.Format(CultureInfo.InvariantCulture,
+                                "https://YOUR_REST_ID.mktorest.com/rest/v1/customobjects/{0}/delete.json",
+                                destinationObjectName));
                 }
 
                 if (opportunityPropertiesToRetrieve != null)
