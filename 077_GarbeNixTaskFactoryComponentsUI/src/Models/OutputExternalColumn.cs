@@ -64,17 +64,17 @@ namespace GarbeNix.TaskFactory.Components.UI.Models {
                 this.Length = 255;
             }
 
-            if (this.CodePage <= 0 && this.DataType == DataType.DT_NTEXT) {
-                this.CodePage = 1242;
+            if (this.CodePage <= 0 && this.DataType == DataType.DT_TEXT) {
+                this.CodePage = 1252;
             }
 
-            if (this.CodePage > 0 && this.DataType == DataType.DT_TEXT) {
+            if (this.CodePage > 0 && this.DataType == DataType.DT_NTEXT) {
                 this.CodePage = 0;
             }
 
-            // Only DT_STR and DT_NTEXT keep a nonzero code page, so the DT_NTEXT default set above
+            // Only DT_STR and DT_TEXT keep a nonzero code page, so the DT_TEXT default set above
             // survives this check.
-            if (this.CodePage != 0 && this.DataType != DataType.DT_STR && this.DataType != DataType.DT_NTEXT) {
+            if (this.CodePage != 0 && this.DataType != DataType.DT_STR && this.DataType != DataType.DT_TEXT) {
                 this.CodePage = 0;
             }
 
