@@ -310,10 +310,15 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.AzureML.ViewModels
         {
             // The URL and the connection are written into the metadata before reinitializing. The
             // form's values are otherwise only stored on Save. A connection must already be
-            // selected, because SelectedConnectionManager.Connection is read without a check.
+            // selected, otherwise a message is shown and nothing is refreshed.
             if (string.IsNullOrEmpty(MetadataUrl))
             {
                 _dialogService.ShowMessage("You must enter the web service metadata url.", "Enter metadata url.");
+                return;
+            }
+            if (SelectedConnectionManager == null)
+            {
+                _dialogService.ShowMessage("Select a connection manager.", "Select connection manager.");
                 return;
             }
 
