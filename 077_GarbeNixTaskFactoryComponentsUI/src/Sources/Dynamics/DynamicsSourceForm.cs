@@ -1363,7 +1363,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                                     string operatorType = GetCamlCompareOperatorForBinary(compareOperator, Convert.ToString(valueOper.Value));
 
                                     sb.AppendFormat("<condition attribute=\"{0}\" operator=\"{1}\" value=\"{2}\" />",
-                                       prop.PropertyName, operatorType,replaceValues ?  ReplaceVariables(Convert.ToString(valueOper.Value)) :Convert.ToString(valueOper.Value));
+                                       prop.PropertyName, operatorType, System.Security.SecurityElement.Escape(replaceValues ?  ReplaceVariables(Convert.ToString(valueOper.Value)) :Convert.ToString(valueOper.Value)));
 
                      } else if (op2 is DevExpress.Data.Filtering.UnaryOperator)
                      {
@@ -1473,11 +1473,11 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                             // and or or element through ConvertFilterToXml.
                             if (((DevExpress.Data.Filtering.GroupOperator)op2).OperatorType == DevExpress.Data.Filtering.GroupOperatorType.And)
                             {
-                                sb.Append(ConvertFilterToXml(op2));
+                                sb.Append(ConvertFilterToXml(op2, replaceValues));
                             }
                             else
                             {
-                                sb.Append(ConvertFilterToXml(op2));
+                                sb.Append(ConvertFilterToXml(op2, replaceValues));
                             }
                         }
                 }
@@ -1658,9 +1658,10 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                     }
                 }
 
-                // Each match is used as a regex pattern, so a $ in the name is escaped first.
+                // Each match is used as a regex pattern, so the name is escaped first and must not
+                // be followed by further name characters. A $ in the value is kept literally.
                 // Every occurrence of the same token is replaced in one pass.
-                value = System.Text.RegularExpressions.Regex.Replace(value, m.Value.Replace("$", "\\$"), valueForVariable);
+                value = System.Text.RegularExpressions.Regex.Replace(value, System.Text.RegularExpressions.Regex.Escape(m.Value) + "(?![a-zA-Z0-9_]|::)", valueForVariable.Replace("$", "$$"));
             }
 
             return value;
