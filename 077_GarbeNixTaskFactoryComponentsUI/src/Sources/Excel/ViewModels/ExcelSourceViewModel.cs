@@ -119,17 +119,17 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
                 var headers = GetHeaders();
                 foreach (var header in headers)
                 {
-                    // A header counts as present when any column has the same Name, ignoring case.
-                    // Columns loaded from metadata set ExternalColumnName but not Name, so they
-                    // may not match here.
-                    if (Columns.Any(x => string.Equals(x.Name, header.Name, StringComparison.CurrentCultureIgnoreCase)) == false)
+                    // A header counts as present when any column has the same ExternalColumnName,
+                    // ignoring case. Columns loaded from metadata set ExternalColumnName but not
+                    // Name, so ExternalColumnName is compared here.
+                    if (Columns.Any(x => string.Equals(x.ExternalColumnName, header.Name, StringComparison.CurrentCultureIgnoreCase)) == false)
                     {                        
                         Columns.Add(CreateExcelOutputExternalColumn(header));
                     }
                 }
 
                 // Remove the removed columns.
-                foreach (var column in Columns.Where(column => headers.Any(x => string.Equals(x.Name, column.Name, StringComparison.CurrentCultureIgnoreCase)) == false))
+                foreach (var column in Columns.Where(column => headers.Any(x => string.Equals(x.Name, column.ExternalColumnName, StringComparison.CurrentCultureIgnoreCase)) == false))
                 {
                     _deletedColumns.Add(column);
                 }
@@ -394,6 +394,11 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
                 return;
             }
 
+            if (GetMetadataReader() == null)
+            {
+                return;
+            }
+
             var excelReader = new ExcelDataReader();
             var connectionString = Convert.ToString(_selectedConnectionManager.Connection.AcquireConnection(null));
             // The same header list defines both the reader's columns and the table's columns, so
@@ -525,7 +530,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
 
         /// <summary>
         /// Builds one mapping for each external column of output 0. A column is matched to output
-        /// 0's output column by external ID and to output 1's output column by name. If there is no
+        /// 0's output column by external ID, and to output 1's external column by name and its output column by that ID. If there is no
         /// output-0 column, the mapping is left out of the output. On error the mappings built so
         /// far are returned.
         /// </summary>
@@ -539,7 +544,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
                 foreach (IDTSExternalMetadataColumn100 column in output0.ExternalMetadataColumnCollection)
                 {
                     IDTSOutputColumn100 outputColumn0 = output0.OutputColumnCollection.OfType<IDTSOutputColumn100>().FirstOrDefault(x => x.ExternalMetadataColumnID == column.ID);
-                    IDTSOutputColumn100 outputColumn1 = output1.OutputColumnCollection.OfType<IDTSOutputColumn100>().FirstOrDefault(x => x.Name == column.Name);
+                    IDTSExternalMetadataColumn100 externalColumn1 = output1.ExternalMetadataColumnCollection.OfType<IDTSExternalMetadataColumn100>().FirstOrDefault(x => x.Name == column.Name);
+                    IDTSOutputColumn100 outputColumn1 = externalColumn1 == null ? null : output1.OutputColumnCollection.OfType<IDTSOutputColumn100>().FirstOrDefault(x => x.ExternalMetadataColumnID == externalColumn1.ID);
                     var columnMapping = new ExcelOutputExternalColumn
                     {
                         ExternalColumnId = column.ID,
@@ -554,10 +560,14 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
 
                     // The IDs from output 1 are kept so Save updates the same columns instead of
                     // creating duplicates.
+                    if (externalColumn1 != null)
+                    {
+                        columnMapping.InvaliExternalMetadataColumnId = externalColumn1.ID;
+                    }
+
                     if (outputColumn1 != null)
                     {
                         columnMapping.InvalidOutputLineageId = outputColumn1.LineageID;
-                        columnMapping.InvaliExternalMetadataColumnId = outputColumn1.ExternalMetadataColumnID;
                     }
 
                     if (outputColumn0 != null)
