@@ -703,7 +703,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Facebook.ViewModels
             // line, and all problems are gathered before the message is shown.
             var sb = string.Empty;
 
-            if (SelectedConnectionManager == null)
+            if (SelectedConnectionManager == null || SelectedConnectionManager.Name == "<Select Connection Manager>")
             {
                 sb += "Select a connection manager.\n";
             }
