@@ -287,9 +287,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Marketo.ViewModels
         }
 
         /// <summary>
-        /// Expects a MarketoApiEndPoint and an already selected connection manager:
-        /// SelectedConnectionManager is read without a null check, and a null Connection only skips
-        /// the REST id substitution.
+        /// Expects a MarketoApiEndPoint; a missing SelectedConnectionManager or a null Connection
+        /// only skips the REST id substitution.
         /// </summary>
         private void UpdateEndPointProperties(IRestApiEndPoint selectedEndPoint)
         {
@@ -304,7 +303,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Marketo.ViewModels
 
             EndPoint = endPoint.Url;
 
-            var manager = SelectedConnectionManager.Connection;
+            var manager = SelectedConnectionManager == null ? null : SelectedConnectionManager.Connection;
             if (manager != null)
             {
                 var restApiUrl = manager.Properties["RestApiUrl"].GetValue(manager).ToString();
