@@ -342,7 +342,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
         public XmlNamespacesControlViewModel XmlNamespacesViewModel { get; private set; }
 
         /// <summary>
-        /// String types get length 255 and no code page. DT_NTEXT gets code page 1252, and all
+        /// String types get length 255 and no code page. DT_TEXT gets code page 1252, and all
         /// other types get zeros.
         /// </summary>
         public void SetOutputColumnDataType(OutputColumn column)
@@ -354,10 +354,10 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
                     SetOutputColumnDataTypeOptions(column, 255, 0, 0, 0);
                     break;
                 case DataType.DT_NTEXT:
-                    SetOutputColumnDataTypeOptions(column, 0, 0, 0, 1252);
+                    SetOutputColumnDataTypeOptions(column, 0, 0, 0, 0);
                     break;
                 case DataType.DT_TEXT:
-                    SetOutputColumnDataTypeOptions(column, 0, 0, 0, 0);
+                    SetOutputColumnDataTypeOptions(column, 0, 0, 0, 1252);
                     break;
                 default:
                     SetOutputColumnDataTypeOptions(column, 0, 0, 0, 0);
@@ -688,7 +688,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
                 // The three create-new placeholders never stay selected. They are swapped for the
                 // newly created manager, or for the "<Select Connection Manager>" entry when
                 // creation does not happen.
-                switch (value.Name)
+                switch (value?.Name)
                 {
                     case CreateNewRestConnectionManager:
                         _selectedConnectionManager = CreateConnectionManager("RestConnectionManagerTF");
@@ -705,7 +705,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
                 }
 
                 // Grab the configurations
-                IConfigurationEndpoints restConnection = _selectedConnectionManager.Connection.InnerObject as IConfigurationEndpoints;
+                IConfigurationEndpoints restConnection = _selectedConnectionManager?.Connection?.InnerObject as IConfigurationEndpoints;
 
                 if (restConnection != null)
                 {
@@ -1121,12 +1121,6 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
                 {
                     // Map the results of the authentication if any mapping setting are there
                     SetVariablesToRestResults(authenticationResults, client.ApiReturnFormat);
-                }
-
-                // Set the variables immediately instead of delaying until save
-                if (!string.IsNullOrEmpty(authenticationResults))
-                {
-                    SetVariablesToRestResults(authenticationResults, ApiReturnResultsFormat);
                 }
 
                 // The variables are set before this check and before the endpoint and post data
