@@ -108,7 +108,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.SocialBase
                     // the token is replaced at once, so later matches of the same token find
                     // nothing left to replace.
                     value = Regex.Replace(value, match.Value.Replace("$", @"\$"),
-                        variableValue);
+                        variableValue.Replace("$", "$$"));
                 }
             }
 
