@@ -157,7 +157,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.TimezoneConversion
         /// </summary>
         private AutoCompleteStringCollection GetTimezonesForAutoComplete()
         {
-            var timezoneDBLocation = Registry.GetValue(@"HKEY_LOCAL_MACHINE\Software\GarbeNix\Task Factory", "TimezoneDB", @"\DB\");
+            var timezoneDBLocation = Registry.GetValue(@"HKEY_LOCAL_MACHINE\Software\GarbeNix\Task Factory", "TimezoneDB", @"\DB\") ?? @"\DB\";
             var timezoneDBPath = timezoneDBLocation.ToString();
             // GetDirectoryName drops the part after the last backslash, so the registry path needs
             // a trailing backslash. For example, "D:\tz\DB\" gives "D:\tz\DB\zone.tab", but
@@ -507,6 +507,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.TimezoneConversion
                     // Replace mode has no output columns. Only the chosen input column carries
                     // "IsOutput".
                     _metaData.OutputCollection[0].OutputColumnCollection.RemoveAll();
+                    _designTimeComponent.SetUsageType(_metaData.InputCollection[0].ID, _metaData.InputCollection[0].GetVirtualInput(), Convert.ToInt32(ReplaceColumnLookupEdit.EditValue), DTSUsageType.UT_READWRITE);
                     bool replaceColumnExists = false;
                     foreach(IDTSInputColumn100 column in _metaData.InputCollection[0].InputColumnCollection)
                     {
@@ -525,7 +526,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.TimezoneConversion
                     {
                         lineageIds.Add(Convert.ToInt32(ReplaceColumnLookupEdit.EditValue));
                         IDTSVirtualInputColumn100 outputColumn = virtualInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(Convert.ToInt32(ReplaceColumnLookupEdit.EditValue));
-                        IDTSInputColumn100 inputOutputColumn = _designTimeComponent.SetUsageType(_metaData.InputCollection[0].ID, virtualInput, outputColumn.LineageID, DTSUsageType.UT_READONLY);
+                        IDTSInputColumn100 inputOutputColumn = _designTimeComponent.SetUsageType(_metaData.InputCollection[0].ID, virtualInput, outputColumn.LineageID, DTSUsageType.UT_READWRITE);
                         CreateCustomProperty(inputOutputColumn.CustomPropertyCollection, "IsOutput", true);
                     }
                 }
