@@ -328,9 +328,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
                 }
 
                 newOrUpdatedColumn.Name = outputColumn.Name;
-                // DT_STR columns are given code page 1252; every other type is saved with code
-                // page 0.
-                var codePage = outputColumn.DataType == DataType.DT_STR ? 1252 : 0;
+                // DT_STR and DT_TEXT columns are given code page 1252; every other type is saved
+                // with code page 0.
+                var codePage = outputColumn.DataType == DataType.DT_STR || outputColumn.DataType == DataType.DT_TEXT ? 1252 : 0;
                 newOrUpdatedColumn.SetDataTypeProperties(outputColumn.DataType,
                     outputColumn.Length, outputColumn.Precision,
                     outputColumn.Scale,
