@@ -503,7 +503,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
 
         private void ChangeFormat(PackedDataFormatEnum format)
         {
-            SettingsViewModel = GetFormatViewModel(format);
+            PackedDataFormat = format;
         }
 
         private string Validate()
@@ -608,7 +608,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
                     // The packed column must stay in the input because it is still unpacked. For
                     // that column only the lineage link and the pass-through output column are
                     // removed.
-                    if (column.Properties.FirstOrDefault(x => x.Name == "Is Packed Data Column") != null)
+                    if (column.LineageID == PackedDataColumn.LineageID)
                     {
                         var lineageIDProperty = MetadataHelpers.GetCustomPropertyInCollection(includedOutput.CustomPropertyCollection, "Input Column Lineage Id");
                         if (lineageIDProperty == null)
