@@ -87,9 +87,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth
 
 			var query = String.Join("&", queryStringParams.ToArray());
 			// Prefixes "&" only when the url already carries a pair with no "&", such as "x?a=1",
-			// and more than one new pair follows; a single pair is appended straight after the
-			// existing one.
-			if(!String.IsNullOrEmpty(query) && queryStringParams.Count > 1 && !url.Contains("&") && url.Contains("="))
+			// and at least one new pair follows.
+			if(!String.IsNullOrEmpty(query) && !url.Contains("&") && url.Contains("="))
 			{
 				query = "&" + query;
 			}
