@@ -58,10 +58,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth
 			}
 
 			var query = String.Join("&", queryStringParams.ToArray());
-			// A url that already had a query gets "&format=json" and so holds "&"; this check then
-			// adds no separator, so the first extra parameter runs straight onto the previous
-			// value.
-			if(!String.IsNullOrEmpty(query) && !url.Contains("&"))
+			// The url always ends with "format=json" here, so any extra parameters need a
+			// leading "&" separator.
+			if(!String.IsNullOrEmpty(query))
 			{
 				query = "&" + query;
 			}
