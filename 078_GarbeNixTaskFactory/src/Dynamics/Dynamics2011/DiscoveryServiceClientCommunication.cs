@@ -39,7 +39,9 @@ namespace GarbeNix.TaskFactory.Dynamics.Dynamics2011
             {
                 // Only the initial WindowsWSTrustBinding is replaced, so a custom binding is built
                 // once and kept on later calls.
+                var sendTimeout = Endpoint.Binding.SendTimeout;
                 Endpoint.Binding = SharedMethods.GetCustomBindingFromProxy(m_tokenPrx);
+                Endpoint.Binding.SendTimeout = sendTimeout;
             }
 
             // Configure proxy and security
