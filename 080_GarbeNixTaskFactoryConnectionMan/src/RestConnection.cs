@@ -170,7 +170,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
                         
             // Placeholders are filled before the request is sent, so the base class receives the
             // final URL.
-            return GetApiWebRequestString(httpMethod, BuildUrlWithParameterQueryString(url, parameters), postData, contentType);
+            return GetApiWebRequestString((GarbeNix.Common.Rest.WebRequestMethod)httpMethod, BuildUrlWithParameterQueryString(url, parameters), postData, contentType);
         }
       
         /// <summary>
