@@ -20,7 +20,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.Views
                 radButton = new RadButton
                     {
                         Content = Content,
-                        CommandParameter = CommandParameter
+                        Command = CommandParameter
                     };
             }
 
