@@ -84,21 +84,24 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
                 {
                     _dialogService.ShowMessage(ex.Message, "Error");
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    _gotCode = false;
+                    _dialogService.ShowMessage(ex.Message, "Error");
                 }
             }
         }
 
         public void GetToken(string code)
         {
-            // Placeholders are replaced on the configuration object itself, so later calls see the
-            // substituted text rather than "{GrantCode}".
-            _configuration.AccessTokenRequestUrl = _configuration.AccessTokenRequestUrl.Replace("{GrantCode}", code);
+            // Placeholders are replaced in local copies, so later calls still see "{GrantCode}"
+            // in the configuration.
+            var accessTokenRequestUrl = _configuration.AccessTokenRequestUrl.Replace("{GrantCode}", code);
+            var accessTokenRequestBody = _configuration.AccessTokenRequestBody;
 
-            if (!string.IsNullOrEmpty(_configuration.AccessTokenRequestBody))
+            if (!string.IsNullOrEmpty(accessTokenRequestBody))
             {
-                _configuration.AccessTokenRequestBody = _configuration.AccessTokenRequestBody.Replace("{GrantCode}", code);
+                accessTokenRequestBody = accessTokenRequestBody.Replace("{GrantCode}", code);
             }
 
             var connection = new BasicRestConnection();
@@ -119,8 +122,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
             }
             
             var apiResults = connection.GetApiWebRequestString(_configuration.AccessTokenRequestMethod, 
-                                                               _configuration.AccessTokenRequestUrl, 
-                                                               _configuration.AccessTokenRequestBody, 
+                                                               accessTokenRequestUrl, 
+                                                               accessTokenRequestBody, 
                                                                string.Empty,
                                                                _configuration.Headers?.Select(x => new RestRequestHeader(x.Name, x.Value)).ToList());
 
@@ -130,8 +133,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
             if (connection.LastStatus != 200)
             {
                 _dialogService.ShowMessage(string.Format(CultureInfo.CurrentCulture, "The last request failed with a status of '{0}' - '{1}'. The response returned was '{2}'", connection.LastStatus, connection.LastStatusMessage, apiResults), "Failed to get token");
-                // Cleared only on a non-200 reply, so a later navigation carrying the code can try
-                // again.
+                // Cleared on a non-200 reply, as on a failed request, so a later navigation
+                // carrying the code can try again.
                 _gotCode = false;
                 return;
             }
@@ -376,7 +379,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
             {
                 // With no authorization URL the browser step is skipped and the token is requested
                 // with an empty grant code.
-                GetToken(string.Empty);
+                try
+                {
+                    GetToken(string.Empty);
+                }
+                catch (Exception ex)
+                {
+                    _dialogService.ShowMessage(ex.Message, "Error");
+                }
             }
         }
 
