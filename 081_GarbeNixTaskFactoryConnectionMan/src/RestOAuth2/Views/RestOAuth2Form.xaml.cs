@@ -164,6 +164,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
         {
             Messenger.Default.Unregister<GetTokenDialogMessage>(this, OnGetTokenDialogMessage);
             Messenger.Default.Unregister<GetParameterValuesMessage>(this, OnGetParameterValuesMessage);
+            Messenger.Default.Unregister<RestApiParametersSetMessage>(this, OnRestApiParametersSet);
         }
     }
 }
