@@ -132,14 +132,16 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI
 			{
 
 				// The lookup must be filled before the saved values are loaded, or the stored
-				// deployment type has no row to select. Any exception here is swallowed, leaving
-				// the fields at their designer defaults.
+				// deployment type has no row to select. Any exception here is reported and the
+				// dialog is cancelled, so designer defaults are never saved over the stored values.
 				LoadEnumIntoLookupEdit(DeploymentTypeLookupEdit, typeof(SharePointConnection.SharepointDeploymentType), "Choose Deployment Type");
 				LoadPropertiesFromConnectionManager();
 
 			}
-			catch (Exception)
+			catch (Exception ex)
 			{
+				MessageBox.Show("Could not load the connection manager: " + ex.Message);
+				DialogResult = System.Windows.Forms.DialogResult.Cancel;
 			}
 
 		}
