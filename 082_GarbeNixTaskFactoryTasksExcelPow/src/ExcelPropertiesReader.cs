@@ -28,7 +28,15 @@ namespace GarbeNix.TaskFactory.Tasks.ExcelPowerRefresh
             {
                 throw new FileNotFoundException(_excelFile);
             }
-            OpenWorkbook(excelFile);
+            try
+            {
+                OpenWorkbook(excelFile);
+            }
+            catch
+            {
+                Close();
+                throw;
+            }
         }
 
         private void OpenWorkbook(string excelFile)
@@ -83,11 +91,11 @@ namespace GarbeNix.TaskFactory.Tasks.ExcelPowerRefresh
             var list = new List<string>();
             foreach (var sheet in _book.Sheets)
             {
-                // Every sheet is cast to Worksheet, so a workbook with chart sheets makes this
-                // cast throw.
-                if (((PivotTables)((Worksheet)sheet).PivotTables()).Count > 0)
+                // Chart sheets are not worksheets and are skipped.
+                var worksheet = sheet as Worksheet;
+                if (worksheet != null && ((PivotTables)worksheet.PivotTables()).Count > 0)
                 {
-                    list.Add(((Worksheet)sheet).Name);
+                    list.Add(worksheet.Name);
                 }
             }
             return list;
