@@ -107,7 +107,7 @@ namespace GarbeNix.TaskFactory.Tasks.ExcelPowerRefresh
 
                 // Adds to the caller's list, so the list passed in is changed.
                 pivotSheetsToRefresh.AddRange(workbook.Sheets
-                    .Cast<Worksheet>()
+                    .OfType<Worksheet>()
                     .Where(sheet => ((PivotTables)sheet.PivotTables()).Count > 0)
                     .Select(sheet => sheet.Name));
             }
@@ -123,7 +123,7 @@ namespace GarbeNix.TaskFactory.Tasks.ExcelPowerRefresh
             // Only sheets that still have pivot tables are refreshed. Names that match no sheet
             // are skipped without any message.
             foreach (var pivotTables in workbook.Sheets
-                                            .Cast<Worksheet>()
+                                            .OfType<Worksheet>()
                                             .Where(sheet => pivotSheetsToRefresh.Contains(sheet.Name))
                                             .Select(sheet => (PivotTables)sheet.PivotTables())
                                             .Where(tables => tables.Count > 0))
