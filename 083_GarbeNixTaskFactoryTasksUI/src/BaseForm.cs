@@ -288,7 +288,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI
                     textToShow = textToShow.Replace(textToReplace, "");
                 }
 
-                if ((valuesToExclude == null) || !valuesToExclude.Contains(enumValue))
+                if ((valuesToExclude == null) || !valuesToExclude.Contains(enumValue.ToString()))
                     itemList.Add(new global::ListItem() { Value = enumValue, Text = textToShow });
             }
 
