@@ -358,8 +358,10 @@ namespace GarbeNix.TaskFactory.Tasks.UI.ExcelPowerRefresh.ViewModels
         /// </summary>
         private void RefreshPowerQueryConnections(BackgroundWorker worker, ObservableCollection<QueryListItem> connections, ObservableCollection<QueryListItem> items)
         {
+            var existing = items.ToList();
+
             // Add what is missing
-            foreach (var connection in connections.Where(connection => items.FirstOrDefault(x => x.Name == connection.Name) == null))
+            foreach (var connection in connections.Where(connection => existing.FirstOrDefault(x => x.Name == connection.Name) == null))
             {
                 var add = new ProgressAction();
                 add.Action = ProgressAction.ActionEnum.Add;
@@ -370,7 +372,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI.ExcelPowerRefresh.ViewModels
 
             // Remove what is extra
             var removed = new ObservableCollection<QueryListItem>();
-            foreach (var connection in items)
+            foreach (var connection in existing)
             {
                 if (connections.FirstOrDefault(x => x.Name == connection.Name) == null)
                 {
