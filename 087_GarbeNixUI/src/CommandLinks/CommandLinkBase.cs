@@ -239,6 +239,16 @@ namespace GarbeNix.UI.CommandLinks
             base.OnGotFocus(e);
         }
 
+        protected override void OnHandleCreated(EventArgs e)
+        {
+            this._animateTimer.Tick -= new EventHandler(this.AnimateTimerTick);
+            this._animateTimer.Tick += new EventHandler(this.AnimateTimerTick);
+            this._animateTimer.Enabled = true;
+            this.HandleDestroyed -= new EventHandler(this.CommandLinkBaseHandleDestroyed);
+            this.HandleDestroyed += new EventHandler(this.CommandLinkBaseHandleDestroyed);
+            base.OnHandleCreated(e);
+        }
+
         [SuppressMessage("Microsoft.Design", "CA1062:Validate arguments of public methods", MessageId = "0", Justification = "KeyEventArgs is never null according to R#")]
         protected override void OnKeyDown(KeyEventArgs e)
         {
