@@ -414,6 +414,10 @@ namespace GarbeNix.UI.CommandLinks
 
                     imageGraphics.DrawImageUnscaled(activeImage, new Point(this._innerPadding.Left, this._innerPadding.Top));
                     glyphSize = activeImage.Size;
+                    if (activeImage != this.ActualImage)
+                    {
+                        activeImage.Dispose();
+                    }
 
                     ImageHelper.DrawAlphaImage(g, bitmap, alpha);
                 }
