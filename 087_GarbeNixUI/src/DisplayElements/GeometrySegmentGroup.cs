@@ -50,8 +50,8 @@ namespace GarbeNix.UI.DisplayElements
 			float offsetX;
 			float offsetY;
 
-			//See how our size compares to the bounding box. We'll scale geometry by whichever edge is smaller
-			if (size.Width < size.Height)
+			//See how our size compares to the bounding box. We'll scale geometry by whichever edge ratio is smaller
+			if (size.Width / _boundingBox.Width < size.Height / _boundingBox.Height)
 			{
 				// A bounding box of zero width or height gives an infinite scale.
 				scale = size.Width / _boundingBox.Width;
