@@ -94,9 +94,9 @@ namespace GarbeNix.UI.Helper
             }
             else
             {
-                // Unlike the horizontal branch, the first band gets no extra pixel here, so
-                // vertical and horizontal fills differ by one pixel at the start edge.
-                firstRect.Height = firstGradientWidth;
+                // As in the horizontal branch, each band is one pixel taller than asked, so
+                // vertical and horizontal fills match at the start edge.
+                firstRect.Height = firstGradientWidth + 1;
                 secondRect.Height = secondGradientWidth + 1;
                 secondRect.Y = bounds.Bottom - secondRect.Height;
                 // The same rule as horizontal, measured on height.
