@@ -471,6 +471,7 @@ namespace GarbeNix.UI.Helper
                 using (var graphics = Graphics.FromImage(bitmap))
                 {
                     graphics.SmoothingMode = SmoothingMode.HighQuality;
+                    graphics.CompositingMode = CompositingMode.SourceCopy;
                     graphics.DrawImage(source, new Rectangle(0, 0, size.Width, size.Height), new Rectangle(0, 0, source.Width, source.Height), GraphicsUnit.Pixel);
                 }
                 return bitmap;
