@@ -92,8 +92,14 @@ namespace GarbeNix.UI.Input
                 }
                 catch (FormatException)
                 {
-                    // Text that does not parse, including empty text after a deletion, clears the
-                    // box; setting Text here runs this handler again.
+                    if (this.Text.Length == 0)
+                    {
+                        base.OnTextChanged(e);
+                        return;
+                    }
+
+                    // Text that does not parse clears the box; setting Text here runs this handler
+                    // again, which passes the empty text on to subscribers.
                     this.Text = string.Empty;
                     this.SelectionStart = 1;
                     return;
