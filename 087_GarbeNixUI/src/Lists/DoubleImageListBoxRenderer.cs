@@ -155,9 +155,10 @@ namespace GarbeNix.UI.Lists
                 textLeftEdge += 4;
             }
 
-            // The text is measured against the client width minus the icon offset. DrawItem wraps
-            // within the narrower bitmap width.
-            SizeF textSize = e.Graphics.MeasureString(item.Text, e.Font, e.ClientRectangle.Width - textLeftEdge);
+            // The text is measured against the same bitmap width DrawItem wraps within, minus the
+            // icon offset.
+            SizeF textSize = e.Graphics.MeasureString(item.Text, e.Font,
+                e.ClientRectangle.Width - (SystemInformation.VerticalScrollBarWidth + 11) - textLeftEdge);
 
             // Rows are at least 24 pixels high. Taller text gets 8 pixels of extra room.
             if (textSize.Height < 24)
