@@ -110,18 +110,23 @@ namespace GarbeNix.UI.Lists
                 try
                 {
                     ClearSelection();
+                    if (value == -1)
+                    {
+                        SelectedIndexChanged.Raise(this);
+                    }
+
                     if (value != -1 && _items.Count > 0)
                     {
                         AddSelectedItem(value);
                         // Cached rectangles do not reach the target yet (nothing painted that
                         // far), so every item is measured here to find its Top before scrolling.
-                        // When Count equals value, the next branch is skipped as well and no
-                        // scroll happens.
-                        if (_itemLocations.Count < value)
+                        // When Count equals value, the target has no rectangle yet, so this
+                        // branch runs as well.
+                        if (_itemLocations.Count <= value)
                         {
                             using (Graphics g = CreateGraphics())
                             {
-                                int yLoc = 0;
+                                int yLoc = AutoScrollPosition.Y;
                                 for (int i = 0; i < _items.Count; i++)
                                 {
                                     if (_itemHeights.Count <= i)
@@ -589,10 +594,10 @@ namespace GarbeNix.UI.Lists
             {
                 var e = new ItemTooltipRequestedEventArgs<T>(_items[CurrentHoverItem]);
                 ItemTooltipRequested.Raise(this, e);
-                if (!string.IsNullOrEmpty(e.Content))
+                if (!string.IsNullOrEmpty(e.Content) && CurrentHoverItem < _itemLocations.Count)
                 {
                     // The hovered index can lie beyond the cached rectangles if the caches were
-                    // cleared since the last paint; this lookup then throws.
+                    // cleared since the last paint; no tooltip is shown then.
                     Rectangle tipItem = _itemLocations[CurrentHoverItem];
                     tipItem.Location = PointToScreen(tipItem.Location);
                     // The tooltip anchor is narrowed by 10 pixels and converted to screen
@@ -691,6 +696,7 @@ namespace GarbeNix.UI.Lists
 
         private void ItemsCleared(object sender, EventArgs e)
         {
+            _lastClickedItem = -1;
             _itemHeights.Clear();
             _selectedItemIndexes.Clear();
             Invalidate();
