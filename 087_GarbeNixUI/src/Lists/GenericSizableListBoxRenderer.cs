@@ -14,9 +14,9 @@ namespace GarbeNix.UI.Lists {
             e.DrawFocusRectangle();
             Rectangle textBounds = e.Bounds;
             Color textColor = SystemColors.ControlText;
-            // This is an exact comparison, so a selected item that is also hot-lit (hovered) gets
-            // no highlight fill here.
-            if (e.State == DrawItemState.Selected) {
+            // This is a flag test, so a selected item that is also hot-lit (hovered) still gets
+            // the highlight fill here.
+            if ((e.State & DrawItemState.Selected) == DrawItemState.Selected) {
                 using (var brush = new SolidBrush(SystemColors.Highlight)) {
                     e.Graphics.FillRectangle(brush, e.Bounds);
                 }
@@ -25,7 +25,7 @@ namespace GarbeNix.UI.Lists {
             }
 
             using (var textBrush = new SolidBrush(textColor)) {
-                e.Graphics.DrawString(e.Item.ToString(), e.Font, textBrush, textBounds.Left, textBounds.Top);
+                e.Graphics.DrawString(e.Item.ToString(), e.Font, textBrush, textBounds);
             }
         }
 
