@@ -618,6 +618,11 @@ public class ListViewXItem
 	{
 		AssertListView();
 		var column = ColumnForSubItem(subItem);
+		if (column == null)
+		{
+			return 0;
+		}
+
 		var columnIndex = visibleColumns.IndexOf(column);
 		Trace.Assert(columnIndex != -1);
 
