@@ -341,12 +341,12 @@ namespace GarbeNix.UI.Lists
         // These hit zones are the 16 px tick (width - 40 .. width - 24) and cross (width - 20 ..
         // width - 4). They must stay in step with the image positions used in DrawCheckBox.
         int width = this.OffScreenBuffer.Width;
-        if(x >= width - 40 && x <= width - 24)
+        if(this.ListBox.CheckBoxes && group.Checkable && x >= width - 40 && x <= width - 24)
         {
           return ItemClickAction.CheckAll;
         }
 
-        if(x >= width - 20 && x <= width - 4)
+        if(this.ListBox.CheckBoxes && group.Checkable && x >= width - 20 && x <= width - 4)
         {
           return ItemClickAction.UncheckAll;
         }
@@ -1147,9 +1147,9 @@ namespace GarbeNix.UI.Lists
 
     private void ListBoxResize(object sender, EventArgs e)
     {
-      // A zero-sized list box is skipped because a Bitmap cannot be created with a zero width or
-      // height.
-      if(this.ListBox.Width > 0 && this.ListBox.Height > 0)
+      // A list box too narrow for a positive buffer width, or with zero height, is skipped because
+      // a Bitmap cannot be created with a zero or negative width or height.
+      if(this.ListBox.Width - (SystemInformation.VerticalScrollBarWidth + 11) > 0 && this.ListBox.Height > 0)
       {
         if(this.OffScreenBuffer != null)
         {
