@@ -183,12 +183,15 @@ namespace GarbeNix.UI.Lists
 		}
 
 		/// <summary>
-		/// The counts are left unchanged here, so GreyedCount, SelectedCount and LeafCount keep
-		/// their old totals after clearing.
+		/// GreyedCount, SelectedCount and LeafCount of this group are reset to zero after
+		/// clearing.
 		/// </summary>
 		public void Clear()
 		{
 			this._groupItems.Clear();
+			this.GreyedCount = 0;
+			this.SelectedCount = 0;
+			this.LeafCount = 0;
 			this.Modified();
 		}
 
