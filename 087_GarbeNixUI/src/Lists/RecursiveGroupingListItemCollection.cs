@@ -113,8 +113,8 @@ namespace GarbeNix.UI.Lists
 		}
 
 		/// <summary>
-		/// Recounts the visible rows on every read. The flat list is rebuilt only when the count
-		/// changes, so a reorder that keeps the same count leaves the old order in place.
+		/// Recounts the visible rows on every read. The flat list is rebuilt when the count
+		/// changes or after the collection has been modified.
 		/// </summary>
 		internal int VisibleCount
 		{
@@ -341,6 +341,7 @@ namespace GarbeNix.UI.Lists
 
 		internal void Modified()
 		{
+			this._lastVisibleCount = -1;
 			if (AssociatedListBox != null)
 			{
 				AssociatedListBox.Modified();
@@ -431,6 +432,10 @@ namespace GarbeNix.UI.Lists
 				{
 					this._currentItemCount++;
 				}
+			}
+			else if (e.Item is RecursiveGroupingListLeaf && e.Item.Parent == null)
+			{
+				this._currentItemCount++;
 			}
 		}
 
