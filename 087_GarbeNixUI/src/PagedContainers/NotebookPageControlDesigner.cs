@@ -29,11 +29,12 @@ namespace GarbeNix.UI.PagedContainers
 
         protected override void Dispose(bool disposing)
         {
-            // The owner is told about removal only when the page still sits two levels under a
+            // The owner is told about removal only when the page still belongs to a
             // NotebookControl, so disposing a page that is already detached skips the callback.
-            if (disposing && Page.Parent != null && Page.Parent.Parent != null && Page.Parent.Parent is NotebookControl)
+            NotebookControl owner = disposing ? Page.Notebook : null;
+            if (owner != null)
             {
-                OwningControl.OnPageRemoved(Page);
+                owner.OnPageRemoved(Page);
             }
             base.Dispose(disposing);
         }
