@@ -1615,9 +1615,9 @@ namespace GarbeNix.UI.PagedContainers
 			// the one to its left, then page 0.
 			if (this._tabPageCollection.Count > 0 && PageSelected == -1)
 			{
-				if (e.OldIndex + 1 < this._tabPageCollection.Count)
+				if (e.OldIndex < this._tabPageCollection.Count)
 				{
-					this.SelectPage(this._tabPageCollection[e.OldIndex + 1]);
+					this.SelectPage(this._tabPageCollection[e.OldIndex]);
 				}
 				else if (e.OldIndex - 1 >= 0)
 				{
