@@ -53,8 +53,8 @@ namespace GarbeNix.UI.PagedContainers
             {
                 case TabControlSwitchDirection.Forward:
                     // Forward preselects the previously used page, at index 1. With a single page
-                    // this index is out of range.
-                    _currentIndex = 1;
+                    // it falls back to index 0.
+                    _currentIndex = _pageStack.Count > 1 ? 1 : 0;
                     break;
                 case TabControlSwitchDirection.Back:
                     // Back preselects the least recently used page, at the end of the list.
