@@ -24,7 +24,7 @@ namespace GarbeNix.UI.Panels
 
         /// <summary>
         /// Arrow keys are consumed here so they reach OnKeyDown instead of moving focus to the next
-        /// control; every other key returns false so it is not treated as handled.
+        /// control; every other key is passed on to the base dialog key handling.
         /// </summary>
         protected override bool ProcessDialogKey(Keys keyData)
         {
@@ -38,7 +38,7 @@ namespace GarbeNix.UI.Panels
                     return true;
 
                 default:
-                    return false;
+                    return base.ProcessDialogKey(keyData);
             }
         }
     }
