@@ -237,7 +237,18 @@ namespace GarbeNix.UI.ServiceProcess
         {
             // Runs on the worker thread. The response must be stored before Close is marshalled,
             // because ShowDialog in Run returns once the form closes.
-            _response = _process.Run(_requestObject);
+            try
+            {
+                _response = _process.Run(_requestObject);
+            }
+            catch (ThreadAbortException)
+            {
+                throw;
+            }
+            catch (Exception ex)
+            {
+                _response = WaitableProcessResponseFactory.GetFailedResponse<TResponse>(ex);
+            }
             ControlHelper.InvokeSafe(this, (MethodInvoker)Close);
         }
 
