@@ -358,6 +358,7 @@ namespace GarbeNix.UI.TreeView
 
             // Begin dragging
             DoDragDrop(_dragNode, DragDropEffects.All);
+            _dragNode = null;
         }
 
         /// <summary>
@@ -467,6 +468,15 @@ namespace GarbeNix.UI.TreeView
             {
                 // Set drop effects manually
                 effect = ((keyState & 8) > 0) ? DragDropEffects.Copy : DragDropEffects.Move;
+                // A node cannot be dropped under one of its own descendants
+                for (TreeNode n = newParentNode; n != null; n = n.Parent)
+                {
+                    if (n == draggedNode)
+                    {
+                        effect = DragDropEffects.None;
+                        return null;
+                    }
+                }
             }
 
             return newParentNode;
