@@ -239,8 +239,12 @@ namespace GarbeNix.UI.TreeView.Managed
                 }
 
                 // Top-level nodes have no Parent but are still given an index of 0 or more by
-                // Flatten. Calling this on such a node dereferences a null Parent. Only -1 is
-                // treated as a root.
+                // Flatten. Their siblings are the top-level nodes of the collection.
+                if (Parent == null)
+                {
+                    return AssociatedCollection == null ? null : AssociatedCollection.ElementAtOrDefault(index + 1);
+                }
+
                 if (Parent.Count > index + 1)
                 {
                     return Parent[index + 1];
@@ -290,6 +294,11 @@ namespace GarbeNix.UI.TreeView.Managed
                 if (index <= 0)
                 {
                     return null;
+                }
+
+                if (Parent == null)
+                {
+                    return AssociatedCollection == null ? null : AssociatedCollection.ElementAtOrDefault(index - 1);
                 }
 
                 return Parent[index - 1];
@@ -373,6 +382,11 @@ namespace GarbeNix.UI.TreeView.Managed
 
             _items.Add(node);
             node.Parent = this;
+
+            if (node.Count > 0)
+            {
+                HasGrandchildren = true;
+            }
 
             // Adding to this node means the parent now has a grandchild. The flatten pass uses
             // that flag to choose between expanding this node itself or recursing into it.
