@@ -134,8 +134,21 @@ namespace GarbeNix.UI.TreeView.Managed
             {
                 if (value != null)
                 {
-                    // The node is placed into the flat list, which the next rebuild replaces. Only
-                    // the dirty flag and AssociatedCollection outlast that rebuild.
+                    // The node is placed into the flat list, which the next rebuild replaces. A
+                    // top-level node is also replaced in _items, and a child node in its parent,
+                    // so it outlasts that rebuild.
+                    ManagedTreeNode oldNode = _flatList[index];
+                    int itemIndex = _items.IndexOf(oldNode);
+                    if (itemIndex >= 0)
+                    {
+                        _items[itemIndex] = value;
+                    }
+                    else if (oldNode.Parent != null)
+                    {
+                        oldNode.Parent.Insert(oldNode.Index, value);
+                        oldNode.Parent.Remove(oldNode);
+                    }
+
                     _flatList[index] = value;
                     value.AssociatedCollection = this;
                     Modified();
