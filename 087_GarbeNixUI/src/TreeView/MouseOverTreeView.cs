@@ -232,9 +232,10 @@ namespace GarbeNix.UI.TreeView
 
             // The previous region is kept and disposed only after the rounded one has replaced it.
             region = Region;
-            Region = Region.FromHrgn(
-                NativeMethods.CreateRoundRectRgn(0, 0, Width, Height, 4 /* rounded rect x radius */,
-                    4 /* rounded rect y radius */));
+            var hrgn = NativeMethods.CreateRoundRectRgn(0, 0, Width, Height, 4 /* rounded rect x radius */,
+                4 /* rounded rect y radius */);
+            Region = Region.FromHrgn(hrgn);
+            NativeMethods.DeleteObject(hrgn);
             if (region != null)
             {
                 region.Dispose();
@@ -364,10 +365,11 @@ namespace GarbeNix.UI.TreeView
                     case WindowMessages.XButtonDoubleClick:
                         // tooltip will not forward double click messages, we need to send that one to the treeview
                         var pos = Translate(m.LParam);
+                        var tvHandle = _tv.Handle;
                         // Hidden first, so the tree's response to the double click is not covered.
                         // The callback closes this tip.
                         HideTooltip();
-                        NativeMethods.PostMessage(_tv.Handle, m.Msg, m.WParam, pos);
+                        NativeMethods.PostMessage(tvHandle, m.Msg, m.WParam, pos);
                         return;
                     case WindowMessages.MouseActivate:
                         // Clicking the tip does not activate it, which would pull focus from the
