@@ -214,9 +214,16 @@ namespace GarbeNix.UI.TreeView.XmlViewer
             // control through XmlLoaded on the UI thread.
             List<ManagedTreeNode> mtnList = new List<ManagedTreeNode>();
 
-            using (TextReader tr = new StringReader(_xml))
+            try
             {
-                ReadCore(tr, mtnList);
+                using (TextReader tr = new StringReader(_xml))
+                {
+                    ReadCore(tr, mtnList);
+                }
+            }
+            catch (XmlException)
+            {
+                // Nodes read before the error are still shown.
             }
 
             // The tree, timer and brushes belong to the UI thread, so the swap is marshalled
@@ -232,12 +239,29 @@ namespace GarbeNix.UI.TreeView.XmlViewer
         internal void LoadThread()
         {
             List<ManagedTreeNode> mtnList = new List<ManagedTreeNode>();
-            using (TextReader tr = new StreamReader(_fileName))
+            string xml = null;
+            try
             {
-                ReadCore(tr, mtnList);
+                using (TextReader tr = new StreamReader(_fileName))
+                {
+                    xml = tr.ReadToEnd();
+                }
+                using (TextReader tr = new StringReader(xml))
+                {
+                    ReadCore(tr, mtnList);
+                }
+            }
+            catch (IOException)
+            {
+            }
+            catch (UnauthorizedAccessException)
+            {
+            }
+            catch (XmlException)
+            {
             }
 
-            MethodInvoker mi = new MethodInvoker(delegate { XmlLoaded(mtnList); });
+            MethodInvoker mi = new MethodInvoker(delegate { _xml = xml; XmlLoaded(mtnList); });
             ControlHelper.InvokeSafe(this, mi);
             Invalidate();
         }
@@ -578,6 +602,10 @@ namespace GarbeNix.UI.TreeView.XmlViewer
         /// </param>
         private void CopyXmlToolStripItemClick(object sender, EventArgs e)
         {
+            if (string.IsNullOrEmpty(_xml))
+            {
+                return;
+            }
             try
             {
                 Clipboard.SetText(_xml);
@@ -704,6 +732,13 @@ namespace GarbeNix.UI.TreeView.XmlViewer
                                                                                                 ee.Message),
                                      Application.ProductName, this);
                 }
+                catch (UnauthorizedAccessException ee)
+                {
+                    ErrorDialog.Show(Strings.XmlViewerTreeView_Error_saving_XML, string.Format(CultureInfo.CurrentCulture,
+                                                                                                Strings.XmlViewerTreeView_ErrorSaving,
+                                                                                                ee.Message),
+                                     Application.ProductName, this);
+                }
             }
         }
 
@@ -747,10 +782,13 @@ namespace GarbeNix.UI.TreeView.XmlViewer
         {
             // The timer is detached and stopped before _loading is cleared, so no later tick
             // repaints the wait gadget over the tree.
-            _animateTimer.Tick -= new EventHandler(this.AnimateTimerTick);
-            _animateTimer.Enabled = false;
-            _animateTimer.Dispose();
-            _animateTimer = null;
+            if (_animateTimer != null)
+            {
+                _animateTimer.Tick -= new EventHandler(this.AnimateTimerTick);
+                _animateTimer.Enabled = false;
+                _animateTimer.Dispose();
+                _animateTimer = null;
+            }
             _loading = false;
             // Dispose of resources.
             _paintBrush1.Dispose();
