@@ -23,10 +23,17 @@ namespace GarbeNix.UI
             // If string, then see if there is XML that needs additional parsing
             if (destinationType == typeof(string))
             {
-                // The value must be well-formed XML text. LoadXml throws for anything else,
-                // including the empty string that Convert.ToString gives for null.
+                // Text that is not well-formed XML, including the empty string that
+                // Convert.ToString gives for null, goes to the base conversion.
                 XmlDocument doc = new XmlDocument();
-                doc.LoadXml(Convert.ToString(value));
+                try
+                {
+                    doc.LoadXml(Convert.ToString(value));
+                }
+                catch (XmlException)
+                {
+                    return base.ConvertTo(context, culture, value, destinationType);
+                }
                 // Only the first child's inner text is shown, so "<v><a>x</a><b>y</b></v>"
                 // displays "x".
                 if (doc.DocumentElement.HasChildNodes)
@@ -54,8 +61,7 @@ namespace GarbeNix.UI
             // If we are converting from a base string value to XML then see if we already have a value, if so, then do not write it out
             if (value is XmlDocument)
             {
-                XmlDocument doc = new XmlDocument();
-                doc.LoadXml(Convert.ToString(value));
+                XmlDocument doc = (XmlDocument)value;
                 // Only a document whose text is exactly "Connection Error" goes on to the base
                 // conversion. Any other document is returned unchanged.
                 if (doc.InnerText != "Connection Error")
