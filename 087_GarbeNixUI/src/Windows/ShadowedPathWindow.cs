@@ -359,7 +359,7 @@ namespace GarbeNix.UI.Windows
                     // fully transparent.
                     using (var bitmap = new Bitmap(Width, Height))
                     {
-                        var graphics = Graphics.FromImage(bitmap);
+                        using (var graphics = Graphics.FromImage(bitmap))
 
                         // The clone is transformed in place below, so the owner's path stays
                         // unchanged.
