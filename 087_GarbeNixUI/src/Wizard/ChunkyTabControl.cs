@@ -1072,7 +1072,7 @@ namespace GarbeNix.UI.Wizard
                 return null;
             }
 
-            for (var i = 0; i < _rects.Count; i++)
+            for (var i = 0; i < _rects.Count && i < tabs.Count; i++)
             {
                 if (_rects[i].Contains(point))
                 {
