@@ -134,7 +134,7 @@ namespace GarbeNix.UI.Wizard
                 // A null value is ignored and leaves the active page as it is.
                 if(value != null)
                 {
-                    this.ActiveWizardPageIndex = value.Index;
+                    this.ActiveWizardPageIndex = value.SelectableIndex;
                 }
             }
         }
@@ -234,7 +234,15 @@ namespace GarbeNix.UI.Wizard
             set
             {
                 this._automaticButtonDisabling = value;
-                this.ReviewButtonEnabledState();
+                if(value)
+                {
+                    this.ReviewButtonEnabledState();
+                }
+                else
+                {
+                    this.BackButtonProperties.InternallyEnabled = true;
+                    this.NextButtonProperties.InternallyEnabled = true;
+                }
             }
         }
 
