@@ -70,6 +70,7 @@ namespace ActivityLogs
 		{
 			lock (this.lockerSearchThreadProperty)
 			{
+				this.searchThread.SafeAbort();
 				this.searchThread = new Thread(() => this.Search(searchParameters));
 				this.searchThread.Start();
 			}
@@ -180,7 +181,10 @@ namespace ActivityLogs
 				// The thread reference is cleared under the same lock used by start and cancel.
 				lock (this.lockerSearchThreadProperty)
 				{
-					this.searchThread = null;
+					if (this.searchThread == Thread.CurrentThread)
+					{
+						this.searchThread = null;
+					}
 				}
 
 				// Raised on every exit path, whether the search finished, failed or was cancelled.
