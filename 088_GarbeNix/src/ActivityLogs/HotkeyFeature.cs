@@ -170,6 +170,7 @@ namespace ActivityLogs
         internal void AssociateWith(IUserAction action)
         {
             AssociatedAction = action;
+            AssociatedActionIsGlobal = action.IsGlobal;
         }
 
         /// <summary>
