@@ -364,13 +364,13 @@ namespace GarbeNix.UI.Activities
                         (DateTime.UtcNow - state.StartDateTimeUtc).FormatTimeSpan());
             }
 
-            // A finished item shows its end time under the "Start" label, with the duration
+            // A finished item shows its start time under the "Start" label, with the duration
             // running from start to end.
             return
                 String.Format(
                         CultureInfo.CurrentCulture,
                         "Start: {0}\nDuration: {1}",
-                        state.EndDateTimeUtc.ToLocalTime().ToString(CultureInfo.CurrentCulture),
+                        state.StartDateTimeUtc.ToLocalTime().ToString(CultureInfo.CurrentCulture),
                         (state.EndDateTimeUtc - state.StartDateTimeUtc).FormatTimeSpan());
         }
 
