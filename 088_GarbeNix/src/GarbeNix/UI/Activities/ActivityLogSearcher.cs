@@ -154,7 +154,7 @@ namespace GarbeNix.UI.Activities
             {
                 // Clears the thread before raising SearchFinished, so a handler may start a new
                 // search; SearchFinished is raised after cancellation and failure too.
-                lock (_lock) _searchThread = null;
+                lock (_lock) if (_searchThread == Thread.CurrentThread) _searchThread = null;
                 SearchFinished.Raise(this);
             }
         }
