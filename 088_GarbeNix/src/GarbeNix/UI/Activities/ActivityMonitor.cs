@@ -419,6 +419,7 @@ namespace GarbeNix.UI.Activities
                         .Replace("\r", ImageResources.ActivityMonitor_VisitMessageNode__SingleSpace)
                         .Replace("\n", ImageResources.ActivityMonitor_VisitMessageNode__SingleSpace);
                     node.Text = newText;
+                    node.Name = messageNode.Text;
                     messageNode.TextDirty = false;
                 }
 
