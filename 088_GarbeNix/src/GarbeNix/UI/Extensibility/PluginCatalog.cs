@@ -263,10 +263,9 @@ namespace GarbeNix.UI.Extensibility
                 throw new InvalidDataException("TypeNames node was not found while loading a PluginCatalogItem");
             }
 
-            // Type names are stored as element names, so only names that are valid XML names
-            // round-trip. A nested type's '+' or a generic's '`' makes new XElement throw when
-            // saving.
-            TypeNames = typeNamesElement.Elements().Select(x => x.Name.LocalName).ToList();
+            // Type names are stored as element names, encoded so that a nested type's '+' or a
+            // generic's '`' still forms a valid XML name.
+            TypeNames = typeNamesElement.Elements().Select(x => XmlConvert.DecodeName(x.Name.LocalName)).ToList();
         }
 
         [Localizable(false)]
@@ -284,7 +283,7 @@ namespace GarbeNix.UI.Extensibility
         private XElement GetTypeNamesElement()
         {
             var element = new XElement("TypeNames");
-            TypeNames.Each(x => element.Add(new XElement(x)));
+            TypeNames.Each(x => element.Add(new XElement(XmlConvert.EncodeLocalName(x))));
             return element;
         }
 
