@@ -17,11 +17,12 @@ namespace GarbeNix.UI.Extensibility.Reporting
         #region Methods
         public void RegisterEnd()
         {
-            // _startTime is not cleared here, so each further call again adds the time since that
-            // same start.
+            // _startTime is cleared here, so each further call adds nothing until the next
+            // start.
             if (_startTime != null)
             {
                 ApplyRuntime((DateTime.UtcNow - _startTime.Value).TotalSeconds);
+                _startTime = null;
             }
         }
 
