@@ -71,6 +71,7 @@ namespace GarbeNix.UI.Extensibility {
       protected virtual void Dispose(bool disposing) {
          // Each member is set to null after disposal, so a second Dispose call finds nothing left
          // to release and does nothing.
+         if (!disposing) return;
          if (TaskPaneControl != null) {
             TaskPaneControl.Dispose();
             TaskPaneControl = null;
