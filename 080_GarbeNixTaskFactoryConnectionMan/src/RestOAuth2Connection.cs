@@ -94,7 +94,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
 
             var queryUrl = BuildUrlWithParameterQueryString(url, parameters);
 
-            return GetApiWebRequestString(requestMethod, queryUrl, postData, contentType);
+            return GetApiWebRequestString((GarbeNix.Common.Rest.WebRequestMethod)requestMethod, queryUrl, postData, contentType);
         }
 
         /// <summary>
@@ -113,7 +113,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             RefreshTokenAccessJsonPath = accessTokenJsonPath;
             RefreshTokenRequestParameters = refreshTokenRequestParameters;
             RefreshToken = refreshToken;
-            RefreshTokenHttpRequestMethod = httpMethod;
+            RefreshTokenHttpRequestMethod = (GarbeNix.Common.Rest.WebRequestMethod)httpMethod;
 
             return GetRefreshAccessToken();
         }
