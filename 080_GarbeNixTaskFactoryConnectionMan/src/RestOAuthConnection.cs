@@ -91,7 +91,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
 
             var queryUrl = BuildUrlWithParameterQueryString(url, parameters);
 
-            return GetApiWebRequestString(requestMethod, queryUrl, postData, contentType);
+            return GetApiWebRequestString((GarbeNix.Common.Rest.WebRequestMethod)requestMethod, queryUrl, postData, contentType);
         }
 
         /// <summary>
