@@ -249,9 +249,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuthConnectionManager
                     // The stored integer is cast directly to the enum, defaulting to 0 when it is
                     // absent.
                     SignatureType = (OAuth1RestConnection.SignatureTypes)Convert.ToInt32(PropertyPersister.GetValueFromConnectionString(value, "SignatureType", 0));
-                    // A missing ProxyPort yields "", which Convert.ToInt32 rejects, so the user
-                    // name, scheme and proxy password after it are skipped.
-                    ProxyPort = Convert.ToInt32(PropertyPersister.GetValueFromConnectionString(value, "ProxyPort", ""));
+                    // A missing ProxyPort yields 0, so the user name, scheme and proxy password
+                    // after it are still read.
+                    ProxyPort = Convert.ToInt32(PropertyPersister.GetValueFromConnectionString(value, "ProxyPort", 0));
                     ProxyUserName = PropertyPersister.GetValueFromConnectionString(value, "ProxyUserName", "");
                     // This is a direct cast of the returned object, not a conversion, so it needs
                     // a value that can be unboxed as AuthorizationScheme.
