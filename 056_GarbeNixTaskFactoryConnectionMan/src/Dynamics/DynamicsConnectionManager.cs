@@ -111,6 +111,18 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             return returnString;
         }
 
+        private string GetRawPasswordElement(XmlElement rootElement, string elementName)
+        {
+            XmlNode passwordNode = rootElement.SelectSingleNode(elementName);
+            if (passwordNode == null)
+            {
+                XmlNamespaceManager nsManager = new XmlNamespaceManager(rootElement.OwnerDocument.NameTable);
+                nsManager.AddNamespace("pw", "www.microsoft.com/SqlServer/Dts");
+                passwordNode = rootElement.SelectSingleNode(string.Format("pw:{0}", elementName), nsManager);
+            }
+            return passwordNode != null ? passwordNode.InnerText : string.Empty;
+        }
+
         /// <summary>
         /// Load the connection manager from an XML Node. This will be used to save the connection that is being passed in from the task.
         /// </summary>
@@ -124,7 +136,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 throw new Exception("Could not load Dynamics Crm Connection Manager. Invalid root node found");
 
             // The two password elements are appended as "Name=value;" pairs so the
-            // ConnectionString setter parses them with the other keys.
+            // ConnectionString setter parses them with the other keys; the passwords are then
+            // taken as written in their own elements.
             string connString = rootElement.GetAttribute("ConnectionString", String.Empty);
 
             connString += GetPasswordBasedElement(rootElement, "ServerPassword");
@@ -133,6 +146,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
             this.ConnectionString = connString;
 
+            string serverPassword = GetRawPasswordElement(rootElement, "ServerPassword");
+            if (serverPassword.Trim().Length > 0)
+                this._serverPassword = serverPassword;
+            string proxyPassword = GetRawPasswordElement(rootElement, "ProxyPassword");
+            if (proxyPassword.Trim().Length > 0)
+                this._proxyPassword = proxyPassword;
         }
 
         /// <summary>
