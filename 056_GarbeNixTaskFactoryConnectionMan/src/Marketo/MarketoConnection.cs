@@ -54,8 +54,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Marketo
             if (!string.IsNullOrEmpty(result))
             {
                 JObject resultObject = JObject.Parse(result);
-                // A reply without a "success" field counts as a token reply. Otherwise only the
-                // first entry in "errors" is used.
+                // A reply without a "success" field counts as a token reply, unless it carries an
+                // "error" key. Otherwise only the first entry in "errors" is used.
+                if (resultObject["success"] == null && resultObject["error"] != null)
+                    throw new Exception((resultObject["error_description"] ?? resultObject["error"]).ToString());
+
                 if (resultObject["success"] == null)
                 {
                     _accessToken = resultObject["access_token"].ToString();
