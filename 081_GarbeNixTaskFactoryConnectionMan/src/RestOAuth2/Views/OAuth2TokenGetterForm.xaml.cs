@@ -140,8 +140,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
                 {
                     _dialogService.ShowMessage(exception.Message, "Error");
                 }
-                catch (Exception)
+                catch (Exception exception)
                 {
+                    _dialogService.ShowMessage(exception.Message, "Error");
                 }
             }
         }
