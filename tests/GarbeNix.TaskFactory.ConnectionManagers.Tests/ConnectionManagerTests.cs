@@ -199,6 +199,74 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Tests
         }
 
         [Fact]
+        public void RestOAuthConnectionManager_ConnectionStringWithoutProxyPort_StillReadsTheLaterSettings()
+        {
+            var manager = new RestOAuthConnectionManagerClass();
+
+            manager.ConnectionString = "ApiKey=key;ProxyHost=proxy.local;ProxyUserName=pat;ConfigurationFilePath=api.xml;";
+
+            Assert.Equal(0, manager.ProxyPort);
+            Assert.Equal("pat", manager.ProxyUserName);
+            Assert.Equal("api.xml", manager.ConfigurationFilePath);
+        }
+
+        [Fact]
+        public void SocialOAuthConnectionManager_FailedSignIn_IsTriedAgainOnTheNextAcquire()
+        {
+            int signIns = 0;
+            using (var server = new LocalHttpServer((request, response) =>
+            {
+                if (++signIns == 1)
+                {
+                    response.StatusCode = 401;
+                    return "{\"errors\":[{\"code\":32}]}";
+                }
+                return "{\"screen_name\":\"gx\"}";
+            }))
+            {
+                var manager = new SocialOAuth.SocialOAuthConnectionManager
+                {
+                    ConnectionType = SocialOAuth.SocialOAuthConnectionFactory.ConnectionTypeEnum.Twitter,
+                    AuthenticationUrl = server.BaseUrl + "verify",
+                    ApiKey = "ck",
+                    ApiSecret = "cs",
+                    Token = "at",
+                    TokenSecret = "ats"
+                };
+
+                Assert.Null(manager.AcquireConnection(null));
+                var connection = manager.AcquireConnection(null);
+
+                Assert.NotNull(connection);
+                Assert.Equal(2, server.Requests.Count);
+            }
+        }
+
+        [Fact]
+        public void TwitterConnection_AppendsAnEscapedPairToAUrlThatHasAQuery()
+        {
+            using (var server = new LocalHttpServer((request, response) => "{}"))
+            {
+                var manager = new SocialOAuth.SocialOAuthConnectionManager
+                {
+                    ConnectionType = SocialOAuth.SocialOAuthConnectionFactory.ConnectionTypeEnum.Twitter,
+                    AuthenticationUrl = server.BaseUrl + "verify",
+                    ApiKey = "ck",
+                    ApiSecret = "cs",
+                    Token = "at",
+                    TokenSecret = "ats"
+                };
+
+                var connection = (SocialOAuth.ISocialConnection)manager.AcquireConnection(null);
+                connection.GetStringFromEndPoint(server.BaseUrl + "search/tweets.json?lang=en",
+                    new List<SocialOAuth.SocialEndpointParameterWithValue> { new SocialOAuth.SocialEndpointParameterWithValue("q", "gx & co") });
+
+                Assert.Equal(server.BaseUrl + "search/tweets.json?lang=en&q=gx%20%26%20co", connection.LastUrl);
+                Assert.Equal("GET /search/tweets.json?lang=en&q=gx%20%26%20co", server.Requests.Last().Key);
+            }
+        }
+
+        [Fact]
         public void HadoopConnectionManager_ListsAndReadsAFileOverWebHdfs()
         {
             string baseUrl = null;

@@ -44,6 +44,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Tests
         }
 
         [Fact]
+        public void DynamicsConnectionManager_SavedPasswordWithSemicolonAndQuote_IsLoadedWhole()
+        {
+            var saved = new DynamicsCrmConnectionManager { ServerHost = "crm.local", ServerPassword = "se;cr\"et" };
+            var doc = new XmlDocument();
+            saved.SaveToXML(doc, null);
+
+            var loaded = new DynamicsCrmConnectionManager();
+            loaded.LoadFromXML(doc.DocumentElement, null);
+
+            Assert.Equal("se;cr\"et", loaded.GetServerPassword());
+        }
+
+        [Fact]
         public void DynamicsConnectionManager_ConnectionStringWithoutPassword_KeepsTheStoredPassword()
         {
             var manager = new DynamicsCrmConnectionManager { ServerPassword = "secret" };
