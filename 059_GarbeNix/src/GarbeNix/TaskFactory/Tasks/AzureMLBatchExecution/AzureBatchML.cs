@@ -103,11 +103,13 @@ namespace GarbeNix.TaskFactory.Tasks.AzureMLBatchExecution
                 requestStream.Write(bytes, 0, bytes.Length);
                 requestStream.Close();
 
-                var response = request.GetResponse();
-                var reader = new StreamReader(response.GetResponseStream());
-                // The body is a JSON string holding the job id. Removing the quotes turns "abc"
-                // into abc.
-                return reader.ReadToEnd().Replace("\"", "");
+                using (var response = request.GetResponse())
+                using (var reader = new StreamReader(response.GetResponseStream()))
+                {
+                    // The body is a JSON string holding the job id. Removing the quotes turns "abc"
+                    // into abc.
+                    return reader.ReadToEnd().Replace("\"", "");
+                }
             }
             catch (Exception e)
             {
@@ -166,7 +168,7 @@ namespace GarbeNix.TaskFactory.Tasks.AzureMLBatchExecution
                 request.Headers.Add("Authorization", string.Format("Bearer {0}", _apiKey));
                 request.Method = "DELETE";
                 request.ContentLength = 0;
-                request.GetResponse();
+                request.GetResponse().Close();
             }
             catch (WebException e)
             {
