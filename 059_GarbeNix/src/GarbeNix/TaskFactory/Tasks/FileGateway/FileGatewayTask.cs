@@ -211,6 +211,16 @@ namespace GarbeNix.TaskFactory.Tasks.FileGateway
                 return true;
             }
             var fileProperties = FileGatewayFactory.GetFileProperties(FileType, SourceFilePath, FileReaderSettings, FilePropertiesValidationRules);
+            if (fileProperties == null)
+            {
+                _componentEvents.FireError(
+                    0,
+                    "File Validation Failed When Checking File Properties",
+                    "File property validation is not supported for file type " + FileType + ".",
+                    string.Empty,
+                    0);
+                return false;
+            }
             fileProperties.LoadProperties();
 
             var filePropertiesValidator = new FilePropertiesValidator(FilePropertiesValidationRules);
