@@ -460,13 +460,13 @@ namespace GarbeNix.TaskFactory
         /// <returns>The fixed table name.</returns>
         public static string FixTableName(string tableName)
         {
-            // Only the first two dot-separated parts are kept. For example, "db.dbo.T" becomes
-            // "[db].[dbo]". Existing brackets are stripped before re-bracketing, so "[dbo].T"
+            // Every dot-separated part is kept. For example, "db.dbo.T" becomes
+            // "[db].[dbo].[T]". Existing brackets are stripped before re-bracketing, so "[dbo].T"
             // becomes "[dbo].[T]".
             if (tableName.Contains("."))
             {
                 var parts = tableName.Split('.');
-                return string.Format("[{0}].[{1}]", parts[0].Replace("[", "").Replace("]", ""), parts[1].Replace("[", "").Replace("]", ""));
+                return string.Join(".", parts.Select(p => string.Format("[{0}]", p.Replace("[", "").Replace("]", ""))));
             }
 
             return string.Format("[{0}]", tableName.Replace("[", "").Replace("]", ""));
