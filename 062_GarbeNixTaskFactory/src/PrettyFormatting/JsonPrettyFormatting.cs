@@ -80,6 +80,14 @@ namespace GarbeNix.TaskFactory.PrettyFormatting
             {
                 char ch = text[i];
 
+                // A backslash inside a double-quoted string is copied together with the character it escapes.
+                if (ch == '\\' && foundBeginQuote && i + 1 < text.Length)
+                {
+                    builder.Append(ch);
+                    builder.Append(text[++i]);
+                    continue;
+                }
+
                 // If we find a double quote and we are not in an apostrophe encapsulated string, than we are either beginning or ending a double quote string.
                 if (ch == '"' && !foundBeginApostrophe)
                 {
