@@ -24,7 +24,7 @@ namespace GarbeNix.TaskFactory.Properties {
         
         [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
-        [global::System.Configuration.DefaultSettingValueAttribute("http://localhost_vti_bin/views.asmx")]
+        [global::System.Configuration.DefaultSettingValueAttribute("http://localhost/_vti_bin/views.asmx")]
         public string SharePoint_Views {
             get {
                 return ((string)(this["SharePoint_Views"]));
