@@ -107,6 +107,17 @@ namespace GarbeNix.TaskFactory.Tests
         }
 
         [Fact]
+        public void FilePropertiesValidator_AppliesAContainsRuleToTheFileProperties()
+        {
+            File.WriteAllText(_file, "Name,Amount\r\nAnn,30\r\n");
+            var rules = Rules<FilePropertiesBase>("HeaderColumnsCount", FilterOperator.Contains, "2");
+            var properties = FileGatewayFactory.GetFileProperties(FileType.Csv, _file, Settings(), rules);
+            properties.LoadProperties();
+
+            Assert.True(new FilePropertiesValidator(rules).ValidateFile(properties));
+        }
+
+        [Fact]
         public void DelimitedReader_ReportsAMalformedLineWithItsIndexAndData()
         {
             var reader = new DelimitedReader(new StringReader("a,b\n\"x\",1\n\"y\"z,2\n"), true, ',', '\n', '"');

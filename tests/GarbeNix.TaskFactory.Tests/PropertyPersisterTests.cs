@@ -35,5 +35,14 @@ namespace GarbeNix.TaskFactory.Tests
             Assert.Equal(saved.Mode, loaded.Mode);
             Assert.Equal(" p w ", loaded.Password);
         }
+
+        [Fact]
+        public void GetValueFromConnectionString_ReadsTheKeyNotALongerKeyEndingInIt()
+        {
+            const string connectionString = "ProxyUserName=proxyuser;ProxyPort=8080;UserName=me;Port=443;";
+
+            Assert.Equal("me", PropertyPersister.GetValueFromConnectionString(connectionString, "UserName", string.Empty));
+            Assert.Equal(443, PropertyPersister.GetValueFromConnectionString<int>(connectionString, "Port", 0));
+        }
     }
 }
