@@ -50,6 +50,32 @@ namespace SsrsProviderShell.Tests
             Assert.Equal("=Sum(Fields!Amount.Value)", Prop(Child(series, "ChartDataPoints", "Item Value 0", "ChartDataPointValues"), "Y"));
         }
 
+        // A report item that none of the item kinds with their own extractor covers (here a line) still gets the
+        // common report item properties.
+        [Fact]
+        public void ALineInTheBodyKeepsItsReportItemProperties()
+        {
+            var path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".rdl");
+            File.WriteAllText(path,
+                "<Report xmlns=\"http://schemas.microsoft.com/sqlserver/reporting/2016/01/reportdefinition\"><ReportSections><ReportSection>" +
+                "<Body><ReportItems><Line Name=\"Divider\"><Top>0.5in</Top><Height>0in</Height><Width>6in</Width></Line></ReportItems>" +
+                "<Height>1in</Height></Body><Width>6.5in</Width><Page /></ReportSection></ReportSections></Report>");
+            try
+            {
+                var report = Report.Load(path);
+                var node = new CarbonObject("Lines", report.GetType());
+                ProviderExtractBase.LoadObject(report, node, RdlomReport.Read, null, null, new DummyReferenceResolver(), 0, 1);
+
+                var line = Child(node, "Body", "ReportItems", "Divider");
+                Assert.Equal("Divider", Prop(line, "Name"));
+                Assert.Equal("0.5in", Prop(line, "Top"));
+            }
+            finally
+            {
+                File.Delete(path);
+            }
+        }
+
         // A file that holds no report: ReadRdlFile fails before it writes anything, and Main reports the exception with exit code 1.
         [Fact]
         public void FileWithoutReportFails()
