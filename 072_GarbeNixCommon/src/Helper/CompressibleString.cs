@@ -53,9 +53,10 @@ namespace GarbeNix.Common.Helper
         private CompressibleString(byte[] compressedBytes)
         {
             _bytes = compressedBytes;
-            // Bytes from FromByteArray are always treated as compressed, so they must start with
-            // the four-byte length prefix written by Compress.
-            _isCompressed = true;
+            // Bytes from FromByteArray are compressed when the GZip magic bytes follow the
+            // four-byte length prefix written by Compress; valid UTF-8 never holds 0x1F then 0x8B.
+            _isCompressed = compressedBytes != null && compressedBytes.Length > 5
+                            && compressedBytes[4] == 0x1F && compressedBytes[5] == 0x8B;
         }
 
         /// <summary>
