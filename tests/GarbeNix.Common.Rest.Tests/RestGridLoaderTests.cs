@@ -16,6 +16,7 @@ namespace GarbeNix.Common.Rest.Tests
     {
         private readonly HttpListener _listener = new HttpListener();
         private readonly string _baseUrl;
+        private int _requests;
 
         public RestGridLoaderTests()
         {
@@ -67,11 +68,32 @@ namespace GarbeNix.Common.Rest.Tests
 
                 string body;
                 var path = context.Request.Url.AbsolutePath;
+                if (++_requests > 10)
+                {
+                    // A reader that keeps paging gets an error instead of endless pages.
+                    context.Response.StatusCode = 500;
+                    context.Response.Close();
+                    continue;
+                }
+
                 if (path == "/json")
                 {
                     body = context.Request.QueryString["cursor"] == "p2"
                         ? "{\"items\":[{\"id\":3,\"name\":\"c\"}],\"next\":\"\"}"
                         : "{\"items\":[{\"id\":1,\"name\":\"a\"},{\"id\":2,\"name\":\"b\"}],\"next\":\"p2\"}";
+                }
+                else if (path == "/lastempty")
+                {
+                    body = context.Request.QueryString["cursor"] == "p2"
+                        ? "{\"items\":[],\"next\":\"\"}"
+                        : "{\"items\":[{\"id\":1,\"name\":\"a\"}],\"next\":\"p2\"}";
+                }
+                else if (path == "/repeat")
+                {
+                    // The last page names its own cursor again instead of the finished value.
+                    body = context.Request.QueryString["cursor"] == "p2"
+                        ? "{\"items\":[{\"id\":2,\"name\":\"b\"}],\"next\":\"p2\"}"
+                        : "{\"items\":[{\"id\":1,\"name\":\"a\"}],\"next\":\"p2\"}";
                 }
                 else
                 {
@@ -100,6 +122,30 @@ namespace GarbeNix.Common.Rest.Tests
                 Assert.Equal(new[] { "Id", "Name" }, new[] { grid.ColumnName(0), grid.ColumnName(1) });
                 Assert.Equal(new object[] { 1, 2, 3 }, grid.Select(r => r[0]).ToArray());
                 Assert.Equal(new object[] { "a", "b", "c" }, grid.Select(r => r[1]).ToArray());
+            }
+        }
+
+        [Fact]
+        public void AnEmptyLastPageEndsTheGrid()
+        {
+            var columns = new[] { new RestColumn { Name = "Id", DataType = typeof(int), TokenPath = "id" } };
+
+            using (var grid = RestGridLoader.LoadGrid(new BasicRestConnection(), _baseUrl + "lastempty", null, null, columns,
+                                                      WebRequestMethod.Get, ApiReturnFormat.Json, "items", "next", "cursor", "", false))
+            {
+                Assert.Equal(new object[] { 1 }, grid.Select(r => r[0]).ToArray());
+            }
+        }
+
+        [Fact]
+        public void ARepeatedCursorEndsThePaging()
+        {
+            var columns = new[] { new RestColumn { Name = "Id", DataType = typeof(int), TokenPath = "id" } };
+
+            using (var grid = RestGridLoader.LoadGrid(new BasicRestConnection(), _baseUrl + "repeat", null, null, columns,
+                                                      WebRequestMethod.Get, ApiReturnFormat.Json, "items", "next", "cursor", "done", false))
+            {
+                Assert.Equal(new object[] { 1, 2 }, grid.Select(r => r[0]).ToArray());
             }
         }
 
