@@ -41,6 +41,7 @@ namespace GarbeNix.UI.Extensibility
         internal void AssociateWith(IUserAction action)
         {
             AssociatedAction = action;
+            AssociatedActionIsGlobal = action.IsGlobal;
         }
 
         /// <summary>
