@@ -123,10 +123,10 @@ namespace ActivityLogs
                 "TypeNames node was not found while loading a PluginCatalogItem");
             }
 
-            // Type names are the local names of the child elements, not their text. An empty
-            // TypeNames node gives an empty list, while a missing node is rejected above.
+            // Type names are the decoded local names of the child elements, not their text. An
+            // empty TypeNames node gives an empty list, while a missing node is rejected above.
             this.TypeNames =
-            typeNames.Elements().Select(node => node.Name.LocalName).ToList();
+            typeNames.Elements().Select(node => System.Xml.XmlConvert.DecodeName(node.Name.LocalName)).ToList();
         }
 
         public string AssemblyFileName
@@ -227,10 +227,10 @@ namespace ActivityLogs
         {
             var output =
                 new System.Xml.Linq.XElement("TypeNames");
-                // Each type name becomes an element name, so it must be a valid XML name or the
-                // XElement constructor throws. The reading constructor takes these same local
-                // names back as the list.
-                this.TypeNames.Each(x => output.Add(new System.Xml.Linq.XElement(x)));
+                // Each type name becomes an element name, encoded so that a nested type's '+' or
+                // a generic's '`' still forms a valid XML name. The reading constructor decodes
+                // these local names back into the list.
+                this.TypeNames.Each(x => output.Add(new System.Xml.Linq.XElement(System.Xml.XmlConvert.EncodeLocalName(x))));
             return output;
         }
     }
