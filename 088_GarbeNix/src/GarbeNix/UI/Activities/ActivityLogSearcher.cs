@@ -44,6 +44,7 @@ namespace GarbeNix.UI.Activities
         {
             lock (_lock)
             {
+                _searchThread.SafeAbort();
                 _searchThread = new Thread(() => Search(searchParameters));
                 _searchThread.Start();
             }
