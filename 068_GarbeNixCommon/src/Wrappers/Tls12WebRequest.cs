@@ -144,6 +144,7 @@ namespace GarbeNix.Common.Wrappers
 			// key on one side only makes deserialization throw.
 			this.headers = (WebHeaderCollection)serializationInfo.GetValue("Headers", typeof(WebHeaderCollection));
 			this.contentLength = serializationInfo.GetInt64("ContentLength");
+			this.uri = (Uri)serializationInfo.GetValue("RequestUri", typeof(Uri));
 
 			this.client.Config(string.Format(System.Globalization.CultureInfo.InvariantCulture, "UseIPv6={0}", serializationInfo.GetBoolean("UseIPv6")));
 			this.client.Config(string.Format(System.Globalization.CultureInfo.InvariantCulture, "UseChunkedEncoding={0}", serializationInfo.GetBoolean("UseChunkedEncoding")));
@@ -159,8 +160,8 @@ namespace GarbeNix.Common.Wrappers
 			this.client.Config(string.Format(System.Globalization.CultureInfo.InvariantCulture, "UserAgent={0}", serializationInfo.GetString("UserAgent")));
 
 			this.client.AuthScheme = (nsoftware.IPWorksSSL.HttpsAuthSchemes)serializationInfo.GetValue("client.AuthScheme", typeof(nsoftware.IPWorksSSL.HttpsAuthSchemes));
-			// The stored proxy must be a WebProxy with NetworkCredential credentials and an
-			// address, or the conversion throws.
+			// A stored proxy must be a WebProxy with an address, or the conversion throws; none
+			// stored leaves the component without a proxy.
 			this.client.Proxy = this.ConvertToIpWorksSslProxy((WebProxy)serializationInfo.GetValue("Proxy", typeof(WebProxy)));
 			this.client.Timeout = serializationInfo.GetInt32("Timeout");
 
@@ -839,6 +840,7 @@ namespace GarbeNix.Common.Wrappers
 			}
 
 			serializationInfo.AddValue("Headers", this.Headers, typeof(WebHeaderCollection));
+			serializationInfo.AddValue("RequestUri", this.uri, typeof(Uri));
 			serializationInfo.AddValue("ContentLength", this.ContentLength);
 			serializationInfo.AddValue("ContentType", this.ContentType);
 			serializationInfo.AddValue("UseIPv6", this.UseIPv6);
@@ -890,6 +892,11 @@ namespace GarbeNix.Common.Wrappers
 
 		private static WebProxy ConvertToWebProxy(nsoftware.IPWorksSSL.Proxy proxy)
 		{
+			if (string.IsNullOrEmpty(proxy.Server))
+			{
+				return null;
+			}
+
 			var webProxy = new WebProxy(proxy.Server, proxy.Port);
 			if (proxy.User.Contains(@"\"))
 			{
@@ -906,14 +913,19 @@ namespace GarbeNix.Common.Wrappers
 
 		private nsoftware.IPWorksSSL.Proxy ConvertToIpWorksSslProxy(WebProxy webProxy)
 		{
-			// The credentials must be a NetworkCredential and the proxy must have an address, or
+			if (webProxy == null)
+			{
+				return new nsoftware.IPWorksSSL.Proxy();
+			}
+
+			// Any credentials must be a NetworkCredential and the proxy must have an address, or
 			// this throws.
 			var creds = (NetworkCredential)webProxy.Credentials;
 			var proxy = new nsoftware.IPWorksSSL.Proxy
 			{
 				AuthScheme = (nsoftware.IPWorksSSL.HttpsAuthSchemes)this.ProxyAuthenticationScheme,
-				User = GetFullyQualifiedUserName(creds),
-				Password = creds.Password,
+				User = creds != null ? GetFullyQualifiedUserName(creds) : string.Empty,
+				Password = creds != null ? creds.Password : string.Empty,
 				Server = webProxy.Address.Host,
 				Port = webProxy.Address.Port
 			};
