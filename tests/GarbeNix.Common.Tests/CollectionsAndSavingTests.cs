@@ -1,0 +1,67 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Xml.Linq;
+using GarbeNix.Common.Collections.Generic;
+using GarbeNix.Common.Events;
+using GarbeNix.Common.Helper;
+using GarbeNix.Common.Serialization;
+using Xunit;
+
+namespace GarbeNix.Common.Tests
+{
+    public class CollectionsAndSavingTests
+    {
+        private class CopyProgress : ProgressEvent
+        {
+            public CopyProgress(int itemsComplete, int totalItems) : base(itemsComplete, totalItems, "Copy") { }
+        }
+
+        private class Notes : IXElementSerializable
+        {
+            public string Text;
+            public XElement ToXElement() { return new XElement("Notes", Text); }
+            public void FromXElement(XElement element) { }
+        }
+
+        [Fact]
+        public void QueueSet_SeededWithRepeatedItems_DequeuesEachItemOnce()
+        {
+            var queue = new QueueSet<string>(new[] { "Sales.rdl", "Stock.rdl", "Sales.rdl" });
+
+            Assert.Equal(2, queue.Count);
+            Assert.Equal("Sales.rdl", queue.Dequeue());
+            Assert.Equal("Stock.rdl", queue.Dequeue());
+            Assert.Equal(0, queue.Count);
+        }
+
+        [Fact]
+        public void SortedList_NegateWithADescendingComparer_KeepsTheListInOrder()
+        {
+            var list = new ValueTypeSortedList<int>(Comparer<int>.Create((a, b) => b.CompareTo(a)));
+            list.AddRange(new[] { 1, 5, 3 });
+
+            list.Negate(4);
+            list.Negate(3);
+
+            Assert.Equal(new[] { 5, 4, 1 }, list.ToArray());
+        }
+
+        [Fact]
+        public void ProgressEvent_ForAnOperationWithNoItems_GivesAPercentage()
+        {
+            Assert.Equal(100, new CopyProgress(0, 0).PercentComplete);
+        }
+
+        [Fact]
+        public void SaveContentTo_WhenTheWriterRejectsTheContent_ReportsTheError()
+        {
+            // A note cut to length in the middle of an emoji keeps only the first half of its surrogate pair.
+            var notes = new Notes { Text = "Shipped \uD83D" };
+
+            Assert.Throws<ArgumentException>(() => notes.SaveContentTo(new MemoryStream(), true));
+            Assert.Throws<ArgumentException>(() => notes.SaveContentTo(new MemoryStream(), false));
+        }
+    }
+}
