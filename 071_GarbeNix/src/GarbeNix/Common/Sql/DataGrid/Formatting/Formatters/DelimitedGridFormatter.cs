@@ -51,17 +51,17 @@ namespace GarbeNix.Common.Sql.DataGrid.Formatting.Formatters
                 var data = row[ci];
                 // The expression below starts by finding out whether any double quote is in the string 
                 // that is to be placed between two column delimiters. If so, then the string needs to be
-                // enclosed in double quotes, provided that the string itself contains either the 
-                // column delimiter or a line-break character. The double quotes that are contained in
+                // enclosed in double quotes, provided that the string itself starts with a double quote or
+                // contains either the column delimiter or a line-break character. The double quotes that are contained in
                 // the string (if any) have to be multiplied by two so that excel interprets them correctly.
                 // If no double quote was found in the string, then the string should still be enclosed in 
                 // double quotes if the column delimiter or any line-break is found 
                   
                 if (data.IndexOf('"') >= 0)
                 {
-                    // A quote alone does not force quoting, so a cell such as a"b is written
-                    // unchanged.
-                    if (data.IndexOf(columnDelimiter) >= 0 || data.IndexOf('\r') >= 0 || data.IndexOf('\n') >= 0)
+                    // A quote alone does not force quoting unless it opens the cell, so a cell
+                    // such as a"b is written unchanged, while "a becomes """a".
+                    if (data[0] == '"' || data.IndexOf(columnDelimiter) >= 0 || data.IndexOf('\r') >= 0 || data.IndexOf('\n') >= 0)
                     {
                         outputBuilder.Append('"');
                         // Inner quotes are doubled only when the cell is wrapped. For example,
