@@ -626,10 +626,10 @@ namespace GarbeNix.Common.Sql.DataGrid
 
                         // If the string being added has a comma in it, this will create an incorrectly parsed CSV.  Need
                         // to surround the data with double quotes.
-                        if (columnName.Contains(","))
+                        if (columnName.Contains(",") || columnName.Contains("\"") || columnName.Contains("\n") || columnName.Contains("\r"))
                         {
                             sb.Append("\"");
-                            sb.Append(columnName);
+                            sb.Append(columnName.Replace("\"", "\"\""));
                             sb.Append("\"");
                         }
                         else
