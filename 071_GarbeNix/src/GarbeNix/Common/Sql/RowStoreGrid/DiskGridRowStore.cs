@@ -20,12 +20,13 @@ namespace GarbeNix.Common.Sql.RowStoreGrid
         {
             private readonly DiskGridRowStore _rowStore;
             private int _rowsServed;
+            private long _position;
             private bool _disposed; 
 
             public DiskGridRowStoreEnumerator(DiskGridRowStore rowStore)
             {
-                // Reset rewinds the single stream that the writer and reader share, so rows come
-                // back in the order they were added.
+                // Reset rewinds this enumerator's own read position, so rows come back in the
+                // order they were added.
                 _rowStore = rowStore;
                 // The read lock is held until the enumerator is disposed, so Add, which needs the
                 // write lock, waits while any enumerator is open.
@@ -68,7 +69,9 @@ namespace GarbeNix.Common.Sql.RowStoreGrid
 
                 // The same handlers must be supplied for reading as were used when the row was
                 // written.
+                _rowStore._storageStream.Position = _position;
                 Current = GridRow.Deserialize(_rowStore._reader, _rowStore._typeHandlers);
+                _position = _rowStore._storageStream.Position;
                 _rowsServed++;
 
                 return true;
@@ -76,7 +79,7 @@ namespace GarbeNix.Common.Sql.RowStoreGrid
 
             public void Reset()
             {
-                _rowStore._storageStream.Position = 0;
+                _position = 0;
             }
 
             public GridRow Current { get; private set; }
@@ -87,7 +90,7 @@ namespace GarbeNix.Common.Sql.RowStoreGrid
             }
         }
 
-        private readonly ReaderWriterLockSlim _lock = new ReaderWriterLockSlim();
+        private readonly ReaderWriterLockSlim _lock = new ReaderWriterLockSlim(LockRecursionPolicy.SupportsRecursion);
         private readonly string _storageFile;
         private readonly FileStream _storageStream;
         private readonly BinaryWriter _writer;
