@@ -105,10 +105,10 @@ namespace GarbeNix.Common.Sql.Models
 				case Common.Enums.FileSystemObjectType.CatalogProject:
 					// Last part is the project; the parts between catalog and project are folders.
 					// Example: "I|||C|||F1|||F2|||P" gives 5 parts, 2 folders "F1\F2", project
-					// "P".
+					// "P"; PackageName stays null.
 					maxFolders = pathParts.Length - 3;
 					projectNameIndex = pathParts.Length - 1;
-					packageNameIndex = 0;
+					packageNameIndex = pathParts.Length;
 					break;
 				case Common.Enums.FileSystemObjectType.CatalogPackageGroup:
 					// Last two parts are project and package. Example: "I|||C|||F|||P|||K" gives 5
