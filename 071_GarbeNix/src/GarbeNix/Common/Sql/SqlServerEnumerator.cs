@@ -174,8 +174,9 @@ namespace GarbeNix.Common.Sql
             actions.Each(x => x.Invoke());
             try
             {
-                // The list is saved after the callbacks run and outside the lock.
-                var temp = new ServerNameList(_foundSqlServerNames);
+                // The list is saved after the callbacks run and outside the lock, from a copy
+                // taken under the lock.
+                var temp = new ServerNameList(Servers);
                 temp.SaveContentTo(_saveFileName);
             }
             catch (IOException)
