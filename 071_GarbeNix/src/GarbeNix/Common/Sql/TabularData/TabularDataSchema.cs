@@ -62,7 +62,7 @@ namespace GarbeNix.Common.Sql.TabularData
         {
             get
             {
-                return this._fields;
+                return this._fields ?? (this._fields = new List<TabularDataField>());
             }
             set
             {
