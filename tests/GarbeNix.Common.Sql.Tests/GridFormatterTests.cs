@@ -36,6 +36,19 @@ namespace GarbeNix.Common.Sql.Tests
         }
 
         [Fact]
+        public void CommaSeparatedStyleQuotesACellThatBeginsWithAQuote()
+        {
+            var table = new DataTable();
+            table.Columns.Add("Name", typeof(string));
+            table.Rows.Add("\"x\" y");
+            using (var grid = new Grid(table.CreateDataReader(), false))
+            {
+                var options = new GridFormattingOptions { Style = GridFormattingStyle.CommaSeparated };
+                Assert.Equal(Lines("Name", "\"\"\"x\"\" y\""), GridFormatter.FormatGrid(grid, options, new CacheableRowItemProperties()));
+            }
+        }
+
+        [Fact]
         public void BoxedStyleAlignsColumnsAndRightAlignsNumbers()
         {
             Assert.Equal(Lines(

@@ -65,6 +65,21 @@ namespace GarbeNix.Common.Sql.Tests
         }
 
         [Fact]
+        public void ReloadedGridIsSortedAgainByTheSameKeys()
+        {
+            using (var grid = new Grid(People().CreateDataReader(), false))
+            {
+                var keys = new[] { new GridSortKey(0, false) };
+                grid.Sort(keys);
+
+                grid.FromDataReader(People().CreateDataReader());
+                grid.Sort(keys);
+
+                Assert.Equal(new object[] { 1, 2, 3 }, grid.Select(r => r[0]).ToArray());
+            }
+        }
+
+        [Fact]
         public void SortingRejectsAKeyOutsideTheColumnsAndDiskGridsRejectSorting()
         {
             using (var memory = new Grid(People().CreateDataReader(), false))
