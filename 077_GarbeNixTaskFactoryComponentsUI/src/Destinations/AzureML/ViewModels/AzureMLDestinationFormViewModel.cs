@@ -329,6 +329,11 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.AzureML.ViewModels
                 _dialogService.ShowMessage("You must enter the web service metadata url.", "Enter metadata url.");
                 return;
             }
+            if (SelectedConnectionManager == null)
+            {
+                _dialogService.ShowMessage("Select a connection manager.", "Select connection manager.");
+                return;
+            }
 
             // The old mappings are copied before reinitializing, because reinitializing rebuilds
             // the external columns and their IDs.
