@@ -1394,7 +1394,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                                             }
 
                                             sb.AppendFormat("<condition attribute=\"{0}\" operator=\"{1}\" value=\"{2}\" />",
-                                               prop1.PropertyName, operatorType, replaceValues ? ReplaceVariables(valueOper.Value.ToString()) :  valueOper.Value);
+                                               prop1.PropertyName, operatorType, System.Security.SecurityElement.Escape(Convert.ToString(replaceValues ? ReplaceVariables(valueOper.Value.ToString()) :  valueOper.Value)));
 
                                             break;
 
@@ -1432,7 +1432,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                                             }
 
                                             sb.AppendFormat("<condition attribute=\"{0}\" operator=\"{1}\" value=\"{2}\" />",
-                                               propX.PropertyName, inOperator, replaceValues ? ReplaceVariables(inValues) :  inValues);
+                                               propX.PropertyName, inOperator, System.Security.SecurityElement.Escape(replaceValues ? ReplaceVariables(inValues) :  inValues));
 
 
                                             break;
@@ -1514,7 +1514,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                         }
 
                         sb.AppendFormat("<condition attribute=\"{0}\" operator=\"{1}\" value=\"{2}\" />",
-                           prop1.PropertyName, operatorType, replaceValues ? ReplaceVariables(valueOper.Value.ToString()) :  valueOper.Value);
+                           prop1.PropertyName, operatorType, System.Security.SecurityElement.Escape(Convert.ToString(replaceValues ? ReplaceVariables(valueOper.Value.ToString()) :  valueOper.Value)));
 
                         break;
 
@@ -1546,7 +1546,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                         }
 
                         sb.AppendFormat("<condition attribute=\"{0}\" operator=\"{1}\" value=\"{2}\" />",
-                           propX.PropertyName, inOperator, replaceValues ? ReplaceVariables(inValues) :  inValues);
+                           propX.PropertyName, inOperator, System.Security.SecurityElement.Escape(replaceValues ? ReplaceVariables(inValues) :  inValues));
 
 
                         break;
@@ -1588,7 +1588,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                 string operatorType = GetCamlCompareOperatorForBinary(compareOperator, Convert.ToString(valueOper.Value));
 
                 sb.AppendFormat("<condition attribute=\"{0}\" operator=\"{1}\" value=\"{2}\" />",
-                   prop.PropertyName, operatorType, replaceValues ?  ReplaceVariables(valueOper.Value.ToString()): valueOper.Value);
+                   prop.PropertyName, operatorType, System.Security.SecurityElement.Escape(Convert.ToString(replaceValues ?  ReplaceVariables(valueOper.Value.ToString()): valueOper.Value)));
             }
             else if (filter is DevExpress.Data.Filtering.InOperator)
             {
@@ -1612,7 +1612,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                 }
 
                 sb.AppendFormat("<condition attribute=\"{0}\" operator=\"{1}\" value=\"{2}\" />",
-                propX.PropertyName, "in", replaceValues ? ReplaceVariables(inValues) :  inValues);
+                propX.PropertyName, "in", System.Security.SecurityElement.Escape(replaceValues ? ReplaceVariables(inValues) :  inValues));
             }
 
 
