@@ -511,7 +511,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.LinkedIn.ViewModels
 
             // Only the connection is checked; a "create new" placeholder selection passes here,
             // although ExecutePreview rejects it.
-            if (SelectedConnectionManager == null)
+            if (SelectedConnectionManager == null || SelectedConnectionManager.Name == "<Select Connection Manager>")
                 messages += "Select a connection manager.\n";
 
             return messages;
