@@ -493,7 +493,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Twitter.ViewModels
         {
             string result = string.Empty;
 
-            if (SelectedConnectionManager == null) result += "Select a connection manager.\n";
+            if (SelectedConnectionManager == null || SelectedConnectionManager.Name == "<Select Connection Manager>") result += "Select a connection manager.\n";
             if (string.IsNullOrEmpty(EndPoint)) result += "API Endpoint cannot be empty.\n";
             if (OutputColumns.Count == 0) result += "There are no Output Columns defined.\n";
             result += ValidateOutputColumns(OutputColumns);
