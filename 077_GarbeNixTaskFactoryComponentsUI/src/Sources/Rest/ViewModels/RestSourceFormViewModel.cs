@@ -1364,7 +1364,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
         {
             string message = string.Empty;
 
-            if (SelectedConnectionManager == null)
+            if (SelectedConnectionManager == null || SelectedConnectionManager.Name == "<Select Connection Manager>")
             {
                 message += "Select a connection manager.\n";
             }
