@@ -947,7 +947,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Rest.ViewModels
         {
             var errorString = string.Empty;
 
-            if (SelectedConnectionManager == null)
+            if (SelectedConnectionManager == null || SelectedConnectionManager.Name == "<Select Connection Manager>")
             {
                 errorString += "Select a connection manager.\n";
             }
