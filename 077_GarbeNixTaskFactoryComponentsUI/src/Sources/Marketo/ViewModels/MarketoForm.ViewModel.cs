@@ -904,7 +904,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Marketo.ViewModels
         {
             var msg = string.Empty;
 
-            if (SelectedConnectionManager == null)
+            if (SelectedConnectionManager == null || SelectedConnectionManager.Name == "<Select Connection Manager>")
                 msg += "Select a connection manager.\n";
 
             if (String.IsNullOrEmpty(EndPoint))
