@@ -1100,7 +1100,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Marketo.ViewModels
         {
             var result = string.Empty;
 
-            if (SelectedConnectionManager == null)
+            if (SelectedConnectionManager == null || SelectedConnectionManager.Name == "<Select Connection Manager>")
             {
                 result += "Select a connection manager.\n";
             }
