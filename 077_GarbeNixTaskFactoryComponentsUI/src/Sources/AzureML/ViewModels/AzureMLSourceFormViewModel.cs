@@ -411,7 +411,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.AzureML.ViewModels
             // each ending in a newline.
             var output = string.Empty;
 
-            if (SelectedConnectionManager == null) { output += "Select a connection manager.\n"; }
+            if (SelectedConnectionManager == null || SelectedConnectionManager.Name == "<Select Connection Manager>") { output += "Select a connection manager.\n"; }
             if (string.IsNullOrEmpty(StorageContainer)) { output += "Enter a storage container.\n"; }
             if (string.IsNullOrEmpty(FileName)) { output += "Enter a file name.\n"; }
 
