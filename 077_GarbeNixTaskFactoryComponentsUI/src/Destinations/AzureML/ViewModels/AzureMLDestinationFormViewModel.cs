@@ -406,7 +406,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.AzureML.ViewModels
         private string Validate()
         {
             string validationMessage = string.Empty;
-            if (SelectedConnectionManager == null)
+            if (SelectedConnectionManager == null || SelectedConnectionManager.Name == "<Select Connection Manager>")
             {
                 validationMessage += "Select a connection manager.\n";
             }
