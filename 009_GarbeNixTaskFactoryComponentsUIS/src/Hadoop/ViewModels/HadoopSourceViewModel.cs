@@ -122,7 +122,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Hadoop.ViewModels
             #region Connection Manager
             // Errors are collected into one newline-separated string so every problem is reported
             // in a single message; an empty string means valid.
-            if (SelectedConnectionManager == null)
+            if (SelectedConnectionManager == null || SelectedConnectionManager.Name == "<Select Connection Manager>")
             {
                 validationErrors += "Select a connection manager.\n";
             }
