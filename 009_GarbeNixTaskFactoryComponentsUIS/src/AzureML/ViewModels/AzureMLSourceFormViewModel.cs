@@ -481,7 +481,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.AzureML.ViewModels
             // Messages pile up one per line, so the user sees every problem at once.
             string returnString = string.Empty;
 
-            if (SelectedConnectionManager == null)
+            if (SelectedConnectionManager == null || SelectedConnectionManager.Name == "<Select Connection Manager>")
             {
                 returnString += "Select a connection manager.\n";
             }
