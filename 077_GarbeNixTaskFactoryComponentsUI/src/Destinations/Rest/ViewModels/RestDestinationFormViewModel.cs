@@ -449,9 +449,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Rest.ViewModels
                     return;
                 }
 
-                // Throws if value is null. The three "<Create New ...>" entries open the SSIS
-                // connection dialog instead of being selected.
-                switch (value.Name)
+                // The three "<Create New ...>" entries open the SSIS connection dialog instead
+                // of being selected.
+                switch (value?.Name)
                 {
                     case CreateNewRestConnectionManager:
                         _selectedConnectionManager = CreateConnectionManager("RestConnectionManagerTF");
@@ -467,9 +467,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Rest.ViewModels
                         break;
                 }
 
-                // Throws if the chosen wrapper has no Connection. Saved endpoints are only
-                // reloaded when the inner object supplies them.
-                var configuration = _selectedConnectionManager.Connection.InnerObject as IConfigurationEndpoints;
+                // Saved endpoints are only reloaded when the chosen wrapper has a Connection whose
+                // inner object supplies them.
+                var configuration = _selectedConnectionManager?.Connection?.InnerObject as IConfigurationEndpoints;
                 if (configuration != null)
                 {
                     ConfigurationEndpoints = new ObservableCollection<IRestApiEndPoint>(configuration.GetEndpoints());
