@@ -862,7 +862,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Rest.ViewModels
                         if (variable != null)
                         {
                             // replace the value
-                            updatedValue = Regex.Replace(updatedValue, currentMatch.Value.Replace("$", @"\$"), variable.Value.ToString());
+                            updatedValue = Regex.Replace(updatedValue, currentMatch.Value.Replace("$", @"\$"), variable.Value.ToString().Replace("$", "$$"));
                         }
                     }
                     value = updatedValue;
