@@ -182,9 +182,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
                 }
 
                 outputColumn.Name = col.Name;
-                // Only DT_STR takes a code page; here 1252 is always used for it, and every other
-                // type gets 0.
-                var CodePage = col.DataType == DataType.DT_STR ? 1252 : 0;
+                // Only DT_STR and DT_TEXT take a code page; here 1252 is always used for them, and
+                // every other type gets 0.
+                var CodePage = col.DataType == DataType.DT_STR || col.DataType == DataType.DT_TEXT ? 1252 : 0;
                 outputColumn.SetDataTypeProperties(col.DataType, col.Length, col.Precision, col.Scale,
                     CodePage);
 
