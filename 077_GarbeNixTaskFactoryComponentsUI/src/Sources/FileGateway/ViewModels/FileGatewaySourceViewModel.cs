@@ -290,8 +290,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
 
         /// <summary>
         /// Main-output columns are matched to their external column by ExternalMetadataColumnID.
-        /// Invalid-output columns are matched by name only. Any failure, including fewer than two
-        /// outputs, shows a message and returns the columns built so far.
+        /// Invalid-output external columns are matched by name, and their output columns by that
+        /// external column's ID. Any failure, including fewer than two outputs, shows a message and
+        /// returns the columns built so far.
         /// </summary>
         private List<FileExternalOutputColumn> CreateColumnMappingsFromMetadata(IDTSComponentMetaData100 metaData)
         {
@@ -305,7 +306,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
                 foreach (IDTSExternalMetadataColumn100 column in output.ExternalMetadataColumnCollection)
                 {
                     var mapping = output.OutputColumnCollection.OfType<IDTSOutputColumn100>().FirstOrDefault(x => x.ExternalMetadataColumnID == column.ID);
-                    IDTSOutputColumn100 invalidOutputColumn = outputTwo.OutputColumnCollection.OfType<IDTSOutputColumn100>().FirstOrDefault(x => x.Name == column.Name);
+                    IDTSExternalMetadataColumn100 invalidExternalColumn = outputTwo.ExternalMetadataColumnCollection.OfType<IDTSExternalMetadataColumn100>().FirstOrDefault(x => x.Name == column.Name);
+                    IDTSOutputColumn100 invalidOutputColumn = invalidExternalColumn == null ? null : outputTwo.OutputColumnCollection.OfType<IDTSOutputColumn100>().FirstOrDefault(x => x.ExternalMetadataColumnID == invalidExternalColumn.ID);
 
                     FileExternalOutputColumn outputColumn = GetOutputColumnType(FileType);
                     outputColumn.ExternalColumnId = column.ID;
@@ -316,10 +318,14 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
                     outputColumn.Precision = column.Precision;
                     outputColumn.Scale = column.Scale;
 
+                    if (invalidExternalColumn != null)
+                    {
+                        outputColumn.InvaliExternalMetadataColumnId = invalidExternalColumn.ID;
+                    }
+
                     if (invalidOutputColumn != null)
                     {
                         outputColumn.InvalidOutputLineageId = invalidOutputColumn.LineageID;
-                        outputColumn.InvaliExternalMetadataColumnId = invalidOutputColumn.ExternalMetadataColumnID;
                     }
 
                     // Only columns that already have an output column on the main output are
