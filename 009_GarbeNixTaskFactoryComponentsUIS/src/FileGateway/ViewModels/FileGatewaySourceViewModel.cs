@@ -140,9 +140,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels {
 
         /// <summary>
         /// This builds one editor column per external metadata column of the main output (index 0).
-        /// An output column is matched by ExternalMetadataColumnID. An invalid-output column is
-        /// matched by name only. A column with no matching output column stays IncludeInOutput =
-        /// false. If the metadata has fewer than two outputs, the exception is shown and the
+        /// An output column is matched by ExternalMetadataColumnID. An invalid-output external
+        /// column is matched by name, and its output column by that external column's ID. A column
+        /// with no matching output column stays IncludeInOutput = false. If the metadata has fewer than two outputs, the exception is shown and the
         /// columns built so far are returned.
         /// </summary>
         private List<FileExternalOutputColumn> CreateColumnMappingsFromMetadata(IDTSComponentMetaData100 metaData) {
@@ -153,10 +153,11 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels {
                 foreach (IDTSExternalMetadataColumn100 externalColumn in output.ExternalMetadataColumnCollection) {
                     IDTSExternalMetadataColumn100 currentExternalColumn = externalColumn;
                     IDTSOutputColumn100 outputColumn = output.OutputColumnCollection.OfType<IDTSOutputColumn100>().FirstOrDefault(x => x.ExternalMetadataColumnID == currentExternalColumn.ID);
-                    // The invalid output is matched by Name rather than by ID. Renaming a column's
-                    // external name outside this editor therefore breaks the link, and a new
+                    // The invalid output's external column is matched by Name rather than by ID. Renaming a
+                    // column's external name outside this editor therefore breaks the link, and a new
                     // invalid-output column is created on the next save.
-                    IDTSOutputColumn100 invalidOutputColumn = invalidOutput.OutputColumnCollection.OfType<IDTSOutputColumn100>().FirstOrDefault(x => x.Name == currentExternalColumn.Name);
+                    IDTSExternalMetadataColumn100 invalidExternalColumn = invalidOutput.ExternalMetadataColumnCollection.OfType<IDTSExternalMetadataColumn100>().FirstOrDefault(x => x.Name == currentExternalColumn.Name);
+                    IDTSOutputColumn100 invalidOutputColumn = invalidExternalColumn == null ? null : invalidOutput.OutputColumnCollection.OfType<IDTSOutputColumn100>().FirstOrDefault(x => x.ExternalMetadataColumnID == invalidExternalColumn.ID);
                     FileExternalOutputColumn column = GetOutputColumnType(FileType);
                     column.ExternalColumnId = currentExternalColumn.ID;
                     column.ExternalColumnName = currentExternalColumn.Name;
@@ -165,9 +166,11 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels {
                     column.CodePage = currentExternalColumn.CodePage;
                     column.Precision = currentExternalColumn.Precision;
                     column.Scale = currentExternalColumn.Scale;
+                    if (invalidExternalColumn != null) {
+                        column.InvaliExternalMetadataColumnId = invalidExternalColumn.ID;
+                    }
                     if (invalidOutputColumn != null) {
                         column.InvalidOutputLineageId = invalidOutputColumn.LineageID;
-                        column.InvaliExternalMetadataColumnId = invalidOutputColumn.ExternalMetadataColumnID;
                     }
                     if (outputColumn != null) {
                         column.IncludeInOutput = true;
