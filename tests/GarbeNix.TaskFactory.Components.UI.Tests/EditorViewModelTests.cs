@@ -114,6 +114,105 @@ namespace GarbeNix.TaskFactory.Components.UI.Tests
         }
 
         [Fact]
+        public void RestSourceEditorSavesANonUnicodeTextColumn()
+        {
+            var component = NewComponent(typeof(RestSource));
+            component.CustomPropertyCollection.Cast<IDTSCustomProperty100>().First(p => p.Name == "End Point").Value = "http://127.0.0.1/orders";
+            var wrapper = new MetaDataWrapper(component);
+            var saved = new List<IMetaDataWrapper>();
+            var dialogs = new Dialogs();
+            var editor = RestEditor(wrapper, dialogs, saved, out var connection);
+            editor.SelectedConnectionManager = editor.ConnectionManagers.First(c => c.ID == connection.ID);
+            var notes = new OutputColumn { Name = "Notes", DataType = DataType.DT_TEXT, ColumnMetadata = "notes" };
+            editor.OutputColumns.Add(notes);
+            editor.SetOutputColumnDataType(notes);
+
+            editor.SaveCommand.Execute(null);
+
+            Assert.Empty(dialogs.Messages);
+            Assert.Same(wrapper, saved.Single());
+        }
+
+        [Fact]
+        public void FileGatewaySourceEditorSavedTwiceKeepsOneInvalidOutputColumnPerFileColumn()
+        {
+            string csv = System.IO.Path.GetTempFileName();
+            System.IO.File.WriteAllText(csv, "Id,Name\n1,Ann\n");
+            var component = NewComponent(typeof(FileGatewaySource));
+            var dialogs = new Dialogs { FileToOpen = csv };
+            var editor = new FileGatewaySourceViewModel(component, new Services(), dialogs);
+            editor.RequestClose += delegate { };
+            editor.ChooseFile(string.Empty);
+            editor.Columns.First().OutputColumnName = "CustomerId";
+            editor.RowValidationRules.Add(new Telerik.Windows.Data.FilterDescriptor("Id", Telerik.Windows.Data.FilterOperator.IsNotNull, null));
+            editor.SaveCommand.Execute(null);
+
+            var reopened = new FileGatewaySourceViewModel(component, new Services(), dialogs);
+            reopened.RequestClose += delegate { };
+            reopened.SaveCommand.Execute(null);
+
+            Assert.Empty(dialogs.Messages);
+            Assert.Equal(2, component.OutputCollection[1].ExternalMetadataColumnCollection.Count);
+            Assert.Equal(2, component.OutputCollection[1].OutputColumnCollection.Count);
+        }
+
+        private static IDTSComponentMetaData100 UnpackComponentAfter(params string[] upstreamColumns)
+        {
+            var pipe = new MainPipeClass();
+            var upstream = pipe.ComponentMetaDataCollection.New().OutputCollection.New();
+            foreach (var name in upstreamColumns)
+            {
+                var column = upstream.OutputColumnCollection.New();
+                column.Name = name;
+                column.SetDataTypeProperties(DataType.DT_WSTR, 100, 0, 0, 0);
+            }
+            var component = pipe.ComponentMetaDataCollection.New();
+            component.ComponentClassID = typeof(UnpackDataTransform).AssemblyQualifiedName;
+            component.Instantiate().ProvideComponentProperties();
+            pipe.PathCollection.New().AttachPathAndPropagateNotifications(upstream, component.InputCollection[0]);
+            return component;
+        }
+
+        [Fact]
+        public void UnpackEditorSavesTheFormatChosenWithTheChangeFormatCommand()
+        {
+            var component = UnpackComponentAfter("Payload");
+            var dialogs = new Dialogs();
+            var editor = new UnpackDataViewModel(component, dialogs);
+            editor.RequestClose += delegate { };
+            editor.PackedDataColumn = editor.InputColumnsForPackedData.Single();
+
+            editor.ChangeFormatCommand.Execute(PackedDataFormatEnum.Json);
+            editor.SaveCommand.Execute(null);
+
+            Assert.Empty(dialogs.Messages);
+            Assert.Equal(PackedDataFormatEnum.Json, (PackedDataFormatEnum)component.CustomPropertyCollection["Packed Data Format"].Value);
+        }
+
+        [Fact]
+        public void UnpackEditorKeepsAPassThroughColumnThatBecomesThePackedColumn()
+        {
+            var component = UnpackComponentAfter("Payload", "Note");
+            var dialogs = new Dialogs();
+            var editor = new UnpackDataViewModel(component, dialogs);
+            editor.RequestClose += delegate { };
+            editor.PackedDataColumn = editor.InputColumnsForPackedData.Single(c => c.Name == "Payload");
+            editor.InputColumnsToIncludeInOutput.Single(c => c.Name == "Note").IsSelected = true;
+            editor.SaveCommand.Execute(null);
+
+            var reopened = new UnpackDataViewModel(component, dialogs);
+            reopened.RequestClose += delegate { };
+            reopened.PackedDataColumn = reopened.InputColumnsForPackedData.Single(c => c.Name == "Note");
+            reopened.InputColumnsToIncludeInOutput.Single(c => c.Name == "Note").IsSelected = false;
+            reopened.SaveCommand.Execute(null);
+
+            Assert.Empty(dialogs.Messages);
+            var packed = component.InputCollection[0].InputColumnCollection.Cast<IDTSInputColumn100>().Single();
+            Assert.Equal("Note", packed.Name);
+            Assert.Contains(packed.CustomPropertyCollection.Cast<IDTSCustomProperty100>(), p => p.Name == "Is Packed Data Column");
+        }
+
+        [Fact]
         public void DelimitedUnpackSettingsLoadAndSaveTheColumnDelimiter()
         {
             var component = NewComponent(typeof(UnpackDataTransform));
