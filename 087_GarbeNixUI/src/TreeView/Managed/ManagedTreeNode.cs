@@ -433,6 +433,11 @@ namespace GarbeNix.UI.TreeView.Managed
             {
                 _items.Add(managedTreeNode);
                 managedTreeNode.Parent = this;
+
+                if (managedTreeNode.Count > 0)
+                {
+                    HasGrandchildren = true;
+                }
             }
 
             // An empty sequence still sets the parent's HasGrandchildren flag, even though no
@@ -524,6 +529,11 @@ namespace GarbeNix.UI.TreeView.Managed
             // range. It throws before the parent link or the dirty flag change.
             _items.Insert(index, node);
             node.Parent = this;
+
+            if (node.Count > 0)
+            {
+                HasGrandchildren = true;
+            }
 
             if (!_grandChildrenInitialised)
             {
