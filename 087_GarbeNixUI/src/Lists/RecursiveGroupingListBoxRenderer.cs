@@ -358,9 +358,10 @@ namespace GarbeNix.UI.Lists
       var leaf = item as RecursiveGroupingListLeaf;
       if(leaf != null)
       {
+        var owner = leaf.Parent as RecursiveGroupingListGroup;
         // The check circle is drawn at indent + 10 with a 12 px diameter. The clickable zone,
         // indent + 8 .. indent + 24, is slightly wider than the circle.
-        if(x >= indentLeft + 8 && x <= indentLeft + 24)
+        if(this.ListBox.CheckBoxes && owner != null && owner.Checkable && x >= indentLeft + 8 && x <= indentLeft + 24)
         {
           return ItemClickAction.ToggleCheck;
         }
