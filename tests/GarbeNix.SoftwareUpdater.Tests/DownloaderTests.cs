@@ -9,6 +9,17 @@ using Xunit;
 
 public class DownloaderTests
 {
+    private static Task ServeOnce(HttpListener listener, byte[] payload)
+    {
+        return Task.Run(() =>
+        {
+            var context = listener.GetContext();
+            context.Response.ContentLength64 = payload.Length;
+            context.Response.OutputStream.Write(payload, 0, payload.Length);
+            context.Response.Close();
+        });
+    }
+
     [Fact]
     public void DownloadFileWritesTheServedBytesAndReportsProgress()
     {
@@ -20,13 +31,7 @@ public class DownloaderTests
         {
             listener.Prefixes.Add(prefix);
             listener.Start();
-            var server = Task.Run(() =>
-            {
-                var context = listener.GetContext();
-                context.Response.ContentLength64 = payload.Length;
-                context.Response.OutputStream.Write(payload, 0, payload.Length);
-                context.Response.Close();
-            });
+            var server = ServeOnce(listener, payload);
 
             var progress = new List<DownloadProgressEventArgs>();
             var downloader = new Downloader();
@@ -74,13 +79,7 @@ public class DownloaderTests
         {
             listener.Prefixes.Add(prefix);
             listener.Start();
-            var server = Task.Run(() =>
-            {
-                var context = listener.GetContext();
-                context.Response.ContentLength64 = payload.Length;
-                context.Response.OutputStream.Write(payload, 0, payload.Length);
-                context.Response.Close();
-            });
+            var server = ServeOnce(listener, payload);
 
             var download = Task.Run(() =>
             {

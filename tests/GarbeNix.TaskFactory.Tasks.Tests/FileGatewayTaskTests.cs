@@ -28,7 +28,7 @@ namespace GarbeNix.TaskFactory.Tasks.Tests
             Directory.Delete(_folder, true);
         }
 
-        private class Events : IDTSComponentEvents
+        internal class Events : IDTSComponentEvents
         {
             public readonly List<string> Errors = new List<string>();
             public bool FireError(int errorCode, string subComponent, string description, string helpFile, int helpContext) { Errors.Add(subComponent + ": " + description); return false; }
