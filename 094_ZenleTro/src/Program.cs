@@ -37,7 +37,7 @@ internal sealed class Program
 
     private static void Start(string[] args)
     {
-        string productCode = null, version = null, pathToExe = null, outputPath = null, productVersion = null;
+        string productCode = null, version = null, pathToExe = null, outputPath = null, productVersion = null, downloadPath = null;
         bool restart = false, isHelp = false;
 
         var p = new OptionSet
@@ -45,7 +45,7 @@ internal sealed class Program
             {"productcode=", a => productCode = a },
             {"productversion=", a => version = a },
             {"pathtoexe=", a => pathToExe = a },
-            {"downloadpath=", a => productVersion = a },
+            {"downloadpath=", a => downloadPath = a },
             {"restart=", a => restart = a != null },
             {"installerargs=", a => outputPath = a },
             {"help", a => isHelp = a != null },
@@ -156,7 +156,7 @@ internal sealed class Program
             return;
         }
 
-        string installerPath = DownloadUpdate(update, pathToExe, productCode, productVersion);
+        string installerPath = DownloadUpdate(update, string.IsNullOrEmpty(downloadPath) ? pathToExe : downloadPath, productCode, productVersion);
         if (string.IsNullOrEmpty(installerPath))
             return;
 
@@ -192,7 +192,7 @@ internal sealed class Program
             {
                 if (Directory.Exists(Path.GetDirectoryName(outputPath)))
                 {
-                    logParam = string.Format(CultureInfo.InvariantCulture, "/v /qn /L*v \"{0}\"", outputPath.Replace("\"", string.Empty));
+                    logParam = string.Format(CultureInfo.InvariantCulture, "/qn /L*v \"{0}\"", outputPath.Replace("\"", string.Empty));
                 }
                 else
                 {

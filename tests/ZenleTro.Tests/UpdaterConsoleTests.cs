@@ -31,7 +31,7 @@ public class UpdaterConsoleTests
     }
 
     [Fact]
-    public void InstalledVersionIsFoundAndTheUpdateCheckIsRefused()
+    public void InstalledVersionIsFoundAndADownloadPathIsNoLicenceKey()
     {
         const string key = @"SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\ZenleTroTest";
         using (var entry = Registry.CurrentUser.CreateSubKey(key + "1"))
@@ -46,10 +46,10 @@ public class UpdaterConsoleTests
         }
         try
         {
-            var output = Run("--productcode=LT --downloadpath=KEY");
-            Assert.Contains("Checking for an update of GarbeNix LegiTest version 2.0.10.0", output);
-            Assert.Contains("Critical Failure!", output);
-            Assert.DoesNotContain("Newer version", output);
+            var output = Run("--productcode=LT --downloadpath=" + Path.GetTempPath());
+            Assert.DoesNotContain("Installation of GarbeNix LegiTest not found.", output);
+            Assert.Contains("license manager", output);
+            Assert.DoesNotContain("Checking for an update", output);
         }
         finally
         {
