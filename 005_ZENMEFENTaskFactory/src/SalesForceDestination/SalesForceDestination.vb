@@ -1089,7 +1089,6 @@ Namespace SalesForceDestination
             ' difference would be negative, it starts at row 0. Results must arrive in the same
             ' order as the rows were sent.
             Try
-                ' Ref Ticket #15517
                 If (buffer.CurrentRow - srCount) < 0 Then buffer.CurrentRow = 0 Else buffer.CurrentRow = buffer.CurrentRow - (srCount - 1)
             Catch ex As Exception
                 ' The end-of-buffer flush comes after NextRow has returned False, and setting the

@@ -1314,7 +1314,6 @@ Public Class SalesForceDestination
                 RenameOutputs()
             End If
             '========================== Version 2 Update =====================================================
-            'bug on issue 13309
             'Renaming the outputs
             If ComponentMetaData.Version <= 3 Then
                 SharedMethods.CreateCustomProperty(ComponentMetaData, "AssignmentRule", "The assignment rule for lead and case objects", "", "", True)
