@@ -1,6 +1,6 @@
 ''' <summary>
-''' Message boxes for callers that show their messages through this assembly (092
-''' AdvancedExpressionControl, 081 AdvancedLookupCacheConnectionView).
+''' Message boxes for callers that show their messages through this assembly
+''' (AdvancedExpressionControl, AdvancedLookupCacheConnectionView).
 ''' </summary>
 Public Class MessageHandler
 
