@@ -491,12 +491,7 @@ Namespace UpdateBatchTransform
             ' Update the live table from the temp table, similar to an upsert but without the insert.
             Dim tempTableToLiveTableUpdateScript As String = _tempTableHelper.GetTempTableToLiveTableUpdateStatement(_liveTableName, _columnMappings, Nothing, Enums.UpsertUpdateMethod.BulkUpdate, "", Nothing, "")
 
-            Dim ms As Integer = 0
-            Dim m As String = ComponentMetaData.Name
-            Dim m2 As String = String.Format("Update Statement: {0}", tempTableToLiveTableUpdateScript)
-            Dim m3 As String = ""
-            Dim m4 As Integer = 0
-            ComponentFireInformation(ms, m, m2, m3, m4, False)
+            ComponentFireInformation(0, ComponentMetaData.Name, String.Format("Update Statement: {0}", tempTableToLiveTableUpdateScript), "", 0, False)
 
 
             Dim executedCommand As String = String.Empty
@@ -616,22 +611,12 @@ Namespace UpdateBatchTransform
                 If Not turnOffInternalTransactionProperty.Value Is Nothing Then _removeInternalTransaction = Convert.ToBoolean(turnOffInternalTransactionProperty.Value)
             End If
 
-            Dim ms As Integer = 0
-            Dim m As String = ComponentMetaData.Name
-            Dim m2 As String = "Calling CreateOutputSchemaFromProperties"
-            Dim m3 As String = ""
-            Dim m4 As Integer = 0
-            ComponentFireInformation(ms, m, m2, m3, m4, False)
+            ComponentFireInformation(0, ComponentMetaData.Name, "Calling CreateOutputSchemaFromProperties", "", 0, False)
             Dim liveTableNameProperty As IDTSCustomProperty100 = ComponentMetaData.CustomPropertyCollection("DESTINATION_TABLE_NAME")
             _liveTableName = liveTableNameProperty.Value.ToString()
 
             _tempTableHelper = New TempTableHelper(_connMgr, GetConnectionManager("DestinationConnection"))
-            ms = 0
-            m = ComponentMetaData.Name
-            m2 = "Calling CreateTempTable"
-            m3 = ""
-            m4 = 0
-            ComponentFireInformation(ms, m, m2, m3, m4, False)
+            ComponentFireInformation(0, ComponentMetaData.Name, "Calling CreateTempTable", "", 0, False)
             ' Needs _columnMappings and _liveTableName, so it must stay after both are assigned.
             _tempTableHelper.CreateTempTable(_liveTableName, _columnMappings, Nothing)
 
@@ -641,12 +626,7 @@ Namespace UpdateBatchTransform
             If Not _usingExternalTransaction Then
                 If Not _removeInternalTransaction Then
                     ' Start a transaction for perf boost
-                    ms = 0
-                    m = ComponentMetaData.Name
-                    m2 = "Beginning Transaction"
-                    m3 = ""
-                    m4 = 0
-                    ComponentFireInformation(ms, m, m2, m3, m4, False)
+                    ComponentFireInformation(0, ComponentMetaData.Name, "Beginning Transaction", "", 0, False)
                     ' Begun only when no external transaction was passed in and the internal one
                     ' is not switched off. In all other cases _tran stays Nothing.
                     _tran = _connMgr.BeginTransaction()
@@ -670,12 +650,7 @@ Namespace UpdateBatchTransform
                     If Not commandTimeoutProperty.Value Is Nothing Then commandTimeout = CType(commandTimeoutProperty.Value, Integer)
                 End If 'If cmd timeout is default set it to 0
 
-                ms = 0
-                m = ComponentMetaData.Name
-                m2 = "Executing 'Set XACT_ABORT ON'"
-                m3 = ""
-                m4 = 0
-                ComponentFireInformation(ms, m, m2, m3, m4, False)
+                ComponentFireInformation(0, ComponentMetaData.Name, "Executing 'Set XACT_ABORT ON'", "", 0, False)
                 ' Runs on the session of _connMgr, so it applies to every later statement this
                 ' component sends on that connection.
                 SharedMethods.GetCommand(GetConnectionManager("DestinationConnection"), "Set XACT_ABORT ON", _connMgr, commandTimeout).ExecuteNonQuery()
