@@ -565,18 +565,18 @@ Public Class PowerCenterToSSISConverter
         ' Operand slots are set to Nothing rather than removed, so the indexes held by the
         ' caller's loop stay valid. The walkers that run afterwards skip Nothing entries.
         If unaryFlag = False Then
-            tknList.Item(idxLeftTkn) = CType(Nothing, Token)
+            tknList.Item(idxLeftTkn) = Nothing
         End If
-        tknList.Item(idxRightTkn) = CType(Nothing, Token)
+        tknList.Item(idxRightTkn) = Nothing
         If unaryFlag = False Then
             ' The closing parenthesis sits directly after its operand and was moved into the
             ' argument list, so its old slot is emptied as well.
             If addLeft Then
-                tknList.Item(idxLeftTkn + 1) = CType(Nothing, Token)
+                tknList.Item(idxLeftTkn + 1) = Nothing
             End If
         End If
         If addRight Then
-            tknList.Item(idxRightTkn + 1) = CType(Nothing, Token)
+            tknList.Item(idxRightTkn + 1) = Nothing
         End If
         Return opFuntoken
     End Function
