@@ -274,9 +274,9 @@ Namespace SalesForceSource
             If isDeletedRecordsNeeded Then
                 ' The service object must be a GzipSforceService, or DirectCast throws
                 ' InvalidCastException. IncludeDeleted selects the query-all call.
-                _mQueryResults = DirectCast(CObj(_mService), GzipSforceService).RunQueryAll(queryString)
+                _mQueryResults = DirectCast(_mService, GzipSforceService).RunQueryAll(queryString)
             Else
-                _mQueryResults = DirectCast(CObj(_mService), GzipSforceService).RunQuery(queryString)
+                _mQueryResults = DirectCast(_mService, GzipSforceService).RunQuery(queryString)
             End If
 
         End Sub
@@ -581,7 +581,7 @@ Namespace SalesForceSource
                     If _mQueryResults.done Then
                         Exit While
                     Else
-                        _mQueryResults = DirectCast(CObj(_mService), GzipSforceService).RunQueryMore(_mQueryResults.queryLocator)
+                        _mQueryResults = DirectCast(_mService, GzipSforceService).RunQueryMore(_mQueryResults.queryLocator)
                     End If
                 End While
 
