@@ -964,7 +964,7 @@ Partial Public Class SharedMethods
     ''' </summary>
     Public Shared Sub GetDtsTypeFromDataRecord(rowCurr As DataRow, isSqlClient As Boolean, ByRef DtsType As DataType, ByRef Length As Integer, ByRef Precision As Integer, ByRef Scale As Integer, ByRef CodePage As Integer)
         Dim tp As Type = GetType([DBNull])
-        DtsType = CType(0, DataType)
+        DtsType = DataType.DT_EMPTY
         Length = 0
         Precision = 0
         Scale = 0
