@@ -226,11 +226,11 @@ Namespace AdvancedExecutePackageTask
             Try
                 Dim pkg As PackageInfo = GetPackageFromCatalog(connections)
 
-                Dim o As Collection(Of PackageInfo.ExecutionValueParameterSet) = GetCatalogPackageMappings(variableDispenser, environment)
+                Dim parameterSets As Collection(Of PackageInfo.ExecutionValueParameterSet) = GetCatalogPackageMappings(variableDispenser, environment)
 
                 Dim env = GetEnvironmentReference(pkg, CatalogEnvironment)
 
-                Dim preValue = pkg.Execute(RunIn32BitMode, env, o)
+                Dim executionId = pkg.Execute(RunIn32BitMode, env, parameterSets)
 
                 Dim ssisCatalog As Catalog = GetIsServer(connections).Catalogs("SSISDB")
                 Dim messageIds As List(Of Long) = New List(Of Long)
@@ -241,7 +241,7 @@ Namespace AdvancedExecutePackageTask
                 Do While execution Is Nothing
                     Thread.Sleep(50)
                     ssisCatalog.Executions.Refresh()
-                    execution = (From i In ssisCatalog.Executions Where i.Id = preValue Select i).FirstOrDefault
+                    execution = (From i In ssisCatalog.Executions Where i.Id = executionId Select i).FirstOrDefault
 
                 Loop
 
