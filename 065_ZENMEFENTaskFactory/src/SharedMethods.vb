@@ -477,9 +477,9 @@ Partial Public Class SharedMethods
 
     Public Shared Function ReplaceVariablesInMessage(message As String, variables As VariableDispenser) As String
         Dim rgx1 As New System.Text.RegularExpressions.Regex("\{\{([\$a-zA-Z0-9_]+::[a-zA-Z0-9_]+)(,[a-zA-Z0-9]+)?\}\}")
-        Dim xx = rgx1.Matches(message)
+        Dim matches = rgx1.Matches(message)
 
-        For Each m As Match In xx
+        For Each m As Match In matches
             'Loop through variables, and find variables we need to replace in the SQL
             Dim varName As String = m.Groups(1).Value
             Dim varVal As String = CStr(GetVariable(variables, varName))
