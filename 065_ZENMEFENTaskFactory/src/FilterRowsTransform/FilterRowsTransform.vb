@@ -32,22 +32,22 @@ Namespace FilterRowsTransform
             ComponentMetaData.ContactInfo = "TF Filter Rows Transform;http://www.tools.example"
 
             ' Name the (one and only) output
-            Dim o As Wrapper.IDTSOutput100 = ComponentMetaData.OutputCollection(0)
-            o.Name = "Filtered Output"
+            Dim filteredOutput As Wrapper.IDTSOutput100 = ComponentMetaData.OutputCollection(0)
+            filteredOutput.Name = "Filtered Output"
 
-            Dim cpcl = o.CustomPropertyCollection
+            Dim cpcl = filteredOutput.CustomPropertyCollection
 
             ' All four custom properties live on the output, not on the component.
             SharedMethods.CreateCustomPropertyInCollection(cpcl, "LastError", "Last Error Text", String.Empty, String.Empty, False, False)
 
-            cpcl = o.CustomPropertyCollection
+            cpcl = filteredOutput.CustomPropertyCollection
             Dim cpFilter As Wrapper.IDTSCustomProperty100 = SharedMethods.CreateCustomPropertyInCollection(cpcl, "Expression", "Filter Expression", String.Empty, String.Empty, True, True)
 
-            cpcl = o.CustomPropertyCollection
+            cpcl = filteredOutput.CustomPropertyCollection
             SharedMethods.CreateCustomPropertyInCollection(cpcl, "FriendlyExpression", "Friendly Filter Expression", String.Empty, "" _
                                                            , True, False)
 
-            cpcl = o.CustomPropertyCollection
+            cpcl = filteredOutput.CustomPropertyCollection
             Dim exp As Wrapper.IDTSCustomProperty100 = SharedMethods.CreateCustomPropertyInCollection(cpcl, "ExpressionColumn" _
                                                                                   , "The expression object", Nothing, "", True, False)
 
@@ -93,13 +93,13 @@ Namespace FilterRowsTransform
         End Sub
 
         Public Overrides Sub DeleteOutput(outputID As Integer)
-            Dim o As Wrapper.IDTSOutput100 = ComponentMetaData.OutputCollection.GetObjectByID(outputID)
+            Dim output As Wrapper.IDTSOutput100 = ComponentMetaData.OutputCollection.GetObjectByID(outputID)
 
             Dim cpDefOut As Wrapper.IDTSCustomProperty100 = Nothing
             ' A failed lookup is treated as "not the default output", so only outputs carrying
             ' IsDefaultOutput are protected from deletion.
             Try
-                cpDefOut = o.CustomPropertyCollection("IsDefaultOutput")
+                cpDefOut = output.CustomPropertyCollection("IsDefaultOutput")
             Catch
             End Try
 
