@@ -213,17 +213,17 @@ Public Class ExceptionDialog
         ' Each inner message goes on a new line, indented three spaces per level, so level 2 is
         ' indented six spaces. Nothing gives an empty string, and any other object gives its
         ' ToString.
-        Dim val As Exception = TryCast(prompt, Exception)
-        If val IsNot Nothing Then
-            Dim message As String = val.Message
+        Dim ex As Exception = TryCast(prompt, Exception)
+        If ex IsNot Nothing Then
+            Dim message As String = ex.Message
             Dim level As Integer = 0
-            Do While val.InnerException IsNot Nothing
+            Do While ex.InnerException IsNot Nothing
                 level += 1
-                val = val.InnerException
-                If val Is Nothing Then
+                ex = ex.InnerException
+                If ex Is Nothing Then
                     Exit Do
                 End If
-                message += Environment.NewLine & Space(level * 3) & val.Message
+                message += Environment.NewLine & Space(level * 3) & ex.Message
             Loop
             Return message
         ElseIf prompt Is Nothing Then
