@@ -193,7 +193,7 @@ Public Class AdvancedExecuteProcessTask
 
                 ' The step's outcome is decided by HasExited below: a process still running after
                 ' the wait timed out or was cancelled, and it is killed.
-                Dim executeResult As DTSExecResult = WaitForProcessExit(pprocess, CType(m_Events, IDTSComponentEvents), p)
+                Dim executeResult As DTSExecResult = WaitForProcessExit(pprocess, m_Events, p)
 
                 Dim StdError As String = String.Empty
                 Dim StdOut As String = String.Empty

@@ -137,7 +137,7 @@ Namespace DeleteBatch
 
                 ' release the managed connection
                 If TypeOf _conn Is System.Data.Common.DbConnection Then
-                    CType(_conn, System.Data.Common.DbConnection).Close()
+                    _conn.Close()
                 Else
                     runtimeConn.ConnectionManager.ReleaseConnection(_conn)
                 End If

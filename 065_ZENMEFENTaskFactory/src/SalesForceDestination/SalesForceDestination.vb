@@ -1072,7 +1072,7 @@ Public Class SalesForceDestination
                     Dim upsertResult As UpsertResult = DirectCast(result, UpsertResult)
                     id = upsertResult.id
                     errorObject = upsertResult.errors
-                    statusMessage = CStr(IIf(DirectCast(upsertResult, UpsertResult).created, "INSERTED", "UPDATED"))
+                    statusMessage = CStr(IIf(upsertResult.created, "INSERTED", "UPDATED"))
 
 
                     Exit Select
