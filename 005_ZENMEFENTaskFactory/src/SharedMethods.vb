@@ -1338,7 +1338,7 @@ Partial Public Class SharedMethods
         ' Nothing fails this TypeOf test and takes the Else branch, which returns an empty
         ' string.
         If TypeOf prompt Is System.Exception Then
-            Dim exception As System.Exception = CType(prompt, System.Exception)
+            Dim exception As System.Exception = prompt
             msg = exception.Message
 
             Do While Not exception.InnerException Is Nothing
