@@ -484,9 +484,8 @@ Partial Public Class SharedMethods
             Dim varName As String = m.Groups(1).Value
             Dim varVal As String = CStr(GetVariable(variables, varName))
             Dim varFormat As String = [String].Empty
-            Dim var As Match = m
-            If Not var.Groups(2).Value Is Nothing Then
-                varFormat = var.Groups(2).Value.ToString().Replace(",", "")
+            If Not m.Groups(2).Value Is Nothing Then
+                varFormat = m.Groups(2).Value.ToString().Replace(",", "")
             End If
             If varFormat.Length = 0 Then
                 If String.IsNullOrEmpty(varVal) Then
