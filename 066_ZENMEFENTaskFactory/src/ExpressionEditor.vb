@@ -450,12 +450,12 @@ Public Class ExpressionEditor
         Me.CommonToolbar1.ButtonRedo.Enabled = txtExpr.CanRedo
 
         ' Enable/disable insert copy, cut, delete
-        Dim flag As Boolean = txtExpr.CanCopy
+        Dim canCopy As Boolean = txtExpr.CanCopy
         ' Copy, cut and delete all follow CanCopy, so they are enabled only while there is a
         ' selection.
-        Me.CommonToolbar1.ButtonCopy.Enabled = flag
-        Me.CommonToolbar1.ButtonDelete.Enabled = flag
-        Me.CommonToolbar1.ButtonCut.Enabled = flag
+        Me.CommonToolbar1.ButtonCopy.Enabled = canCopy
+        Me.CommonToolbar1.ButtonDelete.Enabled = canCopy
+        Me.CommonToolbar1.ButtonCut.Enabled = canCopy
         Me.CommonToolbar1.ButtonPaste.Enabled = txtExpr.CanPaste
 
     End Sub

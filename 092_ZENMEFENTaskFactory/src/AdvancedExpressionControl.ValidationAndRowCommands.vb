@@ -401,12 +401,12 @@ Partial Public Class AdvancedExpressionControl
     ''' than Int64 allows.
     ''' </summary>
     Public Function GetNewName(ByVal s As String) As String
-        Dim num As String = GetLastNumber(s)
-        If String.IsNullOrEmpty(num) Then
+        Dim lastNumber As String = GetLastNumber(s)
+        If String.IsNullOrEmpty(lastNumber) Then
             s &= " 1"
         Else
             s = s.TrimEnd("0123456789".ToCharArray)
-            s &= Convert.ToInt64(num) + 1
+            s &= Convert.ToInt64(lastNumber) + 1
         End If
         Return s
     End Function

@@ -23,32 +23,32 @@ Namespace Global.A
         End Sub
 
         Public Function GetDescriptionHtml() As String
-            Dim text5 As String = String.Empty
+            Dim descriptionHtml As String = String.Empty
             ' Without a parameter list the result is empty, even when a description or examples
             ' exist.
             If (Me.Parameters Is Nothing) Then
-                text5 = String.Empty
+                descriptionHtml = String.Empty
             Else
-                Dim text As String = ""
+                Dim parametersText As String = ""
                 If (Not Me.Parameters Is Nothing) Then
                     Dim parameter As FunctionParameter
                     For Each parameter In Me.Parameters
                         ' One tab-indented line per parameter, e.g. a tab, then "<b>x</b>: count"
                         ' and CRLF.
-                        text = (text & vbTab & "<b>" & parameter.Name & "</b>: " & parameter.Description & ControlChars.CrLf)
+                        parametersText = (parametersText & vbTab & "<b>" & parameter.Name & "</b>: " & parameter.Description & ControlChars.CrLf)
                     Next
                 End If
-                Dim text2 = String.Empty
+                Dim examplesText = String.Empty
                 If Not Me.Examples Is Nothing Then
                     Dim example As HelpItem
                     For Each example In Me.Examples
-                        text2 = (text2 & example.Description & ControlChars.CrLf)
+                        examplesText = (examplesText & example.Description & ControlChars.CrLf)
                     Next
                 End If
                 ' Sections keep this order; a missing example list still prints its heading.
-                text5 = String.Format("<b>Description:</b>{0}" & "<b>Parameters:</b>{1}" & "<b>Return Value:</b>{2}" & "<b>Examples:</b> {3}", Me.Description & ControlChars.CrLf & ControlChars.CrLf, text & ControlChars.CrLf & ControlChars.CrLf, Me.ReturnValue & ControlChars.CrLf & ControlChars.CrLf, text2 & vbCr)
+                descriptionHtml = String.Format("<b>Description:</b>{0}" & "<b>Parameters:</b>{1}" & "<b>Return Value:</b>{2}" & "<b>Examples:</b> {3}", Me.Description & ControlChars.CrLf & ControlChars.CrLf, parametersText & ControlChars.CrLf & ControlChars.CrLf, Me.ReturnValue & ControlChars.CrLf & ControlChars.CrLf, examplesText & vbCr)
             End If
-            Return text5
+            Return descriptionHtml
         End Function
 
 

@@ -468,9 +468,9 @@ Public Class SalesForceDestinationForm
         End If
 
 
-        Dim obj As IDTSCustomProperty100 = _metaData.CustomPropertyCollection("UseLegacyOutputMode")
-        If obj IsNot Nothing Then
-            Me.UseLegacyOutputModeCheckBox.Checked = DirectCast(obj.Value, Boolean)
+        Dim legacyOutputModeProperty As IDTSCustomProperty100 = _metaData.CustomPropertyCollection("UseLegacyOutputMode")
+        If legacyOutputModeProperty IsNot Nothing Then
+            Me.UseLegacyOutputModeCheckBox.Checked = DirectCast(legacyOutputModeProperty.Value, Boolean)
         Else
             Me.UseLegacyOutputModeCheckBox.Checked = False
         End If

@@ -447,14 +447,14 @@ Public Class SharepointDestinationForm
     ''' and "0" pass, while "201", "-1", "abc" and "" are refused.
     ''' </summary>
     Private Sub BatchSizeTextbox_Validating(ByVal sender As Object, ByVal e As CancelEventArgs) Handles BatchSizeTextbox.Validating
-        Dim num As Integer = 0
+        Dim batchSize As Integer = 0
 
-        If Not Integer.TryParse(BatchSizeTextbox.Text, num) Then
+        If Not Integer.TryParse(BatchSizeTextbox.Text, batchSize) Then
             e.Cancel = True
             Exit Sub
         End If
 
-        If num < 0 Or num > 200 Then
+        If batchSize < 0 Or batchSize > 200 Then
             e.Cancel = True
         End If
 
