@@ -80,7 +80,7 @@ Public Class AddNewStep
             CommonMethods.LoadVariablesIntoComboBox(Me.ErrorOutputVariableComboBox, String.Empty, variables, TypeCode.String)
             LoadTree()
         Catch ex As Exception
-            Dim dialog As Windows.Forms.DialogResult = MessageHandler.ShowMessage("Could not load form. " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+            MessageHandler.ShowMessage("Could not load form. " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         End Try
     End Sub
 
@@ -115,7 +115,7 @@ Public Class AddNewStep
             Dim dialog As Windows.Forms.DialogResult = MessageHandler.ShowMessage("Please enter the step name", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
             Return
         ElseIf Me.StepCommandTextbox.Text.Trim.Length = 0 Then
-            Dim dialog As Windows.Forms.DialogResult = MessageHandler.ShowMessage("Please enter the step command", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+            MessageHandler.ShowMessage("Please enter the step command", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
             Return
         End If
 

@@ -220,7 +220,7 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
             Me.Hide()
             Me.DialogResult = DialogResult.OK
         Catch ex As Exception
-            Dim dlgResult As DialogResult = MessageHandler.ShowMessage("Could not save properties. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+            MessageHandler.ShowMessage("Could not save properties. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         End Try
 
     End Sub
@@ -383,7 +383,7 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
             ' Keeps the "@name" choices in step with every committed parameter row.
             LoadParameterComboBox()
         Catch ex As Exception
-            Dim dlgResult As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         End Try
     End Sub
 
@@ -432,7 +432,7 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
                 InputParametersGridControl.DataSource = ConvertColumnsToBindingList(Of AdvancedLookupCacheConnectionManager.InputParameter)(parameters)
             End If
         Catch ex As Exception
-            Dim dlgResult As DialogResult = MessageHandler.ShowMessage("An error occurred while deleting this parameter: " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+            MessageHandler.ShowMessage("An error occurred while deleting this parameter: " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         End Try
     End Sub
 
@@ -491,7 +491,7 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
             ' This uses the same pattern as column names. A parameter name with a space, "#" or
             ' "@" passes here but is rejected by ValidateSmoName on OK.
             If Not ValidateSmoParameterName(CType(sender, DevExpress.XtraEditors.TextEdit).Text) Then
-                Dim dlgResult As DialogResult = MessageHandler.ShowMessage("Invalid column name. Only letters, numbers, dashes and underscores can be used.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+                MessageHandler.ShowMessage("Invalid column name. Only letters, numbers, dashes and underscores can be used.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
                 e.Cancel = True
             End If
         Catch ex As Exception
@@ -732,7 +732,7 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
             End If
 
         Catch ex As Exception
-            Dim dlgResult As DialogResult = MessageHandler.ShowMessage(ex.ToString, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+            MessageHandler.ShowMessage(ex.ToString, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         End Try
     End Sub
 
@@ -779,7 +779,7 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
                     End If
 
                 Catch ex As Exception
-                    Dim dlgresult As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+                    MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
                 End Try
             Next
             ' Removal happens after the loop, because changing the operand list while enumerating

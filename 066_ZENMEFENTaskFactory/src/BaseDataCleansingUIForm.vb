@@ -405,7 +405,7 @@ Public Class BaseDataCleansingUIForm
             If Me.m_metaData IsNot Nothing Then
                 ' The dialog is closed when there is no input or the input has no columns.
                 If m_metaData.InputCollection.Count = 0 OrElse m_metaData.InputCollection(0).InputColumnCollection.Count = 0 Then
-                    Dim result As DialogResult = MessageHandler.ShowMessage("You need to add an input to the data cleansing transform before you can edit the properties.", "Add Input", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                    MessageHandler.ShowMessage("You need to add an input to the data cleansing transform before you can edit the properties.", "Add Input", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                     Me.Close()
                     Return
                 End If
@@ -478,7 +478,7 @@ Public Class BaseDataCleansingUIForm
             GridView1.RefreshData()
 
         Catch ex As Exception
-            Dim result As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         End Try
     End Sub
 

@@ -96,7 +96,7 @@ Public Class ColumnsEditor
 
             End If
         Catch ex As Exception
-            Dim message As DialogResult = MessageHandler.ShowMessage("An error occurred while deleting this column: " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            MessageHandler.ShowMessage("An error occurred while deleting this column: " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         End Try
     End Sub
 #Region "Events For Output Columns"
@@ -117,7 +117,7 @@ Public Class ColumnsEditor
     Private Sub ColumnNameTextbox_Validating(sender As Object, e As CancelEventArgs) Handles ColumnNameTextbox.Validating
         Try
             If Not IsColumnNameValid(DirectCast(sender, DevExpress.XtraEditors.TextEdit).Text) Then
-                Dim message As DialogResult = MessageHandler.ShowMessage("Invalid column name. Only letters, spaces, numbers, dashes and underscores can be used.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                MessageHandler.ShowMessage("Invalid column name. Only letters, spaces, numbers, dashes and underscores can be used.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 ' Cancelling keeps focus in the name cell until the name is valid.
                 e.Cancel = True
             End If

@@ -48,7 +48,7 @@ Public Class CommonMethods
 		If rows.Length > 0 Then
 			Return rows
 		Else
-			Dim result As DialogResult = MessageHandler.ShowMessage(String.Format("Could not find any tables in {0}", SqlConnection.Database), "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+			MessageHandler.ShowMessage(String.Format("Could not find any tables in {0}", SqlConnection.Database), "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
 			Return Nothing
 		End If
 	End Function

@@ -109,12 +109,12 @@ Public Class CreateSecretKeyForm
             ' finished files.
             fsSecret.Close()
             fsPub.Close()
-            Dim d2 As DialogResult = MessageBox.Show("Your public and private keys have been created. They are now available as connection managers in this package with the name given to them.")
+            MessageBox.Show("Your public and private keys have been created. They are now available as connection managers in this package with the name given to them.")
             ' Passes the connection manager names, not file paths.
             RaiseEvent KeysCreated(PrivateKeyLocationTextbox.Text, PublicKeyLocationTextbox.Text)
             Me.Close()
         Catch ex As Exception
-            Dim d As DialogResult = MessageBox.Show(ex.Message)
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 

@@ -131,7 +131,7 @@ Public Class MSDBFolderList
         Catch ex As Exception
             ' Any failure, including an unset ConnectionInfo, is only reported. Nodes added before
             ' the failure remain in the tree.
-            Dim r As Windows.Forms.DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         End Try
 
     End Sub
@@ -206,7 +206,7 @@ Public Class MSDBFolderList
 
             Return n
         Catch ex As Exception
-            Dim r As Windows.Forms.DialogResult = MessageHandler.ShowMessage("Could not retrieve packages from SSIS Catalog. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            MessageHandler.ShowMessage("Could not retrieve packages from SSIS Catalog. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             Return Nothing
         End Try
     End Function
@@ -318,7 +318,7 @@ Public Class MSDBFolderList
                 Catch ex As Exception
                     ' A failing folder is reported and the loop moves on to the next sibling. Its
                     ' subtree may be partly loaded.
-                    Dim r As Windows.Forms.DialogResult = MessageHandler.ShowMessage("Could not add folder " & t.Name & ". Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                    MessageHandler.ShowMessage("Could not add folder " & t.Name & ". Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 End Try
             End While
 

@@ -182,7 +182,7 @@ Public Class MappedColumnsBaseForm
                     End If
                     ' Only UnexpectedColumnTypeException is handled here. The message is shown
                     ' once per failing column and the loop continues with the next row.
-                    Dim result As DialogResult = MessageHandler.ShowMessage(String.Format(CultureInfo.InvariantCulture, "Could not add the column '{0}'. Error was '{1}'. {2}", row.Item("ColumnName").ToString, ex.Message, IIf(String.IsNullOrEmpty(addNote), String.Empty, addNote)), "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                    MessageHandler.ShowMessage(String.Format(CultureInfo.InvariantCulture, "Could not add the column '{0}'. Error was '{1}'. {2}", row.Item("ColumnName").ToString, ex.Message, IIf(String.IsNullOrEmpty(addNote), String.Empty, addNote)), "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 End Try
             Next
         End If
@@ -256,7 +256,7 @@ Public Class MappedColumnsBaseForm
                 End If
 
             Catch ex As Exception
-                Dim result As DialogResult = MessageHandler.ShowMessage(String.Format(CultureInfo.InvariantCulture, "Error occurred in LoadTablesFromConnectionManager: {0}", ex.ToString), "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                MessageHandler.ShowMessage(String.Format(CultureInfo.InvariantCulture, "Error occurred in LoadTablesFromConnectionManager: {0}", ex.ToString), "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             Finally
                 If sqlConnection IsNot Nothing AndAlso sqlConnection.State = ConnectionState.Open Then
                     sqlConnection.Close()

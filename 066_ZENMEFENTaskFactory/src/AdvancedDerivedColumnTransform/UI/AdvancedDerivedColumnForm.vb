@@ -102,7 +102,7 @@ Public Class AdvancedDerivedColumnForm
             ' The dialog cannot edit a transform with no input, so it tells the user and closes
             ' without changing anything.
             If _metaData.InputCollection.Count = 0 Then
-                Dim answer As DialogResult = MessageHandler.ShowMessage("You need to add an input to the transform before you can edit the properties.", "Add Input", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                MessageHandler.ShowMessage("You need to add an input to the transform before you can edit the properties.", "Add Input", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 Me.Close()
             End If
 

@@ -118,7 +118,7 @@ Public Class AdvancedExecutePackageForm
             End If
         Catch ex As Exception
             HideLoading()
-            Dim result As DialogResult = MessageHandler.ShowMessage("Could not load form. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+            MessageHandler.ShowMessage("Could not load form. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         End Try
     End Sub
 
@@ -201,7 +201,7 @@ Public Class AdvancedExecutePackageForm
             End If
 
             If TargetPackageVariableCombobox.Properties.Items.Count = 0 Then
-                Dim result As DialogResult = MessageHandler.ShowMessage("There are not any parameters available in the target package for this mapping direction.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+                MessageHandler.ShowMessage("There are not any parameters available in the target package for this mapping direction.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
                 Exit Sub
             End If
         Catch ex As Exception
@@ -270,7 +270,7 @@ Public Class AdvancedExecutePackageForm
             End If
 
             If TargetPackageVariableCombobox.Properties.Items.Count = 0 Then
-                Dim result As DialogResult = MessageHandler.ShowMessage("There are not any variables available in the target package for this mapping direction.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+                MessageHandler.ShowMessage("There are not any variables available in the target package for this mapping direction.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
                 Exit Sub
             End If
 
@@ -291,7 +291,7 @@ Public Class AdvancedExecutePackageForm
                     If Not CInt(MappingDirectionLookupEdit.EditValue) = 2 Then
 
                         If CType(CatalogExecutionModeLookupEdit.EditValue, Enums.SsisCatalogExecutionMode) = Enums.SsisCatalogExecutionMode.OutOfProcess Then
-                            Dim result As DialogResult = MessageHandler.ShowMessage("Packages stored in the catalog and executed in 'out of process' mode can only have parameters written to the package. Because parameters cannot be altered at runtime the values will not change, therefore value of the parameter will be the same when the package is finished executing", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+                            MessageHandler.ShowMessage("Packages stored in the catalog and executed in 'out of process' mode can only have parameters written to the package. Because parameters cannot be altered at runtime the values will not change, therefore value of the parameter will be the same when the package is finished executing", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
                             Exit Sub
                         End If
 
@@ -627,7 +627,7 @@ Public Class AdvancedExecutePackageForm
             End If
 
         Catch exc As Exception
-            Dim result As DialogResult = MessageHandler.ShowMessage("An error occurred while loading the package: " & exc.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+            MessageHandler.ShowMessage("An error occurred while loading the package: " & exc.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         Finally
             HideLoading()
         End Try
@@ -727,7 +727,7 @@ Public Class AdvancedExecutePackageForm
                 ' anyway.
                 _prev_PackagePath = PackagePathTextbox.Text
             Catch exc As Exception
-                Dim result As DialogResult = MessageHandler.ShowMessage(exc.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+                MessageHandler.ShowMessage(exc.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
             Finally
                 HideLoading()
             End Try
@@ -804,7 +804,7 @@ Public Class AdvancedExecutePackageForm
             Next
 
             If SourcePackageVariableCombobox.Properties.Items.Count = 0 Then
-                Dim result As DialogResult = MessageHandler.ShowMessage(String.Format("There are not any variables available in the source package for this mapping direction or of '{0}' type to match to '{1}'. If you're using Parameters, please note that they are 'Read Only' and cannot be used to read values from a child package. Parameters can only be used to send values to child packages.", dataType, targetParam), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+                MessageHandler.ShowMessage(String.Format("There are not any variables available in the source package for this mapping direction or of '{0}' type to match to '{1}'. If you're using Parameters, please note that they are 'Read Only' and cannot be used to read values from a child package. Parameters can only be used to send values to child packages.", dataType, targetParam), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
             End If
         Catch ex As Exception
             MessageBox.Show(ex.ToString())
@@ -895,7 +895,7 @@ Public Class AdvancedExecutePackageForm
                 Me.Close()
             End If
         Catch ex As Exception
-            Dim result As DialogResult = System.Windows.Forms.MessageBox.Show(ex.Message)
+            System.Windows.Forms.MessageBox.Show(ex.Message)
         End Try
 
     End Sub

@@ -65,7 +65,7 @@ Partial Public Class SSISServerBrowser : Inherits System.Windows.Forms.Form
             End While
 
         Catch ex As Exception
-            Dim result As DialogResult = MessageHandler.ShowMessage("Could not retrieve packages from server. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            MessageHandler.ShowMessage("Could not retrieve packages from server. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         End Try
     End Sub
 
@@ -82,7 +82,7 @@ Partial Public Class SSISServerBrowser : Inherits System.Windows.Forms.Form
             End If
 
         Catch ex As Exception
-            Dim result As DialogResult = MessageHandler.ShowMessage("Could not connect to server. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            MessageHandler.ShowMessage("Could not connect to server. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         End Try
     End Sub
 

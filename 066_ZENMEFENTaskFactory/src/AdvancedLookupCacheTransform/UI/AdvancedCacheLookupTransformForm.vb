@@ -232,7 +232,7 @@ Public Class AdvancedCacheLookupTransformForm
             ' exception stay applied, and the dialog stays open.
             DialogResult = Windows.Forms.DialogResult.OK
         Catch ex As System.Exception
-            Dim res As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         End Try
 
     End Sub
@@ -347,7 +347,7 @@ Public Class AdvancedCacheLookupTransformForm
                 End If
             End If
         Catch ex As Exception
-            Dim res As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         End Try
     End Sub
 

@@ -120,7 +120,7 @@ Public Class AdvancedLookupForm : Inherits BaseForm
             ' The dialog closes when there is no input or the input has no columns, since every
             ' later step reads InputCollection(0) and its virtual columns.
             If _metaData.InputCollection.Count = 0 OrElse _metaData.InputCollection(0).GetVirtualInput.VirtualInputColumnCollection.Count = 0 Then
-                Dim result As DialogResult = MessageHandler.ShowMessage("You need to add an input to the transform before you can edit the properties.", "Add Input", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                MessageHandler.ShowMessage("You need to add an input to the transform before you can edit the properties.", "Add Input", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 Me.Close()
                 Exit Sub
             End If
@@ -503,7 +503,7 @@ Public Class AdvancedLookupForm : Inherits BaseForm
 
             Dim warningMessage As String = ValidateItemsBeforeSave()
             If Not String.IsNullOrEmpty(warningMessage) Then
-                Dim result As DialogResult = MessageHandler.ShowMessage(warningMessage, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                MessageHandler.ShowMessage(warningMessage, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 Exit Sub
             End If
 
@@ -824,7 +824,7 @@ Public Class AdvancedLookupForm : Inherits BaseForm
 
         Catch ex As Exception
             ' Failures are shown and swallowed, leaving the grid and mappings as far as they got.
-            Dim dResult As DialogResult = MessageHandler.ShowMessage("Could not refresh cache column metadata: " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            MessageHandler.ShowMessage("Could not refresh cache column metadata: " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         End Try
     End Sub
 

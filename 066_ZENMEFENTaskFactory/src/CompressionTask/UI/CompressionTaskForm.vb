@@ -266,7 +266,7 @@ Namespace CompressionTask.UI
 
                 ' DialogResult is left unset, so the dialog stays open for correction.
                 If (errors.Length > 0) Then
-                    Dim result As DialogResult = MessageHandler.ShowMessage(errors, "Cannot save task settings", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+                    MessageHandler.ShowMessage(errors, "Cannot save task settings", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
                     Exit Sub
                 End If
 

@@ -270,7 +270,7 @@ Public Class DataCleansingForm
             ' With no input or no input columns, the form tells the user and closes. The header
             ' labels below are still set.
             If _metadata.InputCollection.Count = 0 OrElse _metadata.InputCollection(0).InputColumnCollection.Count = 0 Then
-                Dim result As DialogResult = MessageHandler.ShowMessage("You need to add an input to the data cleansing transform before you can edit the properties.", "Add Input", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+                MessageHandler.ShowMessage("You need to add an input to the data cleansing transform before you can edit the properties.", "Add Input", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
                 Me.Close()
             End If
             TaskNameLabel.Text = "Data Cleansing"

@@ -49,7 +49,7 @@ Namespace DataValidationTransform.UI
                 ' A blank or whitespace-only name or expression keeps the dialog open, because
                 ' DialogResult is not set.
                 If ExpressionNameTextbox.Text.Trim.Length = 0 OrElse ExpressionTextbox.Text.Trim.Length = 0 Then
-                    Dim result As DialogResult = MessageHandler.ShowMessage("You must enter a name and expression before saving!", "Error", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                    MessageHandler.ShowMessage("You must enter a name and expression before saving!", "Error", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                     Exit Sub
                 End If
 

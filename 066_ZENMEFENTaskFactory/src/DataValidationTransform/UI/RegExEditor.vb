@@ -130,7 +130,7 @@ Public Class RegExEditor
             Else
                 ' With no table in the stored XML, the defaults are written to the registry and
                 ' the load is run again.
-                Dim result As DialogResult = MessageHandler.ShowMessage("There were no expressions found. The default expressions will be loaded.", "Expressions not found", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                MessageHandler.ShowMessage("There were no expressions found. The default expressions will be loaded.", "Expressions not found", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 ValidationHelper.LoadDefaultExpressionsIntoRegistry()
                 LoadExpressionsListbox(True)
             End If
@@ -251,7 +251,7 @@ Public Class RegExEditor
     Private Sub SaveButton_Click(sender As Object, e As EventArgs) Handles SaveButton.Click
 
         If Me.ExpressionsListBox.SelectedItem Is Nothing Then
-            Dim result As DialogResult = MessageBox.Show("Please select an expression.")
+            MessageBox.Show("Please select an expression.")
             Exit Sub
         End If
 

@@ -149,7 +149,7 @@ Public Class EmailSourceConnectionManagerForm
                 resultString += vbCrLf + vbCrLf + "Please be sure that if your email server requires a username and password " + vbCrLf + "that you fill in the username and password and test the connection again."
             End If
 
-            Dim mboResult As DialogResult = MessageHandler.ShowMessage(resultString, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            MessageHandler.ShowMessage(resultString, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         Catch ex As Exception
             MessageHandler.ShowErrorMessage(ex.Message, "Error", Nothing, False)
         End Try

@@ -195,7 +195,7 @@ Public Class EmailSourceDeleteMessageForm
             ' When validation fails, the method exits without setting DialogResult, so the dialog
             ' stays open for correction.
             If (errors.Length) > 0 Then
-                Dim result As DialogResult = MessageHandler.ShowMessage(errors, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+                MessageHandler.ShowMessage(errors, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
                 Exit Sub
             End If
             SaveTaskSettings()

@@ -108,7 +108,7 @@ Namespace ExpressionTask.UI
                 End If
                 Me.DialogResult = Windows.Forms.DialogResult.OK
             Catch ex As Exception
-                Dim result As DialogResult = MessageHandler.ShowMessage(ex.Message, "Error occurred", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                MessageHandler.ShowMessage(ex.Message, "Error occurred", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             End Try
 
         End Sub

@@ -163,7 +163,7 @@ Public Class PlaceholderSourceForm
             Me.DialogResult = DialogResult.OK
 
         Catch ex As Exception
-            Dim msgResult As DialogResult = MessageHandler.ShowMessage(SharedMethods.GetDataflowException(ex, m_ComponentMetaData), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+            MessageHandler.ShowMessage(SharedMethods.GetDataflowException(ex, m_ComponentMetaData), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         End Try
     End Sub
 

@@ -237,7 +237,7 @@ TryAgain:
         Try
             Dim errstr As String = ValidateForm()
             If errstr.Length > 0 Then
-                Dim dlgResult As DialogResult = MessageHandler.ShowMessage(errstr, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+                MessageHandler.ShowMessage(errstr, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
                 Return
             End If
 
@@ -333,7 +333,7 @@ TryAgain:
             sftpC.Disconnect()
             Dim dlgResult As DialogResult = MessageHandler.ShowMessage("Connected successfully!", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         Catch ex As Exception
-            Dim dlgResult As DialogResult = MessageHandler.ShowMessage(ex.Message, "Error testing connection...", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+            MessageHandler.ShowMessage(ex.Message, "Error testing connection...", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         End Try
     End Sub
 
@@ -393,7 +393,7 @@ TryAgain:
             sftpC.UploadFile("test.txt", "test.txt", True)
             Dim dlgResult As DialogResult = MessageHandler.ShowMessage("File uploaded", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         Catch ex As Exception
-            Dim dlgResult As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         End Try
     End Sub
 
@@ -407,7 +407,7 @@ TryAgain:
             sftpC.DownloadFile("test1.txt", "test.txt", True)
             Dim dlgResult As DialogResult = MessageHandler.ShowMessage("File download", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         Catch ex As Exception
-            Dim dlgResult As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         End Try
     End Sub
 
@@ -418,7 +418,7 @@ TryAgain:
             sftpC.ChangeRemoteDirectory(DefaultRemoteDirectoryTextbox.Text)
         End If
         sftpC.CreateRemoteDirectory("testdirectory")
-        Dim dlgResult As DialogResult = MessageHandler.ShowMessage("directory created", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+        MessageHandler.ShowMessage("directory created", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
     End Sub
 
     Private Sub DeleteDirectoryTestButton_Click(sender As Object, e As EventArgs)
@@ -428,7 +428,7 @@ TryAgain:
             sftpC.ChangeRemoteDirectory(DefaultRemoteDirectoryTextbox.Text)
         End If
         sftpC.DeleteRemoteDirectory("testdirectory")
-        Dim dlgResult As DialogResult = MessageHandler.ShowMessage("directory deleted", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+        MessageHandler.ShowMessage("directory deleted", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
     End Sub
 
     Private Sub DeleteFileTestButton_Click(sender As Object, e As EventArgs)
@@ -438,7 +438,7 @@ TryAgain:
             sftpC.ChangeRemoteDirectory(DefaultRemoteDirectoryTextbox.Text)
         End If
         sftpC.DeleteRemoteFile("test.txt")
-        Dim dlgResult As DialogResult = MessageHandler.ShowMessage("remote file deleted", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+        MessageHandler.ShowMessage("remote file deleted", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
     End Sub
 
 
@@ -583,7 +583,7 @@ TryAgain:
                 PrivateKeyTextbox.Text = dlg.FileName
             End If
         Catch ex As Exception
-            Dim tmp As DialogResult = MessageHandler.ShowMessage("Could not select file. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+            MessageHandler.ShowMessage("Could not select file. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         End Try
     End Sub
 

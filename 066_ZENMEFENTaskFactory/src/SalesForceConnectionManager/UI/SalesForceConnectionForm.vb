@@ -73,7 +73,7 @@ Public Class SalesForceConnectionForm
             If (ex.Message.Contains("Client found response content type of 'text/html; charset=UTF-8'")) Then
                 MessageHandler.ShowMessage("Could not login. Please verify the Server Url in the Advanced tab is pointing to a valid salesforce.com web service", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             Else
-                Dim result As DialogResult = MessageHandler.ShowMessage("Could not login. Error was : " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                MessageHandler.ShowMessage("Could not login. Error was : " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             End If
 
         End Try

@@ -105,7 +105,7 @@ Partial Public Class SalesForceSourceForm
             Next
 
         Catch ex As Exception
-            Dim d As DialogResult = ShowMessage("Could not load objects: " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            ShowMessage("Could not load objects: " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         Finally
             If (SalesForceConnection IsNot Nothing) Then
                 SalesForceConnection.Close()
@@ -235,7 +235,7 @@ Partial Public Class SalesForceSourceForm
                 Return d
             End If
         Catch ex As Exception
-            Dim d As DialogResult = ShowMessage("Could not retrieve metadata for " & objectName & ". Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            ShowMessage("Could not retrieve metadata for " & objectName & ". Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             ' After showing its own message this returns Nothing. BuildQuery then throws on fields
             ' and its caller's handler reports it, while LoadMetaData shows nothing.
             Return Nothing
@@ -397,7 +397,7 @@ Partial Public Class SalesForceSourceForm
                 ShowMessage("No rows were returned", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             End If
         Catch ex As Exception
-            Dim result As DialogResult = ShowMessage(String.Format("Failed to execute query succesfully, error message was: {0}", ex.Message), "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            ShowMessage(String.Format("Failed to execute query succesfully, error message was: {0}", ex.Message), "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         Finally
             If (salesForceConnection IsNot Nothing) Then
                 salesForceConnection.Close()
@@ -859,7 +859,7 @@ Partial Public Class SalesForceSourceForm
         Try
             Dim selectedConnectionManager As ConnectionManager = GetConnectionManagerByName(ConnectionComboBox.EditValue.ToString, _connections)
             If (IsPackageInOfflineMode(selectedConnectionManager)) Then
-                Dim m As DialogResult = ShowMessage("Package is in offline mode. Objects will not be queried.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                ShowMessage("Package is in offline mode. Objects will not be queried.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 Exit Sub
             End If
 
@@ -879,7 +879,7 @@ Partial Public Class SalesForceSourceForm
             End If
             ObjectComboBox.ShowPopup()
         Catch ex As Exception
-            Dim res As DialogResult = ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         End Try
     End Sub
 
@@ -963,7 +963,7 @@ Partial Public Class SalesForceSourceForm
             previewForm.Message = soqlStatement
             previewForm.ShowDialog()
         Catch ex As Exception
-            Dim dlgResult As DialogResult = ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         End Try
 
     End Sub

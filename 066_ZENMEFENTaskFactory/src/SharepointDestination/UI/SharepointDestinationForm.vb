@@ -375,7 +375,7 @@ Public Class SharepointDestinationForm
             If Not ObjectComboBox.SelectedItem Is Nothing Then
                 _dataFlowComponent.CustomPropertyCollection("DestinationList").Value = ObjectComboBox.SelectedItem.ToString
             Else
-                Dim result As DialogResult = MessageHandler.ShowMessage("Please select a list.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                MessageHandler.ShowMessage("Please select a list.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 Exit Sub
             End If
 
@@ -479,7 +479,7 @@ Public Class SharepointDestinationForm
         End Try
 
         If _sharepointConnection Is Nothing Then
-            Dim result As DialogResult = MessageHandler.ShowMessage("Please choose a connection", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            MessageHandler.ShowMessage("Please choose a connection", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             Exit Sub
         End If
 

@@ -324,7 +324,7 @@ Public Class SharepointSourceForm : Inherits BaseForm
             Next
         Catch ex As Exception
             ' Errors are reported but not rethrown, so Save still closes the dialog with OK.
-            Dim result As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK,
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK,
                                                                             MessageBoxIcon.Information, Nothing)
         End Try
 
@@ -357,7 +357,7 @@ Public Class SharepointSourceForm : Inherits BaseForm
             LoadOutputRows(True)
             FilterData(True)
         Catch ex As Exception
-            Dim result As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK,
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK,
                                                                             MessageBoxIcon.Information, Nothing)
         Finally
             BaseForm.HideLoading()
@@ -467,7 +467,7 @@ Public Class SharepointSourceForm : Inherits BaseForm
             'Downloading attachments requires a directory and the ID column in the output
             If DownloadAttachmentsCheckbox.Checked = True Then
                 If String.IsNullOrEmpty(DownloadsDirectoryTextbox.Text.Trim()) Then
-                    Dim result As DialogResult = MessageHandler.ShowMessage("Please choose a directory to download attachments to.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                    MessageHandler.ShowMessage("Please choose a directory to download attachments to.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                     Exit Sub
                 End If
                 ' The name must be exactly "ID" and ticked.
@@ -589,7 +589,7 @@ Public Class SharepointSourceForm : Inherits BaseForm
                 End If
             End If
         Catch ex As Exception
-            Dim result As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information",
+            MessageHandler.ShowMessage(ex.Message, "Information",
                                                                     MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         End Try
     End Sub
@@ -685,7 +685,7 @@ Public Class SharepointSourceForm : Inherits BaseForm
                 Exit Sub
             End If
         Catch ex As Exception
-            Dim result As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information",
+            MessageHandler.ShowMessage(ex.Message, "Information",
                                                                     MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             Exit Sub
         End Try
@@ -1101,7 +1101,7 @@ Public Class SharepointSourceForm : Inherits BaseForm
                 Dim previewer As New SharepointPreviewRows(ds.Tables(1))
                 Dim result As DialogResult = previewer.ShowDialog()
             Else
-                Dim result As DialogResult = MessageHandler.ShowMessage("No results returned", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                MessageHandler.ShowMessage("No results returned", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             End If
         Catch ex As Exception
             MessageHandler.ShowErrorMessageSimple(ex.Message, False, "Error", Nothing)
@@ -1220,7 +1220,7 @@ Public Class SharepointSourceForm : Inherits BaseForm
             End If
 
         Catch ex As Exception
-            Dim result As DialogResult = MessageHandler.ShowMessage(ex.ToString(), "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            MessageHandler.ShowMessage(ex.ToString(), "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
         End Try
     End Sub
     ''' <summary>

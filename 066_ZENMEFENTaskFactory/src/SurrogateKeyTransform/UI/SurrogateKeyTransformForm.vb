@@ -419,7 +419,7 @@ Public Partial Class SurrogateKeyTransformForm
             Else
                 ' Validate that a variable is selected
                 If SeedVariableComboBox.SelectedItem Is Nothing OrElse SeedVariableComboBox.SelectedItem.ToString = SelectNewVariable Then
-                    Dim retVal As DialogResult = MessageHandler.ShowMessage("Please select the variable to be used for the Seed.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                    MessageHandler.ShowMessage("Please select the variable to be used for the Seed.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                     e.Cancel = True
                 End If
             End If
@@ -573,7 +573,7 @@ Public Partial Class SurrogateKeyTransformForm
             If Not _isCancellingIncrementPopup Then
                 If IncrementRadioGroup.EditValue.ToString = "Text" Then
                     If Me.IncrementTextbox.Text.Trim.Length = 0 Then
-                        Dim retVal As DialogResult = MessageHandler.ShowMessage("Please enter the increment.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                        MessageHandler.ShowMessage("Please enter the increment.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                         e.Cancel = True
                     End If
                 Else

@@ -308,7 +308,7 @@ Public Class TimerTaskForm
 
             ' The dialog stays open and nothing is saved until validation returns no messages.
             If validation.Length > 0 Then
-                Dim dr As DialogResult = ZENMEFEN.TaskFactory.MessageHandler.ShowMessage(validation, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                ZENMEFEN.TaskFactory.MessageHandler.ShowMessage(validation, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             Else
                 SetPropertiesToFormValues()
                 Me.DialogResult = Windows.Forms.DialogResult.OK

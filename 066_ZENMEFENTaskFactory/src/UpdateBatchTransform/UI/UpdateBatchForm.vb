@@ -65,7 +65,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
             Me.componentWrapper = componentMetaData.Instantiate
 
         Catch ex As Exception
-            Dim r As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         Finally
             isLoading = False
         End Try
@@ -173,7 +173,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
                 Me.columnMappings = GetColumnMappingsFromMetaDataTables(Me.componentMetaData, Me.inputSchemaTable, Me.destinationExternalColumns)
             End If
         Catch ex As Exception
-            Dim r As DialogResult = MessageHandler.ShowMessage("Failed to load mappings grid with columns: " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageHandler.ShowMessage("Failed to load mappings grid with columns: " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
 
@@ -223,7 +223,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
             Me.Hide()
 
         Catch ex As Exception
-            Dim r As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         End Try
     End Sub
 
@@ -410,7 +410,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
     Private Function ValidateInput() As Boolean
         ' Throws when nothing is selected. OKButton_Click catches it and shows the message.
         If Me.cboDestinationConnectionManager.SelectedItem.ToString = SelectConnectionManager Then
-            Dim result As DialogResult = MessageHandler.ShowMessage("You must select a connection manager before saving", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageHandler.ShowMessage("You must select a connection manager before saving", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return False
         End If
 
@@ -486,7 +486,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
 
             Me.RefreshMetadataButton.Enabled = True
         Catch ex As Exception
-            Dim r As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         End Try
     End Sub
 
@@ -549,7 +549,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
                 MappingsGroup.Enabled = True
             End If
         Catch ex As Exception
-            Dim r As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Me)
         End Try
     End Sub
 
@@ -655,7 +655,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
         Catch ex As Exception
             'This will never be called as no exception should be thrown. Even if no connectionmanager exists. The MessageHandler picks up the exception before it gets here. It comes from the UI. Not from Code.
             'However I left it in just as a failsafe.
-            Dim result As DialogResult = MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
 
@@ -706,7 +706,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
 
             End If
         Catch ex As Exception
-            Dim result As DialogResult = MessageHandler.ShowMessage(String.Format("Could not refresh metadata. Error was: {0}", ex.Message), "Information", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageHandler.ShowMessage(String.Format("Could not refresh metadata. Error was: {0}", ex.Message), "Information", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Finally
             BaseForm.HideLoading()
         End Try

@@ -599,7 +599,7 @@ Public Class XmlDestinationForm
                 End If
             Else
                 If Me.OutputFileConnectionCombobox.SelectedItem.ToString = SelectConnectionManager Then
-                    Dim dgr As DialogResult = MessageHandler.ShowMessage("You must select a connection manager for the output file", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                    MessageHandler.ShowMessage("You must select a connection manager for the output file", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                     Exit Sub
                 End If
             End If
@@ -805,7 +805,7 @@ Public Class XmlDestinationForm
             ' closes with Cancel before the grid is bound.
             If _MetaData.InputCollection.Count = 0 Then
 
-                Dim dgr As DialogResult = MessageHandler.ShowMessage("You must attach an input to this component", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                MessageHandler.ShowMessage("You must attach an input to this component", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 Me.DialogResult = Windows.Forms.DialogResult.Cancel
                 Me.Close()
                 Return
