@@ -401,7 +401,7 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
 
                 Dim columns As List(Of AdvancedLookupCacheConnectionManager.AdvancedLookupColumn) = ConvertBindingListToList(Of AdvancedLookupCacheConnectionManager.AdvancedLookupColumn)(CType(GridControl1.DataSource, BindingList(Of AdvancedLookupCacheConnectionManager.AdvancedLookupColumn)))
 
-                Dim deleted As Boolean = columns.Remove(columnToDelete)
+                columns.Remove(columnToDelete)
 
                 ' A new binding list is bound, so the grid shows the list without the removed
                 ' column.
@@ -427,7 +427,7 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
 
                 Dim parameters As List(Of AdvancedLookupCacheConnectionManager.InputParameter) = ConvertBindingListToList(Of AdvancedLookupCacheConnectionManager.InputParameter)(CType(InputParametersGridControl.DataSource, BindingList(Of AdvancedLookupCacheConnectionManager.InputParameter)))
 
-                Dim deleted As Boolean = parameters.Remove(parameterToDelete)
+                parameters.Remove(parameterToDelete)
 
                 InputParametersGridControl.DataSource = ConvertColumnsToBindingList(Of AdvancedLookupCacheConnectionManager.InputParameter)(parameters)
             End If

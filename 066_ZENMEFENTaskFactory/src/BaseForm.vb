@@ -527,7 +527,7 @@ Public Class BaseForm
 
         inputColumns.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("ColumnName"))
         inputColumns.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("DisplayText"))
-        Dim lineageIdCol As Integer = inputColumns.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("LineageID"))
+        inputColumns.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("LineageID"))
 
         'hide the columnName column to only show the DisplayText column
         inputColumns.Columns(0).Visible = False
@@ -535,15 +535,15 @@ Public Class BaseForm
         inputColumns.Columns(1).Caption = "Select Column"
 
         Dim lookupTb As DataTable = New DataTable()
-        Dim ColumnNameCol As DataColumn = lookupTb.Columns.Add("ColumnName", GetType(String))
+        lookupTb.Columns.Add("ColumnName", GetType(String))
 
-        Dim DisplayTextCol As DataColumn = lookupTb.Columns.Add("DisplayText", GetType(String))
+        lookupTb.Columns.Add("DisplayText", GetType(String))
 
-        Dim lineageCol As DataColumn = lookupTb.Columns.Add("LineageID", GetType(Integer))
+        lookupTb.Columns.Add("LineageID", GetType(Integer))
 
         ' The two fixed rows carry LineageID -1 and -2 to set them apart from real input columns.
         Dim row As DataRow = lookupTb.Rows.Add("Add New Output", "Add New Output", -1)
-        Dim ignoreRow As DataRow = lookupTb.Rows.Add("Ignore Output", "Ignore Output", -2)
+        lookupTb.Rows.Add("Ignore Output", "Ignore Output", -2)
 
         For Each inputColumn As IDTSVirtualInputColumn100 In input.VirtualInputColumnCollection
             Dim dataRows = lookupTb.Rows.Add(inputColumn.Name, "Replace '" + inputColumn.Name + "'", inputColumn.LineageID)
@@ -759,10 +759,10 @@ Public Class BaseForm
     Protected Sub LoadDBConnectionManagersIntoCombobox(ByVal comboBox As ComboBoxEdit, ByVal connections As Connections, Optional ByVal selectedConnectionManagerId As String = "")
         Dim selectedIndex As Integer = 0
         comboBox.Properties.Items.Clear()
-        Dim selectIndex As Integer = comboBox.Properties.Items.Add(SelectConnectionManager)
+        comboBox.Properties.Items.Add(SelectConnectionManager)
 
-        Dim createIndex As Integer = comboBox.Properties.Items.Add("<Create New ADO.net Connection>")
-        Dim createOleDBIndex As Integer = comboBox.Properties.Items.Add("<Create New OLEDB Connection>")
+        comboBox.Properties.Items.Add("<Create New ADO.net Connection>")
+        comboBox.Properties.Items.Add("<Create New OLEDB Connection>")
 
         If connections IsNot Nothing Then
             Dim connEnum = connections.GetEnumerator()

@@ -188,7 +188,7 @@ Public Class MSDBFolderList
 
                 For Each p As Microsoft.SqlServer.Management.IntegrationServices.ProjectInfo In f.Projects
                     Dim nProj As TreeNode = New TreeNode("Project: " & p.Name)
-                    Dim nProjertyNode As Integer = nf.Nodes.Add(nProj)
+                    nf.Nodes.Add(nProj)
 
                     For Each pkg As Microsoft.SqlServer.Management.IntegrationServices.PackageInfo In p.Packages
                         Dim nPkg As TreeNode = New TreeNode("Package: " & pkg.Name)
@@ -197,7 +197,7 @@ Public Class MSDBFolderList
                         nPkg.Tag = String.Format("\SSISDB\{0}\{1}\{2}", f.Name, p.Name, pkg.Name)
                         nPkg.ImageKey = "ssis"
                         nPkg.SelectedImageKey = "ssis"
-                        Dim nPackageNode As Integer = nProj.Nodes.Add(nPkg)
+                        nProj.Nodes.Add(nPkg)
 
                     Next
                 Next
@@ -337,7 +337,7 @@ Public Class MSDBFolderList
                         tn = New TreeNode(t.Name)
                         tn.ImageKey = "ssis"
                         tn.SelectedImageKey = "ssis"
-                        Dim nRootNode As Integer = tvNodes.Add(tn)
+                        tvNodes.Add(tn)
                         'set the tag property of the tree view with the selected path
                         If tn.Parent Is Nothing Then
                             tn.Tag = "\" & t.Name
@@ -397,7 +397,7 @@ Public Class MSDBFolderList
         Dim node As New TreeNode(text)
         node.ImageKey = imageKey
         node.SelectedImageKey = selectedImageKey
-        Dim node2Position As Integer = nodes.Add(node)
+        nodes.Add(node)
         ' For example "<ROOT>" is tagged "\<ROOT>" until a caller overwrites the Tag.
         node.Tag = "\" & text
         If expandNode Then

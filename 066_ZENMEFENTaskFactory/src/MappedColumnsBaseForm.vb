@@ -26,8 +26,8 @@ Public Class MappedColumnsBaseForm
     Protected Sub LoadADOConnectionsList(ByVal comboBox As System.Windows.Forms.ComboBox, ByVal connections As Microsoft.SqlServer.Dts.Runtime.Connections, Optional ByVal selectedConnectionManagerId As String = "")
         Dim selectedIndex As Integer = 0
         comboBox.Items.Clear()
-        Dim selectItemIndex As Integer = comboBox.Items.Add(SelectConnectionManager)
-        Dim addItemIndex As Integer = comboBox.Items.Add("<Create New ADO.net Connection>")
+        comboBox.Items.Add(SelectConnectionManager)
+        comboBox.Items.Add("<Create New ADO.net Connection>")
         
         If (Not connections Is Nothing) Then
             Dim e As Microsoft.SqlServer.Dts.Runtime.ConnectionEnumerator = connections.GetEnumerator
@@ -251,7 +251,7 @@ Public Class MappedColumnsBaseForm
                         Dim row As DataRow = tables(tableIndex)
                         ' Items are bracketed, e.g. schema dbo and table Orders give
                         ' "[dbo].[Orders]".
-                        Dim itemNumber As Integer = comboBox.Items.Add(String.Format(CultureInfo.InvariantCulture, "[{0}].[{1}]", row.Item("table_schema"), row.Item("table_name")))
+                        comboBox.Items.Add(String.Format(CultureInfo.InvariantCulture, "[{0}].[{1}]", row.Item("table_schema"), row.Item("table_name")))
                     Next
                 End If
 
@@ -551,7 +551,7 @@ Public Class MappedColumnsBaseForm
             Next
 
             For Each mapping As ColumnMapping In itemsToRemove
-                Dim success As Boolean = columnMappings.Remove(mapping)
+                columnMappings.Remove(mapping)
             Next
 
         End If
@@ -612,7 +612,7 @@ Public Class MappedColumnsBaseForm
                 'If it's readonly, only add it if it is an auto-increment/identity
                 If Convert.ToBoolean(row.Item("IsReadOnly")) And Not Convert.ToBoolean(row.Item(identityField)) Then Continue For
             End If
-            Dim item As Integer = comboBox.Items.Add(row.Item("ColumnName").ToString)
+            comboBox.Items.Add(row.Item("ColumnName").ToString)
         Next
     End Sub
 
@@ -629,7 +629,7 @@ Public Class MappedColumnsBaseForm
                 'If it's readonly, only add it if it is an auto-increment/identity
                 If column.IsReadOnly And Not column.IsIdentity Then Continue For
             End If
-            Dim item As Integer = comboBox.Items.Add(column.Name)
+            comboBox.Items.Add(column.Name)
         Next
     End Sub
 
@@ -671,7 +671,7 @@ Public Class MappedColumnsBaseForm
                     Dim item As Integer = comboBox.Items.Add(column.Name)
                 End If
             Else
-                Dim item As Integer = comboBox.Items.Add(column.Name)
+                comboBox.Items.Add(column.Name)
             End If
 
         Next
@@ -708,7 +708,7 @@ Public Class MappedColumnsBaseForm
                     Dim item As Integer = comboBox.Items.Add(row.Item("ColumnName").ToString)
                 End If
             Else
-                Dim item As Integer = comboBox.Items.Add(row.Item("ColumnName").ToString)
+                comboBox.Items.Add(row.Item("ColumnName").ToString)
             End If
         Next
 

@@ -100,7 +100,7 @@ Public Class AdvancedExecutePackageForm
                         If Not String.IsNullOrEmpty(environmentName) Then
                             ' Only the saved name is added, without contacting the server. The
                             ' full list is fetched on the first click of the combobox.
-                            Dim index As Integer = CatalogEnvironmentCombobox.Properties.Items.Add(environmentName)
+                            CatalogEnvironmentCombobox.Properties.Items.Add(environmentName)
                             CatalogEnvironmentCombobox.SelectedIndex = 0
                         End If
                     End If
@@ -839,7 +839,7 @@ Public Class AdvancedExecutePackageForm
             If GridView1.GetSelectedRows.Length > 0 Then
                 If MessageBox.Show("Are you sure you want to delete this mapping?", "Delete Mapping?", MessageBoxButtons.YesNo) = DialogResult.Yes Then
                     Dim mapping As MappingCollection.mappingRecord = DirectCast(GridView1.GetRow(GridView1.GetSelectedRows(0)), MappingCollection.mappingRecord)
-                    Dim removed As Boolean = Mappings.Remove(mapping)
+                    Mappings.Remove(mapping)
 
                     GridControl1.DataSource = GetMappingType(Mappings, "Variable")
 
@@ -922,7 +922,7 @@ Public Class AdvancedExecutePackageForm
                 If MessageBox.Show("Are you sure you want to delete this mapping?", "Delete Mapping?", MessageBoxButtons.YesNo) = DialogResult.Yes Then
 
                     Dim mapping As MappingCollection.mappingRecord = DirectCast(GridView2.GetRow(GridView2.GetSelectedRows(0)), MappingCollection.mappingRecord)
-                    Dim removed As Boolean = Mappings.Remove(mapping)
+                    Mappings.Remove(mapping)
 
                     BindGrids()
                     GridView2.RefreshData()

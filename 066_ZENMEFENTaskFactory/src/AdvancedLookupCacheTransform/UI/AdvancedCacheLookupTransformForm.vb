@@ -142,7 +142,7 @@ Public Class AdvancedCacheLookupTransformForm
     Private Sub s_LoadAvailableCacheColumns(ByVal cacheColumns As List(Of AdvancedLookupCacheConnectionManager.AdvancedLookupColumn))
         CacheColumnsCombobox.Items.Clear()
         'First Add A Ignore Item
-        Dim i As Integer = CacheColumnsCombobox.Items.Add("<ignore>")
+        CacheColumnsCombobox.Items.Add("<ignore>")
 
         Dim comparer As New AdvancedLookupCacheConnectionManager.AdvancedLookupColumnNameComparer
         ' List.Sort works in place, so this reorders the connection manager's own column list, not
@@ -150,7 +150,7 @@ Public Class AdvancedCacheLookupTransformForm
         cacheColumns.Sort(comparer)
 
         For Each col As AdvancedLookupCacheConnectionManager.AdvancedLookupColumn In cacheColumns
-            Dim i1 As Integer = CacheColumnsCombobox.Items.Add(col.Name)
+            CacheColumnsCombobox.Items.Add(col.Name)
         Next
     End Sub
 

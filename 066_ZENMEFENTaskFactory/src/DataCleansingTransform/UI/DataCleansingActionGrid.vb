@@ -89,9 +89,9 @@ Public Class DataCleansingActionGrid
 
             ' The order of these three Adds fixes the indexes used below and in EditValueChanged:
             ' 0 = ColumnName, 1 = DisplayText, 2 = LineageID.
-            Dim intIndexColumnName As Integer = .Columns.Add(New LookUpColumnInfo("ColumnName"))
+            .Columns.Add(New LookUpColumnInfo("ColumnName"))
             .Columns.Add(New LookUpColumnInfo("DisplayText"))
-            Dim intIndexLineageID As Integer = .Columns.Add(New LookUpColumnInfo("LineageID"))
+            .Columns.Add(New LookUpColumnInfo("LineageID"))
 
             .Columns(0).Visible = False
             .Columns(2).Visible = False
@@ -100,8 +100,8 @@ Public Class DataCleansingActionGrid
             Me.CacheColumns = New DataTable()
 
             Me.CacheColumns.Columns.Add("ColumnName", GetType(String))
-            Dim colDisplayText As DataColumn = Me.CacheColumns.Columns.Add("DisplayText", GetType(String))
-            Dim colLineageID As DataColumn = Me.CacheColumns.Columns.Add("LineageID", GetType(Integer))
+            Me.CacheColumns.Columns.Add("DisplayText", GetType(String))
+            Me.CacheColumns.Columns.Add("LineageID", GetType(Integer))
 
             For Each column As IDTSInputColumn100 In Me.cacheInput.InputColumnCollection
                 Dim row As DataRow = Me.CacheColumns.Rows.Add(column.Name, "Replace '" & column.Name & "'", column.LineageID)

@@ -93,7 +93,7 @@ Public Class RegExEditor
         For Each exp As RegularExpressionDefinition In _customExpressions
             Dim customExp As RegularExpressionDefinition = expressions.FirstOrDefault(Function(x) x.ID = exp.ID)
             If customExp IsNot Nothing Then
-                Dim success As Boolean = expressions.Remove(customExp)
+                expressions.Remove(customExp)
             End If
 
             exp.IsCustom = True
@@ -342,8 +342,8 @@ Public Class RegExEditor
                     Dim customExpression As RegularExpressionDefinition = _customExpressions.FirstOrDefault(Function(y) y.ID = x.ID)
 
                     If customExpression IsNot Nothing Then
-                        Dim success As Boolean = _customExpressions.Remove(customExpression)
-                        Dim success1 As Boolean = _regExDefinitions.Remove(x)
+                        _customExpressions.Remove(customExpression)
+                        _regExDefinitions.Remove(x)
                     End If
 
                     ExpressionsListBox.Refresh()

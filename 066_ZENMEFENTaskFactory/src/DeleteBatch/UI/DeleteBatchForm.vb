@@ -273,7 +273,7 @@ Public Class DeleteBatchForm
                             AddOrUpdateMappingProperty(mapping.DestinationColumn, input_column)
                             AddOrUpdateColumnProperty(mapping.IsKey, input_column, "IsKeyColumn", "Is Column A Key Column")
                             AddOrUpdateColumnProperty(mapping.IsDestinationIdentity, input_column, "IsIdentityColumn", "Is Column An Identity Column")
-                            Dim index As Integer = mappedInputIDs.Add(mapping.InputColumnID)
+                            mappedInputIDs.Add(mapping.InputColumnID)
 
                             If mapping.IsKey Then
                                 keySeleted = True
@@ -701,11 +701,11 @@ Public Class DeleteBatchForm
         newList.Insert(0, New ListItem() With {.Value = "", .Text = "<ignore>"})
 
         With currentEditor.Properties
-            Dim value_column_index As Integer = .Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Value"))
+            .Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Value"))
             ' The index positions hold only because Columns was cleared above: index 0 is the
             ' hidden Value column and index 1 is the visible Text column.
             .Columns(0).Visible = False
-            Dim key_column_index As Integer = .Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
+            .Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
             .Columns(1).Caption = "Input Columns"
             .DisplayMember = "Text"
             .ValueMember = "Value"

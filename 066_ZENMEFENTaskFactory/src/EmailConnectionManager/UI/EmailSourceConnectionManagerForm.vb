@@ -46,12 +46,12 @@ Public Class EmailSourceConnectionManagerForm
             Next
 
             'Set up columns and display values
-            Dim v As Integer = AccountTypeComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Value"))
+            AccountTypeComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Value"))
             ' Column 0 must stay the hidden Value column. Every GetColumnValue call in this form
             ' reads the enum value through Columns.Item(0).
             AccountTypeComboBox.Properties.Columns.Item(0).Visible = False
 
-            Dim t As Integer = AccountTypeComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
+            AccountTypeComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
             AccountTypeComboBox.Properties.Columns.Item(1).Caption = "Connection Type"
             AccountTypeComboBox.Properties.DisplayMember = "Text"
             AccountTypeComboBox.Properties.ValueMember = "Value"
@@ -75,7 +75,7 @@ Public Class EmailSourceConnectionManagerForm
             ' Columns.Item(0), so it must be added first.
             combo.Properties.Columns.Item(0).Visible = False
 
-            Dim t As Integer = combo.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
+            combo.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
             combo.Properties.Columns.Item(1).Caption = "Connection Type"
             combo.Properties.DisplayMember = "Text"
             combo.Properties.ValueMember = "Value"

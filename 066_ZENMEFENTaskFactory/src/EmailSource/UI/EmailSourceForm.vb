@@ -319,8 +319,8 @@ Public Class EmailSourceForm
   Protected Sub LoadEmailConnectionManagers(ByVal selectedConnectionManager As String)
     EmailConnectionManagerComboBox.Properties.Items.Clear()
     ' The two placeholders always occupy indices 0 and 1 ahead of the real connections.
-    Dim indexOne As Integer = EmailConnectionManagerComboBox.Properties.Items.Add(SelectConnectionManager)
-    Dim indexTwo As Integer = EmailConnectionManagerComboBox.Properties.Items.Add(CreateNewConnectionManager)
+    EmailConnectionManagerComboBox.Properties.Items.Add(SelectConnectionManager)
+    EmailConnectionManagerComboBox.Properties.Items.Add(CreateNewConnectionManager)
 
     Dim connectionService As IDtsConnectionService = TryCast(mServiceProvider.GetService(GetType(IDtsConnectionService)), IDtsConnectionService)
     For Each connection As ConnectionManager In mConnections

@@ -127,8 +127,8 @@ Public Class EmailSourceDeleteMessageForm
         EmailConnectionManagerComboBox.Properties.Items.Clear()
         ' Index 0 is the placeholder and index 1 is the create item. SelectedIndex = 0 below and
         ' the placeholder check in ValidateTask both rely on this order.
-        Dim index As Integer = EmailConnectionManagerComboBox.Properties.Items.Add(SelectConnectionManager)
-        Dim buttonIndex As Integer = EmailConnectionManagerComboBox.Properties.Items.Add("<Create New Email Connection>")
+        EmailConnectionManagerComboBox.Properties.Items.Add(SelectConnectionManager)
+        EmailConnectionManagerComboBox.Properties.Items.Add("<Create New Email Connection>")
         Dim cService As IDtsConnectionService = TryCast(_serviceProvider.GetService(GetType(IDtsConnectionService)), IDtsConnectionService)
         For Each item As ConnectionManager In _connections
             If item.CreationName IsNot Nothing Then

@@ -51,7 +51,7 @@ Public Class ErrorOutputDescriptionForm
             ' The item text must equal the constants, because PageListBox_SelectedIndexChanged
             ' picks the visible page by comparing that text.
             PageListBox.Items.Add(InputColumns)
-            Dim index As Integer = PageListBox.Items.Add(OutputColumns)
+            PageListBox.Items.Add(OutputColumns)
             PageListBox.SelectedIndex = 0
 
             ' The seven "Add ..." properties must exist on the component. If one is missing, Item

@@ -53,7 +53,7 @@ Partial Public Class SFTPConnectionManagerForm
             Next
             ConnectionTypeComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Value"))
             ConnectionTypeComboBox.Properties.Columns(0).Visible = False
-            Dim inte As Integer = ConnectionTypeComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
+            ConnectionTypeComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
             ConnectionTypeComboBox.Properties.Columns(1).Caption = "Connection Type"
             ConnectionTypeComboBox.Properties.DisplayMember = "Text"
             ConnectionTypeComboBox.Properties.ValueMember = "Value"
@@ -71,7 +71,7 @@ Partial Public Class SFTPConnectionManagerForm
                 proxyTypes.Add(New ListItem With {.Value = vType, .Text = System.Enum.GetName(GetType(Enums.SFTPSSLVersion), vType).Replace("__", " - ").Replace("_", " ")})
             Next
 
-            Dim inte As Integer = cbo.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Value"))
+            cbo.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Value"))
             cbo.Properties.Columns(0).Visible = False
             cbo.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
             cbo.Properties.Columns(1).Caption = "SSL Version"
@@ -92,9 +92,9 @@ Partial Public Class SFTPConnectionManagerForm
                 proxyTypes.Add(New ListItem With {.Value = pType, .Text = System.Enum.GetName(GetType(Enums.ProxyTypeEnum), pType)})
             Next
 
-            Dim inte As Integer = ProxyTypeComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Value"))
+            ProxyTypeComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Value"))
             ProxyTypeComboBox.Properties.Columns(0).Visible = False
-            Dim inte2 As Integer = ProxyTypeComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
+            ProxyTypeComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
             ProxyTypeComboBox.Properties.Columns(1).Caption = "Proxy Type"
             ProxyTypeComboBox.Properties.DisplayMember = "Text"
             ProxyTypeComboBox.Properties.ValueMember = "Value"

@@ -209,11 +209,11 @@ Public Class SalesForceConnectionForm
             New ListItem("Proprietary", GarbeNix.Common.Wrappers.AuthorizationScheme.Proprietary)
         }
 
-        Dim col As Integer = ProxyAuthorizationSchemeLookupEdit.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Value"))
+        ProxyAuthorizationSchemeLookupEdit.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Value"))
         ' Columns(0) is the Value column because it is added first; it stays hidden so only the
         ' scheme names show.
         ProxyAuthorizationSchemeLookupEdit.Properties.Columns(0).Visible = False
-        Dim col2 As Integer = ProxyAuthorizationSchemeLookupEdit.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
+        ProxyAuthorizationSchemeLookupEdit.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
         ProxyAuthorizationSchemeLookupEdit.Properties.Columns(1).Caption = "Select Authorization Scheme"
         ProxyAuthorizationSchemeLookupEdit.Properties.DisplayMember = "Text"
         ProxyAuthorizationSchemeLookupEdit.Properties.ValueMember = "Value"

@@ -154,10 +154,10 @@ Public Class SharepointDestinationForm
                 items.Add(New ListItem() With {.Value = action, .Text = [Enum].GetName(GetType(Enums.SharepointActionTypesEnum), action).Replace("_", " ")})
             Next
 
-            Dim ix As Integer = Me.ActionLookupEdit.Properties.Columns.Add(New LookUpColumnInfo("Value"))
+            Me.ActionLookupEdit.Properties.Columns.Add(New LookUpColumnInfo("Value"))
             ' Value must stay at index 0. The action is read back through Columns(0).
             Me.ActionLookupEdit.Properties.Columns(0).Visible = False
-            Dim ix2 As Integer = Me.ActionLookupEdit.Properties.Columns.Add(New LookUpColumnInfo("Text"))
+            Me.ActionLookupEdit.Properties.Columns.Add(New LookUpColumnInfo("Text"))
             Me.ActionLookupEdit.Properties.Columns(1).Caption = "Select Action"
 
             Me.ActionLookupEdit.Properties.DisplayMember = "Text"
@@ -238,9 +238,9 @@ Public Class SharepointDestinationForm
             items.Insert(0, New ListItem() With {.Value = 0, .Text = "<ignore>"})
 
             With Me.InputColumnsLookupEdit
-                Dim ix As Integer = .Columns.Add(New LookUpColumnInfo("Value"))
+                .Columns.Add(New LookUpColumnInfo("Value"))
                 .Columns(0).Visible = False
-                Dim ix2 As Integer = .Columns.Add(New LookUpColumnInfo("Text"))
+                .Columns.Add(New LookUpColumnInfo("Text"))
                 .Columns(1).Caption = "Input Columns"
 
                 .DisplayMember = "Text"
@@ -287,7 +287,7 @@ Public Class SharepointDestinationForm
 
             Dim lists As List(Of String) = _sharepointConnection.GetLists()
             For Each List As String In lists
-                Dim ix As Integer = ObjectComboBox.Properties.Items.Add(List)
+                ObjectComboBox.Properties.Items.Add(List)
             Next
 
         Catch ex As System.Exception
@@ -342,7 +342,7 @@ Public Class SharepointDestinationForm
 
             ' The saved list is added as the only item so it shows without a server call.
             ' ObjectComboBox_Click treats a single item as not yet loaded.
-            Dim lstIx As Integer = ObjectComboBox.Properties.Items.Add(_dataFlowComponent.CustomPropertyCollection("DestinationList").Value)
+            ObjectComboBox.Properties.Items.Add(_dataFlowComponent.CustomPropertyCollection("DestinationList").Value)
 
             ObjectComboBox.SelectedIndex = 0
 

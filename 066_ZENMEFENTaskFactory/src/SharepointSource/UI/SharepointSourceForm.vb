@@ -652,7 +652,7 @@ Public Class SharepointSourceForm : Inherits BaseForm
             getViewsDictionary = GetsharepointconnectionCreated.GetListViews(ListsComboBox.SelectedItem.ToString)
             For Each view As KeyValuePair(Of String, String) In getViewsDictionary
                 If Not view.Value.Trim() = String.Empty Then ' if the view is not the default
-                    Dim i As Integer = ViewsComboBox.Properties.Items.Add(view.Value)
+                    ViewsComboBox.Properties.Items.Add(view.Value)
                 End If
             Next
 
@@ -824,7 +824,7 @@ Public Class SharepointSourceForm : Inherits BaseForm
         nsMgr.AddNamespace("ls", "http://schemas.microsoft.com/sharepoint/soap/")
         Dim nodes As XmlNodeList = doc.SelectNodes("//ls:CHOICES/ls:CHOICE", nsMgr)
         For Each node As XmlNode In nodes
-            Dim _ix As Integer = _ri.Items.Add(node.InnerText)
+            _ri.Items.Add(node.InnerText)
         Next
     End Sub
 

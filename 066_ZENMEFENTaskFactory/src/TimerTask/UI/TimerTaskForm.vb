@@ -66,8 +66,8 @@ Public Class TimerTaskForm
 
     Private Sub PopulateForm()
         CreateDateTimeComboBox()
-        Dim selectNewVariableIndex As Integer = DateTimeVariableComboBox.Properties.Items.Add(SelectNewVariable)
-        Dim createNewVariableIndex As Integer = DateTimeVariableComboBox.Properties.Items.Add(CreateNewVariable)
+        DateTimeVariableComboBox.Properties.Items.Add(SelectNewVariable)
+        DateTimeVariableComboBox.Properties.Items.Add(CreateNewVariable)
         LoadVariablesIntoComboBox(DateTimeVariableComboBox, String.Empty, _taskHost.Variables, TypeCode.DateTime, True)
         DateTimeVariableComboBox.SelectedIndex = 0
     End Sub
@@ -87,7 +87,7 @@ Public Class TimerTaskForm
 
             TimerFromComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Value"))
             TimerFromComboBox.Properties.Columns(0).Visible = False
-            Dim index As Integer = TimerFromComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
+            TimerFromComboBox.Properties.Columns.Add(New DevExpress.XtraEditors.Controls.LookUpColumnInfo("Text"))
             TimerFromComboBox.Properties.Columns(1).Caption = "Select Object"
 
             TimerFromComboBox.Properties.DisplayMember = "Text"

@@ -90,7 +90,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
             If Not customProp.Value Is Nothing Then
                 selectedTableSchema = (customProp.Value).ToString
                 'Set it to the current value from the pkg
-                Dim i As Integer = Me.cboDestinationTableName.Items.Add(selectedTableSchema)
+                Me.cboDestinationTableName.Items.Add(selectedTableSchema)
                 Me.cboDestinationTableName.SelectedIndex = 0
                 ' While True, the next click on the table combo replaces this single entry with
                 ' the full table list from the server.
@@ -293,7 +293,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
                             AddOrUpdateMappingProperty(mapping.DestinationColumn, mappedInputColumn)
                             AddOrUpdateColumnProperty(mapping.IsKey, mappedInputColumn, "IsKeyColumn", "Is Column A Key Column")
                             AddOrUpdateColumnProperty(mapping.IsDestinationIdentity, mappedInputColumn, "IsIdentityColumn", "Is Column An Identity Column")
-                            Dim i As Integer = processedMappedIDsList.Add(mapping.InputColumnID)
+                            processedMappedIDsList.Add(mapping.InputColumnID)
                             If mapping.IsKey = True Then
                                 hasKey = True
                             End If
@@ -597,7 +597,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
                 If Not String.IsNullOrEmpty(projection.InputColumnID) Then
                     Dim mappedProjection As ListItem = filteredMyInputColumns.FirstOrDefault(Function(x) x.Value.ToString = projection.InputColumnID)
                     If Not mappedProjection Is Nothing Then
-                        Dim result As Boolean = filteredMyInputColumns.Remove(mappedProjection)
+                        filteredMyInputColumns.Remove(mappedProjection)
                     End If
                 End If
             Next

@@ -90,7 +90,7 @@ Public Class XmlDestinationForm
             ' Index 0 is the placeholder that btnSave_Click rejects and that the selection
             ' handlers fall back to. Index 1 triggers variable creation.
             Me.OutputFileConnectionVariablesComboBox.Properties.Items.Add(SelectNewVariable)
-            Dim newIndex As Integer = Me.OutputFileConnectionVariablesComboBox.Properties.Items.Add(CreateNewVariable)
+            Me.OutputFileConnectionVariablesComboBox.Properties.Items.Add(CreateNewVariable)
             LoadStringVariablesIntoComboBox(Me.OutputFileConnectionVariablesComboBox, String.Empty, _SelectedVariables)
 
             ' Selecting the placeholder raises SelectedIndexChanged but does not prompt, since
