@@ -82,7 +82,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge {
                         }
                     } catch (Exception ex) {
                         if (Debugger.IsAttached) Debugger.Break();
-                        SSISUtility.Messaging.PostError((IDTSComponentMetaData100)base.ComponentMetaData,
+                        SSISUtility.Messaging.PostError(base.ComponentMetaData,
                             "Internal error (" + ex.Message + ") in MatchKeys thread getting next workunit.");
                         // Each failure is added to _threadExceptions before it is rethrown, so the
                         // failure is still recorded after this thread ends.
@@ -119,7 +119,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge {
                             } catch (Exception ex) {
                                 if (Debugger.IsAttached) Debugger.Break();
                                 string msg = "Internal error (" + ex.Message + ") in MatchKeys thread checking already queued status of key " + krd + ".";
-                                SSISUtility.Messaging.PostError((IDTSComponentMetaData100)base.ComponentMetaData, msg);
+                                SSISUtility.Messaging.PostError(base.ComponentMetaData, msg);
                                 _threadExceptions.Add(ex);
                                 throw new Exception(msg, ex);
                             }
@@ -149,7 +149,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge {
                                 if (Debugger.IsAttached)
                                     Debugger.Break();
                                 string msg = "Internal error (" + ex.Message + ") in MatchKeys thread searching in other cache (" + wu.OtherCache.InputType + ") for key " + krd + ".";
-                                SSISUtility.Messaging.PostError((IDTSComponentMetaData100)base.ComponentMetaData, msg);
+                                SSISUtility.Messaging.PostError(base.ComponentMetaData, msg);
                                 _threadExceptions.Add(ex);
                                 throw new Exception(msg, ex);
                             }
@@ -196,7 +196,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge {
                                                 if (Debugger.IsAttached)
                                                     Debugger.Break();
                                                 string msg = "Internal error (" + ex.Message + ") in MatchKeys thread recording sort optimization info for key " + krd + ".";
-                                                SSISUtility.Messaging.PostError((IDTSComponentMetaData100)base.ComponentMetaData, msg);
+                                                SSISUtility.Messaging.PostError(base.ComponentMetaData, msg);
                                                 _threadExceptions.Add(ex);
                                                 throw new Exception(msg, ex);
                                             }
@@ -221,7 +221,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge {
                                                 if (Debugger.IsAttached)
                                                     Debugger.Break();
                                                 string msg = "Internal error (" + ex.Message + ") in MatchKeys thread using sort optimization info for key " + krd + ".";
-                                                SSISUtility.Messaging.PostError((IDTSComponentMetaData100)base.ComponentMetaData, msg);
+                                                SSISUtility.Messaging.PostError(base.ComponentMetaData, msg);
                                                 _threadExceptions.Add(ex);
                                                 throw new Exception(msg, ex);
                                             }
@@ -233,7 +233,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge {
                                 if (Debugger.IsAttached)
                                     Debugger.Break();
                                 string msg = "Internal error (" + ex.Message + ") in MatchKeys thread using sort order optimizations with key " + krd + ".";
-                                SSISUtility.Messaging.PostError((IDTSComponentMetaData100)base.ComponentMetaData, msg);
+                                SSISUtility.Messaging.PostError(base.ComponentMetaData, msg);
                                 _threadExceptions.Add(ex);
                                 throw new Exception(msg, ex);
                             }
@@ -279,7 +279,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge {
                             } catch (Exception ex) {
                                 if (Debugger.IsAttached) Debugger.Break();
                                 string msg = "Internal error (" + ex.Message + ") in MatchKeys thread attempting to queue key " + krd + ".";
-                                SSISUtility.Messaging.PostError((IDTSComponentMetaData100)base.ComponentMetaData, msg);
+                                SSISUtility.Messaging.PostError(base.ComponentMetaData, msg);
                                 _threadExceptions.Add(ex);
                                 throw new Exception(msg, ex);
                             }
@@ -291,7 +291,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge {
                     } catch (Exception ex) {
                         if (Debugger.IsAttached)
                             Debugger.Break();
-                        SSISUtility.Messaging.PostError((IDTSComponentMetaData100)base.ComponentMetaData, "Internal error (" + ex.Message + ") in MatchKeys thread.");
+                        SSISUtility.Messaging.PostError(base.ComponentMetaData, "Internal error (" + ex.Message + ") in MatchKeys thread.");
                         _threadExceptions.Add(ex);
                         throw new Exception("Internal error in MatchKeys thread.", ex);
                     }
@@ -306,7 +306,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge {
 
             } catch (Exception ex) {
                 if (Debugger.IsAttached) Debugger.Break();
-                SSISUtility.Messaging.PostError((IDTSComponentMetaData100)base.ComponentMetaData, "Internal error (" + ex.Message + ") in ProcessCache_Thread_MatchKeys.");
+                SSISUtility.Messaging.PostError(base.ComponentMetaData, "Internal error (" + ex.Message + ") in ProcessCache_Thread_MatchKeys.");
                 // A bare throw keeps the original stack trace after the error has been posted.
                 throw;
             }
@@ -391,7 +391,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge {
                     } catch (Exception ex) {
                         if (Debugger.IsAttached) Debugger.Break();
                         string msg = "Internal error (" + ex.Message + ") in ProcessKey determining completion.";
-                        SSISUtility.Messaging.PostError((IDTSComponentMetaData100)base.ComponentMetaData, msg);
+                        SSISUtility.Messaging.PostError(base.ComponentMetaData, msg);
                         _threadExceptions.Add(ex);
                         throw new Exception(msg, ex);
                     }
@@ -404,7 +404,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge {
 
 			} catch (Exception ex) {
 				if (Debugger.IsAttached) Debugger.Break();
-				SSISUtility.Messaging.PostError((IDTSComponentMetaData100)base.ComponentMetaData, "Internal error (" + ex.Message + ") in ProcessCache_Thread_ProcessKey.");
+				SSISUtility.Messaging.PostError(base.ComponentMetaData, "Internal error (" + ex.Message + ") in ProcessCache_Thread_ProcessKey.");
                 throw;
 			}
 		}

@@ -334,7 +334,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
           // The output being saved is whichever one is selected when the tab is left. Switching
           // outputs inside the tab is handled separately, using the output captured when the
           // drop-down opened.
-          SaveTab_OutputColumnSelection((DimensionMergeSCDConfiguration.Output_Type)SSISUtility.EnumEx.Parse(typeof(DimensionMergeSCDConfiguration.Output_Type), (string)((ComboBox)cboOutputName).SelectedItem));
+          SaveTab_OutputColumnSelection((DimensionMergeSCDConfiguration.Output_Type)SSISUtility.EnumEx.Parse(typeof(DimensionMergeSCDConfiguration.Output_Type), (string)cboOutputName.SelectedItem));
           break;
 
         case KSCDTab.Auditing:
