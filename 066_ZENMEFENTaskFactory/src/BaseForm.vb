@@ -691,7 +691,7 @@ Public Class BaseForm
             If Not rows Is Nothing Then
                 If rows.Length > 0 Then
                     For i As Integer = 0 To rows.Length - 1
-                        Dim tRow As DataRow = DirectCast(rows(i), DataRow)
+                        Dim tRow As DataRow = rows(i)
                         combobox.Properties.Items.Add(String.Format("{0}.{1}", tRow("table_schema"), tRow("table_name")))
                     Next
                 End If

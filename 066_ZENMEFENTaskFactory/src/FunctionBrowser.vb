@@ -413,7 +413,7 @@ Public Class FunctionBrowser
             tvFunctions.Nodes.Clear()
             ' The same cached nodes are re-added on every reset. This works only because Clear has
             ' detached them from the tree first.
-            tvFunctions.Nodes.AddRange(CType(iallNodes.ToArray, TreeNode()))
+            tvFunctions.Nodes.AddRange(iallNodes.ToArray)
             tvFunctions.Nodes(0).Expand()
         Catch ex As Exception
 

@@ -244,8 +244,8 @@ Public Class BaseDataCleansingActionPicker
                     ' Same key format as built while loading, e.g. action Trim with parameter
                     ' Length gives "Trim_Length". A DisplayName that is null or empty leaves the
                     ' raw name shown.
-                    If Me.mParameterLookup.ContainsKey(CType(Action.ToString & "_" & e.CellValue.ToString, String)) Then
-                        Dim tmpDisplayName As String = Me.mParameterLookup(CType(Action.ToString & "_" & e.CellValue.ToString, String)).DisplayName
+                    If Me.mParameterLookup.ContainsKey(Action.ToString & "_" & e.CellValue.ToString) Then
+                        Dim tmpDisplayName As String = Me.mParameterLookup(Action.ToString & "_" & e.CellValue.ToString).DisplayName
                         If Not String.IsNullOrEmpty(tmpDisplayName) Then
                             e.DisplayText = tmpDisplayName
                         End If
@@ -272,8 +272,8 @@ Public Class BaseDataCleansingActionPicker
 
         ' The catalogue description for this action and parameter is preferred over the
         ' parameter's own.
-        If Me.mParameterLookup.ContainsKey(CType(Action.ToString & "_" & pParameter.Name, String)) Then
-            Me.lblPropInfo.Text = "<b>" & pParameter.Name & "</b>" & "<br>" & Me.mParameterLookup(CType(Action.ToString & "_" & pParameter.Name, String)).Description
+        If Me.mParameterLookup.ContainsKey(Action.ToString & "_" & pParameter.Name) Then
+            Me.lblPropInfo.Text = "<b>" & pParameter.Name & "</b>" & "<br>" & Me.mParameterLookup(Action.ToString & "_" & pParameter.Name).Description
         ElseIf Not pParameter Is Nothing Then
             Me.lblPropInfo.Text = "<b>" & pParameter.Name & "</b>" & "<br>" & pParameter.Description
         Else

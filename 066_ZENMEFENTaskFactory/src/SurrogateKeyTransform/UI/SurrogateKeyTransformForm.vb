@@ -851,7 +851,7 @@ Public Partial Class SurrogateKeyTransformForm
                     ' The major version is the text before the first dot, so "10.50.1600.1" gives
                     ' 10. A value with no dot makes Substring throw, and a number above 255 makes
                     ' the Byte conversion throw.
-                    Dim localDatabaseVersion As Byte = CByte(Convert.ToByte(objResult.ToString.Substring(0, objResult.ToString.IndexOf("."))))
+                    Dim localDatabaseVersion As Byte = Convert.ToByte(objResult.ToString.Substring(0, objResult.ToString.IndexOf(".")))
                     If localDatabaseVersion < minSqlServerVersion Then
                         Throw New Exception("The minimum version of SQL Server required to run Surrogate Transform is SQL Server 2005.")
                     End If

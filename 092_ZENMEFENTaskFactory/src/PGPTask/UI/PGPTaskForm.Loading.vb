@@ -326,13 +326,13 @@ Namespace PGPTask.UI
             Select Case CType(Me.ActionLookupEdit.GetColumnValue(Me.ActionLookupEdit.Properties.Columns(0)), ZENMEFEN.TaskFactory.Enums.PGPTaskActionEnum)
                 Case Enums.PGPTaskActionEnum.Encrypt_File
                     If EncryptionSourceStoredInVariableCheckbox.Checked Then
-                        LoadStringVariablesIntoComboBox(Me.EncryptionSourceFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
+                        LoadStringVariablesIntoComboBox(Me.EncryptionSourceFileCombobox, String.Empty, mTaskHost.Variables)
                     Else
                         LoadFileConnectionManagers(Me.EncryptionSourceFileCombobox, mConnections, String.Empty, True)
                     End If
 
                     If Me.EncryptionDestinationStoredInVariable.Checked Then
-                        LoadStringVariablesIntoComboBox(Me.EncryptionDestinationFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
+                        LoadStringVariablesIntoComboBox(Me.EncryptionDestinationFileCombobox, String.Empty, mTaskHost.Variables)
                     Else
                         ' Destination pickers pass False as the last argument where source and
                         ' key-ring pickers pass True; keep that split when adding a picker.
@@ -340,7 +340,7 @@ Namespace PGPTask.UI
                     End If
 
                     If Me.EncryptionPublicKeyStoredInVariable.Checked Then
-                        LoadStringVariablesIntoComboBox(Me.EncryptionPublicKeyFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
+                        LoadStringVariablesIntoComboBox(Me.EncryptionPublicKeyFileCombobox, String.Empty, mTaskHost.Variables)
                     Else
                         LoadFileConnectionManagers(Me.EncryptionPublicKeyFileCombobox, mConnections, String.Empty, True)
                     End If
@@ -352,19 +352,19 @@ Namespace PGPTask.UI
 
                 Case Enums.PGPTaskActionEnum.Decrypt_File
                     If DecryptionSourceFileIsVariable.Checked Then
-                        LoadStringVariablesIntoComboBox(Me.DecryptionSourceFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
+                        LoadStringVariablesIntoComboBox(Me.DecryptionSourceFileCombobox, String.Empty, mTaskHost.Variables)
                     Else
                         LoadFileConnectionManagers(Me.DecryptionSourceFileCombobox, mConnections, String.Empty, True)
                     End If
 
                     If DecryptionDestinationIsVariable.Checked Then
-                        LoadStringVariablesIntoComboBox(Me.DecryptionDestinationFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
+                        LoadStringVariablesIntoComboBox(Me.DecryptionDestinationFileCombobox, String.Empty, mTaskHost.Variables)
                     Else
                         LoadFileConnectionManagers(Me.DecryptionDestinationFileCombobox, mConnections, String.Empty, False)
                     End If
 
                     If DecryptionPrivateRingIsVariable.Checked Then
-                        LoadStringVariablesIntoComboBox(Me.DecryptionPrivateKeyFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
+                        LoadStringVariablesIntoComboBox(Me.DecryptionPrivateKeyFileCombobox, String.Empty, mTaskHost.Variables)
                     Else
                         LoadFileConnectionManagers(Me.DecryptionPrivateKeyFileCombobox, mConnections, String.Empty, True)
                     End If
@@ -373,7 +373,7 @@ Namespace PGPTask.UI
                     ' DecryptionVerifySignatureCheckbox, unlike the load above, which reads its
                     ' settings only when that box is checked.
                     If DecryptionVerifySignatureIsVariable.Checked Then
-                        LoadStringVariablesIntoComboBox(Me.DecryptionVerifySignatureCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
+                        LoadStringVariablesIntoComboBox(Me.DecryptionVerifySignatureCombobox, String.Empty, mTaskHost.Variables)
                     Else
                         LoadFileConnectionManagers(Me.DecryptionVerifySignatureCombobox, mConnections, String.Empty, True)
                     End If
@@ -390,19 +390,19 @@ Namespace PGPTask.UI
                     Me.VerifySignaturePanel.Visible = False
 
                     If SignatureSourceFileIsVariable.Checked Then
-                        LoadStringVariablesIntoComboBox(Me.SignatureSourceFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
+                        LoadStringVariablesIntoComboBox(Me.SignatureSourceFileCombobox, String.Empty, mTaskHost.Variables)
                     Else
                         LoadFileConnectionManagers(Me.SignatureSourceFileCombobox, mConnections, String.Empty, True)
                     End If
 
                     If SignatureDestinationFileIsVariable.Checked Then
-                        LoadStringVariablesIntoComboBox(Me.SignatureDestinationFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
+                        LoadStringVariablesIntoComboBox(Me.SignatureDestinationFileCombobox, String.Empty, mTaskHost.Variables)
                     Else
                         LoadFileConnectionManagers(Me.SignatureDestinationFileCombobox, mConnections, String.Empty, False)
                     End If
 
                     If SignaturePrivateKeyRingIsVariable.Checked Then
-                        LoadStringVariablesIntoComboBox(Me.SignaturePrivateKeyFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
+                        LoadStringVariablesIntoComboBox(Me.SignaturePrivateKeyFileCombobox, String.Empty, mTaskHost.Variables)
                     Else
                         LoadFileConnectionManagers(Me.SignaturePrivateKeyFileCombobox, mConnections, String.Empty, True)
                     End If
@@ -414,25 +414,25 @@ Namespace PGPTask.UI
                     Me.VerifySignaturePanel.Visible = True
 
                     If VerifySourceFileIsVariable.Checked Then
-                        LoadStringVariablesIntoComboBox(Me.VerifySourceFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
+                        LoadStringVariablesIntoComboBox(Me.VerifySourceFileCombobox, String.Empty, mTaskHost.Variables)
                     Else
                         LoadFileConnectionManagers(Me.VerifySourceFileCombobox, mConnections, String.Empty, True)
                     End If
 
                     If VerifySignatureFileIsVariable.Checked Then
-                        LoadStringVariablesIntoComboBox(Me.VerifySignatureFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
+                        LoadStringVariablesIntoComboBox(Me.VerifySignatureFileCombobox, String.Empty, mTaskHost.Variables)
                     Else
                         LoadFileConnectionManagers(Me.VerifySignatureFileCombobox, mConnections, String.Empty, True)
                     End If
 
                     If VerifyPublicKeyRingIsVariable.Checked Then
-                        LoadStringVariablesIntoComboBox(Me.VerifyPublicKeyRingFileCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables)
+                        LoadStringVariablesIntoComboBox(Me.VerifyPublicKeyRingFileCombobox, String.Empty, mTaskHost.Variables)
                     Else
                         LoadFileConnectionManagers(Me.VerifyPublicKeyRingFileCombobox, mConnections, String.Empty, True)
                     End If
                     ' The results picker has no file-connection alternative. It is filled with
                     ' TypeCode.Boolean instead of through LoadStringVariablesIntoComboBox.
-                    LoadVariablesIntoComboBox(Me.VerifyResultsVariableCombobox, String.Empty, CType(mTaskHost, DtsContainer).Variables, TypeCode.Boolean)
+                    LoadVariablesIntoComboBox(Me.VerifyResultsVariableCombobox, String.Empty, mTaskHost.Variables, TypeCode.Boolean)
 
             End Select
         End Sub

@@ -496,7 +496,7 @@ Partial Public Class PGPTaskForm
             If Not dtsVariable Is Nothing Then
                 ' The combobox is refilled so the new variable is listed and selected, then its
                 ' name is returned.
-                LoadVariablesIntoComboBox(comboBox, dtsVariable.Name, DirectCast(mTaskHost, DtsContainer).Variables, _
+                LoadVariablesIntoComboBox(comboBox, dtsVariable.Name, mTaskHost.Variables, _
                                           type)
                 Return dtsVariable.Name
 
