@@ -452,7 +452,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
       foreach (Config.Output_Type outputType in Enum.GetValues(typeof(Config.Output_Type)))
         cboOutputName.Items.Add(SSISUtility.EnumEx.GetName(outputType));
       cboOutputName.SelectedIndex = 0;
-      _tpgOutputColumnSelection_PriorOutputType = (Config.Output_Type)0;
+      _tpgOutputColumnSelection_PriorOutputType = Config.Output_Type.Unchanged;
       RefreshTab_OutputColumnSelection();
     }
 

@@ -573,7 +573,7 @@ Public Class SharepointDestinationForm
 
         Dim originalList As String = String.Empty
         'set the action
-        Dim action As Enums.SharepointActionTypesEnum = CType(0, Enums.SharepointActionTypesEnum)
+        Dim action As Enums.SharepointActionTypesEnum = Enums.SharepointActionTypesEnum.Create
 
         Try
 
@@ -641,7 +641,7 @@ Public Class SharepointDestinationForm
 
 
         'set the action
-        Dim action As Enums.SharepointActionTypesEnum = CType(0, Enums.SharepointActionTypesEnum)
+        Dim action As Enums.SharepointActionTypesEnum = Enums.SharepointActionTypesEnum.Create
 
         Try
 
