@@ -136,16 +136,16 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                     // single broken-status error.
                     if (errantColumns.Count > 0)
                     {
-                        string temp = "";
+                        string errantColumnList = "";
                         foreach (string errantColumn in errantColumns)
                         {
-                            if (temp.Length > 0)
+                            if (errantColumnList.Length > 0)
                             {
-                                temp += ", ";
+                                errantColumnList += ", ";
                             }
-                            temp += errantColumn;
+                            errantColumnList += errantColumn;
                         }
-                        _validationWarningsOrErrors.Add(new WarningOrError(true, _input_ExistingDimension.Name + " columns need to be completely mapped to " + _input_SpecialMembers.Name + " columns: " + temp));
+                        _validationWarningsOrErrors.Add(new WarningOrError(true, _input_ExistingDimension.Name + " columns need to be completely mapped to " + _input_SpecialMembers.Name + " columns: " + errantColumnList));
                         ValidationStatusSet(DTSValidationStatus.VS_ISBROKEN);
                     }
 
@@ -228,16 +228,16 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                     }
                     if (errantColumns.Count > 0)
                     {
-                        string temp = "";
+                        string errantColumnList = "";
                         foreach (string errantColumn in errantColumns)
                         {
-                            if (temp.Length > 0)
+                            if (errantColumnList.Length > 0)
                             {
-                                temp += ", ";
+                                errantColumnList += ", ";
                             }
-                            temp += errantColumn;
+                            errantColumnList += errantColumn;
                         }
-                        _validationWarningsOrErrors.Add(new WarningOrError(true, _input_ExistingDimension.Name + " columns need to be completely mapped to " + _input_SourceSystem.Name + " columns: " + temp));
+                        _validationWarningsOrErrors.Add(new WarningOrError(true, _input_ExistingDimension.Name + " columns need to be completely mapped to " + _input_SourceSystem.Name + " columns: " + errantColumnList));
                         ValidationStatusSet(DTSValidationStatus.VS_ISBROKEN);
                     }
 
