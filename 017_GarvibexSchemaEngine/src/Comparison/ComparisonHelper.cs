@@ -489,7 +489,7 @@ namespace Garvibex.SchemaEngine.Comparison
                     {
                         // A user-defined type is judged by its base system type. If that lookup
                         // fails, the user type itself is kept.
-                        so = container.GetClassedObject(DatabaseObjectClass.Type, (int)st.SystemTypeID);
+                        so = container.GetClassedObject(DatabaseObjectClass.Type, st.SystemTypeID);
                         if(so is SysType) { st = so as SysType; }
                     }
                     // any non-native type with full specification requires 2005, unless it's a new type

@@ -242,7 +242,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 
 				if ((options.ReplaceUserDefinedSqlTypesWithBaseTypes) && (type.IsUserDefined))
 				{
-					SysEntry baseType = Container.GetClassedObject(DatabaseObjectClass.Type, (int) type.SystemTypeID);
+					SysEntry baseType = Container.GetClassedObject(DatabaseObjectClass.Type, type.SystemTypeID);
 
 					if (baseType is SysType)
 					{
@@ -598,7 +598,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 						}
 
 						// See if the actual underlying base type is a LOB
-						SysEntry baseType = Container.GetClassedObject(DatabaseObjectClass.Type, (int) type.SystemTypeID);
+						SysEntry baseType = Container.GetClassedObject(DatabaseObjectClass.Type, type.SystemTypeID);
 
 						if (baseType is SysType)
 						{

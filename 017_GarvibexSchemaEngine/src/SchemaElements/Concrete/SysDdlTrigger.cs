@@ -129,15 +129,15 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 		/// <summary>
 		/// The backing storage for the <see cref="Definition"/> property.
 		/// </summary>
-		private GarbeNix.Common.Helper.CompressibleString _definition = (GarbeNix.Common.Helper.CompressibleString)string.Empty;
+		private GarbeNix.Common.Helper.CompressibleString _definition = string.Empty;
 
 		/// <summary>
 		/// Gets or sets the definition for this element.
 		/// </summary>
 		public override string Definition
 		{
-			get { return (string)_definition; }
-			set { _definition = (GarbeNix.Common.Helper.CompressibleString)value; }
+			get { return _definition; }
+			set { _definition = value; }
 		}
 
 		/// <summary>
@@ -264,7 +264,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			_isDisabled = SourceObject.IsDisabled;
 			_isNotForReplication = SourceObject.IsNotForReplication;
 			_isInsteadOfTrigger = SourceObject.IsInsteadOfTrigger;
-			_definition = (GarbeNix.Common.Helper.CompressibleString)SourceObject.Definition;
+			_definition = SourceObject.Definition;
 			_usesAnsiNulls = SourceObject.UsesAnsiNulls;
 			_usesQuotedIdentifier = SourceObject.UsesQuotedIdentifier;
 			_isSchemaBound = SourceObject.IsSchemaBound;
@@ -308,7 +308,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			if (!dataReader.IsDBNull(5))
 				_isInsteadOfTrigger = dataReader.GetBoolean(5);
 			if (!dataReader.IsDBNull(6))
-				_definition = (GarbeNix.Common.Helper.CompressibleString)dataReader.GetString(6);
+				_definition = dataReader.GetString(6);
 			if (!dataReader.IsDBNull(7))
 				_usesAnsiNulls = dataReader.GetBoolean(7);
 			if (!dataReader.IsDBNull(8))
@@ -397,15 +397,15 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 						FieldDifferenceType.MainEntry));
 				isEqual = false;
 			}
-			if (ComparisonHelper.CompareText((string)_definition, (string)upcast._definition, options, false, this, upcast))
+			if (ComparisonHelper.CompareText(_definition, upcast._definition, options, false, this, upcast))
 			{
 				if (diffFields == null)
 					diffFields = new List<SchemaDifferenceField>();
 				diffFields.Add(new SchemaDifferenceField(
 						"Definition",
 						"definition",
-						(string)_definition,
-						(string)upcast._definition,
+						_definition,
+						upcast._definition,
 						FieldDifferenceType.MainEntry));
 				isEqual = false;
 			}

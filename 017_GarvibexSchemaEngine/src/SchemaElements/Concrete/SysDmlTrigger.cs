@@ -32,7 +32,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
         private bool _isDisabled;
         private bool _isNotForReplication;
         private bool _isInsteadOfTrigger;
-        private CompressibleString _definition = (CompressibleString)string.Empty;
+        private CompressibleString _definition = string.Empty;
         private bool _usesAnsiNulls;
         private bool _usesQuotedIdentifier;
         private bool _isSchemaBound;
@@ -59,7 +59,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
             _isDisabled = SourceObject.IsDisabled;
             _isNotForReplication = SourceObject.IsNotForReplication;
             _isInsteadOfTrigger = SourceObject.IsInsteadOfTrigger;
-            _definition = (CompressibleString)SourceObject.Definition;
+            _definition = SourceObject.Definition;
             _usesAnsiNulls = SourceObject.UsesAnsiNulls;
             _usesQuotedIdentifier = SourceObject.UsesQuotedIdentifier;
             _isSchemaBound = SourceObject.IsSchemaBound;
@@ -119,7 +119,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
             }
             if( !dataReader.IsDBNull(8) )
             {
-                _definition = (CompressibleString)dataReader.GetString(8);
+                _definition = dataReader.GetString(8);
             }
             if( !dataReader.IsDBNull(9) )
             {
@@ -215,11 +215,11 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                 compareFields.Add(new SchemaDifferenceField("IsInsteadOfTrigger", "is_instead_of_trigger", _isInsteadOfTrigger.ToString(), comparisonObject._isInsteadOfTrigger.ToString(), FieldDifferenceType.MainEntry));
                 returnValue = false;
             }
-            if (ComparisonHelper.CompareText((string)_definition, (string)comparisonObject._definition, options, false, this, comparisonObject))
+            if (ComparisonHelper.CompareText(_definition, comparisonObject._definition, options, false, this, comparisonObject))
             { 
                 if (compareFields == null)
                     compareFields = new List<SchemaDifferenceField>();
-                compareFields.Add(new SchemaDifferenceField("Definition", "definition", (string)_definition, (string)comparisonObject._definition, FieldDifferenceType.MainEntry));
+                compareFields.Add(new SchemaDifferenceField("Definition", "definition", _definition, comparisonObject._definition, FieldDifferenceType.MainEntry));
                 returnValue = false;
             }
             if (!options.IgnoreAnsiNulls && (_usesAnsiNulls != comparisonObject._usesAnsiNulls))
@@ -757,11 +757,11 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
         {
             get
             {
-                return (string)_definition;
+                return _definition;
             }
             set
             {
-                _definition = (CompressibleString)value;
+                _definition = value;
             }
         }
 

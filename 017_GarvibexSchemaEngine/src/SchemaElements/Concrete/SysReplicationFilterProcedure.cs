@@ -132,11 +132,11 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
         {
             get
             {
-                return (string)this._definition;
+                return this._definition;
             }
             set
             {
-                this._definition = (CompressibleString)value;
+                this._definition = value;
             }
         }
         
@@ -226,7 +226,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 
         // Backer variable generation and declarations
         private string _name = string.Empty;
-        private CompressibleString _definition = (CompressibleString)string.Empty;
+        private CompressibleString _definition = string.Empty;
         public SysReplicationFilterProcedure()
         {
         }
@@ -238,7 +238,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
             this._objectID = SourceObject.ObjectId;
             this._principalID = SourceObject.PrincipalId;
             this._schemaID = SourceObject.SchemaId;
-            this._definition = (CompressibleString)SourceObject.Definition;
+            this._definition = SourceObject.Definition;
             this._usesAnsiNulls = SourceObject.UsesAnsiNulls;
             this._usesQuotedIdentifier = SourceObject.UsesQuotedIdentifier;
             this._isSchemaBound = SourceObject.IsSchemaBound;
@@ -282,7 +282,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
             // Setting this._definition
             if ((dataReader.IsDBNull(4) == false))
             {
-                this._definition = (CompressibleString)dataReader.GetString(4);
+                this._definition = dataReader.GetString(4);
             }
             
             // Setting this._usesAnsiNulls
@@ -365,13 +365,13 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                 localDifferences.Add(new SchemaDifferenceField("SchemaID", "schema_id", leftSchemaContainer, rightSchemaContainer, FieldDifferenceType.MainEntry));
                 valueToReturn = false;
             }
-            if (ComparisonHelper.CompareText((string)this._definition, (string)CompareObject._definition, options, false, this, CompareObject))
+            if (ComparisonHelper.CompareText(this._definition, CompareObject._definition, options, false, this, CompareObject))
             {
                 if ((localDifferences == null))
                 {
                     localDifferences = new List<SchemaDifferenceField>();
                 }
-                localDifferences.Add(new SchemaDifferenceField("Definition", "definition", (string)this._definition, (string)CompareObject._definition, FieldDifferenceType.MainEntry));
+                localDifferences.Add(new SchemaDifferenceField("Definition", "definition", this._definition, CompareObject._definition, FieldDifferenceType.MainEntry));
                 valueToReturn = false;
             }
             if (!(options.IgnoreAnsiNulls))

@@ -145,10 +145,10 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
         {
             get
             {
-                return (string)_definition;
+                return _definition;
             }
 
-            set { _definition = (CompressibleString)value; }
+            set { _definition = value; }
         }
 
         /// <summary>
@@ -276,7 +276,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
             _objectID = SourceObject.ObjectId;
             _principalID = SourceObject.PrincipalId;
             _schemaID = SourceObject.SchemaId;
-            _definition = (CompressibleString)SourceObject.Definition;
+            _definition = SourceObject.Definition;
             _usesAnsiNulls = SourceObject.UsesAnsiNulls;
             _usesQuotedIdentifier = SourceObject.UsesQuotedIdentifier;
             _isSchemaBound = SourceObject.IsSchemaBound;
@@ -326,7 +326,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 
             if (!dataReader.IsDBNull(4))
             {
-                _definition = (CompressibleString)dataReader.GetString(4);
+                _definition = dataReader.GetString(4);
             }
 
             if (!dataReader.IsDBNull(5))
@@ -428,7 +428,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                 returnValue = false;
             }
 
-            if (ComparisonHelper.CompareText((string)_definition, (string)otherEntry._definition, options, false, this, otherEntry))
+            if (ComparisonHelper.CompareText(_definition, otherEntry._definition, options, false, this, otherEntry))
             {
                 if (configurationTestFailureFields == null)
                     configurationTestFailureFields = new List<SchemaDifferenceField>();
@@ -436,8 +436,8 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                 configurationTestFailureFields.Add(
                     new SchemaDifferenceField("Definition",
                                             "definition",
-                                            (string)_definition,
-                                            (string)otherEntry._definition,
+                                            _definition,
+                                            otherEntry._definition,
                                             FieldDifferenceType.MainEntry));
                 returnValue = false;
             }
@@ -587,7 +587,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
         /// <summary>
         /// Private field member for the Definition property.
         /// </summary>
-        private CompressibleString _definition = (CompressibleString)string.Empty;
+        private CompressibleString _definition = string.Empty;
 
         /// <summary>
         /// The name of the schema bound entry.

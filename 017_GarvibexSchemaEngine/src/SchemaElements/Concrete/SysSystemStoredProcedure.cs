@@ -133,7 +133,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 		{
 			get
 			{
-				return (string)_definition;
+				return _definition;
 			}
 			set
 			{
@@ -199,13 +199,13 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 				difs.Add(new SchemaDifferenceField("Name","name", _name, other._name, FieldDifferenceType.MainEntry));
 				returnValue = false;
 			}
-			if (ComparisonHelper.CompareText((string) _definition,(string) other._definition, options, false, this, other ))
+			if (ComparisonHelper.CompareText(_definition,other._definition, options, false, this, other ))
 			{
 				if (difs == null)
 				{
 					difs = new List<SchemaDifferenceField>();
 				}
-				difs.Add(new SchemaDifferenceField("Definition", "definition", (string) _definition, (string) other._definition, FieldDifferenceType.MainEntry));
+				difs.Add(new SchemaDifferenceField("Definition", "definition", _definition, other._definition, FieldDifferenceType.MainEntry));
 				returnValue = false;
 			}
 			differenceFields = difs;

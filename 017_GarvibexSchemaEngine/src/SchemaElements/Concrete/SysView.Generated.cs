@@ -59,7 +59,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
             _schemaID = SourceObject.SchemaId;
             _hasOpaqueMetadata = SourceObject.HasOpaqueMetadata;
             _withCheckOption = SourceObject.WithCheckOption;
-            _definition = (CompressibleString) SourceObject.Definition;
+            _definition = SourceObject.Definition;
             _usesAnsiNulls = SourceObject.UsesAnsiNulls;
             _usesQuotedIdentifier = SourceObject.UsesQuotedIdentifier;
             _isSchemaBound = SourceObject.IsSchemaBound;
