@@ -242,9 +242,9 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			}
 			if (!dataReader.IsDBNull(7))
 			{
-				long num = dataReader.GetBytes(7, 0L, null, 0, 0);
-				_sid = new byte[num];
-				num = dataReader.GetBytes(7, 0L, _sid, 0, (int)num);
+				long sidLength = dataReader.GetBytes(7, 0L, null, 0, 0);
+				_sid = new byte[sidLength];
+				sidLength = dataReader.GetBytes(7, 0L, _sid, 0, (int)sidLength);
 			}
 			if (!dataReader.IsDBNull(8))
 			{
@@ -264,9 +264,9 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			}
 			if (!dataReader.IsDBNull(12))
 			{
-				long num2 = dataReader.GetBytes(12, 0L, null, 0, 0);
-				_thumbprint = new byte[num2];
-				num2 = dataReader.GetBytes(12, 0L, _thumbprint, 0, (int)num2);
+				long thumbprintLength = dataReader.GetBytes(12, 0L, null, 0, 0);
+				_thumbprint = new byte[thumbprintLength];
+				thumbprintLength = dataReader.GetBytes(12, 0L, _thumbprint, 0, (int)thumbprintLength);
 			}
 			if (!dataReader.IsDBNull(13))
 			{

@@ -194,7 +194,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
             SysColumnEncryptionKey otherEntry = entry as SysColumnEncryptionKey;
             List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField> list = null;
 
-            bool flag = true;
+            bool equal = true;
 
             // When the counts differ, only the count is reported, because the values cannot be
             // paired one to one.
@@ -205,7 +205,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
                     list = new List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
                 }
                 list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("Value Count", "Value Count", this.ColumnEncryptionKeyValues.Count.ToString(System.Globalization.CultureInfo.CurrentCulture), otherEntry.ColumnEncryptionKeyValues.Count.ToString(System.Globalization.CultureInfo.CurrentCulture), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.SubEntryCount));
-                flag = false;
+                equal = false;
             }
             else
             {
@@ -217,34 +217,34 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 
                 for (int i = 0; i < this.ColumnEncryptionKeyValues.Count; i++)
                 {
-                    SysColumnEncryptionKeyValue o = this.ColumnEncryptionKeyValues[i];
-                    SysColumnEncryptionKeyValue t = otherEntry.ColumnEncryptionKeyValues[i];
+                    SysColumnEncryptionKeyValue thisValue = this.ColumnEncryptionKeyValues[i];
+                    SysColumnEncryptionKeyValue otherValue = otherEntry.ColumnEncryptionKeyValues[i];
 
                     // The field entry uses ToString on the byte arrays, so it records the array
                     // type name rather than the bytes.
-                    if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareBytes(o.EncryptedValue, t.EncryptedValue))
+                    if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareBytes(thisValue.EncryptedValue, otherValue.EncryptedValue))
                     {
                         if (list == null)
                         {
                             list = new List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
                         }
-                        list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("EncryptedValue (SubObject " + i.ToString(System.Globalization.CultureInfo.CurrentCulture) + ")", "encrypted_value (SubObject " + i.ToString(System.Globalization.CultureInfo.CurrentCulture) + ")", (o.EncryptedValue == null) ? null : o.EncryptedValue.ToString(), (t.EncryptedValue == null) ? null : t.EncryptedValue.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.SubEntry));
-                        flag = false;
+                        list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("EncryptedValue (SubObject " + i.ToString(System.Globalization.CultureInfo.CurrentCulture) + ")", "encrypted_value (SubObject " + i.ToString(System.Globalization.CultureInfo.CurrentCulture) + ")", (thisValue.EncryptedValue == null) ? null : thisValue.EncryptedValue.ToString(), (otherValue.EncryptedValue == null) ? null : otherValue.EncryptedValue.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.SubEntry));
+                        equal = false;
                     }
 
-                    if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(o.EncryptionAlgorithmName, t.EncryptionAlgorithmName, options.UseCaseSensitiveMatching))
+                    if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(thisValue.EncryptionAlgorithmName, otherValue.EncryptionAlgorithmName, options.UseCaseSensitiveMatching))
                     {
                         if (list == null)
                         {
                             list = new List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
                         }
-                        list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("EncryptionAlgorithmName (SubObject " + i.ToString(System.Globalization.CultureInfo.CurrentCulture) + ")", "encryption_algorithm_name (SubObject " + i.ToString(System.Globalization.CultureInfo.CurrentCulture) + ")", o.EncryptionAlgorithmName, t.EncryptionAlgorithmName, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.SubEntry));
-                        flag = false;
+                        list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("EncryptionAlgorithmName (SubObject " + i.ToString(System.Globalization.CultureInfo.CurrentCulture) + ")", "encryption_algorithm_name (SubObject " + i.ToString(System.Globalization.CultureInfo.CurrentCulture) + ")", thisValue.EncryptionAlgorithmName, otherValue.EncryptionAlgorithmName, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.SubEntry));
+                        equal = false;
                     }
                 }
             }
             differenceFields = list;
-            return flag;
+            return equal;
         }
 
         [XmlIgnore]
