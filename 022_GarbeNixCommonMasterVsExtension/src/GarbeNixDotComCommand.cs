@@ -26,7 +26,7 @@ namespace GarbeNix.Common.MasterVsExtension
             OleMenuCommandService commandService = ServiceProvider.GetService(typeof(IMenuCommandService)) as OleMenuCommandService;
             if (commandService != null)
             {
-                var menuCommandId = new CommandID(Guids.GuidGarbeNixCmdSet, (int)CommandIds.CmdGarbeNixDotCom);
+                var menuCommandId = new CommandID(Guids.GuidGarbeNixCmdSet, CommandIds.CmdGarbeNixDotCom);
                 var menuItem = new MenuCommand(MenuItemCallback, menuCommandId);
                 commandService.AddCommand(menuItem);
             }
