@@ -292,10 +292,10 @@ namespace GarbeNix.RowStoreGrid.UI
                 // Moves up before testing, so the original source itself is never checked; the
                 // walk stops at the first cell that has a column.
                 current = VisualTreeHelper.GetParent(current);
-                var column = current as DataGridCell;
-                if (column?.Column != null)
+                var cell = current as DataGridCell;
+                if (cell?.Column != null)
                 {
-                    ShowContextMenu(column.Column.DisplayIndex, column);
+                    ShowContextMenu(cell.Column.DisplayIndex, cell);
                     break;
                 }
             }
