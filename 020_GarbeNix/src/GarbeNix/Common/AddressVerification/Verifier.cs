@@ -41,7 +41,7 @@ namespace GarbeNix.Common.AddressVerification
             CityStateResult configData;
             // The return code from GetState is not checked, so the versions come from whatever
             // configData holds after the call.
-            var configReturnCode = _pInvoke.GetState(out configData);
+            _pInvoke.GetState(out configData);
             return new AmsConfiguration(returnCode,
                                         configData.AmsDataFileVersion,
                                         configData.CdbDataFileVersion,
@@ -114,14 +114,14 @@ namespace GarbeNix.Common.AddressVerification
             var returnCode = inquiry.AssignmentRetCode;
             if (returnCode == 22)
             {
-                var retCode = _pInvoke.GetLookupStatus(ref inquiry);
+                _pInvoke.GetLookupStatus(ref inquiry);
             }
             if (returnCode == 32)
             {
                 _pInvoke.GetStatusCode(ref inquiry);
             }
             Zip4Wrapper.TAbbrSt stateName;
-            var assignmentReturnCode = _pInvoke.GetAbbreviation(ref inquiry, out stateName);
+            _pInvoke.GetAbbreviation(ref inquiry, out stateName);
             var result = VerficationResult.CreateFromResponse(inquiry, stateName);
             // Only multiple or less specific matches fetch candidate records; other results leave
             // AddressRecords unset.
@@ -129,8 +129,7 @@ namespace GarbeNix.Common.AddressVerification
                 result.ResponseCode != AddressInquiryResponseCode.MoreSpecificAddressCouldBeFound)
                 return result;
 
-            var multiAddressRecords = _pInvoke.GetCityRecords(inquiry).Select(AddressRecord.CreateFrom).ToList();
-            result.AddressRecords = multiAddressRecords;
+            result.AddressRecords = _pInvoke.GetCityRecords(inquiry).Select(AddressRecord.CreateFrom).ToList();
             return result;
         }
 
@@ -143,7 +142,7 @@ namespace GarbeNix.Common.AddressVerification
             var pin = _pInvoke;
             if (pin != null)
             {
-                var returnCode = pin.GetRecordCount();
+                pin.GetRecordCount();
             }
             _instance = null;
             _pInvoke = null;
