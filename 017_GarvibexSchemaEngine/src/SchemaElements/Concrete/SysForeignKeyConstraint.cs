@@ -974,7 +974,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
         {
             get
             {
-                if((int)_deleteReferentialAction > 1 || (int)_updateReferentialAction > 1)
+                if(_deleteReferentialAction > ForeignKeyReferentialAction.Cascade || _updateReferentialAction > ForeignKeyReferentialAction.Cascade)
                     return DatabaseServerVersion.SqlServer2005;
 
                 return DatabaseServerVersion.SqlServer2000;

@@ -238,7 +238,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
             if (!options.IgnoreXmlSchemaCollectionProperties)
             {
             // compare XmlCollectionID
-                if ((_validation != Garvibex.SchemaEngine.Enumerations.SchemaElements.ServiceMessageTypeValidation.NoValidation && (int)_validation != 0) || (other._validation != Garvibex.SchemaEngine.Enumerations.SchemaElements.ServiceMessageTypeValidation.NoValidation && (int)other._validation != 0))
+                if ((_validation != Garvibex.SchemaEngine.Enumerations.SchemaElements.ServiceMessageTypeValidation.NoValidation && _validation != Garvibex.SchemaEngine.Enumerations.SchemaElements.ServiceMessageTypeValidation.None) || (other._validation != Garvibex.SchemaEngine.Enumerations.SchemaElements.ServiceMessageTypeValidation.NoValidation && other._validation != Garvibex.SchemaEngine.Enumerations.SchemaElements.ServiceMessageTypeValidation.None))
                 {
                     string value1 = Container.GetClassedObjectName(DatabaseObjectClass.XmlSchemaCollection, _xmlCollectionID);
                     string value2 = other.Container.GetClassedObjectName(DatabaseObjectClass.XmlSchemaCollection, other._xmlCollectionID);
