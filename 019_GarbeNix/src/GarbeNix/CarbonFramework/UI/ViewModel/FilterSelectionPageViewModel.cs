@@ -146,12 +146,12 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
 
 		private void Back()
 		{
-			SendMessage(new ModuleStubA());
+			SendMessage(new ShowTypeSelectionMessage());
 		}
 
 		private void Cancel()
 		{
-			SendMessage(new ModuleStubD());
+			SendMessage(new FilterPageCancelledMessage());
 		}
 
 		private void CreateResultingFilter()

@@ -88,8 +88,8 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
 		public void ViewLoaded()
 		{
 			ReceiveMessage<TypeExclusionList>(LoadBrowseTree);
-			ReceiveMessage<ModuleStubA>(x => ShowTypeSelection());
-			ReceiveMessage<ModuleStubD>(x => Close(false));
+			ReceiveMessage<ShowTypeSelectionMessage>(x => ShowTypeSelection());
+			ReceiveMessage<FilterPageCancelledMessage>(x => Close(false));
 			ReceiveMessage<FilterProviderHolder>(x =>
 			{
 				FilterProvider = x.FilterProvider;

@@ -47,7 +47,7 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
 
 		private void Cancel()
 		{
-			SendMessage(new ModuleStubD());
+			SendMessage(new FilterPageCancelledMessage());
 		}
 
 		private void Next()

@@ -650,7 +650,7 @@ namespace GarbeNix.CarbonFramework.UI.Views
             }
         }
 
-        private void HandleResetBrowserTreeMessage(ModuleStubC message)
+        private void HandleResetBrowserTreeMessage(ResetBrowserTreeMessage message)
         {
             ResetBrowserTree();
         }
@@ -780,7 +780,7 @@ namespace GarbeNix.CarbonFramework.UI.Views
             // this view model, even when several builders are open. Without a view model, no
             // messages are registered at all.
             Messenger.Default.Register<PathBuilderLoadMessage>(this, this.ViewModel.InstanceId, HandleLoadMessage);
-            Messenger.Default.Register<ModuleStubC>(this, this.ViewModel.InstanceId, HandleResetBrowserTreeMessage);
+            Messenger.Default.Register<ResetBrowserTreeMessage>(this, this.ViewModel.InstanceId, HandleResetBrowserTreeMessage);
             Messenger.Default.Register<ValidationResult2>(this, this.ViewModel.InstanceId, HandleValidationMessage);
             Messenger.Default.Register<PathBuilderSelectTheseObjectTypesMessage>(this, this.ViewModel.InstanceId, HandleSelectTheseObjectTypesMessage);
             Messenger.Default.Register<PathBuilderShowInvalidPathWarningMessage>(this, this.ViewModel.InstanceId, HandleShowInvalidPathWarningMessage);

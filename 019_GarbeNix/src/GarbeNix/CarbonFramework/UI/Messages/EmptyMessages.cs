@@ -3,21 +3,21 @@ namespace GarbeNix.CarbonFramework.UI.Messages
   /// <summary>
   /// Message with no payload: the filter selection page asks to go back to the type selection page.
   /// </summary>
-  public class ModuleStubA
+  public class ShowTypeSelectionMessage
   {
   }
 
   /// <summary>
   /// Message with no payload: the path builder view collapses its browser tree.
   /// </summary>
-  public class ModuleStubC
+  public class ResetBrowserTreeMessage
   {
   }
 
   /// <summary>
   /// Message with no payload: a page of the filter window was cancelled.
   /// </summary>
-  public class ModuleStubD
+  public class FilterPageCancelledMessage
   {
   }
 }
