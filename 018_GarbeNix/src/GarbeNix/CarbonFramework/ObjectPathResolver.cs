@@ -117,32 +117,32 @@ namespace GarbeNix.CarbonFramework
                 var co = o as ICarbonObject;
 
                 if (co != null)
-                    return ((Func<ICarbonObject, string>)((ICarbonObject o5) =>
+                    return ((Func<ICarbonObject, string>)((ICarbonObject leaf) =>
                     {
-                        var carbonObject  = o5.Parent;
+                        var carbonObject  = leaf.Parent;
                         var parts         = new List<string>()
                         {
-                            "/" + ((Func<ICarbonObject, string>)((ICarbonObject o2) =>
+                            "/" + ((Func<ICarbonObject, string>)((ICarbonObject pathObject) =>
                             {
-                                var s = ObjectUniqueNameExtensions.GetUniqueNameSelector(o2);
+                                var s = ObjectUniqueNameExtensions.GetUniqueNameSelector(pathObject);
 
                                 return !String.IsNullOrEmpty(s)
-                                     ? GetEncapsulatedObjectName(o2.ObjectName) + s
-                                     : GetEncapsulatedObjectName(o2.ObjectName);
+                                     ? GetEncapsulatedObjectName(pathObject.ObjectName) + s
+                                     : GetEncapsulatedObjectName(pathObject.ObjectName);
 
-                            }))(o5)
+                            }))(leaf)
                         };
 
                         // The loop stops before the root, so the root never contributes an
                         // element; a child of the root yields a single element such as "/A".
                         for (; carbonObject != null && carbonObject.Parent != null; carbonObject = carbonObject.Parent)
-                            parts.Add("/" + ((Func<ICarbonObject, string>)((ICarbonObject o4) =>
+                            parts.Add("/" + ((Func<ICarbonObject, string>)((ICarbonObject pathObject) =>
                             {
-                                var s = ObjectUniqueNameExtensions.GetUniqueNameSelector(o4);
+                                var s = ObjectUniqueNameExtensions.GetUniqueNameSelector(pathObject);
 
                                 return !String.IsNullOrEmpty(s)
-                                     ? GetEncapsulatedObjectName(o4.ObjectName) + s
-                                     : GetEncapsulatedObjectName(o4.ObjectName);
+                                     ? GetEncapsulatedObjectName(pathObject.ObjectName) + s
+                                     : GetEncapsulatedObjectName(pathObject.ObjectName);
 
                             }))(carbonObject));
 

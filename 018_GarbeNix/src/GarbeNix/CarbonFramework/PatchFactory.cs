@@ -63,12 +63,12 @@ namespace GarbeNix.CarbonFramework
 
                             foreach (var item in rightChildren)
                             {
-                                var o5 = item.GetObjectPath();
+                                var objectPath = item.GetObjectPath();
 
                                 // A path goes into duplicates on its second and later occurrences,
                                 // so each clashing path is listed once.
-                                if (!foundItems.Add(o5))
-                                    duplicates.Add(o5);
+                                if (!foundItems.Add(objectPath))
+                                    duplicates.Add(objectPath);
                             }
 
                             return duplicates;
