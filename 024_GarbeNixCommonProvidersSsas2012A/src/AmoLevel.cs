@@ -15,7 +15,7 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
     {
         public static GarbeNix.CarbonFramework.ICarbonObject Read(Microsoft.AnalysisServices.Level originalObject, GarbeNix.CarbonFramework.ICarbonObject carbonObject, GarbeNix.CarbonFramework.IFilterProvider filterProvider, GarbeNix.CarbonFramework.Providers.IProgressReporter reporter, GarbeNix.CarbonFramework.Providers.IReferenceResolver referenceResolver, int itemIndex, int itemsCount)
         {
-            if ((object)carbonObject == null)
+            if (carbonObject == null)
             { throw new System.ArgumentNullException("carbonObject"); }
             ProviderExtractBase.Logger.Info((string.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : Level", carbonObject.Parent == null ? string.Empty : ((GarbeNix.CarbonFramework.ICarbonObjectNameTree)carbonObject.Parent).ObjectName, ((GarbeNix.CarbonFramework.ICarbonObjectNameTree)carbonObject).ObjectName)));
             Extract(() => ReadAnnotations(originalObject, carbonObject, filterProvider, reporter, referenceResolver));

@@ -15,41 +15,41 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 		{
 			if (carbonObject == null)
 				throw new ArgumentNullException("carbonObject");
-			Logger.Info((object)string.Format((IFormatProvider)CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : TraceCollection", new object[2]
+			Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : TraceCollection", new object[2]
 			{
-        carbonObject.Parent == null ? (object) string.Empty : (object) carbonObject.Parent.ObjectName,
-        (object) carbonObject.ObjectName
+        carbonObject.Parent == null ? string.Empty : carbonObject.Parent.ObjectName,
+        carbonObject.ObjectName
 			}));
-			Extract((System.Action)(() => ReadCount(originalObject, carbonObject, filterProvider)));
-			Extract((System.Action)(() => ReadIsFixedSize(originalObject, carbonObject, filterProvider)));
-			Extract((System.Action)(() => ReadIsReadOnly(originalObject, carbonObject, filterProvider)));
-			Extract((System.Action)(() => ReadIsSynchronized(originalObject, carbonObject, filterProvider)));
-			Extract((System.Action)(() => ReadItem(originalObject, carbonObject, filterProvider, reporter, referenceResolver)));
-			Logger.Info((object)string.Format((IFormatProvider)CultureInfo.CurrentCulture, "Finished Processing Object {0}", new object[1]
+			Extract(() => ReadCount(originalObject, carbonObject, filterProvider));
+			Extract(() => ReadIsFixedSize(originalObject, carbonObject, filterProvider));
+			Extract(() => ReadIsReadOnly(originalObject, carbonObject, filterProvider));
+			Extract(() => ReadIsSynchronized(originalObject, carbonObject, filterProvider));
+			Extract(() => ReadItem(originalObject, carbonObject, filterProvider, reporter, referenceResolver));
+			Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", new object[1]
 			{
-        (object) carbonObject.ObjectName
+        carbonObject.ObjectName
 			}));
 			return carbonObject;
 		}
 
 		private static void ReadCount(TraceCollection originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider)
 		{
-			ProviderExtractBase.CreateProperty<int>(carbonObject, "Count", (Func<int>)(() => originalObject.Count), filterProvider);
+			ProviderExtractBase.CreateProperty<int>(carbonObject, "Count", () => originalObject.Count, filterProvider);
 		}
 
 		private static void ReadIsFixedSize(TraceCollection originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider)
 		{
-			ProviderExtractBase.CreateProperty<bool>(carbonObject, "IsFixedSize", (Func<bool>)(() => originalObject.IsFixedSize), filterProvider);
+			ProviderExtractBase.CreateProperty<bool>(carbonObject, "IsFixedSize", () => originalObject.IsFixedSize, filterProvider);
 		}
 
 		private static void ReadIsReadOnly(TraceCollection originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider)
 		{
-			ProviderExtractBase.CreateProperty<bool>(carbonObject, "IsReadOnly", (Func<bool>)(() => originalObject.IsReadOnly), filterProvider);
+			ProviderExtractBase.CreateProperty<bool>(carbonObject, "IsReadOnly", () => originalObject.IsReadOnly, filterProvider);
 		}
 
 		private static void ReadIsSynchronized(TraceCollection originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider)
 		{
-			ProviderExtractBase.CreateProperty<bool>(carbonObject, "IsSynchronized", (Func<bool>)(() => originalObject.IsSynchronized), filterProvider);
+			ProviderExtractBase.CreateProperty<bool>(carbonObject, "IsSynchronized", () => originalObject.IsSynchronized, filterProvider);
 		}
 
 		private static void ReadItem(TraceCollection originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, IProgressReporter reporter, IReferenceResolver referenceResolver)
@@ -61,18 +61,18 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 		{
 			bool readChildren = true;
 			List<DynamicCarbonObjectNode> nodes = new List<DynamicCarbonObjectNode>();
-			Logger.Info((object)string.Format((IFormatProvider)CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : TraceCollection", new object[1]
+			Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : TraceCollection", new object[1]
 			{
-        (object) parent.ObjectName
+        parent.ObjectName
 			}));
 			if (!readChildren)
-				return (IEnumerable<DynamicCarbonObjectNode>)nodes;
-			Extract((System.Action)(() => BrowseItem(originalObject, parent, excludedTypeNames, (IList<DynamicCarbonObjectNode>)nodes)));
-			Logger.Info((object)string.Format((IFormatProvider)CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", new object[1]
+				return nodes;
+			Extract(() => BrowseItem(originalObject, parent, excludedTypeNames, nodes));
+			Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", new object[1]
 			{
-        (object) parent.ObjectName
+        parent.ObjectName
 			}));
-			return (IEnumerable<DynamicCarbonObjectNode>)nodes;
+			return nodes;
 		}
 
 		private static void BrowseItem(TraceCollection originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames, IList<DynamicCarbonObjectNode> nodes)
