@@ -53,13 +53,13 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract
 
 		public static IEnumerable<DynamicCarbonObjectNode> ReadDynamicNodes(AssemblyCollection originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames)
 		{
-			bool flag = true;
+			bool readChildren = true;
 			List<DynamicCarbonObjectNode> nodes = new List<DynamicCarbonObjectNode>();
 			Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : AssemblyCollection", new object[1]
 			{
         parent.ObjectName
 			}));
-			if (!flag)
+			if (!readChildren)
 				return nodes;
 			Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", new object[1]
 			{
