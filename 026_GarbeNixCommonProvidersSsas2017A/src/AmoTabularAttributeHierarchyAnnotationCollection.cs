@@ -19,7 +19,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 			{
 				throw new ArgumentNullException("carbonObject");
 			}
-			ProviderExtractBase.Logger.Info((object)string.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : TabularAttributeHierarchyAnnotationCollection", new object[]
+			ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : TabularAttributeHierarchyAnnotationCollection", new object[]
 			{
 				(carbonObject.Parent == null) ? string.Empty : carbonObject.Parent.ObjectName,
 				carbonObject.ObjectName
@@ -36,7 +36,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 			{
 				AmoTabularAttributeHierarchyAnnotationCollection.ReadItem(originalObject, carbonObject, filterProvider, reporter, referenceResolver);
 			});
-			ProviderExtractBase.Logger.Info((object)string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", new[]
+			ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", new[]
 			{
 				carbonObject.ObjectName
 			}));
@@ -47,8 +47,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 		{
 			ProviderExtractBase.CreateProperty<int>(carbonObject, "Count", delegate
 			{
-				int num = originalObject.Count;
-				return num;
+				return originalObject.Count;
 			}, filterProvider);
 		}
 
@@ -56,8 +55,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 		{
 			ProviderExtractBase.CreateProperty<bool>(carbonObject, "IsReadOnly", delegate
 			{
-				bool flag = originalObject.IsReadOnly;
-				return flag;
+				return originalObject.IsReadOnly;
 			}, filterProvider);
 		}
 
@@ -69,7 +67,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 		public static IEnumerable<DynamicCarbonObjectNode> ReadDynamicNodes(Microsoft.AnalysisServices.Tabular.AttributeHierarchyAnnotationCollection originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames)
 		{
 			List<DynamicCarbonObjectNode> nodes = new List<DynamicCarbonObjectNode>();
-			ProviderExtractBase.Logger.Info((object)string.Format(CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : TabularAttributeHierarchyAnnotationCollection", new[]
+			ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : TabularAttributeHierarchyAnnotationCollection", new[]
 			{
 				parent.ObjectName
 			}));
@@ -77,7 +75,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 			{
 				AmoTabularAttributeHierarchyAnnotationCollection.BrowseItem(originalObject, parent, excludedTypeNames, nodes);
 			});
-			ProviderExtractBase.Logger.Info((object)string.Format(CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", new[]
+			ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", new[]
 			{
 				parent.ObjectName
 			}));

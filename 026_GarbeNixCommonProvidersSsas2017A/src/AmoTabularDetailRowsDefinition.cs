@@ -19,7 +19,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 			{
 				throw new ArgumentNullException("carbonObject");
 			}
-			ProviderExtractBase.Logger.Info((object)string.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : TabularDetailRowsDefinition", new object[]
+			ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began Processing Object {0}.{1} : TabularDetailRowsDefinition", new object[]
 			{
 				(carbonObject.Parent == null) ? string.Empty : carbonObject.Parent.ObjectName,
 				carbonObject.ObjectName
@@ -56,7 +56,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 			{
 				AmoTabularDetailRowsDefinition.ReadState(originalObject, carbonObject, filterProvider);
 			});
-			ProviderExtractBase.Logger.Info((object)string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", new[]
+			ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished Processing Object {0}", new[]
 			{
 				carbonObject.ObjectName
 			}));
@@ -134,7 +134,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 		public static IEnumerable<DynamicCarbonObjectNode> ReadDynamicNodes(Microsoft.AnalysisServices.Tabular.DetailRowsDefinition originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames)
 		{
 			List<DynamicCarbonObjectNode> nodes = new List<DynamicCarbonObjectNode>();
-			ProviderExtractBase.Logger.Info((object)string.Format(CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : TabularDetailRowsDefinition", new[]
+			ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : TabularDetailRowsDefinition", new[]
 			{
 				parent.ObjectName
 			}));
@@ -146,7 +146,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 			{
 				AmoTabularDetailRowsDefinition.BrowseModel(originalObject, parent, excludedTypeNames, nodes);
 			});
-			ProviderExtractBase.Logger.Info((object)string.Format(CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", new[]
+			ProviderExtractBase.Logger.Info(string.Format(CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", new[]
 			{
 				parent.ObjectName
 			}));
