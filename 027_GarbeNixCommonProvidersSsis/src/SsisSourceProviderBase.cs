@@ -461,7 +461,7 @@ namespace GarbeNix.Common.Providers.Ssis
                             // The item counts as having a known version only when the enum's
                             // integer value is 2000 or more; lower values, including the unknown
                             // fallback, leave it unknown.
-                            fileSystemObject.IsSqlServerVersionKnown = (int)fileSystemObject.SqlServerVersion >= 2000;
+                            fileSystemObject.IsSqlServerVersionKnown = (int)fileSystemObject.SqlServerVersion >= (int)SqlServerVersion.Sql2000;
                         }
                     }
 
@@ -619,7 +619,7 @@ namespace GarbeNix.Common.Providers.Ssis
                         AssignSqlServerVersion(child, assignProtectionLevels);
                         // This flag is set on the parent from the parent's own version, while the
                         // version just assigned belongs to the child.
-                        fileSystemObject.IsSqlServerVersionKnown = (int)fileSystemObject.SqlServerVersion >= 2000;
+                        fileSystemObject.IsSqlServerVersionKnown = (int)fileSystemObject.SqlServerVersion >= (int)SqlServerVersion.Sql2000;
                     }
                 }
             }
