@@ -107,7 +107,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
 			// The path ID, formatted with the invariant culture, is used as the node name, so the
 			// name does not depend on the current locale.
 			CarbonObject co = new CarbonObject( path.ID.ToString( CultureInfo.InvariantCulture ),
-												((object)path).GetType() );
+												path.GetType() );
 
 			ICarbonPropertySet properties = co.Properties;
 
@@ -217,7 +217,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
 
 		private static ICarbonObject RuntimeConnection( IDTSRuntimeConnection100 connection )
 		{
-			CarbonObject co = new CarbonObject( connection.Name, ((object)connection).GetType() );
+			CarbonObject co = new CarbonObject( connection.Name, connection.GetType() );
 			ICarbonPropertySet properties = co.Properties;
 
 			properties.Set( "ConnectionManagerID", connection.ConnectionManagerID );
@@ -229,7 +229,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
 
 		private static ICarbonObject Output( IDTSOutput100 output, IFilterProvider filterProvider )
 		{
-			CarbonObject co = new CarbonObject( output.Name, ((object)output).GetType() );
+			CarbonObject co = new CarbonObject( output.Name, output.GetType() );
 			co.Add( Helpers.CreateWithChildren<IDTSCustomProperty100>( output.CustomPropertyCollection,         "CustomProperties",         CustomProperty,           x => x.ID.ToString( CultureInfo.InvariantCulture ), filterProvider ) );
 			co.Add( Helpers.CreateWithChildren<IDTSExternalMetadataColumn100>( output.ExternalMetadataColumnCollection, "ExternalMetadataColumns", x => MetadataColumn( x, filterProvider ), x => x.ID.ToString( CultureInfo.InvariantCulture ), filterProvider ) );
 			co.Add( Helpers.CreateWithChildren<IDTSOutputColumn100>( output.OutputColumnCollection,           "OutputColumns",           x => OutputColumn( x, filterProvider ),  x => x.ID.ToString( CultureInfo.InvariantCulture ), filterProvider ) );
@@ -254,7 +254,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
 
 		private static ICarbonObject OutputColumn( IDTSOutputColumn100 outputColumn, IFilterProvider filterProvider )
 		{
-			CarbonObject co = new CarbonObject( outputColumn.Name, ((object)outputColumn).GetType() );
+			CarbonObject co = new CarbonObject( outputColumn.Name, outputColumn.GetType() );
 			co.Add( Helpers.CreateWithChildren<IDTSCustomProperty100>( outputColumn.CustomPropertyCollection, "CustomProperties", CustomProperty, x => x.ID.ToString( CultureInfo.InvariantCulture ), filterProvider ) );
 
 			ICarbonPropertySet properties = co.Properties;
@@ -281,7 +281,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
 
 		private static ICarbonObject MetadataColumn( IDTSExternalMetadataColumn100 metadataColumn, IFilterProvider filterProvider )
 		{
-			CarbonObject co = new CarbonObject( metadataColumn.Name, ((object)metadataColumn).GetType() );
+			CarbonObject co = new CarbonObject( metadataColumn.Name, metadataColumn.GetType() );
 			co.Add( Helpers.CreateWithChildren<IDTSCustomProperty100>( metadataColumn.CustomPropertyCollection, "CustomProperties", CustomProperty, x => x.ID.ToString( CultureInfo.InvariantCulture ), filterProvider ) );
 
 			ICarbonPropertySet properties = co.Properties;
@@ -305,7 +305,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
 		/// <returns>a carbon representation of the provided object</returns>
 		private static ICarbonObject Input( IDTSInput100 input, IFilterProvider filterProvider )
 		{
-			CarbonObject co = new CarbonObject( input.Name, ((object)input).GetType() );
+			CarbonObject co = new CarbonObject( input.Name, input.GetType() );
 			co.Add( Helpers.CreateWithChildren<IDTSCustomProperty100>( input.CustomPropertyCollection,          "CustomProperties",         CustomProperty,   x => x.ID.ToString( CultureInfo.InvariantCulture ), filterProvider ) );
 			co.Add( Helpers.CreateWithChildren<IDTSExternalMetadataColumn100>( input.ExternalMetadataColumnCollection,  "ExternalMetadataColumns",  x => MetadataColumn( x, filterProvider ),  x => x.ID.ToString( CultureInfo.InvariantCulture ), filterProvider ) );
 			co.Add( Helpers.CreateWithChildren<IDTSInputColumn100>( input.InputColumnCollection,             "InputColumns",             x => InputColumn( x, filterProvider ),  x => x.ID.ToString( CultureInfo.InvariantCulture ), filterProvider ) );
@@ -326,7 +326,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
 
 		private static ICarbonObject InputColumn( IDTSInputColumn100 inputColumn, IFilterProvider filterProvider )
 		{
-			CarbonObject co = new CarbonObject( inputColumn.Name, ((object)inputColumn).GetType() );
+			CarbonObject co = new CarbonObject( inputColumn.Name, inputColumn.GetType() );
 			co.Add( Helpers.CreateWithChildren<IDTSCustomProperty100>( inputColumn.CustomPropertyCollection, "CustomProperties", CustomProperty, x => x.ID.ToString( CultureInfo.InvariantCulture ), filterProvider ) );
 
 			ICarbonPropertySet properties = co.Properties;
@@ -386,7 +386,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
 
 		private static ICarbonObject HandleCustomProperty( IDTSCustomProperty100 property, bool isForScriptComponent )
 		{
-			CarbonObject cObj = new CarbonObject( property.Name, ((object)property).GetType() );
+			CarbonObject cObj = new CarbonObject( property.Name, property.GetType() );
 
 			ICarbonPropertySet properties = cObj.Properties;
 
