@@ -97,11 +97,11 @@ namespace GarbeNix.Common.Providers.Ssas.Helpers
 
                             // Embedded double quotes are doubled so the name can sit inside the
                             // quoted path filter.
-                            ICarbonObject obj2 = carbonObject.GetObjectByPath("./DefaultMdxScript/CalculationProperties/[@CalculationReference == \"" + measureUniqueName.Replace("\"", "\"\"") + "\"]");
+                            ICarbonObject calculationProperty = carbonObject.GetObjectByPath("./DefaultMdxScript/CalculationProperties/[@CalculationReference == \"" + measureUniqueName.Replace("\"", "\"\"") + "\"]");
                             string description = string.Empty;
-                            if (obj2 != null)
+                            if (calculationProperty != null)
                             {
-                                obj2.Properties.TryGetString("Description", out description);
+                                calculationProperty.Properties.TryGetString("Description", out description);
                             }
                             // The caption doubles as the Name property.
                             measureCollection.Add(CreateCalculatedMeasureObject(measureUniqueName, measureGroupName, measureCaption, description, measureDisplayFolder, expression, defaultFormatString, measureCaption));
