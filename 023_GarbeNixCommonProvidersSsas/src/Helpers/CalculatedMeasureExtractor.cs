@@ -34,7 +34,7 @@ namespace GarbeNix.Common.Providers.Ssas.Helpers
             var regex = new Regex(@"(\bCREATE\s*MEMBER\s*.*\[?measures\]?[\n\r]*\.[\n\r]*(?<CalcMeasure>\[?.*\]?)\s*as\b|\bCREATE\s*((?<CalcMeasure>\[.*\])|(?<CalcMeasure>[^\s]*))\s*\=)", RegexOptions.IgnoreCase | RegexOptions.Compiled);
             // Parses one property item such as FORMAT_STRING = "#,0"; the quoted value must run to
             // the end of the item.
-            var regex2 = new Regex(@"\b(?<Name>[^=\s]+)\s*=\s*(?:\""(?<Value>.+)\""$|\'(?<Value>.+)\'$)", RegexOptions.Compiled);
+            var propertyRegex = new Regex(@"\b(?<Name>[^=\s]+)\s*=\s*(?:\""(?<Value>.+)\""$|\'(?<Value>.+)\'$)", RegexOptions.Compiled);
 
             MatchCollection matches = regex.Matches(mdxScript);
             var builder = new StringBuilder(mdxScript);
@@ -70,12 +70,12 @@ namespace GarbeNix.Common.Providers.Ssas.Helpers
                             {
                                 string item = member.Replace("\r", string.Empty).Replace("\n", string.Empty).Trim();
 
-                                Match match2 = regex2.Match(item);
+                                Match propertyMatch = propertyRegex.Match(item);
 
-                                if (match2.Success)
+                                if (propertyMatch.Success)
                                 {
-                                    string left = match2.Groups["Name"].Value;
-                                    string right = match2.Groups["Value"].Value;
+                                    string left = propertyMatch.Groups["Name"].Value;
+                                    string right = propertyMatch.Groups["Value"].Value;
 
                                     if (!string.IsNullOrWhiteSpace(right))
                                     {
