@@ -47,12 +47,12 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
         }
         public static IEnumerable<DynamicCarbonObjectNode> ReadDynamicNodes(MetadataObject originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames)
         {
-            bool includeChildObjects1 = true;
+            bool readChildren = true;
             List<DynamicCarbonObjectNode> nodes = new List<DynamicCarbonObjectNode>();
 
             Logger.Info(string.Format(CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : TabularMetadataObject", parent.ObjectName));
 
-            if (!includeChildObjects1)
+            if (!readChildren)
             {
                 return nodes;
             }
