@@ -1140,10 +1140,10 @@ namespace GarbeNix.Common.Providers.Ssis2012
                     // The rendered image is limited to 2000 by 2000 pixels before it is encoded as
                     // PNG. The PNG bytes are then compressed to a base64 string so the whole image
                     // fits in one string property.
-                    var image2 = GarbeNix.UI.Helper.ImageHelper.LimitTo(image, new Size(2000,2000));
+                    var limitedImage = GarbeNix.UI.Helper.ImageHelper.LimitTo(image, new Size(2000,2000));
                     using (var stream = new MemoryStream())
                     {
-                        image2.Save(stream, ImageFormat.Png);
+                        limitedImage.Save(stream, ImageFormat.Png);
                         setProperty(ArrayCompression.CompressToBase64String(stream.ToArray()));
                     }
                 }
@@ -1163,10 +1163,10 @@ namespace GarbeNix.Common.Providers.Ssis2012
                     {
                         using (var image = context.Renderer.Render(dataFlow.Items))
                         {
-                            var image2 = GarbeNix.UI.Helper.ImageHelper.LimitTo(image, new Size(2000, 2000));
+                            var limitedImage = GarbeNix.UI.Helper.ImageHelper.LimitTo(image, new Size(2000, 2000));
                             using (var stream = new MemoryStream())
                             {
-                                image2.Save(stream, ImageFormat.Png);
+                                limitedImage.Save(stream, ImageFormat.Png);
                                 context.DataFlowImages[dataFlow.Id] = ArrayCompression.CompressToBase64String(stream.ToArray());
                             }
                         }
