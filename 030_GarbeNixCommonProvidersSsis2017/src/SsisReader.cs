@@ -386,8 +386,8 @@ namespace GarbeNix.Common.Providers.Ssis2017
                 projectObject.Properties.Set("FullPath", fileSystemObject.FullPath);
                 // The sequence is materialized once because it is enumerated again for the
                 // templates.
-                var variables1 = variables as IList<string> ?? variables.ToList();
-                ReadProject(projectObject, variables1, messageNode, project, filterProvider,
+                var variableList = variables as IList<string> ?? variables.ToList();
+                ReadProject(projectObject, variableList, messageNode, project, filterProvider,
                     (string x) =>
                     {
                         var directoryName = Path.GetDirectoryName(fileSystemObject.FullPath);
@@ -396,7 +396,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
                         return string.IsNullOrEmpty(directoryName) ? x : Path.Combine(directoryName, x);
                     });
 
-                this.AddExecutableTemplates(fileSystemObject, variables1, filterProvider, messageNode, projectObject);
+                this.AddExecutableTemplates(fileSystemObject, variableList, filterProvider, messageNode, projectObject);
             }
             else
             {

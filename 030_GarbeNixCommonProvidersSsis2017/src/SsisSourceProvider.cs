@@ -297,21 +297,21 @@ namespace GarbeNix.Common.Providers.Ssis2017
         /// </summary>
         public override void SetProperty(object project, object dtsObject, string propertyPath, object value)
         {
-            var dtsObject1 = dtsObject as DtsObject;
-            if (dtsObject1 != null)
-                LocatePropertyValue(project, dtsObject1, propertyPath, true, value);
+            var typedDtsObject = dtsObject as DtsObject;
+            if (typedDtsObject != null)
+                LocatePropertyValue(project, typedDtsObject, propertyPath, true, value);
         }
 
         public override object GetProperty(object project, object dtsObject, string propertyPath)
         {
-            var dtsObject1 = dtsObject as DtsObject;
-            return dtsObject1 == null ? null : LocatePropertyValue(project, dtsObject1, propertyPath, false, null);
+            var typedDtsObject = dtsObject as DtsObject;
+            return typedDtsObject == null ? null : LocatePropertyValue(project, typedDtsObject, propertyPath, false, null);
         }
 
         public override object GetObject(object project, object dtsObject, string objectPath)
         {
-            var dtsObject1 = dtsObject as DtsObject;
-            return dtsObject1 == null ? null : LocatePropertyValue(project, dtsObject1, objectPath, false, null);
+            var typedDtsObject = dtsObject as DtsObject;
+            return typedDtsObject == null ? null : LocatePropertyValue(project, typedDtsObject, objectPath, false, null);
         }
 
         /// <summary>

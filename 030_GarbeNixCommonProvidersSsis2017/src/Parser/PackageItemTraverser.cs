@@ -20,12 +20,12 @@ namespace GarbeNix.Common.Providers.Ssis2017.Parser {
 
                 // Containers are checked first, since they also implement executable interfaces
                 // and would otherwise fall through as plain tasks.
-                var sequence2 = Executable as IDTSSequence;
-                if(sequence2 != null) {
+                var childSequence = Executable as IDTSSequence;
+                if(childSequence != null) {
                     SsisContainer item = new SsisContainer(tasks, Executable, application);
                     // Children go into the container's own list, not into tasks, so the renderer
                     // draws them only when the container is expanded.
-                    Traverse(sequence2, item.Children, taskDictionary, application);
+                    Traverse(childSequence, item.Children, taskDictionary, application);
 
                     taskDictionary[item.Id] = item;
                     tasks.Add(item);
