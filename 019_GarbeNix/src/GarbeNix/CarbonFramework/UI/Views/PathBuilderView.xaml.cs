@@ -338,7 +338,7 @@ namespace GarbeNix.CarbonFramework.UI.Views
             message.SetResult(result);
         }
 
-        private static void HandleValidationMessage(ValidationResult2 validationMessage)
+        private static void HandleValidationMessage(PathValidationResult validationMessage)
         {
             var feedback = new System.Text.StringBuilder();
 
@@ -781,7 +781,7 @@ namespace GarbeNix.CarbonFramework.UI.Views
             // messages are registered at all.
             Messenger.Default.Register<PathBuilderLoadMessage>(this, this.ViewModel.InstanceId, HandleLoadMessage);
             Messenger.Default.Register<ResetBrowserTreeMessage>(this, this.ViewModel.InstanceId, HandleResetBrowserTreeMessage);
-            Messenger.Default.Register<ValidationResult2>(this, this.ViewModel.InstanceId, HandleValidationMessage);
+            Messenger.Default.Register<PathValidationResult>(this, this.ViewModel.InstanceId, HandleValidationMessage);
             Messenger.Default.Register<PathBuilderSelectTheseObjectTypesMessage>(this, this.ViewModel.InstanceId, HandleSelectTheseObjectTypesMessage);
             Messenger.Default.Register<PathBuilderShowInvalidPathWarningMessage>(this, this.ViewModel.InstanceId, HandleShowInvalidPathWarningMessage);
             Messenger.Default.Register<NonfatalErrorMessage>(this, this.ViewModel.InstanceId, HandleNonFatalErrorMessage);

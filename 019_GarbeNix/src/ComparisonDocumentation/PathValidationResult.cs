@@ -8,31 +8,31 @@ namespace ComparisonDocumentation
   /// Validation outcome built only through its factories; Results is non-null only for Success, and
   /// callers should check Status before reading it.
   /// </summary>
-  internal class ValidationResult2
+  internal class PathValidationResult
   {
     public IEnumerable<ICarbonObject> Results { get; private set; }
     public PathBuilderValidationMessageStatus Status { get; private set; }
 
-    private ValidationResult2()
+    private PathValidationResult()
     {
     }
 
-    public static ValidationResult2 Failure()
+    public static PathValidationResult Failure()
     {
-      return new ValidationResult2 { Status = PathBuilderValidationMessageStatus.Failure, Results = null };
+      return new PathValidationResult { Status = PathBuilderValidationMessageStatus.Failure, Results = null };
     }
 
     /// <summary>
     /// The proxies are stored as passed, so an empty or null sequence still reports Success.
     /// </summary>
-    public static ValidationResult2 Success(IEnumerable<ICarbonObject> proxies)
+    public static PathValidationResult Success(IEnumerable<ICarbonObject> proxies)
     {
-      return new ValidationResult2 { Status = PathBuilderValidationMessageStatus.Success, Results = proxies };
+      return new PathValidationResult { Status = PathBuilderValidationMessageStatus.Success, Results = proxies };
     }
 
-    public static ValidationResult2 SyntaxError()
+    public static PathValidationResult SyntaxError()
     {
-      return new ValidationResult2 { Status = PathBuilderValidationMessageStatus.SyntaxError, Results = null };
+      return new PathValidationResult { Status = PathBuilderValidationMessageStatus.SyntaxError, Results = null };
     }
   }
 }
