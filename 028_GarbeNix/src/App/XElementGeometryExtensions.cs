@@ -5,7 +5,7 @@ using System.Xml.Linq;
 
 namespace App
 {
-    internal static class XElementExtensions2
+    internal static class XElementGeometryExtensions
     {
         public static SizeF ParseSizeF(this XElement element, string attributeName)
         {
