@@ -64,18 +64,18 @@ namespace GarbeNix.CarbonFramework
             Dictionary<string, ICarbonObject> leftChildren = left != null ? _comparisonProvider.GetValidChildren(left).ToDictionary(_keyGenerator) : new Dictionary<string, ICarbonObject>();
             Dictionary<string, ICarbonObject> rightChildren = right != null ? _comparisonProvider.GetValidChildren(right).ToDictionary(_keyGenerator) : new Dictionary<string, ICarbonObject>();
 
-            foreach (KeyValuePair<string, ICarbonObject> left1 in leftChildren)
+            foreach (KeyValuePair<string, ICarbonObject> leftChild in leftChildren)
             {
                 ICarbonObject matching;
                 if (_identificationProvider != null)
                 {
                     // Searches from the root of the whole right tree, not just the right siblings,
                     // so a match may sit elsewhere in that tree.
-                    matching = _identificationProvider.FindEquivalentObject(left1.Value, _right.FindRoot());
+                    matching = _identificationProvider.FindEquivalentObject(leftChild.Value, _right.FindRoot());
                 }
                 else
                 {
-                    rightChildren.TryGetValue(left1.Key, out matching);
+                    rightChildren.TryGetValue(leftChild.Key, out matching);
                 }
 
                 if (matching != null)
@@ -86,13 +86,13 @@ namespace GarbeNix.CarbonFramework
                 }
 
                 // Unmatched left children are compared with null, that is, as removed.
-                DoCompare(left1.Value, matching, tuple);
+                DoCompare(leftChild.Value, matching, tuple);
             }
 
-            foreach (KeyValuePair<string, ICarbonObject> right1 in rightChildren)
+            foreach (KeyValuePair<string, ICarbonObject> rightChild in rightChildren)
             {
                 // Whatever is left on the right had no left partner and is compared as added.
-                DoCompare(null, right1.Value, tuple);
+                DoCompare(null, rightChild.Value, tuple);
             }
 
             // Only the top call has no parent; nested results attach to their parent pair.
