@@ -417,11 +417,11 @@ namespace GarbeNix.Common.Providers.Ssrs
 			// Each segment is checked in order from the top down, because a folder can only be
 			// created once its parent exists. Empty segments from doubled or trailing slashes are
 			// dropped.
-			var folders2 = new Queue<string>(path.Split("/".ToCharArray(), StringSplitOptions.RemoveEmptyEntries));
+			var remainingFolders = new Queue<string>(path.Split("/".ToCharArray(), StringSplitOptions.RemoveEmptyEntries));
 
-			while (folders2.Count > 0)
+			while (remainingFolders.Count > 0)
 			{
-				var folder = folders2.Dequeue();
+				var folder = remainingFolders.Dequeue();
 				string newPath = folderPath.EndsWith("/", StringComparison.OrdinalIgnoreCase) ? folderPath + folder : folderPath + "/" + folder;
 				
 				bool valid;

@@ -202,9 +202,9 @@ namespace GarbeNix.Common.Providers.Ssrs.ViewModels
                 });
 
                 warnings.AddRange(
-                    exception.InnerExceptions.Select(exception1 => new ReportItemWarning
+                    exception.InnerExceptions.Select(innerException => new ReportItemWarning
                     {
-                        Message = exception1.Message,
+                        Message = innerException.Message,
                         Severity = "Error"
                     }));
 

@@ -382,8 +382,8 @@ namespace GarbeNix.Common.Providers.Ssrs.ViewModels
                     url = url.TrimEnd(new char[] {'/'});
                     url = url + "/ReportService2010.asmx";
                     webserverUri = new Uri(url);
-                    var server2 = new WebserverReportServer2010(webserverUri);
-                    eventArgs = server2.TestWebserverConnection();
+                    var asmxServer = new WebserverReportServer2010(webserverUri);
+                    eventArgs = asmxServer.TestWebserverConnection();
                 }
             }
 
