@@ -378,8 +378,8 @@ namespace GarbeNix.Common.Providers.Ssis2017
 
                     try
                     {
-                        using (var ms1 = new MemoryStream(collectionBytes))
-                        using (var cs = new CryptoStream(ms1, tripleDesCryptoProvider.CreateDecryptor(), CryptoStreamMode.Read))
+                        using (var cipherStream = new MemoryStream(collectionBytes))
+                        using (var cs = new CryptoStream(cipherStream, tripleDesCryptoProvider.CreateDecryptor(), CryptoStreamMode.Read))
                         using (StreamReader sr = new StreamReader(cs, Encoding.UTF8))
                         {
                             return sr.ReadToEnd();

@@ -611,13 +611,13 @@ namespace GarbeNix.Common.Providers.Ssis2012
                     // PackageEncryptedException rather than as corrupt data.
                     try
                     {
-                        using (MemoryStream stream1 = new MemoryStream(buffer))
+                        using (MemoryStream cipherStream = new MemoryStream(buffer))
                         {
-                            using (CryptoStream stream2 = new CryptoStream(stream1, provider.CreateDecryptor(), CryptoStreamMode.Read))
+                            using (CryptoStream decryptStream = new CryptoStream(cipherStream, provider.CreateDecryptor(), CryptoStreamMode.Read))
                             {
-                                using (StreamReader reader1 = new StreamReader(stream2, Encoding.UTF8))
+                                using (StreamReader plainReader = new StreamReader(decryptStream, Encoding.UTF8))
                                 {
-                                    return reader1.ReadToEnd();
+                                    return plainReader.ReadToEnd();
                                 }
                             }
                         }
