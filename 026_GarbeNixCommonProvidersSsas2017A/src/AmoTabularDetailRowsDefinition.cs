@@ -67,8 +67,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 		{
 			ProviderExtractBase.CreateProperty<string>(carbonObject, "ErrorMessage", delegate
 			{
-				string errorMessage = originalObject.ErrorMessage;
-				return errorMessage;
+				return originalObject.ErrorMessage;
 			}, filterProvider);
 		}
 
@@ -76,8 +75,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 		{
 			ProviderExtractBase.CreateProperty<string>(carbonObject, "Expression", delegate
 			{
-				string expression = originalObject.Expression;
-				return expression;
+				return originalObject.Expression;
 			}, filterProvider);
 		}
 
@@ -85,8 +83,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 		{
 			ProviderExtractBase.CreateProperty<bool>(carbonObject, "IsRemoved", delegate
 			{
-				bool isRemoved = originalObject.IsRemoved;
-				return isRemoved;
+				return originalObject.IsRemoved;
 			}, filterProvider);
 		}
 
@@ -99,8 +96,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 		{
 			ProviderExtractBase.CreateProperty<DateTime>(carbonObject, "ModifiedTime", delegate
 			{
-				DateTime modifiedTime = originalObject.ModifiedTime;
-				return modifiedTime;
+				return originalObject.ModifiedTime;
 			}, filterProvider);
 		}
 
@@ -117,8 +113,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 		{
 			ProviderExtractBase.CreateProperty<ObjectType>(carbonObject, "ObjectType", delegate
 			{
-				ObjectType objectType = originalObject.ObjectType;
-				return objectType;
+				return originalObject.ObjectType;
 			}, filterProvider);
 		}
 
@@ -126,8 +121,7 @@ namespace GarbeNix.Common.Providers.Ssas2017.AmoExtract
 		{
 			ProviderExtractBase.CreateProperty<ObjectState>(carbonObject, "State", delegate
 			{
-				ObjectState state = originalObject.State;
-				return state;
+				return originalObject.State;
 			}, filterProvider);
 		}
 
