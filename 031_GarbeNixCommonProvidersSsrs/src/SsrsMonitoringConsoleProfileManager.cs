@@ -178,8 +178,7 @@ namespace GarbeNix.Common.Providers.Ssrs
 		{
 			// The default is just a newly constructed profile. Whatever defaults it has come from
 			// its constructor.
-			var profile = new SsrsMonitoringConsoleProfile();
-			return profile;
+			return new SsrsMonitoringConsoleProfile();
 		}
 
 		/// <summary>
