@@ -25,101 +25,101 @@ namespace GarbeNix.Common.Providers.Ssas2012.AmoExtract {
         /// <param name="itemIndex">The index of the current item being extracted or re-upped</param>
         /// <param name="itemsCount">The count of items that are being extracted or re-upped</param>
 		private static void PostProcessCarbonObject(ref Binding originalObject, ICarbonObject carbonObject, IFilterProvider filterProvider, ref IProgressReporter reporter, IReferenceResolver referenceResolver, int itemIndex, int itemsCount) {
-            var originalObjectAs1 = originalObject as AttributeBinding;
-            if (originalObjectAs1 != null) {
-                AmoAttributeBinding.Read(originalObjectAs1, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+            var attributeBinding = originalObject as AttributeBinding;
+            if (attributeBinding != null) {
+                AmoAttributeBinding.Read(attributeBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
             } else {
-                var originalObjectAs2 = originalObject as CalculatedMeasureBinding;
-                if (originalObjectAs2 != null) {
-                    AmoCalculatedMeasureBinding.Read(originalObjectAs2, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                var calculatedMeasureBinding = originalObject as CalculatedMeasureBinding;
+                if (calculatedMeasureBinding != null) {
+                    AmoCalculatedMeasureBinding.Read(calculatedMeasureBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                 } else {
-                    var originalObjectAs3 = originalObject as ColumnBinding;
-                    if (originalObjectAs3 != null) {
-                        AmoColumnBinding.Read(originalObjectAs3, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                    var columnBinding = originalObject as ColumnBinding;
+                    if (columnBinding != null) {
+                        AmoColumnBinding.Read(columnBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                     } else {
-                        var originalObjectAs4 = originalObject as CubeAttributeBinding;
-                        if (originalObjectAs4 != null) {
-                            AmoCubeAttributeBinding.Read(originalObjectAs4, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                        var cubeAttributeBinding = originalObject as CubeAttributeBinding;
+                        if (cubeAttributeBinding != null) {
+                            AmoCubeAttributeBinding.Read(cubeAttributeBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                         } else {
-                            var originalObjectAs5 = originalObject as CubeDimensionBinding;
-                            if (originalObjectAs5 != null) {
-                                AmoCubeDimensionBinding.Read(originalObjectAs5, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                            var cubeDimensionBinding = originalObject as CubeDimensionBinding;
+                            if (cubeDimensionBinding != null) {
+                                AmoCubeDimensionBinding.Read(cubeDimensionBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                             } else {
-                                var originalObjectAs6 = originalObject as DataSourceViewBinding;
-                                if (originalObjectAs6 != null) {
-                                    AmoDataSourceViewBinding.Read(originalObjectAs6, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                var dataSourceViewBinding = originalObject as DataSourceViewBinding;
+                                if (dataSourceViewBinding != null) {
+                                    AmoDataSourceViewBinding.Read(dataSourceViewBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                 } else {
-                                    var originalObjectAs7 = originalObject as DimensionBinding;
-                                    if (originalObjectAs7 != null) {
-                                        AmoDimensionBinding.Read(originalObjectAs7, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                    var dimensionBinding = originalObject as DimensionBinding;
+                                    if (dimensionBinding != null) {
+                                        AmoDimensionBinding.Read(dimensionBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                     } else {
-                                        var originalObjectAs8 = originalObject as ExpressionBinding;
-                                        if (originalObjectAs8 != null) {
-                                            AmoExpressionBinding.Read(originalObjectAs8, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                        var expressionBinding = originalObject as ExpressionBinding;
+                                        if (expressionBinding != null) {
+                                            AmoExpressionBinding.Read(expressionBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                         } else {
-                                            var originalObjectAs9 = originalObject as InheritedBinding;
-                                            if (originalObjectAs9 != null) {
-                                                AmoInheritedBinding.Read(originalObjectAs9, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                            var inheritedBinding = originalObject as InheritedBinding;
+                                            if (inheritedBinding != null) {
+                                                AmoInheritedBinding.Read(inheritedBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                             } else {
-                                                var originalObjectAs10 = originalObject as MeasureBinding;
-                                                if (originalObjectAs10 != null) {
-                                                    AmoMeasureBinding.Read(originalObjectAs10, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                var measureBinding = originalObject as MeasureBinding;
+                                                if (measureBinding != null) {
+                                                    AmoMeasureBinding.Read(measureBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                 } else {
-                                                    var originalObjectAs11 = originalObject as MeasureGroupBinding;
-                                                    if (originalObjectAs11 != null) {
-                                                        AmoMeasureGroupBinding.Read(originalObjectAs11, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                    var measureGroupBinding = originalObject as MeasureGroupBinding;
+                                                    if (measureGroupBinding != null) {
+                                                        AmoMeasureGroupBinding.Read(measureGroupBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                     } else {
-                                                        var originalObjectAs12 = originalObject as MeasureGroupDimensionBinding;
-                                                        if (originalObjectAs12 != null) {
-                                                            AmoMeasureGroupDimensionBinding.Read(originalObjectAs12, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                        var measureGroupDimensionBinding = originalObject as MeasureGroupDimensionBinding;
+                                                        if (measureGroupDimensionBinding != null) {
+                                                            AmoMeasureGroupDimensionBinding.Read(measureGroupDimensionBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                         } else {
-                                                            var originalObjectAs13 = originalObject as ProactiveCachingIncrementalProcessingBinding;
-                                                            if (originalObjectAs13 != null) {
-                                                                AmoProactiveCachingIncrementalProcessingBinding.Read(originalObjectAs13, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                            var proactiveCachingIncrementalProcessingBinding = originalObject as ProactiveCachingIncrementalProcessingBinding;
+                                                            if (proactiveCachingIncrementalProcessingBinding != null) {
+                                                                AmoProactiveCachingIncrementalProcessingBinding.Read(proactiveCachingIncrementalProcessingBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                             } else {
-                                                                var originalObjectAs14 = originalObject as ProactiveCachingInheritedBinding;
-                                                                if (originalObjectAs14 != null) {
-                                                                    AmoProactiveCachingInheritedBinding.Read(originalObjectAs14, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                                var proactiveCachingInheritedBinding = originalObject as ProactiveCachingInheritedBinding;
+                                                                if (proactiveCachingInheritedBinding != null) {
+                                                                    AmoProactiveCachingInheritedBinding.Read(proactiveCachingInheritedBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                                 } else {
-                                                                    var originalObjectAs15 = originalObject as ProactiveCachingTablesBinding;
-                                                                    if (originalObjectAs15 != null) {
-                                                                        AmoProactiveCachingTablesBinding.Read(originalObjectAs15, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                                    var proactiveCachingTablesBinding = originalObject as ProactiveCachingTablesBinding;
+                                                                    if (proactiveCachingTablesBinding != null) {
+                                                                        AmoProactiveCachingTablesBinding.Read(proactiveCachingTablesBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                                     } else {
-                                                                        var originalObjectAs16 = originalObject as ProactiveCachingQueryBinding;
-                                                                        if (originalObjectAs16 != null) {
-                                                                            AmoProactiveCachingQueryBinding.Read(originalObjectAs16, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                                        var proactiveCachingQueryBinding = originalObject as ProactiveCachingQueryBinding;
+                                                                        if (proactiveCachingQueryBinding != null) {
+                                                                            AmoProactiveCachingQueryBinding.Read(proactiveCachingQueryBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                                         } else {
-                                                                            var originalObjectAs17 = originalObject as RowBinding;
-                                                                            if (originalObjectAs17 != null) {
-                                                                                AmoRowBinding.Read(originalObjectAs17, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                                            var rowBinding = originalObject as RowBinding;
+                                                                            if (rowBinding != null) {
+                                                                                AmoRowBinding.Read(rowBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                                             } else {
-                                                                                var originalObjectAs18 = originalObject as RowNumberBinding;
-                                                                                if (originalObjectAs18 != null) {
-                                                                                    AmoRowNumberBinding.Read(originalObjectAs18, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                                                var rowNumberBinding = originalObject as RowNumberBinding;
+                                                                                if (rowNumberBinding != null) {
+                                                                                    AmoRowNumberBinding.Read(rowNumberBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                                                 } else {
-                                                                                    var originalObjectAs19 = originalObject as DsvTableBinding;
-                                                                                    if (originalObjectAs19 != null) {
-                                                                                        AmoDsvTableBinding.Read(originalObjectAs19, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                                                    var dsvTableBinding = originalObject as DsvTableBinding;
+                                                                                    if (dsvTableBinding != null) {
+                                                                                        AmoDsvTableBinding.Read(dsvTableBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                                                     } else {
-                                                                                        var originalObjectAs20 = originalObject as QueryBinding;
-                                                                                        if (originalObjectAs20 != null) {
-                                                                                            AmoQueryBinding.Read(originalObjectAs20, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                                                        var queryBinding = originalObject as QueryBinding;
+                                                                                        if (queryBinding != null) {
+                                                                                            AmoQueryBinding.Read(queryBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                                                         } else {
-                                                                                            var originalObjectAs21 = originalObject as TableBinding;
-                                                                                            if (originalObjectAs21 != null) {
-                                                                                                AmoTableBinding.Read(originalObjectAs21, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                                                            var tableBinding = originalObject as TableBinding;
+                                                                                            if (tableBinding != null) {
+                                                                                                AmoTableBinding.Read(tableBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                                                             } else {
-                                                                                                var originalObjectAs22 = originalObject as TimeAttributeBinding;
-                                                                                                if (originalObjectAs22 != null) {
-                                                                                                    AmoTimeAttributeBinding.Read(originalObjectAs22, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                                                                var timeAttributeBinding = originalObject as TimeAttributeBinding;
+                                                                                                if (timeAttributeBinding != null) {
+                                                                                                    AmoTimeAttributeBinding.Read(timeAttributeBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                                                                 } else {
-                                                                                                    var originalObjectAs23 = originalObject as TimeBinding;
-                                                                                                    if (originalObjectAs23 != null) {
-                                                                                                        AmoTimeBinding.Read(originalObjectAs23, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                                                                    var timeBinding = originalObject as TimeBinding;
+                                                                                                    if (timeBinding != null) {
+                                                                                                        AmoTimeBinding.Read(timeBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                                                                     } else {
-                                                                                                        var originalObjectAs24 = originalObject as UserDefinedGroupBinding;
-                                                                                                        if (originalObjectAs24 != null) {
-                                                                                                            AmoUserDefinedGroupBinding.Read(originalObjectAs24, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
+                                                                                                        var userDefinedGroupBinding = originalObject as UserDefinedGroupBinding;
+                                                                                                        if (userDefinedGroupBinding != null) {
+                                                                                                            AmoUserDefinedGroupBinding.Read(userDefinedGroupBinding, carbonObject, filterProvider, reporter, referenceResolver, itemIndex, itemsCount);    
                                                                                                         }
                                                                                                     }
                                                                                                 }
