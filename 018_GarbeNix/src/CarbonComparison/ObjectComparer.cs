@@ -82,7 +82,7 @@ namespace CarbonComparison
         /// until enumeration, so argument checks in the callers fire at call time while lookups
         /// happen later.
         /// </summary>
-        private static IEnumerable<T3> ComparePropertiesWith<T1, T3>(IEnumerable<T1> leftProperties, IEnumerable<T1> rightProperties, Func<T1, string> propertyKey, Func<T1, T1, T3> createPair)
+        private static IEnumerable<TPair> ComparePropertiesWith<TProperty, TPair>(IEnumerable<TProperty> leftProperties, IEnumerable<TProperty> rightProperties, Func<TProperty, string> propertyKey, Func<TProperty, TProperty, TPair> createPair)
         {
             // ToDictionary throws if two left items share a key or a key is null; duplicate keys
             // on the right are not detected here and the second one pairs with default.
@@ -90,7 +90,7 @@ namespace CarbonComparison
 
             foreach(var property in rightProperties)
             {
-                T1 lastValue;
+                TProperty lastValue;
 
                 if (propertiesFound.TryGetValue(propertyKey(property), out lastValue))
                 {
@@ -101,11 +101,11 @@ namespace CarbonComparison
                     continue;
                 }
 
-                yield return createPair(default(T1), property);
+                yield return createPair(default(TProperty), property);
             }
 
             // Whatever remains in the dictionary had no right-side match.
-            foreach (var createdPair in from lastProperty in propertiesFound select createPair(lastProperty.Value, default(T1)))
+            foreach (var createdPair in from lastProperty in propertiesFound select createPair(lastProperty.Value, default(TProperty)))
                 yield return createdPair;
         }
         #endregion
