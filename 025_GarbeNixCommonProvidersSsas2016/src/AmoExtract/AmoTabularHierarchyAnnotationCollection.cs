@@ -42,16 +42,16 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
         
         public static IEnumerable<DynamicCarbonObjectNode> ReadDynamicNodes(m.Tabular.HierarchyAnnotationCollection originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames)
         {
-            bool b = true;
-            List<DynamicCarbonObjectNode> l = new List<DynamicCarbonObjectNode>();
+            bool readChildren = true;
+            List<DynamicCarbonObjectNode> nodes = new List<DynamicCarbonObjectNode>();
             Logger.Info(string.Format(System.Globalization.CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : TabularHierarchyAnnotationCollection", parent.ObjectName));
-            if ((b == false))
+            if ((readChildren == false))
             {
-                return l;
+                return nodes;
             }
-            Extract(() => BrowseItem(originalObject, parent, excludedTypeNames, l));
+            Extract(() => BrowseItem(originalObject, parent, excludedTypeNames, nodes));
             Logger.Info(string.Format(System.Globalization.CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", parent.ObjectName));
-            return l;
+            return nodes;
         }
         
         private static void BrowseItem(m.Tabular.HierarchyAnnotationCollection originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames, IList<DynamicCarbonObjectNode> nodes)

@@ -90,19 +90,19 @@ namespace GarbeNix.Common.Providers.Ssas2016.AmoExtract
         
         public static IEnumerable<DynamicCarbonObjectNode> ReadDynamicNodes(m.Tabular.PerspectiveTable originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames)
         {
-            bool b = true;
-            List<DynamicCarbonObjectNode> l = new List<DynamicCarbonObjectNode>();
+            bool readChildren = true;
+            List<DynamicCarbonObjectNode> nodes = new List<DynamicCarbonObjectNode>();
             Logger.Info(string.Format(System.Globalization.CultureInfo.CurrentCulture, "Began reading dynamic children for object {0} : TabularPerspectiveTable", parent.ObjectName));
-            if ((b == false))
+            if ((readChildren == false))
             {
-                return l;
+                return nodes;
             }
-            Extract(() => BrowsePerspectiveColumns(originalObject, parent, excludedTypeNames, l));
-            Extract(() => BrowsePerspectiveMeasures(originalObject, parent, excludedTypeNames, l));
-            Extract(() => BrowsePerspectiveHierarchies(originalObject, parent, excludedTypeNames, l));
-            Extract(() => BrowseAnnotations(originalObject, parent, excludedTypeNames, l));
+            Extract(() => BrowsePerspectiveColumns(originalObject, parent, excludedTypeNames, nodes));
+            Extract(() => BrowsePerspectiveMeasures(originalObject, parent, excludedTypeNames, nodes));
+            Extract(() => BrowsePerspectiveHierarchies(originalObject, parent, excludedTypeNames, nodes));
+            Extract(() => BrowseAnnotations(originalObject, parent, excludedTypeNames, nodes));
             Logger.Info(string.Format(System.Globalization.CultureInfo.CurrentCulture, "Finished loading from dynamic object {0}", parent.ObjectName));
-            return l;
+            return nodes;
         }
         
         private static void BrowsePerspectiveColumns(m.Tabular.PerspectiveTable originalObject, DynamicCarbonObjectNode parent, ISet<string> excludedTypeNames, IList<DynamicCarbonObjectNode> nodes)
