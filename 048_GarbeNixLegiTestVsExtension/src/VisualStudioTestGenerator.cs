@@ -27,7 +27,7 @@ namespace GarbeNix.LegiTest.VsExtension
           string testSuiteFilepath,
           GarbeNix.LegiTest.Contracts.Core.ITestSuite testSuite)
         {
-            this.GenerateTestOutput(testSuiteFilepath, testSuite, (IEnumerable<GarbeNix.LegiTest.Contracts.Core.IMessageLogger>)Enumerable.Empty<GarbeNix.LegiTest.Contracts.Core.IMessageLogger>());
+            this.GenerateTestOutput(testSuiteFilepath, testSuite, Enumerable.Empty<GarbeNix.LegiTest.Contracts.Core.IMessageLogger>());
         }
         public void GenerateTestOutput(
           string testSuiteFilepath,
@@ -59,14 +59,14 @@ namespace GarbeNix.LegiTest.VsExtension
             if (vsHierarchyFromFilepath == null)
                 return;
             // Example: a suite named "My Suite" gives the folder "My_Suite_Output".
-            string destinationFolderName = string.Format((IFormatProvider)CultureInfo.CurrentCulture, "{0}_Output", new object[1]
+            string destinationFolderName = string.Format(CultureInfo.CurrentCulture, "{0}_Output", new object[1]
             {
-                (object) testSuite.Name.GetSafeFileName('_').Replace(' ', '_')
+                testSuite.Name.GetSafeFileName('_').Replace(' ', '_')
             });
             DirectoryInfo directoryInfo = VisualStudioTestGenerator.CreateTemporaryTargetFolder();
             // The temp folder may be reused, so old top-level files are removed first to keep them
             // out of the project.
-            foreach (string path2 in ((IEnumerable<FileInfo>)directoryInfo.EnumerateFiles("*.*", SearchOption.TopDirectoryOnly)).Select<FileInfo, string>((Func<FileInfo, string>)(x => x.FullName)).ToList<string>().Where<string>(new Func<string, bool>(File.Exists)))
+            foreach (string path2 in directoryInfo.EnumerateFiles("*.*", SearchOption.TopDirectoryOnly).Select<FileInfo, string>(x => x.FullName).ToList<string>().Where<string>(File.Exists))
                 File.Delete(path2);
            
             this.GenerateOutput(testSuite, isInteractive, directoryInfo, vsHierarchyFromFilepath, destinationFolderName);
@@ -78,35 +78,30 @@ namespace GarbeNix.LegiTest.VsExtension
           DirectoryInfo targetFolder, IVsHierarchy hierarchy,
           string destinationFolderName)
         {
-            ITestDecorator iTestDecorator;
+            ITestDecorator decorator;
             // Any framework other than MSTest gets the NUnit decorator; the emitter below follows
             // the same rule so both always target one framework.
-            if ((int)testSuite.TargetFrameworkType != (int)TestFrameworkType.MSTest)
+            if (testSuite.TargetFrameworkType != TestFrameworkType.MSTest)
             {
-                iTestDecorator = (ITestDecorator) new NUnitTestDecorator();
+                decorator = new NUnitTestDecorator();
             }
             else
             {
-                iTestDecorator = (ITestDecorator) new MSTestTestDecorator();
+                decorator = new MSTestTestDecorator();
             }
-                
-    
-            ITestDecorator decorator = iTestDecorator;
 
-            IAssertEmitter iAssertEmitter;
-            if ((int)testSuite.TargetFrameworkType != (int)TestFrameworkType.MSTest)
+            IAssertEmitter emitter;
+            if (testSuite.TargetFrameworkType != TestFrameworkType.MSTest)
             {
-                iAssertEmitter = (IAssertEmitter) new NUnitAssertEmitter();
+                emitter = new NUnitAssertEmitter();
             }
             else
             {
-                iAssertEmitter = (IAssertEmitter)new MSTestAssertEmitter();
+                emitter = new MSTestAssertEmitter();
             }
-            
-            IAssertEmitter emitter = iAssertEmitter;
 
             // C# is the only language emitted; the factory makes a fresh provider on each call.
-            IGenerationTarget projectGenerationTarget = (IGenerationTarget)new ProjectGenerationTarget(decorator, emitter, (Func<System.CodeDom.Compiler.CodeDomProvider>)(() => (System.CodeDom.Compiler.CodeDomProvider)new CSharpCodeProvider()), targetFolder.FullName);
+            IGenerationTarget projectGenerationTarget = new ProjectGenerationTarget(decorator, emitter, () => new CSharpCodeProvider(), targetFolder.FullName);
             try
             {
                 projectGenerationTarget.MessageLogged += new EventHandler<GenerationLogMessageEventArgs>(this.GenerationTargetOnMessageLogged);
@@ -151,7 +146,7 @@ namespace GarbeNix.LegiTest.VsExtension
             // Refresh so the enumeration sees the files generation and the settings save just
             // wrote.
             targetFolder.Refresh();
-            List<string> list = ((IEnumerable<FileInfo>)targetFolder.EnumerateFiles("*.*", SearchOption.TopDirectoryOnly)).Select<FileInfo, string>((Func<FileInfo, string>)(x => x.FullName)).ToList<string>();
+            List<string> list = targetFolder.EnumerateFiles("*.*", SearchOption.TopDirectoryOnly).Select<FileInfo, string>(x => x.FullName).ToList<string>();
             LogMessage(this._loggers, GenerationLogMessageLevel.Info, GarbeNix.LegiTest.VsExtension.Resources.VisualStudioTestGenerator_GenerateTestOutput_Adding_files_to_project___);
             VsHierarchyHelper.AddFilesToProject(hierarchy, destinationFolderName, list, Constants.GroupableFileExtensions, true);
             LogMessage(this._loggers, GenerationLogMessageLevel.Info, GarbeNix.LegiTest.VsExtension.Resources.VisualStudioTestGenerator_GenerateTestOutput_Adding_references_to_project___);
@@ -166,15 +161,15 @@ namespace GarbeNix.LegiTest.VsExtension
             EnvDTE.ProjectItem folderItem = VsHierarchyHelper.GetProjectFolderItem(hierarchy, destinationFolderName);
             if (folderItem == null)
                 return;
-            EnvDTE.ProjectItem projectItem = Enumerable.OfType<EnvDTE.ProjectItem>((IEnumerable)folderItem.ProjectItems).FirstOrDefault<EnvDTE.ProjectItem>((Func<EnvDTE.ProjectItem, bool>)(x => x.Name.EndsWith("parameters.legitestSettings", StringComparison.OrdinalIgnoreCase)));
+            EnvDTE.ProjectItem projectItem = Enumerable.OfType<EnvDTE.ProjectItem>(folderItem.ProjectItems).FirstOrDefault<EnvDTE.ProjectItem>(x => x.Name.EndsWith("parameters.legitestSettings", StringComparison.OrdinalIgnoreCase));
             if (projectItem == null)
                 return;
-            EnvDTE.Property property = projectItem.Properties.Item((object)"CopyToOutputDirectory");
+            EnvDTE.Property property = projectItem.Properties.Item("CopyToOutputDirectory");
             if (property == null)
                 return;
             // The value 1 sets CopyToOutputDirectory to copy always, so the settings file sits
             // beside the built tests at run time.
-            property.Value = (object)1;
+            property.Value = 1;
         }
         private void PushRevisionToAssembly(IVsHierarchy hierarchy, int revision)
         {
@@ -193,7 +188,7 @@ namespace GarbeNix.LegiTest.VsExtension
         }
         private static void UpdateVersion(EnvDTE.ProjectItem projectItem, int revision)
         {
-            string input = File.ReadAllText(projectItem.get_FileNames((short) 0));
+            string input = File.ReadAllText(projectItem.get_FileNames(0));
             System.Text.RegularExpressions.RegexOptions options = System.Text.RegularExpressions.RegexOptions.IgnoreCase | System.Text.RegularExpressions.RegexOptions.Multiline | System.Text.RegularExpressions.RegexOptions.IgnorePatternWhitespace;
             // Multiline anchors each attribute to the start of a line; both the C# "[" and the VB
             // "<" attribute forms match, with either two numbers and "*" or four numbers.
@@ -221,7 +216,7 @@ namespace GarbeNix.LegiTest.VsExtension
                 // An already open file is saved and left open; a window opened only for this edit
                 // is closed with its changes saved.
                 if (flag)
-                    document.Save(projectItem.get_FileNames((short)0));
+                    document.Save(projectItem.get_FileNames(0));
                 else
                     window.Close(EnvDTE.vsSaveChanges.vsSaveChangesYes);
             }
@@ -251,7 +246,7 @@ namespace GarbeNix.LegiTest.VsExtension
         }
         private static string ApplyRevision(string oldVersion, int revision)
         {
-            string str1 = revision.ToString((IFormatProvider)CultureInfo.InvariantCulture);
+            string str1 = revision.ToString(CultureInfo.InvariantCulture);
             if (string.IsNullOrWhiteSpace(oldVersion))
                 return "1.0.0." + str1;
             int length = oldVersion.LastIndexOf('.');
@@ -263,12 +258,12 @@ namespace GarbeNix.LegiTest.VsExtension
         }
         public static EnvDTE.ProjectItem FindProjectItem(EnvDTE.Project project, string name)
         {
-            return project == null ? null : VisualStudioTestGenerator.FindProjectItem((IEnumerable)project.ProjectItems, name);
+            return project == null ? null : VisualStudioTestGenerator.FindProjectItem(project.ProjectItems, name);
         }
         private static EnvDTE.ProjectItem FindProjectItem(IEnumerable projectItems, string name)
         {
             if (projectItems == null)
-                return (EnvDTE.ProjectItem)null;
+                return null;
             // The search is depth-first and returns the first name match, compared
             // case-insensitively, in any nested folder.
             foreach (EnvDTE.ProjectItem projectItem in Enumerable.OfType<EnvDTE.ProjectItem>(projectItems))
@@ -277,12 +272,12 @@ namespace GarbeNix.LegiTest.VsExtension
                     return projectItem;
                 if (projectItem.ProjectItems != null && projectItem.ProjectItems.Count > 0)
                 {
-                    EnvDTE.ProjectItem projectItem2 = VisualStudioTestGenerator.FindProjectItem((IEnumerable)projectItem.ProjectItems, name);
+                    EnvDTE.ProjectItem projectItem2 = VisualStudioTestGenerator.FindProjectItem(projectItem.ProjectItems, name);
                     if (projectItem2 != null)
                         return projectItem2;
                 }
             }
-            return (EnvDTE.ProjectItem)null;
+            return null;
         }
         private void GenerationTargetOnMessageLogged(
           object sender,
@@ -298,7 +293,7 @@ namespace GarbeNix.LegiTest.VsExtension
         {
             // A failing logger is ignored so logging can never break generation or stop the other
             // loggers.
-            loggers.Each<GarbeNix.LegiTest.Contracts.Core.IMessageLogger>((Action<GarbeNix.LegiTest.Contracts.Core.IMessageLogger>)(x =>
+            loggers.Each<GarbeNix.LegiTest.Contracts.Core.IMessageLogger>(x =>
             {
                 try
                 {
@@ -307,7 +302,7 @@ namespace GarbeNix.LegiTest.VsExtension
                 catch (Exception)
                 {
                 }
-            }));
+            });
         }
         private static DirectoryInfo CreateTemporaryTargetFolder()
         {
