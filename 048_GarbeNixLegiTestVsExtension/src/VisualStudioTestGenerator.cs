@@ -66,8 +66,8 @@ namespace GarbeNix.LegiTest.VsExtension
             DirectoryInfo directoryInfo = VisualStudioTestGenerator.CreateTemporaryTargetFolder();
             // The temp folder may be reused, so old top-level files are removed first to keep them
             // out of the project.
-            foreach (string path2 in directoryInfo.EnumerateFiles("*.*", SearchOption.TopDirectoryOnly).Select<FileInfo, string>(x => x.FullName).ToList<string>().Where<string>(File.Exists))
-                File.Delete(path2);
+            foreach (string staleFile in directoryInfo.EnumerateFiles("*.*", SearchOption.TopDirectoryOnly).Select<FileInfo, string>(x => x.FullName).ToList<string>().Where<string>(File.Exists))
+                File.Delete(staleFile);
            
             this.GenerateOutput(testSuite, isInteractive, directoryInfo, vsHierarchyFromFilepath, destinationFolderName);
         }
@@ -146,9 +146,9 @@ namespace GarbeNix.LegiTest.VsExtension
             // Refresh so the enumeration sees the files generation and the settings save just
             // wrote.
             targetFolder.Refresh();
-            List<string> list = targetFolder.EnumerateFiles("*.*", SearchOption.TopDirectoryOnly).Select<FileInfo, string>(x => x.FullName).ToList<string>();
+            List<string> generatedFiles = targetFolder.EnumerateFiles("*.*", SearchOption.TopDirectoryOnly).Select<FileInfo, string>(x => x.FullName).ToList<string>();
             LogMessage(this._loggers, GenerationLogMessageLevel.Info, GarbeNix.LegiTest.VsExtension.Resources.VisualStudioTestGenerator_GenerateTestOutput_Adding_files_to_project___);
-            VsHierarchyHelper.AddFilesToProject(hierarchy, destinationFolderName, list, Constants.GroupableFileExtensions, true);
+            VsHierarchyHelper.AddFilesToProject(hierarchy, destinationFolderName, generatedFiles, Constants.GroupableFileExtensions, true);
             LogMessage(this._loggers, GenerationLogMessageLevel.Info, GarbeNix.LegiTest.VsExtension.Resources.VisualStudioTestGenerator_GenerateTestOutput_Adding_references_to_project___);
             VsHierarchyHelper.AddReferencesToProject(hierarchy, target.ReferencedAssemblies);
             // The temporary folder is removed only after its files have been added to the project.
@@ -192,30 +192,30 @@ namespace GarbeNix.LegiTest.VsExtension
             System.Text.RegularExpressions.RegexOptions options = System.Text.RegularExpressions.RegexOptions.IgnoreCase | System.Text.RegularExpressions.RegexOptions.Multiline | System.Text.RegularExpressions.RegexOptions.IgnorePatternWhitespace;
             // Multiline anchors each attribute to the start of a line; both the C# "[" and the VB
             // "<" attribute forms match, with either two numbers and "*" or four numbers.
-            System.Text.RegularExpressions.Match match1 = System.Text.RegularExpressions.Regex.Match(input, "^[\\[<]assembly:\\s*AssemblyVersion(?:Attribute)?\\s*\\(\\s*\"(?<FullVersion>\\d+\\.\\d+\\.(?:\\*|\\d+\\.\\d+))\"\\s*\\)[\\]>]", options);
-            System.Text.RegularExpressions.Match match2 = System.Text.RegularExpressions.Regex.Match(input, "^[\\[<]assembly:\\s*AssemblyFileVersion(?:Attribute)?\\s*\\(\\s*\"(?<FullVersion>\\d+\\.\\d+\\.(?:\\*|\\d+\\.\\d+))\"\\s*\\)[\\]>]", options);
-            bool success1 = match1.Success;
-            bool success2 = match2.Success;
+            System.Text.RegularExpressions.Match versionMatch = System.Text.RegularExpressions.Regex.Match(input, "^[\\[<]assembly:\\s*AssemblyVersion(?:Attribute)?\\s*\\(\\s*\"(?<FullVersion>\\d+\\.\\d+\\.(?:\\*|\\d+\\.\\d+))\"\\s*\\)[\\]>]", options);
+            System.Text.RegularExpressions.Match fileVersionMatch = System.Text.RegularExpressions.Regex.Match(input, "^[\\[<]assembly:\\s*AssemblyFileVersion(?:Attribute)?\\s*\\(\\s*\"(?<FullVersion>\\d+\\.\\d+\\.(?:\\*|\\d+\\.\\d+))\"\\s*\\)[\\]>]", options);
+            bool hasVersion = versionMatch.Success;
+            bool hasFileVersion = fileVersionMatch.Success;
             // Neither attribute was found in a recognised form, so the file is left untouched and
             // no window is opened.
-            if (!success1 && !success2)
+            if (!hasVersion && !hasFileVersion)
                 return;
             // Remember whether the file was already open, so a window opened here is closed again
             // afterwards and one the user had open stays open.
-            bool flag = projectItem.get_IsOpen("{7651A703-06E5-11D1-8EBD-00A0C90F26EA}");
+            bool wasOpen = projectItem.get_IsOpen("{7651A703-06E5-11D1-8EBD-00A0C90F26EA}");
             EnvDTE.Window window = projectItem.Open("{7651A703-06E5-11D1-8EBD-00A0C90F26EA}");
             if (window == null)
                 return;
             EnvDTE.Document document = window.Document;
             if (document != null)
             {
-                if (success1)
-                    VisualStudioTestGenerator.ReplaceAttributeFromMatch(match1, document, revision);
-                if (success2)
-                    VisualStudioTestGenerator.ReplaceAttributeFromMatch(match2, document, revision);
+                if (hasVersion)
+                    VisualStudioTestGenerator.ReplaceAttributeFromMatch(versionMatch, document, revision);
+                if (hasFileVersion)
+                    VisualStudioTestGenerator.ReplaceAttributeFromMatch(fileVersionMatch, document, revision);
                 // An already open file is saved and left open; a window opened only for this edit
                 // is closed with its changes saved.
-                if (flag)
+                if (wasOpen)
                     document.Save(projectItem.get_FileNames(0));
                 else
                     window.Close(EnvDTE.vsSaveChanges.vsSaveChangesYes);
@@ -224,7 +224,7 @@ namespace GarbeNix.LegiTest.VsExtension
             {
                 // No document to edit: a window the user had open is left alone, one opened here
                 // is closed without saving.
-                if (flag)
+                if (wasOpen)
                     return;
                 window.Close(EnvDTE.vsSaveChanges.vsSaveChangesNo);
             }
@@ -234,27 +234,27 @@ namespace GarbeNix.LegiTest.VsExtension
           EnvDTE.Document doc,
           int revision)
         {
-            string text1 = match.Value;
-            string group = match.Groups["FullVersion"].Value;
-            string revision1 = VisualStudioTestGenerator.ApplyRevision(group, revision);
+            string attributeText = match.Value;
+            string oldVersion = match.Groups["FullVersion"].Value;
+            string newVersion = VisualStudioTestGenerator.ApplyRevision(oldVersion, revision);
             // Only the version text inside the matched attribute is rewritten, so the surrounding
             // attribute syntax keeps its form.
-            string text2 = text1.Replace(group, revision1);
+            string newAttributeText = attributeText.Replace(oldVersion, newVersion);
             // The edit goes through the editor document rather than the file on disk, so an open
             // editor buffer stays in step with the change.
-            doc.ReplaceText(text1, text2, 0);
+            doc.ReplaceText(attributeText, newAttributeText, 0);
         }
         private static string ApplyRevision(string oldVersion, int revision)
         {
-            string str1 = revision.ToString(CultureInfo.InvariantCulture);
+            string revisionText = revision.ToString(CultureInfo.InvariantCulture);
             if (string.IsNullOrWhiteSpace(oldVersion))
-                return "1.0.0." + str1;
-            int length = oldVersion.LastIndexOf('.');
+                return "1.0.0." + revisionText;
+            int lastDotIndex = oldVersion.LastIndexOf('.');
             // A version with no dot or a trailing dot falls back to "1.0.0." plus the revision.
-            if (length < 0 || length + 1 >= oldVersion.Length)
-                return "1.0.0." + str1;
-            string str2 = oldVersion.Substring(0, length + 1);
-            return !(oldVersion.Substring(length + 1) == "*") ? str2 + str1 : str2 + "0." + str1;
+            if (lastDotIndex < 0 || lastDotIndex + 1 >= oldVersion.Length)
+                return "1.0.0." + revisionText;
+            string versionPrefix = oldVersion.Substring(0, lastDotIndex + 1);
+            return !(oldVersion.Substring(lastDotIndex + 1) == "*") ? versionPrefix + revisionText : versionPrefix + "0." + revisionText;
         }
         public static EnvDTE.ProjectItem FindProjectItem(EnvDTE.Project project, string name)
         {
@@ -272,9 +272,9 @@ namespace GarbeNix.LegiTest.VsExtension
                     return projectItem;
                 if (projectItem.ProjectItems != null && projectItem.ProjectItems.Count > 0)
                 {
-                    EnvDTE.ProjectItem projectItem2 = VisualStudioTestGenerator.FindProjectItem(projectItem.ProjectItems, name);
-                    if (projectItem2 != null)
-                        return projectItem2;
+                    EnvDTE.ProjectItem nestedItem = VisualStudioTestGenerator.FindProjectItem(projectItem.ProjectItems, name);
+                    if (nestedItem != null)
+                        return nestedItem;
                 }
             }
             return null;
