@@ -279,18 +279,18 @@ namespace GarbeNix.LegiTest.Salesforce
 		static soapType GetSoapTypeFromEnum(string type)
 		{
 			// An unknown type name falls back to xsdstring.
-			var type1 = soapType.xsdstring;
+			var matchedType = soapType.xsdstring;
 			var t = typeof(soapType);
 			foreach (var item in Enum.GetValues(t))
 			{
 				// Each enum member must carry an XmlEnumAttribute, otherwise the [0] index throws.
 				if (((XmlEnumAttribute)t.GetField(item.ToString()).GetCustomAttributes(typeof(XmlEnumAttribute), true)[0]).Name.Equals(type, StringComparison.OrdinalIgnoreCase))
 				{
-					type1 = (soapType)item;
+					matchedType = (soapType)item;
 					break;
 				}
 			}
-			return type1;
+			return matchedType;
 		}
 
 		Dictionary<string, Field> GetFieldsFromResults(QueryResult result)

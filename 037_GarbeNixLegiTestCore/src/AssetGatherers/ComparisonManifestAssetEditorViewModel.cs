@@ -103,34 +103,34 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
 
         private void SelectRightGridAsset()
         {
-            var obj = _assetPickerProvider.ShowAssetPicker(x => x is IGridColumnProvider, "The right grid");
+            var gridProvider = _assetPickerProvider.ShowAssetPicker(x => x is IGridColumnProvider, "The right grid");
 
-            if (obj != null)
+            if (gridProvider != null)
             {
-                RightGridProvider = obj;
-                RightGridName = obj.GetDescriptivePath();
+                RightGridProvider = gridProvider;
+                RightGridName = gridProvider.GetDescriptivePath();
 
                 // Persists the choice on the asset by unique id so it can be resolved again when
                 // the editor is reopened.
                 if (_asset != null)
                 {
-                    _asset.RightGridProviderElementId = obj.UniqueId;
+                    _asset.RightGridProviderElementId = gridProvider.UniqueId;
                 }
             }
         }
 
         private void SelectLeftGridAsset()
         {
-            var obj = _assetPickerProvider.ShowAssetPicker(x => x is IGridColumnProvider, "The left grid");
+            var gridProvider = _assetPickerProvider.ShowAssetPicker(x => x is IGridColumnProvider, "The left grid");
 
-            if (obj != null)
+            if (gridProvider != null)
             {
-                LeftGridProvider = obj;
-                LeftGridName = obj.GetDescriptivePath();
+                LeftGridProvider = gridProvider;
+                LeftGridName = gridProvider.GetDescriptivePath();
 
                 if (_asset != null)
                 {
-                    _asset.LeftGridProviderElementId = obj.UniqueId;
+                    _asset.LeftGridProviderElementId = gridProvider.UniqueId;
                 }
             }
         }

@@ -67,16 +67,16 @@ namespace GarbeNix.LegiTest.Core.Helper
 
             var version = 1;
             int cols;
-            var num = reader.ReadInt32();
+            var headerOrCount = reader.ReadInt32();
             // Data without the columns header comes from the oldest format, where the first int is
             // the column count itself and widths are absent.
-            if (num == ColumnsHeader)
+            if (headerOrCount == ColumnsHeader)
             {
                 version = reader.ReadInt32();
                 cols = reader.ReadInt32();
             }
             else
-                cols = num;
+                cols = headerOrCount;
 
             if (version > 0)
             {

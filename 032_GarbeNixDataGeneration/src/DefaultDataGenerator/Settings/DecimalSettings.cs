@@ -210,20 +210,20 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
             Decimal tempMax;
             Decimal tempMin;
             // With a positive precision, the range is capped to what the column's digits can hold.
-            // For example, precision 5 and scale 2 leave 3 integer digits, so num is 1000 and the
+            // For example, precision 5 and scale 2 leave 3 integer digits, so integerLimit is 1000 and the
             // range becomes -999.99 to 999.99.
             if (DataGenerationColumn != null && DataGenerationColumn.NumericPrecision > 0)
             {
-                Double num;
+                Double integerLimit;
                 if (DataGenerationColumn.NumericScale < 1)
-                    num = Math.Pow(10, DataGenerationColumn.NumericPrecision);
+                    integerLimit = Math.Pow(10, DataGenerationColumn.NumericPrecision);
                 else
-                    num = Math.Pow(10, DataGenerationColumn.NumericPrecision - DataGenerationColumn.NumericScale);
+                    integerLimit = Math.Pow(10, DataGenerationColumn.NumericPrecision - DataGenerationColumn.NumericScale);
                 // One unit of the last decimal place, for example 0.01 for scale 2.
                 Decimal step = DataGenerationColumn.NumericScale > 0 ? new Decimal(1, 0, 0, false, (Byte)Math.Min(DataGenerationColumn.NumericScale, 28)) : Decimal.One;
                 // All digits are fractional, as in precision 2 and scale 2, so the range falls
                 // back to zero through one step below one.
-                if (Math.Abs(num - 1) < Double.Epsilon)
+                if (Math.Abs(integerLimit - 1) < Double.Epsilon)
                 {
                     tempMax = Decimal.One - step;
                     tempMin = Decimal.Zero;
@@ -233,7 +233,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
                     // Computed in decimal; beyond what decimal can hold its limit is used, and the
                     // fraction is dropped when it would not fit exactly.
                     Int32 digits = DataGenerationColumn.NumericScale < 1 ? DataGenerationColumn.NumericPrecision : DataGenerationColumn.NumericPrecision - DataGenerationColumn.NumericScale;
-                    tempMax = num >= (Double)Decimal.MaxValue ? Decimal.MaxValue : new Decimal(num) - (digits + DataGenerationColumn.NumericScale > 28 ? Decimal.One : step);
+                    tempMax = integerLimit >= (Double)Decimal.MaxValue ? Decimal.MaxValue : new Decimal(integerLimit) - (digits + DataGenerationColumn.NumericScale > 28 ? Decimal.One : step);
                     tempMin = -tempMax;
                 }
 

@@ -142,12 +142,12 @@ namespace App.Validation
 
             // Copies only as many values as both arrays hold. For example, a 4-slot array receives
             // the first four columns and 4 is returned.
-            var num = System.Math.Min(_currentRecord.Length, values.Length);
+            var count = System.Math.Min(_currentRecord.Length, values.Length);
 
-            for (var i = 0; i < num; i++)
+            for (var i = 0; i < count; i++)
                 values[i] = _currentRecord[i];
 
-            return num;
+            return count;
         }
 
         /// <summary>Returns an index in the row data of the specified column.</summary>

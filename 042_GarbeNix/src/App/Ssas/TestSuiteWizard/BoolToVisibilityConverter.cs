@@ -14,11 +14,11 @@ namespace App.Ssas.TestSuiteWizard
         public object Convert(object value, Type targetType, object parameter, CultureInfo culture)
         {
             var nullable = value as bool?;
-            bool flag = nullable.HasValue ? nullable.GetValueOrDefault() : false;
+            bool isTrue = nullable.HasValue ? nullable.GetValueOrDefault() : false;
             // Inverted: true hides the element, false shows it.
             if ((parameter != null ? parameter.ToString() : null) == "true")
-                return flag ? Visibility.Collapsed : Visibility.Visible;
-            return flag ? Visibility.Visible : Visibility.Collapsed;
+                return isTrue ? Visibility.Collapsed : Visibility.Visible;
+            return isTrue ? Visibility.Visible : Visibility.Collapsed;
         }
 
         /// <summary>
@@ -28,10 +28,10 @@ namespace App.Ssas.TestSuiteWizard
         public object ConvertBack(object value, Type targetType, object parameter, CultureInfo culture)
         {
             var nullable = value as Visibility?;
-            Visibility flag = nullable.HasValue ? nullable.GetValueOrDefault() : Visibility.Collapsed;
+            Visibility visibility = nullable.HasValue ? nullable.GetValueOrDefault() : Visibility.Collapsed;
             if ((parameter != null ? parameter.ToString() : null) == "true")
-                return flag == Visibility.Collapsed;
-            return flag == Visibility.Visible;
+                return visibility == Visibility.Collapsed;
+            return visibility == Visibility.Visible;
         }
     }
 }
