@@ -20,7 +20,7 @@ namespace GarbeNix.LegiTest.Core.Elements
         [SuppressMessage("Microsoft.Design", "CA1011:ConsiderPassingBaseTypesAsParameters", Justification = "Considered.")]
         public static CodePropertyReferenceExpression GetManifestResource(ITestGroup group)
         {
-            if ((object)group == null) throw new System.ArgumentNullException("group");
+            if (group == null) throw new System.ArgumentNullException("group");
 
             // The property name must match the one GetManifestResourceName produces when the
             // resource is written, or the generated code will not compile.
@@ -29,7 +29,7 @@ namespace GarbeNix.LegiTest.Core.Elements
 
         public static string GetManifestResourceName(INamedComponent group)
         {
-            if ((object)group == null) throw new System.ArgumentNullException("group");
+            if (group == null) throw new System.ArgumentNullException("group");
 
             // The GUID is appended in "N" format (32 hex digits with no dashes) so the name stays
             // a valid identifier, and it keeps groups with the same cleaned name distinct.
@@ -38,7 +38,7 @@ namespace GarbeNix.LegiTest.Core.Elements
 
         public static CodePropertyReferenceExpression Get(ITestAsset asset)
         {
-            if ((object)asset == null) throw new System.ArgumentNullException("asset");
+            if (asset == null) throw new System.ArgumentNullException("asset");
 
             return new CodePropertyReferenceExpression(new CodeTypeReferenceExpression("Resources"), asset.ResourceName);
         }
@@ -50,7 +50,7 @@ namespace GarbeNix.LegiTest.Core.Elements
         /// </summary>
         public static IEnumerable<CodeStatement> GetAndDeclare(ITestAsset asset, string variableName)
         {
-            if ((object)asset == null) throw new System.ArgumentNullException("asset");
+            if (asset == null) throw new System.ArgumentNullException("asset");
 
             yield return new CodeCommentStatement(string.Format(CultureInfo.CurrentCulture, Strings.AssetResources_Read_asset__0_, asset.Name));
             yield return new CodeVariableDeclarationStatement(asset.StorageType, variableName, AssetResources.Get(asset));
