@@ -98,11 +98,11 @@ namespace GarbeNix.LegiTest.Salesforce
 					// Matches "func(arg)" with an optional alias after it; group 4 holds the
 					// alias.
 					var alpha = new Regex(@"([a-zA-Z0-9_-]+\(\s?[a-zA-Z0-9_-]+\s?\))((\s+|\n|\r\n)?([a-zA-Z0-9_-]+))?");
-					var matches2 = alpha.Matches(part.Trim());
+					var aliasMatches = alpha.Matches(part.Trim());
 
-					if (matches2.Count > 0)
+					if (aliasMatches.Count > 0)
 					{
-						name = matches2[0].Groups[4].Value;
+						name = aliasMatches[0].Groups[4].Value;
 
 						if (string.IsNullOrEmpty(name))
 						{

@@ -442,8 +442,8 @@ namespace GarbeNix.LegiTest.VsExtension
 
 		private static void AddCommand(IMenuCommandService mcs, Guid menuGroup, int commandId, EventHandler commandEvent, EventHandler queryEvent)
 		{
-			var commandId1 = new CommandID(menuGroup, commandId);
-			var cmdEvent = new OleMenuCommand(commandEvent, commandId1);
+			var menuCommandId = new CommandID(menuGroup, commandId);
+			var cmdEvent = new OleMenuCommand(commandEvent, menuCommandId);
 
 			if (queryEvent != null)
 				cmdEvent.BeforeQueryStatus += queryEvent;

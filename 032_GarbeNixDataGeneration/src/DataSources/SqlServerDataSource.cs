@@ -1037,7 +1037,7 @@ namespace GarbeNix.DataGeneration.DataSources
                     var tableName = !row.IsNull(2) ? row[2] as string : null;
                     var columnName = !row.IsNull(3) ? row[3] as string : null;
                     var ordinalPosition = !row.IsNull(4) ? (int)row[4] : 0;
-                    var constraintName1 = !row.IsNull(5) ? row[5] as string : null;
+                    var referencedConstraintName = !row.IsNull(5) ? row[5] as string : null;
                     var sourceTableSchema = !row.IsNull(6) ? row[6] as string : null;
                     var sourceTableName = !row.IsNull(7) ? row[7] as string : null;
                     var sourceColumnName = !row.IsNull(8) ? row[8] as string : null;
@@ -1088,7 +1088,7 @@ namespace GarbeNix.DataGeneration.DataSources
                     dataGenerationColumn.DataGeneratorOutput = null;
                     // The argument order is constraint name, referenced column, referenced key
                     // constraint, referencing column, ordinal.
-                    dataGenerationTable.AddForeignKey(new DataGenerationForeignKey(constraintName, referenceColumn, constraintName1, dataGenerationColumn, ordinalPosition));
+                    dataGenerationTable.AddForeignKey(new DataGenerationForeignKey(constraintName, referenceColumn, referencedConstraintName, dataGenerationColumn, ordinalPosition));
                 }
             }
 

@@ -224,12 +224,12 @@ RaisePropertyChanged("FilterExpression");			}
 			// The three text options go through GetParameterExpression because
 			// ParameterizablePropertyNames lists them. Recursive is not in that list, so it is
 			// baked in as a literal of its current value.
-			var p5 = GetParameterExpression<string>(() => Wildcard);			
-			var p6 = GetParameterExpression<string>(() => FileMatch);			
-			var p7 = new CodePrimitiveExpression(Recursive);			
+			var wildcardArgument = GetParameterExpression<string>(() => Wildcard);			
+			var fileMatchArgument = GetParameterExpression<string>(() => FileMatch);			
+			var recursiveArgument = new CodePrimitiveExpression(Recursive);			
 			// The argument order must match the static Load signature: directory, wildcard,
 			// fileMatch, recursive, filterExpression.
-			var p8 = GetParameterExpression<string>(() => FilterExpression);			return new CodeMethodInvokeExpression(method, new CodeVariableReferenceExpression(directoryVariableName), p5, p6, p7, p8);			
+			var filterArgument = GetParameterExpression<string>(() => FilterExpression);			return new CodeMethodInvokeExpression(method, new CodeVariableReferenceExpression(directoryVariableName), wildcardArgument, fileMatchArgument, recursiveArgument, filterArgument);			
 		}
 		
 		public override IEnumerable<Guid> GetUsedAssetUniqueIds()

@@ -738,8 +738,8 @@ namespace GarbeNix.LegiTest.Core.Actions
                 {
                     // The filter is parsed once here, outside the row loop, and the lambda reuses
                     // the parsed instance for every row.
-                    var filter1 = FilterFactory.Create(filter);
-                    filterFunction = (row) => filter1.Apply(row);
+                    var parsedFilter = FilterFactory.Create(filter);
+                    filterFunction = (row) => parsedFilter.Apply(row);
                 }
 
                 var dataTable = this.CreateDataTable(queries, results, filterFunction);

@@ -375,11 +375,11 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
                     AddComparisonColumn(leftColumn, rightColumn, comparisonColumnsByOrder);
                 }
 
-                var rightColumn2 = _asset.RightColumns.FirstOrDefault(x => string.Equals(x.ColumnName, leftColumn.ColumnName, StringComparison.OrdinalIgnoreCase));
+                var rightColumnByName = _asset.RightColumns.FirstOrDefault(x => string.Equals(x.ColumnName, leftColumn.ColumnName, StringComparison.OrdinalIgnoreCase));
 
-                if (rightColumn2 != null)
+                if (rightColumnByName != null)
                 {
-                    AddComparisonColumn(leftColumn, rightColumn2, comparisonColumnsByName);
+                    AddComparisonColumn(leftColumn, rightColumnByName, comparisonColumnsByName);
                 }
             }
 

@@ -341,7 +341,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
 			// The typed text goes through the suite's parameter provider under this asset's id, so
 			// the test uses any parameter value the suite supplies for "ConnectionString", with
 			// the text box as the fallback.
-			string connectionString2 = parameterProvider.GetTypedParameter(Asset.UniqueId, "ConnectionString", ConnectionStringTextBox.Text);
+			string resolvedConnectionString = parameterProvider.GetTypedParameter(Asset.UniqueId, "ConnectionString", ConnectionStringTextBox.Text);
 			string connectionProvider;
 
 			var selectedProvider = ProviderComboBox.SelectedItem as ProviderEntry;
@@ -362,7 +362,7 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
 
 			// Test the connection
 
-			TestConnection(connectionProvider, connectionString2, dialogProvider);
+			TestConnection(connectionProvider, resolvedConnectionString, dialogProvider);
 		}
 
 		[SuppressMessage("Microsoft.Design",

@@ -127,9 +127,9 @@ namespace GarbeNix.LegiTest.Core.Refactoring
             var assetParameterMappings = testSuite.Parameters.Mappings.Where(x => x.TargetElementId == asset.UniqueId).ToList();
             
             // Now, for each new container we need to handle the proper asset stuffs
-            foreach (var assetContainer1 in newLocations)
+            foreach (var newLocation in newLocations)
             {
-                var newAsset = asset.CopyTo(assetContainer1.Assets, new Dictionary<Guid, Guid>());
+                var newAsset = asset.CopyTo(newLocation.Assets, new Dictionary<Guid, Guid>());
                 
                 // Each copy gets its own copies of the original's parameter mappings, pointed at
                 // the copy's id, so parameters reach it too.

@@ -101,8 +101,8 @@ namespace GarbeNix.LegiTest.Core.Schema
             // The parameters go into a list first, so Parameters receives them only once, already
             // sorted. Mappings are read straight into the live collection, which raises
             // ParameterSetChanged for each one.
-            var params1 = new List<ITestSuiteParameter>();
-            element.DeserializeChildElements<ITestSuiteParameter>(ParametersElementName, params1,
+            var readParameters = new List<ITestSuiteParameter>();
+            element.DeserializeChildElements<ITestSuiteParameter>(ParametersElementName, readParameters,
                 x => new TestSuiteParameter());
             element.DeserializeChildElements<ITestSuiteParameterMapping>(MappingsElementName, Mappings,
                 x => new TestSuiteParameterMapping());
@@ -115,7 +115,7 @@ namespace GarbeNix.LegiTest.Core.Schema
             // The parameters are read into a temporary list and added back ordered by Name.
             // OrderBy uses the default culture-aware comparer here, which can differ from the
             // ignore-case ordering used in SortParameters.
-            params1.OrderBy(x => x.Name).Each(Parameters.Add);
+            readParameters.OrderBy(x => x.Name).Each(Parameters.Add);
         }
 
         #endregion
