@@ -186,10 +186,8 @@ namespace GarbeNix.LegiTest.Core.Actions
                // earlier pair has just set.
                foreach (var adjustedResourceKeyValue in adjustedResourceKeyValues)
                {
-                  var adjustedResourceKeyValue1 = adjustedResourceKeyValue;
-                  // The lambda takes a copy of the loop variable so it sees the pair from this
-                  // pass. The query is lazy and runs in the Each on the next line.
-                  var targetOptions = testResourceOptions.Where(x => x.Value == adjustedResourceKeyValue1.Key);
+                  // The query is lazy and runs in the Each on the next line.
+                  var targetOptions = testResourceOptions.Where(x => x.Value == adjustedResourceKeyValue.Key);
 
                   targetOptions.Each(x => x.Value = adjustedResourceKeyValue.Value);
                }

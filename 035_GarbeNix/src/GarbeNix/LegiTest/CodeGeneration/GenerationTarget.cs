@@ -268,18 +268,14 @@ namespace GarbeNix.LegiTest.CodeGeneration
             {
                 foreach (var asset in suite.Assets)
                 {
-                    // Copies the loop variable so the lambda captures this asset. Under older C#
-                    // compilers a foreach variable was shared across iterations.
-                    var asset1 = asset;
-
                     // Runs the write inside a context tied to this asset and this target. Asset
                     // output is also logged per item.
-                    Generate.Context(asset1, this, () =>
+                    Generate.Context(asset, this, () =>
                     {
                         this.LogMessage(GenerationLogMessageLevel.Diagnostic,
-                            string.Format(CultureInfo.CurrentCulture, GenerationResources.GenerationTarget_Writing_resource_content_for_asset___0_____, asset1.Name));
+                            string.Format(CultureInfo.CurrentCulture, GenerationResources.GenerationTarget_Writing_resource_content_for_asset___0_____, asset.Name));
 
-                        asset1.WriteResource(writer);
+                        asset.WriteResource(writer);
                     });
                 }
 
