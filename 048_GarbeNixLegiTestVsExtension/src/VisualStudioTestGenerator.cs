@@ -202,8 +202,8 @@ namespace GarbeNix.LegiTest.VsExtension
                 return;
             // Remember whether the file was already open, so a window opened here is closed again
             // afterwards and one the user had open stays open.
-            bool wasOpen = projectItem.get_IsOpen("{7651A703-06E5-11D1-8EBD-00A0C90F26EA}");
-            EnvDTE.Window window = projectItem.Open("{7651A703-06E5-11D1-8EBD-00A0C90F26EA}");
+            bool wasOpen = projectItem.get_IsOpen(EnvDTE.Constants.vsViewKindTextView);
+            EnvDTE.Window window = projectItem.Open(EnvDTE.Constants.vsViewKindTextView);
             if (window == null)
                 return;
             EnvDTE.Document document = window.Document;

@@ -49,7 +49,7 @@ namespace GarbeNix.LegiTest.VsExtension
     [ProvideToolWindowVisibility(typeof(FindSourcesToolWindow), "f1536ef8-92ec-443c-9ed7-fdadf150da82")]
     [ProvideEditorExtension(typeof(EditorFactory), ".legitest", 50, ProjectGuid = "{A2FE74E1-B743-11d0-AE1A-00A0C90FFFC3}", TemplateDir = @"ItemTemplates", NameResourceID = 105, DefaultName = "LegiTestSuite")]
     [ProvideKeyBindingTable("3eb83a0a-1f5d-439e-8468-b45ba5cf91b6", 102)]
-    [ProvideEditorLogicalView(typeof(EditorFactory), "{7651A703-06E5-11D1-8EBD-00A0C90F26EA}", IsTrusted = true)]
+    [ProvideEditorLogicalView(typeof(EditorFactory), LogicalViewID.TextView, IsTrusted = true)]
     [ProvideEditorFactory(typeof(EditorFactory), 110, TrustLevel = __VSEDITORTRUSTLEVEL.ETL_AlwaysTrusted)]
     [Guid("e69b5acc-2e09-49f1-b4e1-b5afd7289037")]
     [ExcludeFromCodeCoverage]

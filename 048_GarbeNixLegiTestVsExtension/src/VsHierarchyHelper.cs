@@ -140,7 +140,7 @@ namespace GarbeNix.LegiTest.VsExtension
                 ProjectItem item = queue.Dequeue();
                 // This GUID is the physical-file item kind, while the one in the folder lookups is
                 // the physical-folder kind.
-                if (item.Kind == "{6BB5F8EE-4483-11D3-8BCF-00C04F8EC28C}" &&
+                if (item.Kind == EnvDTE.Constants.vsProjectItemKindPhysicalFile &&
                     item.FileCount == 1 &&
                     item.FileNames[0].EndsWith(
                         ".legitest",
@@ -179,7 +179,7 @@ namespace GarbeNix.LegiTest.VsExtension
             // Only top-level folders of the project are searched; null when none matches, ignoring
             // case.
             return GetCurrentProject(GetProjectFilepath(hierarchyItem)).ProjectItems.OfType<ProjectItem>().
-                FirstOrDefault(x => x.Kind == "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}" && string.Compare(x.Name, destinationFolderName, StringComparison.OrdinalIgnoreCase) == 0);
+                FirstOrDefault(x => x.Kind == EnvDTE.Constants.vsProjectItemKindPhysicalFolder && string.Compare(x.Name, destinationFolderName, StringComparison.OrdinalIgnoreCase) == 0);
         }
 
         public static void AddFilesToProject(IVsHierarchy hierarchyItem, string destinationFolderName, ICollection<string> filepaths, ICollection<KeyValuePair<string, string>> groupableFileExtensions, bool shouldSave)
@@ -291,7 +291,7 @@ namespace GarbeNix.LegiTest.VsExtension
             // lookup finds nothing and the method does nothing.
             string destinationFolderName = string.Format(CultureInfo.CurrentCulture, "{0}_Output", testSuiteName.GetSafeFileName('_').Replace(' ', '_'));
             ProjectItem projectFolder = currentProject.ProjectItems.OfType<ProjectItem>().
-                FirstOrDefault(x => x.Kind == "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}" && string.Compare(x.Name, destinationFolderName, StringComparison.OrdinalIgnoreCase) == 0);
+                FirstOrDefault(x => x.Kind == EnvDTE.Constants.vsProjectItemKindPhysicalFolder && string.Compare(x.Name, destinationFolderName, StringComparison.OrdinalIgnoreCase) == 0);
             // Inside the output folder, the first level is the class's parent file and the second
             // is the generated file nested under it; both are matched by the old class name
             // prefix.
@@ -327,7 +327,7 @@ namespace GarbeNix.LegiTest.VsExtension
                 return false;
             }
 
-            if (projectItem.Kind != "{6BB5F8EE-4483-11D3-8BCF-00C04F8EC28C}" || projectItem.FileCount < 1)
+            if (projectItem.Kind != EnvDTE.Constants.vsProjectItemKindPhysicalFile || projectItem.FileCount < 1)
             {
                 return false;
             }
@@ -377,7 +377,7 @@ namespace GarbeNix.LegiTest.VsExtension
 
             ProjectItem oldProjectFolderItem =
                 currentProject.ProjectItems.OfType<ProjectItem>().
-                    FirstOrDefault(x => x.Kind == "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}" && string.Compare(x.Name, sourceFolderInfo.Name, StringComparison.OrdinalIgnoreCase) == 0);
+                    FirstOrDefault(x => x.Kind == EnvDTE.Constants.vsProjectItemKindPhysicalFolder && string.Compare(x.Name, sourceFolderInfo.Name, StringComparison.OrdinalIgnoreCase) == 0);
             // Only the project item is removed here, not the files in the source directory.
             oldProjectFolderItem?.Remove();
             if (!isGroupableFolder)
@@ -400,7 +400,7 @@ namespace GarbeNix.LegiTest.VsExtension
 
             ProjectItem newFolder =
                 currentProject.ProjectItems.OfType<ProjectItem>().
-                    FirstOrDefault(x => x.Kind == "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}" && string.Compare(x.Name, destinationFolderName, StringComparison.OrdinalIgnoreCase) == 0);
+                    FirstOrDefault(x => x.Kind == EnvDTE.Constants.vsProjectItemKindPhysicalFolder && string.Compare(x.Name, destinationFolderName, StringComparison.OrdinalIgnoreCase) == 0);
 
             if (newFolder == null)
             {
@@ -412,7 +412,7 @@ namespace GarbeNix.LegiTest.VsExtension
                 }
                 else
                 {
-                    newFolder = currentProject.ProjectItems.AddFolder(destinationFolderName, "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}");
+                    newFolder = currentProject.ProjectItems.AddFolder(destinationFolderName, EnvDTE.Constants.vsProjectItemKindPhysicalFolder);
                 }
             }
             return newFolder;
