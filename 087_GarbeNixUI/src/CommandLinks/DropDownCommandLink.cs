@@ -944,7 +944,7 @@ namespace GarbeNix.UI.CommandLinks
             {
                 // Finally draw the text.
                 TextRenderer.DrawText(
-                    (IDeviceContext)g,
+                    g,
                     this.Text,
                     font,
                     textRect,
@@ -956,7 +956,7 @@ namespace GarbeNix.UI.CommandLinks
                 if (this._autoWidthAdjust)
                 {
                     textSize = TextRenderer.MeasureText(
-                        (IDeviceContext)g,
+                        g,
                         this.Text,
                         font,
                         new Size(0, 0),
@@ -967,7 +967,7 @@ namespace GarbeNix.UI.CommandLinks
                 else
                 {
                     textSize = TextRenderer.MeasureText(
-                        (IDeviceContext)g,
+                        g,
                         this.Text,
                         font,
                         new Size(textRect.Width, 0),
@@ -991,7 +991,7 @@ namespace GarbeNix.UI.CommandLinks
                 using (var font = new Font("Segoe UI", 9 * scalingFactor, FontStyle.Regular, GraphicsUnit.Point))
                 {
                     TextRenderer.DrawText(
-                        (IDeviceContext)g,
+                        g,
                         this._subInstruction,
                         font,
                         textRect,
@@ -1001,7 +1001,7 @@ namespace GarbeNix.UI.CommandLinks
                     if (this.AutoWidthAdjust)
                     {
                         instructionSize = TextRenderer.MeasureText(
-                            (IDeviceContext)g,
+                            g,
                             this._subInstruction,
                             font,
                             new Size(0, 0),
@@ -1012,7 +1012,7 @@ namespace GarbeNix.UI.CommandLinks
                     else
                     {
                         instructionSize = TextRenderer.MeasureText(
-                            (IDeviceContext)g,
+                            g,
                             this._subInstruction,
                             font,
                             new Size(textRect.Width, 0),

@@ -15,7 +15,7 @@ namespace GarbeNix.UI.Dialog
 			// With no owner, or an owner not explicitly RightToLeft.Yes, no options are passed, so
 			// inherited settings are not considered.
 			var options = (owner != null && owner.RightToLeft == RightToLeft.Yes)
-				? (MessageBoxOptions)(MessageBoxOptions.RightAlign | MessageBoxOptions.RtlReading)
+				? MessageBoxOptions.RightAlign | MessageBoxOptions.RtlReading
 				: (MessageBoxOptions)0;
 
 			return MessageBox.Show(owner, content, title, buttons, icon, MessageBoxDefaultButton.Button1, options);

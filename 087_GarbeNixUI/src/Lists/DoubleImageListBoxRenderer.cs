@@ -72,7 +72,7 @@ namespace GarbeNix.UI.Lists
                         }
                     }
 
-                    IDoubleImageItem item = (IDoubleImageItem) e.Item;
+                    IDoubleImageItem item = e.Item;
                     // The layout starts 4 pixels in and adds each present image's width plus 4.
                     // For example, two 16-pixel icons put the text at 4 + 20 + 20 = 44.
                     // MeasureItem repeats this sum and must stay in step.
@@ -140,7 +140,7 @@ namespace GarbeNix.UI.Lists
                 return 16;
             }
 
-            IDoubleImageItem item = (IDoubleImageItem) e.Item;
+            IDoubleImageItem item = e.Item;
             int textLeftEdge = 4;
 
             if (item.FirstImage != null)

@@ -132,7 +132,7 @@ namespace GarbeNix.UI.TreeView
                 DragDropEffects effect;
                 // The target is resolved again at drop time because the key state or handler
                 // answers may differ from the last DragOver.
-                targetDragNode = GetTargetParentNode(_dragNode, targetDragNode, (int)drgevent.KeyState, out effect);
+                targetDragNode = GetTargetParentNode(_dragNode, targetDragNode, drgevent.KeyState, out effect);
                 if (targetDragNode == null) 
                 {
                     // A refused drop still ends the drag, so the next DragOver from another source
@@ -265,7 +265,7 @@ namespace GarbeNix.UI.TreeView
             }
 
             DragDropEffects effect;
-            targetDragNode = GetTargetParentNode(_dragNode, targetDragNode, (int)drgevent.KeyState, out effect);
+            targetDragNode = GetTargetParentNode(_dragNode, targetDragNode, drgevent.KeyState, out effect);
             if (targetDragNode == null) 
             {
                 // None shows the no-drop cursor and keeps OnDragDrop from being reached with this

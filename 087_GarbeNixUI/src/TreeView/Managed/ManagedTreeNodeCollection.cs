@@ -251,7 +251,7 @@ namespace GarbeNix.UI.TreeView.Managed
         /// </returns>
         public IEnumerator<ManagedTreeNode> GetEnumerator()
         {
-            return (IEnumerator<ManagedTreeNode>)_items.GetEnumerator();
+            return _items.GetEnumerator();
         }
 
         /// <summary>
@@ -262,7 +262,7 @@ namespace GarbeNix.UI.TreeView.Managed
         /// </returns>
         IEnumerator IEnumerable.GetEnumerator()
         {
-            return (IEnumerator)_items.GetEnumerator();
+            return _items.GetEnumerator();
         }
 
         /// <summary>

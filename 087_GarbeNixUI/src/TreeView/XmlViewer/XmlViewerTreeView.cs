@@ -298,7 +298,7 @@ namespace GarbeNix.UI.TreeView.XmlViewer
             {
                 if (b != null)
                 {
-                    ((IDisposable)b).Dispose();
+                    b.Dispose();
                 }
             }
         }
