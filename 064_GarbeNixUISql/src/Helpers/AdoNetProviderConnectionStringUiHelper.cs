@@ -95,7 +95,7 @@ namespace GarbeNix.UI.Sql.Helpers
 					? new ConnectToDatabase()
 					: new ConnectToDatabase(existingConnectionString))
 					{
-						switch (((Form)dialog).ShowDialog())
+						switch (dialog.ShowDialog())
 						{
 							// OK, Retry and Yes all count as acceptance; any other result returns
 							// null, as does cancelling.

@@ -736,7 +736,7 @@ namespace GarbeNix.UI.Sql.TreeView
                 // of it.
                 if (Parent is Form)
                 {
-                    dr.ShowDialog((IWin32Window)Parent);
+                    dr.ShowDialog(Parent);
                 }
                 else
                 {
