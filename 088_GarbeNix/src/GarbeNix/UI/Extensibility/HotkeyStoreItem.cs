@@ -105,7 +105,7 @@ namespace GarbeNix.UI.Extensibility
                 XAttributeProducers.ToXAttribute(FeatureUniqueId, "featureUniqueId"),
                 XAttributeProducers.ToXAttribute(AssociatedActionKey, "associatedActionKey"));
 
-            _bindings.Each(x => element.Add(((IXElementSerializable)x).ToXElement()));
+            _bindings.Each(x => element.Add(x.ToXElement()));
             return element;
         }
 
