@@ -741,14 +741,14 @@ namespace GarbeNix.Common.Wrappers
 
 			// A Replace change fills both NewItems and OldItems. Each list is handled separately,
 			// so both the added and the removed items are updated.
-			var newItems = e.NewItems as IList;
+			var newItems = e.NewItems;
 			if ( null != newItems )
 			{
 				// Add our object as the parent of all new FileSystemObject items being added
 				newItems.OfType<FileSystemObject>().Each( p => p.Parent = this );
 			}
 
-			var oldItems = e.OldItems as IList;
+			var oldItems = e.OldItems;
 			if ( null == oldItems )
 			{
 				return;
