@@ -32,12 +32,12 @@ namespace BatchRunner
       int columnCount )
     {
       var stringBuilder = new StringBuilder();
-      int num = columnCount - 1;
+      int lastColumnIndex = columnCount - 1;
       char delimiter = Delimiter;
       if( headers != null )
-        AppendRow( stringBuilder, num, headers, delimiter );
+        AppendRow( stringBuilder, lastColumnIndex, headers, delimiter );
       foreach( string[] row in rows )
-        AppendRow( stringBuilder, num, row, delimiter );
+        AppendRow( stringBuilder, lastColumnIndex, row, delimiter );
       return stringBuilder.ToString();
     }
 
@@ -45,34 +45,34 @@ namespace BatchRunner
     /// A cell is quoted only if it holds the delimiter, a carriage return or a line feed, or begins
     /// with a quote; embedded quotes are doubled only then.
     /// </summary>
-    private static void AppendRow( StringBuilder outputBuilder, int rc, IList<string> row, char columnDelimiter )
+    private static void AppendRow( StringBuilder outputBuilder, int lastColumnIndex, IList<string> row, char columnDelimiter )
     {
-      // Loops to rc inclusive, so every column is written, and the delimiter goes only between
+      // Loops to lastColumnIndex inclusive, so every column is written, and the delimiter goes only between
       // cells.
-      for( int index = 0; index <= rc; ++index )
+      for( int index = 0; index <= lastColumnIndex; ++index )
       {
-        string str = row[index];
+        string cell = row[index];
         // For example, with a comma delimiter, a"b stays a"b, while a",b becomes "a"",b".
-        if( str.IndexOf( '"' ) >= 0 )
+        if( cell.IndexOf( '"' ) >= 0 )
         {
-          if( str[0] == '"' || str.IndexOf( columnDelimiter ) >= 0 || str.IndexOf( '\r' ) >= 0 || str.IndexOf( '\n' ) >= 0 )
+          if( cell[0] == '"' || cell.IndexOf( columnDelimiter ) >= 0 || cell.IndexOf( '\r' ) >= 0 || cell.IndexOf( '\n' ) >= 0 )
           {
             outputBuilder.Append( '"' );
-            outputBuilder.Append( str.Replace( "\"", "\"\"" ) );
+            outputBuilder.Append( cell.Replace( "\"", "\"\"" ) );
             outputBuilder.Append( '"' );
           }
           else
-            outputBuilder.Append( str );
+            outputBuilder.Append( cell );
         }
-        else if( str.IndexOf( columnDelimiter ) >= 0 || str.IndexOf( '\r' ) >= 0 || str.IndexOf( '\n' ) >= 0 )
+        else if( cell.IndexOf( columnDelimiter ) >= 0 || cell.IndexOf( '\r' ) >= 0 || cell.IndexOf( '\n' ) >= 0 )
         {
           outputBuilder.Append( '"' );
-          outputBuilder.Append( str );
+          outputBuilder.Append( cell );
           outputBuilder.Append( '"' );
         }
         else
-          outputBuilder.Append( str );
-        if( index < rc )
+          outputBuilder.Append( cell );
+        if( index < lastColumnIndex )
           outputBuilder.Append( columnDelimiter );
       }
       outputBuilder.AppendLine();

@@ -26,19 +26,18 @@ namespace BatchRunner
     public string Format( string[][] rows, string[] headers, int[] columnWidths, bool[] rightAligned, int columnCount )
     {
       var stringBuilder = new StringBuilder();
-      int length = columnCount;
       // Index of the last column, used to close each line with " |" or "-+" instead of a column
       // divider.
-      int num = length - 1;
+      int lastColumnIndex = columnCount - 1;
       if( headers != null )
       {
-        AppendSeparator( columnWidths, stringBuilder, length, num );
-        AppendRow( columnWidths, rightAligned, stringBuilder, length, num, headers );
+        AppendSeparator( columnWidths, stringBuilder, columnCount, lastColumnIndex );
+        AppendRow( columnWidths, rightAligned, stringBuilder, columnCount, lastColumnIndex, headers );
       }
-      AppendSeparator( columnWidths, stringBuilder, length, num );
+      AppendSeparator( columnWidths, stringBuilder, columnCount, lastColumnIndex );
       foreach( string[] row in rows )
-        AppendRow( columnWidths, rightAligned, stringBuilder, length, num, row );
-      AppendSeparator( columnWidths, stringBuilder, length, num );
+        AppendRow( columnWidths, rightAligned, stringBuilder, columnCount, lastColumnIndex, row );
+      AppendSeparator( columnWidths, stringBuilder, columnCount, lastColumnIndex );
       return stringBuilder.ToString();
     }
 
@@ -46,29 +45,29 @@ namespace BatchRunner
     /// Pads each cell to its column width, on the left when right aligned; cells longer than the
     /// width are not cut.
     /// </summary>
-    private static void AppendRow( IList<int> alignments, IList<bool> rightAligned, StringBuilder outputBuilder, int rc, int rcMinus1, IList<string> row )
+    private static void AppendRow( IList<int> columnWidths, IList<bool> rightAligned, StringBuilder outputBuilder, int columnCount, int lastColumnIndex, IList<string> row )
     {
       outputBuilder.Append( "| " );
-      for( int index = 0; index < rc; ++index )
+      for( int index = 0; index < columnCount; ++index )
       {
         // For example, width 5, "ab" becomes "   ab" right aligned or "ab   " left aligned.
-        outputBuilder.Append( rightAligned[index] ? row[index].PadLeft( alignments[index] ) : row[index].PadRight( alignments[index] ) );
-        if( index == rcMinus1 )
+        outputBuilder.Append( rightAligned[index] ? row[index].PadLeft( columnWidths[index] ) : row[index].PadRight( columnWidths[index] ) );
+        if( index == lastColumnIndex )
           outputBuilder.AppendLine( " |" );
         else
           outputBuilder.Append( " | " );
       }
     }
 
-    private static void AppendSeparator( IList<int> alignments, StringBuilder outputBuilder, int rc, int rcMinus1 )
+    private static void AppendSeparator( IList<int> columnWidths, StringBuilder outputBuilder, int columnCount, int lastColumnIndex )
     {
       outputBuilder.Append( "+-" );
-      for( int index = 0; index < rc; ++index )
+      for( int index = 0; index < columnCount; ++index )
       {
         // Dashes match the padded cell width, and the "-+-" divider matches the " | " between
         // cells, so borders line up.
-        outputBuilder.Append( new string( '-', alignments[index] ) );
-        if( index == rcMinus1 )
+        outputBuilder.Append( new string( '-', columnWidths[index] ) );
+        if( index == lastColumnIndex )
           outputBuilder.AppendLine( "-+" );
         else
           outputBuilder.Append( "-+-" );

@@ -31,41 +31,41 @@ namespace BatchRunner
       int columnCount )
     {
       var stringBuilder = new StringBuilder();
-      int num = columnCount - 1;
+      int lastColumnIndex = columnCount - 1;
       if( headers != null )
       {
-        AppendRow( columnWidths, rightAligned, stringBuilder, num, headers );
-        AppendSeparator( columnWidths, stringBuilder, num );
+        AppendRow( columnWidths, rightAligned, stringBuilder, lastColumnIndex, headers );
+        AppendSeparator( columnWidths, stringBuilder, lastColumnIndex );
       }
       foreach( string[] row in rows )
-        AppendRow( columnWidths, rightAligned, stringBuilder, num, row );
+        AppendRow( columnWidths, rightAligned, stringBuilder, lastColumnIndex, row );
       return stringBuilder.ToString();
     }
 
     /// <summary>
-    /// Here rc is the last column index; that cell is written unpadded so lines carry no trailing
+    /// The cell at lastColumnIndex is written unpadded so lines carry no trailing
     /// spaces.
     /// </summary>
-    private static void AppendRow( IList<int> alignments, IList<bool> rightAligned, StringBuilder outputBuilder, int rc, IList<string> row )
+    private static void AppendRow( IList<int> columnWidths, IList<bool> rightAligned, StringBuilder outputBuilder, int lastColumnIndex, IList<string> row )
     {
-      for( int index = 0; index < rc; ++index )
+      for( int index = 0; index < lastColumnIndex; ++index )
       {
-        outputBuilder.Append( rightAligned[index] ? row[index].PadLeft( alignments[index] ) : row[index].PadRight( alignments[index] ) );
+        outputBuilder.Append( rightAligned[index] ? row[index].PadLeft( columnWidths[index] ) : row[index].PadRight( columnWidths[index] ) );
         outputBuilder.Append( "  " );
       }
-      // A column count of zero makes rc -1, and this index then throws.
-      outputBuilder.AppendLine( row[rc] );
+      // A column count of zero makes lastColumnIndex -1, and this index then throws.
+      outputBuilder.AppendLine( row[lastColumnIndex] );
     }
 
-    private static void AppendSeparator( IList<int> alignments, StringBuilder outputBuilder, int rc )
+    private static void AppendSeparator( IList<int> columnWidths, StringBuilder outputBuilder, int lastColumnIndex )
     {
-      for( int index = 0; index < rc; ++index )
+      for( int index = 0; index < lastColumnIndex; ++index )
       {
-        outputBuilder.Append( new string( '-', alignments[index] ) );
+        outputBuilder.Append( new string( '-', columnWidths[index] ) );
         outputBuilder.Append( "  " );
       }
       // The last dash run still uses the last column's width so the rule spans the widest cell.
-      outputBuilder.AppendLine( new string( '-', alignments[rc] ) );
+      outputBuilder.AppendLine( new string( '-', columnWidths[lastColumnIndex] ) );
     }
   }
 }
