@@ -28,25 +28,24 @@ namespace GarbeNix.Common.Sql.DataGrid.Formatting.Formatters
         {
             var dataGridBuilder = new StringBuilder();
 
-            var rc = columnCount;
-            var rcMinus1 = rc - 1;
+            var lastColumnIndex = columnCount - 1;
 
             // output top border
             if (headings != null)
             {
                 // With no headings, only one border precedes the data, so the table still opens
                 // with a single line.
-                AppendSeparator(alignments, dataGridBuilder, rc, rcMinus1);
-                AppendRow(alignments, rightAligned, dataGridBuilder, rc, rcMinus1, headings);
+                AppendSeparator(alignments, dataGridBuilder, columnCount, lastColumnIndex);
+                AppendRow(alignments, rightAligned, dataGridBuilder, columnCount, lastColumnIndex, headings);
             }
-            AppendSeparator(alignments, dataGridBuilder, rc, rcMinus1);
+            AppendSeparator(alignments, dataGridBuilder, columnCount, lastColumnIndex);
 
             foreach (var row in grid)
             {
-                AppendRow(alignments, rightAligned, dataGridBuilder, rc, rcMinus1, row);
+                AppendRow(alignments, rightAligned, dataGridBuilder, columnCount, lastColumnIndex, row);
             }
 
-            AppendSeparator(alignments, dataGridBuilder, rc, rcMinus1);
+            AppendSeparator(alignments, dataGridBuilder, columnCount, lastColumnIndex);
             return dataGridBuilder.ToString();
         }
 
@@ -54,14 +53,14 @@ namespace GarbeNix.Common.Sql.DataGrid.Formatting.Formatters
         /// Pads every cell to its column width, so the widths must already be at least as long as
         /// the longest cell. For width 3 and cell "ab" the output is "ab " or " ab".
         /// </summary>
-        private static void AppendRow(IList<int> alignments, IList<bool> rightAligned, StringBuilder outputBuilder, int rc, int rcMinus1, IList<string> row)
+        private static void AppendRow(IList<int> alignments, IList<bool> rightAligned, StringBuilder outputBuilder, int columnCount, int lastColumnIndex, IList<string> row)
         {
             outputBuilder.Append("| ");
-            for (var ci = 0; ci < rc; ci++)
+            for (var ci = 0; ci < columnCount; ci++)
             {
                 outputBuilder.Append(rightAligned[ci] ? row[ci].PadLeft(alignments[ci]) : row[ci].PadRight(alignments[ci]));
 
-                if (ci == rcMinus1)
+                if (ci == lastColumnIndex)
                 {
                     outputBuilder.AppendLine(" |");
                 }
@@ -77,15 +76,15 @@ namespace GarbeNix.Common.Sql.DataGrid.Formatting.Formatters
         /// each side, so the pluses line up with the pipes. For widths 2 and 1 this gives
         /// "+----+---+".
         /// </summary>
-        private static void AppendSeparator(IList<int> alignments, StringBuilder outputBuilder, int rc, int rcMinus1)
+        private static void AppendSeparator(IList<int> alignments, StringBuilder outputBuilder, int columnCount, int lastColumnIndex)
         {
 
             outputBuilder.Append("+-");
-            for (var ci = 0; ci < rc; ci++)
+            for (var ci = 0; ci < columnCount; ci++)
             {
                 outputBuilder.Append(new string('-', alignments[ci]));
 
-                if (ci == rcMinus1)
+                if (ci == lastColumnIndex)
                 {
                     outputBuilder.AppendLine("-+");
                 }

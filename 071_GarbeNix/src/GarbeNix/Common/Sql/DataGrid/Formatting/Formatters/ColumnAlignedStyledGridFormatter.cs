@@ -27,44 +27,43 @@ namespace GarbeNix.Common.Sql.DataGrid.Formatting.Formatters
         public string Format(string[][] grid, string[] headings, int[] alignments, bool[] rightAligned, int columnCount)
         {
             var outputBuilder = new StringBuilder();
-            // This is the index of the last column, not of a row; columnCount must be at least one
-            // or the last-column lookups go out of range.
-            var lastRowIndex = columnCount - 1;
+            // columnCount must be at least one or the last-column lookups go out of range.
+            var lastColumnIndex = columnCount - 1;
 
             if (headings != null)
             {
-                AppendRow(alignments, rightAligned, outputBuilder, lastRowIndex, headings);
-                AppendSeparator(alignments, outputBuilder, lastRowIndex);
+                AppendRow(alignments, rightAligned, outputBuilder, lastColumnIndex, headings);
+                AppendSeparator(alignments, outputBuilder, lastColumnIndex);
             }
 
             foreach (var row in grid)
             {
-                AppendRow(alignments, rightAligned, outputBuilder, lastRowIndex, row);
+                AppendRow(alignments, rightAligned, outputBuilder, lastColumnIndex, row);
             }
 
             return outputBuilder.ToString();
         }
 
-        private static void AppendSeparator(IList<int> alignments, StringBuilder outputBuilder, int rc)
+        private static void AppendSeparator(IList<int> alignments, StringBuilder outputBuilder, int lastColumnIndex)
         {
-            for (var ci = 0; ci < rc; ci++)
+            for (var ci = 0; ci < lastColumnIndex; ci++)
             {
                 outputBuilder.Append(new string('-', alignments[ci]));
                 outputBuilder.Append("  ");
             }
             // The last dash run is not followed by spaces, so no line ends in trailing blanks.
-            outputBuilder.AppendLine(new string('-', alignments[rc]));
+            outputBuilder.AppendLine(new string('-', alignments[lastColumnIndex]));
         }
 
-        private static void AppendRow(IList<int> alignments, IList<bool> rightAligned, StringBuilder outputBuilder, int rc, IList<string> row)
+        private static void AppendRow(IList<int> alignments, IList<bool> rightAligned, StringBuilder outputBuilder, int lastColumnIndex, IList<string> row)
         {
-            for (var ci = 0; ci < rc; ci++)
+            for (var ci = 0; ci < lastColumnIndex; ci++)
             {
                 outputBuilder.Append(rightAligned[ci] ? row[ci].PadLeft(alignments[ci]) : row[ci].PadRight(alignments[ci]));
                 outputBuilder.Append("  ");
             }
             // The last cell is appended unpadded, so a short final cell leaves no trailing spaces.
-            outputBuilder.AppendLine(row[rc]);
+            outputBuilder.AppendLine(row[lastColumnIndex]);
         }
     }
 }

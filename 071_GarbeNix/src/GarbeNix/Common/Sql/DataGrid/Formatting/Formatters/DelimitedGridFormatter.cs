@@ -28,25 +28,25 @@ namespace GarbeNix.Common.Sql.DataGrid.Formatting.Formatters
         {
             var outputBuilder = new StringBuilder();
             // Index of the last column; AppendRow loops up to and including it.
-            var lastRowIndex = columnCount - 1;
+            var lastColumnIndex = columnCount - 1;
             var columnDelimiter = Delimiter;
 
             if (headings != null)
             {
-                AppendRow(outputBuilder, lastRowIndex, headings, columnDelimiter);
+                AppendRow(outputBuilder, lastColumnIndex, headings, columnDelimiter);
             }
 
             foreach (var row in grid)
             {
-                AppendRow(outputBuilder, lastRowIndex, row, columnDelimiter);
+                AppendRow(outputBuilder, lastColumnIndex, row, columnDelimiter);
             }
 
             return outputBuilder.ToString();
         }
 
-        private static void AppendRow(StringBuilder outputBuilder, int rc, System.Collections.Generic.IList<string> row, char columnDelimiter)
+        private static void AppendRow(StringBuilder outputBuilder, int lastColumnIndex, System.Collections.Generic.IList<string> row, char columnDelimiter)
         {
-            for (var ci = 0; ci <= rc; ci++)
+            for (var ci = 0; ci <= lastColumnIndex; ci++)
             {
                 var data = row[ci];
                 // The expression below starts by finding out whether any double quote is in the string 
@@ -88,7 +88,7 @@ namespace GarbeNix.Common.Sql.DataGrid.Formatting.Formatters
                 
                 // No delimiter follows the last cell, so each line has exactly columnCount - 1
                 // delimiters.
-                if (ci < rc)
+                if (ci < lastColumnIndex)
                 {
                     outputBuilder.Append(columnDelimiter);
                 }
