@@ -76,21 +76,21 @@ namespace GarbeNix.UI.ServiceProcess
 			try
 			{
 				path = new GraphicsPath();
-				Rectangle r = new Rectangle(DisplayRectangle.Location,
+				Rectangle bounds = new Rectangle(DisplayRectangle.Location,
 					new Size(DisplayRectangle.Width - CornerSize, DisplayRectangle.Height - CornerSize));
 
-				Rectangle lt = new Rectangle(r.Left, r.Top, CornerSize, CornerSize);
-				Rectangle rt = new Rectangle(r.Right, r.Top, CornerSize, CornerSize);
-				Rectangle rb = new Rectangle(r.Left, r.Bottom, CornerSize, CornerSize);
-				Rectangle rbb = new Rectangle(r.Right, r.Bottom, CornerSize, CornerSize);
+				Rectangle topLeft = new Rectangle(bounds.Left, bounds.Top, CornerSize, CornerSize);
+				Rectangle topRight = new Rectangle(bounds.Right, bounds.Top, CornerSize, CornerSize);
+				Rectangle bottomLeft = new Rectangle(bounds.Left, bounds.Bottom, CornerSize, CornerSize);
+				Rectangle bottomRight = new Rectangle(bounds.Right, bounds.Bottom, CornerSize, CornerSize);
 
 				// The arcs run clockwise from the top-left corner, each a 90-degree quarter joined
-				// by straight edges. With the default 284x262 client area, r is 264x242, so the
+				// by straight edges. With the default 284x262 client area, bounds is 264x242, so the
 				// corner boxes span 0..20 and 264..284 horizontally.
-				path.AddArc(lt, 180.0f, 90.0f);
-				path.AddArc(rt, 270.0f, 90.0f);
-				path.AddArc(rbb, 360.0f, 90.0f);
-				path.AddArc(rb, 90.0f, 90.0f);
+				path.AddArc(topLeft, 180.0f, 90.0f);
+				path.AddArc(topRight, 270.0f, 90.0f);
+				path.AddArc(bottomRight, 360.0f, 90.0f);
+				path.AddArc(bottomLeft, 90.0f, 90.0f);
 				path.CloseFigure();
 
 				// On success, ownership of the path passes to Path. It is disposed here only when
@@ -106,32 +106,32 @@ namespace GarbeNix.UI.ServiceProcess
 				throw;
 			}
 
-			GraphicsPath path3 = null;
+			GraphicsPath outlinePath = null;
 			try
 			{
-				path3 = new GraphicsPath();
-				// The outline is one pixel smaller than the fill (r3 is 263 wide for a 284-wide
+				outlinePath = new GraphicsPath();
+				// The outline is one pixel smaller than the fill (outlineBounds is 263 wide for a 284-wide
 				// client), so its antialiased stroke stays inside the filled region.
-				var r3 = new Rectangle(DisplayRectangle.Location, new Size(DisplayRectangle.Width - CornerSizeInc, DisplayRectangle.Height - CornerSizeInc));
+				var outlineBounds = new Rectangle(DisplayRectangle.Location, new Size(DisplayRectangle.Width - CornerSizeInc, DisplayRectangle.Height - CornerSizeInc));
 
-				var lt3 = new Rectangle(r3.Left, r3.Top, CornerSize, CornerSize);
-				var rt3 = new Rectangle(r3.Right, r3.Top, CornerSize, CornerSize);
-				var rb3 = new Rectangle(r3.Left, r3.Bottom, CornerSize, CornerSize);
-				var rbb3 = new Rectangle(r3.Right, r3.Bottom, CornerSize, CornerSize);
+				var outlineTopLeft = new Rectangle(outlineBounds.Left, outlineBounds.Top, CornerSize, CornerSize);
+				var outlineTopRight = new Rectangle(outlineBounds.Right, outlineBounds.Top, CornerSize, CornerSize);
+				var outlineBottomLeft = new Rectangle(outlineBounds.Left, outlineBounds.Bottom, CornerSize, CornerSize);
+				var outlineBottomRight = new Rectangle(outlineBounds.Right, outlineBounds.Bottom, CornerSize, CornerSize);
 
-				path3.AddArc(lt3, 180.0f, 90.0f);
-				path3.AddArc(rt3, 270.0f, 90.0f);
-				path3.AddArc(rbb3, 360.0f, 90.0f);
-				path3.AddArc(rb3, 90.0f, 90.0f);
-				path3.CloseFigure();
-				// Ownership of path3 passes to OutlinePath, the same way as for Path.
-				OutlinePath = path3;
+				outlinePath.AddArc(outlineTopLeft, 180.0f, 90.0f);
+				outlinePath.AddArc(outlineTopRight, 270.0f, 90.0f);
+				outlinePath.AddArc(outlineBottomRight, 360.0f, 90.0f);
+				outlinePath.AddArc(outlineBottomLeft, 90.0f, 90.0f);
+				outlinePath.CloseFigure();
+				// Ownership of outlinePath passes to OutlinePath, the same way as for Path.
+				OutlinePath = outlinePath;
 			}
 			catch (Exception)
 			{
-				if (path3 != null)
+				if (outlinePath != null)
 				{
-					path3.Dispose();
+					outlinePath.Dispose();
 				}
 				throw;
 			}
