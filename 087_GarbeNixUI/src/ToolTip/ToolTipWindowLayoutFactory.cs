@@ -62,15 +62,15 @@ namespace GarbeNix.UI.ToolTip
         private static Size GetWindowSize(Size textSize, Padding internalPadding, ToolTipWindowAnchorType anchorType, Image contentImage)
         {
             int width = textSize.Width + internalPadding.Horizontal;
-            int height_2 = (contentImage == null) ? 0 : contentImage.Height;
-            int height_1 = Math.Max(textSize.Height, height_2) + internalPadding.Vertical;
+            int imageHeight = (contentImage == null) ? 0 : contentImage.Height;
+            int height = Math.Max(textSize.Height, imageHeight) + internalPadding.Vertical;
 
             // The anchor strip adds to the width for left/right anchors and to the height
             // otherwise, so the text area keeps its measured size.
             if ((anchorType == ToolTipWindowAnchorType.LeftRightCentered) || (anchorType == ToolTipWindowAnchorType.LeftRightOffset)) width += AnchorSize;
-            else height_1 += AnchorSize;
+            else height += AnchorSize;
 
-            return new Size(width, height_1);
+            return new Size(width, height);
         }
 
         #endregion
