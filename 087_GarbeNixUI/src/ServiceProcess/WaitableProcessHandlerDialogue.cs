@@ -146,8 +146,8 @@ namespace GarbeNix.UI.ServiceProcess
         {
             base.OnPaint(e);
 
-            using (Font f = new Font("Segoe UI", 10, FontStyle.Bold))
-            using (Font f2 = new Font("Segoe UI", 9))
+            using (Font briefFont = new Font("Segoe UI", 10, FontStyle.Bold))
+            using (Font statusFont = new Font("Segoe UI", 9))
             {
                 // The text column runs from the wait pointer to the cancel button, less 12 px each
                 // side. For example, a pointer right edge of 80 and a button left of 395 give 291.
@@ -158,13 +158,13 @@ namespace GarbeNix.UI.ServiceProcess
                 SizeF statusSize;
                 float processLeft;
 
-                processSize = e.Graphics.MeasureString(_processBrief, f, new SizeF(maxWidth, 0));
+                processSize = e.Graphics.MeasureString(_processBrief, briefFont, new SizeF(maxWidth, 0));
                 processHeight += processSize.Height;
 
                 if (!string.IsNullOrEmpty(_processStatus))
                 {
                     // The status may use only the height left below the title, less 12.
-                    statusSize = e.Graphics.MeasureString(_processStatus, f2, new SizeF(maxWidth, Height - 12f - processHeight));
+                    statusSize = e.Graphics.MeasureString(_processStatus, statusFont, new SizeF(maxWidth, Height - 12f - processHeight));
                     processHeight += statusSize.Height;
                     processHeight += 2;
 
@@ -172,15 +172,15 @@ namespace GarbeNix.UI.ServiceProcess
                     // height of 89 and a block of 36 put the title at 26.5.
                     processLeft = (Height - processHeight) / 2f;
                     RectangleF rf = new RectangleF(_waitPointer.Right + 12f, processLeft, maxWidth, processSize.Height);
-                    e.Graphics.DrawString(_processBrief, f, Brushes.Black, rf);
+                    e.Graphics.DrawString(_processBrief, briefFont, Brushes.Black, rf);
 
                     rf = new RectangleF(_waitPointer.Right + 12f, processLeft + processSize.Height + 2, maxWidth, statusSize.Height);
-                    e.Graphics.DrawString(_processStatus, f2, Brushes.Black, rf);
+                    e.Graphics.DrawString(_processStatus, statusFont, Brushes.Black, rf);
                 }
                 else
                 {
                     RectangleF rf = new RectangleF(_waitPointer.Right + 12f, (Height - processHeight) / 2f, maxWidth, processHeight);
-                    e.Graphics.DrawString(_processBrief, f, Brushes.Black, rf);
+                    e.Graphics.DrawString(_processBrief, briefFont, Brushes.Black, rf);
                 }
             }
         }
