@@ -374,17 +374,17 @@ public class ListViewXColumn
 	/// </summary>
 	internal int CompareItems(ListViewXItem a, ListViewXItem b)
 	{
-		var a0 = a.SubItems[Index];
-		var a1 = b.SubItems[Index];
+		var subItemA = a.SubItems[Index];
+		var subItemB = b.SubItems[Index];
 
 		// A comparer set on the column takes priority. Otherwise the sub-item's own CompareTo
 		// decides, which lets sub-item types such as progress cells order themselves.
 		if (_comparer != null)
 		{
-			return _comparer.Compare(a0, a1);
+			return _comparer.Compare(subItemA, subItemB);
 		}
 
-		return a0.CompareTo(a1);
+		return subItemA.CompareTo(subItemB);
 	}
 
 	internal void Paint(Graphics g, Rectangle clipRect)
