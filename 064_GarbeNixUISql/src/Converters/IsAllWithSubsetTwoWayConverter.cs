@@ -88,11 +88,11 @@ namespace GarbeNix.UI.Sql.Converters
                     var arrStringsTempArray = strTarget.Split(new[] {','}, System.StringSplitOptions.RemoveEmptyEntries);
                     foreach (var arrString in arrStringsTempArray)
                     {
-                        int value2;
+                        int outputIndex;
                         if (!string.IsNullOrEmpty(arrString) &&
-                            int.TryParse(arrString, NumberStyles.Integer, NumberFormatInfo.InvariantInfo, out value2))
+                            int.TryParse(arrString, NumberStyles.Integer, NumberFormatInfo.InvariantInfo, out outputIndex))
                         {
-                            outputsToSkip.Add(value2);
+                            outputsToSkip.Add(outputIndex);
                         }
                     }
                 }
