@@ -32,7 +32,7 @@ namespace GarbeNix.UI.PropertyGrid
 			this.previousValue = value;
 			// Uses the current culture, so decimal separators follow the user's locale; derived
 			// types may replace Parse.
-			Parse = value2 => (T)Convert.ChangeType(value2, typeof(T), CultureInfo.CurrentCulture);
+			Parse = rawValue => (T)Convert.ChangeType(rawValue, typeof(T), CultureInfo.CurrentCulture);
 		}
 
 		public override bool IsDirty
