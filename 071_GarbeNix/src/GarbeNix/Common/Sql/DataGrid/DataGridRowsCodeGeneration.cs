@@ -622,22 +622,22 @@ namespace GarbeNix.Common.Sql.DataGrid
         [SuppressMessage("Microsoft.Maintainability", "CA1506:AvoidExcessiveClassCoupling", Justification = "Complex method - coupling is to objects in common namespace")]
         private static CodeConstructor GenerateDataReaderDataClassConstructor(IList<FieldDefinition> fieldDefinitions, bool useOrdinals, IList<string> gridHeadings)
         {
-            CodeConstructor dataConstructorStrong2 = new CodeConstructor();
-            dataConstructorStrong2.Comments.Add(new CodeCommentStatement(DataGridRowsCodeGeneration__summary_, true));
-            dataConstructorStrong2.Comments.Add(new CodeCommentStatement(DataGridRowsCodeGeneration_Data_reader_constructor_for_this_class__This_constructor_will_read_all_column_values_from_the_SqlDataReader_passed_in_as_an_argument_, true));
-            dataConstructorStrong2.Comments.Add(new CodeCommentStatement(DataGridRowsCodeGeneration___summary_, true));
-            dataConstructorStrong2.Comments.Add(new CodeCommentStatement(DataGridRowsCodeGeneration_, true));
+            CodeConstructor dataReaderConstructor = new CodeConstructor();
+            dataReaderConstructor.Comments.Add(new CodeCommentStatement(DataGridRowsCodeGeneration__summary_, true));
+            dataReaderConstructor.Comments.Add(new CodeCommentStatement(DataGridRowsCodeGeneration_Data_reader_constructor_for_this_class__This_constructor_will_read_all_column_values_from_the_SqlDataReader_passed_in_as_an_argument_, true));
+            dataReaderConstructor.Comments.Add(new CodeCommentStatement(DataGridRowsCodeGeneration___summary_, true));
+            dataReaderConstructor.Comments.Add(new CodeCommentStatement(DataGridRowsCodeGeneration_, true));
 
-            dataConstructorStrong2.Attributes = MemberAttributes.Public | MemberAttributes.Final;
+            dataReaderConstructor.Attributes = MemberAttributes.Public | MemberAttributes.Final;
 
-            dataConstructorStrong2.Parameters.Add(new CodeParameterDeclarationExpression(typeof(SqlDataReader), "DataReader"));
+            dataReaderConstructor.Parameters.Add(new CodeParameterDeclarationExpression(typeof(SqlDataReader), "DataReader"));
 
             // In name-lookup mode a single fieldIndex local is declared once and reassigned for
             // each column, so every column costs one GetOrdinal call per row.
             if (!useOrdinals)
             {
-                dataConstructorStrong2.Statements.Add(new CodeCommentStatement(DataGridRowsCodeGeneration_fieldIndex_variable_for_storage_of_returned_ordinals));
-                dataConstructorStrong2.Statements.Add(new CodeVariableDeclarationStatement(typeof(int), "fieldIndex"));
+                dataReaderConstructor.Statements.Add(new CodeCommentStatement(DataGridRowsCodeGeneration_fieldIndex_variable_for_storage_of_returned_ordinals));
+                dataReaderConstructor.Statements.Add(new CodeVariableDeclarationStatement(typeof(int), "fieldIndex"));
             }
 
             // This loop relies on fieldDefinitions having one entry per heading in the same order;
@@ -661,11 +661,11 @@ namespace GarbeNix.Common.Sql.DataGrid
                 }
                 else
                 {
-                    dataConstructorStrong2.Statements.Add(new CodeCommentStatement(String.Format(CultureInfo.CurrentCulture, DataGridRowsCodeGeneration_Find_the_fieldIndex_of_the_field___0__, gridHeadings[i])));
+                    dataReaderConstructor.Statements.Add(new CodeCommentStatement(String.Format(CultureInfo.CurrentCulture, DataGridRowsCodeGeneration_Find_the_fieldIndex_of_the_field___0__, gridHeadings[i])));
                     // The lookup uses the original heading, not the sanitised field name, because
                     // GetOrdinal needs the column name exactly as the query returns it, spaces
                     // included.
-                    dataConstructorStrong2.Statements.Add(
+                    dataReaderConstructor.Statements.Add(
                         new CodeAssignStatement(
                             new CodeVariableReferenceExpression("fieldIndex"),
                             new CodeMethodInvokeExpression(
@@ -821,11 +821,11 @@ namespace GarbeNix.Common.Sql.DataGrid
                 // generated else branch sets the flag to false and then reads the column.
                 ifValueIsNull.FalseStatements.AddRange(else_statements);
                 
-                dataConstructorStrong2.Statements.Add(new CodeCommentStatement(String.Format(CultureInfo.CurrentCulture, DataGridRowsCodeGeneration_Store_the_value_of__0__in_local_storage_, publicFieldName)));
-                dataConstructorStrong2.Statements.Add(ifValueIsNull);
+                dataReaderConstructor.Statements.Add(new CodeCommentStatement(String.Format(CultureInfo.CurrentCulture, DataGridRowsCodeGeneration_Store_the_value_of__0__in_local_storage_, publicFieldName)));
+                dataReaderConstructor.Statements.Add(ifValueIsNull);
             }
 
-            return dataConstructorStrong2;
+            return dataReaderConstructor;
         }
 
         /// <summary>
