@@ -171,9 +171,9 @@ namespace GarbeNix.Common.Sql.RowStoreGrid
 
             if (columnType != null)
             {
-                var success1 = _writers.TryGetValue(columnType, out writer);
-                var success2 = _readers.TryGetValue(columnType, out reader);
-                var success3 = _keyComparers.TryGetValue(columnType, out keyComparer);
+                _writers.TryGetValue(columnType, out writer);
+                _readers.TryGetValue(columnType, out reader);
+                _keyComparers.TryGetValue(columnType, out keyComparer);
             }
 
             return new TypeHandler(columnType, columnIndex, columnName, dataTypeName, writer, reader, keyComparer);
