@@ -110,7 +110,7 @@ namespace GarbeNix.Common.Sql.Batching
 
             bool sqlFound = false;
 
-            int curLine = 0;
+            int parsedRepetitions = 0;
             foreach (string line in lines)
             {
                 lineCount++;
@@ -140,9 +140,9 @@ namespace GarbeNix.Common.Sql.Batching
 
                         if (!string.IsNullOrEmpty(count))
                         {
-                            if (Int32.TryParse(count, out curLine))
+                            if (Int32.TryParse(count, out parsedRepetitions))
                             {
-                                repetitions = curLine;
+                                repetitions = parsedRepetitions;
                             }
                             else
                             {
