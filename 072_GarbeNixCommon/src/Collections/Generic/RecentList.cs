@@ -121,7 +121,7 @@ namespace GarbeNix.Common.Collections.Generic
 
     public void Remove(T listEntry)
     {
-      var foundIt = _items.Remove(listEntry);
+      _items.Remove(listEntry);
     }
 
     public void SaveContentTo(Stream stream)
