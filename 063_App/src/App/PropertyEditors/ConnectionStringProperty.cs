@@ -170,11 +170,11 @@ namespace App.PropertyEditors
             try
             {
                 if (string.IsNullOrEmpty(value)) return null;
-                var str = new SqlConnectionStringBuilder(value);
+                var builder = new SqlConnectionStringBuilder(value);
                 // Only a password that is present is replaced. For example, "Data
                 // Source=x;Password=abc" becomes "Data Source=x;Password=***********".
-                if (!string.IsNullOrEmpty(str.Password)) str.Password = ObscuredPassword;
-                return str.ConnectionString;
+                if (!string.IsNullOrEmpty(builder.Password)) builder.Password = ObscuredPassword;
+                return builder.ConnectionString;
             }
             catch
             {
@@ -189,10 +189,10 @@ namespace App.PropertyEditors
             if (s != null && s.IndexOf(ObscuredPassword, StringComparison.Ordinal) >= 0) return;
             {
                 // A recognised form is stored. Otherwise the raw text, possibly null, is stored.
-                var str = ConnectionStringHelper.TryParseConnectionString(s, true);
-                if (str != null)
+                var parsed = ConnectionStringHelper.TryParseConnectionString(s, true);
+                if (parsed != null)
                 {
-                    _value = str;
+                    _value = parsed;
                     return;
                 }
             }
