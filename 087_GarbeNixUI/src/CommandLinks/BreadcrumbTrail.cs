@@ -406,7 +406,7 @@ namespace GarbeNix.UI.CommandLinks
                                             : new RectangleF();
 
                 _displayItems.Add(new DisplayItem(path, imgpath,
-                    new RectangleF(xStart + (i != 0 ? chevronHeight : 0) + 6 + metric.ImageWidth + (metric.Image != null ? 4 : 0), textHeight +1,
+                    new RectangleF(xStart + (i != 0 ? chevronHeight : 0) + CrumbInnerPadding + metric.ImageWidth + (metric.Image != null ? ImageToTextPadding : 0), textHeight +1,
                     metric.AllowedTextWidth, _fontHeight), metric.Image, metric.Text, metric.ToolTip, metric.ToolTipImage));
                 // The next crumb starts after this one's body plus the gap. Its notch overlaps the
                 // area where this crumb's point is drawn.
