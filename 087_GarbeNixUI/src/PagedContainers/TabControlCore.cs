@@ -243,7 +243,7 @@ namespace GarbeNix.UI.PagedContainers
 
 			this._downButton = new InertButton(MetroImages.Down16, MetroImages.Down16Hot);
 			this._downButton.Click += OnDownButton;
-			this._downButton.Size = new Size(16, 16);
+			this._downButton.Size = new Size(ButtonWidth, ButtonHeight);
 			Controls.Add(this._downButton);
 
 			AddContextMenuItem(this._fileBasedTabContextMenu, Strings.Global_Save, Resources.Save16, delegate(T tabPage) { this.TabSaveRequested.Raise(this, new TabEventArgs<T>(tabPage)); });
@@ -955,13 +955,13 @@ namespace GarbeNix.UI.PagedContainers
 					}
 					else if (page.Selected && !hot && invertWhenNotHot)
 					{
-						ImageHelper.DrawNegativeImage(g, displayImage, new Rectangle(xDraw, displayImageTop, 16, 16));
+						ImageHelper.DrawNegativeImage(g, displayImage, new Rectangle(xDraw, displayImageTop, ImageWidth, ImageHeight));
 					}
 					else
 					{
-						g.DrawImage(displayImage, new Rectangle(xDraw, displayImageTop, 16, 16));
+						g.DrawImage(displayImage, new Rectangle(xDraw, displayImageTop, ImageWidth, ImageHeight));
 					}
-					xDraw += 16;
+					xDraw += ImageWidth;
 				}
 			}
 		}
