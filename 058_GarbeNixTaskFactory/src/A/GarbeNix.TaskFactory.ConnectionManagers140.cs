@@ -22,7 +22,7 @@ using System.Collections;
 using System.IO;
 using OrganizationService = GarbeNix.TaskFactory.Dynamics.Dynamics2011.OrganizationService;
 
-namespace A
+namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 {
 	internal class Dynamics2011Service
 	{

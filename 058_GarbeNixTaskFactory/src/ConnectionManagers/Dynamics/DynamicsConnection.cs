@@ -33,7 +33,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         private DiscoveryService.OrganizationDetail[] _orgList;
         private int _ProxyPort;
         private CrmServiceSupreme _serviceProxy;
-        private A.Dynamics2011Service _connectionManagerHelper2011;
+        private Dynamics2011Service _connectionManagerHelper2011;
         /// <summary>
         /// The attribute type number that marks activity-party columns in fetch metadata for the
         /// CRM 4 path.
@@ -677,7 +677,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 _InternalConnect();
                 return;
             }
-            _connectionManagerHelper2011 = new A.Dynamics2011Service(this);
+            _connectionManagerHelper2011 = new Dynamics2011Service(this);
             try
             {
                 _connectionManagerHelper2011.Connect();
