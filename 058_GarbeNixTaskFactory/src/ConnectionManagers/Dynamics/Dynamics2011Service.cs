@@ -72,9 +72,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		private object FindAttributeValue(AttributeCollection attributes, string attributeName)
 		{
 			int num = attributes.FindIndex((OrganizationService.KeyValuePair<string, object> item) => item.Key.Equals(attributeName, System.StringComparison.OrdinalIgnoreCase));
-			bool flag = num == -1;
 			object result;
-			if (flag)
+			if (num == -1)
 			{
 				result = null;
 			}
@@ -106,8 +105,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			organizationRequest["PagingInfo"] = pagingInfo;
 			OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
 			EntityCollection entityCollection = (EntityCollection)organizationResponse["EntityCollection"];
-			bool flag = entityCollection.Entities.Length != 0;
-			if (flag)
+			if (entityCollection.Entities.Length != 0)
 			{
 				result = entityCollection.Entities[0];
 			}
@@ -123,15 +121,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		{
 			string text = DynamicsConnection.FixAttributeName(attributeName + "type");
 			object obj = this.FindAttributeValue(entity.Attributes, text);
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				text = DynamicsConnection.FixAttributeName(attributeName + "_type");
 				obj = this.FindAttributeValue(entity.Attributes, text);
 			}
-			bool flag2 = obj == null;
 			string result;
-			if (flag2)
+			if (obj == null)
 			{
 				result = defaultLogicalName;
 			}
@@ -140,11 +136,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				int value = -1;
 				// The type value may arrive as numeric text or as an OptionSetValue. Anything else
 				// throws.
-				bool flag3 = !int.TryParse(Convert.ToString(obj), out value);
-				if (flag3)
+				if (!int.TryParse(Convert.ToString(obj), out value))
 				{
-					bool flag4 = !(obj is OptionSetValue);
-					if (flag4)
+					if (!(obj is OptionSetValue))
 					{
 						throw new Exception("Unable to find logical name for property type " + obj.ToString());
 					}
@@ -162,8 +156,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		private OrganizationDetail GetSelectedOrganization()
 		{
 			OrganizationDetail organizationDetail = Array.Find<OrganizationDetail>(this.organizations, this.IsSelectedOrganization);
-			bool flag = organizationDetail == null;
-			if (flag)
+			if (organizationDetail == null)
 			{
 				throw new System.Exception("Invalid organization was specified. Enter a valid organization.");
 			}
@@ -184,8 +177,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			foreach (OrganizationService.KeyValuePair<string, object> keyValuePair in entity.Attributes)
 			{
 				EntityReference entityReference = keyValuePair.Value as EntityReference;
-				bool flag = entityReference != null;
-				if (flag)
+				if (entityReference != null)
 				{
 					entityReference.LogicalName = this.ResolveReferenceLogicalName(entity, keyValuePair.Key, entityReference.LogicalName);
 				}
@@ -225,14 +217,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		/// </summary>
 		public void Close()
 		{
-			bool flag = this.organizationClient != null;
-			if (flag)
+			if (this.organizationClient != null)
 			{
 				this.organizationClient.Dispose();
 				this.organizationClient = null;
 			}
-			bool flag2 = this.discoveryClient != null;
-			if (flag2)
+			if (this.discoveryClient != null)
 			{
 				this.discoveryClient.Dispose();
 				this.discoveryClient = null;
@@ -249,12 +239,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		public void Connect()
 		{
 			WebProxy proxy = null;
-			bool flag = !string.IsNullOrEmpty(this.connection.ProxyHost);
-			if (flag)
+			if (!string.IsNullOrEmpty(this.connection.ProxyHost))
 			{
 				proxy = new WebProxy(this.connection.ProxyHost, this.connection.ProxyPort);
-				bool flag2 = string.IsNullOrEmpty(this.connection.ProxyUser);
-				if (flag2)
+				if (string.IsNullOrEmpty(this.connection.ProxyUser))
 				{
 					// With a proxy host but no proxy user, the process's default credentials are
 					// sent to the proxy.
@@ -282,8 +270,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				this.organizations = organizationsResponse.Details.ToArray();
 				// The organization client is built only when an organization name is set. Without
 				// one, Connect only loads the organization list for GetOrganizationNames.
-				bool flag3 = !string.IsNullOrEmpty(this.connection.OrganizationName);
-				if (flag3)
+				if (!string.IsNullOrEmpty(this.connection.OrganizationName))
 				{
 					OrganizationDetail organizationDetail = this.GetSelectedOrganization();
 					string uri = string.Empty;
@@ -291,8 +278,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 					// URL stays empty.
 					foreach (System.Collections.Generic.KeyValuePair<EndpointType, string> keyValuePair in organizationDetail.Endpoints)
 					{
-						bool flag4 = keyValuePair.Key == EndpointType.OrganizationService;
-						if (flag4)
+						if (keyValuePair.Key == EndpointType.OrganizationService)
 						{
 							uri = keyValuePair.Value;
 							break;
@@ -322,15 +308,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				// half-built connection and Connect can be called again.
 				this.discoveryClient.Dispose();
 				this.discoveryClient = null;
-				bool flag5 = this.organizationClient != null;
-				if (flag5)
+				if (this.organizationClient != null)
 				{
 					this.organizationClient.Dispose();
 					this.organizationClient = null;
 				}
 				string text = string.Empty;
-				bool flag6 = this.TryExtractSoapFault(ex.Message, ref text);
-				if (flag6)
+				if (this.TryExtractSoapFault(ex.Message, ref text))
 				{
 					// The readable fault text replaces the original exception. Otherwise the
 					// original is rethrown with its stack trace intact.
@@ -351,9 +335,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			// A null resolver stops the parser from fetching external entities or DTDs named in
 			// the message text.
 			xmlDocument.XmlResolver = null;
-			bool flag = string.IsNullOrEmpty(text);
 			bool result;
-			if (flag)
+			if (string.IsNullOrEmpty(text))
 			{
 				result = false;
 			}
@@ -363,8 +346,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				{
 					xmlDocument.LoadXml(text);
 					XmlElement documentElement = xmlDocument.DocumentElement;
-					bool flag2 = documentElement == null;
-					if (flag2)
+					if (documentElement == null)
 					{
 						result = false;
 					}
@@ -380,16 +362,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 						}
 						XmlNode xmlNode = documentElement.SelectSingleNode(".//S:Reason", xmlNamespaceManager);
 						XmlNode xmlNode2 = documentElement.SelectSingleNode(".//psf:internalerror/psf:text", xmlNamespaceManager);
-						bool flag3 = xmlNode == null;
-						if (flag3)
+						if (xmlNode == null)
 						{
 							result = false;
 						}
 						else
 						{
 							errorText = xmlNode.InnerText;
-							bool flag4 = xmlNode2 == null;
-							if (flag4)
+							if (xmlNode2 == null)
 							{
 								result = true;
 							}
@@ -419,8 +399,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			ExecuteMultipleAction executeMultipleAction = null;
 			DynamicsConnection.DynamicsEntityMetadata entityInfo = this.connection._GetEntityMetadata()[entity.Name];
 			object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.PrimaryKey);
-			bool flag = entityPropertyValue == null;
-			if (flag)
+			if (entityPropertyValue == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.PrimaryKey));
 			}
@@ -431,16 +410,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			this.FixReferenceLogicalNames(crmEntity);
 			// A record holding one attribute or fewer gets no Upsert request. Only the
 			// special-attribute requests below can then apply.
-			bool flag2 = crmEntity.Attributes.Count > 1;
-			if (flag2)
+			if (crmEntity.Attributes.Count > 1)
 			{
 				OrganizationRequest organizationRequest = new OrganizationRequest
 				{
 					RequestName = "Upsert"
 				};
 				organizationRequest["Target"] = crmEntity;
-				bool flag3 = bypassPlugins;
-				if (flag3)
+				if (bypassPlugins)
 				{
 					// bypassPlugins only controls whether this parameter is sent. The value sent
 					// is always false.
@@ -457,8 +434,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			foreach (string attributeName in Dynamics2011Service.SpecialAttributes)
 			{
 				OrganizationRequest organizationRequest2 = this.CreateSpecialAttributeRequest(attributeName, entity, id);
-				bool flag4 = organizationRequest2 != null;
-				if (flag4)
+				if (organizationRequest2 != null)
 				{
 					if (executeMultipleAction == null)
 					{
@@ -480,9 +456,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		{
 			ExecuteMultipleAction result = null;
 			result = this.CreateSpecialInsertAction(entity);
-			bool flag = result != null;
 			ExecuteMultipleAction result2;
-			if (flag)
+			if (result != null)
 			{
 				result2 = result;
 			}
@@ -493,16 +468,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				// returned.
 				Entity crmEntity = (Entity)entity.CreateEntityWithProperties(primaryKey);
 				this.FixReferenceLogicalNames(crmEntity);
-				bool flag2 = crmEntity.Attributes.Count > 0;
-				if (flag2)
+				if (crmEntity.Attributes.Count > 0)
 				{
 					OrganizationRequest organizationRequest = new OrganizationRequest
 					{
 						RequestName = "Create"
 					};
 					organizationRequest["Target"] = crmEntity;
-					bool flag3 = bypassPlugins;
-					if (flag3)
+					if (bypassPlugins)
 					{
 						organizationRequest["BypassCustomPluginExecution"] = false;
 					}
@@ -531,31 +504,25 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			System.Collections.Generic.Dictionary<ExecuteMultipleAction, ExecuteMultipleAction> originalActions = new System.Collections.Generic.Dictionary<ExecuteMultipleAction, ExecuteMultipleAction>();
 			foreach (System.Collections.Generic.KeyValuePair<int, ExecuteMultipleAction> keyValuePair in actions.GetActions())
 			{
-				bool flag = string.IsNullOrEmpty(keyValuePair.Value.ErrorMessage);
-				bool flag2 = !flag;
-				if (flag2)
+				if (!string.IsNullOrEmpty(keyValuePair.Value.ErrorMessage))
 				{
 					// The match is on lower-cased message text, so "Duplicate" and "UNIQUE" both
 					// count. Any other error is left on the action as it is.
-					bool flag3 = !keyValuePair.Value.ErrorMessage.ToLower().Contains("duplicate");
-					if (flag3)
+					if (!keyValuePair.Value.ErrorMessage.ToLower().Contains("duplicate"))
 					{
-						bool flag4 = !keyValuePair.Value.ErrorMessage.ToLower().Contains("unique");
-						if (flag4)
+						if (!keyValuePair.Value.ErrorMessage.ToLower().Contains("unique"))
 						{
 							continue;
 						}
 					}
-					bool flag5 = updateDuplicates;
-					if (flag5)
+					if (updateDuplicates)
 					{
 						OrganizationRequest organizationRequest = (OrganizationRequest)keyValuePair.Value.Request;
 						IDynamicsEntity entity = keyValuePair.Value.Entity;
 						// The existing record is looked up with the incoming entity's own values
 						// as the query, and only the first match is used.
 						Entity existingEntity = this.RetrieveExistingEntity(entity);
-						bool flag6 = existingEntity == null;
-						if (flag6)
+						if (existingEntity == null)
 						{
 							throw new System.Exception("isupdate was true and entity is null");
 						}
@@ -564,8 +531,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 						IDynamicsEntity dynamicsEntity = entity.Clone();
 						// The clone gets the existing record's id, either by adding the key
 						// property or by overwriting it. The original entity is left unchanged.
-						bool flag7 = !dynamicsEntity.DoesPropertyExist(entityInfo.PrimaryKey);
-						if (flag7)
+						if (!dynamicsEntity.DoesPropertyExist(entityInfo.PrimaryKey))
 						{
 							int index = dynamicsEntity.AddEntityProperty(entityInfo.PrimaryKey, 15, string.Empty);
 							dynamicsEntity.SetEntityPropertyValue(index, guid);
@@ -608,8 +574,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			select action)
 			{
 				organizationRequestCollection.Add((OrganizationRequest)keyValuePair.Value.Request);
-				bool flag = keyValuePair.Value.ChildRequests.Count > 0;
-				if (flag)
+				if (keyValuePair.Value.ChildRequests.Count > 0)
 				{
 					organizationRequestCollection.AddRange(keyValuePair.Value.ChildRequests.Cast<OrganizationRequest>());
 				}
@@ -632,21 +597,17 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			foreach (ExecuteMultipleResponseItem executeMultipleResponseItem in (OrganizationResponseCollection)this.organizationClient.Execute(organizationRequest)["Responses"])
 			{
 				OrganizationRequest sentRequest = organizationRequestCollection[executeMultipleResponseItem.RequestIndex];
-				bool flag2 = sentRequest != null;
-				if (flag2)
+				if (sentRequest != null)
 				{
 					// The owning action is found by reference equality on its Request object or
 					// one of its child requests. A request that matches no action yields a default
 					// pair whose Value is null, and that response is skipped.
 					ExecuteMultipleAction executeMultipleAction = actions.GetActions().FirstOrDefault((System.Collections.Generic.KeyValuePair<int, ExecuteMultipleAction> action) => action.Value.Request == (object)sentRequest || action.Value.ChildRequests.Cast<object>().Contains(sentRequest)).Value;
-					bool flag3 = executeMultipleAction != null;
-					if (flag3)
+					if (executeMultipleAction != null)
 					{
-						bool flag4 = executeMultipleResponseItem.Response != null;
-						if (flag4)
+						if (executeMultipleResponseItem.Response != null)
 						{
-							bool flag5 = executeMultipleResponseItem.Response.Results.Count > 0 && !string.IsNullOrEmpty(executeMultipleAction.FieldToReturn);
-							if (flag5)
+							if (executeMultipleResponseItem.Response.Results.Count > 0 && !string.IsNullOrEmpty(executeMultipleAction.FieldToReturn))
 							{
 								// FieldToReturn names the response key that holds the record id,
 								// such as "id", "Entity" or "UserId". An empty name is used by
@@ -657,8 +618,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 						// A fault leaves the action's ErrorCode non-zero. A later call to this
 						// method then leaves that action out, because only actions with ErrorCode
 						// 0 are sent.
-						bool flag6 = executeMultipleResponseItem.Fault != null;
-						if (flag6)
+						if (executeMultipleResponseItem.Fault != null)
 						{
 							executeMultipleAction.ErrorCode = executeMultipleResponseItem.Fault.ErrorCode;
 							executeMultipleAction.ErrorMessage = executeMultipleResponseItem.Fault.Message;
@@ -672,9 +632,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		{
 			Guid guid = Guid.Empty;
 			Guid? guid2 = this.InsertSpecialEntity(entity);
-			bool flag = guid2 != null;
 			Guid result;
-			if (flag)
+			if (guid2 != null)
 			{
 				result = guid2.Value;
 			}
@@ -682,16 +641,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				Entity crmEntity = (Entity)entity.CreateEntityWithProperties(primaryKey);
 				this.FixReferenceLogicalNames(crmEntity);
-				bool flag2 = crmEntity.Attributes.Count > 0;
-				if (flag2)
+				if (crmEntity.Attributes.Count > 0)
 				{
 					OrganizationRequest organizationRequest = new OrganizationRequest
 					{
 						RequestName = "Create"
 					};
 					organizationRequest["Target"] = crmEntity;
-					bool flag3 = bypassPlugins;
-					if (flag3)
+					if (bypassPlugins)
 					{
 						organizationRequest["BypassCustomPluginExecution"] = false;
 					}
@@ -699,8 +656,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 					// follows, and it runs as a separate call after the write.
 					guid = (Guid)this.organizationClient.Execute(organizationRequest)["id"];
 					OrganizationRequest organizationRequest2 = this.CreateSpecialAttributeRequest("statecode", entity, guid);
-					bool flag4 = organizationRequest2 != null;
-					if (flag4)
+					if (organizationRequest2 != null)
 					{
 						OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest2);
 					}
@@ -713,8 +669,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		private ExecuteMultipleAction CreateSpecialInsertAction(IDynamicsEntity entity)
 		{
 			// The name check is case-sensitive, so "Account" is not handled as a special entity.
-			bool flag = Dynamics2011Service.SpecialEntities.Contains(entity.Name);
-			if (flag)
+			if (Dynamics2011Service.SpecialEntities.Contains(entity.Name))
 			{
 				string name = entity.Name;
 				if (!(name == "account"))
@@ -741,9 +696,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		private Guid? InsertSpecialEntity(IDynamicsEntity entity)
 		{
-			bool flag = Dynamics2011Service.SpecialEntities.Contains(entity.Name);
 			Guid? result;
-			if (flag)
+			if (Dynamics2011Service.SpecialEntities.Contains(entity.Name))
 			{
 				string name = entity.Name;
 				if (!(name == "account"))
@@ -780,29 +734,25 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			object obj = null;
 			obj = entity.GetEntityPropertyValue("accountid");
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "accountid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("statuscode");
-			bool flag2 = obj == null;
-			if (flag2)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "statuscode"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("statecode");
-			bool flag3 = obj == null;
-			if (flag3)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "statecode"));
 			}
 			string text = obj.ToString();
 			int value = -1;
-			bool flag4 = int.TryParse(text, out value);
-			if (flag4)
+			if (int.TryParse(text, out value))
 			{
 				text = this.connection.GetOptionSetValues_Crm2011(value);
 			}
@@ -818,29 +768,25 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			object obj = null;
 			obj = entity.GetEntityPropertyValue("accountid");
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "accountid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("statuscode");
-			bool flag2 = obj == null;
-			if (flag2)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "statuscode"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("statecode");
-			bool flag3 = obj == null;
-			if (flag3)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "statecode"));
 			}
 			string text = obj.ToString();
 			int value = -1;
-			bool flag4 = int.TryParse(text, out value);
-			if (flag4)
+			if (int.TryParse(text, out value))
 			{
 				text = this.connection.GetOptionSetValues_Crm2011(value);
 			}
@@ -860,29 +806,25 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			object obj = null;
 			obj = entity.GetEntityPropertyValue("productid");
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "productid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("id");
-			bool flag2 = obj == null;
-			if (flag2)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "id"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("statecode");
-			bool flag3 = obj == null;
-			if (flag3)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "statecode"));
 			}
 			string text = obj.ToString();
 			int value = -1;
-			bool flag4 = int.TryParse(text, out value);
-			if (flag4)
+			if (int.TryParse(text, out value))
 			{
 				text = this.connection.GetOptionSetValues_Crm2011(value);
 			}
@@ -898,29 +840,25 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			object obj = null;
 			obj = entity.GetEntityPropertyValue("productid");
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "productid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("id");
-			bool flag2 = obj == null;
-			if (flag2)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "id"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("statecode");
-			bool flag3 = obj == null;
-			if (flag3)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "statecode"));
 			}
 			string text = obj.ToString();
 			int value = -1;
-			bool flag4 = int.TryParse(text, out value);
-			if (flag4)
+			if (int.TryParse(text, out value))
 			{
 				text = this.connection.GetOptionSetValues_Crm2011(value);
 			}
@@ -940,15 +878,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			object obj = null;
 			obj = entity.GetEntityPropertyValue("systemuserid");
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "systemuserid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("id");
-			bool flag2 = obj == null;
-			if (flag2)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "id"));
 			}
@@ -965,15 +901,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			object obj = null;
 			obj = entity.GetEntityPropertyValue("systemuserid");
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "systemuserid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("id");
-			bool flag2 = obj == null;
-			if (flag2)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "id"));
 			}
@@ -988,13 +922,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		public ExecuteMultipleAction CreateDeleteAction(IDynamicsEntity entity)
 		{
 			ExecuteMultipleAction executeMultipleAction = this.CreateSpecialDeleteAction(entity);
-			bool flag = executeMultipleAction == null;
-			if (flag)
+			if (executeMultipleAction == null)
 			{
 				DynamicsConnection.DynamicsEntityMetadata entityInfo = this.connection._GetEntityMetadata()[entity.Name];
 				object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.PrimaryKey);
-				bool flag2 = entityPropertyValue == null;
-				if (flag2)
+				if (entityPropertyValue == null)
 				{
 					throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.PrimaryKey));
 				}
@@ -1016,13 +948,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		public void DeleteEntity(IDynamicsEntity entity)
 		{
-			bool flag = this.DeleteSpecialEntity(entity);
-			if (!flag)
+			if (!this.DeleteSpecialEntity(entity))
 			{
 				DynamicsConnection.DynamicsEntityMetadata entityInfo = this.connection._GetEntityMetadata()[entity.Name];
 				object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.PrimaryKey);
-				bool flag2 = entityPropertyValue == null;
-				if (flag2)
+				if (entityPropertyValue == null)
 				{
 					throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.PrimaryKey));
 				}
@@ -1126,15 +1056,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			object obj = null;
 			obj = entity.GetEntityPropertyValue("accountid");
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "accountid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("teamid");
-			bool flag2 = obj == null;
-			if (flag2)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "teamid"));
 			}
@@ -1150,15 +1078,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			object obj = null;
 			obj = entity.GetEntityPropertyValue("accountid");
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "accountid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("teamid");
-			bool flag2 = obj == null;
-			if (flag2)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "teamid"));
 			}
@@ -1178,15 +1104,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			object obj = null;
 			obj = entity.GetEntityPropertyValue("productid");
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "productid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("productid");
-			bool flag2 = obj == null;
-			if (flag2)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "productid"));
 			}
@@ -1206,15 +1130,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			object obj = null;
 			obj = entity.GetEntityPropertyValue("productid");
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "productid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("productid");
-			bool flag2 = obj == null;
-			if (flag2)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "productid"));
 			}
@@ -1230,15 +1152,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			object obj = null;
 			obj = entity.GetEntityPropertyValue("systemuserid");
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "systemuserid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("teamid");
-			bool flag2 = obj == null;
-			if (flag2)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "teamid"));
 			}
@@ -1258,15 +1178,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			object obj = null;
 			obj = entity.GetEntityPropertyValue("systemuserid");
-			bool flag = obj == null;
-			if (flag)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "systemuserid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("teamid");
-			bool flag2 = obj == null;
-			if (flag2)
+			if (obj == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", "teamid"));
 			}
@@ -1286,9 +1204,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				["FetchXml"] = fetchExpression
 			};
 			OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
-			bool flag = organizationResponse != null;
 			string result;
-			if (flag)
+			if (organizationResponse != null)
 			{
 				result = this.FormatEntities(organizationResponse, attributes);
 			}
@@ -1318,9 +1235,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			organizationRequest["Filter"] = filter;
 			OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
-			bool flag = organizationResponse != null;
 			string result;
-			if (flag)
+			if (organizationResponse != null)
 			{
 				result = this.FormatChanges(organizationResponse);
 			}
@@ -1336,9 +1252,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			Dynamics2011Service.ChangeWriter changeWriter = new Dynamics2011Service.ChangeWriter();
 			changeWriter.Owner = this;
 			BusinessEntityChanges businessEntityChanges = response["BusinessEntityChanges"] as BusinessEntityChanges;
-			bool flag = businessEntityChanges == null;
 			string result;
-			if (flag)
+			if (businessEntityChanges == null)
 			{
 				result = string.Empty;
 			}
@@ -1365,15 +1280,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		{
 			Dynamics2011Service.ChangedItemWriter changedItemWriter = new Dynamics2011Service.ChangedItemWriter();
 			changedItemWriter.Owner = this;
-			bool flag = changedItem == null;
-			if (flag)
+			if (changedItem == null)
 			{
 				throw new ArgumentNullException("NewOrUpdatedContentResponse");
 			}
 			changedItemWriter.Builder = new StringBuilder();
 			Entity entity = null;
-			bool flag2 = changedItem.Type == ChangeType.NewOrUpdated;
-			if (flag2)
+			if (changedItem.Type == ChangeType.NewOrUpdated)
 			{
 				entity = ((NewOrUpdatedItem)((object)changedItem)).NewOrUpdatedEntity;
 				// ChangeType and id are added to the entity received from the service, so that the
@@ -1392,9 +1305,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				entity.Attributes.Add(new OrganizationService.KeyValuePair<string, object>("id", entityReference.Id));
 			}
 			entity.Attributes.ForEach(new System.Action<OrganizationService.KeyValuePair<string, object>>(changedItemWriter.AppendAttribute));
-			bool flag3 = !string.IsNullOrEmpty(changedItemWriter.Builder.ToString().Trim());
 			string result;
-			if (flag3)
+			if (!string.IsNullOrEmpty(changedItemWriter.Builder.ToString().Trim()))
 			{
 				result = changedItemWriter.Builder.Insert(0, "<row>").Append("</row>").ToString();
 			}
@@ -1410,20 +1322,17 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			Dynamics2011Service.EntityListWriter entityListWriter = new Dynamics2011Service.EntityListWriter();
 			entityListWriter.Owner = this;
 			entityListWriter.Attributes = attributes;
-			bool flag = response == null;
-			if (flag)
+			if (response == null)
 			{
 				throw new ArgumentNullException("RetrieveMultipleResponse");
 			}
-			bool flag2 = entityListWriter.Attributes == null;
-			if (flag2)
+			if (entityListWriter.Attributes == null)
 			{
 				throw new ArgumentNullException("Attributes");
 			}
 			EntityCollection entityCollection = response["EntityCollection"] as EntityCollection;
-			bool flag3 = entityCollection == null;
 			string result;
-			if (flag3)
+			if (entityCollection == null)
 			{
 				result = string.Empty;
 			}
@@ -1434,8 +1343,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				entityCollection.Entities.ToList<Entity>().ForEach(new System.Action<Entity>(entityListWriter.AppendEntity));
 				// When no entity produces any row text, the result is an empty string with no
 				// content wrapper.
-				bool flag4 = string.IsNullOrEmpty(entityListWriter.Builder.ToString().Trim());
-				if (flag4)
+				if (string.IsNullOrEmpty(entityListWriter.Builder.ToString().Trim()))
 				{
 					result = string.Empty;
 				}
@@ -1455,22 +1363,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			Dynamics2011Service.EntityRowWriter entityRowWriter = new Dynamics2011Service.EntityRowWriter();
 			entityRowWriter.Owner = this;
 			entityRowWriter.Record = entity;
-			bool flag = entityRowWriter.Record == null;
-			if (flag)
+			if (entityRowWriter.Record == null)
 			{
 				throw new ArgumentNullException("NewOrUpdatedContentResponse");
 			}
-			bool flag2 = attributes == null;
-			if (flag2)
+			if (attributes == null)
 			{
 				throw new ArgumentNullException("Attributes");
 			}
 			entityRowWriter.Builder = new StringBuilder();
 			entityRowWriter.Record.Attributes.ForEach(new System.Action<OrganizationService.KeyValuePair<string, object>>(entityRowWriter.AppendAttribute));
 			attributes.ToList<IDynamicsAttribute>().ForEach(new System.Action<IDynamicsAttribute>(entityRowWriter.AppendSelectedAttribute));
-			bool flag3 = !string.IsNullOrEmpty(entityRowWriter.Builder.ToString().Trim());
 			string result;
-			if (flag3)
+			if (!string.IsNullOrEmpty(entityRowWriter.Builder.ToString().Trim()))
 			{
 				result = entityRowWriter.Builder.Insert(0, "<row>").Append("</row>").ToString();
 			}
@@ -1483,8 +1388,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		private string FormatAttribute(OrganizationService.KeyValuePair<string, object> attribute)
 		{
-			bool flag = attribute == null;
-			if (flag)
+			if (attribute == null)
 			{
 				throw new ArgumentNullException("Attribute");
 			}
@@ -1492,9 +1396,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			// Only values that match this exact pattern in the current culture are treated as
 			// dates, and their time part is dropped. For example, "3/7/2015 4:05:00 PM" becomes
 			// "2015-03-07".
-			bool flag2 = DateTime.TryParseExact(attribute.Value.ToString(), "M/d/yyyy h:mm:ss tt", CultureInfo.CurrentCulture, DateTimeStyles.None, out dateTime);
 			string result;
-			if (flag2)
+			if (DateTime.TryParseExact(attribute.Value.ToString(), "M/d/yyyy h:mm:ss tt", CultureInfo.CurrentCulture, DateTimeStyles.None, out dateTime))
 			{
 				result = string.Format("<{0}>{1}</{0}>", attribute.Key, dateTime.ToString("yyyy-MM-dd"));
 			}
@@ -1503,32 +1406,28 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				Guid empty;
 				// The GUID test runs before the type tests, so any value whose text parses as a
 				// GUID is written as an id element with a fixed placeholder text.
-				bool flag3 = Dynamics2011Service.TryParseGuid(attribute.Value.ToString(), out empty);
-				if (flag3)
+				if (Dynamics2011Service.TryParseGuid(attribute.Value.ToString(), out empty))
 				{
 					result = string.Format("<{0} id=\"{1}\">The value does not have a formatted value returned with the retrieve. Using Guid instead</{0}>", attribute.Key, attribute.Value);
 				}
 				else
 				{
 					OptionSetValue optionSetValue = attribute.Value as OptionSetValue;
-					bool flag4 = optionSetValue != null;
-					if (flag4)
+					if (optionSetValue != null)
 					{
 						result = string.Format("<{0}>{1}</{0}>", attribute.Key, optionSetValue.Value);
 					}
 					else
 					{
 						Money money = attribute.Value as Money;
-						bool flag5 = money != null;
-						if (flag5)
+						if (money != null)
 						{
 							result = string.Format("<{0}>{1}</{0}>", attribute.Key, money.Value);
 						}
 						else
 						{
 							EntityReference entityReference = attribute.Value as EntityReference;
-							bool flag6 = entityReference != null;
-							if (flag6)
+							if (entityReference != null)
 							{
 								// A reference is written as an empty element. Its type attribute
 								// carries the entity's numeric object type code, not its logical
@@ -1556,9 +1455,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		private static bool TryParseGuid(string text, out Guid guid)
 		{
-			bool flag = !Guid.TryParse(text, out guid);
 			bool result;
-			if (flag)
+			if (!Guid.TryParse(text, out guid))
 			{
 				guid = Guid.Empty;
 				result = false;
@@ -1575,31 +1473,27 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			DateTime dateTime;
 			// Unlike the single-argument overload, this one uses culture-dependent, lenient
 			// parsing, so more strings are taken as dates here.
-			bool flag = DateTime.TryParse(attribute.Value.ToString(), out dateTime);
 			string result;
-			if (flag)
+			if (DateTime.TryParse(attribute.Value.ToString(), out dateTime))
 			{
 				result = string.Format("<{0}>{1}</{0}>", elementName, dateTime.ToString("yyyy-MM-dd"));
 			}
 			else
 			{
 				Guid empty;
-				bool flag2 = Dynamics2011Service.TryParseGuid(attribute.Value.ToString(), out empty);
-				if (flag2)
+				if (Dynamics2011Service.TryParseGuid(attribute.Value.ToString(), out empty))
 				{
 					result = string.Format("<{0} id=\"{1}\">The value does not have a formatted value returned with the retrieve. Using Guid instead</{0}>", elementName, attribute.Value);
 				}
 				else
 				{
 					EntityReference entityReference = attribute.Value as EntityReference;
-					bool flag3 = entityReference != null;
-					if (flag3)
+					if (entityReference != null)
 					{
 						// When the requested column is the reference's "<key>type" companion
 						// column, the type code is written. Otherwise the reference's display name
 						// is written.
-						bool flag4 = string.Format("{0}type", attribute.Key) == elementName;
-						if (flag4)
+						if (string.Format("{0}type", attribute.Key) == elementName)
 						{
 							result = string.Format("<{0}>{1}</{0}>", elementName, this.GetObjectTypeCode(entityReference.LogicalName));
 							return result;
@@ -1609,16 +1503,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 					else
 					{
 						OptionSetValue optionSetValue = attribute.Value as OptionSetValue;
-						bool flag5 = optionSetValue != null;
-						if (flag5)
+						if (optionSetValue != null)
 						{
 							result = string.Format("<{0}>{1}</{0}>", elementName, optionSetValue.Value);
 						}
 						else
 						{
 							Money money = attribute.Value as Money;
-							bool flag6 = money != null;
-							if (flag6)
+							if (money != null)
 							{
 								result = string.Format("<{0}>{1}</{0}>", elementName, money.Value);
 							}
@@ -1672,29 +1564,25 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			OptionMetadata[] array = null;
 			// The metadata kind is matched by a substring of its type name. Kinds other than
 			// picklist, status and state return an empty map.
-			bool flag = attributeMetadata.GetType().FullName.Contains("PicklistAttributeMetadata");
-			if (flag)
+			if (attributeMetadata.GetType().FullName.Contains("PicklistAttributeMetadata"))
 			{
 				array = ((PicklistAttributeMetadata)attributeMetadata).OptionSet.Options.ToArray<OptionMetadata>();
 			}
 			else
 			{
-				bool flag2 = attributeMetadata.GetType().FullName.Contains("StatusAttributeMetadata");
-				if (flag2)
+				if (attributeMetadata.GetType().FullName.Contains("StatusAttributeMetadata"))
 				{
 					array = ((StatusAttributeMetadata)attributeMetadata).OptionSet.Options.ToArray<OptionMetadata>();
 				}
 				else
 				{
-					bool flag3 = attributeMetadata.GetType().FullName.Contains("StateAttributeMetadata");
-					if (flag3)
+					if (attributeMetadata.GetType().FullName.Contains("StateAttributeMetadata"))
 					{
 						array = ((StateAttributeMetadata)attributeMetadata).OptionSet.Options.ToArray<OptionMetadata>();
 					}
 				}
 			}
-			bool flag4 = array != null;
-			if (flag4)
+			if (array != null)
 			{
 				foreach (OptionMetadata optionMetadata in array)
 				{
@@ -1735,11 +1623,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				["MetadataId"] = default(Guid)
 			};
 			OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
-			bool flag = organizationResponse != null;
-			if (flag)
+			if (organizationResponse != null)
 			{
-				bool flag2 = organizationResponse.Results.Count > 0;
-				if (flag2)
+				if (organizationResponse.Results.Count > 0)
 				{
 					// The first result value is taken as the entity metadata. A null response or
 					// an empty result returns null.
@@ -1760,11 +1646,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				// PrivilegeType.None lists every entity. Otherwise an entity is dropped only when
 				// it is not custom, not importable, lacks the privilege, and fails the
 				// connection's own check.
-				bool flag = privilegeType != PrivilegeType.None;
-				if (flag)
+				if (privilegeType != PrivilegeType.None)
 				{
-					bool flag2 = (entityMetadata.IsCustomEntity == null || !entityMetadata.IsCustomEntity.Value) && !entityMetadata.IsImportable.Value && !this.HasPrivilege(entityMetadata.Privileges, privilegeType) && !this.connection._HaveGenericAttribute(entityInfo.Name);
-					if (flag2)
+					if ((entityMetadata.IsCustomEntity == null || !entityMetadata.IsCustomEntity.Value) && !entityMetadata.IsImportable.Value && !this.HasPrivilege(entityMetadata.Privileges, privilegeType) && !this.connection._HaveGenericAttribute(entityInfo.Name))
 					{
 						continue;
 					}
@@ -1826,8 +1710,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		{
 			DynamicsConnection.DynamicsEntityMetadata entityInfo = this.connection._GetEntityMetadata()[entity.Name];
 			object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.PrimaryKey);
-			bool flag = entityPropertyValue == null;
-			if (flag)
+			if (entityPropertyValue == null)
 			{
 				throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.PrimaryKey));
 			}
@@ -1836,16 +1719,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			this.FixReferenceLogicalNames(crmEntity);
 			// Same threshold as CreateUpsertAction: an upsert is sent only when more than one
 			// attribute is present.
-			bool flag2 = crmEntity.Attributes.Count > 1;
-			if (flag2)
+			if (crmEntity.Attributes.Count > 1)
 			{
 				OrganizationRequest organizationRequest = new OrganizationRequest
 				{
 					RequestName = "Upsert"
 				};
 				organizationRequest["Target"] = crmEntity;
-				bool flag3 = bypassPlugins;
-				if (flag3)
+				if (bypassPlugins)
 				{
 					organizationRequest["BypassCustomPluginExecution"] = false;
 				}
@@ -1856,8 +1737,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			foreach (string attributeName in Dynamics2011Service.SpecialAttributes)
 			{
 				OrganizationRequest organizationRequest2 = this.CreateSpecialAttributeRequest(attributeName, entity, result);
-				bool flag4 = organizationRequest2 != null;
-				if (flag4)
+				if (organizationRequest2 != null)
 				{
 					this.organizationClient.Execute(organizationRequest2);
 				}
@@ -1915,9 +1795,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		private OrganizationRequest CreateDynamicEntityStateRequest(IDynamicsEntity entity, Guid id)
 		{
 			object entityPropertyValue = entity.GetEntityPropertyValue("customertypecode");
-			bool flag = entityPropertyValue == null;
 			OrganizationRequest result;
-			if (flag)
+			if (entityPropertyValue == null)
 			{
 				result = null;
 			}
@@ -1974,17 +1853,15 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		private OrganizationRequest CreateOwnerAssignRequest(IDynamicsEntity entity, Guid id)
 		{
 			object entityPropertyValue = entity.GetEntityPropertyValue("activitytypecode");
-			bool flag = entityPropertyValue == null;
 			OrganizationRequest result;
-			if (flag)
+			if (entityPropertyValue == null)
 			{
 				result = null;
 			}
 			else
 			{
 				object entityPropertyValue2 = entity.GetEntityPropertyValue("ownertypecode");
-				bool flag2 = entityPropertyValue2 == null;
-				if (flag2)
+				if (entityPropertyValue2 == null)
 				{
 					// When ownertypecode is absent it defaults to 8, which picks "systemuser". Any
 					// other value assigns to "team".
@@ -2014,9 +1891,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		private OrganizationRequest CreateAssignRequest(IDynamicsEntity entity, Guid id)
 		{
 			object entityPropertyValue = entity.GetEntityPropertyValue("attachedfiles");
-			bool flag = entityPropertyValue == null;
 			OrganizationRequest result;
-			if (flag)
+			if (entityPropertyValue == null)
 			{
 				result = null;
 			}
@@ -2036,9 +1912,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		private OrganizationRequest CreateSecondaryAssignRequest(IDynamicsEntity entity, Guid id)
 		{
 			object entityPropertyValue = entity.GetEntityPropertyValue("addresstypecode");
-			bool flag = entityPropertyValue == null;
 			OrganizationRequest result;
-			if (flag)
+			if (entityPropertyValue == null)
 			{
 				result = null;
 			}
@@ -2139,29 +2014,25 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			// The connection maps the incoming statecode value, and a null result means no state
 			// request. A statuscode that is absent is sent as -1.
 			object obj = this.connection.GetOptionSetName_Crm2011(entity.Name, "statecode", entity.GetEntityPropertyValue("statecode"));
-			bool flag = obj == null;
 			OrganizationRequest result;
-			if (flag)
+			if (obj == null)
 			{
 				result = null;
 			}
 			else
 			{
 				object entityPropertyValue = entity.GetEntityPropertyValue("statuscode");
-				bool flag2 = entityPropertyValue == null;
-				if (flag2)
+				if (entityPropertyValue == null)
 				{
 					entityPropertyValue = -1;
 				}
-				bool flag3 = entity.Name.Equals("contact", System.StringComparison.OrdinalIgnoreCase);
-				if (flag3)
+				if (entity.Name.Equals("contact", System.StringComparison.OrdinalIgnoreCase))
 				{
 					result = this.CreateContactStateRequest(id, Convert.ToInt32(obj), Convert.ToInt32(entityPropertyValue));
 				}
 				else
 				{
-					bool flag4 = entity.Name.Equals("account", System.StringComparison.OrdinalIgnoreCase);
-					if (flag4)
+					if (entity.Name.Equals("account", System.StringComparison.OrdinalIgnoreCase))
 					{
 						result = this.CreateAccountStateRequest(id, Convert.ToInt32(obj), Convert.ToInt32(entityPropertyValue));
 					}
@@ -2170,8 +2041,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 						// For systemuser, the cast requires the mapped state to be a boxed int.
 						// Only state 1 turns into a directory-status request; other states fall
 						// through to a plain SetState.
-						bool flag5 = entity.Name.Equals("systemuser", System.StringComparison.OrdinalIgnoreCase) && (int)obj == 1;
-						if (flag5)
+						if (entity.Name.Equals("systemuser", System.StringComparison.OrdinalIgnoreCase) && (int)obj == 1)
 						{
 							result = Dynamics2011Service.CreateUserStatusRequest(id, Convert.ToInt32(entityPropertyValue));
 						}
@@ -2229,8 +2099,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			bool flag = true;
 			// A record that already has a primary key value is upserted. One without a key goes
 			// through the insert path.
-			bool flag2 = entity.GetEntityPropertyValue(entity.PrimaryKey) != null;
-			if (flag2)
+			if (entity.GetEntityPropertyValue(entity.PrimaryKey) != null)
 			{
 				flag = false;
 			}
@@ -2256,13 +2125,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		{
 			Guid empty = Guid.Empty;
 			bool flag = true;
-			bool flag2 = entity.GetEntityPropertyValue(entity.PrimaryKey) != null;
-			if (flag2)
+			if (entity.GetEntityPropertyValue(entity.PrimaryKey) != null)
 			{
 				flag = false;
 			}
-			bool flag3 = flag;
-			if (flag3)
+			if (flag)
 			{
 				try
 				{
@@ -2270,16 +2137,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				}
 				catch (System.Exception ex)
 				{
-					bool flag4 = updateDuplicates;
-					if (!flag4)
+					if (!updateDuplicates)
 					{
 						throw;
 					}
 					// Only when updateDuplicates is set and the message contains lower-case
 					// "unique" is the failure retried as an upsert of the existing record's id.
 					// Any other error is rethrown.
-					bool flag5 = !ex.Message.Contains("unique");
-					if (flag5)
+					if (!ex.Message.Contains("unique"))
 					{
 						throw;
 					}
@@ -2317,9 +2182,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			// The entity name is lower-cased before lookup, while the attribute name is compared
 			// ignoring case.
 			entityName = entityName.ToLower();
-			bool flag = !hashtable.Contains(entityName);
 			bool result;
-			if (flag)
+			if (!hashtable.Contains(entityName))
 			{
 				result = false;
 			}
@@ -2360,16 +2224,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			entityName = entityName.ToLower();
 			// statecode is ignored for every entity, before the per-entity table is checked.
-			bool flag = attributeName.Equals("statecode", System.StringComparison.OrdinalIgnoreCase);
 			bool result;
-			if (flag)
+			if (attributeName.Equals("statecode", System.StringComparison.OrdinalIgnoreCase))
 			{
 				result = true;
 			}
 			else
 			{
-				bool flag2 = !hashtable.Contains(entityName);
-				if (flag2)
+				if (!hashtable.Contains(entityName))
 				{
 					result = false;
 				}
@@ -2445,17 +2307,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				// Only attributes with AttributeMetadata are written. Attributes with a YomiOf
 				// value are skipped.
 				attributeMatcher.Metadata = attribute.AttributeMetadata as AttributeMetadata;
-				bool flag = attributeMatcher.Metadata == null;
-				if (flag)
+				if (attributeMatcher.Metadata == null)
 				{
 					return;
 				}
 				StringAttributeMetadata stringAttributeMetadata = attribute.AttributeMetadata as StringAttributeMetadata;
-				bool flag2 = stringAttributeMetadata != null;
-				if (flag2)
+				if (stringAttributeMetadata != null)
 				{
-					bool flag3 = !string.IsNullOrEmpty(stringAttributeMetadata.YomiOf);
-					if (flag3)
+					if (!string.IsNullOrEmpty(stringAttributeMetadata.YomiOf))
 					{
 						return;
 					}
@@ -2463,17 +2322,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				// The record's attribute is matched by the metadata's AttributeOf name, not by the
 				// attribute's own name. When no match is found, nothing is written for the column.
 				OrganizationService.KeyValuePair<string, object> keyValuePair = this.Record.Attributes.FirstOrDefault(new Func<OrganizationService.KeyValuePair<string, object>, bool>(attributeMatcher.MatchesAttribute));
-				bool flag4 = keyValuePair == null;
-				if (flag4)
+				if (keyValuePair == null)
 				{
 					return;
 				}
 				OrganizationService.KeyValuePair<string, string> keyValuePair2 = this.Record.FormattedValues.FirstOrDefault(new Func<OrganizationService.KeyValuePair<string, string>, bool>(attributeMatcher.MatchesFormattedValue));
-				bool flag5 = keyValuePair2 != null;
-				if (flag5)
+				if (keyValuePair2 != null)
 				{
-					bool flag6 = keyValuePair2.Value != null;
-					if (flag6)
+					if (keyValuePair2.Value != null)
 					{
 						// When a formatted value exists, it overwrites the key and value of the
 						// record's own attribute pair in place. The record is changed, and later
