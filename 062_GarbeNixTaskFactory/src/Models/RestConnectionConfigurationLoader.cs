@@ -87,16 +87,16 @@ namespace GarbeNix.TaskFactory.Models
 
             foreach (var xelement in element.XPathSelectElements("./Parameters/Parameter"))
             {
-                var text = xelement.Attribute("Type")?.Value ?? "System.String";
-                var text2 = xelement.Attribute("Name")?.Value ?? string.Empty;
+                var typeName = xelement.Attribute("Type")?.Value ?? "System.String";
+                var name = xelement.Attribute("Name")?.Value ?? string.Empty;
                 var description = xelement.Attribute("Description")?.Value ?? string.Empty;
-                var text3 = xelement.Attribute("Key")?.Value ?? string.Empty;
-                var xattribute = xelement.Attribute("Required");
+                var key = xelement.Attribute("Key")?.Value ?? string.Empty;
+                var requiredAttribute = xelement.Attribute("Required");
                 // Convert.ToBoolean takes only "True" or "False", in any case and with surrounding
                 // whitespace. Values such as "1" or "yes" throw FormatException. A missing
                 // attribute means not required.
-                var isRequired = xattribute != null && Convert.ToBoolean(xattribute.Value);
-                var item = new RestApiEndPointParameter(text2, text, description, isRequired, text3);
+                var isRequired = requiredAttribute != null && Convert.ToBoolean(requiredAttribute.Value);
+                var item = new RestApiEndPointParameter(name, typeName, description, isRequired, key);
                 list.Add(item);
             }
 
@@ -108,62 +108,62 @@ namespace GarbeNix.TaskFactory.Models
             var list = new List<IRestApiEndPoint>();
             foreach (var xelement in root.XPathSelectElements("./Configuration/EndPoints/EndPoint"))
             {
-                var xattribute = xelement.Attribute("Name");
-                var xattribute2 = xelement.Attribute("Url");
-                var xattribute3 = xelement.Attribute("RootJsonPath");
-                var xattribute4 = xelement.Attribute("ApiUrl");
-                var xattribute5 = xelement.Attribute("ReturnType");
-                var xattribute6 = xelement.Attribute("HttpMethod");
+                var nameAttribute = xelement.Attribute("Name");
+                var urlAttribute = xelement.Attribute("Url");
+                var rootJsonPathAttribute = xelement.Attribute("RootJsonPath");
+                var apiUrlAttribute = xelement.Attribute("ApiUrl");
+                var returnTypeAttribute = xelement.Attribute("ReturnType");
+                var httpMethodAttribute = xelement.Attribute("HttpMethod");
                 // Name is checked before Url, so an endpoint missing both reports only the missing
                 // name.
-                if (xattribute == null)
+                if (nameAttribute == null)
                 {
                     throw new Exception("The name parameter for an endpoint is missing from the configuration. All endpoints must have a name.");
                 }
 
-                if (xattribute2 == null)
+                if (urlAttribute == null)
                 {
                     throw new Exception("The url parameter for an endpoint is missing from the configuration. All endpoints must have a url.");
                 }
 
                 var rootPath = string.Empty;
-                if (xattribute3 != null)
+                if (rootJsonPathAttribute != null)
                 {
-                    rootPath = xattribute3.Value;
+                    rootPath = rootJsonPathAttribute.Value;
                 }
 
                 var apiUrl = string.Empty;
-                if (xattribute4 != null)
+                if (apiUrlAttribute != null)
                 {
-                    apiUrl = xattribute4.Value;
+                    apiUrl = apiUrlAttribute.Value;
                 }
 
                 // These are the defaults when the attributes are absent: a String return format
                 // and a GET request.
                 var output = ApiReturnFormat.String;
                 var httpMethod = WebRequestMethod.Get;
-                if (xattribute5 != null)
+                if (returnTypeAttribute != null)
                 {
                     // Enum.Parse is case-sensitive and throws ArgumentException for an unknown
                     // name. It also accepts a numeric string, so "7" parses even if no member has
                     // that value.
-                    output = (ApiReturnFormat)Enum.Parse(typeof(ApiReturnFormat), xattribute5.Value);
+                    output = (ApiReturnFormat)Enum.Parse(typeof(ApiReturnFormat), returnTypeAttribute.Value);
                 }
 
-                if (xattribute6 != null)
+                if (httpMethodAttribute != null)
                 {
-                    httpMethod = (WebRequestMethod)Enum.Parse(typeof(WebRequestMethod), xattribute6.Value);
+                    httpMethod = (WebRequestMethod)Enum.Parse(typeof(WebRequestMethod), httpMethodAttribute.Value);
                 }
 
                 // Name and Url are required constructor arguments. RootJsonPath and ApiUrl become
                 // empty strings when absent.
-                var restApiEndPoint = new RestApiEndPoint(xattribute.Value, xattribute2.Value, rootPath, apiUrl)
+                var restApiEndPoint = new RestApiEndPoint(nameAttribute.Value, urlAttribute.Value, rootPath, apiUrl)
                 {
                     ReturnType = output,
                     HttpMethod = httpMethod,
-                    Parameters = GetParameters(xelement, xattribute.Value),
+                    Parameters = GetParameters(xelement, nameAttribute.Value),
                     Paging = GetPaging(xelement),
-                    OutputColumns = GetOutputColumns(xelement, xattribute.Value),
+                    OutputColumns = GetOutputColumns(xelement, nameAttribute.Value),
                     PostBody = GetPostBody(xelement),
                     XmlNamespaces = GetXmlNamespaces(xelement),
                     Headers = GetCustomHeaders(xelement),
@@ -180,26 +180,26 @@ namespace GarbeNix.TaskFactory.Models
 
         private static RestApiPaging GetPaging(XElement endPoint)
         {
-            var obj = endPoint.XPathSelectElement("./Paging");
-            if (obj == null)
+            var pagingElement = endPoint.XPathSelectElement("./Paging");
+            if (pagingElement == null)
             {
                 // Having no Paging element yields null, not an empty paging object, so callers
                 // must check for null.
                 return null;
             }
 
-            var xattribute = obj.Attribute("PagingToken");
-            var xattribute2 = obj.Attribute("IsFinishedPagingValue");
-            var xattribute3 = obj.Attribute("PagingQueryStringValue");
-            var xattribute4 = obj.Attribute("IsPagingTokenUrl");
+            var pagingTokenAttribute = pagingElement.Attribute("PagingToken");
+            var isFinishedPagingValueAttribute = pagingElement.Attribute("IsFinishedPagingValue");
+            var pagingQueryStringValueAttribute = pagingElement.Attribute("PagingQueryStringValue");
+            var isPagingTokenUrlAttribute = pagingElement.Attribute("IsPagingTokenUrl");
             // Token and value attributes stay null when absent. Only IsPagingTokenUrl gets a
             // default, which is false.
             return new RestApiPaging
             {
-                PagingToken = xattribute?.Value,
-                PagingQueryStringValue = xattribute3?.Value,
-                IsFinishedPagingValue = xattribute2?.Value,
-                IsPagingTokenUrl = xattribute4 != null && Convert.ToBoolean(xattribute4.Value)
+                PagingToken = pagingTokenAttribute?.Value,
+                PagingQueryStringValue = pagingQueryStringValueAttribute?.Value,
+                IsFinishedPagingValue = isFinishedPagingValueAttribute?.Value,
+                IsPagingTokenUrl = isPagingTokenUrlAttribute != null && Convert.ToBoolean(isPagingTokenUrlAttribute.Value)
             };
         }
 
@@ -268,27 +268,27 @@ namespace GarbeNix.TaskFactory.Models
                 // non-numeric value makes Convert.ToInt32 throw FormatException. A missing
                 // attribute defaults to DT_WSTR.
                 var dataType = xelement.Attribute("DataType") != null ? (DataType)Convert.ToInt32(xelement.Attribute("DataType").Value) : DataType.DT_WSTR;
-                var xattribute = xelement.Attribute("Name");
-                if (xattribute == null)
+                var nameAttribute = xelement.Attribute("Name");
+                if (nameAttribute == null)
                 {
                     throw new XmlException(string.Format(CultureInfo.InvariantCulture, "Could not load configuration file. There is an output column attribute with a missing name element in the '{0}' section.", currentElementName));
                 }
 
-                var value = xattribute.Value;
-                var xattribute2 = xelement.Attribute("Length");
+                var value = nameAttribute.Value;
+                var lengthAttribute = xelement.Attribute("Length");
                 // Length, Precision, Scale and CodePage default to 0 when absent. Each throws
                 // FormatException if the value is not an integer.
-                var length = xattribute2 == null ? 0 : Convert.ToInt32(xattribute2.Value);
-                var xattribute3 = xelement.Attribute("Precision");
-                var precision = xattribute3 == null ? 0 : Convert.ToInt32(xattribute3.Value);
-                var xattribute4 = xelement.Attribute("Scale");
-                var scale = xattribute4 == null ? 0 : Convert.ToInt32(xattribute4.Value);
-                var xattribute5 = xelement.Attribute("CodePage");
-                var codePage = xattribute5 == null ? 0 : Convert.ToInt32(xattribute5.Value);
-                var xattribute6 = xelement.Attribute("TokenPath");
+                var length = lengthAttribute == null ? 0 : Convert.ToInt32(lengthAttribute.Value);
+                var precisionAttribute = xelement.Attribute("Precision");
+                var precision = precisionAttribute == null ? 0 : Convert.ToInt32(precisionAttribute.Value);
+                var scaleAttribute = xelement.Attribute("Scale");
+                var scale = scaleAttribute == null ? 0 : Convert.ToInt32(scaleAttribute.Value);
+                var codePageAttribute = xelement.Attribute("CodePage");
+                var codePage = codePageAttribute == null ? 0 : Convert.ToInt32(codePageAttribute.Value);
+                var tokenPathAttribute = xelement.Attribute("TokenPath");
                 // TokenPath is stored as the column metadata. A missing attribute gives an empty
                 // string.
-                var colMetadata = xattribute6 == null ? string.Empty : Convert.ToString(xattribute6.Value);
+                var colMetadata = tokenPathAttribute == null ? string.Empty : Convert.ToString(tokenPathAttribute.Value);
                 var item = new OutputColumn
                 {
                     Name = value,
@@ -318,19 +318,19 @@ namespace GarbeNix.TaskFactory.Models
 
             foreach (var xelement in endPoint.XPathSelectElements("./Parameters/Parameter"))
             {
-                var text = xelement.Attribute("Type")?.Value ?? "System.String";
-                var xattribute = xelement.Attribute("Name");
-                if (xattribute == null)
+                var typeName = xelement.Attribute("Type")?.Value ?? "System.String";
+                var nameAttribute = xelement.Attribute("Name");
+                if (nameAttribute == null)
                 {
                     throw new XmlException(string.Format(CultureInfo.InvariantCulture, "Could not load configuration file. There is an attribute with a missing name element in the '{0}'.", currentElementName));
                 }
 
-                var text2 = xattribute.Value;
+                var name = nameAttribute.Value;
                 var description = xelement.Attribute("Description")?.Value ?? string.Empty;
-                var text3 = xelement.Attribute("Key")?.Value ?? string.Empty;
-                var xattribute2 = xelement.Attribute("Required");
-                var isRequired = xattribute2 != null && Convert.ToBoolean(xattribute2.Value);
-                var item = new RestApiEndPointParameter(text2, text, description, isRequired, text3);
+                var key = xelement.Attribute("Key")?.Value ?? string.Empty;
+                var requiredAttribute = xelement.Attribute("Required");
+                var isRequired = requiredAttribute != null && Convert.ToBoolean(requiredAttribute.Value);
+                var item = new RestApiEndPointParameter(name, typeName, description, isRequired, key);
                 list.Add(item);
             }
 
