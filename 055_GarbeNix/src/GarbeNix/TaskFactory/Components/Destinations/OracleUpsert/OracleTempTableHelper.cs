@@ -164,11 +164,11 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             // not assigned twice.
             if (!string.IsNullOrEmpty(postUpdateColumn))
             {
-                StringBuilder stringBuilder3 = stringBuilder.AppendFormat("c.{0} = SYSDATE", new object[]
+                stringBuilder.AppendFormat("c.{0} = SYSDATE", new object[]
                 {
                     postUpdateColumn
                 });
-                StringBuilder stringBuilder4 = stringBuilder2.AppendFormat("b.{0}", new object[]
+                stringBuilder2.AppendFormat("b.{0}", new object[]
                 {
                     postUpdateColumn
                 });
@@ -189,11 +189,11 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                         {
                             if (stringBuilder.Length > 0)
                             {
-                                StringBuilder stringBuilder3 = stringBuilder.Append(",");
+                                stringBuilder.Append(",");
                             }
                             if (stringBuilder2.Length > 0)
                             {
-                                StringBuilder stringBuilder4 = stringBuilder2.Append(",");
+                                stringBuilder2.Append(",");
                             }
                             string text2 = current.DestinationColumn;
                             // The alias gets a two-character suffix, so the column name is cut to
@@ -204,8 +204,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                             {
                                 text2 = text2.Substring(0, 28);
                             }
-                            StringBuilder stringBuilder5 = stringBuilder.AppendFormat("c.{0}_b = c.{0}_a",text2);
-                            StringBuilder stringBuilder6 = stringBuilder2.AppendFormat("a.{0} as {1}_a, b.{0} as {1}_b", current.DestinationColumn, text2);
+                            stringBuilder.AppendFormat("c.{0}_b = c.{0}_a",text2);
+                            stringBuilder2.AppendFormat("a.{0} as {1}_a, b.{0} as {1}_b", current.DestinationColumn, text2);
                         }
                     }
                 }
@@ -302,11 +302,11 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 {
                     if (stringBuilder.Length > 0)
                     {
-                        StringBuilder stringBuilder3 = stringBuilder.Append(",");
-                        StringBuilder stringBuilder4 = stringBuilder2.Append(",");
+                        stringBuilder.Append(",");
+                        stringBuilder2.Append(",");
                     }
-                    StringBuilder stringBuilder5 = stringBuilder2.AppendFormat("a.{0}", current.DestinationColumn);
-                    StringBuilder stringBuilder6 = stringBuilder.AppendFormat("{0}", current.DestinationColumn);
+                    stringBuilder2.AppendFormat("a.{0}", current.DestinationColumn);
+                    stringBuilder.AppendFormat("{0}", current.DestinationColumn);
                     if (current.IsKey)
                     {
                         list.Add(current.DestinationColumn);
@@ -623,7 +623,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 cmdText = string.Format("drop TABLE {0}", this._tempTableName);
                 this.DeleteTempTableStatement = cmdText;
                 DbCommand command = Common.GetCommand(this.mConnectionManager, cmdText, mConn, 0);
-                int num = command.ExecuteNonQuery();
+                command.ExecuteNonQuery();
                 _tempTableDeleted = true;
             }
             catch (Exception ex)
@@ -666,7 +666,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             DbDataAdapter adapter = bulkCopyWrapper.CreateDataAdapter(cmd);
             DataSet ds = new DataSet();
 
-            int num = adapter.Fill(ds);
+            adapter.Fill(ds);
             if (ds.Tables.Count > 0)
             {
                 return ds.Tables[0];
@@ -704,7 +704,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                             {
                                 cmdText += ")";
 
-                                int num = Common.GetCommand(mConnectionManager, cmdText, mConn, 0).ExecuteNonQuery();
+                                Common.GetCommand(mConnectionManager, cmdText, mConn, 0).ExecuteNonQuery();
                             }
 
                             // The copied name is "ix", a running number and the 32 hex GUID
@@ -739,7 +739,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                         cmdText += ")";
                         IndexRebuilds.Add(cmdText);
                         OnFireInformation(0, string.Empty, string.Format("Unique Index Creation Script: {0}", cmdText));
-                        int num = Common.GetCommand(mConnectionManager, cmdText, mConn, 0).ExecuteNonQuery();
+                        Common.GetCommand(mConnectionManager, cmdText, mConn, 0).ExecuteNonQuery();
 
                         return true;
                     }
@@ -781,7 +781,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                             {
                                 cmdText += ")";
 
-                                int num = Common.GetCommand(mConnectionManager, cmdText, mConn, 0).ExecuteNonQuery();
+                                Common.GetCommand(mConnectionManager, cmdText, mConn, 0).ExecuteNonQuery();
                             }
 
                             string ConstraintName = string.Format("pk_{0}"
@@ -806,7 +806,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
                         DbCommand cmd = Common.GetCommand(mConnectionManager, cmdText, mConn, 0);
                         OnFireInformation(0, string.Empty, string.Format("Primary Key Creation Script: {0}", cmdText));
-                        int num = cmd.ExecuteNonQuery();
+                        cmd.ExecuteNonQuery();
 
                         return true;
                     }
@@ -870,7 +870,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             DbDataAdapter adapter = bulkCopyWrapper.CreateDataAdapter(cmd);
 
             DataSet ds = new DataSet();
-            int num = adapter.Fill(ds);
+            adapter.Fill(ds);
 
             // A table that is missing or not visible returns no rows and is reported as an error
             // instead of yielding an empty column list.
