@@ -70,7 +70,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
         /// </summary>
         internal string CreateTempTableName(string tableName)
         {
-            string text = string.Format("tmpups_{0}_{1}", new object[]
+            string tempTableName = string.Format("tmpups_{0}_{1}", new object[]
             {
                 GetTableWithoutSchema(tableName).Length > 14 ? GetTableWithoutSchema(tableName).Substring(0, 14) : GetTableWithoutSchema(tableName),
                 _tableGuid.Replace("-", "")
@@ -79,11 +79,11 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             // "tmpups_ORDERS_" is 14 characters, and adding the 32 hex characters gives 46, which
             // is cut to 30. That keeps only the first 16 hex characters. Longer table names keep
             // fewer, but the table part is cut to 14 characters so at least 8 remain.
-            if (text.Length > 30)
+            if (tempTableName.Length > 30)
             {
-                text = text.Substring(0, 30);
+                tempTableName = tempTableName.Substring(0, 30);
             }
-            return text;
+            return tempTableName;
         }
 
         public string TempTableName
@@ -96,49 +96,49 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
         public string GetTempTableToLiveTableDeleteStatement(string selectedTableName, IList<ColumnMapping> columnMappings, FormatOptions rowFlagColumnSettings = null)
         {
-            string text = CreateTempTableName(selectedTableName);
-            List<string> list = new List<string>();
-            string text2 = "";
+            string tempTableName = CreateTempTableName(selectedTableName);
+            List<string> keyColumns = new List<string>();
+            string statementFormat = "";
             if (rowFlagColumnSettings != null)
             {
                 // With a row flag, the delete is correlated on alias c, which is the live table.
                 // Only live rows whose keys match a staged row carrying the delete flag value are
                 // removed.
-                text2 = "delete from {1} c where exists (select b.* from {0} a inner join {1} b on {2} where {3})";
+                statementFormat = "delete from {1} c where exists (select b.* from {0} a inner join {1} b on {2} where {3})";
             }
             else
             {
-                text2 = "delete from {1} b where exists (select 1 from {0} a where {2})";
+                statementFormat = "delete from {1} b where exists (select 1 from {0} a where {2})";
             }
             foreach (ColumnMapping addMapping in columnMappings)
             {
                 if (addMapping.IsKey)
                 {
-                    list.Add(addMapping.DestinationColumn);
+                    keyColumns.Add(addMapping.DestinationColumn);
                 }
             }
             // Without any key column there is nothing to join on, so an empty string is returned
             // and the caller has nothing to run.
-            if (list.Count > 0)
+            if (keyColumns.Count > 0)
             {
                 string result = string.Empty;
                 if (rowFlagColumnSettings != null)
                 {
-                    result = string.Format(text2, new object[]
+                    result = string.Format(statementFormat, new object[]
                     {
-                        GetTableWithoutSchema(text),
+                        GetTableWithoutSchema(tempTableName),
                         FixTableNameWithSquareBrackets(selectedTableName),
-                        GetInsertKeysJoinStatement(list),
-                        GetRowFlagDeleteWhereStatement(rowFlagColumnSettings, rowFlagColumnSettings.Format, list)
+                        GetInsertKeysJoinStatement(keyColumns),
+                        GetRowFlagDeleteWhereStatement(rowFlagColumnSettings, rowFlagColumnSettings.Format, keyColumns)
                     });
                 }
                 else
                 {
-                    result = string.Format(text2, new object[]
+                    result = string.Format(statementFormat, new object[]
                     {
-                        GetTableWithoutSchema(text),
+                        GetTableWithoutSchema(tempTableName),
                         FixTableNameWithSquareBrackets(selectedTableName),
-                        GetInsertKeysJoinStatement(list)
+                        GetInsertKeysJoinStatement(keyColumns)
                     });
                 }
                 return result;
@@ -148,10 +148,10 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
         public string GetTempTableToLiveTableUpdateStatement(string selectedTableName, List<ColumnMapping> columnMappings, List<ColumnMapping> columnUpdateMappings, OracleUpsertDestination.UpsertUpdateMethod updateMethod, string postUpdateColumn = "", FormatOptions rowFlagColumnSettings = null)
         {
-            StringBuilder stringBuilder = new StringBuilder(100);
-            StringBuilder stringBuilder2 = new StringBuilder(100);
-            List<string> list = new List<string>();
-            string text = CreateTempTableName(selectedTableName);
+            StringBuilder setList = new StringBuilder(100);
+            StringBuilder selectList = new StringBuilder(100);
+            List<string> keyColumns = new List<string>();
+            string tempTableName = CreateTempTableName(selectedTableName);
             // The update goes through an inline view of the join. Each non-key column appears
             // twice, once as the staged value (_a) and once as the live value (_b), and the set
             // clause copies _a into _b. Placeholder {5} puts the optional where clause inside the
@@ -164,11 +164,11 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             // not assigned twice.
             if (!string.IsNullOrEmpty(postUpdateColumn))
             {
-                stringBuilder.AppendFormat("c.{0} = SYSDATE", new object[]
+                setList.AppendFormat("c.{0} = SYSDATE", new object[]
                 {
                     postUpdateColumn
                 });
-                stringBuilder2.AppendFormat("b.{0}", new object[]
+                selectList.AppendFormat("b.{0}", new object[]
                 {
                     postUpdateColumn
                 });
@@ -181,61 +181,61 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 {
                     if (current.IsKey)
                     {
-                        list.Add(current.DestinationColumn);
+                        keyColumns.Add(current.DestinationColumn);
                     }
                     else if (!current.IsDestinationIdentity)
                     {
                         if (current.DestinationColumn != postUpdateColumn)
                         {
-                            if (stringBuilder.Length > 0)
+                            if (setList.Length > 0)
                             {
-                                stringBuilder.Append(",");
+                                setList.Append(",");
                             }
-                            if (stringBuilder2.Length > 0)
+                            if (selectList.Length > 0)
                             {
-                                stringBuilder2.Append(",");
+                                selectList.Append(",");
                             }
-                            string text2 = current.DestinationColumn;
+                            string columnAlias = current.DestinationColumn;
                             // The alias gets a two-character suffix, so the column name is cut to
                             // 28 characters to keep "name_a" and "name_b" within 30. Two long
                             // columns that share their first 28 characters would produce the same
                             // alias.
-                            if (text2.Length > 28)
+                            if (columnAlias.Length > 28)
                             {
-                                text2 = text2.Substring(0, 28);
+                                columnAlias = columnAlias.Substring(0, 28);
                             }
-                            stringBuilder.AppendFormat("c.{0}_b = c.{0}_a",text2);
-                            stringBuilder2.AppendFormat("a.{0} as {1}_a, b.{0} as {1}_b", current.DestinationColumn, text2);
+                            setList.AppendFormat("c.{0}_b = c.{0}_a",columnAlias);
+                            selectList.AppendFormat("a.{0} as {1}_a, b.{0} as {1}_b", current.DestinationColumn, columnAlias);
                         }
                     }
                 }
             }
             // If no column is left to assign, an empty string is returned, so no update is issued.
-            if (stringBuilder.Length > 0)
+            if (setList.Length > 0)
             {
-                string text3 = string.Empty;
+                string whereClause = string.Empty;
                 // A change filter takes precedence, and it adds the row-flag condition itself. The
                 // row flag alone is used only when no update columns were given.
                 if (columnUpdateMappings != null)
                 {
-                    text3 = GetColumnUpdateWhereStatement(columnUpdateMappings, updateMethod, rowFlagColumnSettings);
+                    whereClause = GetColumnUpdateWhereStatement(columnUpdateMappings, updateMethod, rowFlagColumnSettings);
                 }
                 else if (rowFlagColumnSettings != null)
                 {
-                    text3 = GetRowFlagWhereStatement(rowFlagColumnSettings, rowFlagColumnSettings.Prefix);
+                    whereClause = GetRowFlagWhereStatement(rowFlagColumnSettings, rowFlagColumnSettings.Prefix);
                 }
-                if (text3.Length > 0)
+                if (whereClause.Length > 0)
                 {
-                    text3 = " where " + text3;
+                    whereClause = " where " + whereClause;
                 }
                 return string.Format(format, new object[]
                 {
-                    stringBuilder2.ToString(),
-                    GetTableWithoutSchema(text),
+                    selectList.ToString(),
+                    GetTableWithoutSchema(tempTableName),
                     FixTableNameWithSquareBrackets(selectedTableName),
-                    GetInsertKeysJoinStatement(list),
-                    stringBuilder.ToString(),
-                    text3
+                    GetInsertKeysJoinStatement(keyColumns),
+                    setList.ToString(),
+                    whereClause
                 });
             }
             return string.Empty;
@@ -243,25 +243,25 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
         private string GetRowFlagDeleteWhereStatement(FormatOptions rowColumnSettings, string value, List<string> keysList)
         {
-            string text = string.Empty;
+            string whereClause = string.Empty;
             // String flag values are quoted, with embedded single quotes doubled. Any other value
             // type is inserted into the SQL verbatim.
             if (rowColumnSettings.ValueType == typeof(string))
             {
-                text = string.Format("a.{0} = '{1}'", rowColumnSettings.Key, value.Replace("'", "''"));
+                whereClause = string.Format("a.{0} = '{1}'", rowColumnSettings.Key, value.Replace("'", "''"));
             }
             else
             {
-                text = string.Format("a.{0} = {1}", rowColumnSettings.Key, value);
+                whereClause = string.Format("a.{0} = {1}", rowColumnSettings.Key, value);
             }
             // Each key also ties the flagged staged row to the outer live row (c). Without these
             // terms, one flagged row would delete every live row that has any match.
-            foreach (string text2 in keysList)
+            foreach (string keyColumn in keysList)
             {
-                text += " and ";
-                text += string.Format("c.{0} = a.{0}", text2);
+                whereClause += " and ";
+                whereClause += string.Format("c.{0} = a.{0}", keyColumn);
             }
-            return text;
+            return whereClause;
         }
 
         private string GetRowFlagWhereStatement(FormatOptions rowColumnSettings, string value)
@@ -279,8 +279,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             {
                 // Only the first two dot-separated parts are used, so a three-part name keeps just
                 // the owner and the table.
-                string[] array = tableName.Split(new char[] {'.'});
-                return string.Format("{0}.{1}", array[0], array[1]);
+                string[] nameParts = tableName.Split(new char[] {'.'});
+                return string.Format("{0}.{1}", nameParts[0], nameParts[1]);
             }
             return string.Format("{0}", tableName);
         }
@@ -291,30 +291,30 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
         /// </summary>
         public string GetTempTableToLiveTableInsertStatement(string tableName, IList<ColumnMapping> columnMappings, bool enableIdentityInsert, FormatOptions rowFlagColumnSettings = null)
         {
-            StringBuilder stringBuilder = new StringBuilder(100);
-            StringBuilder stringBuilder2 = new StringBuilder(100);
+            StringBuilder columnList = new StringBuilder(100);
+            StringBuilder selectList = new StringBuilder(100);
             string tempTableName = this.TempTableName;
-            List<string> list = new List<string>();
-            string text = "insert into " + FixTableNameWithSquareBrackets(tableName);
+            List<string> keyColumns = new List<string>();
+            string insertInto = "insert into " + FixTableNameWithSquareBrackets(tableName);
             foreach (ColumnMapping current in columnMappings)
             {
                 if (current.DestinationColumn != "<ignore>")
                 {
-                    if (stringBuilder.Length > 0)
+                    if (columnList.Length > 0)
                     {
-                        stringBuilder.Append(",");
-                        stringBuilder2.Append(",");
+                        columnList.Append(",");
+                        selectList.Append(",");
                     }
-                    stringBuilder2.AppendFormat("a.{0}", current.DestinationColumn);
-                    stringBuilder.AppendFormat("{0}", current.DestinationColumn);
+                    selectList.AppendFormat("a.{0}", current.DestinationColumn);
+                    columnList.AppendFormat("{0}", current.DestinationColumn);
                     if (current.IsKey)
                     {
-                        list.Add(current.DestinationColumn);
+                        keyColumns.Add(current.DestinationColumn);
                     }
                 }
             }
             // If no column is mapped, an empty string is returned.
-            if (stringBuilder.Length > 0)
+            if (columnList.Length > 0)
             {
                 string insertKeysWhereStatement = string.Empty;
                 if (rowFlagColumnSettings != null)
@@ -327,9 +327,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 }
                 else
                 {
-                    insertKeysWhereStatement = this.GetInsertKeysWhereStatement(list);
+                    insertKeysWhereStatement = this.GetInsertKeysWhereStatement(keyColumns);
                 }
-                string format = string.Empty;
+                string statement = string.Empty;
                 if (insertKeysWhereStatement.Length > 0)
                 {
                     // Without a row flag, this is an anti-join: only staged rows that have no live
@@ -337,14 +337,14 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                     // "left join T b on a.ID = b.ID where b.ID is null".
                     if (rowFlagColumnSettings == null)
                     {
-                        format = string.Format("{0} ({1}) select {2} from {3} a left join {4} b on {5} where {6}", new object[]
+                        statement = string.Format("{0} ({1}) select {2} from {3} a left join {4} b on {5} where {6}", new object[]
                         {
-                            text,
-                            stringBuilder.ToString(),
-                            stringBuilder2.ToString(),
+                            insertInto,
+                            columnList.ToString(),
+                            selectList.ToString(),
                             this.GetTableWithoutSchema(tempTableName),
                             FixTableNameWithSquareBrackets(tableName),
-                            this.GetInsertKeysJoinStatement(list),
+                            this.GetInsertKeysJoinStatement(keyColumns),
                             insertKeysWhereStatement
                         });
                     }
@@ -352,11 +352,11 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                     {
                         // With a row flag, no live-table join is made. Staged rows carrying the
                         // insert flag value are inserted as they stand.
-                        format = string.Format("{0} ({1}) select {2} from {3} a where {4}", new object[]
+                        statement = string.Format("{0} ({1}) select {2} from {3} a where {4}", new object[]
                         {
-                            text,
-                            stringBuilder.ToString(),
-                            stringBuilder2.ToString(),
+                            insertInto,
+                            columnList.ToString(),
+                            selectList.ToString(),
                             this.GetTableWithoutSchema(tempTableName),
                             insertKeysWhereStatement
                         });
@@ -366,32 +366,32 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 {
                     // Reached only without a row flag and without keys. Every staged row is then
                     // inserted.
-                    format = string.Format("{0} ({1}) select {2} from {3} a", new object[]
+                    statement = string.Format("{0} ({1}) select {2} from {3} a", new object[]
                     {
-                        text,
-                        stringBuilder.ToString(),
-                        stringBuilder2.ToString(),
+                        insertInto,
+                        columnList.ToString(),
+                        selectList.ToString(),
                         this.GetTableWithoutSchema(tempTableName)
                     });
                 }
-                return format;
+                return statement;
             }
             return string.Empty;
         }
 
         public string GetInsertKeysJoinStatement(List<string> keysList)
         {
-            string text = string.Empty;
+            string joinStatement = string.Empty;
             foreach (string current in keysList)
             {
-                if (text.Length > 0)
+                if (joinStatement.Length > 0)
                 {
-                    text += " and ";
+                    joinStatement += " and ";
                 }
                 string keyStatement = GetKeyStatement(current);
-                text += keyStatement;
+                joinStatement += keyStatement;
             }
-            return text;
+            return joinStatement;
         }
 
         /// <summary>
@@ -402,65 +402,65 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
         /// </summary>
         private string GetKeyStatement(string key)
         {
-            string text = string.Empty;
+            string keyStatement = string.Empty;
             if (mDestinationSchemaTable != null)
             {
-                DataRow[] array = mDestinationSchemaTable.Select("COLUMN_NAME = '" + key.Replace("'", "''") + "'");
-                if (array != null && array.Length != 0)
+                DataRow[] rows = mDestinationSchemaTable.Select("COLUMN_NAME = '" + key.Replace("'", "''") + "'");
+                if (rows != null && rows.Length != 0)
                 {
-                    DataRow row = array[0];
+                    DataRow row = rows[0];
                     if (row["NULLABLE"].ToString() == "Y")
                     {
                         if (IsColumnNumeric(row["DATA_TYPE"].ToString()))
                         {
-                            text = string.Format("NVL(a.{0}, 0) = NVL(b.{0}, 0)", key);
+                            keyStatement = string.Format("NVL(a.{0}, 0) = NVL(b.{0}, 0)", key);
                         }
                         else if (IsColumnBinary(row["DATA_TYPE"].ToString()))
                         {
-                            text = string.Format("a.{0} = b.{0}", key);
+                            keyStatement = string.Format("a.{0} = b.{0}", key);
                         }
                         else
                         {
-                            text = string.Format("NVL(a.{0}, '') = NVL(b.{0}, '')", key);
+                            keyStatement = string.Format("NVL(a.{0}, '') = NVL(b.{0}, '')", key);
                         }
                     }
                 }
             }
-            if (text.Length == 0)
+            if (keyStatement.Length == 0)
             {
-                text = string.Format("a.{0} = b.{0}", key);
+                keyStatement = string.Format("a.{0} = b.{0}", key);
             }
-            return text;
+            return keyStatement;
         }
 
         public string GetInsertKeysWhereStatement(List<string> keysList)
         {
-            string text = string.Empty;
+            string whereStatement = string.Empty;
             foreach (string current in keysList)
             {
-                if (text.Length > 0)
+                if (whereStatement.Length > 0)
                 {
-                    text += " and ";
+                    whereStatement += " and ";
                 }
-                string text2 = string.Format("b.{0} is null", current);
-                text += text2;
+                string keyCondition = string.Format("b.{0} is null", current);
+                whereStatement += keyCondition;
             }
-            return text;
+            return whereStatement;
         }
 
         public string GetDeleteFromUpsertKeysWhereStatement(List<string> keysList)
         {
-            string text = string.Empty;
+            string whereStatement = string.Empty;
             foreach (string current in keysList)
             {
-                if (text.Length > 0)
+                if (whereStatement.Length > 0)
                 {
-                    text += " and ";
+                    whereStatement += " and ";
                 }
-                string text2 = string.Format("a.{0} is null", current);
-                text += text2;
+                string keyCondition = string.Format("a.{0} is null", current);
+                whereStatement += keyCondition;
             }
-            return text;
+            return whereStatement;
         }
 
         /// <summary>
@@ -469,7 +469,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
         /// </summary>
         public string GetColumnUpdateWhereStatement(List<ColumnMapping> updateColumns, OracleUpsertDestination.UpsertUpdateMethod updateMethod, FormatOptions rowFlagColumnSettings)
         {
-            string text = string.Empty;
+            string whereStatement = string.Empty;
             // A bulk update applies no change filter, so every matched row is rewritten and the
             // row flag is not applied here either.
             if (updateMethod == OracleUpsertDestination.UpsertUpdateMethod.BulkUpdate)
@@ -480,20 +480,20 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             {
                 if (mDestinationSchemaTable != null)
                 {
-                    DataRow[] array = mDestinationSchemaTable.Select("COLUMN_NAME = '" + current.DestinationColumn.Replace("'", "''") + "'");
-                    string text2 = string.Empty;
-                    if (array != null && array.Length != 0)
+                    DataRow[] rows = mDestinationSchemaTable.Select("COLUMN_NAME = '" + current.DestinationColumn.Replace("'", "''") + "'");
+                    string columnCondition = string.Empty;
+                    if (rows != null && rows.Length != 0)
                     {
-                        DataRow row = array[0];
+                        DataRow row = rows[0];
                         if (row["NULLABLE"].ToString() == "Y")
                         {
                             if (IsColumnNumeric(row["DATA_TYPE"].ToString()))
                             {
-                                text2 = string.Format("nvl(a.{0}, 0) <> nvl(b.{0}, 0)", current.DestinationColumn);
+                                columnCondition = string.Format("nvl(a.{0}, 0) <> nvl(b.{0}, 0)", current.DestinationColumn);
                             }
                             else if (IsColumnBinary(row["DATA_TYPE"].ToString()))
                             {
-                                text2 = string.Format("a.{0} <> b.{1}", current.DestinationColumn, current.DestinationColumn);
+                                columnCondition = string.Format("a.{0} <> b.{1}", current.DestinationColumn, current.DestinationColumn);
                             }
                             else if (IsColumnDate(row["DATA_TYPE"].ToString()))
                             {
@@ -502,32 +502,32 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                                 // staged date is not.
                                 if (updateMethod == OracleUpsertDestination.UpsertUpdateMethod.LastUpdateCompare)
                                 {
-                                    text2 = string.Format("a.{0} > b.{0} or a.{0} is not null and b.{0} is null"
+                                    columnCondition = string.Format("a.{0} > b.{0} or a.{0} is not null and b.{0} is null"
                                         , current.DestinationColumn);
                                 }
                                 else
                                 {
                                     // The null cases are spelled out because "<>" is not true when
                                     // either side is null.
-                                    text2 = string.Format("a.{0} <> b.{0} or a.{0} is null and b.{0} is not null or a.{0} is not null and b.{0} is null"
+                                    columnCondition = string.Format("a.{0} <> b.{0} or a.{0} is null and b.{0} is not null or a.{0} is not null and b.{0} is null"
                                         , current.DestinationColumn);
                                 }
                             }
                             else
                             {
-                                text2 = string.Format("a.{0} <> b.{0} or a.{0} is null and b.{0} is not null or a.{0} is not null and b.{0} is null", current.DestinationColumn);
+                                columnCondition = string.Format("a.{0} <> b.{0} or a.{0} is null and b.{0} is not null or a.{0} is not null and b.{0} is null", current.DestinationColumn);
                             }
                         }
                         else
                         {
-                            text2 = string.Format("a.{0} <> b.{1}", current.DestinationColumn, current.DestinationColumn);
+                            columnCondition = string.Format("a.{0} <> b.{1}", current.DestinationColumn, current.DestinationColumn);
                         }
                     }
-                    if (text.Length > 0)
+                    if (whereStatement.Length > 0)
                     {
-                        text += " or ";
+                        whereStatement += " or ";
                     }
-                    text += text2;
+                    whereStatement += columnCondition;
                 }
                 else
                 {
@@ -536,28 +536,28 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                     throw new Exception("Could not retrieve metadata from destination table. GetColumnUpdateWhereStatement");
                 }
             }
-            if (text.Length > 0)
+            if (whereStatement.Length > 0)
             {
                 // Parentheses keep the "or" chain together, so that the row-flag condition
                 // appended below applies to all of it.
-                text = string.Format("({0})", text);
+                whereStatement = string.Format("({0})", whereStatement);
                 if (rowFlagColumnSettings != null)
                 {
-                    text = text + " and " + this.GetRowFlagWhereStatement(rowFlagColumnSettings, rowFlagColumnSettings.Prefix);
+                    whereStatement = whereStatement + " and " + this.GetRowFlagWhereStatement(rowFlagColumnSettings, rowFlagColumnSettings.Prefix);
                 }
             }
             else if (rowFlagColumnSettings != null)
             {
-                text += GetRowFlagWhereStatement(rowFlagColumnSettings, rowFlagColumnSettings.Prefix);
+                whereStatement += GetRowFlagWhereStatement(rowFlagColumnSettings, rowFlagColumnSettings.Prefix);
             }
-            return text;
+            return whereStatement;
         }
 
         public string CreateTempTableStatement { get; private set; }
 
         public void CreateTempTable(string tableName, List<ColumnMapping> columnMappings, FormatOptions rowFlagColumnSettings = null, bool onlyRunInserts = false)
         {
-            string text = string.Empty;
+            string createStatement = string.Empty;
             try
             {
                 string tableColumnsSql = GetTableColumnsSql(tableName, columnMappings, rowFlagColumnSettings);
@@ -566,29 +566,29 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 // A global temporary table with ON COMMIT PRESERVE ROWS keeps its rows across
                 // commits, but only for the creating session. Staging, the move statements and the
                 // drop must therefore all run on mConn.
-                text = string.Format(CultureInfo.InvariantCulture, "create GLOBAL TEMPORARY TABLE {0} ({1}) ON COMMIT PRESERVE ROWS", new object[]
+                createStatement = string.Format(CultureInfo.InvariantCulture, "create GLOBAL TEMPORARY TABLE {0} ({1}) ON COMMIT PRESERVE ROWS", new object[]
                 {
                     _tempTableName,
                     tableColumnsSql
                 });
                 OnFireInformation(0, string.Empty, string.Format(CultureInfo.InvariantCulture, "Temp Table Script: {0}", new object[]
                 {
-                    text
+                    createStatement
                 }));
 
-                CreateTempTableStatement = text;
+                CreateTempTableStatement = createStatement;
 
-                DbCommand command = Common.GetCommand(mConnectionManager, text, mConn, 0);
+                DbCommand command = Common.GetCommand(mConnectionManager, createStatement, mConn, 0);
 
                 command.ExecuteNonQuery();
 
                 // Both copies always run, so the temp table may receive unique indexes as well as
                 // a primary key.
-                bool flag = CreateTempTableUniqueIndexes(tableName);
-                bool flag2 = CreatePrimaryKeyTableIndexes(tableName);
+                bool hasUniqueIndexes = CreateTempTableUniqueIndexes(tableName);
+                bool hasPrimaryKey = CreatePrimaryKeyTableIndexes(tableName);
                 // Updates and deletes join on key columns, so a destination with neither a unique
                 // nor a primary-key constraint is rejected unless only inserts will be run.
-                if (!flag && !flag2 && !onlyRunInserts)
+                if (!hasUniqueIndexes && !hasPrimaryKey && !onlyRunInserts)
                 {
                     throw new Exception("Could not add the unique index or primary key index to the destination table because no unique indexes or primary key indexs are defined for '" + tableName + "'");
                 }
@@ -600,7 +600,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 throw new Exception(string.Format(CultureInfo.InvariantCulture, "Could not create temporary destination table: {0}. Statement was {1}", new object[]
                 {
                     arg.Message,
-                    text
+                    createStatement
                 }));
             }
         }
@@ -828,12 +828,12 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
         {
             if (tableName.Contains("."))
             {
-                string[] array = tableName.Split(new char[]
+                string[] nameParts = tableName.Split(new char[]
 				{
 					'.'
 				});
-                tableOwner = array[0];
-                tableWithoutOwner = array[1];
+                tableOwner = nameParts[0];
+                tableWithoutOwner = nameParts[1];
                 return;
             }
             tableOwner = string.Empty;
@@ -886,7 +886,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
         public List<string> GetColumnsFromTable(string tableName)
         {
-            List<string> list = new List<string>();
+            List<string> columns = new List<string>();
             // With no connection, an empty list is returned and nothing is queried.
             if (mConn != null)
             {
@@ -897,7 +897,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                     {
                         foreach (DataRow dataRow in tableDefinition.Rows)
                         {
-                            list.Add(string.Format("{0}", dataRow["COLUMN_NAME"]));
+                            columns.Add(string.Format("{0}", dataRow["COLUMN_NAME"]));
                         }
                     }
                     else
@@ -910,18 +910,18 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                     throw new Exception(string.Format("An error occurred while trying to retrieve the table columns for the destination table {0}. Error was : {1}", tableName, ex.Message));
                 }
             }
-            return list;
+            return columns;
         }
 
         public string GetTableColumnsSql(string tableName, List<ColumnMapping> columnMappings, FormatOptions rowFlagColumnSettings = null)
         {
-            StringBuilder stringBuilder = new StringBuilder(100);
+            StringBuilder columnsSql = new StringBuilder(100);
             if (mConn != null)
             {
                 try
                 {
                     DataTable tableDefinition = GetTableDefinition(tableName);
-                    bool flag = false;
+                    bool rowFlagColumnExists = false;
                     if (tableDefinition != null)
                     {
                         // Cached for the later key-join and change-filter generation. Each call
@@ -929,25 +929,25 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                         mDestinationSchemaTable = tableDefinition;
                         foreach (DataRow dataRow in tableDefinition.Rows)
                         {
-                            if (stringBuilder.Length > 0)
+                            if (columnsSql.Length > 0)
                             {
-                                stringBuilder.Append(",\n");
+                                columnsSql.Append(",\n");
                             }
-                            string text = "";
+                            string nullability = "";
                             if (dataRow["NULLABLE"].ToString() == "N")
                             {
-                                text = "not null";
+                                nullability = "not null";
                             }
                             // Each column is written as "name type (length) collation
                             // nullability". Unused slots stay empty, for example "NAME VARCHAR2
                             // (50 CHAR)  not null".
-                            stringBuilder.AppendFormat("{0} {1} {2} {3} {4} {5} ", new object[]
+                            columnsSql.AppendFormat("{0} {1} {2} {3} {4} {5} ", new object[]
                             {
                                 dataRow["COLUMN_NAME"].ToString(),
                                 dataRow["DATA_TYPE"].ToString(),
                                 GetLengthPrecisionAndScale(dataRow),
                                 GetCollationForColumn(dataRow),
-                                text,
+                                nullability,
                                 string.Empty
                             });
                             if (rowFlagColumnSettings != null)
@@ -956,7 +956,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                                 {
                                     if (dataRow["COLUMN_NAME"].ToString() == rowFlagColumnSettings.Key)
                                     {
-                                        flag = true;
+                                        rowFlagColumnExists = true;
                                     }
                                 }
                             }
@@ -966,21 +966,21 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                         // string flags and number otherwise.
                         if (rowFlagColumnSettings != null)
                         {
-                            if (!string.IsNullOrEmpty(rowFlagColumnSettings.Key) && !flag)
+                            if (!string.IsNullOrEmpty(rowFlagColumnSettings.Key) && !rowFlagColumnExists)
                             {
-                                if (stringBuilder.Length > 0)
+                                if (columnsSql.Length > 0)
                                 {
-                                    stringBuilder.Append(",\n");
+                                    columnsSql.Append(",\n");
                                 }
-                                string text = "number";
+                                string flagColumnType = "number";
                                 if (rowFlagColumnSettings.ValueType == typeof(string))
                                 {
-                                    text = "varchar2 (50)";
+                                    flagColumnType = "varchar2 (50)";
                                 }
-                                stringBuilder.AppendFormat("{0} {1} {2} {3} {4} {5} ", new object[]
+                                columnsSql.AppendFormat("{0} {1} {2} {3} {4} {5} ", new object[]
                                 {
                                     rowFlagColumnSettings.Key,
-                                    text,
+                                    flagColumnType,
                                     string.Empty,
                                     string.Empty,
                                     "null",
@@ -1000,7 +1000,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                     throw new Exception(string.Format("An error occurred while trying to retrieve the table columns for the temporary destination table: {0}", ex.Message));
                 }
             }
-            return stringBuilder.ToString();
+            return columnsSql.ToString();
         }
 
         private bool IsColumnNumeric(string columnType)
@@ -1062,9 +1062,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
         private string GetLengthPrecisionAndScale(DataRow dr)
         {
-            string text = "({0})";
-            string text2 = dr["DATA_TYPE"].ToString().ToUpper();
-            switch (text2)
+            string format = "({0})";
+            string dataType = dr["DATA_TYPE"].ToString().ToUpper();
+            switch (dataType)
             {
                 case "VARCHAR":
                 case "VARCHAR2":
@@ -1081,19 +1081,19 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                         string b = string.Empty;
                         if (!Convert.IsDBNull(dr["CHAR_USED"]))
                         {
-                            text = "({0} {1})";
+                            format = "({0} {1})";
                             // CHAR_USED "C" means character length semantics. Any other value
                             // gives BYTE. For example, a 20-character column becomes "(20 CHAR)".
                             b = ((dr["CHAR_USED"].ToString() == "C") ? "CHAR" : "BYTE");
-                            return string.Format(text, dr["DATA_LENGTH"], b);
+                            return string.Format(format, dr["DATA_LENGTH"], b);
                         }
-                        return string.Format(text, dr["DATA_LENGTH"]);
+                        return string.Format(format, dr["DATA_LENGTH"]);
                     }
                     break;
                 case "NVARCHAR2":
                     if (!Convert.IsDBNull(dr["DATA_LENGTH"]))
                     {
-                        return string.Format(text, dr["CHAR_LENGTH"]);
+                        return string.Format(format, dr["CHAR_LENGTH"]);
                     }
                     break;
                 case "DECIMAL":
@@ -1104,13 +1104,13 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                     {
                         // Precision and scale together, for example "(10,2)". A NUMBER with no
                         // precision gets no length, so it is created unconstrained.
-                        return string.Format(text, dr["DATA_PRECISION"] + "," + dr["DATA_SCALE"]);
+                        return string.Format(format, dr["DATA_PRECISION"] + "," + dr["DATA_SCALE"]);
                     }
                     break;
                 case "FLOAT":
                     if (!Convert.IsDBNull(dr["DATA_PRECISION"]))
                     {
-                        return string.Format(text, dr["DATA_PRECISION"]);
+                        return string.Format(format, dr["DATA_PRECISION"]);
                     }
                     break;
             }
