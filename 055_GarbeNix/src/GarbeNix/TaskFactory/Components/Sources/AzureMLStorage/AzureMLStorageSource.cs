@@ -167,8 +167,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.AzureMLStorage
             }
             catch (Exception)
             {
-                bool flag;
-                this.ErrorSupport.FireErrorWithArgs(-1071611878, out flag, new object[]{"AZURESTORAGECONNECTION"});
+                bool cancel;
+                this.ErrorSupport.FireErrorWithArgs(-1071611878, out cancel, new object[]{"AZURESTORAGECONNECTION"});
                 throw new PipelineComponentHResultException(-1071611878);
             }
 
@@ -176,8 +176,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.AzureMLStorage
 
             if (temp == null)
             {
-                bool flag;
-                this.ErrorSupport.FireErrorWithArgs(-1071611877, out flag, new object[] { connection.ConnectionManagerID });
+                bool cancel;
+                this.ErrorSupport.FireErrorWithArgs(-1071611877, out cancel, new object[] { connection.ConnectionManagerID });
                 throw new PipelineComponentHResultException(-1071611877);
             }
 
@@ -187,8 +187,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.AzureMLStorage
             }
             catch (Exception ex)
             {
-                bool flag;
-                this.ErrorSupport.FireErrorWithArgs(-1073548540, out flag, new object[] { ex.Message });
+                bool cancel;
+                this.ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, new object[] { ex.Message });
                 throw new PipelineComponentHResultException(-1071611876);
             }
         }
@@ -229,8 +229,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.AzureMLStorage
             }
             catch (COMException ex)
             {
-                bool flag;
-                this.ErrorSupport.FireError(ex.ErrorCode, out flag);
+                bool cancel;
+                this.ErrorSupport.FireError(ex.ErrorCode, out cancel);
                 // The column is restored before rethrowing, so a rejected change leaves the column
                 // as it was.
                 column.SetDataTypeProperties(oldDataType, oldLength, oldPrecision, oldScale, oldCodePage);
@@ -501,13 +501,13 @@ namespace GarbeNix.TaskFactory.Components.Sources.AzureMLStorage
                             errorEx.CurrentRecordIndex, errorEx.Message, errorEx.CurrentFieldIndex, errorEx.RawData);
                 }
 
-                bool flag;
-                this.ErrorSupport.FireErrorWithArgs(-1073548540, out flag,
+                bool cancel;
+                this.ErrorSupport.FireErrorWithArgs(-1073548540, out cancel,
                     new object[]
                     {
                         errorMessage
                     });
-                this.ErrorSupport.FireErrorWithArgs(-1071607563, out flag,
+                this.ErrorSupport.FireErrorWithArgs(-1071607563, out cancel,
                     new object[]
                     {
                         this.ComponentMetaData.IdentificationString
