@@ -87,7 +87,7 @@ namespace InputCaching
             object colValue = null;
             // Null LOBs come back as null here, while GetConvertedValue maps other nulls to
             // DBNull.Value.
-            if (m_CurrentBuffer.IsNull(index) || ((object) m_CurrentBuffer[index]).Equals(DBNull.Value))
+            if (m_CurrentBuffer.IsNull(index) || m_CurrentBuffer[index].Equals(DBNull.Value))
             {
                 return null;
             }
@@ -668,7 +668,7 @@ namespace InputCaching
                         // A flag equal to Prefix marks an update. When keys are not enabled, the
                         // row goes to the error output with code 1000, and the message is written
                         // first if an error column index was supplied.
-                        if (Convert.ToString((object) m_CurrentBuffer[m_FlagColumnID]) == m_System.Prefix)
+                        if (Convert.ToString(m_CurrentBuffer[m_FlagColumnID]) == m_System.Prefix)
                         {
                             //This case deals with clear updates.
                             if (m_System.IsEnabled == false)
@@ -683,7 +683,7 @@ namespace InputCaching
 
                         // A flag equal to Format marks a delete, which is handled the same way
                         // with code 1100.
-                        if (Convert.ToString((object) m_CurrentBuffer[m_FlagColumnID]) == m_System.Format)
+                        if (Convert.ToString(m_CurrentBuffer[m_FlagColumnID]) == m_System.Format)
                         {
                             //This case deals with clear deletes.
                             if (m_System.IsEnabled == false)
@@ -698,7 +698,7 @@ namespace InputCaching
 
                         // Only a flag equal to Suffix is sent to the normal output here. Flag
                         // values that match none of the three are not directed.
-                        if (Convert.ToString((object) m_CurrentBuffer[m_FlagColumnID]) == m_System.Suffix)
+                        if (Convert.ToString(m_CurrentBuffer[m_FlagColumnID]) == m_System.Suffix)
                         {
                             m_CurrentBuffer.DirectRow(m_RowsToProcess);
                         }

@@ -87,7 +87,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData.Configuration
                 {
                     // Two output columns with the same name would make Add throw and stop the load
                     // halfway.
-                    _xPathQueryDict.Add(column.Name, ((object)property.Value).ToString());
+                    _xPathQueryDict.Add(column.Name, property.Value.ToString());
                     _columnIndexDict.Add(column.Name,_bufferManager.FindColumnByLineageID(_output.Buffer, column.LineageID));
                 }
                 else
@@ -100,7 +100,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.UnpackData.Configuration
                         // The lineage id may be stored with a '#' prefix. For example, "#42" is
                         // stripped to "42" and parsed as 42. A non-numeric value makes
                         // Convert.ToInt32 throw.
-                        _includeColumns.Add(_bufferManager.FindColumnByLineageID(_output.Buffer, column.LineageID), _bufferManager.FindColumnByLineageID(_input.Buffer, Convert.ToInt32(((object)inputColumnLineageId.Value).ToString().Replace("#", ""))));
+                        _includeColumns.Add(_bufferManager.FindColumnByLineageID(_output.Buffer, column.LineageID), _bufferManager.FindColumnByLineageID(_input.Buffer, Convert.ToInt32(inputColumnLineageId.Value.ToString().Replace("#", ""))));
                     }
                 }
             }
