@@ -1288,7 +1288,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			Entity entity = null;
 			if (changedItem.Type == ChangeType.NewOrUpdated)
 			{
-				entity = ((NewOrUpdatedItem)((object)changedItem)).NewOrUpdatedEntity;
+				entity = ((NewOrUpdatedItem)changedItem).NewOrUpdatedEntity;
 				// ChangeType and id are added to the entity received from the service, so that the
 				// entity itself is changed.
 				entity.Attributes.Add(new OrganizationService.KeyValuePair<string, object>("ChangeType", ChangeType.NewOrUpdated));
@@ -1298,7 +1298,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				// Any item that is not NewOrUpdated is treated as a removal. Its row carries only
 				// the change type and the id.
-				EntityReference entityReference = ((RemovedOrDeletedItem)((object)changedItem)).RemovedItem;
+				EntityReference entityReference = ((RemovedOrDeletedItem)changedItem).RemovedItem;
 				entity = new Entity();
 				entity.Attributes = new AttributeCollection();
 				entity.Attributes.Add(new OrganizationService.KeyValuePair<string, object>("ChangeType", ChangeType.RemoveOrDeleted));
