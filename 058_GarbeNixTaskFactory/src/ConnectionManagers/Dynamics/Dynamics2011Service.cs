@@ -158,7 +158,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			OrganizationDetail organizationDetail = Array.Find<OrganizationDetail>(this.organizations, this.IsSelectedOrganization);
 			if (organizationDetail == null)
 			{
-				throw new System.Exception("Invalid organization was specified. Enter a valid organization.");
+				throw new System.Exception(InvalidOrganizationMessage);
 			}
 			return organizationDetail;
 		}
@@ -329,7 +329,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			// Pulls the SOAP envelope out of an exception message so that only its Reason text,
 			// plus any internal-error text, is shown. It returns false when no envelope is
 			// present, when the envelope can't be parsed, or when it has no Reason.
-			Regex regex = new Regex("<S:Envelope.*>([\\w|\\W])*</S:Envelope>");
+			Regex regex = new Regex(SoapEnvelopePattern);
 			string text = regex.Match(message).ToString();
 			XmlDocument xmlDocument = new XmlDocument();
 			// A null resolver stops the parser from fetching external entities or DTDs named in
@@ -360,8 +360,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 						{
 							xmlNamespaceManager.AddNamespace(xmlAttribute.LocalName, xmlAttribute.Value);
 						}
-						XmlNode xmlNode = documentElement.SelectSingleNode(".//S:Reason", xmlNamespaceManager);
-						XmlNode xmlNode2 = documentElement.SelectSingleNode(".//psf:internalerror/psf:text", xmlNamespaceManager);
+						XmlNode xmlNode = documentElement.SelectSingleNode(ReasonXPath, xmlNamespaceManager);
+						XmlNode xmlNode2 = documentElement.SelectSingleNode(InternalErrorXPath, xmlNamespaceManager);
 						if (xmlNode == null)
 						{
 							result = false;
@@ -401,7 +401,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.PrimaryKey);
 			if (entityPropertyValue == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.PrimaryKey));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, entityInfo.PrimaryKey));
 			}
 			// The primary key value must be text that parses as a GUID. Otherwise the Guid
 			// constructor throws.
@@ -736,19 +736,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			obj = entity.GetEntityPropertyValue("accountid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "accountid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "accountid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("statuscode");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "statuscode"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "statuscode"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("statecode");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "statecode"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "statecode"));
 			}
 			string text = obj.ToString();
 			int value = -1;
@@ -770,19 +770,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			obj = entity.GetEntityPropertyValue("accountid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "accountid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "accountid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("statuscode");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "statuscode"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "statuscode"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("statecode");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "statecode"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "statecode"));
 			}
 			string text = obj.ToString();
 			int value = -1;
@@ -808,19 +808,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			obj = entity.GetEntityPropertyValue("productid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "productid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "productid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("id");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "id"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "id"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("statecode");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "statecode"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "statecode"));
 			}
 			string text = obj.ToString();
 			int value = -1;
@@ -842,19 +842,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			obj = entity.GetEntityPropertyValue("productid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "productid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "productid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("id");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "id"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "id"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("statecode");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "statecode"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "statecode"));
 			}
 			string text = obj.ToString();
 			int value = -1;
@@ -880,13 +880,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			obj = entity.GetEntityPropertyValue("systemuserid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "systemuserid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "systemuserid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("id");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "id"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "id"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
@@ -903,13 +903,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			obj = entity.GetEntityPropertyValue("systemuserid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "systemuserid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "systemuserid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("id");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "id"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "id"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			ExecuteMultipleAction result = new ExecuteMultipleAction(organizationRequest, "UserId")
@@ -928,7 +928,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.PrimaryKey);
 				if (entityPropertyValue == null)
 				{
-					throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.PrimaryKey));
+					throw new System.Exception(string.Format(PropertyNotFoundMessage, entityInfo.PrimaryKey));
 				}
 				OrganizationRequest organizationRequest = new OrganizationRequest
 				{
@@ -954,7 +954,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.PrimaryKey);
 				if (entityPropertyValue == null)
 				{
-					throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.PrimaryKey));
+					throw new System.Exception(string.Format(PropertyNotFoundMessage, entityInfo.PrimaryKey));
 				}
 				OrganizationRequest organizationRequest = new OrganizationRequest
 				{
@@ -1058,13 +1058,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			obj = entity.GetEntityPropertyValue("accountid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "accountid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "accountid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("teamid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "teamid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "teamid"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			OrganizationResponse organizationResponse = (OrganizationResponse)((OrganizationService.OrganizationServiceClient)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService)).Execute(organizationRequest);
@@ -1080,13 +1080,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			obj = entity.GetEntityPropertyValue("accountid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "accountid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "accountid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("teamid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "teamid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "teamid"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			ExecuteMultipleAction result = new ExecuteMultipleAction(organizationRequest, "")
@@ -1106,13 +1106,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			obj = entity.GetEntityPropertyValue("productid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "productid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "productid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("productid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "productid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "productid"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			ExecuteMultipleAction result = new ExecuteMultipleAction(organizationRequest, "")
@@ -1132,13 +1132,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			obj = entity.GetEntityPropertyValue("productid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "productid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "productid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("productid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "productid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "productid"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
@@ -1154,13 +1154,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			obj = entity.GetEntityPropertyValue("systemuserid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "systemuserid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "systemuserid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("teamid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "teamid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "teamid"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			ExecuteMultipleAction result = new ExecuteMultipleAction(organizationRequest, "")
@@ -1180,13 +1180,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			obj = entity.GetEntityPropertyValue("systemuserid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "systemuserid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "systemuserid"));
 			}
 			organizationRequest["EntityId"] = new Guid(obj.ToString());
 			obj = entity.GetEntityPropertyValue("teamid");
 			if (obj == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", "teamid"));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, "teamid"));
 			}
 			organizationRequest["State"] = new Guid(obj.ToString());
 			OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
@@ -1712,7 +1712,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			object entityPropertyValue = entity.GetEntityPropertyValue(entityInfo.PrimaryKey);
 			if (entityPropertyValue == null)
 			{
-				throw new System.Exception(string.Format("Property '{0}' was not found.", entityInfo.PrimaryKey));
+				throw new System.Exception(string.Format(PropertyNotFoundMessage, entityInfo.PrimaryKey));
 			}
 			Guid result = new Guid(entityPropertyValue.ToString());
 			Entity crmEntity = (Entity)entity.CreateEntityWithProperties(string.Empty);
