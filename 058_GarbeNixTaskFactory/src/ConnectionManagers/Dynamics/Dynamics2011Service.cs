@@ -71,15 +71,15 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		/// </summary>
 		private object FindAttributeValue(AttributeCollection attributes, string attributeName)
 		{
-			int num = attributes.FindIndex((OrganizationService.KeyValuePair<string, object> item) => item.Key.Equals(attributeName, System.StringComparison.OrdinalIgnoreCase));
+			int index = attributes.FindIndex((OrganizationService.KeyValuePair<string, object> item) => item.Key.Equals(attributeName, System.StringComparison.OrdinalIgnoreCase));
 			object result;
-			if (num == -1)
+			if (index == -1)
 			{
 				result = null;
 			}
 			else
 			{
-				result = attributes[num].Value;
+				result = attributes[index].Value;
 			}
 			return result;
 		}
@@ -119,15 +119,15 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		/// </summary>
 		private string ResolveReferenceLogicalName(Entity entity, string attributeName, string defaultLogicalName)
 		{
-			string text = DynamicsConnection.FixAttributeName(attributeName + "type");
-			object obj = this.FindAttributeValue(entity.Attributes, text);
-			if (obj == null)
+			string typeAttributeName = DynamicsConnection.FixAttributeName(attributeName + "type");
+			object typeValue = this.FindAttributeValue(entity.Attributes, typeAttributeName);
+			if (typeValue == null)
 			{
-				text = DynamicsConnection.FixAttributeName(attributeName + "_type");
-				obj = this.FindAttributeValue(entity.Attributes, text);
+				typeAttributeName = DynamicsConnection.FixAttributeName(attributeName + "_type");
+				typeValue = this.FindAttributeValue(entity.Attributes, typeAttributeName);
 			}
 			string result;
-			if (obj == null)
+			if (typeValue == null)
 			{
 				result = defaultLogicalName;
 			}
@@ -136,13 +136,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				int value = -1;
 				// The type value may arrive as numeric text or as an OptionSetValue. Anything else
 				// throws.
-				if (!int.TryParse(Convert.ToString(obj), out value))
+				if (!int.TryParse(Convert.ToString(typeValue), out value))
 				{
-					if (!(obj is OptionSetValue))
+					if (!(typeValue is OptionSetValue))
 					{
-						throw new Exception("Unable to find logical name for property type " + obj.ToString());
+						throw new Exception("Unable to find logical name for property type " + typeValue.ToString());
 					}
-					value = ((OptionSetValue)obj).Value;
+					value = ((OptionSetValue)typeValue).Value;
 				}
 				result = this.connection.GetOptionSetValues_Crm2011(value);
 			}
@@ -190,7 +190,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		/// </summary>
 		public Dictionary<string, DynamicsConnection.DynamicsEntityMetadata> RetrieveEntityMetadata()
 		{
-			Dictionary<string, DynamicsConnection.DynamicsEntityMetadata> dictionary = new Dictionary<string, DynamicsConnection.DynamicsEntityMetadata>();
+			Dictionary<string, DynamicsConnection.DynamicsEntityMetadata> entityMetadataByName = new Dictionary<string, DynamicsConnection.DynamicsEntityMetadata>();
 			OrganizationRequest organizationRequest = new OrganizationRequest
 			{
 				RequestName = "RetrieveAllEntities"
@@ -198,8 +198,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			organizationRequest["RetrieveAsIfPublished"] = false;
 			organizationRequest["EntityFilters"] = (EntityFilters.Entity | EntityFilters.Privileges | EntityFilters.Relationships);
 			OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
-			EntityMetadata[] array = (EntityMetadata[])organizationResponse["EntityMetadata"];
-			foreach (EntityMetadata entityMetadata in array)
+			EntityMetadata[] entityMetadataItems = (EntityMetadata[])organizationResponse["EntityMetadata"];
+			foreach (EntityMetadata entityMetadata in entityMetadataItems)
 			{
 				DynamicsConnection.DynamicsEntityMetadata entityInfo = new DynamicsConnection.DynamicsEntityMetadata
 				{
@@ -207,9 +207,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 					Name = entityMetadata.LogicalName,
 					PrimaryKey = entityMetadata.PrimaryIdAttribute
 				};
-				dictionary[entityInfo.Name] = entityInfo;
+				entityMetadataByName[entityInfo.Name] = entityInfo;
 			}
-			return dictionary;
+			return entityMetadataByName;
 		}
 
 		/// <summary>
@@ -313,12 +313,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 					this.organizationClient.Dispose();
 					this.organizationClient = null;
 				}
-				string text = string.Empty;
-				if (this.TryExtractSoapFault(ex.Message, ref text))
+				string faultText = string.Empty;
+				if (this.TryExtractSoapFault(ex.Message, ref faultText))
 				{
 					// The readable fault text replaces the original exception. Otherwise the
 					// original is rethrown with its stack trace intact.
-					throw new System.Exception(text);
+					throw new System.Exception(faultText);
 				}
 				throw;
 			}
@@ -330,13 +330,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			// plus any internal-error text, is shown. It returns false when no envelope is
 			// present, when the envelope can't be parsed, or when it has no Reason.
 			Regex regex = new Regex(SoapEnvelopePattern);
-			string text = regex.Match(message).ToString();
+			string envelope = regex.Match(message).ToString();
 			XmlDocument xmlDocument = new XmlDocument();
 			// A null resolver stops the parser from fetching external entities or DTDs named in
 			// the message text.
 			xmlDocument.XmlResolver = null;
 			bool result;
-			if (string.IsNullOrEmpty(text))
+			if (string.IsNullOrEmpty(envelope))
 			{
 				result = false;
 			}
@@ -344,7 +344,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				try
 				{
-					xmlDocument.LoadXml(text);
+					xmlDocument.LoadXml(envelope);
 					XmlElement documentElement = xmlDocument.DocumentElement;
 					if (documentElement == null)
 					{
@@ -360,16 +360,16 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 						{
 							xmlNamespaceManager.AddNamespace(xmlAttribute.LocalName, xmlAttribute.Value);
 						}
-						XmlNode xmlNode = documentElement.SelectSingleNode(ReasonXPath, xmlNamespaceManager);
-						XmlNode xmlNode2 = documentElement.SelectSingleNode(InternalErrorXPath, xmlNamespaceManager);
-						if (xmlNode == null)
+						XmlNode reasonNode = documentElement.SelectSingleNode(ReasonXPath, xmlNamespaceManager);
+						XmlNode internalErrorNode = documentElement.SelectSingleNode(InternalErrorXPath, xmlNamespaceManager);
+						if (reasonNode == null)
 						{
 							result = false;
 						}
 						else
 						{
-							errorText = xmlNode.InnerText;
-							if (xmlNode2 == null)
+							errorText = reasonNode.InnerText;
+							if (internalErrorNode == null)
 							{
 								result = true;
 							}
@@ -377,7 +377,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 							{
 								// When an internal-error text is present, it is appended to the
 								// Reason text on a new line.
-								errorText = errorText + "\r\n" + xmlNode2.InnerText;
+								errorText = errorText + "\r\n" + internalErrorNode.InnerText;
 								result = true;
 							}
 						}
@@ -732,31 +732,31 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				RequestName = "SetState"
 			};
-			object obj = null;
-			obj = entity.GetEntityPropertyValue("accountid");
-			if (obj == null)
+			object propertyValue = null;
+			propertyValue = entity.GetEntityPropertyValue("accountid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "accountid"));
 			}
-			organizationRequest["EntityId"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("statuscode");
-			if (obj == null)
+			organizationRequest["EntityId"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("statuscode");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "statuscode"));
 			}
-			organizationRequest["State"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("statecode");
-			if (obj == null)
+			organizationRequest["State"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("statecode");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "statecode"));
 			}
-			string text = obj.ToString();
+			string stateName = propertyValue.ToString();
 			int value = -1;
-			if (int.TryParse(text, out value))
+			if (int.TryParse(stateName, out value))
 			{
-				text = this.connection.GetOptionSetValues_Crm2011(value);
+				stateName = this.connection.GetOptionSetValues_Crm2011(value);
 			}
-			organizationRequest["DynamicEntity"] = text;
+			organizationRequest["DynamicEntity"] = stateName;
 			return (Guid)((OrganizationService.OrganizationServiceClient)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService)).Execute(organizationRequest)["Entity"];
 		}
 
@@ -766,31 +766,31 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				RequestName = "SetState"
 			};
-			object obj = null;
-			obj = entity.GetEntityPropertyValue("accountid");
-			if (obj == null)
+			object propertyValue = null;
+			propertyValue = entity.GetEntityPropertyValue("accountid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "accountid"));
 			}
-			organizationRequest["EntityId"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("statuscode");
-			if (obj == null)
+			organizationRequest["EntityId"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("statuscode");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "statuscode"));
 			}
-			organizationRequest["State"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("statecode");
-			if (obj == null)
+			organizationRequest["State"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("statecode");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "statecode"));
 			}
-			string text = obj.ToString();
+			string stateName = propertyValue.ToString();
 			int value = -1;
-			if (int.TryParse(text, out value))
+			if (int.TryParse(stateName, out value))
 			{
-				text = this.connection.GetOptionSetValues_Crm2011(value);
+				stateName = this.connection.GetOptionSetValues_Crm2011(value);
 			}
-			organizationRequest["DynamicEntity"] = text;
+			organizationRequest["DynamicEntity"] = stateName;
 			ExecuteMultipleAction result = new ExecuteMultipleAction(organizationRequest, "Entity")
 			{
 				Entity = entity
@@ -804,31 +804,31 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				RequestName = "SetState"
 			};
-			object obj = null;
-			obj = entity.GetEntityPropertyValue("productid");
-			if (obj == null)
+			object propertyValue = null;
+			propertyValue = entity.GetEntityPropertyValue("productid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "productid"));
 			}
-			organizationRequest["EntityId"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("id");
-			if (obj == null)
+			organizationRequest["EntityId"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("id");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "id"));
 			}
-			organizationRequest["State"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("statecode");
-			if (obj == null)
+			organizationRequest["State"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("statecode");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "statecode"));
 			}
-			string text = obj.ToString();
+			string stateName = propertyValue.ToString();
 			int value = -1;
-			if (int.TryParse(text, out value))
+			if (int.TryParse(stateName, out value))
 			{
-				text = this.connection.GetOptionSetValues_Crm2011(value);
+				stateName = this.connection.GetOptionSetValues_Crm2011(value);
 			}
-			organizationRequest["DynamicEntity"] = text;
+			organizationRequest["DynamicEntity"] = stateName;
 			return (Guid)((OrganizationService.OrganizationServiceClient)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService)).Execute(organizationRequest)["Entity"];
 		}
 
@@ -838,31 +838,31 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				RequestName = "SetState"
 			};
-			object obj = null;
-			obj = entity.GetEntityPropertyValue("productid");
-			if (obj == null)
+			object propertyValue = null;
+			propertyValue = entity.GetEntityPropertyValue("productid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "productid"));
 			}
-			organizationRequest["EntityId"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("id");
-			if (obj == null)
+			organizationRequest["EntityId"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("id");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "id"));
 			}
-			organizationRequest["State"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("statecode");
-			if (obj == null)
+			organizationRequest["State"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("statecode");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "statecode"));
 			}
-			string text = obj.ToString();
+			string stateName = propertyValue.ToString();
 			int value = -1;
-			if (int.TryParse(text, out value))
+			if (int.TryParse(stateName, out value))
 			{
-				text = this.connection.GetOptionSetValues_Crm2011(value);
+				stateName = this.connection.GetOptionSetValues_Crm2011(value);
 			}
-			organizationRequest["DynamicEntity"] = text;
+			organizationRequest["DynamicEntity"] = stateName;
 			ExecuteMultipleAction result = new ExecuteMultipleAction(organizationRequest, "Entity")
 			{
 				Entity = entity
@@ -876,19 +876,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				RequestName = "WhoAmI"
 			};
-			object obj = null;
-			obj = entity.GetEntityPropertyValue("systemuserid");
-			if (obj == null)
+			object propertyValue = null;
+			propertyValue = entity.GetEntityPropertyValue("systemuserid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "systemuserid"));
 			}
-			organizationRequest["EntityId"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("id");
-			if (obj == null)
+			organizationRequest["EntityId"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("id");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "id"));
 			}
-			organizationRequest["State"] = new Guid(obj.ToString());
+			organizationRequest["State"] = new Guid(propertyValue.ToString());
 			OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
 			return (Guid)organizationResponse["UserId"];
 		}
@@ -899,19 +899,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				RequestName = "WhoAmI"
 			};
-			object obj = null;
-			obj = entity.GetEntityPropertyValue("systemuserid");
-			if (obj == null)
+			object propertyValue = null;
+			propertyValue = entity.GetEntityPropertyValue("systemuserid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "systemuserid"));
 			}
-			organizationRequest["EntityId"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("id");
-			if (obj == null)
+			organizationRequest["EntityId"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("id");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "id"));
 			}
-			organizationRequest["State"] = new Guid(obj.ToString());
+			organizationRequest["State"] = new Guid(propertyValue.ToString());
 			ExecuteMultipleAction result = new ExecuteMultipleAction(organizationRequest, "UserId")
 			{
 				Entity = entity
@@ -1054,19 +1054,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				RequestName = "RevokeAccess"
 			};
-			object obj = null;
-			obj = entity.GetEntityPropertyValue("accountid");
-			if (obj == null)
+			object propertyValue = null;
+			propertyValue = entity.GetEntityPropertyValue("accountid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "accountid"));
 			}
-			organizationRequest["EntityId"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("teamid");
-			if (obj == null)
+			organizationRequest["EntityId"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("teamid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "teamid"));
 			}
-			organizationRequest["State"] = new Guid(obj.ToString());
+			organizationRequest["State"] = new Guid(propertyValue.ToString());
 			OrganizationResponse organizationResponse = (OrganizationResponse)((OrganizationService.OrganizationServiceClient)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService)).Execute(organizationRequest);
 		}
 
@@ -1076,19 +1076,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				RequestName = "RevokeAccess"
 			};
-			object obj = null;
-			obj = entity.GetEntityPropertyValue("accountid");
-			if (obj == null)
+			object propertyValue = null;
+			propertyValue = entity.GetEntityPropertyValue("accountid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "accountid"));
 			}
-			organizationRequest["EntityId"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("teamid");
-			if (obj == null)
+			organizationRequest["EntityId"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("teamid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "teamid"));
 			}
-			organizationRequest["State"] = new Guid(obj.ToString());
+			organizationRequest["State"] = new Guid(propertyValue.ToString());
 			ExecuteMultipleAction result = new ExecuteMultipleAction(organizationRequest, "")
 			{
 				Entity = entity
@@ -1102,19 +1102,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				RequestName = "RemoveParentChild"
 			};
-			object obj = null;
-			obj = entity.GetEntityPropertyValue("productid");
-			if (obj == null)
+			object propertyValue = null;
+			propertyValue = entity.GetEntityPropertyValue("productid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "productid"));
 			}
-			organizationRequest["EntityId"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("productid");
-			if (obj == null)
+			organizationRequest["EntityId"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("productid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "productid"));
 			}
-			organizationRequest["State"] = new Guid(obj.ToString());
+			organizationRequest["State"] = new Guid(propertyValue.ToString());
 			ExecuteMultipleAction result = new ExecuteMultipleAction(organizationRequest, "")
 			{
 				Entity = entity
@@ -1128,19 +1128,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				RequestName = "RemoveParentChild"
 			};
-			object obj = null;
-			obj = entity.GetEntityPropertyValue("productid");
-			if (obj == null)
+			object propertyValue = null;
+			propertyValue = entity.GetEntityPropertyValue("productid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "productid"));
 			}
-			organizationRequest["EntityId"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("productid");
-			if (obj == null)
+			organizationRequest["EntityId"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("productid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "productid"));
 			}
-			organizationRequest["State"] = new Guid(obj.ToString());
+			organizationRequest["State"] = new Guid(propertyValue.ToString());
 			OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
 		}
 
@@ -1150,19 +1150,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				RequestName = "AddUserToRecordTeam"
 			};
-			object obj = null;
-			obj = entity.GetEntityPropertyValue("systemuserid");
-			if (obj == null)
+			object propertyValue = null;
+			propertyValue = entity.GetEntityPropertyValue("systemuserid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "systemuserid"));
 			}
-			organizationRequest["EntityId"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("teamid");
-			if (obj == null)
+			organizationRequest["EntityId"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("teamid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "teamid"));
 			}
-			organizationRequest["State"] = new Guid(obj.ToString());
+			organizationRequest["State"] = new Guid(propertyValue.ToString());
 			ExecuteMultipleAction result = new ExecuteMultipleAction(organizationRequest, "")
 			{
 				Entity = entity
@@ -1176,19 +1176,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			{
 				RequestName = "AddUserToRecordTeam"
 			};
-			object obj = null;
-			obj = entity.GetEntityPropertyValue("systemuserid");
-			if (obj == null)
+			object propertyValue = null;
+			propertyValue = entity.GetEntityPropertyValue("systemuserid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "systemuserid"));
 			}
-			organizationRequest["EntityId"] = new Guid(obj.ToString());
-			obj = entity.GetEntityPropertyValue("teamid");
-			if (obj == null)
+			organizationRequest["EntityId"] = new Guid(propertyValue.ToString());
+			propertyValue = entity.GetEntityPropertyValue("teamid");
+			if (propertyValue == null)
 			{
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "teamid"));
 			}
-			organizationRequest["State"] = new Guid(obj.ToString());
+			organizationRequest["State"] = new Guid(propertyValue.ToString());
 			OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
 		}
 
@@ -1262,7 +1262,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				// The header is built first but inserted at position 0 after the rows are written.
 				// MoreRecords becomes 1 or 0, the paging cookie is escaped, and pageNumber is
 				// always written as 1.
-				string text = string.Format("<NewOrUpdatedContent moreData=\"{0}\" pageNumber=\"1\" timestamp=\"{1}\" token=\"{2}\">", new object[]
+				string contentHeader = string.Format("<NewOrUpdatedContent moreData=\"{0}\" pageNumber=\"1\" timestamp=\"{1}\" token=\"{2}\">", new object[]
 				{
 					Convert.ToInt32(businessEntityChanges.MoreRecords),
 					SecurityElement.Escape(businessEntityChanges.PagingCookie),
@@ -1270,7 +1270,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				});
 				changeWriter.Builder = new StringBuilder();
 				businessEntityChanges.Changes.ToList<IChangedItem>().ForEach(new System.Action<IChangedItem>(changeWriter.AppendChange));
-				changeWriter.Builder.Insert(0, text).Append("</NewOrUpdatedContent>");
+				changeWriter.Builder.Insert(0, contentHeader).Append("</NewOrUpdatedContent>");
 				result = changeWriter.Builder.ToString();
 			}
 			return result;
@@ -1338,7 +1338,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			}
 			else
 			{
-				string text = string.Format("<content moreData=\"{0}\" pageNumber=\"1\" token=\"{1}\">", Convert.ToInt32(entityCollection.MoreRecords), SecurityElement.Escape(entityCollection.PagingCookie));
+				string contentHeader = string.Format("<content moreData=\"{0}\" pageNumber=\"1\" token=\"{1}\">", Convert.ToInt32(entityCollection.MoreRecords), SecurityElement.Escape(entityCollection.PagingCookie));
 				entityListWriter.Builder = new StringBuilder();
 				entityCollection.Entities.ToList<Entity>().ForEach(new System.Action<Entity>(entityListWriter.AppendEntity));
 				// When no entity produces any row text, the result is an empty string with no
@@ -1349,7 +1349,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				}
 				else
 				{
-					entityListWriter.Builder.Insert(0, text).Append("</content>");
+					entityListWriter.Builder.Insert(0, contentHeader).Append("</content>");
 					// The built XML goes through the connection's post-processing together with
 					// the requested attributes.
 					result = this.connection._FillActivityPartyAttributes(entityListWriter.Builder.ToString(), entityListWriter.Attributes, 10);
@@ -1527,7 +1527,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		internal Dictionary<int, string> GetObjectTypeCodes()
 		{
-			Dictionary<int, string> dictionary = new Dictionary<int, string>();
+			Dictionary<int, string> entityNamesByTypeCode = new Dictionary<int, string>();
 			using (Dictionary<string, DynamicsConnection.DynamicsEntityMetadata>.ValueCollection.Enumerator enumerator = this.connection._GetEntityMetadata().Values.GetEnumerator())
 			{
 				while (enumerator.MoveNext())
@@ -1536,10 +1536,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 					EntityMetadata entityMetadata = (EntityMetadata)entityInfo.entityMetadata;
 					// Keyed by object type code. This throws if a type code is null, and for a
 					// repeated code the last entity read wins.
-					dictionary[entityMetadata.ObjectTypeCode.Value] = entityInfo.Name;
+					entityNamesByTypeCode[entityMetadata.ObjectTypeCode.Value] = entityInfo.Name;
 				}
 			}
-			return dictionary;
+			return entityNamesByTypeCode;
 		}
 
 		internal int GetObjectTypeCode(string entityName)
@@ -1551,7 +1551,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		public Dictionary<string, int> GetOptionSetValues(string entityName, string attributeName)
 		{
-			Dictionary<string, int> dictionary = new Dictionary<string, int>();
+			Dictionary<string, int> optionValuesByLabel = new Dictionary<string, int>();
 			OrganizationRequest organizationRequest = new OrganizationRequest
 			{
 				RequestName = "RetrieveAttribute",
@@ -1561,37 +1561,37 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				["LogicalName"] = attributeName
 			};
 			AttributeMetadata attributeMetadata = (AttributeMetadata)this.organizationClient.Execute(organizationRequest)["AttributeMetadata"];
-			OptionMetadata[] array = null;
+			OptionMetadata[] options = null;
 			// The metadata kind is matched by a substring of its type name. Kinds other than
 			// picklist, status and state return an empty map.
 			if (attributeMetadata.GetType().FullName.Contains("PicklistAttributeMetadata"))
 			{
-				array = ((PicklistAttributeMetadata)attributeMetadata).OptionSet.Options.ToArray<OptionMetadata>();
+				options = ((PicklistAttributeMetadata)attributeMetadata).OptionSet.Options.ToArray<OptionMetadata>();
 			}
 			else
 			{
 				if (attributeMetadata.GetType().FullName.Contains("StatusAttributeMetadata"))
 				{
-					array = ((StatusAttributeMetadata)attributeMetadata).OptionSet.Options.ToArray<OptionMetadata>();
+					options = ((StatusAttributeMetadata)attributeMetadata).OptionSet.Options.ToArray<OptionMetadata>();
 				}
 				else
 				{
 					if (attributeMetadata.GetType().FullName.Contains("StateAttributeMetadata"))
 					{
-						array = ((StateAttributeMetadata)attributeMetadata).OptionSet.Options.ToArray<OptionMetadata>();
+						options = ((StateAttributeMetadata)attributeMetadata).OptionSet.Options.ToArray<OptionMetadata>();
 					}
 				}
 			}
-			if (array != null)
+			if (options != null)
 			{
-				foreach (OptionMetadata optionMetadata in array)
+				foreach (OptionMetadata optionMetadata in options)
 				{
 					// Keyed by the first localized label only. When two options share a label, the
 					// later option's value replaces the earlier one.
-					dictionary[optionMetadata.Label.LocalizedLabels[0].Label] = optionMetadata.Value.Value;
+					optionValuesByLabel[optionMetadata.Label.LocalizedLabels[0].Label] = optionMetadata.Value.Value;
 				}
 			}
-			return dictionary;
+			return optionValuesByLabel;
 		}
 
 		public ArrayList GetAttributes(string entityName)
@@ -1638,9 +1638,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		public ArrayList GetEntityNames(int privilegeTypeCode)
 		{
 			ArrayList arrayList = new ArrayList();
-			Dictionary<string, DynamicsConnection.DynamicsEntityMetadata> dictionary = this.connection._GetEntityMetadata();
+			Dictionary<string, DynamicsConnection.DynamicsEntityMetadata> entityMetadataByName = this.connection._GetEntityMetadata();
 			PrivilegeType privilegeType = (PrivilegeType)privilegeTypeCode;
-			foreach (DynamicsConnection.DynamicsEntityMetadata entityInfo in dictionary.Values)
+			foreach (DynamicsConnection.DynamicsEntityMetadata entityInfo in entityMetadataByName.Values)
 			{
 				EntityMetadata entityMetadata = (EntityMetadata)entityInfo.entityMetadata;
 				// PrivilegeType.None lists every entity. Otherwise an entity is dropped only when
@@ -1660,17 +1660,17 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		internal Dictionary<int, string> GetEntityTypeCodes()
 		{
-			Dictionary<int, string> dictionary = new Dictionary<int, string>();
+			Dictionary<int, string> entityNamesByTypeCode = new Dictionary<int, string>();
 			using (Dictionary<string, DynamicsConnection.DynamicsEntityMetadata>.ValueCollection.Enumerator enumerator = this.connection._GetEntityMetadata().Values.GetEnumerator())
 			{
 				while (enumerator.MoveNext())
 				{
 					DynamicsConnection.DynamicsEntityMetadata entityInfo = enumerator.Current;
 					EntityMetadata entityMetadata = (EntityMetadata)entityInfo.entityMetadata;
-					dictionary[entityMetadata.ObjectTypeCode.Value] = entityInfo.Name;
+					entityNamesByTypeCode[entityMetadata.ObjectTypeCode.Value] = entityInfo.Name;
 				}
 			}
-			return dictionary;
+			return entityNamesByTypeCode;
 		}
 
 		public string[] GetOrganizationNames()
@@ -2013,9 +2013,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		{
 			// The connection maps the incoming statecode value, and a null result means no state
 			// request. A statuscode that is absent is sent as -1.
-			object obj = this.connection.GetOptionSetName_Crm2011(entity.Name, "statecode", entity.GetEntityPropertyValue("statecode"));
+			object stateCode = this.connection.GetOptionSetName_Crm2011(entity.Name, "statecode", entity.GetEntityPropertyValue("statecode"));
 			OrganizationRequest result;
-			if (obj == null)
+			if (stateCode == null)
 			{
 				result = null;
 			}
@@ -2028,20 +2028,20 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				}
 				if (entity.Name.Equals("contact", System.StringComparison.OrdinalIgnoreCase))
 				{
-					result = this.CreateContactStateRequest(id, Convert.ToInt32(obj), Convert.ToInt32(entityPropertyValue));
+					result = this.CreateContactStateRequest(id, Convert.ToInt32(stateCode), Convert.ToInt32(entityPropertyValue));
 				}
 				else
 				{
 					if (entity.Name.Equals("account", System.StringComparison.OrdinalIgnoreCase))
 					{
-						result = this.CreateAccountStateRequest(id, Convert.ToInt32(obj), Convert.ToInt32(entityPropertyValue));
+						result = this.CreateAccountStateRequest(id, Convert.ToInt32(stateCode), Convert.ToInt32(entityPropertyValue));
 					}
 					else
 					{
 						// For systemuser, the cast requires the mapped state to be a boxed int.
 						// Only state 1 turns into a directory-status request; other states fall
 						// through to a plain SetState.
-						if (entity.Name.Equals("systemuser", System.StringComparison.OrdinalIgnoreCase) && (int)obj == 1)
+						if (entity.Name.Equals("systemuser", System.StringComparison.OrdinalIgnoreCase) && (int)stateCode == 1)
 						{
 							result = Dynamics2011Service.CreateUserStatusRequest(id, Convert.ToInt32(entityPropertyValue));
 						}
@@ -2059,7 +2059,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 							organizationRequest["EntityMoniker"] = entityReference;
 							OptionSetValue optionSetValue = new OptionSetValue
 							{
-								Value = Convert.ToInt32(obj)
+								Value = Convert.ToInt32(stateCode)
 							};
 							organizationRequest["State"] = optionSetValue;
 							OptionSetValue optionSetValue2 = new OptionSetValue
@@ -2077,9 +2077,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		private static OrganizationRequest CreateUserStatusRequest(Guid id, int status)
 		{
-			string text = "SetActiveDirectoryStatus";
+			string requestName = "SetActiveDirectoryStatus";
 			OrganizationRequest organizationRequest = new OrganizationRequest();
-			organizationRequest.RequestName = text;
+			organizationRequest.RequestName = requestName;
 			OptionSetValue optionSetValue = new OptionSetValue
 			{
 				Value = status
@@ -2096,15 +2096,15 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		public ExecuteMultipleAction CreateWriteAction(IDynamicsEntity entity, bool updateDuplicates)
 		{
-			bool flag = true;
+			bool isNew = true;
 			// A record that already has a primary key value is upserted. One without a key goes
 			// through the insert path.
 			if (entity.GetEntityPropertyValue(entity.PrimaryKey) != null)
 			{
-				flag = false;
+				isNew = false;
 			}
 			ExecuteMultipleAction result;
-			if (flag)
+			if (isNew)
 			{
 				ExecuteMultipleAction executeMultipleAction = this.CreateInsertAction(entity, updateDuplicates, entity.PrimaryKey);
 				if (executeMultipleAction != null)
@@ -2124,12 +2124,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		public Guid WriteEntity(IDynamicsEntity entity, bool updateDuplicates)
 		{
 			Guid empty = Guid.Empty;
-			bool flag = true;
+			bool isNew = true;
 			if (entity.GetEntityPropertyValue(entity.PrimaryKey) != null)
 			{
-				flag = false;
+				isNew = false;
 			}
-			if (flag)
+			if (isNew)
 			{
 				try
 				{
