@@ -1607,7 +1607,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			foreach (AttributeMetadata attributeMetadata in ((EntityMetadata)this.organizationClient.Execute(organizationRequest)["EntityMetadata"]).Attributes)
 			{
-				int num = arrayList.Add(new DynamicsAttribute2011(attributeMetadata));
+				arrayList.Add(new DynamicsAttribute2011(attributeMetadata));
 			}
 			return arrayList;
 		}
@@ -1653,7 +1653,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 						continue;
 					}
 				}
-				int num = arrayList.Add(entityInfo.Name);
+				arrayList.Add(entityInfo.Name);
 			}
 			return arrayList;
 		}
@@ -1678,7 +1678,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			ArrayList arrayList = new ArrayList();
 			foreach (OrganizationDetail organizationDetail in this.organizations)
 			{
-				int num = arrayList.Add(organizationDetail.FriendlyName);
+				arrayList.Add(organizationDetail.FriendlyName);
 			}
 			return (string[])arrayList.ToArray(typeof(string));
 		}
@@ -1751,17 +1751,16 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		/// </summary>
 		private OrganizationRequest CreateSpecialAttributeRequest(string attributeName, IDynamicsEntity entity, Guid id)
 		{
-			string text = attributeName;
 			OrganizationRequest result;
-			if (!(text == "statecode"))
+			if (!(attributeName == "statecode"))
 			{
-				if (!(text == "activitytypecode"))
+				if (!(attributeName == "activitytypecode"))
 				{
-					if (!(text == "addresstypecode"))
+					if (!(attributeName == "addresstypecode"))
 					{
-						if (!(text == "customertypecode"))
+						if (!(attributeName == "customertypecode"))
 						{
-							if (!(text == "attachedfiles"))
+							if (!(attributeName == "attachedfiles"))
 							{
 								result = null;
 							}
@@ -2257,7 +2256,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		{
 			internal void AppendChange(IChangedItem changedItem)
 			{
-				StringBuilder stringBuilder = this.Builder.Append(this.Owner.FormatChangedItem(changedItem));
+				this.Builder.Append(this.Owner.FormatChangedItem(changedItem));
 			}
 
 			public StringBuilder Builder;
@@ -2284,7 +2283,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		{
 			internal void AppendEntity(Entity entity)
 			{
-				StringBuilder stringBuilder = this.Builder.Append(this.Owner.FormatEntity(entity, this.Attributes));
+				this.Builder.Append(this.Owner.FormatEntity(entity, this.Attributes));
 			}
 
 			public StringBuilder Builder;
@@ -2298,7 +2297,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 		{
 			internal void AppendAttribute(OrganizationService.KeyValuePair<string, object> attribute)
 			{
-				StringBuilder stringBuilder = this.Builder.Append(this.Owner.FormatAttribute(attribute));
+				this.Builder.Append(this.Owner.FormatAttribute(attribute));
 			}
 
 			internal void AppendSelectedAttribute(IDynamicsAttribute attribute)
