@@ -919,35 +919,35 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "AddItemCampaignActivity";
 
-            object obj = null;
+            object propertyValue = null;
 
             // get the id
-            obj = entity.GetEntityPropertyValue("campaignactivityid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("campaignactivityid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "campaignactivityid"));
             }
             // Ids are read through their string form, so both Guid and string values work; a
             // malformed string throws FormatException.
-            request["CampaignActivityId"] = new Guid(obj.ToString());
+            request["CampaignActivityId"] = new Guid(propertyValue.ToString());
 
             // get the item id
-            obj = entity.GetEntityPropertyValue("itemid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("itemid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "itemid"));
             }
-            request["ItemId"] = new Guid(obj.ToString());
+            request["ItemId"] = new Guid(propertyValue.ToString());
 
             // get the item type
-            obj = entity.GetEntityPropertyValue("itemobjecttypecode");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("itemobjecttypecode");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "itemobjecttypecode"));
             }
             // The item type may be given as a logical name, used as is, or as a numeric type code
             // mapped to a logical name.
-            string itemObjectEntity = obj.ToString();
+            string itemObjectEntity = propertyValue.ToString();
             int itemObjectTypeCode = -1;
 
             // check if the type is an entity code
@@ -982,31 +982,31 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "AddItemCampaignActivity";
 
-            object obj = null;
+            object propertyValue = null;
 
             // get the id
-            obj = entity.GetEntityPropertyValue("campaignactivityid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("campaignactivityid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "campaignactivityid"));
             }
-            request["CampaignActivityId"] = new Guid(obj.ToString());
+            request["CampaignActivityId"] = new Guid(propertyValue.ToString());
 
             // get the item id
-            obj = entity.GetEntityPropertyValue("itemid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("itemid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "itemid"));
             }
-            request["ItemId"] = new Guid(obj.ToString());
+            request["ItemId"] = new Guid(propertyValue.ToString());
 
             // get the item type
-            obj = entity.GetEntityPropertyValue("itemobjecttypecode");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("itemobjecttypecode");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "itemobjecttypecode"));
             }
-            string itemObjectEntity = obj.ToString();
+            string itemObjectEntity = propertyValue.ToString();
             int itemObjectTypeCode = -1;
 
             // check if the type is an entity code
@@ -1036,33 +1036,33 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "AddItemCampaign";
 
-            object obj = null;
+            object propertyValue = null;
 
             // get the id
-            obj = entity.GetEntityPropertyValue("campaignid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("campaignid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "campaignid"));
             }
-            request["CampaignId"] = new Guid(obj.ToString());
+            request["CampaignId"] = new Guid(propertyValue.ToString());
 
             // get the item id
-            obj = entity.GetEntityPropertyValue("entityid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("entityid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "entityid"));
             }
-            request["EntityId"] = new Guid(obj.ToString());
+            request["EntityId"] = new Guid(propertyValue.ToString());
 
             // get the item type
-            obj = entity.GetEntityPropertyValue("entitytype");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("entitytype");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "entitytype"));
             }
             // A numeric value is treated as a type code; any other value is sent as the logical
             // name.
-            string itemObjectEntity = obj.ToString();
+            string itemObjectEntity = propertyValue.ToString();
             int itemObjectTypeCode = -1;
 
             // check if the type is an entity code
@@ -1093,31 +1093,31 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "AddItemCampaign";
 
-            object obj = null;
+            object propertyValue = null;
 
             // get the id
-            obj = entity.GetEntityPropertyValue("campaignid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("campaignid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "campaignid"));
             }
-            request["CampaignId"] = new Guid(obj.ToString());
+            request["CampaignId"] = new Guid(propertyValue.ToString());
 
             // get the item id
-            obj = entity.GetEntityPropertyValue("entityid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("entityid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "entityid"));
             }
-            request["EntityId"] = new Guid(obj.ToString());
+            request["EntityId"] = new Guid(propertyValue.ToString());
 
             // get the item type
-            obj = entity.GetEntityPropertyValue("entitytype");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("entitytype");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "entitytype"));
             }
-            string itemObjectEntity = obj.ToString();
+            string itemObjectEntity = propertyValue.ToString();
             int itemObjectTypeCode = -1;
 
             // check if the type is an entity code
@@ -1148,23 +1148,23 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "AddMemberList";
 
-            object obj = null;
+            object propertyValue = null;
 
             // get the id
-            obj = entity.GetEntityPropertyValue("listid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("listid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "listid"));
             }
-            request["ListId"] = new Guid(obj.ToString());
+            request["ListId"] = new Guid(propertyValue.ToString());
 
             // get the entity id
-            obj = entity.GetEntityPropertyValue("entityid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("entityid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "entityid"));
             }
-            request["EntityId"] = new Guid(obj.ToString());
+            request["EntityId"] = new Guid(propertyValue.ToString());
 
 
             OrganizationService service = (OrganizationService)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService);
@@ -1182,23 +1182,23 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "AddMemberList";
 
-            object obj = null;
+            object propertyValue = null;
 
             // get the id
-            obj = entity.GetEntityPropertyValue("listid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("listid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "listid"));
             }
-            request["ListId"] = new Guid(obj.ToString());
+            request["ListId"] = new Guid(propertyValue.ToString());
 
             // get the entity id
-            obj = entity.GetEntityPropertyValue("entityid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("entityid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "entityid"));
             }
-            request["EntityId"] = new Guid(obj.ToString());
+            request["EntityId"] = new Guid(propertyValue.ToString());
 
             return new ExecuteMultipleAction(request, "Id")
             {
@@ -1222,8 +1222,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             if (null == action)
             {
                 var cache = _connection.GetOrCreateEntityDictionary()[entity.Name];
-                object obj = entity.GetEntityPropertyValue(cache.PrimaryKey);
-                if (null == obj)
+                object propertyValue = entity.GetEntityPropertyValue(cache.PrimaryKey);
+                if (null == propertyValue)
                 {
                     throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, cache.PrimaryKey));
                 }
@@ -1233,7 +1233,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 EntityReference reference = new EntityReference();
                 reference.LogicalName = entity.Name;
                 // Throws FormatException if the key value is not a valid Guid string.
-                reference.Id = new Guid(obj.ToString());
+                reference.Id = new Guid(propertyValue.ToString());
                 request["Target"] = reference;
                 // Delete returns no id, so the response field name is left empty.
                 action = new ExecuteMultipleAction(request, "");
@@ -1253,8 +1253,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             if (!this.CheckAndRunCustomDelete(entity))
             {
                 var cache = _connection.GetOrCreateEntityDictionary()[entity.Name];
-                object obj = entity.GetEntityPropertyValue(cache.PrimaryKey);
-                if (null == obj)
+                object propertyValue = entity.GetEntityPropertyValue(cache.PrimaryKey);
+                if (null == propertyValue)
                 {
                     throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, cache.PrimaryKey));
                 }
@@ -1262,7 +1262,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 request.RequestName = "Delete";
                 EntityReference reference = new EntityReference();
                 reference.LogicalName = entity.Name;
-                reference.Id = new Guid(obj.ToString());
+                reference.Id = new Guid(propertyValue.ToString());
                 request["Target"] = reference;
 
                 // delete the record
@@ -1342,23 +1342,23 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "RemoveItemCampaignActivity";
 
-            object obj = null;
+            object propertyValue = null;
 
             // get the id
-            obj = entity.GetEntityPropertyValue("campaignactivityid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("campaignactivityid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "campaignactivityid"));
             }
-            request["CampaignActivityId"] = new Guid(obj.ToString());
+            request["CampaignActivityId"] = new Guid(propertyValue.ToString());
 
             // get the item id
-            obj = entity.GetEntityPropertyValue("campaignactivityitemid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("campaignactivityitemid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "campaignactivityitemid"));
             }
-            request["ItemId"] = new Guid(obj.ToString());
+            request["ItemId"] = new Guid(propertyValue.ToString());
 
             OrganizationService service = (OrganizationService)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService);
             // The response is not used; a failure surfaces as an exception from Execute.
@@ -1376,23 +1376,23 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "RemoveItemCampaignActivity";
 
-            object obj = null;
+            object propertyValue = null;
 
             // get the id
-            obj = entity.GetEntityPropertyValue("campaignactivityid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("campaignactivityid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "campaignactivityid"));
             }
-            request["CampaignActivityId"] = new Guid(obj.ToString());
+            request["CampaignActivityId"] = new Guid(propertyValue.ToString());
 
             // get the item id
-            obj = entity.GetEntityPropertyValue("campaignactivityitemid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("campaignactivityitemid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "campaignactivityitemid"));
             }
-            request["ItemId"] = new Guid(obj.ToString());
+            request["ItemId"] = new Guid(propertyValue.ToString());
 
             return new ExecuteMultipleAction(request, "")
             {
@@ -1411,23 +1411,23 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "RemoveItemCampaign";
 
-            object obj = null;
+            object propertyValue = null;
 
             // get the id
-            obj = entity.GetEntityPropertyValue("campaignid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("campaignid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "campaignid"));
             }
-            request["CampaignId"] = new Guid(obj.ToString());
+            request["CampaignId"] = new Guid(propertyValue.ToString());
 
             // get the item id
-            obj = entity.GetEntityPropertyValue("campaignitemid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("campaignitemid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "campaignitemid"));
             }
-            request["EntityId"] = new Guid(obj.ToString());
+            request["EntityId"] = new Guid(propertyValue.ToString());
 
             return new ExecuteMultipleAction(request, "")
             {
@@ -1445,23 +1445,23 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "RemoveItemCampaign";
 
-            object obj = null;
+            object propertyValue = null;
 
             // get the id
-            obj = entity.GetEntityPropertyValue("campaignid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("campaignid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "campaignid"));
             }
-            request["CampaignId"] = new Guid(obj.ToString());
+            request["CampaignId"] = new Guid(propertyValue.ToString());
 
             // get the item id
-            obj = entity.GetEntityPropertyValue("campaignitemid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("campaignitemid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "campaignitemid"));
             }
-            request["EntityId"] = new Guid(obj.ToString());
+            request["EntityId"] = new Guid(propertyValue.ToString());
 
             OrganizationService service = (OrganizationService)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService);
             OrganizationResponse response = service.Execute(request);
@@ -1480,23 +1480,23 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "RemoveMemberList";
 
-            object obj = null;
+            object propertyValue = null;
 
             // get the id
-            obj = entity.GetEntityPropertyValue("listid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("listid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "listid"));
             }
-            request["ListId"] = new Guid(obj.ToString());
+            request["ListId"] = new Guid(propertyValue.ToString());
 
             // get the item id
-            obj = entity.GetEntityPropertyValue("listmemberid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("listmemberid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "listmemberid"));
             }
-            request["EntityId"] = new Guid(obj.ToString());
+            request["EntityId"] = new Guid(propertyValue.ToString());
 
             return new ExecuteMultipleAction(request,"")
             {
@@ -1514,23 +1514,23 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "RemoveMemberList";
 
-            object obj = null;
+            object propertyValue = null;
 
             // get the id
-            obj = entity.GetEntityPropertyValue("listid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("listid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "listid"));
             }
-            request["ListId"] = new Guid(obj.ToString());
+            request["ListId"] = new Guid(propertyValue.ToString());
 
             // get the entity id
-            obj = entity.GetEntityPropertyValue("listmemberid");
-            if (null == obj)
+            propertyValue = entity.GetEntityPropertyValue("listmemberid");
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, "listmemberid"));
             }
-            request["EntityId"] = new Guid(obj.ToString());
+            request["EntityId"] = new Guid(propertyValue.ToString());
 
             OrganizationService service = (OrganizationService)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService);
             OrganizationResponse response = service.Execute(request);
@@ -2206,12 +2206,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             // update record on CRM
             var cache = _connection.GetOrCreateEntityDictionary()[entity.Name];
             // Updates need the primary key already set, and they never create a record.
-            object obj = entity.GetEntityPropertyValue(cache.PrimaryKey);
-            if (null == obj)
+            object propertyValue = entity.GetEntityPropertyValue(cache.PrimaryKey);
+            if (null == propertyValue)
             {
                 throw new Exception(string.Format(ERROR_PROPERTY_NOT_FOUND, cache.PrimaryKey));
             }
-            Guid id = new Guid(obj.ToString());
+            Guid id = new Guid(propertyValue.ToString());
             Entity dynamicEntity = (Entity)entity.CreateEntityWithProperties(string.Empty);
             SetReferencePropertyValues(dynamicEntity);
             // More than one attribute is required because the built entity always includes the
@@ -2286,15 +2286,15 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         {
             // Only sent when businessunitid is set on the row. The user is also passed as
             // ReassignPrincipal, so the user's records stay with that user.
-            object obj = entity.GetEntityPropertyValue("businessunitid");
-            if (null == obj)
+            object propertyValue = entity.GetEntityPropertyValue("businessunitid");
+            if (null == propertyValue)
             {
                 return null;
             }
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "SetBusinessSystemUser";
             request["UserId"] = id;
-            request["BusinessId"] = new Guid(obj.ToString());
+            request["BusinessId"] = new Guid(propertyValue.ToString());
             EntityReference reference = new EntityReference();
             reference.LogicalName = "systemuser";
             reference.Id = id;
@@ -2396,9 +2396,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         private OrganizationRequest GetUpdateParentBusinessunitRequest(IDynamicsEntity entity, Guid id)
         {
             // get parent business unit
-            object obj = entity.GetEntityPropertyValue("parentbusinessunitid");
+            object propertyValue = entity.GetEntityPropertyValue("parentbusinessunitid");
             // Only sent when parentbusinessunitid is set on the row.
-            if (null == obj)
+            if (null == propertyValue)
             {
                 return null;
             }
@@ -2406,7 +2406,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "SetParentBusinessUnit";
             request["BusinessUnitId"] = id;
-            request["ParentId"] = new Guid(obj.ToString());
+            request["ParentId"] = new Guid(propertyValue.ToString());
             return request;
         }
 
@@ -2419,9 +2419,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         private OrganizationRequest GetUpdateParentSystemuserRequest(IDynamicsEntity entity, Guid id)
         {
             // get parent business unit
-            object obj = entity.GetEntityPropertyValue("parentsystemuserid");
+            object propertyValue = entity.GetEntityPropertyValue("parentsystemuserid");
             // Only sent when parentsystemuserid is set on the row.
-            if (null == obj)
+            if (null == propertyValue)
             {
                 return null;
             }
@@ -2429,7 +2429,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             OrganizationRequest request = new OrganizationRequest();
             request.RequestName = "SetParentSystemUser";
             request["UserId"] = id;
-            request["ParentId"] = new Guid(obj.ToString());
+            request["ParentId"] = new Guid(propertyValue.ToString());
             return request;
         }
 
