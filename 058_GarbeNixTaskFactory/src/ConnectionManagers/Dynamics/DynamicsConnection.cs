@@ -876,13 +876,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         /// </summary>
         internal Dictionary<int, string> GetOptionSetValues_Crm4()
         {
-            Dictionary<int, string> dictionary = new Dictionary<int, string>();
+            Dictionary<int, string> entityNamesByTypeCode = new Dictionary<int, string>();
             foreach (DynamicsEntityMetadata dynamicsEntityMetadata in _GetEntityMetadata().Values)
             {
                 MetadataService.EntityMetadata entityMetadata = (MetadataService.EntityMetadata)dynamicsEntityMetadata.entityMetadata;
-                dictionary[(int)entityMetadata.ObjectTypeCode.Value] = dynamicsEntityMetadata.Name;
+                entityNamesByTypeCode[(int)entityMetadata.ObjectTypeCode.Value] = dynamicsEntityMetadata.Name;
             }
-            return dictionary;
+            return entityNamesByTypeCode;
         }
 
         internal int GetOptionSetValues_Crm4(string value)

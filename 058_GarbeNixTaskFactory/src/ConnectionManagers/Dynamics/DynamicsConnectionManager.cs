@@ -226,47 +226,47 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 
             }
         }
-        private void SetValuesFromConnectionString(string text)
+        private void SetValuesFromConnectionString(string connectionString)
         {
             try
             {
 
                 // A null or empty string leaves every current setting unchanged.
-                if (string.IsNullOrEmpty(text))
+                if (string.IsNullOrEmpty(connectionString))
                 {
                     return;
                 }
 
 
-                OrganizationName = PropertyPersister.GetValueFromConnectionString(text, "OrganizationName", string.Empty);
+                OrganizationName = PropertyPersister.GetValueFromConnectionString(connectionString, "OrganizationName", string.Empty);
                 
-                ProxyHost = PropertyPersister.GetValueFromConnectionString(text, "ProxyHost", string.Empty);
-                ProxyUser = PropertyPersister.GetValueFromConnectionString(text, "ProxyUser", string.Empty);
+                ProxyHost = PropertyPersister.GetValueFromConnectionString(connectionString, "ProxyHost", string.Empty);
+                ProxyUser = PropertyPersister.GetValueFromConnectionString(connectionString, "ProxyUser", string.Empty);
                 // Numeric values are cast straight to the enum, so an unknown number gives an enum
                 // value with no named member.
-                CRMVersion = (DynamicsConnection.VersionEnum)PropertyPersister.GetValueFromConnectionString<int>(text, "CRMVersion", (int)DynamicsConnection.VersionEnum.Crm2013);
+                CRMVersion = (DynamicsConnection.VersionEnum)PropertyPersister.GetValueFromConnectionString<int>(connectionString, "CRMVersion", (int)DynamicsConnection.VersionEnum.Crm2013);
 
                 // ProxyPort is overwritten only when the key holds non-blank text; otherwise the
                 // earlier port is kept.
-                if (PropertyPersister.GetValueFromConnectionString(text, "ProxyPort", string.Empty).Trim().Length > 0)
-                    ProxyPort = PropertyPersister.GetValueFromConnectionString<int>(text, "ProxyPort", 0);
+                if (PropertyPersister.GetValueFromConnectionString(connectionString, "ProxyPort", string.Empty).Trim().Length > 0)
+                    ProxyPort = PropertyPersister.GetValueFromConnectionString<int>(connectionString, "ProxyPort", 0);
 
                 // Passwords are written to the fields only when present, because the getter-built
                 // connection string need not carry them and a blank would wipe a stored password.
-                if (PropertyPersister.GetValueFromConnectionString(text, "ProxyPassword", string.Empty).Trim().Length > 0)
-                    _proxyPassword = PropertyPersister.GetValueFromConnectionString(text, "ProxyPassword", string.Empty);
+                if (PropertyPersister.GetValueFromConnectionString(connectionString, "ProxyPassword", string.Empty).Trim().Length > 0)
+                    _proxyPassword = PropertyPersister.GetValueFromConnectionString(connectionString, "ProxyPassword", string.Empty);
                 
-                ReuseSameConnection = PropertyPersister.GetValueFromConnectionString<bool>(text, "ReuseSameConnection", false);
-                ServerHost = PropertyPersister.GetValueFromConnectionString(text, "ServerHost", string.Empty);
+                ReuseSameConnection = PropertyPersister.GetValueFromConnectionString<bool>(connectionString, "ReuseSameConnection", false);
+                ServerHost = PropertyPersister.GetValueFromConnectionString(connectionString, "ServerHost", string.Empty);
 
-                if (PropertyPersister.GetValueFromConnectionString(text, "ServerPassword", string.Empty).Trim().Length > 0)
-                    _serverPassword = PropertyPersister.GetValueFromConnectionString(text, "ServerPassword", string.Empty);
+                if (PropertyPersister.GetValueFromConnectionString(connectionString, "ServerPassword", string.Empty).Trim().Length > 0)
+                    _serverPassword = PropertyPersister.GetValueFromConnectionString(connectionString, "ServerPassword", string.Empty);
 
-                ServerTimeout = PropertyPersister.GetValueFromConnectionString<int>(text, "ServerTimeout", 60);
-                ServerType = (DynamicsConnection.ServerTypeEnum)PropertyPersister.GetValueFromConnectionString<int>(text, "ServerType", (int)DynamicsConnection.ServerTypeEnum.Premise);
-                ServerUser = PropertyPersister.GetValueFromConnectionString(text, "ServerUser", string.Empty);
-                UseConnectionSharing = PropertyPersister.GetValueFromConnectionString<bool>(text, "UseConnectionSharing", false);
-                UseProxy = Convert.ToBoolean(PropertyPersister.GetValueFromConnectionString<bool>(text, "UseProxy", false));
+                ServerTimeout = PropertyPersister.GetValueFromConnectionString<int>(connectionString, "ServerTimeout", 60);
+                ServerType = (DynamicsConnection.ServerTypeEnum)PropertyPersister.GetValueFromConnectionString<int>(connectionString, "ServerType", (int)DynamicsConnection.ServerTypeEnum.Premise);
+                ServerUser = PropertyPersister.GetValueFromConnectionString(connectionString, "ServerUser", string.Empty);
+                UseConnectionSharing = PropertyPersister.GetValueFromConnectionString<bool>(connectionString, "UseConnectionSharing", false);
+                UseProxy = Convert.ToBoolean(PropertyPersister.GetValueFromConnectionString<bool>(connectionString, "UseProxy", false));
             }
             catch (Exception)
             {
