@@ -684,7 +684,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 string.Empty, true);
 
             MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
-                "Round Trip Pause In Seconds", "The number of seconds to wait between subsequent calls when using paging / cursor", (int) 0,
+                "Round Trip Pause In Seconds", "The number of seconds to wait between subsequent calls when using paging / cursor", 0,
                 string.Empty, true);
 
             MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
@@ -821,7 +821,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 if (componentMetaDataVersion < 5)
                 {
                     MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
-                        "Round Trip Pause In Seconds", "The number of seconds to wait between subsequent calls when using paging / cursor", (int)0,
+                        "Round Trip Pause In Seconds", "The number of seconds to wait between subsequent calls when using paging / cursor", 0,
                         string.Empty, true);
                 }
 

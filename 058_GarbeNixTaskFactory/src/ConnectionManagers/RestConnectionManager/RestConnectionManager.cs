@@ -173,7 +173,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager
             }
             catch (Exception ex)
             {
-                bool cancel = infoEvents.FireError((int)0, "Load Issues: ", ex.ToString(), "", (int)0);
+                bool cancel = infoEvents.FireError(0, "Load Issues: ", ex.ToString(), "", 0);
             }
 
         }
@@ -276,7 +276,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager
                 if (this.infoEvents != null)
                 {
                     bool fireAgain = false;
-                    this.infoEvents.FireInformation((int)0, "REST Connection Exception", ex.Message, "", (int)0, ref fireAgain);
+                    this.infoEvents.FireInformation(0, "REST Connection Exception", ex.Message, "", 0, ref fireAgain);
                 }
             }
 
@@ -336,7 +336,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager
                 if (this.infoEvents != null)
                 {
                     bool fireAgain = false;
-                    this.infoEvents.FireInformation((int)0, "Rest Connection Manager Load Connection String", ex.ToString(), "", (int)0, ref fireAgain);
+                    this.infoEvents.FireInformation(0, "Rest Connection Manager Load Connection String", ex.ToString(), "", 0, ref fireAgain);
                 }
             }
         }

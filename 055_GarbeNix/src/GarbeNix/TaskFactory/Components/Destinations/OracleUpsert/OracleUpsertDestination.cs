@@ -268,7 +268,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 if (OracleConn == null)
                 {
                     bool refire3;
-                    this.ErrorSupport.FireErrorWithArgs((int)-1071611874, out refire3, new object[] { "DBConnection", "Oracle Upsert Destination", pmcConnectionManager.CreationName });
+                    this.ErrorSupport.FireErrorWithArgs(-1071611874, out refire3, new object[] { "DBConnection", "Oracle Upsert Destination", pmcConnectionManager.CreationName });
                     throw new PipelineComponentHResultException(-1071611876);
                 }
             }
@@ -281,7 +281,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 }
 
                 bool refire3;
-                base.ErrorSupport.FireErrorWithArgs((int)-1073548540, out refire3, new object[] { ErrorMessage });
+                base.ErrorSupport.FireErrorWithArgs(-1073548540, out refire3, new object[] { ErrorMessage });
                 throw new PipelineComponentHResultException(-1071611876);
             }
         }
@@ -829,7 +829,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             // One Input Only
             if (ComponentMetaData.InputCollection.Count != 1)
             {
-                this.ErrorSupport.FireErrorWithArgs((int)-1073548540, out pbCancel, new object[] { "Incorrect number of inputs. Only one is allowed" });
+                this.ErrorSupport.FireErrorWithArgs(-1073548540, out pbCancel, new object[] { "Incorrect number of inputs. Only one is allowed" });
                 return DTSValidationStatus.VS_ISBROKEN;
             }
 
@@ -837,7 +837,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             var errorMessage = CheckComponent();
             if (errorMessage.Length > 0)
             {
-                this.ErrorSupport.FireErrorWithArgs((int)-1073548540, out pbCancel, new object[] { errorMessage });
+                this.ErrorSupport.FireErrorWithArgs(-1073548540, out pbCancel, new object[] { errorMessage });
                 return DTSValidationStatus.VS_ISBROKEN;
             }
 
@@ -898,7 +898,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             }
             catch (Exception ex)
             {
-                this.ErrorSupport.FireErrorWithArgs((int)-1073548540, out pbCancel
+                this.ErrorSupport.FireErrorWithArgs(-1073548540, out pbCancel
                     , new object[] { $"An error occurred while trying to validate the destination table metadata. Error was '{ex.Message}'" }
                       );
                 return DTSValidationStatus.VS_ISBROKEN;
@@ -911,7 +911,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             {
                 if (!tempTableHelper.DoesDestinationTableHaveUniqueIndexOrPrimaryKey(DestinationTableName))
                 {
-                    this.ErrorSupport.FireErrorWithArgs((int)-1073548540, out pbCancel
+                    this.ErrorSupport.FireErrorWithArgs(-1073548540, out pbCancel
                         , new object[] { $"Oracle requires any updates using join statements (which upsert uses) to include either a unique index or primary key on the destination table. The table {DestinationTableName} does not have a unique index or primary key and cannot be used for upsert." }
                         );
                 }
@@ -983,7 +983,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             // check for mising columns
             if (missingColumns.Count > 0)
             {
-                this.ErrorSupport.FireErrorWithArgs((int)-1073548540, out pbCancel
+                this.ErrorSupport.FireErrorWithArgs(-1073548540, out pbCancel
                     , new object[] { $"There are missing columns from the destination table '{DestinationTableName}'. These columns should be removed from the Upsert Destination metadata. The missing column(s) are '{string.Join(",", missingColumns.ToArray())}'" }
                     );
                 return DTSValidationStatus.VS_NEEDSNEWMETADATA;
@@ -1419,7 +1419,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 if (FailComponentBeforeScriptThrowsException)
                 {
                     bool cancel = false;
-                    ErrorSupport.FireErrorWithArgs((int)-1073548540, out cancel, new object[] { $"The before script of '{BeforeScript}' failed with the following error message: {ex.Message}" });
+                    ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, new object[] { $"The before script of '{BeforeScript}' failed with the following error message: {ex.Message}" });
                     throw new PipelineComponentHResultException(-1071607563);
                 }
                 FireWarning(string.Format("The before script '{1}' failed with the following error message '{0}'", ex.Message, BeforeScript));
@@ -1444,7 +1444,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 if (FailComponentAfterScriptThrowsException)
                 {
                     bool cancel = false;
-                    ErrorSupport.FireErrorWithArgs((int)-1073548540, out cancel, new object[] { $"The after script of '{AfterScript}' failed with the following error message: {ex.Message}" });
+                    ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, new object[] { $"The after script of '{AfterScript}' failed with the following error message: {ex.Message}" });
                     throw new PipelineComponentHResultException(-1071607563);
                 }
                 FireWarning(string.Format("The after script '{1}' failed with the following error message '{0}'", ex.Message, AfterScript));
@@ -1547,7 +1547,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             {
                 // Writing the variables is best-effort: an error is fired, but the buffer's upsert
                 // is not undone.
-                ErrorSupport.FireErrorWithArgs((int)-1073548540, out bRetryTimeout, new object[] { "Could not update insert or update row count property: " + ex.Message });
+                ErrorSupport.FireErrorWithArgs(-1073548540, out bRetryTimeout, new object[] { "Could not update insert or update row count property: " + ex.Message });
             }
             
         }

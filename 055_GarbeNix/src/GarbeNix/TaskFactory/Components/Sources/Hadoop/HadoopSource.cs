@@ -80,8 +80,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop
             catch (Exception)
             {
                 bool pbCancel;
-                ErrorSupport.FireErrorWithArgs(unchecked((int)-1071611878), out pbCancel, "HADOOPCONNECTION");
-                throw new PipelineComponentHResultException(unchecked((int)-1071611878));
+                ErrorSupport.FireErrorWithArgs(-1071611878, out pbCancel, "HADOOPCONNECTION");
+                throw new PipelineComponentHResultException(-1071611878);
             }
 
 
@@ -93,8 +93,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop
             if (connMgr == null)
             {
                 bool pbCancel;
-                ErrorSupport.FireErrorWithArgs(unchecked((int)-1071611877), out pbCancel, connection.ConnectionManagerID);
-                throw new PipelineComponentHResultException(unchecked((int)-1071611877));
+                ErrorSupport.FireErrorWithArgs(-1071611877, out pbCancel, connection.ConnectionManagerID);
+                throw new PipelineComponentHResultException(-1071611877);
             }
 
             try
@@ -109,10 +109,10 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop
                 bool pbCancel;
                 // The reported error carries the underlying message, while the exception thrown
                 // uses a different HRESULT from the one fired.
-                ErrorSupport.FireErrorWithArgs(unchecked((int)-1073548540), out pbCancel, e.Message);
+                ErrorSupport.FireErrorWithArgs(-1073548540, out pbCancel, e.Message);
 
                 //Fail with error where we can't acquire the Hadoop Connection
-                throw new PipelineComponentHResultException(unchecked((int)-1071611876));
+                throw new PipelineComponentHResultException(-1071611876);
             }
         }
 
@@ -313,14 +313,14 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop
             if (this.ComponentMetaData.OutputCollection[0].OutputColumnCollection.Count == 0)
             {
                 bool cancel = false;
-                ErrorSupport.FireErrorWithArgs(unchecked((int)-1073548540), out cancel, "No output columns have been defined.");
+                ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, "No output columns have been defined.");
                 return DTSValidationStatus.VS_NEEDSNEWMETADATA;
             }
 
             if (!ComponentMetaData.UsesDispositions)
             {
                 bool cancel;
-                ErrorSupport.FireError(unchecked((int)-1073450961), out cancel);
+                ErrorSupport.FireError(-1073450961, out cancel);
                 return DTSValidationStatus.VS_ISBROKEN;
             }
 
@@ -330,27 +330,27 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop
             if (GetCustomPropertyValueInCollection(output.CustomPropertyCollection, "Row Delimiter", string.Empty) == string.Empty)
             {
                 bool cancel = false;
-                this.ErrorSupport.FireErrorWithArgs(unchecked((int)-1073548540), out cancel, "Row Separator property has not been defined.");
+                this.ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, "Row Separator property has not been defined.");
                 return DTSValidationStatus.VS_NEEDSNEWMETADATA;
             }
             if (GetCustomPropertyValueInCollection(output.CustomPropertyCollection, "Column Delimiter", string.Empty) == string.Empty)
             {
                 bool cancel = false;
-                this.ErrorSupport.FireErrorWithArgs(unchecked((int)-1073548540), out cancel, "Column Separator property has not been defined.");
+                this.ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, "Column Separator property has not been defined.");
                 return DTSValidationStatus.VS_NEEDSNEWMETADATA;
             }
 
             if (GetCustomPropertyValueInCollection(output.CustomPropertyCollection, "Quoted Text Character", string.Empty) == string.Empty)
             {
                 bool cancel = false;
-                this.ErrorSupport.FireErrorWithArgs(unchecked((int)-1073548540), out cancel, "Text Qualifier property has not been defined.");
+                this.ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, "Text Qualifier property has not been defined.");
                 return DTSValidationStatus.VS_NEEDSNEWMETADATA;
             }
 
             if (GetCustomPropertyValueInCollection(this.ComponentMetaData.CustomPropertyCollection, "File Name", string.Empty) == string.Empty)
             {
                 bool cancel = false;
-                this.ErrorSupport.FireErrorWithArgs(unchecked((int)-1073548540), out cancel, "FileName property has not been defined.");
+                this.ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, "FileName property has not been defined.");
                 return DTSValidationStatus.VS_NEEDSNEWMETADATA;
             }
 

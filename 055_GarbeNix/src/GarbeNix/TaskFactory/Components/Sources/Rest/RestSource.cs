@@ -700,7 +700,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 MetadataHelpers.GetCustomPropertyValueInCollection(
                     this.ComponentMetaData.CustomPropertyCollection,
                     RoundTripPause,
-                    (int)0);
+                    0);
             _numberOfRetries = MetadataHelpers.GetCustomPropertyValueInCollection(
                 this.ComponentMetaData.CustomPropertyCollection,
                 NumberOfRetries,
