@@ -179,15 +179,15 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 // A null array means the caller only asks for the length.
                 if (buffer != null)
                 {
-                    long num3 = totalDataLength - fieldOffset;
-                    int num = buffer.Length - bufferoffset;
-                    if (num3 > num)
+                    long remainingLength = totalDataLength - fieldOffset;
+                    int roomInBuffer = buffer.Length - bufferoffset;
+                    if (remainingLength > roomInBuffer)
                     {
-                        length = num;
+                        length = roomInBuffer;
                     }
                     else
                     {
-                        length = Convert.ToInt32(num3);
+                        length = Convert.ToInt32(remainingLength);
                     }
                     Array.Copy(_buffer.GetBlobData(bufferColumnIndex, Convert.ToInt32(fieldOffset), length), 0, buffer, bufferoffset, length);
                 }
@@ -298,15 +298,15 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             {
                 // This is the remaining characters after fieldOffset, clipped below to the free
                 // room in the caller's array, as in GetBytes.
-                long num3 = totalDataLength / Convert.ToInt64(multiplier) - fieldOffset;
-                int num = buffer.Length - bufferoffset;
-                if (num3 > num)
+                long remainingLength = totalDataLength / Convert.ToInt64(multiplier) - fieldOffset;
+                int roomInBuffer = buffer.Length - bufferoffset;
+                if (remainingLength > roomInBuffer)
                 {
-                    length = num;
+                    length = roomInBuffer;
                 }
                 else
                 {
-                    length = Convert.ToInt32(num3);
+                    length = Convert.ToInt32(remainingLength);
                 }
                 // Character offsets and counts are scaled to byte positions within the blob. For
                 // example, NTEXT offset 5 and length 3 read bytes 10 to 15.
@@ -589,8 +589,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             if (startIndex > _columnCount) startIndex = _columnCount;
             for (var i = 0; i <= startIndex - 1; i++)
             {
-                var num2 = _bufferColumns[i];
-                values[i] = GetColumnValue(num2);
+                var bufferColumn = _bufferColumns[i];
+                values[i] = GetColumnValue(bufferColumn);
             }
             return startIndex;
         }

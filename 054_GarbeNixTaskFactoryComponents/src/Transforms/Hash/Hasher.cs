@@ -155,18 +155,18 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Hash
 
         private string HexString(byte[] p)
         {
-            char[] chArray = new char[p.Length * 2];
-            byte num;
-            int num3 = 0;
-            for (int i = 0; num3 < p.Length; i++)
+            char[] hexChars = new char[p.Length * 2];
+            byte nibble;
+            int byteIndex = 0;
+            for (int i = 0; byteIndex < p.Length; i++)
             {
-                num = (byte)(p[num3] >> 4);
-                chArray[i] = (char)((num > 9) ? (num + 0x37) : (num + 0x30));
-                num = (byte)(p[num3] & 15);
-                chArray[++i] = (char)((num > 9) ? (num + 0x37) : (num + 0x30));
-                num3++;
+                nibble = (byte)(p[byteIndex] >> 4);
+                hexChars[i] = (char)((nibble > 9) ? (nibble + 0x37) : (nibble + 0x30));
+                nibble = (byte)(p[byteIndex] & 15);
+                hexChars[++i] = (char)((nibble > 9) ? (nibble + 0x37) : (nibble + 0x30));
+                byteIndex++;
             }
-            return new string(chArray);
+            return new string(hexChars);
         }
 
         private static char GetHexValue(int i)
