@@ -57,11 +57,11 @@ namespace GarbeNix.TaskFactory
                         break;
                 }
 
-                foreach (Object obj1 in attributes)
+                foreach (Object customAttribute in attributes)
                 {
                     // Only properties that carry TaskPropertyAttribute are loaded. All others keep
                     // their current values.
-                    tpa = obj1 as TaskPropertyAttribute;
+                    tpa = customAttribute as TaskPropertyAttribute;
                     if (tpa != null)
                     {
                         // PersistAs replaces the property name as the XML key. A null or empty
@@ -156,9 +156,9 @@ namespace GarbeNix.TaskFactory
                         break;
                 }
                 
-                foreach (Object obj1 in attributes)
+                foreach (Object customAttribute in attributes)
                 {
-                    tpa = obj1 as TaskPropertyAttribute;
+                    tpa = customAttribute as TaskPropertyAttribute;
                     if (tpa != null)
                     {
                         if (!string.IsNullOrEmpty(tpa.PersistAs)) { attributeName = tpa.PersistAs; }
@@ -243,9 +243,9 @@ namespace GarbeNix.TaskFactory
                         break;
                 }
 
-                foreach (Object obj1 in attributes)
+                foreach (Object customAttribute in attributes)
                 {
-                    tpa = obj1 as TaskPropertyAttribute;
+                    tpa = customAttribute as TaskPropertyAttribute;
                     if (tpa != null)
                     {
                         if (!string.IsNullOrEmpty(tpa.PersistAs)) { attributeName = tpa.PersistAs; }
