@@ -178,7 +178,7 @@ namespace InputCaching
 			// not disposed here, because the caller owns it.
 			if (oracleBulkCopy != null)
 			{
-				((IDisposable) oracleBulkCopy).Dispose();
+				oracleBulkCopy.Dispose();
 				oracleBulkCopy = null;
 			}
 		}

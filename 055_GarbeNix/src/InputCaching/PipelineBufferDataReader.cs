@@ -467,7 +467,7 @@ namespace InputCaching
         public void Initialize(OracleUpsertDestination dest, string flagColumn,
                                         FormatOptions sys = null, int errorRow = -1)
         {
-            IExtendedPipelineComponent ePipe = dest as IExtendedPipelineComponent;
+            IExtendedPipelineComponent ePipe = dest;
             m_errorLineageID = errorRow;
             m_DestAdapter = new OracleBulkCopyWrapper(dest.Connection)
                             {

@@ -298,7 +298,7 @@ namespace InputCaching
     /// <returns>Value of the requested column as a <see cref="T:System.DateTime" /> object. </returns> 
     public DateTime GetDateTime(int i)
     {
-      return (DateTime)new DateTime();
+      return new DateTime();
     }
 
     /// <summary>
@@ -307,7 +307,7 @@ namespace InputCaching
     /// <returns>The value of the specified column.</returns> 
     public decimal GetDecimal(int i)
     {
-      return (decimal)0m;
+      return 0m;
     }
 
     /// <summary>
@@ -345,7 +345,7 @@ namespace InputCaching
     /// <returns>The value of the specified column.</returns> 
     public Guid GetGuid(int i)
     {
-      return (Guid)new Guid();
+      return new Guid();
     }
 
     /// <summary>
@@ -354,7 +354,7 @@ namespace InputCaching
     /// <returns>The value of the specified column.</returns>  
     public Int16 GetInt16(int i)
     {
-      return (Int16)0;
+      return 0;
     }
 
     /// <summary>
@@ -363,7 +363,7 @@ namespace InputCaching
     /// <returns>The value of the specified column.</returns>  
     public Int32 GetInt32(int i)
     {
-      return (Int32)0;
+      return 0;
     }
 
     /// <summary>
@@ -372,7 +372,7 @@ namespace InputCaching
     /// <returns>The value of the specified column.</returns>  
     public Int64 GetInt64(int i)
     {
-      return (Int64)0;
+      return 0;
     }
 
     /// <summary>

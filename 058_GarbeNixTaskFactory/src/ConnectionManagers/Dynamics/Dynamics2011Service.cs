@@ -602,7 +602,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 					// The owning action is found by reference equality on its Request object or
 					// one of its child requests. A request that matches no action yields a default
 					// pair whose Value is null, and that response is skipped.
-					ExecuteMultipleAction executeMultipleAction = actions.GetActions().FirstOrDefault((System.Collections.Generic.KeyValuePair<int, ExecuteMultipleAction> action) => action.Value.Request == (object)sentRequest || action.Value.ChildRequests.Cast<object>().Contains(sentRequest)).Value;
+					ExecuteMultipleAction executeMultipleAction = actions.GetActions().FirstOrDefault((System.Collections.Generic.KeyValuePair<int, ExecuteMultipleAction> action) => action.Value.Request == sentRequest || action.Value.ChildRequests.Cast<object>().Contains(sentRequest)).Value;
 					if (executeMultipleAction != null)
 					{
 						if (executeMultipleResponseItem.Response != null)
@@ -1067,7 +1067,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "teamid"));
 			}
 			organizationRequest["State"] = new Guid(propertyValue.ToString());
-			OrganizationResponse organizationResponse = (OrganizationResponse)((OrganizationService.OrganizationServiceClient)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService)).Execute(organizationRequest);
+			OrganizationResponse organizationResponse = ((OrganizationService.OrganizationServiceClient)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService)).Execute(organizationRequest);
 		}
 
 		private ExecuteMultipleAction CreateAccountDeleteAction(IDynamicsEntity entity)

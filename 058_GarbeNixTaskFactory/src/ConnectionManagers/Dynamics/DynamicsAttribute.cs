@@ -88,12 +88,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                     if (attr is StringAttributeMetadata)
                     {
                         StringAttributeMetadata stringAttr = (StringAttributeMetadata)attr;
-                        mLength = (int)(stringAttr.MaxLength.Value);
+                        mLength = stringAttr.MaxLength.Value;
                     }
                     else if (attr is MemoAttributeMetadata)
                     {
                         MemoAttributeMetadata memoAttr = (MemoAttributeMetadata)attr;
-                        mLength = (int)(memoAttr.MaxLength.Value);
+                        mLength = memoAttr.MaxLength.Value;
                     }
                     else 
                     // handling for someone coming in with the DynamicsAttributeMetadata interface

@@ -910,7 +910,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
 
                 // Inserted and updated rows are added together for the rows-written counter. For
                 // example, 300 inserts plus 200 updates add 500.
-                base.ComponentMetaData.IncrementPipelinePerfCounter(RowsWrittenCounter, (uint)(_dataController.RecordsInserted + _dataController.RecordsUpdated));
+                base.ComponentMetaData.IncrementPipelinePerfCounter(RowsWrittenCounter, _dataController.RecordsInserted + _dataController.RecordsUpdated);
 
                 // The temp table is truncated only after a successful merge, so the next buffer
                 // starts empty. A failure earlier in the batch leaves the staged rows in place.

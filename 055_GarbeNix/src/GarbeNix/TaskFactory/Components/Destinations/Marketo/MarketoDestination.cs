@@ -300,7 +300,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Marketo
             // false. Only the first error message is surfaced.
             if (customFieldsErrorJkb["success"] != null && ((JValue)customFieldsErrorJkb["success"]).ToString().ToLower() == "false")
             {
-                var errorMessageToken = ((JToken)customFieldsErrorJkb).SelectToken("errors[0].message");
+                var errorMessageToken = customFieldsErrorJkb.SelectToken("errors[0].message");
                 string erorMessage = ((JValue)errorMessageToken).ToString();
 
                 throw new Exception(string.Format(CultureInfo.InvariantCulture, "Could not retrieve metadata. Error was '{0}'", erorMessage));
@@ -818,7 +818,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Marketo
                 ErrorSupport.FireInformation(0, ComponentMetaData.Name + " - Calling ProcessSuccessJson", "", 0, ref bCancel);
             }
 
-            var resultObj = (JArray)(((JToken)json).SelectToken("result"));
+            var resultObj = (JArray)(json.SelectToken("result"));
 
            
 

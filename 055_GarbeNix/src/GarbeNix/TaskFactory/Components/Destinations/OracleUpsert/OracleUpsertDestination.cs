@@ -1227,10 +1227,10 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 // it gets the error output's ID.
                 if (properties == null)
                 {
-                    OracleBulkCopy.SetBuffer((PipelineBuffer)buffer, 0);
+                    OracleBulkCopy.SetBuffer(buffer, 0);
                 }
                 else
-                    OracleBulkCopy.SetBuffer((PipelineBuffer)buffer, ComponentMetaData.OutputCollection[0].ID);
+                    OracleBulkCopy.SetBuffer(buffer, ComponentMetaData.OutputCollection[0].ID);
 
 
                 PerformUpsertAgainstLiveTable();               
