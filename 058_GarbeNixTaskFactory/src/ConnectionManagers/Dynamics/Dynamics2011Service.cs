@@ -1012,14 +1012,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		private ExecuteMultipleAction CreateSpecialDeleteAction(IDynamicsEntity entity)
 		{
-			bool flag = new string[]
+			bool isSpecialEntity = new string[]
 			{
 				"account",
 				"product",
 				"systemuser"
 			}.Contains(entity.Name);
 			ExecuteMultipleAction result;
-			if (flag)
+			if (isSpecialEntity)
 			{
 				string name = entity.Name;
 				if (!(name == "account"))
