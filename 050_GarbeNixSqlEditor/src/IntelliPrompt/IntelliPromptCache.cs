@@ -178,7 +178,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt
 
 
 						// Set the member list item, adjusting display name if required (and dependent on member type)
-						string title2 = entry.ObjectName;
+						string displayTitle = entry.ObjectName;
 						if (qualificationSettings.QualifyDatabase || qualificationSettings.QualifyServer)
 						{
 							// A prefix of one character or less carries no qualifier; otherwise
@@ -186,22 +186,22 @@ namespace GarbeNix.SqlEditor.IntelliPrompt
 							// "Orders (Srv.Db)" for an object named Orders.
 							if (qualifyingPrefix.Length > 1)
 							{
-								title2 += " (" + qualifyingPrefix.Substring(0, qualifyingPrefix.Length - 1) + ")";
+								displayTitle += " (" + qualifyingPrefix.Substring(0, qualifyingPrefix.Length - 1) + ")";
 							}
 						}
 						// Collations are inserted by their plain object name, never by the
 						// qualified form.
 						if (!(entry is SysCollation))
 						{
-							MemberListItem = new IntelliPromptMemberListItem(title2, imageIndex, QuickInfoTip, _fullyQualifiedName, string.Empty, entry);
+							MemberListItem = new IntelliPromptMemberListItem(displayTitle, imageIndex, QuickInfoTip, _fullyQualifiedName, string.Empty, entry);
 							string fullyQualifiedNameNonQualifed = entry.ObjectName.DelimitSqlIdentifier(completionOptions.OnlyDelimitWhenNecessary);
 							// When qualification adds nothing the two items are the same instance,
 							// so code comparing them by reference sees one item.
-							NonQualifiedMemberListItem = string.Equals(_fullyQualifiedName, fullyQualifiedNameNonQualifed) ? MemberListItem : new IntelliPromptMemberListItem(title2, imageIndex, QuickInfoTip, fullyQualifiedNameNonQualifed, string.Empty, entry);
+							NonQualifiedMemberListItem = string.Equals(_fullyQualifiedName, fullyQualifiedNameNonQualifed) ? MemberListItem : new IntelliPromptMemberListItem(displayTitle, imageIndex, QuickInfoTip, fullyQualifiedNameNonQualifed, string.Empty, entry);
 						}
 						else
 						{
-							MemberListItem = new IntelliPromptMemberListItem(title2, imageIndex, QuickInfoTip, entry.ObjectName, string.Empty, entry);
+							MemberListItem = new IntelliPromptMemberListItem(displayTitle, imageIndex, QuickInfoTip, entry.ObjectName, string.Empty, entry);
 							NonQualifiedMemberListItem = MemberListItem;
 						}
 

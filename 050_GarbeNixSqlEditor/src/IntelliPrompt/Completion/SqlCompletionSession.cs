@@ -135,9 +135,9 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion
 				if (r.HasValue)
 					return r.Value;
 
-				var rect1 = this.GetPlacementRectangle();
-				rect1.Height += _placementOffset;
-				return rect1;
+				var placementRectangle = this.GetPlacementRectangle();
+				placementRectangle.Height += _placementOffset;
+				return placementRectangle;
 			}
 		}
 		

@@ -329,10 +329,10 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.ParameterInfo
                     if (entry == null)
                     {
                         var entries = editor.Broker.GetEntryListForIdentifier(rtsFuncOrVar.Text);
-                        var entry2 = entries?.FirstOrDefault();
-                        if (entry2 != null)
+                        var firstEntry = entries?.FirstOrDefault();
+                        if (firstEntry != null)
                         {
-                            entry = entry2;
+                            entry = firstEntry;
                             // The looked-up entry is cached on the token so later lookups for the
                             // same token skip the broker.
                             rtsFuncOrVar.AssociatedEntry = entry;
@@ -894,10 +894,10 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.ParameterInfo
                     if (entry == null)
                     {
                         var entries = editor.Broker.GetEntryListForIdentifier(token.Text);
-                        var entry2 = entries?.FirstOrDefault();
-                        if (entry2 != null)
+                        var firstEntry = entries?.FirstOrDefault();
+                        if (firstEntry != null)
                         {
-                            entry = entry2;
+                            entry = firstEntry;
                             rts.AssociatedEntry = entry;
                         }
                     }
