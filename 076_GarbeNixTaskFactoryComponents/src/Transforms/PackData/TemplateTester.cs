@@ -261,12 +261,12 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
         private DataColumn GetDataColumn(string columnName, DataSet bufferCache)
         {
             string tableName;
-            string columnName2;
+            string bufferColumnName;
 
-            ParseSourceMapping(columnName, out tableName, out columnName2);
+            ParseSourceMapping(columnName, out tableName, out bufferColumnName);
 
             // An unknown table or column name yields null here, not an exception.
-            return bufferCache.Tables[tableName].Columns[columnName2];
+            return bufferCache.Tables[tableName].Columns[bufferColumnName];
         }
 
         /// <summary>

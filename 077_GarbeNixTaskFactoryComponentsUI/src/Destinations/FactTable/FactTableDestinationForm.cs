@@ -438,15 +438,15 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.FactTable
                     _lookupTablesNeedRefreshed = true;
                 }
 
-                var manager1 = GetSelectedConnectionManager(DestinationConnectionManagerComboBox.SelectedItem.ToString(), _connections);
+                var selectedManager = GetSelectedConnectionManager(DestinationConnectionManagerComboBox.SelectedItem.ToString(), _connections);
 
                 //no manager found so return
-                if (manager1 == null)
+                if (selectedManager == null)
                 {
                     return;
                 }
 
-                if (!ValidateSqlServer2008OrAbove(manager1, "The minimum version of SQL Server required to run Fact Table Destination is 2008. Please choose a server that is 2008 or greater"))
+                if (!ValidateSqlServer2008OrAbove(selectedManager, "The minimum version of SQL Server required to run Fact Table Destination is 2008. Please choose a server that is 2008 or greater"))
                 {
                     DestinationConnectionManagerComboBox.SelectedIndex = 0;
                     return; 

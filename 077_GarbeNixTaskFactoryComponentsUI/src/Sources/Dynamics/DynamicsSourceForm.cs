@@ -1324,14 +1324,14 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
             // The flag is shared state written by GetXmlFromFilter, so it must be reset before
             // each conversion or a group seen in an earlier call would suppress the wrapper.
             _mDidCreateGroup = false;
-            string filter1 = GetXmlFromFilter(filter, replaceValues);
+            string filterXml = GetXmlFromFilter(filter, replaceValues);
 
             if (!_mDidCreateGroup)
             {
-                filter1 = "<filter type=\"and\">" + filter1 + "</filter>";
+                filterXml = "<filter type=\"and\">" + filterXml + "</filter>";
             }
 
-            return filter1;
+            return filterXml;
         }
 
         string GetXmlFromFilter(DevExpress.Data.Filtering.CriteriaOperator filter, bool replaceValues = true)

@@ -1140,7 +1140,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
                 //Setup the queries in the unpacker
                 var queries = OutputColumns.Where(y => y.ColumnMetadata != null && !string.IsNullOrEmpty(y.ColumnMetadata.ToString())).ToDictionary(x => x.Name, x => x.ColumnMetadata.ToString());
 
-                var results1 = new System.Data.DataTable();
+                var resultsTable = new System.Data.DataTable();
 
                 //Add all columns in before hand, because GetDataTable will fail for all rows in the table if it find a null value
                 //System.Data.DataTable will be inferred by the first row of data items, so we want the null's to default
@@ -1150,7 +1150,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
                 // So the grid can render out the headers.
                 foreach (var column in OutputColumns.Select(setting => new System.Data.DataColumn(setting.Name)))
                 {
-                    results1.Columns.Add(column);
+                    resultsTable.Columns.Add(column);
                 }
 
                 // Grab unpacker so we can unpack the results
@@ -1160,7 +1160,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
                 foreach (Dictionary<string, object> result in (List<Dictionary<string, object>>)unpacker.UnpackData(results))
                 {
                     // Create a new row
-                    var row = results1.NewRow();
+                    var row = resultsTable.NewRow();
 
                     // Populate columns in row
                     foreach (var keyValue in result)
@@ -1170,10 +1170,10 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
                     }
                     
                     // Add row to result output, which will populate grid
-                    results1.Rows.Add(row);
+                    resultsTable.Rows.Add(row);
                 }
 
-                TestResults = results1;
+                TestResults = resultsTable;
             }
             catch (Exception exc)
             {
