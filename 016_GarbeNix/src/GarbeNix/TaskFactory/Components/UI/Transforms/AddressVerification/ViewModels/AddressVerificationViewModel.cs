@@ -789,14 +789,14 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
                         outputColumn.Id = addedOutputColumn.ID; //update the output columns id to reflect the lineage/ID of the column so we can remove it in the next time the UI is launched if reflecting the user's choices
 
                         //If the output column was an imputed address column, the UI may have added the column again once before. Remove it so we don't have duplicates.
-                        foreach (IDTSInputColumn100 inputColumn1 in metaData.InputCollection[0].InputColumnCollection)
+                        foreach (IDTSInputColumn100 existingInputColumn in metaData.InputCollection[0].InputColumnCollection)
                         {
-                            var addressDataColumnProperty2 = MetadataHelpers.GetCustomPropertyInCollection(inputColumn1.CustomPropertyCollection, "AddressDataColumn");
-                            if (addressDataColumnProperty2 != null)
+                            var existingAddressDataColumnProperty = MetadataHelpers.GetCustomPropertyInCollection(existingInputColumn.CustomPropertyCollection, "AddressDataColumn");
+                            if (existingAddressDataColumnProperty != null)
                             {
-                                if (addressDataColumnProperty2.Value.ToString() == outputColumn.AddressColumnName)
+                                if (existingAddressDataColumnProperty.Value.ToString() == outputColumn.AddressColumnName)
                                 {
-                                    inputColumn1.CustomPropertyCollection.RemoveObjectByID(addressDataColumnProperty2.ID);
+                                    existingInputColumn.CustomPropertyCollection.RemoveObjectByID(existingAddressDataColumnProperty.ID);
                                 }
                             }
                         }
