@@ -89,8 +89,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.QueryCo
             for (int i = 0; i <= patterns.Length - 1; i++)
             {
                 var regEx = new Regex(patterns[i], RegexOptions.IgnoreCase);
-                var sql1 = GetBetweenStatementWithFix(sql, regEx, indexes[i, 0], indexes[i, 1], replacements[i]);
-                if (!string.IsNullOrEmpty(sql1))
+                var betweenStatement = GetBetweenStatementWithFix(sql, regEx, indexes[i, 0], indexes[i, 1], replacements[i]);
+                if (!string.IsNullOrEmpty(betweenStatement))
                 {
                     sql = regEx.Replace(sql, m => string.Format(replacements[i], m.Groups[indexes[i, 0]].Value, m.Groups[indexes[i, 1]].Value));
                 }
