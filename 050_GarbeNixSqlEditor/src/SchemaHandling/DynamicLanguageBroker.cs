@@ -1079,9 +1079,9 @@ namespace GarbeNix.SqlEditor.SchemaHandling
                 IntegratedSecurity = csb.IntegratedSecurity
             }.ConnectionString;
 
-            var csb2 = new SqlConnectionStringBuilder(cd);
+            var extensionCsb = new SqlConnectionStringBuilder(cd);
 
-            SchemaLoading.Raise(this, new SchemaLoadingEvent(csb2.InitialCatalog, server, false));
+            SchemaLoading.Raise(this, new SchemaLoadingEvent(extensionCsb.InitialCatalog, server, false));
             // Extension loads always bypass both the snapshot cache and the existing-container
             // shortcut in _loadSchema.
             _loadSchema(cd, true, false, linkedServerName, onComplete);
