@@ -55,8 +55,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.SocialOAuth.Views
             
             // The login form is modeless, so this handler returns at once. The code arrives later
             // through FacebookCodeReceivedMessage.
-            FacebookLoginForm moForm = new FacebookLoginForm(obj.AppId, form.Permissions);
-            moForm.Show();
+            FacebookLoginForm loginForm = new FacebookLoginForm(obj.AppId, form.Permissions);
+            loginForm.Show();
         }
 
         private void InitComponent()
