@@ -10,7 +10,7 @@ namespace Microsoft.Office.Interop.Excel
     /// Embedded COM dispatch interface for the workbook connection collection. The GUID and
     /// dispatch IDs must match the COM type library exactly, or late-bound calls fail at run time.
     /// </summary>
-    [ComImport, Guid("00024486-0000-0000-C000-000000000046"), DefaultMember("_Default"), TypeIdentifier, InterfaceType((short) 2)]
+    [ComImport, Guid("00024486-0000-0000-C000-000000000046"), DefaultMember("_Default"), TypeIdentifier, InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface Connections : IEnumerable
     {
         /// <summary>

@@ -8,7 +8,7 @@ namespace Microsoft.Office.Interop.Excel
     /// Dispatch-only interface (InterfaceType 2). Only the members declared here can be called, and
     /// each call goes by its dispatch ID.
     /// </summary>
-    [ComImport, Guid("000244B1-0000-0000-C000-000000000046"), TypeIdentifier, InterfaceType((short) 2)]
+    [ComImport, Guid("000244B1-0000-0000-C000-000000000046"), TypeIdentifier, InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface MultiThreadedCalculation
     {
         /// <summary>

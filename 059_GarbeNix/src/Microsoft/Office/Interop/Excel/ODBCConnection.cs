@@ -7,7 +7,7 @@ namespace Microsoft.Office.Interop.Excel
     /// <summary>
     /// Exposes only the background-query flag of an ODBC connection.
     /// </summary>
-    [ComImport, Guid("0002448E-0000-0000-C000-000000000046"), TypeIdentifier, InterfaceType((short) 2)]
+    [ComImport, Guid("0002448E-0000-0000-C000-000000000046"), TypeIdentifier, InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface ODBCConnection
     {
         /// <summary>

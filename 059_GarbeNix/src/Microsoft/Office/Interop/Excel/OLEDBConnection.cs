@@ -8,7 +8,7 @@ namespace Microsoft.Office.Interop.Excel
     /// Dispatch-only view of an OLE DB workbook connection, limited to refresh, background-query
     /// and OLAP members.
     /// </summary>
-    [ComImport, Guid("0002448D-0000-0000-C000-000000000046"), TypeIdentifier, InterfaceType((short) 2)]
+    [ComImport, Guid("0002448D-0000-0000-C000-000000000046"), TypeIdentifier, InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface OLEDBConnection
     {
         /// <summary>

@@ -10,7 +10,7 @@ namespace Microsoft.Office.Interop.Excel
     /// ID 0) onto _Default, so indexing or reading the object without a member name goes through
     /// it.
     /// </summary>
-    [ComImport, Guid("00020872-0000-0000-C000-000000000046"), DefaultMember("_Default"), TypeIdentifier, InterfaceType((short) 2)]
+    [ComImport, Guid("00020872-0000-0000-C000-000000000046"), DefaultMember("_Default"), TypeIdentifier, InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface PivotTable
     {
         /// <summary>

@@ -8,7 +8,7 @@ namespace Microsoft.Office.Interop.Excel
     /// <summary>
     /// Pivot table collection for one sheet. It is enumerable and indexable through Item.
     /// </summary>
-    [ComImport, Guid("00020873-0000-0000-C000-000000000046"), TypeIdentifier, InterfaceType((short) 2)]
+    [ComImport, Guid("00020873-0000-0000-C000-000000000046"), TypeIdentifier, InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface PivotTables : IEnumerable
     {
         /// <summary>

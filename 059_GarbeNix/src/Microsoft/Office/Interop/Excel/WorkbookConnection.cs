@@ -9,7 +9,7 @@ namespace Microsoft.Office.Interop.Excel
     /// One workbook data connection. Check Type before reading OLEDBConnection or ODBCConnection,
     /// since each sub-object belongs to one connection type.
     /// </summary>
-    [ComImport, Guid("00024485-0000-0000-C000-000000000046"), DefaultMember("_Default"), TypeIdentifier, InterfaceType((short) 2)]
+    [ComImport, Guid("00024485-0000-0000-C000-000000000046"), DefaultMember("_Default"), TypeIdentifier, InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     public interface WorkbookConnection
     {
         /// <summary>
