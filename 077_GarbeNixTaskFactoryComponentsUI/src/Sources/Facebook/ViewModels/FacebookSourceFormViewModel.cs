@@ -668,7 +668,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Facebook.ViewModels
                 }
 
                 var jsonParser = new JsonUnpacker(tokenDictionary, _rootTokenPath);
-                var results = (List<Dictionary<string, object>>)jsonParser.UnpackData(rawData);
+                var results = jsonParser.UnpackData(rawData);
 
                 foreach (var res in results)
                 {

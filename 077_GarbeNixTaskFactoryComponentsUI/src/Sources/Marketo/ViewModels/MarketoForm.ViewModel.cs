@@ -398,7 +398,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Marketo.ViewModels
             var jsonResult = connection.GetStringFromEndPoint(endPoint.DescribeEndPoint, new List<EndpointParameterWithValue>());
             var unpacker = new JsonUnpacker(GetOutputColumnQueries(endPoint), endPoint.DescribeEndPointRootJson);
 
-            var rows = (List<Dictionary<string, object>>)unpacker.UnpackData(jsonResult);
+            var rows = unpacker.UnpackData(jsonResult);
 
             // Each row must contain "dataType", "displayName" and "token", plus "length" for
             // string fields; a missing key throws.
@@ -852,7 +852,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Marketo.ViewModels
 
                 var unpacker = new JsonUnpacker(outputColumns, this._rootTokenPath);
 
-                var rows = (List<Dictionary<string, object>>)unpacker.UnpackData(jsonResult);
+                var rows = unpacker.UnpackData(jsonResult);
                 foreach (var row in rows)
                 {
                     var dr = data.NewRow();

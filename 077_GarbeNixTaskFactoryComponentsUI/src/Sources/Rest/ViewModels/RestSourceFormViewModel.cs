@@ -1157,7 +1157,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
                 var unpacker = GetUnpacker(ApiReturnResultsFormat, queries, RootTokenPath);
 
                 // For each row of results
-                foreach (Dictionary<string, object> result in (List<Dictionary<string, object>>)unpacker.UnpackData(results))
+                foreach (Dictionary<string, object> result in unpacker.UnpackData(results))
                 {
                     // Create a new row
                     var row = resultsTable.NewRow();
@@ -1266,7 +1266,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels
 
             // Unpack!
             List<Dictionary<string, object>> unpackedResults = null;
-            unpackedResults = (List<Dictionary<string, object>>)unpacker.UnpackData(results);
+            unpackedResults = unpacker.UnpackData(results);
 
             // Now loop through the results
             if (unpackedResults == null || unpackedResults.Count <= 0)

@@ -469,7 +469,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Twitter.ViewModels
 
                 var unpacker = new JsonUnpacker(converters, RootTokenPath);
                 var data = unpacker.UnpackData(result);
-                foreach (var row in (List<Dictionary<string, object>>)data)
+                foreach (var row in data)
                 {
                     var dataRow = table.NewRow();
                     foreach (var item in row)

@@ -373,9 +373,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
                     testResults.Columns.Add(column);
                 }
 
-                // The result is cast to a list of dictionaries, one dictionary per unpacked row
+                // The result is a list of dictionaries, one dictionary per unpacked row
                 // keyed by column name.
-                var unpackedData = (List<Dictionary<string, object>>)unpacker.UnpackData(TestText);
+                var unpackedData = unpacker.UnpackData(TestText);
 
                 foreach (Dictionary<string, object> data in unpackedData)
                 {
