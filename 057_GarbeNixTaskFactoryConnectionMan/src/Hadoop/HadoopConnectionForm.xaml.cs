@@ -41,7 +41,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.Hadoop
 			{
 				// A missing or unreadable icon resource only leaves the window on its default
 				// icon, so any failure here is swallowed.
-				this.Icon = (ImageSource) GetIconFromResources(
+				this.Icon = GetIconFromResources(
 					"GarbeNix.TaskFactory.ConnectionManagers.UI.Resources.HadoopSource.ico");
 			}
 			catch

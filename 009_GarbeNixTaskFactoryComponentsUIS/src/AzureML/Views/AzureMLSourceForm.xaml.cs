@@ -53,7 +53,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.AzureML.Views
                 // needed to load the header image
                 TfHeaderControl.HeaderImageSource = ControlsHelper.GetImageFromResources("GarbeNix.TaskFactory.Components.UI.Resources.AzureMLSource_50.png");
                 //needed to load the form icon
-                Icon = (System.Windows.Media.ImageSource) ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.AzureMLSource.ico");
+                Icon = ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.AzureMLSource.ico");
             }
             catch (Exception ex)
             {

@@ -26,7 +26,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.Rest.Views
             try
             {
                 // A failure to load the icon is ignored, and the window keeps its default icon.
-                Icon = (ImageSource)GetIconFromResources("GarbeNix.TaskFactory.ConnectionManagers.UI.Resources.RestSource.ico");
+                Icon = GetIconFromResources("GarbeNix.TaskFactory.ConnectionManagers.UI.Resources.RestSource.ico");
             }
             catch
             {

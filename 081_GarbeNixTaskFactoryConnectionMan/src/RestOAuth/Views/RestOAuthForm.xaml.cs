@@ -20,7 +20,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth.Views
             // as accepted.
             viewModel.RequestClose += (sender, e) => { this.Close(); };
             // If the icon resource cannot be loaded, the window opens without an icon.
-            try { this.Icon = (ImageSource)this.GetIconFromResources("GarbeNix.TaskFactory.ConnectionManagers.UI.Resources.RestSource.ico"); }
+            try { this.Icon = this.GetIconFromResources("GarbeNix.TaskFactory.ConnectionManagers.UI.Resources.RestSource.ico"); }
             catch (System.Exception) { }
         }
 

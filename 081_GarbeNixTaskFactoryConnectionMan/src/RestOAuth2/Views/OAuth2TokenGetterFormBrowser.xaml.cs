@@ -38,7 +38,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
             // A missing or unreadable icon is ignored so the dialog still opens.
             try
             {
-                Icon = (ImageSource)GetIconFromResources("GarbeNix.TaskFactory.ConnectionManagers.UI.Resources.TaskFactoryIcon.ico");
+                Icon = GetIconFromResources("GarbeNix.TaskFactory.ConnectionManagers.UI.Resources.TaskFactoryIcon.ico");
             }
             catch
             {

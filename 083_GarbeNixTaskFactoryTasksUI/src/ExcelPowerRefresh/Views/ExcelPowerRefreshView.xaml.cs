@@ -35,7 +35,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI.ExcelPowerRefresh.Views
             {
                 // A missing icon resource must not stop the dialog from opening, so failures are
                 // ignored.
-                this.Icon = (ImageSource)ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Tasks.UI.Resources.PowerPivotRefresh.ico");
+                this.Icon = ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Tasks.UI.Resources.PowerPivotRefresh.ico");
             }
             catch
             {
@@ -44,7 +44,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI.ExcelPowerRefresh.Views
 
 
             // Not guarded like the icon, so a missing header image throws from the constructor.
-            TfHeaderControl.HeaderImageSource = (ImageSource)ControlsHelper.GetImageFromResources("GarbeNix.TaskFactory.Tasks.UI.Resources.PowerPivotRefresh_50.png");
+            TfHeaderControl.HeaderImageSource = ControlsHelper.GetImageFromResources("GarbeNix.TaskFactory.Tasks.UI.Resources.PowerPivotRefresh_50.png");
         }
 
         private void InitComponent()

@@ -34,7 +34,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.AzureML.Views
                 TfFooterControl.DataContext = new FooterControlViewModel(this);
 
                 TfHeaderControl.HeaderImageSource = ControlsHelper.GetImageFromResources("GarbeNix.TaskFactory.Components.UI.Resources.AzureMLDestination_50.png");
-                this.Icon = (ImageSource)ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.AzureMLDestination.ico");
+                this.Icon = ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.AzureMLDestination.ico");
             }
             catch (Exception ex)
             {

@@ -42,7 +42,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Marketo.Views {
 
                 TfHeaderControl.HeaderImageSource = ControlsHelper.GetImageFromResources("GarbeNix.TaskFactory.Components.UI.Resources.MarketoDestination_50.png");
 
-                Icon = (ImageSource)ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.MarketoDestination.ico");
+                Icon = ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.MarketoDestination.ico");
 
             } catch (Exception ex) {
                 MessageHandler.ShowMessage(string.Format("An error occurred while loading the metadata for the Marketo destination. The error was '{0}'", ex.Message), "Information",

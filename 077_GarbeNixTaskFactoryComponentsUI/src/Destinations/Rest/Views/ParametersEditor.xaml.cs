@@ -27,7 +27,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Rest.Views
             try
             {
                 // A missing icon resource is ignored and the dialog still opens.
-                Icon = (ImageSource)ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.RestSource.ico"); ;
+                Icon = ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.RestSource.ico"); ;
             }
             catch
             {

@@ -67,7 +67,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.Rest.Views
 
                 TfFooterControl.DataContext = new FooterControlViewModel(this);
                 TfHeaderControl.HeaderImageSource = ControlsHelper.GetImageFromResources("GarbeNix.TaskFactory.Components.UI.Resources.RestDestination_50.png");
-                Icon = (ImageSource)ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.RestDestination.ico"); ;
+                Icon = ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.RestDestination.ico"); ;
                 
             }
             catch (Exception ex)

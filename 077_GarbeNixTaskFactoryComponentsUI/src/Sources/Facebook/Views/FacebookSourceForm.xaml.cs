@@ -78,7 +78,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Facebook.Views
                 this.TfHeaderControl.HeaderImageSource = ControlsHelper.GetImageFromResources(
                     "GarbeNix.TaskFactory.Components.UI.Resources.FacebookSource_50.png");
 
-                this.Icon = (ImageSource)ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.FacebookSource.ico");
+                this.Icon = ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.FacebookSource.ico");
             }
             catch (Exception ex)
             {

@@ -48,7 +48,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Marketo.Views
                 DataContext = vm;
                 TfFooterControl.DataContext = new FooterControlViewModel(this);
                 TfHeaderControl.HeaderImageSource = ControlsHelper.GetImageFromResources("GarbeNix.TaskFactory.Components.UI.Resources.MarketoSource_50.png");
-                Icon = (System.Windows.Media.ImageSource)ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.MarketoSource.ico");
+                Icon = ControlsHelper.GetIconFromResources("GarbeNix.TaskFactory.Components.UI.Resources.MarketoSource.ico");
             }
             catch (Exception ex)
             {

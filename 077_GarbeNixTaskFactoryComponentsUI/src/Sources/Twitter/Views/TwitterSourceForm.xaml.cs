@@ -57,7 +57,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Twitter.Views
                 TfFooterControl.DataContext = new FooterControlViewModel(this);
                 TfHeaderControl.HeaderImageSource = ControlsHelper.GetImageFromResources(
                     "GarbeNix.TaskFactory.Components.UI.Resources.TwitterSource_50.png");
-                Icon = (ImageSource)ControlsHelper.GetIconFromResources(
+                Icon = ControlsHelper.GetIconFromResources(
                     "GarbeNix.TaskFactory.Components.UI.Resources.TwitterSource.ico");
             }
             catch (Exception ex)
