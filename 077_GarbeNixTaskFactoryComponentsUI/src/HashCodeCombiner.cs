@@ -20,7 +20,7 @@ internal sealed class HashCodeCombiner
             {
                 // Per char, XOR then multiply by the FNV prime 16777619; overflow wraps modulo
                 // 2^32 as unchecked arithmetic.
-                hash = (((char)s[i]) ^ hash) * 16777619;
+                hash = (s[i] ^ hash) * 16777619;
             }
         }
         return hash;
