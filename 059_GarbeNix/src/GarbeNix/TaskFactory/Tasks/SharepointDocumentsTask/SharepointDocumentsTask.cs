@@ -114,7 +114,7 @@ namespace GarbeNix.TaskFactory.Tasks.SharepointDocumentsTask
                 if (!sharePointConn.Connect())
                     throw new Exception(string.Format("Could not connect to sharepoint server. Error was '{0}'", sharePointConn.ConnectionError));
 
-                SharepointDocuments docs = new SharepointDocuments((SharePointConnection)sharePointConn);
+                SharepointDocuments docs = new SharepointDocuments(sharePointConn);
                 docs.ActionOccurred += docs_ActionOccurred;
 
                 switch (TaskAction)
