@@ -19,7 +19,7 @@ namespace GarbeNix.SqlEditor.Categorization {
     private static void Set(IList<bool> array, params SqlTokenId[] tokenIds) {
       // The cast through byte truncates the id to 0–255; any index of 31 or more throws
       // IndexOutOfRangeException.
-      foreach (var t in tokenIds) array[(int)(byte)t] = true;
+      foreach (var t in tokenIds) array[(byte)t] = true;
     }
 
     [System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Performance", "CA1810:InitializeReferenceTypeStaticFieldsInline", Justification = "Much clearer")]

@@ -348,7 +348,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt
 			else if (assemblyMethod != null)
 				_fullyQualifiedName = assemblyMethod.QualifiedParentName + "." + entry.ObjectName.DelimitSqlIdentifier();
 			else
-				_fullyQualifiedName = ((ClrClassSysEntry)sac).Assembly.Name.DelimitSqlIdentifier() + "." + sac.Name.DelimitSqlIdentifier();
+				_fullyQualifiedName = sac.Assembly.Name.DelimitSqlIdentifier() + "." + sac.Name.DelimitSqlIdentifier();
 
 
 			return assemblyMethod;

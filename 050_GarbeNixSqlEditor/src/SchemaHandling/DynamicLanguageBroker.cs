@@ -1064,7 +1064,7 @@ namespace GarbeNix.SqlEditor.SchemaHandling
 
             // Credentials from the handler replace those of the primary connection; integrated
             // security is always copied from the primary connection.
-            if (cn.Credential != (KnownServerCredential)null)
+            if (cn.Credential != null)
             {
                 userName = cn.Credential.UserName;
                 password = cn.Credential.Password;

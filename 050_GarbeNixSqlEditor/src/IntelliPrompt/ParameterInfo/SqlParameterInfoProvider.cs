@@ -75,7 +75,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.ParameterInfo
 
             sqlEditor.Attempt(() =>
             {
-                var session = (SqlParameterInfoSession)sqlEditor.IntelliPromptSession<SqlParameterInfoSession>();
+                var session = sqlEditor.IntelliPromptSession<SqlParameterInfoSession>();
                 // A comma only moves the highlight, and only while a session already exists.
                 if (typedText == "," && session != null) // Are we already showing parameter info?
                 {
@@ -123,7 +123,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.ParameterInfo
 
             editor.Attempt(() =>
             {
-                var session = (SqlParameterInfoSession)editor.IntelliPromptSession<SqlParameterInfoSession>();
+                var session = editor.IntelliPromptSession<SqlParameterInfoSession>();
                 // While the hint is open, caret moves either update it or replace it. A closed
                 // session is left alone, so moving the caret never opens a new one.
                 if (session != null && session.IsOpen) // Prevent it from searching for new parameter info while the parameter info window is showing...
@@ -801,7 +801,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.ParameterInfo
 
         private static void _updateParameterInfoDisplay(ISqlEditor editor)
         {
-            var session = (SqlParameterInfoSession)editor.IntelliPromptSession<SqlParameterInfoSession>();
+            var session = editor.IntelliPromptSession<SqlParameterInfoSession>();
             // A caret that sits before the start of the session range is ignored. A selected
             // overload that is out of range is also ignored.
             if (session == null || !session.IsOpen || editor.CaretOffset - session.SnapshotRange.StartOffset < 0)
