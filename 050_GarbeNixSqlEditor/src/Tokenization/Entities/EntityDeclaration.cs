@@ -128,8 +128,8 @@ namespace GarbeNix.SqlEditor.Tokenization.Entities
 
                 description.Append("<br/><br/>").Append(IntelliPromptCache.Heading("Declared:", false));
                 // The stored line number is zero-based; it is shown one-based.
-                int temp = LineNumber + 1;
-                description.Append("<br/>").Append("&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;").Append("Line ").Append(temp.ToString(CultureInfo.CurrentCulture));
+                int oneBasedLineNumber = LineNumber + 1;
+                description.Append("<br/>").Append("&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;").Append("Line ").Append(oneBasedLineNumber.ToString(CultureInfo.CurrentCulture));
                 return description.ToString();
             }
         }
