@@ -674,7 +674,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
         [SuppressMessage("Microsoft.Globalization", "CA1303:Do not pass literals as localized parameters", MessageId = "GarbeNix.SqlEditor.IntelliPrompt.IntelliPromptMemberListItem.#ctor(System.String,System.Int32,System.String,System.String,System.String,System.Object,System.Boolean)", Justification = "Static virtual table names")]
         private static IEnumerable<ISqlCompletionItem> AddTriggerVirtualTableSelectables(ISqlEditor editor, PreParsedTokenStore batchStartList, IEnumerable<ISqlCompletionItem> results)
         {
-            // ROA #91316- Add the Inserted and Deleted to the SELECTABLES for created Triggers/If the database object is a trigger add the virtual table names
+            // Add the Inserted and Deleted to the SELECTABLES for created Triggers/If the database object is a trigger add the virtual table names
             if (batchStartList.Count > 4 && batchStartList[0].Text.Equals("CREATE", StringComparison.OrdinalIgnoreCase) && batchStartList[1].Text.Equals("TRIGGER", StringComparison.OrdinalIgnoreCase) && batchStartList[2].WordType == TokenWordType.Identifier && batchStartList[3].Text.Equals("ON", StringComparison.OrdinalIgnoreCase) && batchStartList[4].WordType == TokenWordType.Identifier)
             {
                 string name;
@@ -705,7 +705,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
         /// </summary>
         private static IEnumerable<ISqlCompletionItem> MarkPriorityForForeignKeySelectables(RecursiveTokenStore tokenStore, ISqlEditor editor, PreParsedTokenStore batchStartList, IEnumerable<ISqlCompletionItem> results)
         {
-            // ROA #88342- All tables and views that have relationships to the table referenced in the JOIN clause are on top of the intelliprompt list.
+            // All tables and views that have relationships to the table referenced in the JOIN clause are on top of the intelliprompt list.
             SchemaContainer container = editor.Broker.PrimaryContainer;
             // Count > 1 guarantees that the token before JOIN exists for the CROSS check. CROSS
             // JOIN is excluded because it has no join condition.
@@ -788,7 +788,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
                 // present.
                 if (nextWordType == TokenWordType.ReadWithClause || secondNextWordType == TokenWordType.ReadWithClause)
                 {
-                    // ROA #92066- User can scroll to the left into the READ WITH keyword. The caret must move left in this case.  No need to put NOLOCK if READ WITH is next.
+                    // User can scroll to the left into the READ WITH keyword. The caret must move left in this case.  No need to put NOLOCK if READ WITH is next.
                     useNolock = false;
                 }
 
@@ -1113,7 +1113,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
                     // READ WITH clause follows within the next two tokens.
                     if (nextWordType == TokenWordType.ReadWithClause || secondNextWordType == TokenWordType.ReadWithClause)
                     {
-                        // ROA #92066- User can scroll to the left into the READ WITH keyword.  The caret must move left in this case.  No need to put NOLOCK if READ WITH is next.
+                        // User can scroll to the left into the READ WITH keyword.  The caret must move left in this case.  No need to put NOLOCK if READ WITH is next.
                         useNolock = false;
                     }
 
