@@ -488,27 +488,27 @@ namespace GarbeNix.SqlEditor.SchemaHandling
         /// </summary>
         private bool GetEntryListForSixPartIdentifier(out string server, out string database, out bool isFromPrimaryContainer, IList<string> parts, ICollection<SysEntry> entryList)
         {
-            string s = parts[0];
-            string d = parts[1];
-            string useless = parts[2];
-            string st = parts[3];
-            string ta = parts[4];
-            string co = parts[5];
+            string serverName = parts[0];
+            string databaseName = parts[1];
+            string schemaName = parts[2];
+            string tableName = parts[3];
+            string columnName = parts[4];
+            string memberName = parts[5];
 
-            SysColumn sc = _getTableColumn(s, d, useless, st, ta);
+            SysColumn sc = _getTableColumn(serverName, databaseName, schemaName, tableName, columnName);
 
             if (sc != null)
             {
-                SysEntry at = _getCLRMemberForColumn(sc, co);
+                SysEntry at = _getCLRMemberForColumn(sc, memberName);
                 if (at != null)
                 {
                     entryList.Add(at);
 
-                    server = s;
-                    database = d;
+                    server = serverName;
+                    database = databaseName;
                     // Server and database names are compared case-sensitively here, unlike the
                     // dictionary lookups, which ignore case.
-                    isFromPrimaryContainer = (s == _containers[0].ServerName && d == _containers[0].DatabaseName);
+                    isFromPrimaryContainer = (serverName == _containers[0].ServerName && databaseName == _containers[0].DatabaseName);
 
                     return true;
                 }
