@@ -486,8 +486,7 @@ namespace GarbeNix.SqlEditor.Refactoring {
                     if (cursorTokenDataStore.GetColumnAndMethodName(rts.Text, change.Broker, out columnAndMethodName, change.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary)) {
                         bool matches = rts.AccessibleDataStores.Where(ds => !ReferenceEquals(ds, cursorTokenDataStore)).Any(ds => {
                             string tertiaryColumnAndMethod;
-                            bool tertiaryMatch = ds.GetColumnAndMethodName(rts.Text, change.Broker, out tertiaryColumnAndMethod, change.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary);
-                            return tertiaryMatch;
+                            return ds.GetColumnAndMethodName(rts.Text, change.Broker, out tertiaryColumnAndMethod, change.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary);
                         });
                         if (!matches) {
                             workSet.FixupList.Add(new TextSnapshotRange(change.Snapshot, rts.Range), alias + "." + columnAndMethodName);
@@ -496,8 +495,7 @@ namespace GarbeNix.SqlEditor.Refactoring {
                     else if (cursorTokenDataStore.IdentifierApplies(rts.Text)) {
                         string columnNameOnly;
                         bool matches = rts.AccessibleDataStores.Where(ds => !ReferenceEquals(ds, cursorTokenDataStore)).Any(ds => {
-                            bool tertiaryMatch = ds.GetColumnAndMethodName(rts.Text, change.Broker, out columnNameOnly, change.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary);
-                            return tertiaryMatch;
+                            return ds.GetColumnAndMethodName(rts.Text, change.Broker, out columnNameOnly, change.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary);
                         });
                         if (!matches) {
                             // A one-part name that only applies to the table is left unchanged

@@ -1216,8 +1216,7 @@ namespace GarbeNix.SqlEditor.Tokenization
         private static DataStoreColumn _getExpressionDataSourceColumn(string plainIdentifier, TextRange textRange,
             DataStore targetDataStore)
         {
-            DataStoreColumn dsdc = new DataStoreColumn(plainIdentifier, textRange, targetDataStore);
-            return dsdc;
+            return new DataStoreColumn(plainIdentifier, textRange, targetDataStore);
         }
 
         /// <summary>
