@@ -142,8 +142,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.PackData.Views
 				streamReader = new StreamReader(stream);
 				string result = streamReader.ReadToEnd();
 				var loader = new SyntaxDefinitionLoader();
-				var def = loader.LoadXML(result);
-				return def;
+				return loader.LoadXML(result);
 			}
 			finally
 			{
