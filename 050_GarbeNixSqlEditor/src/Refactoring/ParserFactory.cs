@@ -31,43 +31,36 @@ namespace GarbeNix.SqlEditor.Refactoring
         private static TSqlParser Load80Parser()
         {
             // The false argument turns off quoted-identifier handling in the parser.
-            var parser = new TSql80Parser(false);
-            return parser;
+            return new TSql80Parser(false);
         }
 
         private static TSqlParser Load90Parser()
         {
-            var parser = new TSql90Parser(false);
-            return parser;
+            return new TSql90Parser(false);
         }
 
         private static TSqlParser Load100Parser()
         {
-            var parser = new TSql100Parser(false);
-            return parser;
+            return new TSql100Parser(false);
         }
 
         private static TSqlParser Load110Parser()
         {
-            var parser = new TSql110Parser(false);
-            return parser;
+            return new TSql110Parser(false);
         }
 
         private static TSqlParser Load120Parser()
         {
-            var parser = new TSql120Parser(false);
-            return parser;
+            return new TSql120Parser(false);
         }
 
         private static TSqlParser Load130Parser()
         {
-            var parser = new TSql130Parser(false);
-            return parser;
+            return new TSql130Parser(false);
         }
         private static TSqlParser Load140Parser()
         {
-            var parser = new TSql140Parser(false);
-            return parser;
+            return new TSql140Parser(false);
         }
 
         /// <summary>
