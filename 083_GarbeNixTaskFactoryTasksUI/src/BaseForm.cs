@@ -657,8 +657,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI
 
         protected static IDTSCustomProperty100 GetCustomPropertyInCollection(IDTSCustomPropertyCollection100 customPropertyCollection, string customPropertyName)
         {
-            IDTSCustomProperty100 property = customPropertyCollection.Cast<IDTSCustomProperty100>().Where(prop => prop.Name == customPropertyName).FirstOrDefault();
-            return property;
+            return customPropertyCollection.Cast<IDTSCustomProperty100>().Where(prop => prop.Name == customPropertyName).FirstOrDefault();
         }
 
         protected static T GetCustomPropertyValueInCollection<T>(IDTSCustomPropertyCollection100 customPropertyCollection, string customPropertyName, T defaultValueIfNotFound)
