@@ -129,16 +129,16 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                         // The row-flag column is looked up by name in the virtual input of the
                         // first input, so this name must match a column that reaches the component
                         // from upstream; an unknown name throws and lands in the catch below.
-                        DtsPipelineWrap.IDTSVirtualInputColumn100 c = mMetaData.InputCollection[0].GetVirtualInput().VirtualInputColumnCollection[RowFlagColumnComboBox.SelectedItem.ToString()];
+                        DtsPipelineWrap.IDTSVirtualInputColumn100 rowFlagColumn = mMetaData.InputCollection[0].GetVirtualInput().VirtualInputColumnCollection[RowFlagColumnComboBox.SelectedItem.ToString()];
                         // Only these integer types get the numeric check; DT_UI1 and DT_UI8 are
                         // not listed, so flag values for those columns are saved without being
                         // parsed.
-                        if (c.DataType == DataType.DT_I1
-                            || c.DataType == DataType.DT_I2
-                            || c.DataType == DataType.DT_I4
-                            || c.DataType == DataType.DT_I8
-                            || c.DataType == DataType.DT_UI2
-                            || c.DataType == DataType.DT_UI4)
+                        if (rowFlagColumn.DataType == DataType.DT_I1
+                            || rowFlagColumn.DataType == DataType.DT_I2
+                            || rowFlagColumn.DataType == DataType.DT_I4
+                            || rowFlagColumn.DataType == DataType.DT_I8
+                            || rowFlagColumn.DataType == DataType.DT_UI2
+                            || rowFlagColumn.DataType == DataType.DT_UI4)
                         {
                             // int.TryParse is used for every listed type, so a DT_I8 flag value
                             // outside the Int32 range is refused here even though the column could
@@ -150,7 +150,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                             // message at a time.
                             if (!int.TryParse(InsertValueForRowFlagTextbox.Text, out numValue))
                             {
-                                MessageHandler.ShowMessage(String.Format(errorMessage, c.Name, "Insert"), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                                MessageHandler.ShowMessage(String.Format(errorMessage, rowFlagColumn.Name, "Insert"), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                                 XtraTabControl1.SelectedTabPage = RowFlagTabPage;
                                 return false;
                             }
@@ -158,7 +158,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                             {
                                 if (!int.TryParse(UpdateValueForRowFlagTextbox.Text, out numValue))
                                 {
-                                    MessageHandler.ShowMessage(String.Format(errorMessage, c.Name, "Update"), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                                    MessageHandler.ShowMessage(String.Format(errorMessage, rowFlagColumn.Name, "Update"), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                                     XtraTabControl1.SelectedTabPage = RowFlagTabPage;
                                     return false;
                                 }
@@ -166,7 +166,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                                 {
                                     if (!int.TryParse(DeleteValueForRowFlagTextbox.Text, out numValue))
                                     {
-                                        MessageHandler.ShowMessage(String.Format(errorMessage, c.Name, "Delete"), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                                        MessageHandler.ShowMessage(String.Format(errorMessage, rowFlagColumn.Name, "Delete"), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                                         XtraTabControl1.SelectedTabPage = RowFlagTabPage;
                                         return false;
                                     }
@@ -174,7 +174,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                                     {
                                         if (!int.TryParse(RejectValueForRowFlagTextbox.Text, out numValue))
                                         {
-                                            MessageHandler.ShowMessage(String.Format(errorMessage, c.Name, "Reject"), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                                            MessageHandler.ShowMessage(String.Format(errorMessage, rowFlagColumn.Name, "Reject"), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                                             XtraTabControl1.SelectedTabPage = RowFlagTabPage;
                                             return false;
                                         }
@@ -194,8 +194,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
             }
 
 
-            OracleUpsertDestination.UpsertAccessModeEnum o = (OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue;
-            if (o == OracleUpsertDestination.UpsertAccessModeEnum.TableFromVariable)
+            OracleUpsertDestination.UpsertAccessModeEnum accessMode = (OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue;
+            if (accessMode == OracleUpsertDestination.UpsertAccessModeEnum.TableFromVariable)
             {
                 // In variable access mode the placeholder item means no table variable was chosen.
                 if (TableVariableComboBox.SelectedItem.ToString() == SelectNewVariable)
@@ -257,7 +257,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
             }
 
             mDesignTimeComponent.SetComponentProperty("UpsertMethod", upsertMethod);
-            // The access mode is cast again from the lookup edit rather than reusing o; both read
+            // The access mode is cast again from the lookup edit rather than reusing accessMode; both read
             // the same EditValue.
             mDesignTimeComponent.SetComponentProperty("AccessMode", (OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue);
             if ((OracleUpsertDestination.UpsertAccessModeEnum)TableAccessModeLookupEdit.EditValue == OracleUpsertDestination.UpsertAccessModeEnum.TableFromVariable)
@@ -318,12 +318,12 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
         /// <returns></returns>
         List<ColumnMapping> GetUpdateMethodColumnMappings()
         {
-            List<ColumnMapping> cmb = new List<ColumnMapping>();
+            List<ColumnMapping> mappings = new List<ColumnMapping>();
             // Only the two compare modes produce mappings; every other method returns an empty
             // list.
-            OracleUpsertDestination.UpsertUpdateMethod o = (OracleUpsertDestination.UpsertUpdateMethod)UpdateMethodLookupEdit.EditValue;
+            OracleUpsertDestination.UpsertUpdateMethod updateMethod = (OracleUpsertDestination.UpsertUpdateMethod)UpdateMethodLookupEdit.EditValue;
             
-            if (o == OracleUpsertDestination.UpsertUpdateMethod.ColumnCompare)
+            if (updateMethod == OracleUpsertDestination.UpsertUpdateMethod.ColumnCompare)
             {
                 foreach (TreeListNode n in TreeList1.Nodes)
                 {
@@ -331,19 +331,19 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                     {
                         // Each checked tree node becomes one mapping from its InputColumn and
                         // DestinationColumn cells.
-                        cmb.Add(new ColumnMapping { InputColumn = n["InputColumn"].ToString(), DestinationColumn = n["DestinationColumn"].ToString()});
+                        mappings.Add(new ColumnMapping { InputColumn = n["InputColumn"].ToString(), DestinationColumn = n["DestinationColumn"].ToString()});
                     }
                 }
             }
-            else if (o == OracleUpsertDestination.UpsertUpdateMethod.LastUpdateCompare)
+            else if (updateMethod == OracleUpsertDestination.UpsertUpdateMethod.LastUpdateCompare)
             {
                 // Last Update mode always yields exactly one mapping, the pair of Last Updated
                 // columns.
-                ColumnMapping c = new ColumnMapping { InputColumn = SourceUpdateMethodColumnComboBox.SelectedItem.ToString(), DestinationColumn = DestinationUpdateMethodColumnComboBox.SelectedItem.ToString() };
-                cmb.Add(c);
+                ColumnMapping lastUpdateMapping = new ColumnMapping { InputColumn = SourceUpdateMethodColumnComboBox.SelectedItem.ToString(), DestinationColumn = DestinationUpdateMethodColumnComboBox.SelectedItem.ToString() };
+                mappings.Add(lastUpdateMapping);
             }
 
-            return cmb;
+            return mappings;
         }
         #endregion
 

@@ -483,8 +483,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                     _mTablesNeedRefreshed = true;
                 }
 
-                ConnectionManager db = GetSelectedConnectionManager(DestinationConnectionManagerComboBox.SelectedItem.ToString(), _mConnections);
-                if (db != null)
+                ConnectionManager selectedManager = GetSelectedConnectionManager(DestinationConnectionManagerComboBox.SelectedItem.ToString(), _mConnections);
+                if (selectedManager != null)
                 {
                     ChangeFormToShowDestinationOptions();
                     MappingsGroup.Enabled = true;
