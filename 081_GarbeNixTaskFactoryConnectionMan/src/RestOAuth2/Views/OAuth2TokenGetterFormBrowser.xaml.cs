@@ -141,13 +141,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
 
             var jsonReader = new JsonTextReader(new StringReader(apiResults));
             var serializer = new JsonSerializer();
-            var o = serializer.Deserialize(jsonReader);
+            var parsedResults = serializer.Deserialize(jsonReader);
 
             // Only a top-level JSON object yields a token; an array or scalar leaves the dialog
             // open with no message.
-            if (o.GetType() == typeof(JObject))
+            if (parsedResults.GetType() == typeof(JObject))
             {
-                var jObject = (JObject)o;
+                var jObject = (JObject)parsedResults;
                 
                 var token = BuildSelectedTokenMessage(jObject);
 
