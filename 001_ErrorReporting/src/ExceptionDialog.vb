@@ -158,8 +158,8 @@ Public Class ExceptionDialog
 
         errMsg.LicenseInfo = ""
         errMsg.WorkingSet = My.Application.Info.WorkingSet
-        ' If the dialog was given Nothing, this throws. Both callers catch the exception.
-        errMsg.ErrorType = Me.ExceptionMessageOrObject.GetType.FullName
+        ' If the dialog was given Nothing, the error type is left empty.
+        errMsg.ErrorType = If(Me.ExceptionMessageOrObject Is Nothing, String.Empty, Me.ExceptionMessageOrObject.GetType.FullName)
         errMsg.ErrorMessage1 = Me.txtMessage.Text
         errMsg.ErrorReport = ""
         errMsg.TotalPhysicalMem = My.Computer.Info.TotalPhysicalMemory
