@@ -674,7 +674,7 @@ Namespace AddressParseTransform
                             ' so each check asks whether two address parts are mapped to the same
                             ' source column.
                             If mInputBufferIndexes("City") = mInputBufferIndexes("State") AndAlso mInputBufferIndexes("City") = mInputBufferIndexes("PostalCode") Then
-                                cityStatePostal = GetDataFromBuffer(buffer, mInputBufferIndexes("City")).ToString & " " & GetDataFromBuffer(buffer, mInputBufferIndexes("State")).ToString & " " & GetDataFromBuffer(buffer, mInputBufferIndexes("PostalCode")).ToString
+                                cityStatePostal = GetDataFromBuffer(buffer, mInputBufferIndexes("City")).ToString
                             Else
                                 ' Each distinct source column is appended once. State is skipped
                                 ' when it shares City's column, and PostalCode is skipped when it
@@ -841,7 +841,7 @@ Namespace AddressParseTransform
             Try
                 ' Indexes of -1 mark unmapped parts and are not written. Any failure is rewrapped
                 ' with the column name and the value.
-                If mOutputBufferIndexes(bufferColumn) > 0 Then
+                If mOutputBufferIndexes(bufferColumn) >= 0 Then
                     buffer(mOutputBufferIndexes(bufferColumn)) = data
                 End If
             Catch ex As Exception
