@@ -207,6 +207,7 @@ Public Class AdvancedEmailTask
             Dim noi As IOutgoingMailConnection = DirectCast(DirectCast(_mConnections(mMailConnection).InnerObject, ZENMEFEN.TaskFactory.EmailConnectionManager.EmailConnectionManager).GetConnection, IOutgoingMailConnection)
         Catch ex As Exception
             componentEvents.FireError(0, "Validate", "Please select an email connection manager with a protocol type of 'SMTP'", String.Empty, 0)
+            Return DTSExecResult.Failure
         End Try
 
 
@@ -305,8 +306,11 @@ Public Class AdvancedEmailTask
                 file = System.IO.File.CreateText(filePath)
             End If
 
-            file.Write(sessionLog)
-            file.Close()
+            Try
+                file.Write(sessionLog)
+            Finally
+                file.Close()
+            End Try
         Catch ex As Exception
             componentEvents.FireError(0, "DEBUG", "An error occurred writing the log file: " & ex.Message, String.Empty, 0)
         End Try
