@@ -171,11 +171,17 @@ Namespace AdvancedExecutePackageTask
                     Dim ServerConnection = PackagePath.Substring(0, PackagePath.IndexOf("\", StringComparison.Ordinal))
                     Dim PackageConnection = PackagePath.Substring(ServerConnection.Length + 1)
 
+                    Dim sqlConnection As Object = Nothing
                     Try
                         'use an sql server package
-                        pkg = pkgApp.LoadFromSqlServer2(PackageConnection, m_connectionManager.AcquireConnection(Nothing), events)
+                        sqlConnection = m_connectionManager.AcquireConnection(Nothing)
+                        pkg = pkgApp.LoadFromSqlServer2(PackageConnection, sqlConnection, events)
                     Catch ex As System.Exception
                         Throw New Exception("Could not load package '" & PackageConnection & "'. Error was '" & ex.Message)
+                    Finally
+                        If sqlConnection IsNot Nothing Then
+                            m_connectionManager.ReleaseConnection(sqlConnection)
+                        End If
                     End Try
                 End If
 
@@ -477,7 +483,12 @@ Namespace AdvancedExecutePackageTask
                                     Dim PackageConnection = nuggetPackagePath
 
                                     'use an sql server package
-                                    pkg2 = pkgApp.LoadFromSqlServer2(PackageConnection, m_connectionManager.AcquireConnection(Nothing), events)
+                                    Dim nuggetConnection As Object = m_connectionManager.AcquireConnection(Nothing)
+                                    Try
+                                        pkg2 = pkgApp.LoadFromSqlServer2(PackageConnection, nuggetConnection, events)
+                                    Finally
+                                        m_connectionManager.ReleaseConnection(nuggetConnection)
+                                    End Try
                                 End If
 
                                 'get task
