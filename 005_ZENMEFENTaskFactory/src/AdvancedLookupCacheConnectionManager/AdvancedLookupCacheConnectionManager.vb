@@ -453,7 +453,7 @@ Namespace AdvancedLookupCacheConnectionManager
         Private Function GetParametersFromFilterCriteria() As List(Of String)
             ' Distinct names are returned, keeping the @, in order of first appearance. For
             ' example, "between('@Low','@High')" gives @Low, @High.
-            Dim pattern As New System.Text.RegularExpressions.Regex("(@[a-zA-Z0-9-_\s]+)")
+            Dim pattern As New System.Text.RegularExpressions.Regex("(@[a-zA-Z0-9-_]+)")
 
             Dim matchCollection As System.Text.RegularExpressions.MatchCollection = pattern.Matches(_mFilterCriteria)
 
@@ -496,7 +496,7 @@ Namespace AdvancedLookupCacheConnectionManager
                 columnList.Append("*")
             End If
 
-            _mSearchQuery = String.Format(Me._mBaseSearchQuery, columnList.ToString())
+            Dim selectList As String = String.Format(Me._mBaseSearchQuery, columnList.ToString())
 
             _mCommand = New System.Data.SQLite.SQLiteCommand()
             _mCommand.Connection = Me.GetConnection()
@@ -577,7 +577,7 @@ Namespace AdvancedLookupCacheConnectionManager
 
             ' Example result: "select [A],[B] from table1 where Code = @Code order by
             ' ThePrimaryKey__ asc".
-            _mSearchQuery &= query.ToString() & _orderByStatement
+            _mSearchQuery = selectList & query.ToString() & _orderByStatement
 
             WriteDebugInformation("Search Query: " & _mSearchQuery)
 
@@ -613,6 +613,10 @@ Namespace AdvancedLookupCacheConnectionManager
                     columnList.Append(String.Format("[{0}]", column.Name))
                 End If
             Next
+
+            If columnList.Length = 0 Then
+                columnList.Append("*")
+            End If
 
             FixBetweenStatementInFilterCriteria()
 
@@ -707,14 +711,14 @@ Namespace AdvancedLookupCacheConnectionManager
 
         Private Sub FixDatesWithPoundSymbols()
             ' Rewrites #yyyy-mm-dd# or #yyyy-mm-dd hh:mm:ss# as the same text in single quotes.
-            ' Only the text of the first match is replaced, wherever that exact text occurs.
+            ' Every match is replaced.
             Dim datesWithPoundSymbolsPattern As New System.Text.RegularExpressions.Regex("#(\d{4}\-\d{2}\-\d{2}(\s\d{2}:\d{2}:\d{2})?)#", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
             Dim match As System.Text.RegularExpressions.Match = datesWithPoundSymbolsPattern.Match(_mFilterCriteria)
 
             If match IsNot Nothing AndAlso match.Success Then
 
-                _mFilterCriteria = _mFilterCriteria.Replace(match.Groups(0).Value, String.Format("'{0}'", match.Groups(1).Value))
+                _mFilterCriteria = datesWithPoundSymbolsPattern.Replace(_mFilterCriteria, "'$1'")
             End If
         End Sub
 
@@ -740,12 +744,12 @@ Namespace AdvancedLookupCacheConnectionManager
 
                 Dim betweenRegExPattern As New System.Text.RegularExpressions.Regex(betweenPattern, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
-                ' rep is built from the first match only. Replace then writes that text in place
-                ' of every match of the pattern.
+                ' rep is built from the first match only and shows that the pattern occurs. Each
+                ' match is then rewritten with its own values.
                 Dim rep As String = GetBetweenStatementWithFix(_mFilterCriteria, betweenRegExPattern, indexesToMatches(index, 0), indexesToMatches(index, 1), replacements(index))
 
                 If String.IsNullOrEmpty(rep) = False Then
-                    _mFilterCriteria = betweenRegExPattern.Replace(_mFilterCriteria, rep)
+                    _mFilterCriteria = betweenRegExPattern.Replace(_mFilterCriteria, Function(m) String.Format(replacements(index), m.Groups(indexesToMatches(index, 0)).Value, m.Groups(indexesToMatches(index, 1)).Value))
                 End If
 
             Next
@@ -755,8 +759,6 @@ Namespace AdvancedLookupCacheConnectionManager
 
         Private Sub InitializeDisconnectedSearch()
             '' Initialize the command so that the search is faster.
-
-            DebugMode = True
 
             WriteDebugInformation("InitializeDisconnectedSearch called")
 
@@ -919,7 +921,7 @@ Namespace AdvancedLookupCacheConnectionManager
         End Function
 
         ''' <summary>
-        ''' Same row handling as the parameter-array overload, but every value is turned into a
+        ''' Same row handling as the parameter-array overload, but every non-NULL value is turned into a
         ''' string before conversion. This overload takes the lock itself.
         ''' </summary>
         Private Function ExecuteSQLiteSearch(ByVal sqlCommand As String) As List(Of KeyValuePair(Of String, Object))
@@ -953,7 +955,7 @@ Namespace AdvancedLookupCacheConnectionManager
                             Dim fieldName = sqlReader.GetName(i)
 
                             If fieldName <> PrimaryKeyName Then
-                                returnValues.Add(New KeyValuePair(Of String, Object)(fieldName, ConvertDataToType(fieldName, sqlReader(i).ToString())))
+                                returnValues.Add(New KeyValuePair(Of String, Object)(fieldName, ConvertDataToType(fieldName, If(sqlReader.IsDBNull(i), CObj(DBNull.Value), sqlReader(i).ToString()))))
                             End If
                         Next
 
@@ -968,6 +970,7 @@ Namespace AdvancedLookupCacheConnectionManager
                     Return returnValues
 
                 Catch
+                    Throw
                 Finally
                     If (sqlReader IsNot Nothing AndAlso sqlReader.IsClosed = False) Then
                         sqlReader.Close()
@@ -999,7 +1002,6 @@ Namespace AdvancedLookupCacheConnectionManager
                 If _mIsDisconnectedSearchInitialized = False Then
                     Me.InitializeDisconnectedSearch()
                 End If
-            End SyncLock
 
             Dim searchQuery As String = _mSearchQuery
 
@@ -1047,6 +1049,8 @@ Namespace AdvancedLookupCacheConnectionManager
                     Throw New Exception(String.Format("Column '{0}' was not found in the output columns of the connection manager", columnName))
                 End If
             End If
+
+            End SyncLock
 
             Return Nothing
         End Function
