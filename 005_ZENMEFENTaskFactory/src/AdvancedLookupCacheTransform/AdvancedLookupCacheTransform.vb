@@ -204,6 +204,10 @@ Public Class AdvancedLookupCacheTransform
     ' Remove cache column mappings that no longer exist in the cache connection manager.
     Public Overrides Sub ReinitializeMetaData()
 
+        If _conn Is Nothing Then
+            Exit Sub
+        End If
+
         For Each inputColumn As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSInputColumn100 In Me.ComponentMetaData.InputCollection(0).InputColumnCollection
 
             Dim cacheColumnNameProperty As IDTSCustomProperty100 = SharedMethods.GetCustomPropertyInCollection(inputColumn.CustomPropertyCollection, "CacheColumnName")
@@ -550,7 +554,7 @@ Public Class AdvancedLookupCacheTransform
     Private Shared Function GetLineageFromInputColumnUsingCacheColumn(ByVal inputColumns As IDTSInputColumnCollection100, ByVal columnName As String) As Integer
         For Each inputColumn As IDTSInputColumn100 In inputColumns
             Dim cacheColumnNameProperty As IDTSCustomProperty100 = SharedMethods.GetCustomPropertyInCollection(inputColumn.CustomPropertyCollection, "CacheColumnName")
-            If cacheColumnNameProperty IsNot Nothing AndAlso cacheColumnNameProperty.Value.ToString <> "<ignore>" AndAlso cacheColumnNameProperty.Value.ToString = columnName Then
+            If cacheColumnNameProperty IsNot Nothing AndAlso cacheColumnNameProperty.Value.ToString <> "<ignore>" AndAlso String.Compare(cacheColumnNameProperty.Value.ToString, columnName, True) = 0 Then
                 Return inputColumn.LineageID
             End If
         Next
