@@ -55,10 +55,12 @@ Namespace AdvancedLookupTransform
             mConnectionManager = GetConnectionManager(0)
             If mConnectionManager IsNot Nothing Then
                 Try
-                    ' DirectCast throws if the inner object is another type. The empty Catch then
-                    ' leaves mAdvancedConnection as it was, which may be Nothing.
+                    ' DirectCast throws if the inner object is another type. The Catch then
+                    ' reports the wrong connection manager type and rethrows.
                     mAdvancedConnection = DirectCast(mConnectionManager.InnerObject, AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager)
-                Catch
+                Catch ex As InvalidCastException
+                    ComponentMetaData.FireError(7, "", "The selected connection manager is not an Advanced Lookup Cache connection manager.", "", 0, Nothing)
+                    Throw
                 End Try
             End If
         End Sub
@@ -468,7 +470,7 @@ Namespace AdvancedLookupTransform
                                 convertedRowValue = (Convert.ToDateTime(buffer(mParameterMappingsList(i).FirstColumnInformation.BufferIndex))).ToString("yyyy-MM-dd'T'HH:mm:ss.fff")
                             ElseIf mParameterMappingsList(i).FirstColumnInformation.DataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_DBTIMESTAMP Then
                                 convertedRowValue = (Convert.ToDateTime(buffer(mParameterMappingsList(i).FirstColumnInformation.BufferIndex))).ToString("yyyy-MM-dd'T'HH:mm:ss.fff")
-                            ElseIf mParameterMappingsList(i).FirstColumnInformation.DataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_DATE OrElse mParameterMappingsList(i).FirstColumnInformation.DataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_DBTIMESTAMPOFFSET Then
+                            ElseIf mParameterMappingsList(i).FirstColumnInformation.DataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_DATE Then
                                 convertedRowValue = (Convert.ToDateTime(buffer(mParameterMappingsList(i).FirstColumnInformation.BufferIndex))).ToString("yyyy-MM-dd'T'HH:mm:ss.fff")
                             ElseIf mParameterMappingsList(i).FirstColumnInformation.DataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_DBTIMESTAMP2 OrElse (mParameterMappingsList(i).FirstColumnInformation.DataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_DBTIME OrElse mParameterMappingsList(i).FirstColumnInformation.DataType = Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_DBTIME2) Then
                                 ' These time and timestamp types keep the value's own ToString
@@ -532,7 +534,9 @@ Namespace AdvancedLookupTransform
                         If setColumnValue.Value Is DBNull.Value Then
                             ' Only keys present in mOutputBufferIndexes, meaning cache columns
                             ' mapped to a buffer column, receive values.
-                            buffer.SetNull(mOutputBufferIndexes(setColumnValue.Key))
+                            If mOutputBufferIndexes.ContainsKey(setColumnValue.Key) Then
+                                buffer.SetNull(mOutputBufferIndexes(setColumnValue.Key))
+                            End If
                         Else
                             If mOutputBufferIndexes.ContainsKey(setColumnValue.Key) Then
 
