@@ -119,7 +119,7 @@ Public Class ColumnBase
             Case Enums.DataTypeEnum.DT_CY
                 result = "money"
             Case Enums.DataTypeEnum.DT_DATE
-                result = "date"
+                result = "datetime"
             Case Enums.DataTypeEnum.DT_DBDATE
                 result = "date"
             Case Enums.DataTypeEnum.DT_DBTIME
