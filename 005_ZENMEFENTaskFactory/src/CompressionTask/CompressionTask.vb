@@ -27,8 +27,7 @@ Namespace CompressionTask
         Private _mVariables As VariableDispenser
         Private _mConnections As Connections
         ''' <summary>
-        ''' Only Validate sets this, yet Execute and HydrateObject read it, so Execute relies on
-        ''' Validate having run on the same instance first.
+        ''' Set by Validate and Execute; Execute and HydrateObject read it.
         ''' </summary>
         Private _mEvents As IDTSComponentEvents
         Private _mTaskAction As Enums.CompressionTaskActionEnum = Enums.CompressionTaskActionEnum.Compress
@@ -226,8 +225,7 @@ Namespace CompressionTask
         Public Overrides Function Validate(ByVal connections As Connections, ByVal variableDispenser As VariableDispenser, ByVal componentEvents As IDTSComponentEvents, ByVal log As IDTSLogging) As DTSExecResult
             ' The license check comes before any setting is examined.
             Licensing.CheckLicense("IsCompressionTaskEnabled")
-            ' Stored for the GetUsageType calls below, and for Execute, which reads _mEvents
-            ' without setting it.
+            ' Stored for the GetUsageType calls below.
             Me._mConnections = connections
             Me._mVariables = variableDispenser
             Me._mEvents = componentEvents
@@ -357,6 +355,7 @@ Namespace CompressionTask
 
                 Me._mConnections = connections
                 Me._mVariables = variableDispenser
+                Me._mEvents = componentEvents
 
                 ' A CompressionType outside these four leaves _mCompression empty. HydrateObject
                 ' then fails, and the Catch below reports it.
