@@ -352,7 +352,7 @@ Public Class DataCleansingComponentBase
 
                 End If
 
-                If current_action_param_1.Value.ToString <> "{{DT_DBTIMESTAMP}}" AndAlso current_action_param_1.Value.ToString.Length <= out_col_length Then
+                If bValidatePassed AndAlso current_action_param_1.Value.ToString <> "{{DT_DBTIMESTAMP}}" AndAlso current_action_param_1.Value.ToString.Length <= out_col_length Then
 
                     bValidateResult = True
 
@@ -783,9 +783,7 @@ Public Class DataCleansingComponentBase
 
                 ' At design time, no buffer exists, so only the column metadata is loaded,
                 ' without buffer indexes or caches.
-                If _mBufferIndexesToProcess Is Nothing Then
-                    PopulateColumnsMetaData(False)
-                End If
+                PopulateColumnsMetaData(False)
 
                 For Each dcic As DataCleansingInputColumn In _mBufferIndexesToProcess
 
@@ -1197,9 +1195,9 @@ Public Class DataCleansingComponentBase
                 Case Enums.DataTypeEnum.DT_TEXT, Enums.DataTypeEnum.DT_NTEXT
 
                     ' Text and ntext columns are blobs and cannot take SetString. The result
-                    ' is encoded with Encoding.Default, the system ANSI code page, and written
-                    ' as blob bytes.
-                    Dim bytes() As Byte = Encoding.Default.GetBytes(Me._mCurrentColumn.Cache.ReplaceSpecifiedCharactersOrWords_RegX_Obj.Replace(_mCurrentBuffer.GetString(_mCurrentColumn.Cache.InputDataColumnIndex), Me._mCurrentColumn.Cache.ReplaceSpecifiedCharactersOrWords_ReplacementValue, _mCurrentColumn.Cache.ReplaceSpecifiedCharactersOrWords_MaximumReplacements, 0))
+                    ' is encoded as UTF-16 for ntext and with Encoding.Default, the system ANSI
+                    ' code page, for text, and written as blob bytes.
+                    Dim bytes() As Byte = If(_mCurrentColumn.DataType = Enums.DataTypeEnum.DT_NTEXT, Encoding.Unicode, Encoding.Default).GetBytes(Me._mCurrentColumn.Cache.ReplaceSpecifiedCharactersOrWords_RegX_Obj.Replace(_mCurrentBuffer.GetString(_mCurrentColumn.Cache.InputDataColumnIndex), Me._mCurrentColumn.Cache.ReplaceSpecifiedCharactersOrWords_ReplacementValue, _mCurrentColumn.Cache.ReplaceSpecifiedCharactersOrWords_MaximumReplacements, 0))
 
                     ' The existing blob data is reset first, because AddBlobData appends to
                     ' what is already in the column.
@@ -1317,7 +1315,7 @@ Public Class DataCleansingComponentBase
         Select Case sAction
             Case AlphaNumericActionEnum.ReplaceAlpha.ToString
                 ParseAlphaNumericAction = AlphaNumericActionEnum.ReplaceAlpha
-                sRegX = "[a-zA-z]"
+                sRegX = "[a-zA-Z]"
             Case AlphaNumericActionEnum.ReplaceAlphaNumeric.ToString
                 ParseAlphaNumericAction = AlphaNumericActionEnum.ReplaceAlphaNumeric
                 sRegX = "[a-zA-Z0-9]"
@@ -1484,7 +1482,7 @@ Public Class DataCleansingComponentBase
             Dim m As Match = re.Match(input)
 
             If m.Success Then
-                ExtractRegXData = m.Result(extractPlaceholder)
+                ExtractRegXData = If(extractPlaceholderIsEmpty, m.Value, m.Result(extractPlaceholder))
             Else
                 ExtractRegXData = NonMatchValue
             End If
@@ -1770,7 +1768,7 @@ Public Class DataCleansingComponentBase
                 netCaseObj.Static_Key = "<NETCASE_STATIC_KEY>"
                 ' Registry.GetValue returns the default NetCase.ref only when the key exists
                 ' but has no ProperCaseRefFile value.
-                netCaseObj.Reference_File_Path = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\GarbeNix\Task Factory", "ProperCaseRefFile", "NetCase.ref").ToString()
+                netCaseObj.Reference_File_Path = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\GarbeNix\Task Factory", "ProperCaseRefFile", "NetCase.ref"), "NetCase.ref").ToString()
 
                 If Not value1 Is Nothing Then
                     netCaseObj.Text_Style = value1.ToString()
