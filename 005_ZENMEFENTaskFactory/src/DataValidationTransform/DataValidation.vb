@@ -135,8 +135,8 @@ Public Class DataValidation
         End If
 
         Dim vInput As IDTSVirtualInput100 = ComponentMetaData.InputCollection(0).GetVirtualInput
-        ' Every upstream column must also be an input column. A single unselected one sends the
-        ' component back for new metadata.
+        ' Every upstream column other than DT_IMAGE and DT_NTEXT must also be an input column. A
+        ' single unselected one sends the component back for new metadata.
         For Each vCol As IDTSVirtualInputColumn100 In vInput.VirtualInputColumnCollection
             Dim vColUsed As Boolean = False
             For Each col As IDTSInputColumn100 In ComponentMetaData.InputCollection(0).InputColumnCollection
@@ -145,7 +145,7 @@ Public Class DataValidation
                     Exit For
                 End If
             Next
-            If Not vColUsed Then
+            If Not vColUsed AndAlso vCol.DataType <> DataType.DT_IMAGE AndAlso vCol.DataType <> DataType.DT_NTEXT Then
                 Return DTSValidationStatus.VS_NEEDSNEWMETADATA
             End If
         Next
@@ -343,7 +343,11 @@ Public Class DataValidation
 
                 If y_Column.DataType = DataType.DT_TEXT OrElse y_Column.DataType = DataType.DT_NTEXT Then
                     currentInfo.IsBlob = True
-                    currentInfo.CodePage = y_Column.CodePage
+                    If y_Column.DataType = DataType.DT_NTEXT Then
+                        currentInfo.CodePage = Text.Encoding.Unicode.CodePage
+                    Else
+                        currentInfo.CodePage = y_Column.CodePage
+                    End If
                 End If
 
 
@@ -372,9 +376,9 @@ Public Class DataValidation
             Next
 
         Catch ex As Exception
-            ' Errors here are reported but not rethrown. Columns added before the failure remain
-            ' in _mColumns.
+            ' Errors here are reported and then rethrown, which stops execution.
             FireError(0, "PreExecute", ex.Message)
+            Throw
         End Try
 
     End Sub
