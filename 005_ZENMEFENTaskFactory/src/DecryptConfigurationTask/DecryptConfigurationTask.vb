@@ -434,13 +434,13 @@ Namespace DecryptConfigurationTask
                             ' Failures here are collected and reported as one warning instead of
                             ' being thrown, whatever ContinueOnFailure says. This includes
                             ' failures while loading the file.
-                            failDictionary.Add(sPath, "Failed to configure property: " & sPath & ". Error: " & ex.Message)
+                            failDictionary(sPath) = "Failed to configure property: " & sPath & ". Error: " & ex.Message
                         End Try
                     Next
                 Next
 
             Catch ex As Exception
-                failDictionary.Add(sPath, "Failed to configure property: Error: " & ex.Message)
+                failDictionary(sPath) = "Failed to configure property: Error: " & ex.Message
             End Try
 
             If failDictionary.Count > 0 Then
@@ -500,7 +500,7 @@ Namespace DecryptConfigurationTask
                     Catch ex As Exception
                         ' Row failures are collected and reported as one warning, whatever
                         ' ContinueOnFailure says. Only query errors reach the caller.
-                        failDictionary.Add(path, "Failed to configure property: " & path & ". Error: " & ex.Message)
+                        failDictionary(path) = "Failed to configure property: " & path & ". Error: " & ex.Message
                     End Try
                 Next
             Catch ex As Exception
