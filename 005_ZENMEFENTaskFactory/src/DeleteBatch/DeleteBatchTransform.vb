@@ -56,7 +56,7 @@ Namespace DeleteBatch
             Return PipelineComponent.BufferTypeToDataRecordType(type)
         End Function
         Friend Function ConvertBufferDataTypeToFitManaged(ByVal dt As DataType, ByRef isLong As Boolean) As DataType Implements IExtendedPipelineComponent.ConvertBufferDataTypeToFitManaged
-            Return PipelineComponent.ConvertBufferDataTypeToFitManaged(dt, (isLong))
+            Return PipelineComponent.ConvertBufferDataTypeToFitManaged(dt, isLong)
         End Function
 
 #Region "Design Time Methods"
@@ -115,7 +115,7 @@ Namespace DeleteBatch
             Dim currentVersion = DirectCast(Attribute.GetCustomAttribute(Me.GetType(), GetType(DtsPipelineComponentAttribute), False), DtsPipelineComponentAttribute).CurrentVersion
 
             If ComponentMetaData.Version < currentVersion Then
-                SharedMethods.CreateCustomProperty(ComponentMetaData, "COMMAND_TIMEOUT", String.Empty, "", "", True)
+                SharedMethods.CreateCustomProperty(ComponentMetaData, "COMMAND_TIMEOUT", String.Empty, 60, "", True)
                 SharedMethods.CreateCustomProperty(ComponentMetaData, "TURN_OFF_INTERNAL_TRANSACTION", String.Empty, False, "", True)
 
                 ' Packages saved at version 3 or lower store mappings in the COLUMN_MAPPINGS
@@ -483,7 +483,7 @@ Namespace DeleteBatch
                 End If
 
                 failedStep = "Delete Statement"
-                Dim insertToDestinationTableCmd As DbCommand = SharedMethods.GetCommand(MyBase.GetConnectionManager("DestinationConnection"), deleteStatement, mConn, 0)
+                Dim insertToDestinationTableCmd As DbCommand = SharedMethods.GetCommand(MyBase.GetConnectionManager("DestinationConnection"), deleteStatement, mConn, commandTimeout)
                 ' The internal transaction is attached only when this component started it. Under
                 ' a package transaction the connection is already enlisted, and with the internal
                 ' transaction turned off mTrans is Nothing.
