@@ -165,7 +165,12 @@ Public Class DataFlowNugget
             ' gives "SRV01" and the package name "Folder\Pkg".
             Dim srvrName As String = dataFlowNuggetPackage.Substring(0, dataFlowNuggetPackage.IndexOf("\"))
             Dim pckgName As String = dataFlowNuggetPackage.Substring(srvrName.Length + 1)
-            pckg = dtsApp.LoadFromSqlServer2(pckgName, connMgr.AcquireConnection(Nothing), Nothing)
+            Dim sqlConn As Object = connMgr.AcquireConnection(Nothing)
+            Try
+                pckg = dtsApp.LoadFromSqlServer2(pckgName, sqlConn, Nothing)
+            Finally
+                connMgr.ReleaseConnection(sqlConn)
+            End Try
         End If
 
         ' The task ID must name a top-level executable of the nugget package that hosts a data
