@@ -153,9 +153,9 @@ Public Class DynamicFlowHelper
                 Dim terminatorInput = terminator.InputCollection(0)
                 For Each path As IDTSPath100 In dynamicFlow.PathCollection
                     If path.EndPoint.ID = terminatorInput.ID Then
-                        ' Uses the upstream component's first output, not path.StartPoint. The two
-                        ' differ only when that component has several outputs.
-                        endOutput = path.StartPoint.Component.OutputCollection(0)
+                        ' Uses path.StartPoint, the output actually connected to the terminator,
+                        ' which need not be the upstream component's first output.
+                        endOutput = path.StartPoint
                         Exit For
                     End If
                 Next
