@@ -82,15 +82,15 @@ Public Class EmailColumnFilter
                 End If
             Case "Equals"
                 Dim valueInt As Integer
-                ' When value parses as an integer, FilterText must be an integer too, or
-                ' Convert.ToInt32 throws. So "12" against "12" is True, and "12" against "twelve"
-                ' throws.
-                If Int32.TryParse(value, valueInt) Then
-                    Return valueInt = Convert.ToInt32(FilterText)
-
-                ElseIf Not String.IsNullOrEmpty(filterDelimeter) AndAlso (FilterText.ToLower.Contains(filterDelimeter)) Then
+                ' When FilterText holds no delimiter and value parses as an integer, FilterText must
+                ' be an integer too, or Convert.ToInt32 throws. So "12" against "12" is True, and
+                ' "12" against "twelve" throws.
+                If Not String.IsNullOrEmpty(filterDelimeter) AndAlso (FilterText.ToLower.Contains(filterDelimeter)) Then
 
                     Return ValidateFilterValueDelimited(value, filterDelimeter)
+                ElseIf Int32.TryParse(value, valueInt) Then
+                    Return valueInt = Convert.ToInt32(FilterText)
+
                 Else
                     Return value.ToLower = Me.FilterText.ToLower
                 End If
