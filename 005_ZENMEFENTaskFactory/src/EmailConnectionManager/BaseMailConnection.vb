@@ -117,9 +117,12 @@ Public MustInherit Class BaseMailConnection
         Dim xPriority As String = email.GetHeaderField("X-Priority")
         If xPriority IsNot Nothing AndAlso xPriority.Length > 0 Then
             ' Only the first character is parsed, e.g. "3 (Normal)" gives 3. A leading space or
-            ' non-digit makes Int32.Parse throw FormatException.
+            ' non-digit leaves the priority unset.
             If xPriority.Length > 1 Then xPriority = xPriority.Substring(0, 1)
-            emailMessage.Priority = Int32.Parse(xPriority, CultureInfo.InvariantCulture)
+            Dim priorityValue As Integer
+            If Int32.TryParse(xPriority, NumberStyles.Integer, CultureInfo.InvariantCulture, priorityValue) Then
+                emailMessage.Priority = priorityValue
+            End If
         End If
         ' Keys are Chilkat indexes 0 to NumAttachments - 1. With no attachments the dictionary is
         ' left unassigned, and the same applies to related items.
