@@ -29,6 +29,8 @@ Namespace EmailConnectionManager
             mConnection.ReadTimeout = ServerTimeout
             ' SSL encrypts from the moment of connecting. TLS connects in plain text and then
             ' upgrades with STARTTLS. None sets neither flag.
+            mConnection.Ssl = False
+            mConnection.StartTls = False
             If EncryptionType = Enums.MailEncryptionTypeEnum.SSL Then
                 mConnection.Ssl = True
             ElseIf EncryptionType = Enums.MailEncryptionTypeEnum.TLS Then
@@ -434,12 +436,13 @@ Namespace EmailConnectionManager
                         If Not String.IsNullOrEmpty(filterDelimeter) AndAlso filter.FilterText.Contains(filterDelimeter) Then
                             Return String.Empty
                         End If
-                        searchCriteria = searchCriteria + "UID " + QuoteImapString(filter.FilterText)
+                        searchCriteria = searchCriteria + "UID " + filter.FilterText
 
                     Case Else
                         'Don't filter on the server, we can do it in the final step
 
                 End Select
+                searchCriteria = searchCriteria.TrimEnd()
             Next
 
             Return searchCriteria
