@@ -836,7 +836,7 @@ Namespace ErrorOutputDescription
                         Case DataType.DT_BOOL
                             _outputBuffer.SetBoolean(icol.OutputBufferIndex, buffer.GetBoolean(icol.InputBufferIndex))
                         Case DataType.DT_BYTES
-                            _outputBuffer.SetByte(icol.OutputBufferIndex, buffer.GetByte(icol.InputBufferIndex))
+                            _outputBuffer.SetBytes(icol.OutputBufferIndex, buffer.GetBytes(icol.InputBufferIndex))
                         Case DataType.DT_CY, DataType.DT_NUMERIC, DataType.DT_DECIMAL
                             _outputBuffer.SetDecimal(icol.OutputBufferIndex, buffer.GetDecimal(icol.InputBufferIndex))
                         Case DataType.DT_DATE, DataType.DT_DBTIMESTAMP
