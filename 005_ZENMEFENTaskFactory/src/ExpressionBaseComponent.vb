@@ -158,7 +158,7 @@ Partial Public Class ExpressionBaseComponent
 
                 ' Group 1 is the column name and group 2 its lineage ID in each placeholder of the
                 ' Expression property.
-                Dim sREXPattern As String = "<%(.*)\|\|([0-9]+)%>>"
+                Dim sREXPattern As String = "<%((?:(?!%>>).)*?)\|\|([0-9]+)%>>"
 
                 Dim frgxp As New System.Text.RegularExpressions.Regex(sREXPattern)
                 Dim mc As MatchCollection = frgxp.Matches(pE.Value.ToString)
@@ -482,7 +482,7 @@ Partial Public Class ExpressionBaseComponent
                 Continue For
             End If
 
-            colInfo = New ExpressionEngine.ExpressionFieldInfo(ip_col.Name, ip_col.LineageID, ip_col.DataType, ip_col.Length, ip_col.Scale, ip_col.Precision, "")
+            colInfo = New ExpressionEngine.ExpressionFieldInfo(ip_col.Name, ip_col.LineageID, ip_col.DataType, ip_col.Length, ip_col.Precision, ip_col.Scale, "")
             colInfo.CodePage = ip_col.CodePage
             colInfo.ErrorRowDisposition = CInt(op.ErrorRowDisposition)
             colInfo.TruncateRowDisposition = CInt(op.TruncationRowDisposition)
@@ -723,6 +723,7 @@ Partial Public Class ExpressionBaseComponent
         _truncateWarningCount = 0
         _currentErrorCounter = 0
         _currentWarningCounter = 0
+        mRowsPresent = False
 
     End Sub
 
@@ -769,6 +770,7 @@ Partial Public Class ExpressionBaseComponent
 
         While buffer.NextRow()
             flagFirstCol = True
+            defaultOutputCondition = False
             Try
                 For Each kvp As KeyValuePair(Of String, ExpressionColumn) In _mExprColumnsDict
                     expColumn = kvp.Value
@@ -958,7 +960,14 @@ Partial Public Class ExpressionBaseComponent
             Case Wrapper.DataType.DT_UI8
                 buffer.SetUInt64(bufferIndex, Convert.ToUInt64(value))
             Case Wrapper.DataType.DT_IMAGE, Wrapper.DataType.DT_TEXT, Wrapper.DataType.DT_NTEXT
-                buffer.AddBlobData(bufferIndex, buffer.GetBlobData(bufferIndex, 0, CInt(buffer.GetBlobLength(bufferIndex))))
+                buffer.ResetBlobData(bufferIndex)
+                If TypeOf value Is Byte() Then
+                    buffer.AddBlobData(bufferIndex, CType(value, Byte()))
+                ElseIf colDataType = Wrapper.DataType.DT_NTEXT Then
+                    buffer.AddBlobData(bufferIndex, System.Text.Encoding.Unicode.GetBytes(value.ToString()))
+                Else
+                    buffer.AddBlobData(bufferIndex, System.Text.Encoding.GetEncoding(BufferColumnLookup(bufferIndex).lCodePage).GetBytes(value.ToString()))
+                End If
             Case Else
                 buffer(bufferIndex) = value
         End Select
@@ -1003,6 +1012,8 @@ Partial Public Class ExpressionBaseComponent
                     End If
                 End If
                 SetBufferValueForDataType(buffer, bufferIndex, Convert.ToDouble(value))
+            Else
+                Throw
             End If
         End Try
     End Sub
@@ -1303,7 +1314,7 @@ Partial Public Class ExpressionBaseComponent
                 prevValue = _groupPrevRowValues(colInfo.BufferIndex)
                 ' Object.Equals on boxed values is type-sensitive. For example, an Int32 5 and an
                 ' Int64 5 count as different and start a new group.
-                If Not prevValue.Equals(nextValue) Then
+                If Not Object.Equals(prevValue, nextValue) Then
 
                     _groupChanged = True
 
