@@ -88,7 +88,7 @@ Public Module ExpressionBaseUtil
                 Call SetTruncateOrErrorRowDisposition(output, setforError, DTSRowDisposition.RD_IgnoreFailure)
             Case ZENMEFEN.ExpressionEngine.Enums.ErrorAndTruncationOption.Output_Truncated_Data
                 If setforError Then Return
-                Call SetTruncateOrErrorRowDisposition(output, setforError, DTSRowDisposition.RD_FailComponent)
+                Call SetTruncateOrErrorRowDisposition(output, setforError, DTSRowDisposition.RD_IgnoreFailure)
             Case ZENMEFEN.ExpressionEngine.Enums.ErrorAndTruncationOption.Redirect_Row_to_Error_Output
                 Call SetTruncateOrErrorRowDisposition(output, setforError, DTSRowDisposition.RD_RedirectRow)
             Case Else
@@ -1080,6 +1080,12 @@ Public Module ExpressionBaseUtil
             Dim fileErrors As New ArrayList
 
             ValidateForDuplicateName(allGridColumns, exprColsToValidate, inColList, sucessFlag)
+            ' Only derived columns share the buffer with the upstream columns (aggregator and split
+            ' outputs may reuse their names), and only the editor's rows carry their column action;
+            ' rows read back from metadata (validateLineageID) would show replaced columns as clashes.
+            If exprMode = ExpressionMode.DerivedColumn AndAlso Not validateLineageID AndAlso inColList IsNot Nothing Then
+                ValidateDuplicateColumnNameWithInVirtualInput(exprColsToValidate, sucessFlag, inColList)
+            End If
             If Not sucessFlag Then Return False
 
             If validateLineageID Then
@@ -1142,6 +1148,11 @@ Public Module ExpressionBaseUtil
                                 ' Each column gets its own assembly built from expressionparams.
                                 ' DoSyntaxValidation has just reset that list to this column and
                                 ' its variable-column dependencies.
+                                If asmExp IsNot Nothing Then
+                                    asmExp.Dispose()
+                                    asmExp = Nothing
+                                End If
+                                fileErrors.Clear()
                                 asmExp = DoCompileTest(exprMode, expressionparams, fileErrors, sucessFlag, funchList, col, allGridColumns, showDetailedErrors)
                                 If testArg IsNot Nothing Then
                                     testArg.CompileEnd = Now
@@ -1187,6 +1198,7 @@ Public Module ExpressionBaseUtil
                             ' Columns with DisableExpressionTest are not executed and count as
                             ' passed.
                             If Not col.DisableExpressionTest Then
+                                linearTestResult.Clear()
                                 DoExecuteExprTest(linearTestResult, asmExp, col, col.ExpressionInfo, resultValOrErr, "", testOK, testArg, connectionList, showDetailedErrors)
                             End If
                             If Not testOK Then
@@ -1522,8 +1534,10 @@ Public Module ExpressionBaseUtil
                     LineageId = mt.Groups(2).Value
                     LineageIdValue = LineageId.Trim("#{}".ToCharArray)
                     ' An ID of 0, or one absent from the positive upstream IDs, counts as missing.
-                    ' The exceptions are a negative ID or a placeholder name containing "dbtype.".
-                    If LineageIdValue = "0" OrElse Not inputColHash.ContainsKey(Convert.ToInt32(LineageIdValue)) Then
+                    ' A non-numeric ID (braced hex, or "#" alone) counts as missing too. The
+                    ' exceptions are a negative ID or a placeholder name containing "dbtype.".
+                    Dim idNum As Int32
+                    If LineageIdValue = "0" OrElse Not Int32.TryParse(LineageIdValue, idNum) OrElse Not inputColHash.ContainsKey(idNum) Then
                         If Not LineageId.StartsWith("-") Then
                             PlaceHolderName = mt.Groups(1).Value
                             'dont get hit by the special case <<%DBTYPE.STRING||#170%>> This is the token for the string type
@@ -1650,8 +1664,8 @@ TheEnd2:
 
     ''' <summary>
     ''' Reads the whole blob at once. Convert.ToInt32 throws OverflowException for a length above
-    ''' Int32.MaxValue. DT_TEXT and DT_NTEXT are decoded with Encoding.Unicode; anything else comes
-    ''' back as hex.
+    ''' Int32.MaxValue. DT_NTEXT is decoded with Encoding.Unicode and DT_TEXT with the column's code
+    ''' page; anything else comes back as hex.
     ''' </summary>
     Public Function BlobColumnToString(ByVal column As Object) As String
         Dim blobCol As BlobColumn = CType(column, BlobColumn)
@@ -1661,8 +1675,10 @@ TheEnd2:
         Dim lng As Int32 = Convert.ToInt32(blobCol.Length)
         Dim retB() As Byte = blobCol.GetBlobData(0, lng)
         Select Case blobCol.ColumnInfo.DataType
-            Case Wrapper.DataType.DT_NTEXT, Wrapper.DataType.DT_TEXT
+            Case Wrapper.DataType.DT_NTEXT
                 Return System.Text.Encoding.Unicode.GetString(retB)
+            Case Wrapper.DataType.DT_TEXT
+                Return System.Text.Encoding.GetEncoding(blobCol.ColumnInfo.CodePage).GetString(retB)
             Case Else
                 Return EngineHelper.ByteArrayToHexString(retB, False)
         End Select
