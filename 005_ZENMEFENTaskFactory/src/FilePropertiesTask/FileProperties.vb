@@ -371,8 +371,11 @@ Public Class FileProperties
             If Not String.IsNullOrEmpty(variableName) AndAlso variableDispenser.Contains(variableName) Then
                 Dim variables As Microsoft.SqlServer.Dts.Runtime.Variables = Nothing
                 variableDispenser.LockOneForWrite(variableName, variables)
-                variables(variableName).Value = ConvertValueToType(variables(variableName).DataType, value)
-                variables.Unlock()
+                Try
+                    variables(variableName).Value = ConvertValueToType(variables(variableName).DataType, value)
+                Finally
+                    variables.Unlock()
+                End Try
             End If
         Catch ex As Exception
             ' Failures become warnings only, so one bad variable does not stop the remaining
