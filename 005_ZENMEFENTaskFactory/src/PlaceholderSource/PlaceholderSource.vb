@@ -11,7 +11,7 @@ Namespace PlaceholderSource
   , Description:="Acts as placeholder source to generate random or manually input data" _
   , IconResource:="ZENMEFEN.TaskFactory.DummySource.ico" _
   , CurrentVersion:=2 _
-  , ComponentType:=ComponentType.Transform _
+  , ComponentType:=ComponentType.SourceAdapter _
   , UITypeName:="ZENMEFEN.TaskFactory.PlaceholderSource.UI.PlaceholderSourceUI,ZENMEFEN.TaskFactory140.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39")> _
 Public Class PlaceholderSource
     Inherits BasePipelineComponent
@@ -223,10 +223,11 @@ Public Class PlaceholderSource
         Dim result As Object
         Dim colInfo As BufferColumn = outputBuffer.GetColumnInfo(colIdx)
 
+        SyncLock randomGenerator
         Select Case colInfo.DataType
             Case DataType.DT_BYTES
                 ' Two bytes per character, so MaxLength 50 gives 25 characters and 50 bytes.
-                result = GetBytes(GetRandomString(Convert.ToInt32(colInfo.MaxLength / 2), False))
+                result = GetBytes(GetRandomString(colInfo.MaxLength \ 2, False))
                 Exit Select
             Case DataType.DT_IMAGE
                 result = GetBytes(GetRandomString(100, False))
@@ -298,6 +299,7 @@ Public Class PlaceholderSource
                 result = Nothing
                 Exit Select
         End Select
+        End SyncLock
 
 
         Return result
