@@ -215,7 +215,7 @@ Public Class PropertyPersister
     ''' </summary>
     Public Shared Function GetValueFromConnectionString(Of T)(ByVal connectionString As String, ByVal parameter As String, ByVal defaultValue As T) As T
         parameter &= "="
-        Dim start As Integer = connectionString.IndexOf(parameter)
+        Dim start As Integer = (";" & connectionString).IndexOf(";" & parameter)
 
         If start <> -1 Then
             start += parameter.Length
@@ -234,7 +234,7 @@ Public Class PropertyPersister
     ''' </summary>
     Public Shared Function GetValueFromConnectionString(ByVal connectionString As String, ByVal parameter As String, ByVal defaultValue As String) As String
         parameter &= "="
-        Dim start As Integer = connectionString.IndexOf(parameter)
+        Dim start As Integer = (";" & connectionString).IndexOf(";" & parameter)
 
         If start <> -1 Then
             start += parameter.Length
