@@ -43,6 +43,7 @@ Namespace SFTPConnectionManager
             ' Clearing first means a DefaultDirectory applied below starts from the root of this
             ' state, not appended to a previous session's path.
             _currentDirectory = String.Empty
+            _hasSetBaseDirectory = False
             ' An open session being reused skips proxy, packet-size and authentication setup
             ' entirely. Only the default directory is reapplied.
             If (_connection.IsConnected AndAlso Me.ReuseConnection) Then
@@ -123,12 +124,12 @@ Namespace SFTPConnectionManager
                         "Could not open private key ssh file '{0}'. Error was '{1}'",
                         KeyFile, _privateKey.LastErrorText))
             End If
-            ' With no passphrase only the key is offered. Otherwise the passphrase is also passed
-            ' as the password argument of AuthenticatePwPk.
-            If (String.IsNullOrEmpty(KeyFilePassPhrase)) Then
+            ' With no password only the key is offered. Otherwise the account password is also
+            ' passed to AuthenticatePwPk. The passphrase is used solely to decrypt the key on load.
+            If (String.IsNullOrEmpty(Password)) Then
                 success = _connection.AuthenticatePk(Username, _privateKey)
             Else
-                success = _connection.AuthenticatePwPk(Username, KeyFilePassPhrase, _privateKey)
+                success = _connection.AuthenticatePwPk(Username, Password, _privateKey)
             End If
             If (Not success) Then
                 _privateKey.Dispose()
@@ -170,7 +171,7 @@ Namespace SFTPConnectionManager
             RaiseEvent FireDebugInfo("Changing remote directory to '" & remoteDirectory & "'")
             Reconnect()
             If (Trim(remoteDirectory) <> "") Then
-                If remoteDirectory = ".." Then
+                If remoteDirectory = ".." AndAlso _currentDirectory.Length > 0 Then
                     If _currentDirectory = "/" Then
                         Return
                     End If
@@ -203,10 +204,11 @@ Namespace SFTPConnectionManager
         End Sub
         Public Sub RenameFile(currentFileName As String, newFileName As String) Implements ISftpConnection.RenameFile
             RaiseEvent FireDebugInfo("Renaming file from '" & currentFileName & "' to '" & newFileName & "'")
-            ' The existence check resolves currentFileName against _currentDirectory. The rename
-            ' call receives both names exactly as given.
+            ' The existence check and the rename both resolve the names against _currentDirectory.
             If (DoesRemoteFileExist(currentFileName)) Then
-                _connection.RenameFileOrDir(currentFileName, newFileName)
+                If (Not _connection.RenameFileOrDir(_currentDirectory & currentFileName, _currentDirectory & newFileName)) Then
+                    Throw New SftpActionFailedException(_connection.LastErrorText)
+                End If
             Else
                 Throw New SftpActionFailedException("File " & currentFileName & " doesn't exist on the server. Cannot be renamed.")
             End If
@@ -278,6 +280,8 @@ Namespace SFTPConnectionManager
                 Else
                     _connection.CloseHandle(dirHandle)
                 End If
+            Else
+                _connection.CloseHandle(dirHandle)
             End If
         End Sub
         Public Sub DeleteRemoteFile(remoteFile As String) Implements ISftpConnection.DeleteRemoteFile
@@ -300,19 +304,26 @@ Namespace SFTPConnectionManager
         Public Sub DeleteDirectoryFiles(directory As String, Optional fileFilter As String = "*") Implements ISftpConnection.DeleteDirectoryFiles
             Reconnect()
             RaiseEvent FireDebugInfo("DeleteDirectoryFiles called for '" & directory & "' with filter '" & fileFilter & "'")
-            ' Files are listed and removed in the current directory, and subdirectories are never
-            ' touched. The first failure stops the loop, and files already deleted stay deleted.
-            Dim remoteFileList As ArrayList = GetRemoteFiles(fileFilter)
-            For Each remoteFile As String In remoteFileList
-                RaiseEvent FireDebugInfo("Deleting file '" & _currentDirectory & remoteFile & "'")
-                Try
-                    If (Not _connection.RemoveFile(_currentDirectory & remoteFile)) Then
-                        Throw New SftpActionFailedException("Could not remove file '" & _currentDirectory & remoteFile & "': " & _connection.LastErrorText)
-                    End If
-                Catch ex As Exception
-                    Throw New SftpActionFailedException("Could not delete file '" & remoteFile & "'. Error was " & ex.Message & "'")
-                End Try
-            Next
+            ' Files are listed and removed in the given directory, resolved against the current
+            ' directory, and subdirectories are never touched. The current directory is restored
+            ' afterwards. The first failure stops the loop, and files already deleted stay deleted.
+            Dim savedDirectory As String = _currentDirectory
+            ChangeRemoteDirectory(directory)
+            Try
+                Dim remoteFileList As ArrayList = GetRemoteFiles(fileFilter)
+                For Each remoteFile As String In remoteFileList
+                    RaiseEvent FireDebugInfo("Deleting file '" & _currentDirectory & remoteFile & "'")
+                    Try
+                        If (Not _connection.RemoveFile(_currentDirectory & remoteFile)) Then
+                            Throw New SftpActionFailedException("Could not remove file '" & _currentDirectory & remoteFile & "': " & _connection.LastErrorText)
+                        End If
+                    Catch ex As Exception
+                        Throw New SftpActionFailedException("Could not delete file '" & remoteFile & "'. Error was " & ex.Message & "'")
+                    End Try
+                Next
+            Finally
+                _currentDirectory = savedDirectory
+            End Try
         End Sub
         Public Sub DeleteRemoteDirectory(remoteDirectory As String) Implements ISftpConnection.DeleteRemoteDirectory
             Reconnect()
@@ -321,7 +332,9 @@ Namespace SFTPConnectionManager
 
             If (Not dirHandle Is Nothing) Then
                 If (Not _connection.RemoveDir(_currentDirectory & remoteDirectory)) Then
-                    Throw New SftpActionFailedException("Could not remove remote directory '" & _currentDirectory & remoteDirectory & "': " & _connection.LastErrorText)
+                    Dim errorMessage As String = _connection.LastErrorText
+                    _connection.CloseHandle(dirHandle)
+                    Throw New SftpActionFailedException("Could not remove remote directory '" & _currentDirectory & remoteDirectory & "': " & errorMessage)
                 Else
                     _connection.CloseHandle(dirHandle)
                     _connection.ClearCache()
