@@ -22,6 +22,10 @@ Namespace SFTPConnectionManager
         ''' </summary>
         Private WithEvents mConnection As ISftpConnection
         ''' <summary>
+        ''' Holds the object discarded by Disconnect until its settings are copied onto a rebuilt one.
+        ''' </summary>
+        Private mDisconnectedConnection As ISftpConnection
+        ''' <summary>
         ''' The only constructor overwrites this initial value. It is later read to rebuild the
         ''' backing object.
         ''' </summary>
@@ -48,12 +52,43 @@ Namespace SFTPConnectionManager
                 mConnection = New ZENMEFEN.TaskFactory.SFTP.EdtFtpNetProSftp
                 mConnection.ConnectionType = type
             End If
+            If (mDisconnectedConnection IsNot Nothing) Then
+                CopySettings(mDisconnectedConnection, mConnection)
+                mDisconnectedConnection = Nothing
+            End If
+        End Sub
+
+        Private Sub CopySettings(source As ISftpConnection, target As ISftpConnection)
+            target.ConnectionType = source.ConnectionType
+            target.DirectoryUponConnection = source.DirectoryUponConnection
+            target.Timeout = source.Timeout
+            target.Host = source.Host
+            target.Port = source.Port
+            target.Username = source.Username
+            target.Password = source.Password
+            target.AuthenticationMode = source.AuthenticationMode
+            target.KeyFile = source.KeyFile
+            target.KeyFilePassPhrase = source.KeyFilePassPhrase
+            target.ProxyHost = source.ProxyHost
+            target.ProxyPassword = source.ProxyPassword
+            target.ProxyPort = source.ProxyPort
+            target.ProxyType = source.ProxyType
+            target.ProxyUsername = source.ProxyUsername
+            target.UseProxy = source.UseProxy
+            target.ReuseConnection = source.ReuseConnection
+            target.DefaultDirectory = source.DefaultDirectory
+            target.TransferBufferSize = source.TransferBufferSize
+            target.UseBinaryTransfer = source.UseBinaryTransfer
+            target.UsePassiveMode = source.UsePassiveMode
+            target.IgnoreServerIP = source.IgnoreServerIP
+            target.SSLVersion = source.SSLVersion
+            target.MaxSSLVersion = source.MaxSSLVersion
         End Sub
 
         ''' <summary>
         ''' Rebuilds the backing object if Disconnect cleared it, and connects only when it is not
-        ''' already connected. Settings assigned through the properties below are not copied onto a
-        ''' rebuilt object.
+        ''' already connected. Settings assigned through the properties below are copied from the
+        ''' discarded object onto a rebuilt object.
         ''' </summary>
         Private Sub Reconnect()
             If (mConnection Is Nothing) Then SetConnectionType(_connectionType)
@@ -143,6 +178,7 @@ Namespace SFTPConnectionManager
         Public Sub Disconnect()
             If (IsConnected AndAlso Not ReuseConnection) Then
                 mConnection.Disconnect()
+                mDisconnectedConnection = mConnection
                 ' Discarded so the next operation builds and connects a fresh object through
                 ' Reconnect.
                 mConnection = Nothing
