@@ -228,6 +228,9 @@ Namespace SFTPConnectionManager
 				If PropertyPersister.GetValueFromConnectionString(value, "UsePassiveMode", "").Trim.Length > 0 Then
 					Me.UsePassiveMode = Convert.ToBoolean(PropertyPersister.GetValueFromConnectionString(value, "UsePassiveMode", "True"), Globalization.CultureInfo.InvariantCulture)
 				End If
+				If PropertyPersister.GetValueFromConnectionString(value, "IgnoreServerIP", "").Trim.Length > 0 Then
+					Me.IgnoreServerIP = Convert.ToBoolean(PropertyPersister.GetValueFromConnectionString(value, "IgnoreServerIP", "True"), Globalization.CultureInfo.InvariantCulture)
+				End If
 				' A blank password in the string never clears one already held. LoadFromXML can
 				' still set it afterwards from a child element.
 				If PropertyPersister.GetValueFromConnectionString(value, "Password", "").Trim.Length > 0 Then
