@@ -287,7 +287,7 @@ Namespace SFTPTask
 
             ' In variable mode this field holds the variable name, so Validate checks only that a
             ' name was given. An empty variable value is noticed only at run time.
-            If _mTaskAction = Enums.TaskActionEnum.Create_directory_on_server AndAlso _mRemoteDirectoryOrFile.Trim.Length = 0 Then
+            If _mTaskAction = Enums.TaskActionEnum.Create_directory_on_server AndAlso (_mRemoteDirectoryOrFile Is Nothing OrElse _mRemoteDirectoryOrFile.Trim.Length = 0) Then
                 componentEvents.FireError(0, "Validate", "Please enter the remote directory that will be created on the server.", String.Empty, 0)
                 Return DTSExecResult.Failure
             End If
@@ -386,8 +386,11 @@ Namespace SFTPTask
                 End If
 
                 sftpConnection.Connect()
-                ExecuteTask(sftpConnection)
-                sftpConnection.Disconnect()
+                Try
+                    ExecuteTask(sftpConnection)
+                Finally
+                    sftpConnection.Disconnect()
+                End Try
 
                 Return DTSExecResult.Success
             Catch ex As Exception
@@ -786,7 +789,7 @@ Namespace SFTPTask
             DownloadFilesFromServer(localPath, remoteDirectory, ftpClient, ftpFiles)
 
             If _mIncludeSubdirectories Then
-                DownloadSubDirectories(localPath, remoteDirectory, ftpClient, filter, ftpFiles)
+                DownloadSubDirectories(localPath, ftpClient.WorkingDirectory, ftpClient, filter, ftpFiles)
             End If
 
         End Sub
