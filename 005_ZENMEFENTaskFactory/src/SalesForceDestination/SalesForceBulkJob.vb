@@ -83,6 +83,9 @@ Public Class SalesForceBulkJob
         If _useZipCompression Then
 
 
+            If _zipFile IsNot Nothing Then
+                _zipFile.Dispose()
+            End If
             _zipFile = New Zip()
             _zipFile.UnlockComponent("CHILKAT_ZIP_UNLOCK_CODE")
             If String.IsNullOrEmpty(_tempZipDirectory) Then
@@ -92,9 +95,11 @@ Public Class SalesForceBulkJob
                 _zipFile.TempDir = _tempZipDirectory
             End If
 
-            ' Path.GetTempFileName creates an empty file in the system temp folder, and only its
-            ' name is reused. For example, "tmpAB12.tmp" gives "<TempDir>\tmpAB12.zip".
-            _zipFilePath = Path.Combine(_zipFile.TempDir, String.Format(CultureInfo.InvariantCulture, "{0}.zip", Path.GetFileNameWithoutExtension(Path.GetTempFileName())))
+            ' Path.GetTempFileName creates an empty file in the system temp folder, which is deleted
+            ' at once, and only its name is reused. For example, "tmpAB12.tmp" gives "<TempDir>\tmpAB12.zip".
+            Dim tempFileName As String = Path.GetTempFileName()
+            File.Delete(tempFileName)
+            _zipFilePath = Path.Combine(_zipFile.TempDir, String.Format(CultureInfo.InvariantCulture, "{0}.zip", Path.GetFileNameWithoutExtension(tempFileName)))
 
             _zipFile.NewZip(_zipFilePath)
 
@@ -111,14 +116,14 @@ Public Class SalesForceBulkJob
             Return
         End If
 
-        If TypeOf field Is String OrElse TypeOf field Is Boolean OrElse TypeOf field Is Integer OrElse TypeOf field Is Double OrElse TypeOf field Is Decimal OrElse TypeOf field Is Long OrElse TypeOf field Is Guid Then
+        If TypeOf field Is String OrElse TypeOf field Is Boolean OrElse TypeOf field Is Integer OrElse TypeOf field Is Double OrElse TypeOf field Is Decimal OrElse TypeOf field Is Long OrElse TypeOf field Is Guid OrElse TypeOf field Is Short OrElse TypeOf field Is Single OrElse TypeOf field Is Byte Then
             If field Is Nothing Then
                 field = "#N/A"
             Else
                 If addQuotes Then
                     ' Wraps the value in quotes and doubles any embedded quote, so ab"c becomes
                     ' "ab""c".
-                    field = String.Format(CultureInfo.InvariantCulture, """{0}""", Convert.ToString(field).Replace("""", """"""))
+                    field = String.Format(CultureInfo.InvariantCulture, """{0}""", Convert.ToString(field, CultureInfo.InvariantCulture).Replace("""", """"""))
                 Else
                     field = String.Format(CultureInfo.InvariantCulture, "{0}", Convert.ToString(field))
                 End If
@@ -127,10 +132,11 @@ Public Class SalesForceBulkJob
 
             _rowsBuilder.Append(Convert.ToString(field))
         Else
-            If TypeOf field Is DateTime Then
-                ' T and Z are literal characters in this pattern. The value is written as held,
-                ' with no time-zone conversion here.
-                _rowsBuilder.AppendFormat("{0}", Convert.ToDateTime(field).ToString("yyyy-MM-ddTHH:mm:ssZ"))
+            If TypeOf field Is DateTime OrElse TypeOf field Is DateTimeOffset Then
+                ' T and Z are literal characters in this pattern. A DateTime is written as held,
+                ' with no time-zone conversion here; a DateTimeOffset is written as UTC.
+                Dim dateValue As DateTime = If(TypeOf field Is DateTimeOffset, DirectCast(field, DateTimeOffset).UtcDateTime, Convert.ToDateTime(field))
+                _rowsBuilder.AppendFormat("{0}", dateValue.ToString("yyyy-MM-ddTHH:mm:ssZ"))
             Else
 
                 ' A binary cell holds a reference to a zip entry named after the counter. The
@@ -138,7 +144,7 @@ Public Class SalesForceBulkJob
                 ' "2". Quotes are off so the reference is not wrapped as text.
                 WriteDataToStringBuilder(String.Format(CultureInfo.InvariantCulture, "#{0}", _zipFileCounter), False)
 
-                ' Any value that is not Nothing, one of the listed scalar types or a DateTime must
+                ' Any value that is not Nothing, one of the listed scalar types, a DateTime or a DateTimeOffset must
                 ' be a Byte array, or DirectCast throws InvalidCastException. It also needs zip
                 ' mode, or AddZipEntry throws.
                 AddZipEntry(_zipFileCounter.ToString(), DirectCast(field, Byte()))
@@ -172,6 +178,9 @@ Public Class SalesForceBulkJob
         End If
 
         Dim req As WebRequest = WebRequest.Create(_salesForceJobUrl)
+        If _proxy IsNot Nothing Then
+            req.Proxy = _proxy
+        End If
         req.Headers.Add("X-SFDC-Session", _sessionId)
         req.Method = "POST"
         req.ContentType = "application/xml; charset=UTF-8"
@@ -181,7 +190,7 @@ Public Class SalesForceBulkJob
 
             reqStream.Write(reqData, 0, reqData.Length)
         End Using
-        req.GetResponse()
+        req.GetResponse().Close()
 
 
         ' The job is marked closed only after the server responds, so if the request throws,
@@ -318,6 +327,8 @@ Public Class SalesForceBulkJob
             ' A protocol error is rethrown with the server's response body as the message.
             If ex.Status = WebExceptionStatus.ProtocolError Then
                 Throw New SalesForceBulkJobFailedException(New StreamReader(ex.Response.GetResponseStream()).ReadToEnd().Trim())
+            Else
+                Throw
             End If
         End Try
 
@@ -462,7 +473,11 @@ Public Class SalesForceBulkJob
             End Using
         Catch ex As WebException
             If ex.Status = WebExceptionStatus.ProtocolError Then
-                Throw New SalesForceBulkJobFailedException(New StreamReader(ex.Response.GetResponseStream()).ReadToEnd().Trim())
+                Using errorResponse As WebResponse = ex.Response
+                    Using errorReader As New StreamReader(errorResponse.GetResponseStream())
+                        Throw New SalesForceBulkJobFailedException(errorReader.ReadToEnd().Trim())
+                    End Using
+                End Using
             Else
                 Throw
             End If
