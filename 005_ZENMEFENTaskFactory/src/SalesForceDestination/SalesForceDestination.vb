@@ -692,7 +692,7 @@ Namespace SalesForceDestination
                             Case DataType.DT_DATE, DataType.DT_DBTIMESTAMP
                                 ' The date is formatted with a literal Z and is not converted.
                                 ' Example: 2015-03-04 13:05:00 becomes "2015-03-04T13:05:00Z".
-                                value = Convert.ToDateTime(buffer.GetDateTime(bufferColumnIndex)).ToString("yyyy-MM-ddTHH:mm:ssZ")
+                                value = Convert.ToDateTime(buffer.GetDateTime(bufferColumnIndex)).ToString("yyyy-MM-ddTHH:mm:ssZ", CultureInfo.InvariantCulture)
 
                             Case DataType.DT_DBDATE
                                 ' The sortable "s" format has no zone. Example: 2015-03-04 becomes
