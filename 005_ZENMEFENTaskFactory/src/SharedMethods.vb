@@ -581,7 +581,7 @@ Partial Public Class SharedMethods
     End Function
 
     Public Shared Function GetComponentStringProperty(mMetaData As IDTSComponentMetaData100, name As String) As String
-        Return mMetaData.CustomPropertyCollection(name).ToString
+        Return Convert.ToString(mMetaData.CustomPropertyCollection(name).Value)
     End Function
 
     Public Shared Function GetComponentPropertyValueSafe(mMetaData As IDTSComponentMetaData100, name As String, Optional defaultValue As Object = Nothing) As Object
@@ -619,8 +619,8 @@ Partial Public Class SharedMethods
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Shared Function GetVariableName(taskHost As TaskHost, name As String) As Object
-        ' Returns the Name of the task property found under name.
-        Return taskHost.Properties(name).Name
+        ' Returns the value of the task property found under name, which holds the variable name.
+        Return taskHost.Properties(name).GetValue(taskHost)
     End Function
 
     Public Shared Function GetBoolProperty(taskHost As TaskHost, name As String) As Boolean
@@ -733,7 +733,7 @@ Partial Public Class SharedMethods
                 ' variable, the value and the formatter.
                 Try
                     ' Replace the placeholder in the message with variable value using the formatter
-                    message = Text.RegularExpressions.Regex.Replace(message, m.Value, String.Format(format, typeCastValue))
+                    message = Text.RegularExpressions.Regex.Replace(message, m.Value.Replace("$", "\$"), String.Format(format, typeCastValue))
 
                 Catch ex As Exception
                     Throw New FormatException(String.Format("Could not format variable '{0}' with value '{1}' using formatter '{2}'", variableName, variableValue, variableFormatter))
@@ -876,9 +876,9 @@ Partial Public Class SharedMethods
     ''' <param name="value"></param>
     ''' <remarks></remarks>
     Public Shared Sub SetVariable(ByVal variables As VariableDispenser, ByVal variableName As String, ByVal value As Object)
-        ' Passes False, so the value is assigned as is, with no conversion to the variable's
-        ' type.
-        SetVariable(variables, variableName, value, False)
+        ' Passes True, so the value is converted to the variable's type before it is
+        ' assigned.
+        SetVariable(variables, variableName, value, True)
     End Sub
 
 
@@ -1876,6 +1876,7 @@ Partial Public Class SharedMethods
         Dim inputOuputRetvals As Boolean
 
         Dim retVal As Object = Nothing
+        Dim readerHasRow As Boolean = False
         Dim returnParam As System.Data.IDbDataParameter = Nothing
         Dim returnCode As System.Data.IDbDataParameter = Nothing
 
@@ -1982,18 +1983,21 @@ Partial Public Class SharedMethods
                 'Return perhaps first row first column scalar value if default values provided
                 'If Using of Reader then reads values and return if colIdx is specified
                 ' it's no matter if there was an io parameter or not, if it has hard coded value read it in using a reader
-                Dim dr As IDataReader = icmd.ExecuteReader()
+                Using dr As IDataReader = icmd.ExecuteReader()
 
                 Do While dr.Read()
                     ' A String colIdx is always treated as a column name, even "2". Pass an
-                    ' Integer to read by ordinal. The value from the first row is returned at
-                    ' once, which skips the output copy-back below.
+                    ' Integer to read by ordinal. The value from the first row is returned after
+                    ' the reader is closed and the output copy-back below has run.
+                    readerHasRow = True
                     If TypeOf colIdx Is String Then
-                        Return dr(colIdx.ToString)
+                        retVal = dr(colIdx.ToString)
                     Else
-                        Return dr(CInt(colIdx))
+                        retVal = dr(CInt(colIdx))
                     End If
+                    Exit Do
                 Loop
+                End Using
             End If
         End If
 
@@ -2025,6 +2029,10 @@ Partial Public Class SharedMethods
                     End If
                 End If
             Next
+        End If
+
+        If readerHasRow Then
+            Return retVal
         End If
 
         ' Priority: the marked data parameter first, then a ReturnValue parameter, then the
