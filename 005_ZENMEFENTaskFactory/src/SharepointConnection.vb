@@ -1029,13 +1029,15 @@ Public Class SharePointConnection
 
         ''' <summary>
         ''' Reads the whole response into memory. An HTTP error status makes GetResponse throw
-        ''' WebException. The CookieContainer is attached only when UseClaimsHeader is set,
-        ''' while the Cookie string is sent whenever it is non-empty.
+        ''' WebException. The CookieContainer is attached whenever it is set, and the Cookie
+        ''' string is sent whenever it is non-empty.
         ''' </summary>
         Public Function GetFileBytes(ByVal url As String) As Byte()
             Dim request = CType(Net.HttpWebRequest.Create(url), Net.HttpWebRequest)
             If Me.UseClaimsHeader Then
                 request.Headers.Add("X-FORMS_BASED_AUTH_ACCEPTED", "f")
+            End If
+            If Me.CookieContainer IsNot Nothing Then
                 request.CookieContainer = Me.CookieContainer
             End If
             If Not String.IsNullOrEmpty(Me.Cookie) Then
@@ -1045,6 +1047,9 @@ Public Class SharePointConnection
             request.UseDefaultCredentials = Me.UseDefaultCredentials
             If Me.Credentials IsNot Nothing Then
                 request.Credentials = Me.Credentials
+            End If
+            If Me.Proxy IsNot Nothing Then
+                request.Proxy = Me.Proxy
             End If
 
             Dim response = CType(request.GetResponse(), Net.HttpWebResponse)
