@@ -9,8 +9,8 @@ Namespace SharepointConnectionManager
 	End Class
 
 	''' <summary>
-	''' Registered under SharepointConnectionType. Unlike the SFTP manager, hydration and
-	''' acquisition errors are caught and reported as events instead of thrown.
+	''' Registered under SharepointConnectionType. Unlike the SFTP manager, acquisition errors, and
+	''' hydration errors once events are available, are caught and reported as events instead of thrown.
 	''' </summary>
 	<Microsoft.SqlServer.Dts.Runtime.DtsConnection(ConnectionType:=Constants.SharepointConnectionType, _
 			   DisplayName:="TF Sharepoint Connection Manager", _
@@ -23,8 +23,8 @@ Namespace SharepointConnectionManager
 		Implements Microsoft.SqlServer.Dts.Runtime.IDTSComponentPersist
 
 		''' <summary>
-		''' Set only in LoadFromXML. Until then, errors caught in AcquireConnection and in hydration
-		''' are dropped without any event.
+		''' Set only in LoadFromXML. Until then, errors caught in AcquireConnection are dropped
+		''' without any event, and hydration errors are thrown.
 		''' </summary>
 		Private mEvents As Microsoft.SqlServer.Dts.Runtime.IDTSInfoEvents
 		Private mConnection As SharePointConnection
@@ -158,7 +158,7 @@ Namespace SharepointConnectionManager
 
 				End If
 			Catch ex As Exception
-				If mEvents IsNot Nothing Then mEvents.FireInformation(0, "HydrateObjectWithConnectionString", ex.ToString, "", 0, False)
+				If mEvents IsNot Nothing Then mEvents.FireError(0, "HydrateObjectWithConnectionString", ex.ToString, "", 0) Else Throw
 			End Try
 		End Sub
 
