@@ -18,7 +18,7 @@ Namespace SharepointDestination
    UITypeName:="ZENMEFEN.TaskFactory.SharepointDestination.UI.SharepointDestinationUI,ZENMEFEN.TaskFactory100.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39", _
    IconResource:="ZENMEFEN.TaskFactory.sharepoint_destination.ico", _
    CurrentVersion:=1, _
-   ComponentType:=ComponentType.SourceAdapter)> _
+   ComponentType:=ComponentType.DestinationAdapter)> _
        Partial Public Class SharepointDestination
     Inherits BasePipelineComponent
 
@@ -96,8 +96,10 @@ Namespace SharepointDestination
                 Case DataType.DT_IMAGE
                     ' DT_IMAGE is sent as Base64 of the whole blob.
                     Return Convert.ToBase64String(longCol.GetBlobData(0, CInt(longCol.Length)))
-                Case DataType.DT_TEXT, DataType.DT_NTEXT
-                    Return RemoveInvalidXmlChars(buffer.GetString(index))
+                Case DataType.DT_TEXT
+                    Return RemoveInvalidXmlChars(Encoding.GetEncoding(longCol.ColumnInfo.CodePage).GetString(longCol.GetBlobData(0, CInt(longCol.Length))))
+                Case DataType.DT_NTEXT
+                    Return RemoveInvalidXmlChars(Encoding.Unicode.GetString(longCol.GetBlobData(0, CInt(longCol.Length))))
                 Case Else
                     ' Any other blob type stops the load through ProcessInput's error handler.
                     Throw New Exception("Unhandled long data.")
@@ -273,11 +275,12 @@ Namespace SharepointDestination
                     Dim error_message As String
 
                     ' Fall back to the fixed message table only when the result element has no
-                    ' text.
-                    If result.InnerText = "" Then
+                    ' error text.
+                    Dim errorTextNode As XmlNode = result.SelectSingleNode("pf:ErrorText", xmlns)
+                    If errorTextNode Is Nothing OrElse errorTextNode.InnerText = "" Then
                         error_message = GetErrorString(values)
                     Else
-                        error_message = result.InnerText
+                        error_message = errorTextNode.InnerText
                     End If
 
                     Select Case input.ErrorRowDisposition
