@@ -731,7 +731,7 @@ Namespace SharepointSource
                     ' leading run of letters followed by ";#". For example, "3;#Alice;#5;#Bob"
                     ' becomes "Alice;#Bob". It is applied only in the string branch below, so
                     ' typed columns are never stripped.
-                    Dim re As New Regex("[0-9]+;#|^[a-zA-z]+;#")
+                    Dim re As New Regex("[0-9]+;#|^[a-zA-Z]+;#")
 
                     For Each row As XmlNode In data.ChildNodes
 
@@ -799,7 +799,7 @@ Namespace SharepointSource
                                                     destBuffer.Item(i) = Convert.ToInt32(text, culture)
                                                     Exit Select
                                                 Case DataType.DT_R4
-                                                    destBuffer.Item(i) = text
+                                                    destBuffer.Item(i) = Convert.ToSingle(text, culture)
                                                     Exit Select
                                                 Case DataType.DT_R8
                                                     destBuffer.Item(i) = Convert.ToDouble(text, culture)
