@@ -558,11 +558,13 @@ Public Class SurrogateKeyTransform
         param.Value = mRowIdentifier
         cmd.Parameters.Add(param)
 
+        Dim reader As DbDataReader = Nothing
+        Try
         If mConn.State = ConnectionState.Closed Then
             mConn.Open()
         End If
 
-        Dim reader As DbDataReader = cmd.ExecuteReader()
+        reader = cmd.ExecuteReader()
 
         Dim shouldInsertNewRowIdentifier As Boolean = True
         If (reader IsNot Nothing) Then
@@ -606,8 +608,13 @@ Public Class SurrogateKeyTransform
             mCurrentValue = mSeed
         End If
 
-        ' Closed after the read; every later update reopens and closes it again.
-        mConn.Close()
+        Finally
+            If reader IsNot Nothing Then
+                reader.Close()
+            End If
+            ' Closed after the read; every later update reopens and closes it again.
+            mConn.Close()
+        End Try
 
     End Sub
 
@@ -652,10 +659,9 @@ Public Class SurrogateKeyTransform
                     ' emitted. Example: max 10, increment 1 emits 10 and then wraps or stops.
                     If ((mCurrentValue + mIncrement) > mMaxValue) Then
                         If mCycleValue Then
-                            ' Setting the counter to mSeed - 1 makes the next key mSeed - 1 +
-                            ' mIncrement, which is the seed only when the increment is 1.
-                            ' CheckForMaxValueHit instead restarts at mCycleStartValue.
-                            mCurrentValue = mSeed - 1
+                            ' Setting the counter to mCycleStartValue - mIncrement makes the next
+                            ' key mCycleStartValue, the same restart point CheckForMaxValueHit uses.
+                            mCurrentValue = mCycleStartValue - mIncrement
                         Else
                             mMaxValueHit = True
                         End If
@@ -730,11 +736,11 @@ Public Class SurrogateKeyTransform
                     If IsOledbDataConnection(mConn) Then
                         ' Single quotes in the row identifier are doubled so the identifier stays
                         ' inside the string literal of this embedded select.
-                        query = String.Format("select CurrentValue from {0} where RowIdentifier = '{1}' ", tableName, mRowIdentifier.Replace("'", "''")) & ControlChars.CrLf
-                        query += String.Format("update {0} set CurrentValue = CurrentValue + ? where RowIdentifier = ? ", tableName)
+                        query = String.Format("update {0} set CurrentValue = CurrentValue + ? where RowIdentifier = ? ", tableName) & ControlChars.CrLf
+                        query += String.Format("select CurrentValue from {0} where RowIdentifier = '{1}' ", tableName, mRowIdentifier.Replace("'", "''"))
                     Else
-                        query = String.Format("select CurrentValue from {0} where RowIdentifier = '{1}' ", tableName, mRowIdentifier.Replace("'", "''")) & ControlChars.CrLf
-                        query += String.Format("update {0} set CurrentValue = CurrentValue + @CurrentValue where RowIdentifier = @RowIdentifier ", tableName)
+                        query = String.Format("update {0} set CurrentValue = CurrentValue + @CurrentValue where RowIdentifier = @RowIdentifier ", tableName) & ControlChars.CrLf
+                        query += String.Format("select CurrentValue from {0} where RowIdentifier = '{1}' ", tableName, mRowIdentifier.Replace("'", "''"))
                     End If
                 Else
                     If IsOledbDataConnection(mConn) Then
@@ -785,23 +791,31 @@ Public Class SurrogateKeyTransform
                 mConn.Open()
             End If
 
-            ' The shared block request runs as one batch: the select returns the stored value
-            ' before the update adds cacheIncrement. If that stored value is beyond the current
-            ' block end, it becomes the start of this instance's new block. Example: stored 1001,
-            ' block size 1000 gives keys 1001..2000 here and leaves 2001 in the table for the next
-            ' caller.
+            ' The shared block request runs as one batch: the update adds cacheIncrement and the
+            ' select then returns the new stored value, so the value before the update is that
+            ' minus cacheIncrement. If that earlier value is beyond the current block end, it
+            ' becomes the start of this instance's new block. Example: stored 1001, block size
+            ' 1000 gives keys 1001..2000 here and leaves 2001 in the table for the next caller.
             If (mIsShared AndAlso cacheIncrement > 0) Then
+                Dim blockTransaction As DbTransaction = Nothing
+                If Not mIsPackageUsingTransaction Then
+                    blockTransaction = mConn.BeginTransaction()
+                    cmd.Transaction = blockTransaction
+                End If
                 Dim reader As DbDataReader = cmd.ExecuteReader()
                 Dim tempCurrentValue As Int64
                 If (reader IsNot Nothing) Then
                     If (reader.Read()) Then
-                        tempCurrentValue = Convert.ToInt64(reader("CurrentValue"))
+                        tempCurrentValue = Convert.ToInt64(reader("CurrentValue")) - cacheIncrement
                         If (tempCurrentValue > mMaxCachedValue) Then
                             mCurrentValue = tempCurrentValue
                             mMaxCachedValue = tempCurrentValue + cacheIncrement
                         End If
                     End If
                     reader.Close()
+                End If
+                If blockTransaction IsNot Nothing Then
+                    blockTransaction.Commit()
                 End If
             Else
                 cmd.ExecuteNonQuery()
