@@ -568,7 +568,7 @@ Class SqlPipelineBufferBulkCopyReaderSingleRow
     Inherits ZENMEFEN.TaskFactory.SqlPipelineBufferBulkCopyReader
 
     Private _buffer As System.Data.DataRow()
-    Private _currentIndex As Int32 = 0
+    Private _currentIndex As Int32 = -1
 
     ''' <summary>
     ''' The DataRow array overload of WriteToServer is used, so the rows reach the server from
@@ -577,8 +577,8 @@ Class SqlPipelineBufferBulkCopyReaderSingleRow
     Public Sub Run(buffer As System.Data.DataRow())
         ' Setup the batch buffer to write out to the server
         _buffer = buffer
-        ' The row position restarts at 0 for each new array.
-        _currentIndex = 0
+        ' The row position restarts before the first row for each new array.
+        _currentIndex = -1
         ' Send it
         BulkCopy.WriteToServer(buffer)
     End Sub
@@ -586,7 +586,7 @@ Class SqlPipelineBufferBulkCopyReaderSingleRow
     Public Overrides Function Read() As Boolean
         Dim hasRows As Boolean = False
 
-        If _currentIndex <= _buffer.Length Then
+        If _currentIndex + 1 < _buffer.Length Then
             _currentIndex += 1
             hasRows = True
         End If
@@ -594,7 +594,7 @@ Class SqlPipelineBufferBulkCopyReaderSingleRow
     End Function ' Read
 
     Private Function GetColumnValue(columnIndex As Int32) As Object
-        Dim columnValue As Object = _buffer(_currentIndex)
+        Dim columnValue As Object = _buffer(_currentIndex).Item(columnIndex)
 
         If Nothing Is columnValue Then
             columnValue = DBNull.Value
