@@ -614,7 +614,7 @@ Public Class TempTableHelper
                         ElseIf IsColumnGuid(row("DATA_TYPE").ToString()) Then
                             columnResult = String.Format("isnull(a.[{0}], '{1}') <> isnull(b.[{0}], '{1}')  or (a.[{0}] is not null and b.[{0}] is null) or (a.[{0}] is null and b.[{0}] is not null)", column.DestinationColumn, Guid.Empty.ToString())
                         ElseIf IsColumnBinary(row("DATA_TYPE").ToString()) Then
-                            columnResult = String.Format("a.[{0}] <> b.[{1}]", column.DestinationColumn, column.DestinationColumn)
+                            columnResult = String.Format("a.[{0}] <> b.[{0}] or (a.[{0}] is not null and b.[{0}] is null) or (a.[{0}] is null and b.[{0}] is not null)", column.DestinationColumn)
                         ElseIf IsColumnDate(row("DATA_TYPE").ToString()) Then
                             'this option only update if the last update date is greater than upsert date
 
