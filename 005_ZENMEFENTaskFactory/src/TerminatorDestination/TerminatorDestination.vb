@@ -37,6 +37,7 @@ Public Class TerminatorDestination
     Private stream As StreamWriter
     Private rowCount As Int32
     Private bufferColCount As Integer
+    Private bufferColIndexes As Integer()
 
 #Region "Component Properties"
     Public Overloads Overrides Sub PerformUpgrade(ByVal pipelineVersion As Integer)
@@ -317,8 +318,13 @@ Public Class TerminatorDestination
         If Me.EnableDataDump Then
             If Not (Me.EnableDataDump AndAlso Me.ComponentMetaData.InputCollection.Item(0).InputColumnCollection.Count = 0) Then ' Only if there are no input columns, don't access Input buffers - throws an invalid call to GetBuffer exception.
                 ' The header takes names by the same index i from the input column collection. It
-                ' lines up with the data only while buffer column i is input column i.
-                bufferColCount = buffer.ColumnCount
+                ' lines up with the data because each buffer column is found by lineage ID.
+                Dim in1 As IDTSInput100 = Me.ComponentMetaData.InputCollection.Item(0)
+                bufferColCount = in1.InputColumnCollection.Count
+                ReDim bufferColIndexes(bufferColCount - 1)
+                For c As Integer = 0 To bufferColCount - 1
+                    bufferColIndexes(c) = BufferManager.FindColumnByLineageID(in1.Buffer, in1.InputColumnCollection.Item(c).LineageID)
+                Next
                 Try
                     While buffer.NextRow()
                         ' rowCount is reset only in PreExecute, so the header is written once per
@@ -365,7 +371,7 @@ Public Class TerminatorDestination
 
     Private Sub WriteBufferToFile(ByVal buffer As PipelineBuffer)
         For i As Integer = 0 To bufferColCount - 1 Step 1
-            stream.Write(buffer.Item(i))
+            stream.Write(buffer.Item(bufferColIndexes(i)))
             ' Values are written as their text form with no quoting. A value that contains the
             ' column separator therefore cannot be told apart from two columns.
             If i < bufferColCount - 1 Then stream.Write(Me.ColumnSeperator)
