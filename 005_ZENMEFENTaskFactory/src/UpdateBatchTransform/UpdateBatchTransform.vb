@@ -465,11 +465,11 @@ Namespace UpdateBatchTransform
                             ' current type. A mismatch in them triggers an update only when that
                             ' type is one of the listed ones.
                             If externalColumn.Length <> length Then
-                                If externalColumn.DataType = DataType.DT_NTEXT OrElse externalColumn.DataType = DataType.DT_TEXT Then
+                                If externalColumn.DataType = DataType.DT_STR OrElse externalColumn.DataType = DataType.DT_WSTR Then
                                     typeChanged = True
                                 End If
                             End If
-                            If externalColumn.DataType = DataType.DT_TEXT Then
+                            If externalColumn.DataType = DataType.DT_TEXT OrElse externalColumn.DataType = DataType.DT_STR Then
                                 If externalColumn.CodePage <> codepage Then
                                     typeChanged = True
                                 End If
