@@ -192,8 +192,8 @@ Namespace UpsertDestinationTask
                     SharedMethods.CreateCustomProperty(ComponentMetaData, "COMMAND_TIMEOUT", String.Empty, "", "", True)
                 End If
 
-                ' Only stored versions 2 and 3 run this step.
-                If (ComponentMetaData.Version > 1 AndAlso ComponentMetaData.Version < 4) Then
+                ' Stored versions 1 to 3 run this step.
+                If (ComponentMetaData.Version < 4) Then
 
                     UpgradeToV3()
                 End If
@@ -350,8 +350,7 @@ Namespace UpsertDestinationTask
             updateMethodProperty.TypeConverter = GetType(Enums.UpsertUpdateMethod).AssemblyQualifiedName
             SharedMethods.CreateCustomProperty(ComponentMetaData, "ACTION_INSERT", String.Empty, True, "", True)
             SharedMethods.CreateCustomProperty(ComponentMetaData, "ACTION_UPDATE", String.Empty, True, "", True)
-            SharedMethods.CreateCustomProperty(ComponentMetaData, "COLUMN_MAPPINGS_UPDATE_METHOD", String.Empty, String.Empty, "", True)
-            updateMethodProperty.TypeConverter = GetType(List(Of ColumnMapping)).AssemblyQualifiedName
+            SharedMethods.CreateCustomProperty(ComponentMetaData, "COLUMN_MAPPINGS_UPDATE_METHOD", String.Empty, String.Empty, "", True).TypeConverter = GetType(List(Of ColumnMapping)).AssemblyQualifiedName
             SharedMethods.CreateCustomProperty(ComponentMetaData, "POST_UPDATE_COLUMN", String.Empty, String.Empty, "", True)
 
 
@@ -470,21 +469,21 @@ Namespace UpsertDestinationTask
         ''' <param name="updateColumnMappings">Update ColumnMapping that contains the information that will be used in the update</param>
         Private Shared Sub UpgradeColumnMappings(mapping As ColumnMapping, inputColumn As Wrapper.IDTSInputColumn100, updateColumnMappings As List(Of ColumnMapping))
             ' Matches by input column name and stops at the first match. Both values written come
-            ' from the main mapping. UpdateMethodDestinationColumn is written only when the update
+            ' from the update mapping. UpdateMethodDestinationColumn is written only when the update
             ' mapping names a destination column.
             For Each cm As ColumnMapping In updateColumnMappings
                 If cm.InputColumn = inputColumn.Name Then
                     SharedMethods.CreateCustomPropertyInCollection(inputColumn.CustomPropertyCollection,
                         "UseAsUpdateMatchColumn",
                         "Set to true if the column will be used as a column match during updates",
-                        "", "", True, False).Value = mapping.IsKey
+                        "", "", True, False).Value = cm.IsKey
                     If String.IsNullOrEmpty(cm.DestinationColumn) Then
                         Exit For
                     End If
                     SharedMethods.CreateCustomPropertyInCollection(inputColumn.CustomPropertyCollection,
                        "UpdateMethodDestinationColumn",
                        "Update Method Destination Column",
-                       "", "", True, False).Value = mapping.DestinationColumn
+                       "", "", True, False).Value = cm.DestinationColumn
                     Exit For
                 End If
             Next
@@ -1144,15 +1143,15 @@ Namespace UpsertDestinationTask
 
         ''' <summary>
         ''' Per-row fallback for a batch that failed to send. SendDataToDestination has already
-        ''' rolled back the internal transaction on that failure, so a new one is begun here for the
-        ''' per-row sends.
+        ''' rolled back that buffer's work to its savepoint, so the per-row sends continue in the
+        ''' same internal transaction. A new one is begun here only when none is usable.
         ''' </summary>
         Private Sub ExecuteRowByRowMerge(buffer As PipelineBuffer)
 
             'In this mode, the component tries to merge execute batches as merge batch
             'then, if an error occurs, it uses this point to send back offending rows if possible
 
-            If Not _mTurnOffInternalTransaction Then
+            If Not _mIsPackageUsingTransaction AndAlso Not _mTurnOffInternalTransaction AndAlso (_mTrans Is Nothing OrElse _mTrans.Connection Is Nothing) Then
                 ComponentFireInformation(0, ComponentMetaData.Name, "Beginning Transaction", "", 0, False)
                 _mTrans = _mConn.BeginTransaction()
             End If
@@ -1257,7 +1256,7 @@ Namespace UpsertDestinationTask
 
         ''' <summary>
         ''' Converts a buffer value into something a DataRow accepts. Null becomes DBNull. DT_IMAGE
-        ''' blobs become a Base64 string, so 3 bytes become 4 characters. Text and ntext blobs
+        ''' blobs become a byte array. Text and ntext blobs
         ''' become strings, and any other blob type throws.
         ''' </summary>
         Private Shared Function GetValueFromBuffer(buffer As PipelineBuffer, index As Integer) As Object
@@ -1274,7 +1273,7 @@ Namespace UpsertDestinationTask
             Select Case blob.ColumnInfo.DataType
                 Case DataType.DT_IMAGE
                     ' CInt on a blob length above Integer.MaxValue throws OverflowException.
-                    Return Convert.ToBase64String(blob.GetBlobData(0, CInt(blob.Length)))
+                    Return blob.GetBlobData(0, CInt(blob.Length))
 
                 Case DataType.DT_NTEXT, DataType.DT_TEXT
                     Return buffer.GetString(index)
@@ -1322,6 +1321,9 @@ Namespace UpsertDestinationTask
             Dim updatedRows As Long = 0
             Dim insertedRows As Long = 0
             Try
+                If Not _mIsPackageUsingTransaction AndAlso Not skipRollback AndAlso _mTrans IsNot Nothing Then
+                    DirectCast(_mTrans, SqlTransaction).Save("UpsertBuffer")
+                End If
                 ' In row flag mode, updates and deletes run only when at least one key column is
                 ' mapped. This overrides the values set in SetupModuleLevelProperties, and it does
                 ' so on every buffer.
@@ -1369,10 +1371,11 @@ Namespace UpsertDestinationTask
                 SetInsertAndUpdateProperties(updatedRows, insertedRows)
 
             Catch exp As Exception
-                ' The component rolls back only a transaction it began itself. The per-row path
-                ' passes skipRollback to keep the transaction open for the remaining rows.
-                If Not _mIsPackageUsingTransaction AndAlso Not skipRollback AndAlso _mTrans IsNot Nothing Then
-                    _mTrans.Rollback()
+                ' The component rolls back only a transaction it began itself, and only to the
+                ' savepoint taken for this buffer. The per-row path passes skipRollback to keep the
+                ' transaction open for the remaining rows.
+                If Not _mIsPackageUsingTransaction AndAlso Not skipRollback AndAlso _mTrans IsNot Nothing AndAlso _mTrans.Connection IsNot Nothing Then
+                    DirectCast(_mTrans, SqlTransaction).Rollback("UpsertBuffer")
                 End If
 
                 ' currentAction names the step that failed, for example "Failed running 'Insert
@@ -1512,7 +1515,7 @@ Namespace UpsertDestinationTask
 
         Public Overrides Sub PostExecute()
             ' Commits only a transaction the component began, and only when the last buffer
-            ' succeeded. A failed send has already rolled back in SendDataToDestination.
+            ' succeeded. A failed send has already rolled back its buffer in SendDataToDestination.
             If Not _mIsPackageUsingTransaction AndAlso Not _mTurnOffInternalTransaction AndAlso _mBulkCopySuccessful Then
                 ComponentFireInformation(0, ComponentMetaData.Name, "Committing Transaction", "", 0, False)
                 _mTrans.Commit()
