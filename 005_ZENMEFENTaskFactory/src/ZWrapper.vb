@@ -82,6 +82,8 @@ Public Class ZWrapper
 
         If Not IO.Directory.Exists(Destination) Then
             destinationDirectoryPath = Destination
+        Else
+            destinationDirectoryPath = IO.Path.Combine(Destination, IO.Path.GetFileNameWithoutExtension(Source))
         End If
 
         ' A failed expansion stops the task with Chilkat's error text.
