@@ -212,6 +212,7 @@ Public Class ZipWrapper
             ' from the full log text.
             Dim err As String = ChilkatErrorXmlParser.GetErrorString("//ChilkatLog/OpenZip/error", _mZip.LastErrorXml)
             _mEvents.FireError(0, "ExecuteDecompress", "Could not open '" & Source & "'. Error was '" & err & "'", "", 0)
+            Exit Sub
         End If
         Dim numEntries As Integer = _mZip.NumEntries
 
@@ -221,6 +222,7 @@ Public Class ZipWrapper
             ' stops the task with nothing written.
             _mZip.DecryptPassword = Password
             If Not _mZip.VerifyPassword() Then
+                _mZip.CloseZip()
                 Throw New Exception("The password for the zip file " & Source & " is invalid.")
             End If
         End If
