@@ -172,6 +172,7 @@ Namespace Global.A
         '    Frees, releases, or resets unmanaged resources.
         Public Sub Dispose() Implements IDisposable.Dispose
             If Not (Me._bulkCopy Is Nothing) Then
+                Me._bulkCopy.Close()
                 Me._bulkCopy = Nothing
             End If
 
