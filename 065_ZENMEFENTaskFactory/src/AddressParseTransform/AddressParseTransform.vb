@@ -992,9 +992,9 @@ Public Class AddressParseTransform
         Dim repairedString As String = Encoding.ASCII.GetString(iso8859.GetBytes(addressString))
 
         If _replaceNullText Then
-            ' The comparison ignores case and replaces every occurrence, including inside words.
-            ' Example: "Nullarbor Rd" becomes "arbor Rd" and "NULL" becomes "".
-            repairedString = Replace(repairedString, "null", String.Empty, 1, -1, CompareMethod.Text)
+            ' The comparison ignores case and replaces only whole-word occurrences.
+            ' Example: "Nullarbor Rd" stays as it is and "NULL" becomes "".
+            repairedString = System.Text.RegularExpressions.Regex.Replace(repairedString, "\bnull\b", String.Empty, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         End If
 
         Return repairedString
