@@ -103,6 +103,7 @@ IconResource:="ZENMEFEN.TaskFactory.AdvancedEmailandSMS.ico"
 					Dim conn As IOutgoingMailConnection = DirectCast(mc.GetConnection(), IOutgoingMailConnection)
 				Catch ex As Exception
 					componentEvents.FireError(0, "Validate", "Please select an email connection manager with a protocol type of 'SMTP'", String.Empty, 0)
+					Return DTSExecResult.Failure
 				End Try
 
 				If String.IsNullOrEmpty(Me.Subject) OrElse Me.Subject.Length = 0 Then
@@ -202,8 +203,11 @@ IconResource:="ZENMEFEN.TaskFactory.AdvancedEmailandSMS.ico"
 					file = IO.File.AppendText(filePath)
 				End If
 
-				file.Write(log)
-				file.Close()
+				Try
+					file.Write(log)
+				Finally
+					file.Close()
+				End Try
 			Catch ex As Exception
 				' A write failure is raised as an error event only. The result that Execute
 				' returns does not change.
