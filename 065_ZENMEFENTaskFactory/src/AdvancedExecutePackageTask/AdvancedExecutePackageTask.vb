@@ -390,10 +390,16 @@ Namespace AdvancedExecutePackageTask
                     ' returns Failure.
                     Dim serverName As String = PackagePath.Substring(0, PackagePath.IndexOf("\", StringComparison.Ordinal))
                     Dim packageName As String = PackagePath.Substring(serverName.Length + 1)
+                    Dim sqlConnection As Object = Nothing
                     Try
-                        pkg = app.LoadFromSqlServer2(packageName, conman.AcquireConnection(Nothing), nullableDataEventWrapper)
+                        sqlConnection = conman.AcquireConnection(Nothing)
+                        pkg = app.LoadFromSqlServer2(packageName, sqlConnection, nullableDataEventWrapper)
                     Catch ex As Exception
                         Throw New Exception("Could not load package '" & packageName & "'. Error was '" & ex.Message)
+                    Finally
+                        If sqlConnection IsNot Nothing Then
+                            conman.ReleaseConnection(sqlConnection)
+                        End If
                     End Try
                 ElseIf PackageLocation = Enums.SSISStorageLocation.SSIS_Catalog Then
                     Try
@@ -655,6 +661,7 @@ Namespace AdvancedExecutePackageTask
                     tempCm.ConnectionManager.ConnectionString = cm.ConnectionManager.ConnectionString
                     tempProjectXML = tempProjectXML.Replace(cm.ConnectionManager.ID, tempCm.ConnectionManager.ID)
                 Next
+                tempProject.PackageItems(0).Package.LoadFromXML(tempProjectXML, Nothing)
 
                 'add project parameters
                 For Each projectParameter As Parameter In project.Parameters
@@ -887,7 +894,12 @@ Namespace AdvancedExecutePackageTask
                                     ' nugget path is passed as the package name.
                                     Dim conman As Microsoft.SqlServer.Dts.Runtime.ConnectionManager = mainADOPackage.Connections(component.RuntimeConnectionCollection(0).ConnectionManagerID)
                                     Dim serverName As String = nuggetPackagePath
-                                    dataflownuggetPackage = app.LoadFromSqlServer2(serverName, conman.AcquireConnection(Nothing), lEvent)
+                                    Dim sqlConnection As Object = conman.AcquireConnection(Nothing)
+                                    Try
+                                        dataflownuggetPackage = app.LoadFromSqlServer2(serverName, sqlConnection, lEvent)
+                                    Finally
+                                        conman.ReleaseConnection(sqlConnection)
+                                    End Try
                                 ElseIf nuggetPackageLocation = Enums.SSISStorageLocation.SSIS_Catalog Then
                                     dataflownuggetPackage = LoadCatalogPackage(mainADOPackage.Connections, component.RuntimeConnectionCollection(0).ConnectionManagerID, nuggetPackagePath)
                                 End If
