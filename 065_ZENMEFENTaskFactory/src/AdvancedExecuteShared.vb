@@ -51,7 +51,15 @@ Public Class AdvancedExecuteShared
 
         ' if there is no sql connection, then use the server/catalog provided
         If isObject Is Nothing Then
-            Dim packageServer As New Server(isConnection.DataSource)
+            Dim serverName As String
+            If isConnection IsNot Nothing Then
+                serverName = isConnection.DataSource
+            Else
+                Dim builder As New System.Data.Common.DbConnectionStringBuilder()
+                builder.ConnectionString = cn.ConnectionString
+                serverName = CStr(builder("Data Source"))
+            End If
+            Dim packageServer As New Server(serverName)
             isObject = New IntegrationServices(packageServer)
         End If
 
