@@ -197,6 +197,8 @@ Namespace AdvancedLookupCacheTransform
 
                 If cacheColumnNameProp IsNot Nothing Then
                     Select Case cacheColumnNameProp.Value.ToString()
+                        Case "<ignore>"
+                            ' A deliberate exclusion is kept as it is.
                         Case Else
                             Dim cacheColumnExists As Boolean = False
 
@@ -579,9 +581,9 @@ Namespace AdvancedLookupCacheTransform
                             Continue For
 
                         Case Else
-                            ' This match is exact and case-sensitive, and the first input column
-                            ' mapped to the name wins.
-                            If cacheColumnNameProp.Value.ToString() = columnName Then
+                            ' This match ignores letter case, as in Validate, and the first input
+                            ' column mapped to the name wins.
+                            If [String].Compare(cacheColumnNameProp.Value.ToString(), columnName, True) = 0 Then
                                 Return acol.LineageID
                             End If
                     End Select
