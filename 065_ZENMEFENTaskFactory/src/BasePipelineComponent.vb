@@ -507,7 +507,7 @@ Public Class BasePipelineComponent
             ' is the only regex metacharacter the token pattern can contain (as in
             ' "$Package::Name"). All copies of a token are replaced at once, so a repeated token
             ' just replaces again with the same value on its later matches.
-            sql = Regex.Replace(sql, mt.Value.Replace("$", "\$"), sval)
+            sql = Regex.Replace(sql, mt.Value.Replace("$", "\$"), sval.Replace("$", "$$"))
         Next
         Return sql
     End Function
