@@ -164,7 +164,7 @@ Public Class ColumnBase
 			Case Enums.DataTypeEnum.DT_R4
 				Return "real"
 			Case Enums.DataTypeEnum.DT_R8
-				Return "real"
+				Return "float"
 			Case Enums.DataTypeEnum.DT_STR
 				Return String.Concat("varchar(", col.Length.ToString(), ")")
 			' Unsigned types go to a SQL type that holds their full range: DT_UI1 to tinyint,
