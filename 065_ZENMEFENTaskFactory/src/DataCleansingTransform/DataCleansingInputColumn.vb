@@ -143,7 +143,7 @@ Namespace DataCleansingTransform
 				For Each param As DataCleansingActionParameter In ActionParameters
 					' Each field is written through its ToString, so Value comes back from
 					' LoadParametersFromXml as a String whatever type it was.
-					xml &= String.Format("<Parameter><Name>{0}</Name><BindingType>{1}</BindingType><Value>{2}</Value><Description><![CDATA[{3}]]></Description><DataType>{4}</DataType><AllowBlank>{5}</AllowBlank><LookupValues>{6}</LookupValues><LookupDel>{7}</LookupDel><IsLookupReadOnly>{8}</IsLookupReadOnly><DisplayName>{9}</DisplayName><AllowedBindingTypes>{10}</AllowedBindingTypes></Parameter>", param.Name, param.BindingType, param.Value, param.Description, param.DataType, param.AllowBlank, param.LookupValues, param.LookupDel, param.IsLookupReadOnly, param.DisplayName, param.AllowedBindingTypes)
+					xml &= String.Format("<Parameter><Name>{0}</Name><BindingType>{1}</BindingType><Value>{2}</Value><Description><![CDATA[{3}]]></Description><DataType>{4}</DataType><AllowBlank>{5}</AllowBlank><LookupValues>{6}</LookupValues><LookupDel>{7}</LookupDel><IsLookupReadOnly>{8}</IsLookupReadOnly><DisplayName>{9}</DisplayName><AllowedBindingTypes>{10}</AllowedBindingTypes></Parameter>", EscapeText(param.Name), param.BindingType, EscapeText(param.Value), param.Description, EscapeText(param.DataType), param.AllowBlank, EscapeText(param.LookupValues), EscapeText(param.LookupDel), param.IsLookupReadOnly, EscapeText(param.DisplayName), EscapeText(param.AllowedBindingTypes))
 				Next
 
 				If String.IsNullOrEmpty(xml) Then
@@ -154,6 +154,10 @@ Namespace DataCleansingTransform
 			Else
 				Return ""
 			End If
+		End Function
+
+		Private Shared Function EscapeText(ByVal value As Object) As String
+			Return System.Security.SecurityElement.Escape(Convert.ToString(value))
 		End Function
 
 #End Region
