@@ -134,11 +134,8 @@ Partial Public Class DataCleansingTransform
                 Return DTSValidationStatus.VS_ISCORRUPT
             End If
 
-            If _colObjects Is Nothing Then
-                ' After PreExecute, _colObjects already holds run-time metadata and is reused as
-                ' it is.
-                GetMetaData(False)          ' if no _colObjects then not called from pre-exceute. Needs to set this way because picking the correct colum position during validation is uncertain.
-            End If
+            ' The column list is rebuilt on every validation so that later edits are checked.
+            GetMetaData(False)          ' Validation metadata only. Needs to set this way because picking the correct colum position during validation is uncertain.
 
             For Each oDCcolumn As DataCleansingInputColumn In _colObjects
                 ' Validate parameters of each column (action). One column could have multiple parameters, example is the proper case transformation action which has 8 parameters
@@ -236,9 +233,9 @@ Partial Public Class DataCleansingTransform
                     status = status And valid
                 End If
 
-                ' A text output whose format string fits the target length returns True here, even
-                ' when errors were fired above.
-                If pUIT.Value.ToString <> "{{DT_DBTIMESTAMP}}" AndAlso pUIT.Value.ToString.Length <= oldInputColumnLength Then
+                ' A text output whose format string fits the target length returns True here,
+                ' unless errors were fired above.
+                If status AndAlso pUIT.Value.ToString <> "{{DT_DBTIMESTAMP}}" AndAlso pUIT.Value.ToString.Length <= oldInputColumnLength Then
                     Return True
                 ElseIf Not status Then
                     Return False
@@ -643,7 +640,9 @@ Partial Public Class DataCleansingTransform
             ' both formats are "{{DT_DBTIMESTAMP}}", no branch runs and the value is left as it
             ' was.
             If Not _dataCleansingInputColumn.Cache.DateFormatChange_IsOutput_DateTime AndAlso Not _dataCleansingInputColumn.Cache.DateFormatChange_IsInput_DateTime Then
-                If Not String.IsNullOrEmpty(_pipelineBuffer.GetString(_dataCleansingInputColumn.Cache.InputDataColumnIndex)) Then
+                If _pipelineBuffer.IsNull(_dataCleansingInputColumn.Cache.InputDataColumnIndex) Then
+                    _pipelineBuffer.SetNull(_bufferColIndex)
+                ElseIf Not String.IsNullOrEmpty(_pipelineBuffer.GetString(_dataCleansingInputColumn.Cache.InputDataColumnIndex)) Then
                     Dim inputDate As String = _pipelineBuffer.GetString(_dataCleansingInputColumn.Cache.InputDataColumnIndex)
                     ' ParseExact throws when the text does not fit the from-format exactly, and
                     ' the row then follows the error disposition. An empty input is copied through
@@ -824,7 +823,7 @@ Partial Public Class DataCleansingTransform
                 ElseIf a = CType(vbTab, Char) Then
                     chars = chars & "\t"
                 Else
-                    chars = chars & "\x" & Asc(a).ToString("X")
+                    chars = chars & "\x" & Asc(a).ToString("X2")
                 End If
             Next
             chars = "[" & chars & "]"
@@ -849,6 +848,7 @@ Partial Public Class DataCleansingTransform
 
         ' Words precede the character class, so the alternation tries whole words before single
         ' characters at each position.
+        If chars = "" AndAlso rs <> "" Then rs = rs.Substring(0, rs.Length - 1)
         chars = rs & chars
         Return chars
     End Function
@@ -1061,8 +1061,8 @@ Partial Public Class DataCleansingTransform
 
                 ' The reference file path comes from the registry value ProperCaseRefFile and
                 ' falls back to "NetCase.ref" when that value is absent. If the key itself is
-                ' missing, GetValue returns Nothing and ToString throws.
-                n.Reference_File_Path = Registry.GetValue("HKEY_LOCAL_MACHINE\Software\GarbeNix\Task Factory", "ProperCaseRefFile", "NetCase.ref").ToString
+                ' missing, GetValue returns Nothing and the same fallback is used.
+                n.Reference_File_Path = If(Registry.GetValue("HKEY_LOCAL_MACHINE\Software\GarbeNix\Task Factory", "ProperCaseRefFile", "NetCase.ref"), "NetCase.ref").ToString
                 If Not vInputDataColumn Is Nothing Then
                     n.Text_Style = vInputDataColumn.ToString
                 End If
@@ -1396,10 +1396,9 @@ Partial Public Class DataCleansingTransform
 
     ' Replace escape sequences with the proper characters
     Public Function ReplaceEscapeSequence(ByVal s As String) As String
-        ' The replacements run in this order. "\\" is handled after "\n", so the input \\n becomes
-        ' a backslash followed by a line feed. "\0" is handled after "\\", so \\0 ends as a null
-        ' character.
-        Return s.Replace("\t", ControlChars.Tab).Replace("\n", ControlChars.Lf).Replace("\r", ControlChars.Cr).Replace("\'", "'").Replace("\\", "\").Replace("\" & ControlChars.Quote, ControlChars.Quote).Replace("\0", ControlChars.NullChar).Replace("\v", ControlChars.VerticalTab)
+        ' Each "\\" pair is split out first and becomes a single backslash, so the input \\n stays
+        ' a backslash followed by n, and \\0 stays a backslash followed by 0.
+        Return String.Join("\", Array.ConvertAll(s.Split(New String() {"\\"}, StringSplitOptions.None), Function(p As String) p.Replace("\t", ControlChars.Tab).Replace("\n", ControlChars.Lf).Replace("\r", ControlChars.Cr).Replace("\'", "'").Replace("\" & ControlChars.Quote, ControlChars.Quote).Replace("\0", ControlChars.NullChar).Replace("\v", ControlChars.VerticalTab)))
     End Function
 
     ''' <summary>
