@@ -329,7 +329,7 @@ Namespace DataValidationTransform
                                     ' the code page cached in PreExecute. This text is matched as
                                     ' is, while other types are trimmed first, so " 123 " is
                                     ' matched as "123".
-                                    ColumnText = System.Text.Encoding.GetEncoding(blobCodePage).GetString(blobData, 0, blobSize)
+                                    ColumnText = If(blobCodePage = 0, System.Text.Encoding.Unicode, System.Text.Encoding.GetEncoding(blobCodePage)).GetString(blobData, 0, blobSize)
                                 Else
                                     ' not blob
                                     ColumnText = buffer.Item(CurrentInfo.ValidationColumnBufferIndex).ToString.Trim()
@@ -550,8 +550,10 @@ Namespace DataValidationTransform
                 Next
 
             Catch ex As Exception
-                ' Failures while building the cache are reported with the message only.
+                ' Failures while building the cache are reported with the message only, then
+                ' rethrown.
                 FireError(0, "PreExecute", ex.Message)
+                Throw
             End Try
 
         End Sub
