@@ -265,7 +265,7 @@ Public Class DynamicFlowHelper
                     'get the output from the start point
                     'could get multiple matches, so exit after
                     'first found.
-                    dynamicFlowOutput = path.StartPoint.Component.OutputCollection(0)
+                    dynamicFlowOutput = path.StartPoint
                     Exit For
                 End If
             Next
