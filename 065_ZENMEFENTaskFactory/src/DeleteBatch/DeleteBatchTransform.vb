@@ -564,7 +564,7 @@ Namespace DeleteBatch
                 ' This could very well include the merge statement.
                 '--------------------------------------------------------------------------
                 deleteStatement = ("Delete Statement")
-                Dim deleteCommand As System.Data.Common.DbCommand = GetCommand(GetConnectionManager("DestinationConnection"), deleteSql, _conn, 0)
+                Dim deleteCommand As System.Data.Common.DbCommand = GetCommand(GetConnectionManager("DestinationConnection"), deleteSql, _conn, commandTimeout)
                 ' The internal transaction is attached only when this component began it. If the
                 ' transaction is external or turned off, _adapterTransaction is Nothing and the
                 ' command runs without one here.
