@@ -159,9 +159,19 @@ Partial Public Class DataFlowNugget
             ' and Substring then throws.
             Dim server As String = ddPackagePath.Substring(0, ddPackagePath.IndexOf("\"))
             Dim packageName As String = ddPackagePath.Substring(server.Length + 1)
-            pkg = app.LoadFromSqlServer2(packageName, pkgCm.AcquireConnection(Nothing), Nothing)
+            Dim pkgConn As Object = pkgCm.AcquireConnection(Nothing)
+            Try
+                pkg = app.LoadFromSqlServer2(packageName, pkgConn, Nothing)
+            Finally
+                pkgCm.ReleaseConnection(pkgConn)
+            End Try
         ElseIf storageLocation = Enums.SSISStorageLocation.SSIS_Catalog Then
             pkg = GetPackageFromSSISCatalog(ddPackagePath)
+        End If
+
+        If pkg Is Nothing Then
+            ComponentMetaData.FireError(0, ComponentMetaData.Name, "The data flow nugget package could not be found.", "", 0, False)
+            Return DTSValidationStatus.VS_ISBROKEN
         End If
 
         'Validate that the package id matches a data flow task
@@ -283,6 +293,9 @@ Partial Public Class DataFlowNugget
             End If
         End If
         If ssisServices Is Nothing Then
+            If managerConnection Is Nothing Then
+                Throw New Exception("Could not get a connection from the connection manager for the SSIS catalog.")
+            End If
             Dim ssisServer As New Microsoft.SqlServer.Management.Smo.Server(managerConnection.DataSource)
             ssisServices = New SsisCatalog.IntegrationServices(ssisServer)
         End If
