@@ -203,7 +203,10 @@ Namespace EmailConnectionManager
                     priority = priority.Substring(0, 1)
                 End If
 
-                emailMessage.Priority = Integer.Parse(priority, CultureInfo.InvariantCulture)
+                Dim parsedPriority As Integer
+                If (Integer.TryParse(priority, NumberStyles.Integer, CultureInfo.InvariantCulture, parsedPriority) = True) Then
+                    emailMessage.Priority = parsedPriority
+                End If
             End If
 
 
@@ -392,8 +395,11 @@ Namespace EmailConnectionManager
 
                     ' attachmentsPath is joined as is, so it must end with a separator: "C:\Out\"
                     ' gives "C:\Out\<guid>\report.pdf".
-                    savedAttachments.Add(attachmentKey, attachmentsPath & attachmentPath)
                     result = email.SaveAttachedFile(attachmentKey, attachmentsPath & attachmentFolder)
+                    If (result = False) Then
+                        Throw New IOException("Could not save attachment " & attachmentName & ".")
+                    End If
+                    savedAttachments.Add(attachmentKey, attachmentsPath & attachmentPath)
                 Next
 
                 Return savedAttachments
@@ -440,8 +446,11 @@ Namespace EmailConnectionManager
                                                                  attachmentFolder,
                                                                  attachmentName)
 
-                    savedAttachments.Add(attachmentKey, attachmentsPath & attachmentPath)
                     result = email.SaveRelatedItem(attachmentKey, attachmentsPath & attachmentFolder)
+                    If (result = False) Then
+                        Throw New IOException("Could not save related item " & attachmentName & ".")
+                    End If
+                    savedAttachments.Add(attachmentKey, attachmentsPath & attachmentPath)
                 Next
 
                 Return savedAttachments
