@@ -142,9 +142,9 @@ Namespace EmailConnectionManager
                 Me.RootFolder = PropertyPersister.GetValueFromConnectionString(connectionString, "RootFolder", String.Empty)
                 Me.ServerAddress = PropertyPersister.GetValueFromConnectionString(connectionString, "ServerAddress", String.Empty)
                 Me.ServerPort = Convert.ToInt32(PropertyPersister.GetValueFromConnectionString(Of Integer)(connectionString, "ServerPort", 0))
-                Me.ServerTimeout = Convert.ToInt32(PropertyPersister.GetValueFromConnectionString(Of Integer)(connectionString, "ServerTimeout ", 60))
-                Me.SMTPConnectionSetting = PropertyPersister.GetValueFromConnectionString(connectionString, "SMTPConnectionSetting ", String.Empty)
-                Me.SMTPConnectionUsername = PropertyPersister.GetValueFromConnectionString(connectionString, "SMTPConnectionUsername ", String.Empty)
+                Me.ServerTimeout = Convert.ToInt32(PropertyPersister.GetValueFromConnectionString(Of Integer)(connectionString, "ServerTimeout", 60))
+                Me.SMTPConnectionSetting = PropertyPersister.GetValueFromConnectionString(connectionString, "SMTPConnectionSetting", String.Empty)
+                Me.SMTPConnectionUsername = PropertyPersister.GetValueFromConnectionString(connectionString, "SMTPConnectionUsername", String.Empty)
                 Me.UserName = PropertyPersister.GetValueFromConnectionString(connectionString, "UserName", "")
                 ' Passwords and ReuseConnection are overwritten only when the string holds a
                 ' non-blank value, so a string without them keeps the current settings.
