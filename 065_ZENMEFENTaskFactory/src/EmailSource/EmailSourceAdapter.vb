@@ -320,9 +320,10 @@ Namespace EmailSource
 
                 Try
                     Dim value As Object = GetVariableValue(variableName)
-                    filter.FilterText = regex.Replace(filterText, value.ToString())
-                Catch
-
+                    filter.FilterText = regex.Replace(filterText, Function(m As System.Text.RegularExpressions.Match) GetVariableValue(m.Groups(1).Value).ToString() & m.Groups(2).Value)
+                Catch ex As Exception
+                    ComponentMetaData.FireError(0, ComponentMetaData.Name, "Could not resolve the variables in the filter: " & ex.Message, "", 0, False)
+                    Throw
                 End Try
             End If
             Return filter
@@ -358,16 +359,14 @@ Namespace EmailSource
 
                 For Each msg In Messages
 
-                    ' A failing message is reported as information and the loop moves on to the
+                    Dim rowAdded As Boolean = False
+                    ' A failing message is reported as a warning and the loop moves on to the
                     ' next one.
                     Try
 
-                        ' Added before the row is built, so the message reaches the variable even
-                        ' if writing its row fails.
-                        mailmessages.Add(DirectCast(msg.OriginalMessage, Chilkat.Email))
-
                         'Add messages to pipeline
                         Buffer.AddRow()
+                        rowAdded = True
                         Buffer.SetString(m_DictionaryColumns("Body"), msg.Body)
                         Buffer.SetString(m_DictionaryColumns("BodyHTML"), msg.BodyHTML)
                         Buffer.SetString(m_DictionaryColumns("Subject"), msg.Subject)
@@ -388,11 +387,18 @@ Namespace EmailSource
                             Buffer.SetString(m_DictionaryColumns("MessageID"), msg.MessageID)
                         End If
 
+                        ' Added after the row is built, so a message whose row fails is not
+                        ' handed on to the variable.
+                        mailmessages.Add(DirectCast(msg.OriginalMessage, Chilkat.Email))
+
                     Catch ex As Exception
-                        If m_IsDebug Then
-                            ComponentMetaData.FireInformation(0, ComponentMetaData.Name, "DEBUG (PrimeOutput): Could not download email: " & ex.Message, "", 0, False)
+                        If rowAdded Then
+                            Buffer.RemoveRow()
+                        End If
+                        If Not m_IsDebug Then
+                            ComponentMetaData.FireWarning(0, ComponentMetaData.Name, "DEBUG (PrimeOutput): Could not download email: " & ex.Message, "", 0)
                         Else
-                            ComponentMetaData.FireInformation(0, ComponentMetaData.Name, "DEBUG (PrimeOutput): Could not download email: " & ex.ToString(), "", 0, False)
+                            ComponentMetaData.FireWarning(0, ComponentMetaData.Name, "DEBUG (PrimeOutput): Could not download email: " & ex.ToString(), "", 0)
                         End If
                     End Try
                 Next
