@@ -790,7 +790,7 @@ Namespace ErrorOutputDescription
                         Case DataType.DT_BOOL
                             _outputBuffer.SetBoolean(icolumn.OutputBufferIndex, buffer.GetBoolean(icolumn.InputBufferIndex))
                         Case DataType.DT_BYTES
-                            _outputBuffer.SetByte(icolumn.OutputBufferIndex, buffer.GetByte(icolumn.InputBufferIndex))
+                            _outputBuffer.SetBytes(icolumn.OutputBufferIndex, buffer.GetBytes(icolumn.InputBufferIndex))
                         Case DataType.DT_CY, DataType.DT_DECIMAL, DataType.DT_NUMERIC
                             _outputBuffer.SetDecimal(icolumn.OutputBufferIndex, buffer.GetDecimal(icolumn.InputBufferIndex))
                         Case DataType.DT_DATE, DataType.DT_DBTIMESTAMP
