@@ -185,7 +185,7 @@ Partial Public Class ExpressionBaseComponent
                 Dim txtCustomPropForNoReplacements As IDTSCustomProperty100 = SharedMethods.GetCustomPropertyInCollection(col.CustomPropertyCollection, "Expression")
 
                 If txtCustomProp IsNot Nothing AndAlso txtCustomPropForNoReplacements IsNot Nothing Then
-                    Dim re As String = "<%(.*)\|\|([0-9]+)%>>"
+                    Dim re As String = "<%((?:(?!%>>).)*?)\|\|([0-9]+)%>>"
 
                     Dim regexobj As New Regex(re)
                     Dim mc As MatchCollection = regexobj.Matches(txtCustomPropForNoReplacements.Value.ToString())
@@ -206,12 +206,12 @@ Partial Public Class ExpressionBaseComponent
                                 If String.Compare(dtsInputCol.Name, colName, True) <> 0 Then
                                     ' The old name is replaced only inside the <<% ... ||
                                     ' prefix, allowing one optional space on either side.
-                                    txtCustomPropForNoReplacements.Value = Regex.Replace(txtCustomPropForNoReplacements.Value.ToString(), "<<%\s?" & colName & "\s?\|\|", "<<%" & dtsInputCol.Name & "||", RegexOptions.IgnoreCase)
+                                    txtCustomPropForNoReplacements.Value = Regex.Replace(txtCustomPropForNoReplacements.Value.ToString(), "<<%\s?" & Regex.Escape(colName) & "\s?\|\|", "<<%" & dtsInputCol.Name & "||", RegexOptions.IgnoreCase)
                                     ' The friendly text is renamed only where the name stands
                                     ' between '(' or ',' and ')' or ','. For example,
                                     ' UPPER(OldName) becomes UPPER(NewName), while a bare
                                     ' OldName + 1 is left alone.
-                                    txtCustomProp.Value = Regex.Replace(txtCustomProp.Value.ToString(), "(\(\s?|,\s?)(" & colName & ")\s?(\)|,)", "$1" & dtsInputCol.Name & "$3")
+                                    txtCustomProp.Value = Regex.Replace(txtCustomProp.Value.ToString(), "(\(\s?|,\s?)(" & Regex.Escape(colName) & ")\s?(\)|,)", "$1" & dtsInputCol.Name & "$3")
                                 End If
 
                             End If
@@ -436,7 +436,7 @@ Partial Public Class ExpressionBaseComponent
         Dim input As IDTSInput100 = Me.ComponentMetaData.InputCollection(0)
         For Each col As IDTSInputColumn100 In input.InputColumnCollection
             If col.CustomPropertyCollection.Count > 0 Then
-                Dim exprFieldInfo As ExpressionFieldInfo = New ExpressionFieldInfo(col.Name, col.LineageID, col.DataType, col.Length, col.Scale, col.Precision, "")
+                Dim exprFieldInfo As ExpressionFieldInfo = New ExpressionFieldInfo(col.Name, col.LineageID, col.DataType, col.Length, col.Precision, col.Scale, "")
                 exprFieldInfo.CodePage = col.CodePage
 
                 ' Input columns always take the output's dispositions, whatever the component
@@ -735,6 +735,7 @@ Partial Public Class ExpressionBaseComponent
 
         While buffer.NextRow()
             firstRow = True
+            fRowSentToOutput = False
 
             Try
                 For Each keyValuePair As KeyValuePair(Of String, ExpressionColumn) In mDictColumns
@@ -1163,8 +1164,9 @@ Partial Public Class ExpressionBaseComponent
         If Me.m_nTruncationWarnCnt < Me.m_nWarnThrottleLimit Then
             Me.ComponentMetaData.FireWarning(0, Me.ComponentMetaData.Name, String.Format("Data truncated for buffer column [Index={0}] at Row Number [{1}]. Expected length [{2}], Actual length of data [{3}]. Original Value [{4}], Truncated Value [{5}]", bufferIndex, m_rowid, maxLen, stringValue.ToString.Length, stringValue, truncatedText), "", 0)
             Me.m_nTruncationWarnCnt = Me.m_nTruncationWarnCnt + 1
-        ElseIf Me.m_nTruncationWarnCnt > 0 Then
+        ElseIf Me.m_nTruncationWarnCnt > 0 AndAlso Me.m_nTruncationWarnCnt = Me.m_nWarnThrottleLimit Then
             Me.ComponentMetaData.FireWarning(0, Me.ComponentMetaData.Name, "Maximum Truncation warnings reached. All subsequent rows will be processed without warning.", "", 0)
+            Me.m_nTruncationWarnCnt = Me.m_nTruncationWarnCnt + 1
         End If
         Return truncatedText
     End Function
@@ -1279,7 +1281,7 @@ Partial Public Class ExpressionBaseComponent
                 ' the finished group has been emitted.
                 value2 = m_aggrOPValues(exprColumn.BufferIndex)
 
-                If Not value2.Equals(value) Then
+                If Not Object.Equals(value2, value) Then
 
                     m_groupComplete = True
 
