@@ -113,7 +113,7 @@ Public Module ExpressionBaseUtil
                 If bSetErrorDisposition Then
                     'Cannot set Error Disposition to Truncation Disposition
                 Else
-                    SetComponentDisposition(mOutputCol, bSetErrorDisposition, DTSRowDisposition.RD_FailComponent)
+                    SetComponentDisposition(mOutputCol, bSetErrorDisposition, DTSRowDisposition.RD_IgnoreFailure)
                 End If
             ElseIf mTruncOrErrOptionValue = Enums.ErrorAndTruncationOption.Redirect_Row_to_Error_Output Then
                 SetComponentDisposition(mOutputCol, bSetErrorDisposition, DTSRowDisposition.RD_RedirectRow)
@@ -1274,10 +1274,12 @@ Public Module ExpressionBaseUtil
         Dim count As Integer = Convert.ToInt32(ssisBlobColumn.Length)
         Dim bBytes As Byte() = ssisBlobColumn.GetBlobData(0, count)
         Select Case ssisBlobColumn.ColumnInfo.DataType
-            ' Both text blob types decode with Encoding.Unicode. Any other blob becomes a hex
-            ' string.
-            Case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_NTEXT, Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_TEXT
+            ' DT_NTEXT decodes with Encoding.Unicode and DT_TEXT with its column code page. Any
+            ' other blob becomes a hex string.
+            Case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_NTEXT
                 Return System.Text.Encoding.Unicode.GetString(bBytes)
+            Case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_TEXT
+                Return System.Text.Encoding.GetEncoding(ssisBlobColumn.ColumnInfo.CodePage).GetString(bBytes)
             Case Else
                 Return ZENMEFEN.ExpressionEngine.EngineHelper.ByteArrayToHexString(bBytes, False)
         End Select
@@ -1403,6 +1405,12 @@ Public Module ExpressionBaseUtil
 
             ''Make sure we have required column before performing validation for each collection
             ValidateForDuplicateName(allGridColumns, exprColsToValidate, inColList, validateSuccessFlg)
+            ' Only derived columns share the buffer with the upstream columns (aggregator and split
+            ' outputs may reuse their names), and only the editor's rows carry their column action;
+            ' rows read back from metadata (validateLineageID) would show replaced columns as clashes.
+            If exprMode = ExpressionMode.DerivedColumn AndAlso Not validateLineageID AndAlso allGridColumns IsNot Nothing AndAlso inColList IsNot Nothing Then
+                ValidateVariableColNameOnGrid(allGridColumns, validateSuccessFlg, inColList)
+            End If
             If validateSuccessFlg = False Then Return False
 
             If validateLineageID Then
@@ -1484,6 +1492,7 @@ Public Module ExpressionBaseUtil
                                 If Not testArg Is Nothing Then
                                     testArg.CompileStart = Now
                                 End If
+                                If Not building Is Nothing Then building.Dispose()
                                 building = GetAssemblyForExpressionValidation(exprMode, colList, errorsList, validateSuccessFlg, listFunctions, ec, allGridColumns, showDetailedErrors)
 
                                 If Not testArg Is Nothing Then
@@ -1849,7 +1858,8 @@ Public Module ExpressionBaseUtil
 
                         'This check should be applied to output only not on derived column.
                         'eg. <<getvariable...#-100 is allow
-                        If lineageidOnly = "0" OrElse df.ContainsKey(Convert.ToInt32(lineageidOnly)) = False Then
+                        Dim parsedLineageId As Integer
+                        If lineageidOnly = "0" OrElse Integer.TryParse(lineageidOnly, parsedLineageId) = False OrElse df.ContainsKey(parsedLineageId) = False Then
                             'this ignores -100 linages
 
                             If Not lineageIDstring.StartsWith("-") Then ' Ignore any lineage for variable column  
