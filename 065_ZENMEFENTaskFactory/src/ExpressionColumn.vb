@@ -110,9 +110,9 @@ Public Class ExpressionColumn
     End Property
 
     Public Function Clone() As Object Implements ICloneable.Clone
-        ' The copy starts from the parameterless constructor, and Precision, Scale, BufferIndex,
-        ' SSISColumn, AssertInfo and both delegates are not copied. It keeps 18, 4, 0 and Nothing
-        ' instead of the source values.
+        ' The copy starts from the parameterless constructor, and BufferIndex, SSISColumn,
+        ' AssertInfo and both delegates are not copied. It keeps 0 and Nothing instead of the
+        ' source values.
         Dim lCol As New ExpressionColumn
         lCol.IsDirty = IsDirty
         lCol.IsValid = IsValid
@@ -122,6 +122,8 @@ Public Class ExpressionColumn
         lCol.DataType = DataType
         lCol.Length = Length
         lCol.CodePage = CodePage
+        lCol.Precision = Precision
+        lCol.Scale = Scale
         lCol.Expression = Expression
         lCol.ExpressionWithPlaceHolders = ExpressionWithPlaceHolders
         lCol.GroupBy = GroupBy
@@ -284,8 +286,8 @@ Public Class ExpressionColumn
         End Set
     End Property
 
-    <System.Xml.Serialization.XmlIgnore()> Private _SSISColumn As Object
-    Public Property SSISColumn() As Object
+    Private _SSISColumn As Object
+    <System.Xml.Serialization.XmlIgnore()> Public Property SSISColumn() As Object
         Get
             Return _SSISColumn
         End Get
