@@ -383,12 +383,15 @@ Namespace FilePropertiesTask
                         Case variableDispenser.Contains(ParameterVal)
                             Dim dispenser As Variables = Nothing
                             variableDispenser.LockOneForWrite(ParameterVal, dispenser)
-                            ' The value is converted to the variable's declared type. For example,
-                            ' Length 1048576 fits an Int32 variable, but the same value into an
-                            ' Int16 overflows and ends in the warning below with the variable
-                            ' unchanged.
-                            dispenser(ParameterVal).Value = ConvertValueToType(dispenser(ParameterVal).DataType, value)
-                            dispenser.Unlock()
+                            Try
+                                ' The value is converted to the variable's declared type. For example,
+                                ' Length 1048576 fits an Int32 variable, but the same value into an
+                                ' Int16 overflows and ends in the warning below with the variable
+                                ' unchanged.
+                                dispenser(ParameterVal).Value = ConvertValueToType(dispenser(ParameterVal).DataType, value)
+                            Finally
+                                dispenser.Unlock()
+                            End Try
 
                     End Select
                 End If
@@ -421,7 +424,9 @@ Namespace FilePropertiesTask
                     return_value = Convert.ToByte(value)
                 Case dataType = TypeCode.DateTime
                     return_value = Convert.ToDateTime(value)
-                ' Any other type, including String, receives the value as it was passed, without
+                Case dataType = TypeCode.String
+                    return_value = Convert.ToString(value)
+                ' Any other type receives the value as it was passed, without
                 ' conversion.
                 Case Else
                     return_value = value
