@@ -119,6 +119,10 @@ Public Class GZipWrapper
             MyBase.Destination = targetPath
         End If
 
+        If Not MyBase.OverwriteDestination AndAlso File.Exists(MyBase.Destination) Then
+            Throw New Exception("The file " & MyBase.Destination & " exists and the setting for Overwrite Destination is set to false")
+        End If
+
         If Not _compressionManager.UncompressFile(MyBase.Source, MyBase.Destination) Then
             Throw New Exception("Could not decompress " & MyBase.Source & " to " & MyBase.Destination & ":" &
                                 _compressionManager.LastErrorText)
