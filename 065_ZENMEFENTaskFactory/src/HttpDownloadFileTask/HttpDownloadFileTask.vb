@@ -350,12 +350,14 @@ Namespace HttpDownloadFileTask
                 _mainVariableDispenser.LockOneForRead(Name, variables)
 
                 If variables IsNot Nothing Then
-                    Dim value As String = variables(Name).Value.ToString()
-                    ' The lock is released once the value has been copied to a string, so others
-                    ' can write the variable again.
-                    variables.Unlock()
-
-                    Return value
+                    Try
+                        Dim value As String = variables(Name).Value.ToString()
+                        Return value
+                    Finally
+                        ' The lock is released once the value has been copied to a string, so others
+                        ' can write the variable again.
+                        variables.Unlock()
+                    End Try
                 Else
                     Throw New Exception(String.Format("Could not retrieve the value for variable '{0}'", Name))
                 End If
