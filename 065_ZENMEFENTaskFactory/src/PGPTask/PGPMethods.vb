@@ -278,8 +278,11 @@ Public Class PGPMethods
                 End If
 
                 Dim fOut As IO.Stream = System.IO.File.Create(outFileName)
-                Org.BouncyCastle.Utilities.IO.Streams.PipeAll(ld.GetInputStream(), fOut)
-                fOut.Close()
+                Try
+                    Org.BouncyCastle.Utilities.IO.Streams.PipeAll(ld.GetInputStream(), fOut)
+                Finally
+                    fOut.Close()
+                End Try
             ElseIf TypeOf message Is Org.BouncyCastle.Bcpg.OpenPgp.PgpOnePassSignatureList Then
                 Throw New Org.BouncyCastle.Bcpg.OpenPgp.PgpException("encrypted message contains a signed message - not literal data.")
             Else
@@ -289,6 +292,7 @@ Public Class PGPMethods
             If pbe.IsIntegrityProtected() Then
                 If Not pbe.Verify() Then
                     Console.Error.WriteLine("message failed integrity check")
+                    Throw New Org.BouncyCastle.Bcpg.OpenPgp.PgpException("message failed integrity check")
                 Else
                     Console.Error.WriteLine("message integrity check passed")
                 End If
@@ -303,6 +307,7 @@ Public Class PGPMethods
                 Console.Error.WriteLine(underlyingException.Message)
                 Console.Error.WriteLine(underlyingException.StackTrace)
             End If
+            Throw
         End Try
     End Sub
 
@@ -348,7 +353,7 @@ Public Class PGPMethods
         Dim inStream As IO.FileStream = Nothing
         Dim armoredOutputStream As Org.BouncyCastle.Bcpg.ArmoredOutputStream = Nothing
         Dim outStream As IO.Stream = Nothing
-        Dim pgpEncryptedDataGenerator As New Org.BouncyCastle.Bcpg.OpenPgp.PgpEncryptedDataGenerator(Org.BouncyCastle.Bcpg.SymmetricKeyAlgorithmTag.Cast5, False, New Org.BouncyCastle.Security.SecureRandom())
+        Dim pgpEncryptedDataGenerator As New Org.BouncyCastle.Bcpg.OpenPgp.PgpEncryptedDataGenerator(Org.BouncyCastle.Bcpg.SymmetricKeyAlgorithmTag.Aes256, True, New Org.BouncyCastle.Security.SecureRandom())
         Dim pgpLiteralDataGenerator As New Org.BouncyCastle.Bcpg.OpenPgp.PgpLiteralDataGenerator()
         If createAsPgp2 = True Then
             pgpEncryptedDataGenerator = New Org.BouncyCastle.Bcpg.OpenPgp.PgpEncryptedDataGenerator(Org.BouncyCastle.Bcpg.SymmetricKeyAlgorithmTag.Cast5, New Org.BouncyCastle.Security.SecureRandom(), True)
@@ -440,7 +445,7 @@ Public Class PGPMethods
         Using signatureInputStream As IO.Stream = Org.BouncyCastle.Bcpg.OpenPgp.PgpUtilities.GetDecoderStream(GetInputStream(System.IO.File.OpenRead(signatureFilePath)))
             Dim pgpObjectFactory As Org.BouncyCastle.Bcpg.OpenPgp.PgpObjectFactory = New Org.BouncyCastle.Bcpg.OpenPgp.PgpObjectFactory(signatureInputStream)
             Dim pgpObject As Org.BouncyCastle.Bcpg.OpenPgp.PgpObject = pgpObjectFactory.NextPgpObject()
-            While Not TypeOf pgpObject Is Org.BouncyCastle.Bcpg.OpenPgp.PgpSignatureList
+            While pgpObject IsNot Nothing AndAlso Not TypeOf pgpObject Is Org.BouncyCastle.Bcpg.OpenPgp.PgpSignatureList
                 If TypeOf pgpObject Is Org.BouncyCastle.Bcpg.OpenPgp.PgpCompressedData Then
                     Dim pgpCompressedData As Org.BouncyCastle.Bcpg.OpenPgp.PgpCompressedData = DirectCast(pgpObject, Org.BouncyCastle.Bcpg.OpenPgp.PgpCompressedData)
                     pgpObjectFactory = New Org.BouncyCastle.Bcpg.OpenPgp.PgpObjectFactory(pgpCompressedData.GetDataStream())
@@ -450,6 +455,9 @@ Public Class PGPMethods
 
                 pgpObject = pgpObjectFactory.NextPgpObject()
             End While
+            If pgpObject Is Nothing Then
+                Return False
+            End If
             'Set the pgpSignatureList now
             pgpSignatureList = DirectCast(pgpObject, Org.BouncyCastle.Bcpg.OpenPgp.PgpSignatureList)
         End Using
@@ -471,6 +479,10 @@ Public Class PGPMethods
                 End If
             Next
         End Using
+
+        If signature Is Nothing Then
+            Return False
+        End If
 
         Using fileInputStream As IO.Stream = System.IO.File.OpenRead(sourceFilePath)
             Dim b As Byte() = New Byte(65535) {}
@@ -630,8 +642,12 @@ Public Class PGPMethods
     Public Shared Function GetPublicKeysListFromFile(ByVal fileName As String) As Dictionary(Of Long, String)
         Dim fInputStream As System.IO.Stream = System.IO.File.OpenRead(fileName)
         Dim ret As New Dictionary(Of Long, String)
-        Dim pgpFile As New Org.BouncyCastle.Bcpg.OpenPgp.PgpPublicKeyRingBundle(Org.BouncyCastle.Bcpg.OpenPgp.PgpUtilities.GetDecoderStream(fInputStream))
-        fInputStream.Close()
+        Dim pgpFile As Org.BouncyCastle.Bcpg.OpenPgp.PgpPublicKeyRingBundle = Nothing
+        Try
+            pgpFile = New Org.BouncyCastle.Bcpg.OpenPgp.PgpPublicKeyRingBundle(Org.BouncyCastle.Bcpg.OpenPgp.PgpUtilities.GetDecoderStream(fInputStream))
+        Finally
+            fInputStream.Close()
+        End Try
 
         For Each pPass As Org.BouncyCastle.Bcpg.OpenPgp.PgpPublicKeyRing In pgpFile.GetKeyRings()
             Dim pASS As Org.BouncyCastle.Bcpg.OpenPgp.PgpPublicKey
@@ -662,8 +678,12 @@ Public Class PGPMethods
     Public Shared Function GetSecretKeysListFromFile(ByVal fileName As String) As Dictionary(Of Long, String)
         Dim fInputStream As System.IO.Stream = System.IO.File.OpenRead(fileName)
         Dim ret As New Dictionary(Of Long, String)
-        Dim pgpSec As New Org.BouncyCastle.Bcpg.OpenPgp.PgpSecretKeyRingBundle(Org.BouncyCastle.Bcpg.OpenPgp.PgpUtilities.GetDecoderStream(fInputStream))
-        fInputStream.Close()
+        Dim pgpSec As Org.BouncyCastle.Bcpg.OpenPgp.PgpSecretKeyRingBundle = Nothing
+        Try
+            pgpSec = New Org.BouncyCastle.Bcpg.OpenPgp.PgpSecretKeyRingBundle(Org.BouncyCastle.Bcpg.OpenPgp.PgpUtilities.GetDecoderStream(fInputStream))
+        Finally
+            fInputStream.Close()
+        End Try
 
         For Each pPass As Org.BouncyCastle.Bcpg.OpenPgp.PgpSecretKeyRing In pgpSec.GetKeyRings()
             For Each pPass1 As Org.BouncyCastle.Bcpg.OpenPgp.PgpSecretKey In pPass.GetSecretKeys()
