@@ -83,9 +83,11 @@ Public Class PropertyPersister
                         End If
                     End If
 
-                    ' This runs even when no attribute or element was found. A missing entry sets
-                    ' the property to Nothing instead of keeping its current value.
-                    propertyInfo.SetValue(obj, value, Nothing)
+                    ' This runs only when an attribute or element was found. A missing entry keeps
+                    ' the property's current value.
+                    If value IsNot Nothing Then
+                        propertyInfo.SetValue(obj, value, Nothing)
+                    End If
 
                     'We have found our property attribute and would not expect to find another
                     'since we only allow one attribute per property
@@ -236,9 +238,12 @@ Public Class PropertyPersister
     Public Shared Function GetValueFromConnectionString(Of T)(ByVal connectionString As String, ByVal parameter As String,
                                                      ByVal defaultValue As T) As T
         parameter &= "="
-        ' This uses the first "name=" found anywhere in the string, even inside a longer name.
+        ' This uses the first "name=" that starts the string or follows a ';'.
         ' Values are read only up to the next ';'.
         Dim idx As Integer = connectionString.IndexOf(parameter)
+        While idx > 0 AndAlso connectionString(idx - 1) <> ";"c
+            idx = connectionString.IndexOf(parameter, idx + 1)
+        End While
         If idx <> -1 Then
             idx += parameter.Length
             ' Every pair must end in ';', as PersistObjectToConnectionString writes them. Without
@@ -257,6 +262,9 @@ Public Class PropertyPersister
                                                         ByVal defaultValue As String) As String
         parameter &= "="
         Dim idx As Integer = connectionString.IndexOf(parameter)
+        While idx > 0 AndAlso connectionString(idx - 1) <> ";"c
+            idx = connectionString.IndexOf(parameter, idx + 1)
+        End While
         If idx <> -1 Then
             idx += parameter.Length
             Dim endIdx As Integer = connectionString.IndexOf(";", idx)
