@@ -137,7 +137,7 @@ Namespace SFTPConnectionManager
             End If
             If DefaultDirectory IsNot Nothing Then
                 If DefaultDirectory.Length > 0 Then
-                    If ReuseConnection AndAlso Not _isAlreadyConnected OrElse Not ReuseConnection Then
+                    If ReuseConnection AndAlso Not _isAlreadyConnected OrElse Not ReuseConnection OrElse String.IsNullOrEmpty(_currentWorkingDirectory) Then
                         ChangeRemoteDirectory(DefaultDirectory)
                         _isAlreadyConnected = True
                     End If
@@ -161,10 +161,10 @@ Namespace SFTPConnectionManager
                 chilkatKey.Dispose()
                 Throw New SftpConnectionFailedException(String.Format(CultureInfo.CurrentCulture, "Could not open private key ssh file '{0}'. Error was '{1}'", KeyFile, chilkatKey.LastErrorText))
             End If
-            If String.IsNullOrEmpty(KeyFilePassPhrase) Then
+            If String.IsNullOrEmpty(Password) Then
                 success = _sftp.AuthenticatePk(Username, chilkatKey)
             Else
-                success = _sftp.AuthenticatePwPk(Username, KeyFilePassPhrase, chilkatKey)
+                success = _sftp.AuthenticatePwPk(Username, Password, chilkatKey)
             End If
 
             If Not success Then
@@ -190,7 +190,7 @@ Namespace SFTPConnectionManager
             RaiseEvent FireDebugInfo("Changing remote directory to '" & remoteDirectory & "'")
             EnsureConnected()
             If Trim(remoteDirectory) = "" Then Exit Sub
-            If remoteDirectory = ".." Then
+            If remoteDirectory = ".." AndAlso _currentWorkingDirectory.Length > 0 Then
                 If _currentWorkingDirectory = "/" Then Exit Sub 'can't go higher than the root directory
                 Dim newDir As String
                 newDir = Left(_currentWorkingDirectory, _currentWorkingDirectory.Length - 1)
@@ -203,7 +203,7 @@ Namespace SFTPConnectionManager
                 If Not Right(remoteDirectory, 1) = "/" Then
                     remoteDirectory = remoteDirectory & "/"
                 End If
-                If Not String.IsNullOrEmpty(_currentWorkingDirectory) Then
+                If Not String.IsNullOrEmpty(_currentWorkingDirectory) AndAlso Not remoteDirectory.StartsWith("/", StringComparison.Ordinal) Then
                     _currentWorkingDirectory &= remoteDirectory
                 Else
                     _currentWorkingDirectory = remoteDirectory
@@ -216,7 +216,10 @@ Namespace SFTPConnectionManager
         Public Sub RenameFile(ByVal currentFileName As String, ByVal newFileName As String) Implements ISftpConnection.RenameFile
             RaiseEvent FireDebugInfo("Renaming file from '" & currentFileName & "' to '" & newFileName & "'")
             If DoesRemoteFileExist(currentFileName) Then
-                Dim success As Boolean = _sftp.RenameFileOrDir(currentFileName, newFileName)
+                Dim success As Boolean = _sftp.RenameFileOrDir(_currentWorkingDirectory & currentFileName, _currentWorkingDirectory & newFileName)
+                If Not success Then
+                    Throw New SftpActionFailedException("Could not rename file '" & currentFileName & "' to '" & newFileName & "': " & _sftp.LastErrorText)
+                End If
             Else
                 Throw New SftpActionFailedException("File " & currentFileName & " doesn't exist on the server. Cannot be renamed.")
             End If
@@ -263,7 +266,6 @@ Namespace SFTPConnectionManager
 
                     If Not ReuseConnection Then
                         _sftp.Disconnect()
-                        _sftp = Nothing
                     End If
                 End If
             End If
@@ -277,6 +279,8 @@ Namespace SFTPConnectionManager
                     _sftp.CloseHandle(handle)
                     Throw New SftpActionFailedException("Could not create remote directory '" & _currentWorkingDirectory & remoteDirectory & "': " & _sftp.LastErrorText)
                 End If
+                _sftp.CloseHandle(handle)
+            Else
                 _sftp.CloseHandle(handle)
             End If
         End Sub
@@ -298,18 +302,24 @@ Namespace SFTPConnectionManager
         Public Sub DeleteDirectoryFiles(ByVal directory As String, Optional ByVal fileFilter As String = "*") Implements ISftpConnection.DeleteDirectoryFiles
             EnsureConnected()
             RaiseEvent FireDebugInfo("DeleteDirectoryFiles called for '" & directory & "' with filter '" & fileFilter & "'")
-            Dim list As ArrayList = GetRemoteFiles(fileFilter)
-            For Each fileName As String In list
-                RaiseEvent FireDebugInfo("Deleting file '" & _currentWorkingDirectory & fileName & "'")
-                Try
-                    If Not _sftp.RemoveFile(_currentWorkingDirectory & fileName) Then
-                        Throw New SftpActionFailedException("Could not remove file '" & _currentWorkingDirectory & fileName & "': " & _sftp.LastErrorText)
-                    End If
+            Dim previousDirectory As String = _currentWorkingDirectory
+            ChangeRemoteDirectory(directory)
+            Try
+                Dim list As ArrayList = GetRemoteFiles(fileFilter)
+                For Each fileName As String In list
+                    RaiseEvent FireDebugInfo("Deleting file '" & _currentWorkingDirectory & fileName & "'")
+                    Try
+                        If Not _sftp.RemoveFile(_currentWorkingDirectory & fileName) Then
+                            Throw New SftpActionFailedException("Could not remove file '" & _currentWorkingDirectory & fileName & "': " & _sftp.LastErrorText)
+                        End If
 
-                Catch ex As Exception
-                    Throw New SftpActionFailedException("Could not delete file '" & fileName & "'. Error was " & ex.Message & "'")
-                End Try
-            Next
+                    Catch ex As Exception
+                        Throw New SftpActionFailedException("Could not delete file '" & fileName & "'. Error was " & ex.Message & "'")
+                    End Try
+                Next
+            Finally
+                _currentWorkingDirectory = previousDirectory
+            End Try
 
         End Sub
 
@@ -319,7 +329,9 @@ Namespace SFTPConnectionManager
             Dim hDir As String = _sftp.OpenDir(_currentWorkingDirectory & remoteDirectory)
             If hDir IsNot Nothing Then
                 If Not _sftp.RemoveDir(_currentWorkingDirectory & remoteDirectory) Then
-                    Throw New SftpActionFailedException("Could not remove remote directory '" & _currentWorkingDirectory & remoteDirectory & "': " & _sftp.LastErrorText)
+                    Dim err As String = _sftp.LastErrorText
+                    _sftp.CloseHandle(hDir)
+                    Throw New SftpActionFailedException("Could not remove remote directory '" & _currentWorkingDirectory & remoteDirectory & "': " & err)
                 End If
                 Dim success2 As Boolean = _sftp.CloseHandle(hDir)
                 _sftp.ClearCache()
