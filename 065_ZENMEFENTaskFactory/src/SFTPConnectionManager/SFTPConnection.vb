@@ -22,6 +22,10 @@ Public Class SFTPConnection
     ''' constructor.
     ''' </summary>
     Private mConnectionType As Enums.ConnectionTypeEnum = Enums.ConnectionTypeEnum.SFTP__SSH_FTP
+    ''' <summary>
+    ''' Backend dropped by Disconnect, kept so a rebuild restores it with its settings.
+    ''' </summary>
+    Private mDroppedConnection As ZENMEFEN.TaskFactory.SFTP.ISftpConnection
 
 #End Region
 
@@ -53,6 +57,11 @@ Public Class SFTPConnection
     ''' goes to the edtFTPnet backend with the value passed through unchanged.
     ''' </summary>
     Private Sub SetupConnectionObject(ByVal connType As Enums.ConnectionTypeEnum)
+        If mDroppedConnection IsNot Nothing Then
+            mConnection = mDroppedConnection
+            mDroppedConnection = Nothing
+            Return
+        End If
         If connType = Enums.ConnectionTypeEnum.SFTP__SSH_FTP Then
             mConnection = New ChilkatSftp()
             mConnection.ConnectionType = ZENMEFEN.TaskFactory.SFTP.ConnectionType.SFTP__SSH_FTP
@@ -65,8 +74,8 @@ Public Class SFTPConnection
 
     ''' <summary>
     ''' Precondition for each remote operation. It rebuilds a dropped backend and connects if not
-    ''' connected. A rebuilt backend is not given any settings earlier applied through this class's
-    ''' properties.
+    ''' connected. A rebuilt backend is the one dropped by Disconnect, with the settings earlier
+    ''' applied through this class's properties.
     ''' </summary>
     Private Sub MakeSureConnectionIsSetup()
 
@@ -186,6 +195,7 @@ Public Class SFTPConnection
         ' backend is Nothing.
         If IsConnected AndAlso (Not ReuseConnection) Then
             mConnection.Disconnect()
+            mDroppedConnection = mConnection
             mConnection = Nothing
         End If
     End Sub
