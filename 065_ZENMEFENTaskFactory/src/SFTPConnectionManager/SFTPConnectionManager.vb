@@ -288,13 +288,13 @@ Namespace SFTPConnectionManager
         End Sub
 
         ''' <summary>
-        ''' Returns Canceled after firing the error, and the base validation is skipped in that
+        ''' Returns Failure after firing the error, and the base validation is skipped in that
         ''' case.
         ''' </summary>
         Public Overrides Function Validate(infoEvents As IDTSInfoEvents) As DTSExecResult
             If Me.m_connectionType = ConnectionTypeEnum.None Then
                 infoEvents.FireError(0, "SFTPConnectionManager", "A connection type has not been selected.", "", 0)
-                Return DTSExecResult.Canceled
+                Return DTSExecResult.Failure
             End If
             Return MyBase.Validate(infoEvents)
         End Function
