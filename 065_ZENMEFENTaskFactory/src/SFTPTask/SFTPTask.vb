@@ -161,21 +161,21 @@ Namespace SFTPTask
             End If
 
             If (TaskAction = Enums.TaskActionEnum.Create_directory_on_server) Then
-                If (RemoteDirectoryOrFile.Trim().Length = 0) Then
+                If (String.IsNullOrWhiteSpace(RemoteDirectoryOrFile)) Then
                     componentEvents.FireError(0, "Validate", "Please enter the remote directory that will be created on the server.", String.Empty, 0)
                     Return DTSExecResult.Failure
                 End If
             End If
 
             If (TaskAction = Enums.TaskActionEnum.Delete_directory_on_server OrElse TaskAction = Enums.TaskActionEnum.Delete_file_on_server) Then
-                If (RemoteDirectoryOrFile.Trim().Length = 0) Then
+                If (String.IsNullOrWhiteSpace(RemoteDirectoryOrFile)) Then
                     componentEvents.FireError(0, "Validate", "Please enter the remote directory / file that will be deleted on the server.", String.Empty, 0)
                     Return DTSExecResult.Failure
                 End If
             End If
 
             If (TaskAction = Enums.TaskActionEnum.Check_if_file_exists_on_server) Then
-                If (RemoteDirectoryOrFile.Trim().Length = 0) Then
+                If (String.IsNullOrWhiteSpace(RemoteDirectoryOrFile)) Then
                     componentEvents.FireError(0, "Validate", "Please enter the remote directory / file that will be deleted on the server.", String.Empty, 0)
                     Return DTSExecResult.Failure
                 End If
@@ -187,8 +187,8 @@ Namespace SFTPTask
             End If
 
             If (TaskAction = Enums.TaskActionEnum.Rename_file) Then
-                If RemoteDirectoryOrFile.Trim().Length = 0 Then
-                    If (RemoteDirectoryOrFile.Trim().Length = 0) Then
+                If String.IsNullOrWhiteSpace(RemoteDirectoryOrFile) Then
+                    If (String.IsNullOrWhiteSpace(RemoteDirectoryOrFile)) Then
                         componentEvents.FireError(0, "Validate", "Please enter the remote file that will be renamed on the server.", String.Empty, 0)
                         Return DTSExecResult.Failure
                     End If
@@ -299,8 +299,11 @@ Namespace SFTPTask
                 End If
 
                 sftpConnectionManager.Connect()
-                ExecuteTask(sftpConnectionManager)
-                sftpConnectionManager.Disconnect()
+                Try
+                    ExecuteTask(sftpConnectionManager)
+                Finally
+                    sftpConnectionManager.Disconnect()
+                End Try
 
                 Return DTSExecResult.Success
 
@@ -767,7 +770,7 @@ Namespace SFTPTask
 
             'Optional recursion into directories
             If (IncludeSubdirectories) Then
-                DownloadDirectoryRecursive(localPath, remoteFileLocation, ftpClient, fileFilter, listFtpFiles)
+                DownloadDirectoryRecursive(localPath, ftpClient.WorkingDirectory, ftpClient, fileFilter, listFtpFiles)
             End If
 
 
