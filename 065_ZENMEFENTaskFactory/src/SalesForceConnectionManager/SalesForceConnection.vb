@@ -219,7 +219,11 @@ Namespace SalesForceConnectionManager
                   If CType(ex, System.Net.WebException).Response IsNot Nothing Then
                      ' The response body replaces the exception so the server's fault text becomes
                      ' the message. The original status and stack are not carried over.
-                     Throw New System.Net.WebException(New System.IO.StreamReader(CType(ex, System.Net.WebException).Response.GetResponseStream()).ReadToEnd())
+                     Using errorResponse As WebResponse = CType(ex, System.Net.WebException).Response
+                        Using errorReader As New System.IO.StreamReader(errorResponse.GetResponseStream())
+                           Throw New System.Net.WebException(errorReader.ReadToEnd())
+                        End Using
+                     End Using
                   End If
                End If
                Throw
