@@ -101,6 +101,10 @@ Namespace SalesForceConnectionManager
             If m_InnerConnection Is Nothing OrElse m_ResetConnection Then
                 m_ResetConnection = False
 
+                If (Not m_InnerConnection Is Nothing) Then
+                    m_InnerConnection.Close()
+                End If
+
                 m_InnerConnection = New SalesForceConnection(ZENMEFEN.TaskFactory.SharedMethods.IsNet45Installed()) With {
                     .Password = m_SalesForcePassword,
                     .Timeout = m_Timeout,
