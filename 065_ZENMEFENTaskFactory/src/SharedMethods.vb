@@ -228,7 +228,7 @@ Partial Public Class SharedMethods
 
     <CLSCompliant(False)> _
     Public Shared Sub PostError(componentMetaData As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSComponentMetaData100, message As String, ByRef cancel As Boolean)
-        componentMetaData.FireError(0, componentMetaData.Name, message, "", 0, (cancel))
+        componentMetaData.FireError(0, componentMetaData.Name, message, "", 0, cancel)
     End Sub
 
     <CLSCompliant(False)> _
@@ -396,7 +396,7 @@ Partial Public Class SharedMethods
     End Function
 
     Public Shared Function GetComponentStringProperty(mMetaData As IDTSComponentMetaData100, name As String) As String
-        Return mMetaData.CustomPropertyCollection(name).ToString()
+        Return Convert.ToString(mMetaData.CustomPropertyCollection(name).Value)
     End Function
 
     Public Shared Function GetComponentPropertyValueSafe(mMetaData As IDTSComponentMetaData100, name As String, Optional ByVal defaultValue As Object = Nothing) As Object
@@ -491,7 +491,7 @@ Partial Public Class SharedMethods
                 If String.IsNullOrEmpty(varVal) Then
                     varVal = ""
                 End If
-                message = System.Text.RegularExpressions.Regex.Replace(message, m.Value.Replace("$", "\$"), varVal)
+                message = System.Text.RegularExpressions.Regex.Replace(message, m.Value.Replace("$", "\$"), varVal.Replace("$", "$$"))
             Else
                 Dim varForm As String = "{0:" + varFormat + "}"
                 Dim newVarVal As Object
@@ -504,7 +504,7 @@ Partial Public Class SharedMethods
                 End If
 
                 Try
-                    message = System.Text.RegularExpressions.Regex.Replace(message, m.Value.Replace("$", "\$"), String.Format(varForm, newVarVal))
+                    message = System.Text.RegularExpressions.Regex.Replace(message, m.Value.Replace("$", "\$"), String.Format(varForm, newVarVal).Replace("$", "$$"))
                 Catch ex As Exception
                     Throw New FormatException(String.Format("Could not format variable '{0}' with value '{1}' using formatter '{2}'", varName, varVal, varFormat))
                 End Try
@@ -552,7 +552,7 @@ Partial Public Class SharedMethods
                     value = Convert.ToDateTime(value).ToString("yyyy-MM-ddTHH:mm:ssZ")
                 End If
             End If
-            sql = Regex.Replace(sql, m.Value.Replace("$", "\$"), value)
+            sql = Regex.Replace(sql, m.Value.Replace("$", "\$"), value.Replace("$", "$$"))
         Next
         Return sql
 
@@ -576,8 +576,9 @@ Partial Public Class SharedMethods
                     Else
                         Throw
                     End If
+                Finally
+                    vars.Unlock()
                 End Try
-                vars.Unlock()
 
                 Return val
             Else
@@ -828,11 +829,11 @@ Partial Public Class SharedMethods
             Dim xmlStream As New MemoryStream()
             Dim serializer As New XmlSerializer(GetType(List(Of T)))
             Dim xmlWriter As New XmlTextWriter(xmlStream, Encoding.UTF8)
-            serializer.[Serialize](xmlWriter, obj)
+            serializer.[Serialize](xmlWriter, If(obj Is Nothing, Nothing, New List(Of T)(obj)))
             xmlStream = CType(xmlWriter.BaseStream, MemoryStream)
             Return UTF8ByteArrayToString(xmlStream.ToArray())
         Catch
-            Return [String].Empty
+            Throw
         End Try
     End Function
 
@@ -1270,6 +1271,7 @@ Partial Public Class SharedMethods
                  ParamArray paramsUser() As IDbDataParameter) As Object
 
         Dim ret As Object = Nothing
+        Dim readerHasRow As Boolean = False
 
         If dbconn.State = ConnectionState.Closed Then
             dbconn.Open()
@@ -1343,12 +1345,15 @@ Partial Public Class SharedMethods
                 Dim rdr As IDataReader = cmd.ExecuteReader()
 
                 While rdr.Read()
+                    readerHasRow = True
                     If TypeOf colIdx Is String Then
-                        Return rdr(colIdx.ToString())
+                        ret = rdr(colIdx.ToString())
                     Else
-                        Return rdr(Convert.ToInt32(colIdx))
+                        ret = rdr(Convert.ToInt32(colIdx))
                     End If
+                    Exit While
                 End While
+                rdr.Close()
             End If
 
         End If
@@ -1370,6 +1375,10 @@ Partial Public Class SharedMethods
                     SetVariable(CType(vars, VariableDispenser), varName, dbParam.Value)
                 End If
             Next
+        End If
+
+        If readerHasRow Then
+            Return ret
         End If
 
         If paramValParam IsNot Nothing Then
