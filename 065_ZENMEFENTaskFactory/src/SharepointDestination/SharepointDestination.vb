@@ -222,7 +222,13 @@ Public Class SharepointDestination
                 ' Each Method appended a row and moved the buffer one row forward, so stepping
                 ' back resultCount - 1 rows lands on the first row of this batch. Example: 200
                 ' results with the buffer on the last of them moves back 199 rows.
-                buffer.CurrentRow -= (resultCount - 1)
+                ' After the read loop has ended the buffer is already one past the last row, so
+                ' one more row is stepped back.
+                If buffer.CurrentRow >= buffer.RowCount Then
+                    buffer.CurrentRow -= resultCount
+                Else
+                    buffer.CurrentRow -= (resultCount - 1)
+                End If
             Catch ex As Exception
                 ' When the relative move fails, the batch is taken to be the last resultCount rows
                 ' of the buffer.
