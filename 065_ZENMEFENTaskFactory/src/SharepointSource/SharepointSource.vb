@@ -515,7 +515,7 @@ Namespace SharepointSource
                 End Try
                 Dim position As String = String.Empty
                 Dim xpathNamespaceManager As XmlNamespaceManager = Nothing
-                Dim invariantCulture As CultureInfo = CultureInfo.GetCultureInfo(ComponentMetaData.LocaleID)
+                Dim invariantCulture As CultureInfo = CultureInfo.InvariantCulture
                 Encoding.GetEncoding(invariantCulture.TextInfo.OEMCodePage)
 
                 ' The first request sends an empty position, which asks for the first page. Each
@@ -602,9 +602,9 @@ Namespace SharepointSource
                                             End If
                                         End If
 
-                                        ' invariantCulture is built from
-                                        ' ComponentMetaData.LocaleID. Numbers and dates therefore
-                                        ' parse by the package locale.
+                                        ' invariantCulture is the invariant culture. Numbers and
+                                        ' dates therefore parse in the list service's format,
+                                        ' whatever the package locale.
                                         Select Case column.DataType
                                             Case DataType.DT_I4
                                                 buffer(columnId) = Convert.ToInt32(propertyValue, invariantCulture)
@@ -649,6 +649,9 @@ Namespace SharepointSource
                                     Catch ex As Exception
                                         Dim cancel As Boolean = False
                                         ErrorSupport.FireErrorWithArgs(-1073548540, cancel, String.Format("Could not retrieve data for column {0}. Error is {1}", column.Name, ex.Message))
+                                        If column.ErrorRowDisposition = DTSRowDisposition.RD_FailComponent Then
+                                            Throw
+                                        End If
                                     End Try
                                 End If
                             Next
@@ -866,9 +869,9 @@ Namespace SharepointSource
         End Sub
 
         ''' <summary>
-        ''' Existing columns are found by display name and get their Description and field-type
-        ''' properties refreshed. Fields with no such column are added. Columns that match no field
-        ''' are then removed.
+        ''' Existing columns are found by field name, or else by a display name not used by another
+        ''' field, and get their Description and field-type properties refreshed. Fields with no
+        ''' such column are added. Columns that match no field are then removed.
         ''' </summary>
         Public Overrides Sub ReinitializeMetaData()
             MyBase.ReinitializeMetaData()
@@ -883,9 +886,9 @@ Namespace SharepointSource
                 Dim displayName As String = nameToXmlElementKvp.Value.Attributes("DisplayName").Value
                 Dim outputColumn As IDTSOutputColumn100 = Nothing
                 Try
-                    ' The lookup throws when no column has this name. The Catch leaves
-                    ' outputColumn as Nothing, so the field is treated as new.
-                    outputColumn = ComponentMetaData.OutputCollection(0).OutputColumnCollection(displayName)
+                    ' When no column matches, outputColumn stays Nothing, so the field is
+                    ' treated as new.
+                    outputColumn = FindOutputColumnForField(columnNameToXmlElementMap, nameToXmlElementKvp.Value)
                 Catch
                 End Try
 
@@ -923,7 +926,7 @@ Namespace SharepointSource
             'if not then remove it
             Dim columnsToRemove As List(Of Integer) = New List(Of Integer)
             ' A column is kept only when its Description equals the field's Name attribute and its
-            ' Name equals the field's DisplayName attribute. Here displayName holds Name and
+            ' Name equals the field's DisplayName or Name attribute. Here displayName holds Name and
             ' columnName holds DisplayName.
             For Each outputColumn As IDTSOutputColumn100 In output.OutputColumnCollection
                 Dim foundFlag As Boolean = False
@@ -932,7 +935,7 @@ Namespace SharepointSource
                     Dim displayName As String = nameToXmlElementKvp.Value.Attributes("Name").Value
                     Dim columnName As String = nameToXmlElementKvp.Value.Attributes("DisplayName").Value
                     If outputColumn.Description = displayName Then
-                        If outputColumn.Name = columnName Then
+                        If outputColumn.Name = columnName OrElse outputColumn.Name = displayName Then
                             foundFlag = True
                         End If
                     End If
@@ -953,6 +956,21 @@ Namespace SharepointSource
             output.ExclusionGroup = 0
             output.SynchronousInputID = 0
         End Sub
+
+        Private Function FindOutputColumnForField(ByVal fields As Dictionary(Of String, XmlElement), ByVal xmlcolumn As XmlElement) As IDTSOutputColumn100
+            Dim fieldName As String = xmlcolumn.Attributes("Name").Value
+            Dim displayName As String = xmlcolumn.Attributes("DisplayName").Value
+            Dim byDisplayName As IDTSOutputColumn100 = Nothing
+            For Each col As IDTSOutputColumn100 In ComponentMetaData.OutputCollection(0).OutputColumnCollection
+                If col.Description = fieldName AndAlso (col.Name = displayName OrElse col.Name = fieldName) Then
+                    Return col
+                End If
+                If byDisplayName Is Nothing AndAlso col.Name = displayName AndAlso Not fields.Values.Any(Function(f) f.Attributes("Name").Value = col.Description) Then
+                    byDisplayName = col
+                End If
+            Next
+            Return byDisplayName
+        End Function
 
         Public Overrides Sub ReleaseConnections()
 
@@ -1099,7 +1117,7 @@ Namespace SharepointSource
         End Property
         Friend ReadOnly Property InputViewID() As String
             Get
-                Return ComponentMetaData.CustomPropertyCollection("InputView").Value.ToString()
+                Return ComponentMetaData.CustomPropertyCollection("InputViewID").Value.ToString()
             End Get
         End Property
         'added for the advanced tab of the ui
