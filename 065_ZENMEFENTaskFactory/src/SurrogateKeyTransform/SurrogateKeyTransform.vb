@@ -188,7 +188,7 @@ Namespace SurrogateKeyTransform
                 ' With the current-value output switched off, a leftover second column fails
                 ' validation without an error message; ReinitializeMetaData removes it.
                 If ComponentMetaData.OutputCollection(0).OutputColumnCollection.Count = 2 Then
-                    Return DTSValidationStatus.VS_ISBROKEN
+                    Return DTSValidationStatus.VS_NEEDSNEWMETADATA
                 End If
             End If
 
@@ -210,7 +210,7 @@ Namespace SurrogateKeyTransform
                 ' once MaxValue is that high.
                 If _maxValue > Int32.MaxValue AndAlso col.DataType = DataType.DT_I4 Then
                     ComponentMetaData.FireError(0, ComponentMetaData.Name, "Expecting DT_I8 datatype but DT_I4 was used.", "", 0, Nothing)
-                    Return DTSValidationStatus.VS_ISBROKEN
+                    Return DTSValidationStatus.VS_NEEDSNEWMETADATA
                 End If
             Next
 
@@ -657,18 +657,19 @@ Namespace SurrogateKeyTransform
         Private Sub AcquireStoredValue()
 
             Dim _query As String
+
+            ' If the runtime has not supplied a connection yet, AcquireConnections is called with
+            ' the transaction it last received.
+            If _connection Is Nothing Then
+                AcquireConnections(_transaction)
+            End If
+
             ' OLE DB providers take positional ? markers; other providers use the named
             ' @RowIdentifier parameter. The parameter keeps its @ name either way.
             If (IsOLeDb(_connection)) Then
                 _query = "select CurrentValue from " & SharedMethods.FixTableName(_storageTable) & " where RowIdentifier = ?"
             Else
                 _query = "select CurrentValue from " & SharedMethods.FixTableName(_storageTable) & " where RowIdentifier = @RowIdentifier"
-            End If
-
-            ' If the runtime has not supplied a connection yet, AcquireConnections is called with
-            ' the transaction it last received.
-            If _connection Is Nothing Then
-                AcquireConnections(_transaction)
             End If
 
             Dim cmd As DbCommand = SharedMethods.GetCommand(GetConnectionManager("StorageConnectionName"), _query, _connection, Nothing)
@@ -865,7 +866,7 @@ Namespace SurrogateKeyTransform
 
             ' Runs before each buffer's rows. With cycling off it sets _cycleOccurred, so every
             ' row of the buffer is skipped.
-            If _nextAvailableID + _increment > _maxValue Then
+            If _nextAvailableID > _maxValue Then
 
                 _cycleOccurred = True
 
