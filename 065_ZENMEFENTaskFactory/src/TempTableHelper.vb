@@ -298,11 +298,12 @@ Public Class TempTableHelper
                 End If
 
                 ' Mapped identity columns are always inserted. Only with enableIdentityInsert and
-                ' no row flags is a null staged value replaced by IDENT_CURRENT plus IDENT_INCR,
-                ' e.g. current 41 and increment 1 give 42. Explicit identity values need
+                ' no row flags is a null staged value replaced by IDENT_CURRENT plus IDENT_INCR
+                ' times its position among the null rows, e.g. current 41 and increment 1 give 42,
+                ' 43 and so on. Explicit identity values need
                 ' IDENTITY_INSERT on for the table in this session, and nothing here turns it on.
                 If currentColumnMapping.IsDestinationIdentity AndAlso enableIdentityInsert AndAlso rowFlagColumnSettings Is Nothing Then
-                    selectColumnsString.AppendFormat("isnull(a.[{0}], IDENT_CURRENT('{1}') + IDENT_INCR('{1}')) [{0}]", currentColumnMapping.DestinationColumn, tableName)
+                    selectColumnsString.AppendFormat("isnull(a.[{0}], IDENT_CURRENT('{1}') + IDENT_INCR('{1}') * ROW_NUMBER() OVER (PARTITION BY a.[{0}] ORDER BY (SELECT NULL))) [{0}]", currentColumnMapping.DestinationColumn, tableName)
                 Else
                     selectColumnsString.AppendFormat("a.[{0}]", currentColumnMapping.DestinationColumn)
                 End If
@@ -541,7 +542,7 @@ Public Class TempTableHelper
                         ElseIf IsNotSizeCheckedComparable(dr("DATA_TYPE").ToString()) Then
                             ' Plain "<>" yields unknown when either side is null, so a change to
                             ' or from null in a binary column is not seen.
-                            updateColumnCheck = String.Format(CultureInfo.InvariantCulture, "a.[{0}] <> b.[{1}]", updateColumn.DestinationColumn, updateColumn.DestinationColumn)
+                            updateColumnCheck = String.Format(CultureInfo.InvariantCulture, "cast(a.[{0}] as varbinary(max)) <> cast(b.[{1}] as varbinary(max))", updateColumn.DestinationColumn, updateColumn.DestinationColumn)
                         ElseIf IsSizeCheckedDateTime(dr("DATA_TYPE").ToString()) Then
                             If updateMethod = UpsertUpdateMethod.LastUpdateCompare Then
                                 ' Under LastUpdateCompare, a live date is replaced only by a later
@@ -964,7 +965,7 @@ Public Class TempTableHelper
 
 
         If updateMethod = UpsertUpdateMethod.BulkUpdate Then
-            Return String.Empty
+            Return If(rowFlagColumnSettings IsNot Nothing, GetDeleteCondition(rowFlagColumnSettings, rowFlagColumnSettings.UpdateValue), String.Empty)
         End If
 
         For Each updateColumn As ColumnMapping In updateColumns
@@ -981,7 +982,7 @@ Public Class TempTableHelper
                         ElseIf IsSizeCheckedGuid(dr("DATA_TYPE").ToString()) Then
                             updateColumnCheck = String.Format(CultureInfo.InvariantCulture, "isnull(a.[{0}], '{1}') <> isnull(b.[{0}], '{1}')", updateColumn.DestinationColumn, Guid.Empty.ToString())
                         ElseIf IsNotSizeCheckedComparable(dr("DATA_TYPE").ToString()) Then
-                            updateColumnCheck = String.Format(CultureInfo.InvariantCulture, "a.[{0}] <> b.[{1}]", updateColumn.DestinationColumn, updateColumn.DestinationColumn)
+                            updateColumnCheck = String.Format(CultureInfo.InvariantCulture, "cast(a.[{0}] as varbinary(max)) <> cast(b.[{1}] as varbinary(max))", updateColumn.DestinationColumn, updateColumn.DestinationColumn)
                         ElseIf IsSizeCheckedDateTime(dr("DATA_TYPE").ToString()) Then
                             If updateMethod = UpsertUpdateMethod.LastUpdateCompare Then
                                 updateColumnCheck = String.Format(CultureInfo.InvariantCulture, "a.[{0}] > b.[{0}] or a.[{0}] is not null and b.[{0}] is null", updateColumn.DestinationColumn, Guid.Empty.ToString())
