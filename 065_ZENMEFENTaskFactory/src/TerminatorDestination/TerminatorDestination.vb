@@ -37,6 +37,7 @@ Namespace TerminatorDestination
         Private _myStreamWriter As StreamWriter
         Private _rowCounter As Integer
         Private _inputColumns As Integer
+        Private _bufferIndexes As Integer()
 
         Private _addDumpFileHeader As Boolean = True
         Private _enableDataDump As Boolean
@@ -326,7 +327,11 @@ Namespace TerminatorDestination
 
                 ' The same count drives both the header names, which are read by index from the
                 ' input column collection, and the values written from the buffer.
-                _inputColumns = buffer.ColumnCount
+                _inputColumns = ComponentMetaData.InputCollection(0).InputColumnCollection.Count
+                ReDim _bufferIndexes(_inputColumns - 1)
+                For c = 0 To _inputColumns - 1
+                    _bufferIndexes(c) = BufferManager.FindColumnByLineageID(ComponentMetaData.InputCollection(0).Buffer, ComponentMetaData.InputCollection(0).InputColumnCollection(c).LineageID)
+                Next
 
                 Try
                     While buffer.NextRow()
@@ -441,7 +446,7 @@ Namespace TerminatorDestination
         Private Sub AddRowToFile(ByVal myBuffer As PipelineBuffer)
             For i = 0 To _inputColumns - 1
                 ' Values are written in their default text form, with no quoting or escaping.
-                _myStreamWriter.Write(myBuffer(i))
+                _myStreamWriter.Write(myBuffer(_bufferIndexes(i)))
                 If (i < _inputColumns - 1) Then
                     _myStreamWriter.Write(Me.ColumnSeperator)
                 End If
