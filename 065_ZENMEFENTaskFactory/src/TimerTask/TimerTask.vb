@@ -225,7 +225,7 @@ Public Class TimerTask
 
         ' A stored TimerFrom of "timer_task" is rewritten to "TimerTask" before loading, so it
         ' resolves to the enum member of that name.
-        If attr1.Value = "timer_task" Then
+        If attr1 IsNot Nothing AndAlso attr1.Value = "timer_task" Then
             attr1.Value = "TimerTask"
         End If
 
