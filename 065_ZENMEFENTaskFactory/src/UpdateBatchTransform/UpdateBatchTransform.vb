@@ -318,6 +318,7 @@ Namespace UpdateBatchTransform
             Catch ex As Exception
                 ' Any exception during validation, including from the schema query, ends it as
                 ' VS_ISBROKEN.
+                ErrorSupport.FireErrorWithArgs(-1073548540, False, ex.Message)
                 Return DTSValidationStatus.VS_ISBROKEN
             End Try
         End Function
