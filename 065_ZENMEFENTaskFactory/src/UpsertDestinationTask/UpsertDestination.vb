@@ -69,6 +69,7 @@ Namespace UpsertDestinationTask
     ''' Holds the bulk insert statement while the row-by-row insert-only statement is in use.
     ''' </summary>
     Private m_InsertOnlyInsertStatementBackup As String = String.Empty
+    Private Const BufferSavepointName As String = "UpsertBuffer"
 
 #End Region
 
@@ -210,7 +211,7 @@ Namespace UpsertDestinationTask
         ' Every check compares against the stored version, which changes only at the end. Each
         ' step therefore sees the original version, and all steps that apply run in order. For
         ' example, version 5 metadata runs the steps for 5, 6, 7, 8, 9, 12 and 13.
-        If Me.ComponentMetaData.Version > 1 Then
+        If Me.ComponentMetaData.Version >= 1 Then
           'add the update method settings and convert pre version 4 column mappings
           If ComponentMetaData.Version < 4 Then
             Upgrade_ForUpsertVersion3()
@@ -384,9 +385,9 @@ Namespace UpsertDestinationTask
 
       Dim actionUpdate As IDTSCustomProperty100 = SharedMethods.CreateCustomProperty(ComponentMetaData, "ACTION_UPDATE", String.Empty, True, "", True)
 
-      SharedMethods.CreateCustomProperty(ComponentMetaData, "COLUMN_MAPPINGS_UPDATE_METHOD", String.Empty, "", "", True)
+      Dim columnMappingsUpdateMethod As IDTSCustomProperty100 = SharedMethods.CreateCustomProperty(ComponentMetaData, "COLUMN_MAPPINGS_UPDATE_METHOD", String.Empty, "", "", True)
 
-      updateMethod.TypeConverter = GetType(List(Of ColumnMapping)).AssemblyQualifiedName()
+      columnMappingsUpdateMethod.TypeConverter = GetType(List(Of ColumnMapping)).AssemblyQualifiedName()
 
       Dim postUpdateColumn As IDTSCustomProperty100 = SharedMethods.CreateCustomProperty(ComponentMetaData, "POST_UPDATE_COLUMN", String.Empty, "", "", True)
 
@@ -1177,6 +1178,10 @@ Namespace UpsertDestinationTask
 
         Me.m_AllBufferProcessedSuccessfully = False
         Try
+          ' Marks where this buffer's work begins in the internal transaction.
+          If Not Me.m_UsingExternalTransaction AndAlso Not Me.m_Transaction Is Nothing Then
+            CType(Me.m_Transaction, SqlClient.SqlTransaction).Save(BufferSavepointName)
+          End If
           ' The before script runs inside this Try. Any exception it raises, including the one
           ' thrown when it is set to fail the component, goes through the input's error
           ' disposition like a write failure.
@@ -1349,9 +1354,9 @@ Namespace UpsertDestinationTask
 
 
     ''' <summary>
-    ''' A new internal transaction is begun here unless internal transactions are turned off. It
-    ''' replaces the field, so PostExecute commits this one. Both writers are then re-created or
-    ''' re-initialised for per-row use.
+    ''' A new internal transaction is begun here only when none is open, no external transaction
+    ''' is used and internal transactions are not turned off. PostExecute commits the open one.
+    ''' Both writers are then re-created or re-initialised for per-row use.
     ''' </summary>
     Private Sub ProcessBufferInEachRowMode(ByVal buffer As PipelineBuffer)
 
@@ -1360,7 +1365,7 @@ Namespace UpsertDestinationTask
       Dim AddActionsToExecuteAfterProcessing As Action(Of PipelineBuffer)
 
       'if we do not have an inner transaction, start one
-      If Not Me.m_TurnOffInternalTransaction Then
+      If Not Me.m_UsingExternalTransaction AndAlso Not Me.m_TurnOffInternalTransaction AndAlso Me.m_Transaction Is Nothing Then
         Me.ComponentFireInformation(0, Me.ComponentMetaData.Name, "Beginning Transaction", "", 0, False)
         Me.m_Transaction = Me.m_dbConnection.BeginTransaction
       End If
@@ -1514,10 +1519,9 @@ Namespace UpsertDestinationTask
           'long data needs to be read from the blob
           Select Case blob.ColumnInfo.DataType
             Case DataType.DT_IMAGE
-              ' Image data is stored as a Base64 string of the whole blob. For example, the bytes
-              ' 1, 2, 3 become "AQID". A blob longer than Int32.MaxValue bytes raises an
-              ' OverflowException in CInt.
-              value = Convert.ToBase64String(blob.GetBlobData(0, CInt(blob.Length)))
+              ' Image data is stored as the bytes of the whole blob. A blob longer than
+              ' Int32.MaxValue bytes raises an OverflowException in CInt.
+              value = blob.GetBlobData(0, CInt(blob.Length))
             Case DataType.DT_TEXT, DataType.DT_NTEXT
               value = buffer.GetString(bufferIndex)
             Case Else
@@ -1658,14 +1662,12 @@ Namespace UpsertDestinationTask
 
       Catch ex As Exception
         ' Only the internal transaction is rolled back, and never in row-by-row mode. There, one
-        ' failing row must not undo the rows already applied in the same transaction. Clearing the
-        ' field keeps PostExecute from committing a rolled-back transaction.
+        ' failing row must not undo the rows already applied in the same transaction. The rollback
+        ' goes back only to the start of the current buffer, so earlier buffers stay in the
+        ' transaction.
         If Not Me.m_UsingExternalTransaction AndAlso Not inEachRowMode AndAlso Not Me.m_Transaction Is Nothing Then
           Try
-            Me.m_Transaction.Rollback()
-
-            'only set transaction to nothing in order 
-            Me.m_Transaction = Nothing
+            CType(Me.m_Transaction, SqlClient.SqlTransaction).Rollback(BufferSavepointName)
           Catch rex As Exception
             ' 
             ' Simply fire a warning, we don't care it it fails.
