@@ -797,8 +797,8 @@ Class DynamicFlowProtoPackageBuilder
     Private Sub AssignReEngineeredPackageVariables(ByVal context As ProtoPackageContext)
         Dim flag = 0
         ' At most two passes run. A DtsRuntimeException or COMException reloads the clone package
-        ' from its file and restarts the loop; if the second pass fails too, the loop ends without
-        ' rethrowing.
+        ' from its file and restarts the loop; if the second pass fails too, the exception is
+        ' rethrown.
         While flag < 2
             Try
                 For Each variable As Variable In context.CloneTaskHost.Variables.OfType(Of Variable)()
@@ -848,10 +848,12 @@ Class DynamicFlowProtoPackageBuilder
                 Next
             Catch ex As DtsRuntimeException
                 flag = flag + 1
+                If flag >= 2 Then Throw
                 context.ReloadPackage()
                 Continue While
             Catch ex As COMException
                 flag = flag + 1
+                If flag >= 2 Then Throw
                 context.ReloadPackage()
                 Continue While
             End Try
@@ -1602,23 +1604,29 @@ Class DynamicFlowProtoPackageBuilder
                 End If
 
                 ' The task is found again by name because the reloaded package holds new objects.
-                ' Every exception is swallowed; if no executable carries the old name, the context
-                ' ends with no task host and no pipeline.
+                ' Every exception is swallowed; if loading fails or no executable carries the old
+                ' name, the context keeps the old package, task host and pipeline.
                 Dim taskName As String = _taskHost.Name
-                _pipeline = Nothing
-                _taskHost.Dispose()
-                _taskHost = Nothing
-                _package.Dispose()
 
                 Dim packageXml As String = File.ReadAllText(_packagePath)
-                _package = New Package()
-                _package.LoadFromXML(packageXml, Nothing)
-                For Each host As TaskHost In _package.Executables
+                Dim newPackage As New Package()
+                newPackage.LoadFromXML(packageXml, Nothing)
+                Dim newHost As TaskHost = Nothing
+                For Each host As TaskHost In newPackage.Executables
                     If host.Name = taskName Then
-                        _taskHost = host
+                        newHost = host
                         Exit For
                     End If
                 Next
+                If newHost Is Nothing Then
+                    newPackage.Dispose()
+                    Return
+                End If
+                _pipeline = Nothing
+                _taskHost.Dispose()
+                _package.Dispose()
+                _package = newPackage
+                _taskHost = newHost
                 _pipeline = TryCast(_taskHost.InnerObject, MainPipe)
             Catch ex As Exception
             End Try
