@@ -81,7 +81,7 @@ Public Class ZWrapper : Inherits CompressionBase
         If success Then
             ' This is only a warning and does not fail the task, e.g. "out.gz" warns that ".gz"
             ' does not match ".z".
-            If Not _extension = System.IO.Path.GetExtension(Destination) Then
+            If Not String.Equals(_extension, System.IO.Path.GetExtension(Destination), System.StringComparison.OrdinalIgnoreCase) Then
                 _componentEvents.FireWarning(0, "CompressionTask", "The extension for the destination file ('" & System.IO.Path.GetExtension(Destination) & "') does not match the extension for the file created ('.z'). You may have trouble opening this file.", String.Empty, 0)
             End If
         Else
