@@ -133,7 +133,11 @@ Public Class ZipWrapper : Inherits CompressionBase : Implements IZip
         ' IncludeSubdirectories is set. A single file is added on its own.
         If IsDir Then
             APIresult = _zip.AppendFiles(Source & "\*", Me._includeSubdirectories)
-        Else : _zip.AppendOneFileOrDir(Source, False)
+        Else : APIresult = _zip.AppendOneFileOrDir(Source, False)
+        End If
+
+        If APIresult <> True Then
+            Throw New Exception("Could not add " & Source & " to " & Dest & ". Error was " & _zip.LastErrorText)
         End If
 
         ' The encryption settings are applied before WriteExe, so the exe carries them. A
@@ -142,7 +146,8 @@ Public Class ZipWrapper : Inherits CompressionBase : Implements IZip
             _zip.AutoTemp = True
 
             If Password.Trim.Length > 0 Then
-                _zip.Encryption = 128
+                _zip.Encryption = 4
+                _zip.EncryptKeyLength = 128
                 _zip.PasswordProtect = True
                 _zip.SetPassword(Me.Password)
             End If
@@ -207,6 +212,7 @@ Public Class ZipWrapper : Inherits CompressionBase : Implements IZip
             ' throws and no files are written.
             _zip.DecryptPassword = Me.Password
             If _zip.VerifyPassword = False Then
+                _zip.CloseZip()
                 Throw New Exception("The password for the zip file " & Source & " is invalid.")
             End If
         End If

@@ -21,8 +21,10 @@ namespace Chilkat
         public string TempDir { get; set; } = Path.GetTempPath();
         public bool AutoTemp { get; set; }
 
-        /// <summary>0 = ZipCrypto when a password is set; 128 or 256 = AES with that key size.</summary>
+        /// <summary>0 = ZipCrypto when a password is set; 4 = WinZip AES with EncryptKeyLength bits.</summary>
         public int Encryption { get; set; }
+        /// <summary>AES key length in bits when Encryption is 4: 128, or 256 (192 is written as 256).</summary>
+        public int EncryptKeyLength { get; set; } = 128;
         public bool PasswordProtect { get; set; }
         public string DecryptPassword { get; set; }
         public bool OverwriteExisting { get; set; } = true;
@@ -161,8 +163,8 @@ namespace Chilkat
                 foreach (var entry in _entries)
                 {
                     var target = new SzEntry(SzEntry.CleanName(entry.FileName)) { DateTime = entry.FileDateTime };
-                    if (encrypt && Encryption > 0)
-                        target.AESKeySize = Encryption == 128 ? 128 : 256;
+                    if (encrypt && Encryption == 4)
+                        target.AESKeySize = EncryptKeyLength == 128 ? 128 : 256;
                     zip.PutNextEntry(target);
                     using (var source = entry.OpenSource())
                     {
