@@ -161,6 +161,7 @@ Public Class AddNewStep
             Dim data As System.Windows.Forms.TreeNode = CheckDataFromTree(e.Data)
             If Not data Is Nothing Then
                 Dim variableKey As String = data.Text
+                If Not Me.taskVariables.Contains(variableKey) Then Return
                 Dim selectedVariable = Me.taskVariables(variableKey)
 
                 ' The node text is wrapped in double braces, so dragging "User::Path" inserts
