@@ -27,11 +27,14 @@ Partial Public Class SSISServerBrowser : Inherits System.Windows.Forms.Form
         Dim server As String = fullServer.Substring(0, fullServer.IndexOf("\"))
         txtServerName.Text = server
         Dim fullFile As String = fullServer
-        ' Loads the tree first so Find can match node keys. The path must exist on the server, or
-        ' indexing the empty result throws.
+        ' Loads the tree first so Find can match node keys. If the path is not found on the server,
+        ' nothing is selected.
         btnConnect_Click(Me, Nothing)
         'Find the appropriate Node in the treeView and Highlight it 
-        treeView1.SelectedNode = treeView1.Nodes.Find(fullFile, True)(0)
+        Dim foundNodes As TreeNode() = treeView1.Nodes.Find(fullFile, True)
+        If foundNodes.Length > 0 Then
+            treeView1.SelectedNode = foundNodes(0)
+        End If
     End Sub
 
     Private Sub SSISServerBrowser_Load(ByVal sender As System.Object, ByVal eventArgs As System.EventArgs)
@@ -55,7 +58,7 @@ Partial Public Class SSISServerBrowser : Inherits System.Windows.Forms.Form
                     End If
                     Dim fullFolderPath As String = newNode.FullPath
                     ' With server "SRV", "SRV\A\B" becomes "/\A\B", then "//A/B", then "/A/B".
-                    fullFolderPath = fullFolderPath.Replace(txtServerName.Text, "/")
+                    fullFolderPath = "/" + fullFolderPath.Substring(txtServerName.Text.Length)
                     fullFolderPath = fullFolderPath.Replace("\", "/")
                     fullFolderPath = fullFolderPath.Replace("//", "/")
                     Dim tempPackageInfo As PackageInfos = app.GetDtsServerPackageInfos(fullFolderPath, txtServerName.Text)
