@@ -81,10 +81,10 @@ Public Class AdvancedExecuteProcessForm
 
 
             'Do Save
-            If _ProcessSteps.Count > 0 Then
+            If _ProcessSteps IsNot Nothing Then
 
-                ' This runs only with at least one step. With an empty list neither property is
-                ' written, yet the dialog still returns OK.
+                ' This writes the steps and the flag even when the list is empty, so deleting
+                ' every step is saved too.
                 Dim psList As String = SharedMethods.SerializeListObject(Of ProcessStep)(_ProcessSteps)
                 SharedMethods.SetValue(_taskHost, "ProcessSteps", psList)
                 SharedMethods.SetValue(_taskHost, "FailTaskIfStepUnsuccessful", FailTaskCheckbox.Checked)
@@ -194,7 +194,7 @@ Public Class AdvancedExecuteProcessForm
     Private Sub EditStep(s As ProcessStep)
         '012 Edit Step
 
-        Dim F As New AddNewStep(s, _taskHost.Variables, _package, _variableService, _serviceProvider)
+        Using F As New AddNewStep(s, _taskHost.Variables, _package, _variableService, _serviceProvider)
         If F.ShowDialog() = Windows.Forms.DialogResult.OK Then
             '011 Save Step
             s.StepName = F.StepName
@@ -223,6 +223,7 @@ Public Class AdvancedExecuteProcessForm
 
             GridView1.RefreshData()
         End If
+        End Using
     End Sub
 
     ''' <summary>
@@ -351,7 +352,7 @@ Public Class AdvancedExecuteProcessForm
             ShowExpressionsWindow(_taskHost)
 
         Catch ex As Exception
-
+            MessageHandler.ShowErrorMessage("An error occurred while trying to show the expressions window. " & ex.Message, "Error", Nothing, False)
         End Try
     End Sub
 
