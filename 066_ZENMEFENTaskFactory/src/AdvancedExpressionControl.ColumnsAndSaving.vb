@@ -175,7 +175,7 @@ Partial Public Class AdvancedExpressionControl
         Dim result As DialogResult = System.Windows.Forms.DialogResult.Yes
         ' Yes falls through to save. No and Cancel both return Cancel without saving anything.
         If String.IsNullOrEmpty(allErrorsText) = False OrElse String.IsNullOrEmpty(compileMessages) = False Then
-            result = MessageHandler.ShowMessage("Do you want to continue? One or more expression(s) could be either invalid or may have warnings (such as data truncation)." & vbNewLine & vbNewLine, "Validation Alert", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Warning, Nothing)
+            result = MessageHandler.ShowMessage("Do you want to continue? One or more expression(s) could be either invalid or may have warnings (such as data truncation)." & vbNewLine & vbNewLine & allErrorsText, "Validation Alert", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Warning, Nothing)
             If result = Windows.Forms.DialogResult.No OrElse result = Windows.Forms.DialogResult.Cancel Then
                 Return DialogResult.Cancel
             End If
