@@ -124,7 +124,7 @@ Partial Public Class AdvancedExpressionControl
         frmMsg.StripHTML = False
         ' The current cell text is written into the row before the dialog opens. On Cancel the row
         ' keeps this text; only OK replaces it.
-        Dim s = Me.GridView1.EditingValue.ToString
+        Dim s = Convert.ToString(Me.GridView1.EditingValue)
         row.Expression = s
         frmMsg.Message = row.Expression
         frmMsg.MemoEdit1.Properties.ReadOnly = False
@@ -160,8 +160,8 @@ Partial Public Class AdvancedExpressionControl
         Editor.SimpleMode = simpleMode
         Dim s As String
         ' The text being typed in the cell is copied into the row before the editor loads, so
-        ' unsaved typing is what the dialog opens with. EditingValue must not be Nothing here.
-        s = Me.GridView1.EditingValue.ToString
+        ' unsaved typing is what the dialog opens with. A Nothing EditingValue gives an empty string.
+        s = Convert.ToString(Me.GridView1.EditingValue)
         currentRow.Expression = s
 
         Me.Editor.LoadUI(Me, Me.GetMetaData(), currentRow, Me._udmInfo, Me._package, Me.Tables, Me.Connections, Me.Variables)
@@ -194,7 +194,7 @@ Partial Public Class AdvancedExpressionControl
             End If
             Me.GridView1.RefreshRowCell(rowHandle, Me.ExpressionColumn)
             ' Called after the row has been revalidated and its cell refreshed.
-            Me.GridView1.CloseEditor()
+            Me.GridView1.HideEditor()
             Me.GridView1.LayoutChanged()
         End If
 
