@@ -300,11 +300,11 @@ Partial Public Class AdvancedExpressionControl
             ' Unused column data is cleared from the rows before the test runs.
             Me.CleanUnusedColDataForRows()
             Dim currentRow As ExpressionColumn = GetCurrentRow()
-            ' The result and success flag are not used. Any exception ends the test without a
-            ' message.
+            ' The result and success flag are not used. Any exception ends the test and is
+            ' reported to the user.
             Dim expValue As Object = TestExpression(True, currentRow, GetGridColumnList(), m_sourceCols, Me.m_inVars, Me.m_inConns, successflag, Nothing)
         Catch ex As Exception
-
+            MessageHandler.ShowErrorMessageSimple(ex, False, "Error", Nothing)
         End Try
     End Sub
 
@@ -432,7 +432,7 @@ Partial Public Class AdvancedExpressionControl
                     End If
                     If itm.ExpressionInfo.UsedConnections IsNot Nothing Then
                         For Each usedVar As ExpressionFieldInfo In itm.ExpressionInfo.UsedConnections
-                            Me.SetExpFldInfoFromList(usedVar, Me.m_inVars, True)
+                            Me.SetExpFldInfoFromList(usedVar, Me.m_inConns, True)
                         Next
                     End If
                 End If
