@@ -53,7 +53,7 @@ Partial Public Class AdvancedExpressionControl
             Case Enums.DataTypeEnum.DT_DATE, Enums.DataTypeEnum.DT_DBDATE, Enums.DataTypeEnum.DT_DBTIMESTAMP
                 Convert.ToDateTime(SharedMethods.EmptyToNull(expressionCol.Expression))
             Case Enums.DataTypeEnum.DT_I1
-                Dim dummyVar As Byte = Convert.ToByte(SharedMethods.EmptyToNull(expressionCol.Expression))
+                Dim dummyVar As SByte = Convert.ToSByte(SharedMethods.EmptyToNull(expressionCol.Expression))
             Case Enums.DataTypeEnum.DT_I2
                 Dim dummyVar As Int16 = Convert.ToInt16(SharedMethods.EmptyToNull(expressionCol.Expression))
             Case Enums.DataTypeEnum.DT_I4
@@ -253,6 +253,7 @@ Partial Public Class AdvancedExpressionControl
                 MessageHandler.ShowErrorMessageSimple(errMsgs, False, "Error", Nothing)
             End If
         Catch ex As Exception
+            MessageHandler.ShowErrorMessage(ex, "Error", Nothing, False)
 
         End Try
     End Sub
