@@ -129,7 +129,7 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
                             errors &= col.Name & " has an invalid precision. Must be between greater than 0. Default is 18." & vbCrLf
                         End If
                     Case Enums.DataTypeEnum.DT_BYTES
-                        If col.Length = 0 Then
+                        If (col.Length = 0 OrElse col.Length > 8000) Then
                             errors &= col.Name & " has an invalid length. Must be between 1 and 8000." & vbCrLf
                         End If
                     Case Enums.DataTypeEnum.DT_TEXT
@@ -822,6 +822,10 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
     ''' clauses are compared by bare PropertyName, as "Amount".
     ''' </summary>
     Private Function ConditionColumnsMatchAvailableColumns(ByVal criteria As CriteriaOperator, ByVal availableColumns As List(Of AdvancedLookupCacheConnectionManager.AdvancedLookupColumn)) As String
+        ' A single condition at the root is checked as a group holding only that condition.
+        If criteria IsNot Nothing AndAlso Not TypeOf criteria Is DevExpress.Data.Filtering.GroupOperator Then
+            Return ConditionColumnsMatchAvailableColumns(New DevExpress.Data.Filtering.GroupOperator(criteria), availableColumns)
+        End If
         Dim errors As String = String.Empty
         If TypeOf criteria Is DevExpress.Data.Filtering.GroupOperator Then
             'The criteria is a group
@@ -860,7 +864,8 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
                         End If
                     Next
                 ElseIf TypeOf criterion Is DevExpress.Data.Filtering.GroupOperator Then
-                    Return ConditionColumnsMatchAvailableColumns(criterion, availableColumns)
+                    errors &= ConditionColumnsMatchAvailableColumns(criterion, availableColumns)
+                    foundColumn = True
                 End If
 
                 If Not foundColumn Then
@@ -895,7 +900,9 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
                         Return True
                     End If
                 ElseIf TypeOf criterion Is DevExpress.Data.Filtering.GroupOperator Then
-                    Return ConditionParameterExists(criterion, parameterName)
+                    If ConditionParameterExists(criterion, parameterName) Then
+                        Return True
+                    End If
                 End If
             Next
             Return False
