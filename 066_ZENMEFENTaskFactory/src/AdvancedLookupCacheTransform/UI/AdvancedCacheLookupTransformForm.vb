@@ -132,8 +132,8 @@ Public Class AdvancedCacheLookupTransformForm
     Private Sub MapAvailableCacheColumns(ByVal cm As AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager)
         s_LoadAvailableCacheColumns(cm.Columns)
         ' Rows are rebuilt from name matches only, so mappings the user made by hand are lost when
-        ' the connection changes. Rows come from the input column collection, not the virtual
-        ' input.
+        ' the connection changes. Rows come from the virtual input, so every upstream column gets
+        ' one.
         Dim cols As List(Of ExternalColumnMapping) = f_MapExistingMappedColumns(cm.Columns, f_metadata.InputCollection(0).InputColumnCollection)
 
         GridControl1.DataSource = cols
@@ -157,7 +157,7 @@ Public Class AdvancedCacheLookupTransformForm
     Private Function f_MapExistingMappedColumns(ByVal cacheColumns As List(Of AdvancedLookupCacheConnectionManager.AdvancedLookupColumn), ByVal inputCollection As IDTSInputColumnCollection100) As List(Of ExternalColumnMapping)
         Dim cols As New List(Of ExternalColumnMapping)
 
-        For Each col As IDTSInputColumn100 In inputCollection
+        For Each col As IDTSVirtualInputColumn100 In f_metadata.InputCollection(0).GetVirtualInput.VirtualInputColumnCollection
             Dim tExColMap As New ExternalColumnMapping
             tExColMap.InputColumnID = col.LineageID
             tExColMap.InputColumnName = col.Name
@@ -259,6 +259,7 @@ Public Class AdvancedCacheLookupTransformForm
             IconPictureBox.Image = My.Resources.AdvancedLookupCache
             f_inLoadingMode = False
         Catch ex As Exception
+            f_inLoadingMode = False
             MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
 
 
