@@ -467,16 +467,27 @@ Public Class AdvancedLookupForm : Inherits BaseForm
         End If
 
         Dim outputColumns As List(Of OutputColumnCacheCopy) = CType(GridControl1.DataSource, List(Of OutputColumnCacheCopy))
+        Dim newAliases As New List(Of String)
 
         For Each col As OutputColumnCacheCopy In outputColumns
 
             Dim cacheCol = GetCacheColumn(Me.GetCacheConnection.OutputColumns, col.ColumnName)
+
+            If col.ColumnAction = "Add New Output" Then
+                If newAliases.Contains(col.ColumnAlias) Then
+                    Return String.Format("More than one new output column is named '{0}'. Please give each new output column a different alias.", col.ColumnAlias)
+                End If
+                newAliases.Add(col.ColumnAlias)
+            End If
 
             If col.ColumnAction <> "Add New Output" AndAlso col.ColumnAction <> "Ignore Output" Then
 
                 'Make Sure Data Types Match
                 For Each column As IDTSInputColumn100 In _metaData.InputCollection(0).InputColumnCollection
                     If col.ColumnAction = column.Name Then
+                        If cacheCol Is Nothing Then
+                            Return String.Format("Cache column '{0}' no longer exists in the cache connection. Please choose a different cache column for '{1}' or set the column action to 'Ignore Output'", col.ColumnName, column.Name)
+                        End If
                         ' Only the DataType enum is compared. Length, precision, scale and code
                         ' page may still differ.
                         If CInt(column.DataType) <> CInt(cacheCol.DataType) Then
@@ -634,8 +645,7 @@ Public Class AdvancedLookupForm : Inherits BaseForm
                     If found = False Then
                         Dim cache = GetCacheColumn(cacheColumns, col.ColumnName)
                         ' Keyed by alias, so two new rows with the same alias make Add throw.
-                        ' OKButton_Click reports that as a message, but writes made before it
-                        ' stay.
+                        ' ValidateItemsBeforeSave rejects such rows before anything is written.
                         outputListName.Add(col.ColumnAlias, cache)
                     End If
 
