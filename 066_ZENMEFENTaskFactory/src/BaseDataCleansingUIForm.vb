@@ -188,6 +188,7 @@ Public Class BaseDataCleansingUIForm
 
             ClosePopupEdit()
         Catch ex As Exception
+            MessageHandler.ShowErrorMessage(ex.Message, "Error", Me, False)
         End Try
     End Sub
 
