@@ -291,6 +291,8 @@ Public Class BaseForm
     Protected Sub ShowExpressionsWindow(ByVal taskHost As TaskHost)
         Try
             Dim wrapperAssemblyName As New AssemblyName("Microsoft.DataTransformationServices.Controls, Version=9.0.242.0, Culture=neutral, PublicKeyToken=89845dcd8080cc91")
+            ' Match the editor assembly to the version of the loaded runtime.
+            wrapperAssemblyName.Version = GetType(TaskHost).Assembly.GetName().Version
             Dim editorAssembly As Assembly = Assembly.Load(wrapperAssemblyName)
             Dim editor As Object = editorAssembly.CreateInstance("Microsoft.DataTransformationServices.Controls.PropertyExpressionsEditor")
 
