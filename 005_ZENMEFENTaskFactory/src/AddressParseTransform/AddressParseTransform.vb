@@ -858,15 +858,15 @@ Namespace AddressParseTransform
         ''' Encoding to ISO-8859-1 and decoding the bytes as ASCII turns every non-ASCII character
         ''' into "?". Characters outside Latin-1 are replaced when encoded, and accented Latin-1
         ''' bytes above 127 are replaced when decoded, so "Café" becomes "Caf?". When
-        ''' ReplaceNullText is on, "null" is then removed in any letter case as a plain substring,
-        ''' so those four letters are also removed from inside longer words.
+        ''' ReplaceNullText is on, "null" is then removed in any letter case as a whole word, so
+        ''' longer words that contain those four letters stay as they are.
         ''' </summary>
         Private Function ReplaceBadCharactersAndNullText(value As String) As String
             Dim encoder As System.Text.Encoding
             encoder = System.Text.Encoding.GetEncoding("iso-8859-1")
             Dim newValue As String = System.Text.Encoding.ASCII.GetString(encoder.GetBytes(value))
             If mReplaceNullText Then
-                newValue = Replace(newValue, "null", String.Empty, , , CompareMethod.Text)
+                newValue = System.Text.RegularExpressions.Regex.Replace(newValue, "\bnull\b", String.Empty, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             End If
             Return newValue
         End Function
