@@ -397,9 +397,12 @@ Public Class HttpDownloadFileTask
 
                 ' The value is copied to a string before unlocking, so the read lock is held only
                 ' for this read.
-                Dim varName As String = lockedVariableCollection(variableName).Value.ToString
-                lockedVariableCollection.Unlock()
-                Return varName
+                Try
+                    Dim varName As String = lockedVariableCollection(variableName).Value.ToString
+                    Return varName
+                Finally
+                    lockedVariableCollection.Unlock()
+                End Try
             Else
                 Throw New Exception(String.Format("Could not retrieve the value for variable '{0}'", variableName))
             End If
