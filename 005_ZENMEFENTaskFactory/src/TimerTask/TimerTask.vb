@@ -145,7 +145,7 @@ Namespace TimerTask
 
         ' Rewrites "timer_task" to the enum name before the persister parses the node, so both
         ' spellings load.
-        If TimerFromProperty.Value = "timer_task" Then TimerFromProperty.Value = "TimerTask"
+        If TimerFromProperty IsNot Nothing AndAlso TimerFromProperty.Value = "timer_task" Then TimerFromProperty.Value = "TimerTask"
 
         PropertyPersister.LoadFromXML(Me, node, infoEvents)
 
