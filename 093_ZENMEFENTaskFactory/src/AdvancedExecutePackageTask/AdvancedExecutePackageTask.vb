@@ -431,10 +431,16 @@ Namespace AdvancedExecutePackageTask
                     Dim serverName As String = Me.PackagePath.Substring(0, Me.PackagePath.IndexOf("\", StringComparison.Ordinal))
                     Dim pkgName As String = Me.PackagePath.Substring(serverName.Length + 1)
 
+                    Dim sqlConnection As Object = Nothing
                     Try
-                        pkg = app.LoadFromSqlServer2(pkgName, connmgr.AcquireConnection(Nothing), events)
+                        sqlConnection = connmgr.AcquireConnection(Nothing)
+                        pkg = app.LoadFromSqlServer2(pkgName, sqlConnection, events)
                     Catch ex As Exception
                         Throw New Exception("Could not load package '" & pkgName & "'. Error was '" & ex.Message)
+                    Finally
+                        If sqlConnection IsNot Nothing Then
+                            connmgr.ReleaseConnection(sqlConnection)
+                        End If
                     End Try
 
                 ElseIf PackageLocation = Enums.SSISStorageLocation.SSIS_Catalog Then
@@ -686,6 +692,7 @@ Namespace AdvancedExecutePackageTask
                     connMgrItem.ConnectionManager.ConnectionString = projConnectionItem.ConnectionManager.ConnectionString
                     projectXml = projectXml.Replace(projConnectionItem.ConnectionManager.ID, connMgrItem.ConnectionManager.ID)
                 Next
+                pkgProject.PackageItems(0).Package.LoadFromXML(projectXml, Nothing)
 
                 For Each paramItem As Parameter In sourceProject.Parameters
                     pkgProject.Parameters.Add(paramItem.Name, paramItem.DataType).Value = paramItem.Value
@@ -942,7 +949,12 @@ Namespace AdvancedExecutePackageTask
                                     ' connections.
                                     Dim connmgr As ConnectionManager = pkg.Connections(dynamicFlowComponent.RuntimeConnectionCollection(0).ConnectionManagerID)
                                     Dim pkgName As String = nuggetPackagePath
-                                    dynamicFlowPackage = app.LoadFromSqlServer2(pkgName, connmgr.AcquireConnection(Nothing), events)
+                                    Dim sqlConnection As Object = connmgr.AcquireConnection(Nothing)
+                                    Try
+                                        dynamicFlowPackage = app.LoadFromSqlServer2(pkgName, sqlConnection, events)
+                                    Finally
+                                        connmgr.ReleaseConnection(sqlConnection)
+                                    End Try
                                 ElseIf pkgLocation = Enums.SSISStorageLocation.SSIS_Catalog Then
                                     ' The same ConnectionManagerID is passed where
                                     ' GetBinaryPackageFromCatalog takes a connection manager name.
