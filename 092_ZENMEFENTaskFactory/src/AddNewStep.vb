@@ -148,6 +148,7 @@ Public Class AddNewStep
             Dim nd As TreeNode = GetDragNode(e.Data)
             If nd IsNot Nothing Then
                 Dim variableName As String = nd.Text
+                If Not mVariables.Contains(variableName) Then Return
                 ' Get the variable represented by the drag-drop source node
                 Dim Var As Variable = mVariables(variableName)
                 ' The node text is wrapped in double braces. A node "User::FileName" inserts
