@@ -40,7 +40,7 @@ Public Class SSISServerBrowser
                         treeView1.SelectedNode = tnode
                     End If
                     Dim pathInfo As String = tnode.FullPath
-                    pathInfo = pathInfo.Replace(txtServerName.Text, "/")
+                    pathInfo = "/" & pathInfo.Substring(txtServerName.Text.Length)
                     pathInfo = pathInfo.Replace("\", "/")
                     pathInfo = pathInfo.Replace("//", "/")
                     Dim pi1 As PackageInfos = app.GetDtsServerPackageInfos(pathInfo, txtServerName.Text)
