@@ -113,9 +113,9 @@ Public Class AdvancedExecuteProcessForm
 
     Private Sub SaveButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SaveButton.Click
         Try
-            ' With zero steps nothing is written, so any previously saved steps and flag stay in
-            ' the package. DialogResult is still set to OK.
-            If mProcessSteps.Count > 0 Then
+            ' This writes the steps and the flag even when the list is empty, so deleting every
+            ' step is saved too.
+            If mProcessSteps IsNot Nothing Then
                 Dim procStepSerialized As String = SharedMethods.SerializeListObject(Of ProcessStep)(mProcessSteps)
                 SharedMethods.SetValue(mTaskHost, "ProcessSteps", procStepSerialized)
                 SharedMethods.SetValue(mTaskHost, "FailTaskIfStepUnsuccessful", FailTaskCheckbox.Checked)
@@ -198,7 +198,7 @@ Public Class AdvancedExecuteProcessForm
     ''' and this method has no Try of its own, so the caller's Catch reports it.
     ''' </summary>
     Private Sub EditStep(ByVal pStep As ProcessStep)
-        Dim frm As New ZENMEFEN.TaskFactory.AddNewStep(pStep, CType(mTaskHost, DtsContainer).Variables, dtsContainer, mDtsVariableService, mServiceProvider)
+        Using frm As New ZENMEFEN.TaskFactory.AddNewStep(pStep, CType(mTaskHost, DtsContainer).Variables, dtsContainer, mDtsVariableService, mServiceProvider)
         If frm.ShowDialog() = Windows.Forms.DialogResult.OK Then
             pStep.StepName = frm.StepName
             pStep.StepCommand = frm.StepCommand
@@ -225,6 +225,7 @@ Public Class AdvancedExecuteProcessForm
 
             GridView1.RefreshData()
         End If
+        End Using
     End Sub
 
     ''' <summary>
@@ -327,7 +328,7 @@ Public Class AdvancedExecuteProcessForm
         Try
             ShowExpressionsWindow(mTaskHost)
         Catch ex As Exception
-
+            MessageHandler.ShowErrorMessage("An error occurred while trying to show the expressions window. " & ex.Message, "Error", Nothing, False)
         End Try
     End Sub
 
