@@ -20,4 +20,19 @@ Public Class AddressParseTransformTests
         Assert.Equal("IL", rows.GetValue(0, at("State")))
         Assert.Equal("62704", rows.GetValue(0, at("PostalCode")))
     End Sub
+
+    <Fact>
+    Public Sub KeepsAStreetNameThatContainsTheLettersNull()
+        Dim h As New PipelineHarness(GetType(AddressParseTransform.AddressParseTransform), "Address")
+        h.Wrapper.SetUsageType(h.Component.InputCollection(0).ID, h.Component.InputCollection(0).GetVirtualInput(),
+                               h.Component.InputCollection(0).GetVirtualInput().VirtualInputColumnCollection("Address").LineageID, DTSUsageType.UT_READONLY)
+        h.Component.CustomPropertyCollection("ColumnsSource").Value = "SingleColumn"
+        h.Component.CustomPropertyCollection("Address1Source").Value = "Address"
+        Dim output = h.Component.OutputCollection(0)
+        Dim at = Function(column As String) h.Pipe.BufferManager.FindColumnByLineageID(h.Component.InputCollection(0).Buffer, output.OutputColumnCollection(column).LineageID)
+
+        Dim rows = h.Run(New Object() {"45 nullarbor street, springfield illinois 62704"})
+
+        Assert.Equal("Nullarbor", rows.GetValue(0, at("StreetName")))
+    End Sub
 End Class
