@@ -75,6 +75,18 @@ Public Class TaskTests
     End Sub
 
     <Fact>
+    Public Sub Timer_LoadsAStoredTaskThatHasNoTimerFrom()
+        Dim doc As New Xml.XmlDocument()
+        Call New TimerTask.TimerTask() With {.TimerSeconds = 5}.SaveToXML(doc, Nothing)
+        doc.DocumentElement.Attributes.RemoveNamedItem("TimerFrom")
+        Dim task As New TimerTask.TimerTask()
+
+        task.LoadFromXML(doc.DocumentElement, Nothing)
+
+        Assert.Equal(5S, task.TimerSeconds)
+    End Sub
+
+    <Fact>
     Public Sub FileProperties_SetsTheFilesPropertiesIntoVariables()
         Dim file = Path.Combine(_folder, "report.csv")
         IO.File.WriteAllText(file, "a,b")
