@@ -347,4 +347,26 @@ Public Class EditorTests
         Assert.False(shown("PassphraseTextbox"))
     End Sub
 
+    <Fact>
+    Public Sub ExecuteProcessEditorSavesTheDeletionOfEveryStep()
+        Dim package As New Package()
+        Dim host = DirectCast(package.Executables.Add(GetType(ZENMEFEN.TaskFactory.AdvancedExecuteProcessTask.AdvancedExecuteProcessTask).AssemblyQualifiedName), TaskHost)
+        Dim steps As New List(Of ZENMEFEN.TaskFactory.AdvancedExecuteProcessTask.ProcessStep) From {
+            New ZENMEFEN.TaskFactory.AdvancedExecuteProcessTask.ProcessStep() With {.StepName = "List", .StepCommand = "ls", .StepOrder = 1}}
+        host.Properties("ProcessSteps").SetValue(host, ZENMEFEN.TaskFactory.SharedMethods.SerializeListObject(steps))
+        Dim editor As New ZENMEFEN.TaskFactory.AdvancedExecuteProcessTask.UI.AdvancedExecuteProcessTaskUI()
+        editor.Initialize(host, New Services(package))
+        Dim messages As String = Nothing
+
+        Dim saved = RunForm(DirectCast(editor.GetView(), Form),
+            Sub(form)
+                ' Deleting a step removes it from the list that the grid shows.
+                DirectCast(Find(Of DevExpress.XtraGrid.GridControl)(form, "GridControl1").DataSource, Collections.IList).Clear()
+                Find(Of DevExpress.XtraEditors.SimpleButton)(form, "SaveButton").PerformClick()
+            End Sub, messages)
+
+        Assert.True(saved, messages)
+        Assert.Empty(ZENMEFEN.TaskFactory.SharedMethods.DeserializeListObject(Of ZENMEFEN.TaskFactory.AdvancedExecuteProcessTask.ProcessStep)(CStr(host.Properties("ProcessSteps").GetValue(host))))
+    End Sub
+
 End Class
