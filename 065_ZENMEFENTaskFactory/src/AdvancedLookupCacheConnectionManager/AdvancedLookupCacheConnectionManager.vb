@@ -445,7 +445,7 @@ Public Class AdvancedLookupCacheConnectionManager
     Private Function GetInputParameterNames() As List(Of String)
         ' Names keep the "@" and exclude % signs, so "'%@City%'" yields "@City". Duplicates are
         ' dropped and first-appearance order is kept.
-        Dim regxparam = New Regex("(@[a-zA-Z0-9-_\s]+)")
+        Dim regxparam = New Regex("(@[a-zA-Z0-9-_]+)")
         Dim parameters As MatchCollection = regxparam.Matches(_filterCriteria)
         Dim result As New List(Of String)
 
@@ -483,7 +483,7 @@ Public Class AdvancedLookupCacheConnectionManager
             If searchQueryFieldsValues.Length = 0 Then
                 searchQueryFieldsValues.Append("*")
             End If
-            SearchQueryString = String.Format(SearchQuerySelectClause, searchQueryFieldsValues.ToString())
+            Dim selectClause As String = String.Format(SearchQuerySelectClause, searchQueryFieldsValues.ToString())
 
             _lookupCacheDbCommand = New SQLiteCommand()
             _lookupCacheDbCommand.Connection = GetConnection()
@@ -538,7 +538,7 @@ Public Class AdvancedLookupCacheConnectionManager
 
             End Try
 
-            SearchQueryString += searchQueryBuilder.ToString() + SearchQueryOrderByClause
+            SearchQueryString = selectClause + searchQueryBuilder.ToString() + SearchQueryOrderByClause
 
             LogDebugMessage("Search Query: " + SearchQueryString)
         End If
@@ -575,6 +575,9 @@ Public Class AdvancedLookupCacheConnectionManager
                 searchQueryFieldsValues.Append(String.Format("[{0}]", col.Name))
             End If
         Next
+        If searchQueryFieldsValues.Length = 0 Then
+            searchQueryFieldsValues.Append("*")
+        End If
 
 
         SetBetweenCondVals()
@@ -680,7 +683,8 @@ Public Class AdvancedLookupCacheConnectionManager
 
             Dim val As String = SearchUsingRegex(_filterCriteria, expression, groups(i, 0), groups(i, 1), functionReplacers(i))
             If Not String.IsNullOrEmpty(val) Then
-                _filterCriteria = expression.Replace(_filterCriteria, val)
+                Dim index As Integer = i
+                _filterCriteria = expression.Replace(_filterCriteria, Function(m) String.Format(functionReplacers(index), m.Groups(groups(index, 0)).Value, m.Groups(groups(index, 1)).Value))
             End If
         Next
     End Sub
@@ -696,17 +700,12 @@ Public Class AdvancedLookupCacheConnectionManager
             Return
         End If
 
-        ' "#yyyy-mm-dd#" becomes "'yyyy-mm-dd'". Only the first match is read, and Replace
-        ' converts every copy of that same literal.
-        _filterCriteria = _filterCriteria.Replace(regexMatch.Groups(0).Value, String.Format("'{0}'", regexMatch.Groups(1).Value))
+        ' "#yyyy-mm-dd#" becomes "'yyyy-mm-dd'", for every date in the criteria.
+        _filterCriteria = expression.Replace(_filterCriteria, "'$1'")
 
     End Sub
 
     Private Sub InitializeDisconnectedSearch()
-        ' This forces debug mode on, so LogDebugMessage reports whenever ComponentMetadata is set.
-        ' Errors from the parameter-array search then include the full exception text.
-        DebugMode = True
-
         LogDebugMessage("InitializeDisconnectedSearch called")
 
         InitializeDisconnectedSQLiteSearch()
@@ -868,9 +867,8 @@ Public Class AdvancedLookupCacheConnectionManager
                     For i As Integer = 0 To rdr.FieldCount - 1
                         Dim fn As String = rdr.GetName(i)
                         If fn <> _primaryKeyColumnName Then
-                            ' ToString turns NULL into an empty string before conversion, so the
-                            ' DBNull branch of GetTaskFactoryTypedValue is not reached from here.
-                            output.Add(New KeyValuePair(Of String, Object)(fn, GetTaskFactoryTypedValue(fn, rdr(i).ToString())))
+                            ' NULL stays DBNull; other values are turned into strings before conversion.
+                            output.Add(New KeyValuePair(Of String, Object)(fn, GetTaskFactoryTypedValue(fn, If(rdr.IsDBNull(i), CObj(DBNull.Value), rdr(i).ToString()))))
                         End If
                     Next
                     recordCounter += 1
@@ -883,6 +881,7 @@ Public Class AdvancedLookupCacheConnectionManager
                 Return output
 
             Catch
+                Throw
             Finally
                 If Not rdr Is Nothing Then
                     If Not rdr.IsClosed Then
@@ -905,7 +904,6 @@ Public Class AdvancedLookupCacheConnectionManager
             If (Not Me._initialized) Then
                 InitializeDisconnectedSearch()
             End If
-        End SyncLock
 
         ' we need to build a KeyValuePair
         Dim currentQuery As String = SearchQueryString
@@ -948,6 +946,8 @@ Public Class AdvancedLookupCacheConnectionManager
                 End If
             End If
         End If
+
+        End SyncLock
 
         Return Nothing
     End Function
