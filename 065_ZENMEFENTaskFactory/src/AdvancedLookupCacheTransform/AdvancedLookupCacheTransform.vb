@@ -190,6 +190,10 @@ Namespace AdvancedLookupCacheTransform
 
         Public Overrides Sub ReinitializeMetaData()
 
+            If _cacheConnection Is Nothing Then
+                Exit Sub
+            End If
+
             'Remove input column mappings if the input columns no longer exist in the cache connection.
             For Each column As IDTSInputColumn100 In ComponentMetaData.InputCollection(0).InputColumnCollection
                 Dim customProps As IDTSCustomPropertyCollection100 = column.CustomPropertyCollection
