@@ -211,9 +211,9 @@ Public Class AdvancedLookupCacheTransform
         For Each inputColumn As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSInputColumn100 In Me.ComponentMetaData.InputCollection(0).InputColumnCollection
 
             Dim cacheColumnNameProperty As IDTSCustomProperty100 = SharedMethods.GetCustomPropertyInCollection(inputColumn.CustomPropertyCollection, "CacheColumnName")
-            ' Removes the mapping property when its value names no cache column. This reads
-            ' _conn.Columns, so it needs an acquired connection.
-            If cacheColumnNameProperty IsNot Nothing Then
+            ' Removes the mapping property when its value names no cache column. An "<ignore>"
+            ' mapping is kept.
+            If cacheColumnNameProperty IsNot Nothing AndAlso cacheColumnNameProperty.Value.ToString <> "<ignore>" Then
                 Dim found As Boolean = False
                 For Each cacheColumn As AdvancedLookupColumn In _conn.Columns
                     If String.Compare(cacheColumn.Name, cacheColumnNameProperty.Value.ToString, True) = 0 Then
