@@ -434,13 +434,23 @@ Public Class AdvancedLookupForm
 
         'if action column not saved or deleted, data types should match column action data type
         Dim outputColumns As List(Of OutputColumnCacheCopy) = Me.GridControl1.DataSource
+        Dim newAliases As New List(Of String)
         For Each outputColumn As OutputColumnCacheCopy In outputColumns
             Dim cacheColumn As AdvancedLookupColumn = FindCacheColumn(Me.GetAdvancedLookupCacheConnectionManager.OutputColumns, outputColumn.ColumnName)
+            If outputColumn.ColumnAction = "Add New Output" Then
+                If newAliases.Contains(outputColumn.ColumnAlias) Then
+                    Return String.Format("More than one new output column is named '{0}'. Please give each new output column a different alias.", outputColumn.ColumnAlias)
+                End If
+                newAliases.Add(outputColumn.ColumnAlias)
+            End If
             ' Only replace rows are type-checked. A replaced input column must have the same
             ' DataType as the cache column, so a DT_I4 column cannot take a DT_WSTR cache column.
             ' Length is not compared.
             If outputColumn.ColumnAction <> "Add New Output" AndAlso outputColumn.ColumnAction <> "Ignore Output" Then
                 For Each idtsInputColumn As IDTSInputColumn100 In mMetaData.InputCollection(0).InputColumnCollection
+                    If outputColumn.ColumnAction = idtsInputColumn.Name AndAlso cacheColumn Is Nothing Then
+                        Return String.Format("Cache column '{0}' no longer exists in the cache connection. Please choose a different cache column for '{1}' or set the column action to 'Ignore Output'", outputColumn.ColumnName, idtsInputColumn.Name)
+                    End If
                     If outputColumn.ColumnAction = idtsInputColumn.Name AndAlso idtsInputColumn.DataType <> cacheColumn.DataType Then
                         Return String.Format("Column '{0}' with Data Type '{1}' cannot be replaced with data from cache column '{2}' with a data type of '{3}'. Please choose a different column to replace or set the column action to 'Add New Output'", idtsInputColumn.Name, idtsInputColumn.DataType.ToString(), cacheColumn.Name, cacheColumn.DataType.ToString())
                     End If
@@ -593,9 +603,8 @@ Public Class AdvancedLookupForm
                 End If
 
                 ' Only "Add New Output" rows with no output column tagged with their cache column
-                ' get here. The dictionary is keyed by alias, so two such rows with the same alias
-                ' make Add throw, and the catch in OKButton_Click shows the message and keeps the
-                ' dialog open.
+                ' get here. The dictionary is keyed by alias; ValidateForm rejects two such rows with
+                ' the same alias before anything is written.
                 If Not found Then
                     Dim selectedCacheColumn As AdvancedLookupColumn = FindCacheColumn(cacheColumns, outputColumn.ColumnName)
                     columnsToAdd.Add(outputColumn.ColumnAlias, selectedCacheColumn)
