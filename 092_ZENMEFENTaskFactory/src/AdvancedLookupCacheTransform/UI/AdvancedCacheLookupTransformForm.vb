@@ -181,13 +181,12 @@ Public Class AdvancedCacheLookupTransformForm
     End Sub
 
     ''' <summary>
-    ''' Only columns already in InputColumnCollection are mapped, so upstream columns that are not
-    ''' yet in use do not appear in the grid.
+    ''' Every upstream column of the virtual input gets a row.
     ''' </summary>
     Private Function AutoMapInputColumnsToCacheColumns(ByVal columns As List(Of ZENMEFEN.TaskFactory.AdvancedLookupCacheConnectionManager.AdvancedLookupColumn), ByVal inputColumns As IDTSInputColumnCollection100) As List(Of ExternalColumnMapping)
         Dim columnMappings As New List(Of ExternalColumnMapping)
 
-        For Each input As IDTSInputColumn100 In inputColumns
+        For Each input As IDTSVirtualInputColumn100 In mMetaData.InputCollection(0).GetVirtualInput.VirtualInputColumnCollection
             Dim map As New ExternalColumnMapping()
             ' LineageID is the key that later finds the column for SetUsageType and
             ' GetInputColumnByLineageID.
@@ -290,6 +289,7 @@ Public Class AdvancedCacheLookupTransformForm
             mIsLoading = False
 
         Catch ex As Exception
+            mIsLoading = False
             MessageHandler.ShowMessage(ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             Exit Sub
         End Try
