@@ -45,4 +45,37 @@ Public Class AdvancedLookupTransformTests
         Assert.Equal(lookup.OutputID(0), rows.GetRowOutput(0))
         Assert.Equal(lookup.OutputID(1), rows.GetRowOutput(1))
     End Sub
+
+    <Fact>
+    Public Sub SearchesTheCacheByTwoParametersJoinedByAnd()
+        Dim edited As New AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager()
+        edited.Columns = New List(Of AdvancedLookupColumn) From {
+            New AdvancedLookupColumn With {.Name = "Code", .DataType = ZENMEFEN.TaskFactory.Enums.DataTypeEnum.DT_WSTR, .Length = 100, .UseAsInput = True},
+            New AdvancedLookupColumn With {.Name = "Region", .DataType = ZENMEFEN.TaskFactory.Enums.DataTypeEnum.DT_WSTR, .Length = 100, .UseAsInput = True},
+            New AdvancedLookupColumn With {.Name = "Country", .DataType = ZENMEFEN.TaskFactory.Enums.DataTypeEnum.DT_WSTR, .Length = 100, .UseAsOutput = True}}
+        edited.InputParameters = New List(Of InputParameter) From {New InputParameter With {.ParameterName = "Code"}, New InputParameter With {.ParameterName = "Region"}}
+        edited.FilterCriteria = "[Code] = '@Code' And [Region] = '@Region'"
+        Dim cache = FillCache(edited, Function(name) name, New Object() {"SE", "N", "Norrland"}, New Object() {"SE", "S", "Svealand"})
+
+        Assert.Equal("Svealand", cache.ExecuteSearchByColumn("Country", "SE", "S"))
+    End Sub
+
+    ''' <summary>Loads the connection manager as a package does, and fills it through the cache transform, each input column mapped to the cache column that mapName gives.</summary>
+    Private Shared Function FillCache(ByVal edited As AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager, ByVal mapName As Func(Of String, String), ByVal ParamArray rows As Object()()) As AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager
+        Dim saved As New Xml.XmlDocument()
+        edited.SaveToXML(saved, Nothing)
+        Dim cm = New Package().Connections.Add(GetType(AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager).AssemblyQualifiedName)
+        Dim cache = DirectCast(cm.InnerObject, AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager)
+        cache.LoadFromXML(saved.DocumentElement, Nothing)
+
+        Dim fill As New PipelineHarness(GetType(AdvancedLookupCacheTransform.AdvancedLookupCacheTransform), edited.Columns.Select(Function(c) c.Name).ToArray())
+        fill.Component.RuntimeConnectionCollection("ConnectionManager").ConnectionManager = cm
+        For Each column As IDTSInputColumn100 In fill.Component.InputCollection(0).InputColumnCollection
+            column.CustomPropertyCollection.New().Name = "CacheColumnName"
+            column.CustomPropertyCollection("CacheColumnName").Value = mapName(column.Name)
+        Next
+        fill.Wrapper.AcquireConnections(Nothing)
+        fill.Run(rows)
+        Return cache
+    End Function
 End Class
