@@ -60,6 +60,19 @@ Public Class AdvancedLookupTransformTests
         Assert.Equal("Svealand", cache.ExecuteSearchByColumn("Country", "SE", "S"))
     End Sub
 
+    <Fact>
+    Public Sub CachesAColumnMappedToACacheColumnNameInOtherLetterCase()
+        Dim edited As New AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager()
+        edited.Columns = New List(Of AdvancedLookupColumn) From {
+            New AdvancedLookupColumn With {.Name = "Code", .DataType = ZENMEFEN.TaskFactory.Enums.DataTypeEnum.DT_WSTR, .Length = 100, .UseAsInput = True},
+            New AdvancedLookupColumn With {.Name = "Country", .DataType = ZENMEFEN.TaskFactory.Enums.DataTypeEnum.DT_WSTR, .Length = 100, .UseAsOutput = True}}
+        edited.InputParameters = New List(Of InputParameter) From {New InputParameter With {.ParameterName = "Code"}}
+        edited.FilterCriteria = "[Code] = '@Code'"
+        Dim cache = FillCache(edited, Function(name) name.ToLowerInvariant(), New Object() {"SE", "Sweden"})
+
+        Assert.Equal("Sweden", cache.ExecuteSearchByColumn("Country", "SE"))
+    End Sub
+
     ''' <summary>Loads the connection manager as a package does, and fills it through the cache transform, each input column mapped to the cache column that mapName gives.</summary>
     Private Shared Function FillCache(ByVal edited As AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager, ByVal mapName As Func(Of String, String), ByVal ParamArray rows As Object()()) As AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager
         Dim saved As New Xml.XmlDocument()
