@@ -1493,6 +1493,7 @@ Public Module ExpressionBaseUtil
                                     testArg.CompileStart = Now
                                 End If
                                 If Not building Is Nothing Then building.Dispose()
+                                errorsList.Clear()
                                 building = GetAssemblyForExpressionValidation(exprMode, colList, errorsList, validateSuccessFlg, listFunctions, ec, allGridColumns, showDetailedErrors)
 
                                 If Not testArg Is Nothing Then
@@ -1543,6 +1544,7 @@ Public Module ExpressionBaseUtil
                             For Each newInColumn As ExpressionColumn In exprColsToValidate
                                 Dim testResult As Boolean = True
                                 If newInColumn.DisableExpressionTest = False Then
+                                    resultList.Clear()
                                     ValidateIndividualExpressionColumnForExecuteTest(resultList, building, newInColumn, newInColumn.ExpressionInfo, resultValOrErr, Nothing, testResult, testArg, connectionList, showDetailedErrors)
                                 End If
                                 If testResult = False Then
