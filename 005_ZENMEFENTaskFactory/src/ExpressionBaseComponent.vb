@@ -192,11 +192,11 @@ Partial Public Class ExpressionBaseComponent
                         If InColInfo.LineageID = colLineageID AndAlso String.Compare(InColInfo.Name, colName, True) <> 0 Then
 
                             REM change name in Expression and FriendlyExpression
-                            pE.Value = System.Text.RegularExpressions.Regex.Replace(pE.Value.ToString, "<<%\s?" & colName & "\s?\|\|", "<<%" & InColInfo.Name & "||", RegexOptions.IgnoreCase)
+                            pE.Value = System.Text.RegularExpressions.Regex.Replace(pE.Value.ToString, "<<%\s?" & Regex.Escape(colName) & "\s?\|\|", "<<%" & InColInfo.Name & "||", RegexOptions.IgnoreCase)
                             ' In FriendlyExpression, the name is replaced only right after "(" or
                             ' "," and right before ")" or ",": "UPPER(OldName)" becomes
                             ' "UPPER(NewName)".
-                            pFE.Value = System.Text.RegularExpressions.Regex.Replace(pFE.Value.ToString, "(\(\s?|,\s?)(" & colName & ")\s?(\)|,)", "$1" & InColInfo.Name & "$3")
+                            pFE.Value = System.Text.RegularExpressions.Regex.Replace(pFE.Value.ToString, "(\(\s?|,\s?)(" & Regex.Escape(colName) & ")\s?(\)|,)", "$1" & InColInfo.Name & "$3")
                         End If
 
                     End If
