@@ -687,6 +687,7 @@ Partial Public Class ExpressionBaseComponent
         m_groupingInProgress = False
         m_aggrOPValues.Clear()
         m_groupComplete = False
+        m_UndoCreateAggrOutputBufferRow = False
         m_nRowNum = 0
         m_bFailOnDataUnsorted = False
         m_bAutoTestingData = False
@@ -954,8 +955,7 @@ Partial Public Class ExpressionBaseComponent
                 ' DoesNotFitBufferException, reach the caller's error handling. For numeric
                 ' columns an empty or whitespace-only string becomes 0, because TrimEnd with
                 ' an empty array trims white space. Any other value is retried as a Double.
-                ' For non-numeric columns the exception ends here and nothing is written to
-                ' the column.
+                ' For non-numeric columns the exception goes on to the caller's error handling.
                 If ParserUtil.IsSSISDataTypeNumeric(dtmColumn.DataType) Then
                     If TypeOf value Is String Then
                         Dim valueStr As String = value.ToString()
@@ -969,6 +969,8 @@ Partial Public Class ExpressionBaseComponent
                     End If
 
                     StoreValueInPlaceholder(idwBuffer, index, Convert.ToDouble(value))
+                Else
+                    Throw
                 End If
             End Try
         Else
