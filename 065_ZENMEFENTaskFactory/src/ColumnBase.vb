@@ -138,7 +138,7 @@ Public Class ColumnBase
 			Case Enums.DataTypeEnum.DT_CY
 				Return "money"
 			Case Enums.DataTypeEnum.DT_DATE
-				Return "date"
+				Return "datetime"
 			Case Enums.DataTypeEnum.DT_DBDATE
 				Return "date"
 			Case Enums.DataTypeEnum.DT_DBTIME
