@@ -61,7 +61,7 @@ Partial Public Class AdvancedExpressionControl
         output = DialogResult.Yes
         'if there was something wrong during validation then show the messagebox
         If Not String.IsNullOrEmpty(validationMessage) OrElse Not String.IsNullOrEmpty(compilerError) Then
-            output = MessageHandler.ShowMessage("Do you want to continue? One or more expression(s) could be either invalid or may have warnings (such as data truncation)." & vbCrLf & vbCrLf, "Validation Alert", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Exclamation, Nothing)
+            output = MessageHandler.ShowMessage("Do you want to continue? One or more expression(s) could be either invalid or may have warnings (such as data truncation)." & vbCrLf & vbCrLf & validationMessage, "Validation Alert", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Exclamation, Nothing)
             ' No and Cancel both abort. Only Yes reaches SaveUI, and the caller then gets OK,
             ' never Yes.
             If output = DialogResult.No OrElse output = DialogResult.Cancel Then
