@@ -558,7 +558,7 @@ Partial Public Class AdvancedExpressionControl
         frmCopyMsg.StripHTML = False
         ' The text still being edited in the cell is copied into the row first. If the dialog
         ' is cancelled, the row keeps that text.
-        Dim input As String = GridView1.EditingValue.ToString
+        Dim input As String = Convert.ToString(GridView1.EditingValue)
         row.Expression = input
 
         frmCopyMsg.Message = row.Expression
@@ -598,7 +598,7 @@ Partial Public Class AdvancedExpressionControl
         GridView1.InvalidateRowCell(focusedRow, Me.ExpressionColumn)
 
         editor.SimpleMode = simpleMode
-        Dim input As String = GridView1.EditingValue.ToString
+        Dim input As String = Convert.ToString(GridView1.EditingValue)
         Expr_Column.Expression = input
 
         editor.LoadUI(Me, GetDataSourceAsList(), Expr_Column, mVariables, mConnections, Me._inColList, Me._inVarList, Me._inConnList)
@@ -631,7 +631,7 @@ Partial Public Class AdvancedExpressionControl
             End If
 
             GridView1.RefreshRowCell(focusedRow, Me.ExpressionColumn)
-            GridView1.CloseEditor()
+            GridView1.HideEditor()
             GridView1.LayoutChanged()
         End If
 
