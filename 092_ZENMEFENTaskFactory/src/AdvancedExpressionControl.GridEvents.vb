@@ -542,7 +542,7 @@ Partial Public Class AdvancedExpressionControl
             TestExpression(True, currentRow, GetDataSourceAsList(), Me._inColList, Me._inVarList, Me._inConnList, eresult, Nothing)
 
         Catch ex As Exception
-
+            MessageHandler.ShowErrorMessage(ex, "Error", Nothing, False)
         End Try
     End Sub
 
