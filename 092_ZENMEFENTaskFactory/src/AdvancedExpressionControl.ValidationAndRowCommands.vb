@@ -72,7 +72,7 @@ Partial Public Class AdvancedExpressionControl
 
                     If Not ec.ExpressionInfo.UsedConnections Is Nothing Then
                         For Each ef As ExpressionFieldInfo In ec.ExpressionInfo.UsedConnections
-                            SetFieldInfoUsage(ef, _inVarList, True)
+                            SetFieldInfoUsage(ef, _inConnList, True)
                         Next
                     End If
                 End If
