@@ -313,7 +313,7 @@ Partial Public Class AdvancedExpressionControl
                 MessageHandler.ShowErrorMessageSimple(errorMessage, False, "Error", Nothing)
             End If
         Catch ex As Exception
-
+            MessageHandler.ShowErrorMessage(ex, "Error", Nothing, False)
         End Try
 
     End Sub
