@@ -34,6 +34,19 @@ Public Class AdvancedAggregatorTransformTests
         Assert.Equal({2, 1}, {Convert.ToInt32(rows.GetValue(0, countAt)), Convert.ToInt32(rows.GetValue(1, countAt))})
     End Sub
 
+    <Fact>
+    Public Sub ASecondRunWithNoRowsEmitsNoGroup()
+        Dim h As New PipelineHarness(GetType(AdvancedAggregatorTransform.AdvancedAggregatorTransform), "Name", "City")
+        h.UseColumn("Name")
+        h.UseColumn("City")
+        AddColumn(h, h.Component.OutputCollection(0), "City", Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_WSTR, "City", EngineEnums.SSISDataType.DT_WSTR, True)
+        h.Run(New Object() {"Ann", "Bergen"})
+
+        h.Run()
+
+        Assert.Equal(0, h.AsyncBuffers(0).RowCount)
+    End Sub
+
     Private Shared Function AddColumn(h As PipelineHarness, output As IDTSOutput100, name As String, type As Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType, expression As String, engineType As EngineEnums.SSISDataType, groupBy As Boolean) As IDTSOutputColumn100
         Dim column = output.OutputColumnCollection.New()
         column.Name = name
