@@ -47,6 +47,21 @@ Public Class AdvancedAggregatorTransformTests
         Assert.Equal(0, h.AsyncBuffers(0).RowCount)
     End Sub
 
+    <Fact>
+    Public Sub ARowWithANullGroupKeyStartsItsOwnGroup()
+        Dim h As New PipelineHarness(GetType(AdvancedAggregatorTransform.AdvancedAggregatorTransform), "Name", "City")
+        h.UseColumn("Name")
+        h.UseColumn("City")
+        Dim output = h.Component.OutputCollection(0)
+        Dim city = AddColumn(h, output, "City", Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_WSTR, "City", EngineEnums.SSISDataType.DT_WSTR, True)
+
+        h.Run(New Object() {"Ann", Nothing}, New Object() {"Bob", "Oslo"})
+
+        Dim rows = h.AsyncBuffers(0)
+        Assert.Equal(2, rows.RowCount)
+        Assert.Equal("Oslo", rows.GetValue(1, h.Pipe.BufferManager.FindColumnByLineageID(output.Buffer, city.LineageID)))
+    End Sub
+
     Private Shared Function AddColumn(h As PipelineHarness, output As IDTSOutput100, name As String, type As Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType, expression As String, engineType As EngineEnums.SSISDataType, groupBy As Boolean) As IDTSOutputColumn100
         Dim column = output.OutputColumnCollection.New()
         column.Name = name
