@@ -192,7 +192,7 @@ Namespace SFTPConnectionManager
                         remoteDirectory &= "/"
                     End If
 
-                    If Not String.IsNullOrEmpty(_currentDirectory) Then
+                    If Not String.IsNullOrEmpty(_currentDirectory) AndAlso Not remoteDirectory.StartsWith("/", StringComparison.Ordinal) Then
                         _currentDirectory &= remoteDirectory
                     Else
                         _currentDirectory = remoteDirectory
@@ -262,10 +262,9 @@ Namespace SFTPConnectionManager
         End Sub
         Public Sub Disconnect() Implements ISftpConnection.Disconnect
             ' With ReuseConnection the session stays open for the next Connect. Otherwise the
-            ' Chilkat object is released and _connection becomes Nothing.
+            ' session is closed and the Chilkat object is kept, so a later Connect can reopen it.
             If (_connection IsNot Nothing AndAlso IsConnected AndAlso Not ReuseConnection) Then
                 _connection.Disconnect()
-                _connection = Nothing
             End If
 
         End Sub
