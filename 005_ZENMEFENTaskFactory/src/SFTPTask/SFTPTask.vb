@@ -293,14 +293,14 @@ Namespace SFTPTask
             End If
 
             If _mTaskAction = Enums.TaskActionEnum.Delete_directory_on_server OrElse _mTaskAction = Enums.TaskActionEnum.Delete_file_on_server Then
-                If _mRemoteDirectoryOrFile.Trim.Length = 0 Then
+                If _mRemoteDirectoryOrFile Is Nothing OrElse _mRemoteDirectoryOrFile.Trim.Length = 0 Then
                     componentEvents.FireError(0, "Validate", "Please enter the remote directory / file that will be deleted on the server.", String.Empty, 0)
                     Return DTSExecResult.Failure
                 End If
             End If
 
             If _mTaskAction = Enums.TaskActionEnum.Check_if_file_exists_on_server Then
-                If _mRemoteDirectoryOrFile.Trim.Length = 0 Then
+                If _mRemoteDirectoryOrFile Is Nothing OrElse _mRemoteDirectoryOrFile.Trim.Length = 0 Then
                     componentEvents.FireError(0, "Validate", "Please enter the remote directory / file that will be deleted on the server.", String.Empty, 0)
                     Return DTSExecResult.Failure
                 End If
@@ -311,7 +311,7 @@ Namespace SFTPTask
             End If
 
             If _mTaskAction = Enums.TaskActionEnum.Rename_file Then
-                If _mRemoteDirectoryOrFile.Trim.Length = 0 AndAlso _mRemoteDirectoryOrFile.Trim.Length = 0 Then
+                If _mRemoteDirectoryOrFile Is Nothing OrElse _mRemoteDirectoryOrFile.Trim.Length = 0 Then
                     componentEvents.FireError(0, "Validate", "Please enter the remote file that will be renamed on the server.", String.Empty, 0)
                     Return DTSExecResult.Failure
                 End If
