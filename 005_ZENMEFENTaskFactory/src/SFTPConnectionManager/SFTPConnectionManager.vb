@@ -266,13 +266,13 @@ Namespace SFTPConnectionManager
 		End Sub
 
 		''' <summary>
-		''' Checks only that a connection type is chosen. It reports Canceled, not Failure, along
+		''' Checks only that a connection type is chosen. It reports Failure along
 		''' with the error event.
 		''' </summary>
 		Public Overrides Function Validate(ByVal infoEvents As Microsoft.SqlServer.Dts.Runtime.IDTSInfoEvents) As Microsoft.SqlServer.Dts.Runtime.DTSExecResult
 			If (Me.mConnectionType = Enums.ConnectionTypeEnum.None) Then
 				infoEvents.FireError(0, "SFTPConnectionManager", "A connection type has not been selected.", "", 0)
-				Return Microsoft.SqlServer.Dts.Runtime.DTSExecResult.Canceled
+				Return Microsoft.SqlServer.Dts.Runtime.DTSExecResult.Failure
 			End If
 			Return MyBase.Validate(infoEvents)
 		End Function
