@@ -249,6 +249,9 @@ Namespace SFTPConnectionManager
                 If PropertyPersister.GetValueFromConnectionString(connectionString, "UsePassiveMode", "").Trim().Length > 0 Then
                     UsePassiveMode = Convert.ToBoolean(PropertyPersister.GetValueFromConnectionString(connectionString, "UsePassiveMode", "True"), CultureInfo.InvariantCulture)
                 End If
+                If PropertyPersister.GetValueFromConnectionString(connectionString, "IgnoreServerIP", "").Trim().Length > 0 Then
+                    IgnoreServerIP = Convert.ToBoolean(PropertyPersister.GetValueFromConnectionString(connectionString, "IgnoreServerIP", "True"), CultureInfo.InvariantCulture)
+                End If
                 ' A password made only of spaces is treated as absent and does not overwrite the
                 ' current one.
                 If PropertyPersister.GetValueFromConnectionString(connectionString, "Password", "").Trim().Length > 0 Then
