@@ -165,16 +165,16 @@ Public Class EdtFtpNetProSftp
             _secureFtpConnection.ServerPort = Me.Port
             _secureFtpConnection.UserName = Me.Username
 
-            ' With key-file authentication, the passphrase is also sent as the password. An
-            ' empty passphrase means public key only; otherwise both the key and the password
+            ' With key-file authentication, the passphrase only decrypts the key. An empty
+            ' password means public key only; otherwise both the key and the account password
             ' are used.
             If Me.AuthenticationMode = SFTPAuthenticationMode.ByPassword Then
                 _secureFtpConnection.Password = Me.Password
             Else
                 _secureFtpConnection.ClientPrivateKeyFile = Me.KeyFile
                 _secureFtpConnection.ClientPrivateKeyPassphrase = Me.KeyFilePassPhrase
-                _secureFtpConnection.Password = Me.KeyFilePassPhrase
-                If String.IsNullOrEmpty(Me.KeyFilePassPhrase) Then
+                _secureFtpConnection.Password = Me.Password
+                If String.IsNullOrEmpty(Me.Password) Then
                     _secureFtpConnection.AuthenticationMethod = EnterpriseDT.Net.Ssh.AuthenticationType.PublicKey
                 Else
                     _secureFtpConnection.AuthenticationMethod = EnterpriseDT.Net.Ssh.AuthenticationType.PublicKeyAndPassword
