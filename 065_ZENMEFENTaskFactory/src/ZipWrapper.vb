@@ -195,6 +195,7 @@ Public Class ZipWrapper : Inherits CompressionBase : Implements IZip
         If Not _zip.OpenZip(Source) Then
             Dim errorString As String = ChilkatErrorXmlParser.GetErrorString("//ChilkatLog/OpenZip/error", _zip.LastErrorXml)
             Dim fireAgain As Boolean = _componentEvents.FireError(0, "ExecuteDecompress", "Could not open '" & Source & "'. Error was '" & errorString & "'", String.Empty, 0)
+            Exit Sub
         End If
 
         Dim numEntries As Integer = _zip.NumEntries
