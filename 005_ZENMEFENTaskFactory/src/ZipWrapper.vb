@@ -135,11 +135,15 @@ Public Class ZipWrapper
 
         ' For a folder, "\*" adds its contents rather than the folder itself, and subfolders
         ' follow IncludeSubdirectories.
+        Dim appended As Boolean
         If compressDirectory Then
             'Include sub-directories if this property is set to true
-            _mZip.AppendFiles(Source & "\*", _mIncludeSubdirectories)
+            appended = _mZip.AppendFiles(Source & "\*", _mIncludeSubdirectories)
         Else
-            _mZip.AppendOneFileOrDir(Source, False)
+            appended = _mZip.AppendOneFileOrDir(Source, False)
+        End If
+        If Not appended Then
+            Throw New Exception("Could not add " & Source & " to " & destinationFilePath & ". Error was " & _mZip.LastErrorText)
         End If
 
         'If the user wants to create a self extracting exe file instead of a zip file
@@ -152,7 +156,8 @@ Public Class ZipWrapper
             If Password.Trim().Length > 0 Then
                 ' Only the exe path sets Encryption before the password. The zip branch below
                 ' sets PasswordProtect and the password only.
-                _mZip.Encryption = 128
+                _mZip.Encryption = 4
+                _mZip.EncryptKeyLength = 128
                 _mZip.PasswordProtect = True
                 _mZip.SetPassword(Password)
             End If
