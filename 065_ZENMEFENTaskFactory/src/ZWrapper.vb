@@ -97,10 +97,12 @@ Public Class ZWrapper : Inherits CompressionBase
             Throw New System.IO.FileNotFoundException(Source)
         End If
 
-        ' The path passed to UncompressFile is Destination only when no directory by that name
-        ' exists. Otherwise it stays empty.
+        ' The path passed to UncompressFile is Destination when no directory by that name
+        ' exists. Otherwise it is the source's name without its extension inside that folder.
         If Directory.Exists(Destination) = False Then
             temp = Destination
+        Else
+            temp = Path.Combine(Destination, Path.GetFileNameWithoutExtension(Source))
         End If
 
         If Not _z.UncompressFile(Source, temp) Then
