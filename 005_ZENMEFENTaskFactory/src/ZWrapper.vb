@@ -64,7 +64,7 @@ Public Class ZWrapper
         ' The extension check runs only after a successful compress. Failure throws with
         ' Chilkat's error text instead.
         If _mZip.CompressFile(Source, destinationFilePath) Then
-            If MExtension <> IO.Path.GetExtension(Destination) Then
+            If Not String.Equals(MExtension, IO.Path.GetExtension(Destination), StringComparison.OrdinalIgnoreCase) Then
                 _mEvents.FireWarning(0, "CompressionTask", "The extension for the destination file ('" & IO.Path.GetExtension(Destination) & "') does not match the extension for the file created ('.z'). You may have trouble opening this file.", "", 0)
             End If
         Else
