@@ -98,7 +98,7 @@ Public Class Bz2Wrapper
     End Sub
 
     ''' <summary>
-    ''' OverwriteDestination is not checked when decompressing.
+    ''' An existing destination is replaced only when OverwriteDestination is set.
     ''' </summary>
     Private Sub DeCompressFile()
 
@@ -108,6 +108,10 @@ Public Class Bz2Wrapper
 
         If System.IO.Directory.Exists(Destination) Then
             Throw New System.Exception("Directories cannot be used as the destination for compressed files. Please choose a destination that points to a file.")
+        End If
+
+        If Not OverwriteDestination AndAlso System.IO.File.Exists(Destination) Then
+            Throw New System.Exception("The file " & Destination & " exists and the setting for Overwrite Destination is set to false")
         End If
 
         If Not _zip.UncompressFile(Source, Destination) Then
