@@ -105,6 +105,10 @@ Public Class ZWrapper : Inherits CompressionBase
             temp = Path.Combine(Destination, Path.GetFileNameWithoutExtension(Source))
         End If
 
+        If Not OverwriteDestination AndAlso File.Exists(temp) Then
+            Throw New Exception("The file " & temp & " exists and the setting for Overwrite Destination is set to false")
+        End If
+
         If Not _z.UncompressFile(Source, temp) Then
             Throw New Exception("Could not decompress " & Source & " to " & Destination & ":" & _z.LastErrorText)
         End If
