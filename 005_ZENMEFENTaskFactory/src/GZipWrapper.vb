@@ -85,6 +85,9 @@ Public Class GZipWrapper
             ' message.
             Me.Destination = mTarget
         End If
+        If Not Me.OverwriteDestination AndAlso File.Exists(Me.Destination) Then
+            Throw New Exception("The file " + Me.Destination + " exists and the setting for Overwrite Destination is set to false")
+        End If
         If _mGZip.UncompressFile(Me.Source, Me.Destination) = False Then
             Throw New Exception("Could not decompress " + Me.Source + " to " + Me.Destination + ":" + _mGZip.LastErrorText)
         End If
