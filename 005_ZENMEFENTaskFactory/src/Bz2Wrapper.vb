@@ -73,7 +73,7 @@ Public Class Bz2Wrapper
 
     ''' <summary>
     ''' Decompression needs a file destination, because a .bz2 file carries no stored name to
-    ''' place inside a folder. OverwriteDestination is not consulted here.
+    ''' place inside a folder. An existing file is replaced only when OverwriteDestination is set.
     ''' </summary>
     Private Sub ExecuteDecompress()
         If File.Exists(Me.Source) = False Then
@@ -81,6 +81,9 @@ Public Class Bz2Wrapper
         End If
         If Directory.Exists(Me.Destination) Then
             Throw New Exception("Directories cannot be used as the destination for compressed files. Please choose a destination that points to a file.")
+        End If
+        If Not Me.OverwriteDestination AndAlso File.Exists(Me.Destination) Then
+            Throw New Exception("The file " + Me.Destination + " exists and the setting for Overwrite Destination is set to false")
         End If
         If _mBz2.UncompressFile(Me.Source, Me.Destination) = False Then
             Throw New Exception("Could not decompress " + Me.Source + " to " + Me.Destination + ":" + _mBz2.LastErrorText)
