@@ -86,6 +86,10 @@ Public Class ZWrapper
             destinationDirectoryPath = IO.Path.Combine(Destination, IO.Path.GetFileNameWithoutExtension(Source))
         End If
 
+        If Not OverwriteDestination AndAlso IO.File.Exists(destinationDirectoryPath) Then
+            Throw New Exception("The file " & destinationDirectoryPath & " exists and the setting for Overwrite Destination is set to false")
+        End If
+
         ' A failed expansion stops the task with Chilkat's error text.
         If Not _mZip.UncompressFile(Source, destinationDirectoryPath) Then
             Throw New Exception("Could not decompress " & Source & " to " & Destination & ":" & _mZip.LastErrorText)
