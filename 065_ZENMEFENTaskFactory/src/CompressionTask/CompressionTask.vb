@@ -31,8 +31,7 @@ Namespace CompressionTask
         Dim _variableDispenser As VariableDispenser
         Dim _connections As Connections
         ''' <summary>
-        ''' Set only in Validate, but Execute and LoadProperties use it, so Validate must run on
-        ''' this instance before Execute.
+        ''' Set by Validate and Execute; Execute and LoadProperties use it.
         ''' </summary>
         Dim _componentEvents As IDTSComponentEvents
         ''' <summary>
@@ -345,11 +344,10 @@ Namespace CompressionTask
         Public Overrides Function Execute(connections As Connections, variableDispenser As VariableDispenser, componentEvents As Microsoft.SqlServer.Dts.Runtime.IDTSComponentEvents, log As Microsoft.SqlServer.Dts.Runtime.IDTSLogging, transaction As Object) As DTSExecResult
 
             Try
-                ' Connections and variables come from this call. The events kept by Validate are
-                ' still used by LoadProperties and the information message, while the wrapper gets
-                ' this call's componentEvents.
+                ' Connections, variables and events come from this call.
                 _connections = connections
                 _variableDispenser = variableDispenser
+                _componentEvents = componentEvents
 
                 'instantiate the compression object
                 Select Case _compressionType
