@@ -76,9 +76,11 @@ Public Class PropertyPersister
                             propertyValue = ConvertValue(info.PropertyType, attrib.Value)
                         End If
                     End If
-                    ' This runs even when no attribute or child was found, so the current value is
-                    ' overwritten with Nothing.
-                    info.SetValue(obj, propertyValue, Nothing)
+                    ' This runs only when an attribute or child was found. A missing entry keeps
+                    ' the current value.
+                    If propertyValue IsNot Nothing Then
+                        info.SetValue(obj, propertyValue, Nothing)
+                    End If
 
                     ' Only the first TaskPropertyAttribute on a property is used.
                     Exit For
