@@ -410,8 +410,10 @@ Public Class FileProperties
             Return Convert.ToByte(value)
         ElseIf type = TypeCode.DateTime Then
             Return Convert.ToDateTime(value)
+        ElseIf type = TypeCode.String Then
+            Return Convert.ToString(value)
         Else
-            ' Types not listed, such as String and Object, receive the value unchanged.
+            ' Types not listed, such as Object, receive the value unchanged.
             Return value
         End If
     End Function
