@@ -122,7 +122,8 @@ Public Class PGPMethods
             'do the decryption here
             Dim pgpEncryptedDataList As Org.BouncyCastle.Bcpg.OpenPgp.PgpEncryptedDataList = If(TypeOf pgpObject Is Org.BouncyCastle.Bcpg.OpenPgp.PgpEncryptedDataList, DirectCast(pgpObject, Org.BouncyCastle.Bcpg.OpenPgp.PgpEncryptedDataList), DirectCast(oi.NextPgpObject(), Org.BouncyCastle.Bcpg.OpenPgp.PgpEncryptedDataList))
             'Now add the code to decrypt the .PGP file
-            oi = New Org.BouncyCastle.Bcpg.OpenPgp.PgpObjectFactory(GetDecryptedStream(pgpEncryptedDataList, pgpSec, password))
+            Dim encryptedData As Org.BouncyCastle.Bcpg.OpenPgp.PgpEncryptedData = Nothing
+            oi = New Org.BouncyCastle.Bcpg.OpenPgp.PgpObjectFactory(GetDecryptedStream(pgpEncryptedDataList, pgpSec, password, encryptedData))
             pgpObject = oi.NextPgpObject()
             If TypeOf pgpObject Is Org.BouncyCastle.Bcpg.OpenPgp.PgpCompressedData Then
                 Dim compressedData As Org.BouncyCastle.Bcpg.OpenPgp.PgpCompressedData = DirectCast(pgpObject, Org.BouncyCastle.Bcpg.OpenPgp.PgpCompressedData)
@@ -164,6 +165,9 @@ Public Class PGPMethods
                     destination.Close()
                 End If
             End Try
+            If encryptedData.IsIntegrityProtected() AndAlso Not encryptedData.Verify() Then
+                Throw New Org.BouncyCastle.Bcpg.OpenPgp.PgpException("message failed integrity check")
+            End If
         End Using
 
     End Sub
@@ -192,7 +196,7 @@ Public Class PGPMethods
     End Function
 
 
-    Private Shared Function GetDecryptedStream(ByVal pgpEncryptedDataList As Org.BouncyCastle.Bcpg.OpenPgp.PgpEncryptedDataList, ByVal pgpSec As Org.BouncyCastle.Bcpg.OpenPgp.PgpSecretKeyRingBundle, ByVal password As String) As IO.Stream
+    Private Shared Function GetDecryptedStream(ByVal pgpEncryptedDataList As Org.BouncyCastle.Bcpg.OpenPgp.PgpEncryptedDataList, ByVal pgpSec As Org.BouncyCastle.Bcpg.OpenPgp.PgpSecretKeyRingBundle, ByVal password As String, ByRef encryptedData As Org.BouncyCastle.Bcpg.OpenPgp.PgpEncryptedData) As IO.Stream
         Dim clear As IO.Stream = Nothing
         Dim passphrase As Char() = password.ToCharArray()
         For Each data As Org.BouncyCastle.Bcpg.OpenPgp.PgpEncryptedData In pgpEncryptedDataList.GetEncryptedDataObjects()
@@ -210,9 +214,11 @@ Public Class PGPMethods
                     Continue For
                 End If
                 clear = publicKeyData.GetDataStream(privateKey)
+                encryptedData = publicKeyData
                 Exit For
             ElseIf TypeOf data Is Org.BouncyCastle.Bcpg.OpenPgp.PgpPbeEncryptedData Then
                 clear = DirectCast(data, Org.BouncyCastle.Bcpg.OpenPgp.PgpPbeEncryptedData).GetDataStream(passphrase)
+                encryptedData = data
                 Exit For
             End If
         Next
