@@ -36,6 +36,22 @@ Public Class TaskTests
         Assert.Equal("hello zip", File.ReadAllText(Path.Combine(extracted, "data.txt")))
     End Sub
 
+    <Fact>
+    Public Sub GZip_DecompressKeepsAnExistingFileWhenOverwriteIsOff()
+        Dim source = Path.Combine(_folder, "data.txt")
+        File.WriteAllText(source, "new data")
+        Dim archive = Path.Combine(_folder, "data.gz")
+        Dim events As New RecordingEvents()
+        Dim gzip As New GZipWrapper() With {.TaskAction = CompressionTaskActionEnum.Compress, .Source = source, .Destination = archive}
+        gzip.Execute(events)
+        File.WriteAllText(source, "existing data")
+
+        Dim gunzip As New GZipWrapper() With {.TaskAction = CompressionTaskActionEnum.Decompress, .Source = archive, .Destination = source, .OverwriteDestination = False}
+
+        Assert.Throws(Of Exception)(Sub() gunzip.Execute(events))
+        Assert.Equal("existing data", File.ReadAllText(source))
+    End Sub
+
     ''' <summary>
     ''' Validate begins with the licence check, which refuses here; what it keeps after the check
     ''' (connections, variables, events) is stored as it would store them.
