@@ -52,6 +52,22 @@ Public Class TaskTests
         Assert.Equal("existing data", File.ReadAllText(source))
     End Sub
 
+    <Fact>
+    Public Sub Z_DecompressesIntoAnExistingFolder()
+        Dim source = Path.Combine(_folder, "data.txt")
+        File.WriteAllText(source, "hello z")
+        Dim archive = Path.Combine(_folder, "data.txt.Z")
+        Dim extracted = Directory.CreateDirectory(Path.Combine(_folder, "out")).FullName
+        Dim events As New RecordingEvents()
+        Dim compress As New ZWrapper() With {.TaskAction = CompressionTaskActionEnum.Compress, .Source = source, .Destination = archive}
+        compress.Execute(events)
+
+        Dim expand As New ZWrapper() With {.TaskAction = CompressionTaskActionEnum.Decompress, .Source = archive, .Destination = extracted}
+        expand.Execute(events)
+
+        Assert.Equal("hello z", File.ReadAllText(Path.Combine(extracted, "data.txt")))
+    End Sub
+
     ''' <summary>
     ''' Validate begins with the licence check, which refuses here; what it keeps after the check
     ''' (connections, variables, events) is stored as it would store them.
