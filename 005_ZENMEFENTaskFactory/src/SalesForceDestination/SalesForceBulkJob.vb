@@ -136,7 +136,7 @@ Public Class SalesForceBulkJob
                 ' T and Z are literal characters in this pattern. A DateTime is written as held,
                 ' with no time-zone conversion here; a DateTimeOffset is written as UTC.
                 Dim dateValue As DateTime = If(TypeOf field Is DateTimeOffset, DirectCast(field, DateTimeOffset).UtcDateTime, Convert.ToDateTime(field))
-                _rowsBuilder.AppendFormat("{0}", dateValue.ToString("yyyy-MM-ddTHH:mm:ssZ"))
+                _rowsBuilder.AppendFormat("{0}", dateValue.ToString("yyyy-MM-ddTHH:mm:ssZ", CultureInfo.InvariantCulture))
             Else
 
                 ' A binary cell holds a reference to a zip entry named after the counter. The
