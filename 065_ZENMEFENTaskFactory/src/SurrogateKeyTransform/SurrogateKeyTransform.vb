@@ -685,68 +685,74 @@ Namespace SurrogateKeyTransform
                 _connection.Open()
             End If
 
-            Dim reader As DbDataReader = cmd.ExecuteReader()
-            Dim IsEmpty As Boolean = True
-            If (reader IsNot Nothing) Then
-                If reader.Read Then
+            Dim reader As DbDataReader = Nothing
+            Try
+                reader = cmd.ExecuteReader()
+                Dim IsEmpty As Boolean = True
+                If (reader IsNot Nothing) Then
+                    If reader.Read Then
 
-                    ' An existing row resumes from its stored value and the seed is not used.
-                    _nextAvailableID = Convert.ToInt64(reader("CurrentValue"))
+                        ' An existing row resumes from its stored value and the seed is not used.
+                        _nextAvailableID = Convert.ToInt64(reader("CurrentValue"))
 
-                    IsEmpty = False
-                End If
-                reader.Close()
-            End If
-
-            Dim NHighestValueID As Long
-
-            If IsEmpty Then
-
-                ' If count is 0 then this is the first run
-
-                If _IsShared Then
-                    ' Calculate the next NHighestValue only if this is shared counter
-
-                    _NHighestValue = _storedKeyValue + _NumberOfCachedValues * _increment
-
-                    ' First run of a shared counter creates the row already holding the end of
-                    ' this component's first block, so a sharer starting later takes values beyond
-                    ' it. Example: seed 1, increment 1, 1000 cached inserts 1001, and this
-                    ' component stamps 1 to 1000. A non-shared first run inserts 0, because
-                    ' NHighestValueID stays 0.
-                    NHighestValueID = _NHighestValue
-
+                        IsEmpty = False
+                    End If
+                    reader.Close()
                 End If
 
-                Dim keyQuery As String = String.Empty
+                Dim NHighestValueID As Long
 
-                If (IsOLeDb(_connection)) Then
-                    ' Only the row identifier is a parameter; the starting value is concatenated
-                    ' as a number.
-                    keyQuery = String.Format("insert into {0}(CurrentValue, RowIdentifier) values(" & NHighestValueID & ",?)",
-                                             SharedMethods.FixTableName(_storageTable))
-                Else
-                    keyQuery = String.Format("insert into {0}(CurrentValue, RowIdentifier) values(" & NHighestValueID & ",@RowIdentifier)",
-                                             SharedMethods.FixTableName(_storageTable))
+                If IsEmpty Then
+
+                    ' If count is 0 then this is the first run
+
+                    If _IsShared Then
+                        ' Calculate the next NHighestValue only if this is shared counter
+
+                        _NHighestValue = _storedKeyValue + _NumberOfCachedValues * _increment
+
+                        ' First run of a shared counter creates the row already holding the end of
+                        ' this component's first block, so a sharer starting later takes values beyond
+                        ' it. Example: seed 1, increment 1, 1000 cached inserts 1001, and this
+                        ' component stamps 1 to 1000. A non-shared first run inserts 0, because
+                        ' NHighestValueID stays 0.
+                        NHighestValueID = _NHighestValue
+
+                    End If
+
+                    Dim keyQuery As String = String.Empty
+
+                    If (IsOLeDb(_connection)) Then
+                        ' Only the row identifier is a parameter; the starting value is concatenated
+                        ' as a number.
+                        keyQuery = String.Format("insert into {0}(CurrentValue, RowIdentifier) values(" & NHighestValueID & ",?)",
+                                                 SharedMethods.FixTableName(_storageTable))
+                    Else
+                        keyQuery = String.Format("insert into {0}(CurrentValue, RowIdentifier) values(" & NHighestValueID & ",@RowIdentifier)",
+                                                 SharedMethods.FixTableName(_storageTable))
+                    End If
+                    Dim keyCmd As DbCommand = SharedMethods.GetCommand(GetConnectionManager("StorageConnectionName"), keyQuery, _connection, Nothing)
+
+                    replaceParam = keyCmd.CreateParameter()
+                    replaceParam.ParameterName = "@RowIdentifier"
+                    replaceParam.DbType = DbType.String
+                    replaceParam.Size = 50
+                    replaceParam.Value = _rowIdentifier
+                    keyCmd.Parameters.Add(replaceParam)
+
+                    Dim resultKey As Integer = keyCmd.ExecuteNonQuery()
+                    ' A newly created row always starts this run at the seed.
+                    _nextAvailableID = _storedKeyValue
+
                 End If
-                Dim keyCmd As DbCommand = SharedMethods.GetCommand(GetConnectionManager("StorageConnectionName"), keyQuery, _connection, Nothing)
-
-                replaceParam = keyCmd.CreateParameter()
-                replaceParam.ParameterName = "@RowIdentifier"
-                replaceParam.DbType = DbType.String
-                replaceParam.Size = 50
-                replaceParam.Value = _rowIdentifier
-                keyCmd.Parameters.Add(replaceParam)
-
-                Dim resultKey As Integer = keyCmd.ExecuteNonQuery()
-                ' A newly created row always starts this run at the seed.
-                _nextAvailableID = _storedKeyValue
-
-            End If
-
-            ' The connection is closed after this read or insert; UpdateCurrentIncrementValue
-            ' opens it again when needed.
-            _connection.Close()
+            Finally
+                If reader IsNot Nothing Then
+                    reader.Close()
+                End If
+                ' The connection is closed after this read or insert, also when either fails;
+                ' UpdateCurrentIncrementValue opens it again when needed.
+                _connection.Close()
+            End Try
 
         End Sub
 
@@ -822,11 +828,9 @@ Namespace SurrogateKeyTransform
 
                         If _cycleValue Then
 
-                            ' Wrapping inside a buffer restarts from the seed: seed minus one is
-                            ' set here and the increment is added below. With seed 1, increment 1
-                            ' and max 10, the key after 10 is 1; with other increments the restart
-                            ' is seed − 1 + increment.
-                            _nextAvailableID = _storedKeyValue - 1
+                            ' Setting the counter to CycleStartValue minus the increment makes the
+                            ' next key CycleStartValue, the same restart point CheckForMaxValue uses.
+                            _nextAvailableID = _resetCounterStartValue - _increment
 
                         Else
                             _cycleOccurred = True
@@ -872,8 +876,8 @@ Namespace SurrogateKeyTransform
 
                 If _cycleValue Then
 
-                    ' A wrap found at the start of a buffer restarts at CycleStartValue, not at
-                    ' the seed used by the in-row wrap.
+                    ' A wrap found at the start of a buffer restarts at CycleStartValue, as the
+                    ' in-row wrap does.
                     _nextAvailableID = _resetCounterStartValue
                     _cycleOccurred = False
 
@@ -942,15 +946,15 @@ Namespace SurrogateKeyTransform
 
                     If LocalVarNumberOfCachedValues > 0 Then
                         If (IsOLeDb(_connection)) Then
-                            ' Shared block fetch. The select returns CurrentValue before the
-                            ' update adds the block size, so the value read is the start of the
-                            ' block this component gets. The row identifier is inlined with quotes
-                            ' doubled, and the two ? markers take the block size, then the row
-                            ' identifier.
-                            _query = String.Format("select CurrentValue from {0} where RowIdentifier = '{1}' " & vbCrLf & "update {0} set CurrentValue = CurrentValue + ? where RowIdentifier = ? ",
+                            ' Shared block fetch. The update adds the block size first and the
+                            ' select then returns the new CurrentValue, so the start of the block
+                            ' this component gets is that value minus the block size. The row
+                            ' identifier is inlined with quotes doubled, and the two ? markers
+                            ' take the block size, then the row identifier.
+                            _query = String.Format("update {0} set CurrentValue = CurrentValue + ? where RowIdentifier = ? " & vbCrLf & "select CurrentValue from {0} where RowIdentifier = '{1}' ",
                                                    _query, _rowIdentifier.Replace("'", "''")) ' ? is param marker 
                         Else
-                            _query = String.Format("select CurrentValue from {0} where RowIdentifier = '{1}' " & vbCrLf & "update {0} set CurrentValue = CurrentValue + @CurrentValue where RowIdentifier = @RowIdentifier ",
+                            _query = String.Format("update {0} set CurrentValue = CurrentValue + @CurrentValue where RowIdentifier = @RowIdentifier " & vbCrLf & "select CurrentValue from {0} where RowIdentifier = '{1}' ",
                                                    _query, _rowIdentifier.Replace("'", "''"))
                         End If
                     Else
@@ -1018,14 +1022,19 @@ Namespace SurrogateKeyTransform
                 If _IsShared AndAlso LocalVarNumberOfCachedValues > 0 Then
 
                     Dim newStorageValue As Long
-                    ' The row read is the select's result, taken before the update in the same
-                    ' batch.
+                    ' The row read is the select's result, taken after the update in the same
+                    ' batch and transaction.
+                    Dim blockTransaction As DbTransaction = Nothing
+                    If _transaction Is Nothing Then
+                        blockTransaction = _connection.BeginTransaction()
+                        cmd.Transaction = blockTransaction
+                    End If
                     Dim adapter As DbDataReader = cmd.ExecuteReader()
 
                     If (adapter IsNot Nothing) Then
                         If (adapter.Read) Then ' Should always Read
 
-                            newStorageValue = Convert.ToInt64(adapter("CurrentValue"))
+                            newStorageValue = Convert.ToInt64(adapter("CurrentValue")) - LocalVarNumberOfCachedValues
 
                             ' Only a value above the current high mark moves this component to a
                             ' new block; otherwise _nextAvailableID and _NHighestValue are left as
@@ -1042,6 +1051,9 @@ Namespace SurrogateKeyTransform
                         End If
 
                         adapter.Close()
+                    End If
+                    If blockTransaction IsNot Nothing Then
+                        blockTransaction.Commit()
                     End If
 
                 Else
