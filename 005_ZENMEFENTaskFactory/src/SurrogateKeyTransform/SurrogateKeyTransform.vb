@@ -538,15 +538,16 @@ Public Class SurrogateKeyTransform
     Private Sub FetchSavedRowCounter()
 
         Dim query As String
-        If IsOledbDataConnection(mConn) Then
-            query = String.Format("select CurrentValue from {0} where RowIdentifier = ?", SharedMethods.FixTableName(mTableName))
-        Else
-            query = String.Format("select CurrentValue from {0} where RowIdentifier = @RowIdentifier", SharedMethods.FixTableName(mTableName))
-        End If
 
         ' The connection is acquired lazily with the transaction saved by AcquireConnections.
         If mConn Is Nothing Then
             AcquireConnections(mTransaction)
+        End If
+
+        If IsOledbDataConnection(mConn) Then
+            query = String.Format("select CurrentValue from {0} where RowIdentifier = ?", SharedMethods.FixTableName(mTableName))
+        Else
+            query = String.Format("select CurrentValue from {0} where RowIdentifier = @RowIdentifier", SharedMethods.FixTableName(mTableName))
         End If
 
         Dim cmd As DbCommand = SharedMethods.GetCommand(Me.GetConnectionManager("StorageConnectionName"), query, mConn, 0)
@@ -687,11 +688,11 @@ Public Class SurrogateKeyTransform
     End Sub 'ProcessInput 
 
     ''' <summary>
-    ''' Sets mMaxValueHit when the next value passes the ceiling. With cycling on, it restarts at
-    ''' mCycleStartValue and clears the flag.
+    ''' Sets mMaxValueHit when the current value passes the ceiling. With cycling on, it restarts
+    ''' at mCycleStartValue and clears the flag.
     ''' </summary>
     Private Sub CheckForMaxValueHit()
-        If ((mCurrentValue + mIncrement) > mMaxValue) Then
+        If (mCurrentValue > mMaxValue) Then
             mMaxValueHit = True
 
             If mCycleValue Then
