@@ -182,10 +182,11 @@ Namespace SalesForceDestination
                 End Using
             Catch exception As WebException
                 ' Only HTTP error responses become SalesForceBulkJobFailedException carrying the
-                ' server body. Other WebException statuses fall through and setup continues.
+                ' server body. Other WebException statuses are rethrown unchanged.
                 If exception.Status = WebExceptionStatus.ProtocolError Then
                     Throw New SalesForceBulkJobFailedException(New StreamReader(exception.Response.GetResponseStream).ReadToEnd.Trim)
                 End If
+                Throw
             End Try
 
             _SalesForceJobFields = fields
@@ -220,6 +221,9 @@ Namespace SalesForceDestination
 	        ' newline.
 	        Dim sb As StringBuilder = _XmlRecords.Append((String.Join(",", _SalesForceJobFields) & Environment.NewLine))
 	        If _useZipCompression Then
+	            If _CurrentZipFile IsNot Nothing Then
+	                _CurrentZipFile.Dispose()
+	            End If
 	            _CurrentZipFile = New Zip()
 	            _CurrentZipFile.UnlockComponent("CHILKAT_UNLOCK_CODE")
 
@@ -231,9 +235,11 @@ Namespace SalesForceDestination
 	                _CurrentZipFile.TempDir = _tempDirectory
 	            End If
 
-	            ' Only the base name of the new temp file is used, so the archive is written as
-	            ' e.g. "tmp1A2B.zip" in TempDir.
-	            _zipFileName = System.IO.Path.Combine(_CurrentZipFile.TempDir, String.Format(CultureInfo.InvariantCulture, "{0}.zip", Path.GetFileNameWithoutExtension(IO.Path.GetTempFileName())))
+	            ' Only the base name of the new temp file is used, and the empty file is deleted at
+	            ' once, so the archive is written as e.g. "tmp1A2B.zip" in TempDir.
+	            Dim tempFileName As String = IO.Path.GetTempFileName()
+	            File.Delete(tempFileName)
+	            _zipFileName = System.IO.Path.Combine(_CurrentZipFile.TempDir, String.Format(CultureInfo.InvariantCulture, "{0}.zip", Path.GetFileNameWithoutExtension(tempFileName)))
 	            _CurrentZipFile.NewZip(_zipFileName)
 	            _i = 1
 	        End If
@@ -251,21 +257,21 @@ Namespace SalesForceDestination
 
         ''' <summary>
         ''' Nothing is written unquoted as "#N/A". The listed scalars are quoted with inner quotes
-        ''' doubled, e.g. a"b becomes "a""b". Convert.ToString uses the current culture, so Double
-        ''' and Decimal follow its decimal separator.
+        ''' doubled, e.g. a"b becomes "a""b". Quoted values are written in the invariant culture, so
+        ''' Double and Decimal always use a dot.
         ''' </summary>
         Private Sub AddColumnToRecord(ByVal col As Object, Optional ByVal wrapColumn As Boolean = True)
             If col Is Nothing Then
                 col = "#N/A"
                 _XmlRecords.Append(Convert.ToString(col))
                 Exit Sub
-            ElseIf TypeOf col Is String OrElse TypeOf col Is Boolean OrElse TypeOf col Is Integer OrElse TypeOf col Is Double OrElse TypeOf col Is Decimal OrElse TypeOf col Is Int64 OrElse TypeOf col Is Guid Then
+            ElseIf TypeOf col Is String OrElse TypeOf col Is Boolean OrElse TypeOf col Is Integer OrElse TypeOf col Is Double OrElse TypeOf col Is Decimal OrElse TypeOf col Is Int64 OrElse TypeOf col Is Guid OrElse TypeOf col Is Short OrElse TypeOf col Is Single OrElse TypeOf col Is Byte Then
 
                 If col Is Nothing Then
                     col = "#N/A"
                 Else
                     If wrapColumn Then
-                        col = String.Format(CultureInfo.InvariantCulture, """{0}""", (Convert.ToString(col).Replace("""", """""")))
+                        col = String.Format(CultureInfo.InvariantCulture, """{0}""", (Convert.ToString(col, CultureInfo.InvariantCulture).Replace("""", """""")))
                     Else
                         col = String.Format(CultureInfo.InvariantCulture, "{0}", Convert.ToString(col))
                     End If
@@ -274,12 +280,16 @@ Namespace SalesForceDestination
                 _XmlRecords.Append(Convert.ToString(col))
                 Exit Sub
             ElseIf TypeOf col Is DateTime Then
-                ' The value is not converted to UTC. 'Z' is appended literally, and ':' is the
-                ' current culture's time separator.
-                _XmlRecords.AppendFormat("{0}", Convert.ToDateTime(col).ToString("yyyy-MM-ddTHH:mm:ssZ"))
+                ' The value is not converted to UTC. 'Z' is appended literally, and the invariant
+                ' culture keeps ':' as the time separator.
+                _XmlRecords.AppendFormat("{0}", Convert.ToDateTime(col).ToString("yyyy-MM-ddTHH:mm:ssZ", CultureInfo.InvariantCulture))
+                Exit Sub
+            ElseIf TypeOf col Is DateTimeOffset Then
+                ' The offset is known, so the value is written as UTC.
+                _XmlRecords.AppendFormat("{0}", DirectCast(col, DateTimeOffset).UtcDateTime.ToString("yyyy-MM-ddTHH:mm:ssZ", CultureInfo.InvariantCulture))
                 Exit Sub
             Else
-                ' Any other type, Single or Int16 included, must be a Byte array, or DirectCast
+                ' Any other type must be a Byte array, or DirectCast
                 ' throws. The cell gets "#1", "#2" and so on, unquoted, and the bytes are stored
                 ' as zip entries "1", "2" and so on.
                 AddColumnToRecord(String.Format(CultureInfo.InvariantCulture, "#{0}", _i), False)
@@ -313,6 +323,9 @@ Namespace SalesForceDestination
 			OnLogInfo("Closing Job")
 			If Not IsOpen() Then Exit Sub
 			Dim sfConnection As WebRequest = WebRequest.Create(_SalesForceJobUrl)
+			If _proxy IsNot Nothing Then
+				sfConnection.Proxy = _proxy
+			End If
 			sfConnection.Headers.Add("X-SFDC-Session", _SessionId)
 			sfConnection.Method = "POST"
 			sfConnection.ContentType = "application/xml; charset=UTF-8"
@@ -321,7 +334,7 @@ Namespace SalesForceDestination
 				Dim postData As Byte() = Encoding.UTF8.GetBytes(strXML)
 				sfRequestStream.Write(postData, 0, postData.Length)
 			End Using
-			Dim sfResponse As WebResponse = sfConnection.GetResponse()
+			sfConnection.GetResponse().Close()
 
 			_SalesForceJobId = String.Empty
 			_SalesForceJobFields = Nothing
@@ -458,7 +471,11 @@ Namespace SalesForceDestination
 				End Using
 			Catch exception As WebException
 				If exception.Status = WebExceptionStatus.ProtocolError Then
-					Throw New SalesForceBulkJobFailedException(New StreamReader(exception.Response.GetResponseStream).ReadToEnd.Trim)
+					Using errorResponse As WebResponse = exception.Response
+						Using errorReader As New StreamReader(errorResponse.GetResponseStream)
+							Throw New SalesForceBulkJobFailedException(errorReader.ReadToEnd.Trim)
+						End Using
+					End Using
 				End If
 				Throw
 			End Try
