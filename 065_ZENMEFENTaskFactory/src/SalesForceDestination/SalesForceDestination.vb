@@ -650,7 +650,7 @@ Public Class SalesForceDestination
                             ' No conversion to UTC is done here. The wall-clock value is written
                             ' as it stands with a literal Z after it, giving the form
                             ' yyyy-MM-ddTHH:mm:ssZ.
-                            value = Convert.ToDateTime(buffer.GetDateTime(inputColumnBufferIndex)).ToString("yyyy-MM-ddTHH:mm:ssZ")
+                            value = Convert.ToDateTime(buffer.GetDateTime(inputColumnBufferIndex)).ToString("yyyy-MM-ddTHH:mm:ssZ", CultureInfo.InvariantCulture)
                             Exit Select
                         Case Else
                             ' Invariant culture keeps the decimal point as "." whatever the
