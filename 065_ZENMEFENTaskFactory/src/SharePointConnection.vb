@@ -871,10 +871,12 @@ Public Class SharePointConnection
         Public Function GetContent(ByVal uri As String) As Byte()
             Dim req As HttpWebRequest = CType(WebRequest.Create(uri), HttpWebRequest)
 
-            ' The cookie container is attached only together with the claims header. A Cookie
-            ' string is sent on its own below.
+            ' The cookie container is attached whenever it is set. A Cookie string is sent on its
+            ' own below.
             If UseClaimsHeader Then
                 req.Headers.Add("X-FORMS_BASED_AUTH_ACCEPTED", "f")
+            End If
+            If CookieContainer IsNot Nothing Then
                 req.CookieContainer = CookieContainer
             End If
 
