@@ -199,7 +199,9 @@ Public Class SharepointConnectionManager
             End If
         Catch ex As Exception
             If Me.pInfoEvents IsNot Nothing Then
-                pInfoEvents.FireInformation(0, "HydrateObjectWithConnectionString", ex.ToString(), "", 0, False)
+                pInfoEvents.FireError(0, "HydrateObjectWithConnectionString", ex.ToString(), "", 0)
+            Else
+                Throw
             End If
         End Try
     End Sub
