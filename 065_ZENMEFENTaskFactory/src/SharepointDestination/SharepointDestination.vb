@@ -88,9 +88,11 @@ Public Class SharepointDestination
                 Case DataType.DT_IMAGE
                     'Treat the value as a byte array
                     Return Convert.ToBase64String(blobCol.GetBlobData(0, CInt(blobCol.Length)))
-                Case DataType.DT_TEXT, DataType.DT_NTEXT
+                Case DataType.DT_TEXT
                     'Treat as strings
-                    Return CleanString(buffer.GetString(col))
+                    Return CleanString(Encoding.GetEncoding(blobCol.ColumnInfo.CodePage).GetString(blobCol.GetBlobData(0, CInt(blobCol.Length))))
+                Case DataType.DT_NTEXT
+                    Return CleanString(Encoding.Unicode.GetString(blobCol.GetBlobData(0, CInt(blobCol.Length))))
                 Case Else
                     Throw New Exception("Unhandled long data.")
             End Select
@@ -254,10 +256,11 @@ Public Class SharepointDestination
                     rowCount += rowIncrement
                 Else
                     Dim errorDescription As String
-                    If resultEl.InnerText = "" Then
+                    Dim errorTextNode As XmlNode = resultEl.SelectSingleNode("pf:ErrorText", ns)
+                    If errorTextNode Is Nothing OrElse errorTextNode.InnerText = "" Then
                         errorDescription = GetErrorCodeDescription(resultCode)
                     Else
-                        errorDescription = resultEl.InnerText
+                        errorDescription = errorTextNode.InnerText
                     End If
 
                     Select Case input.ErrorRowDisposition
