@@ -539,7 +539,7 @@ Namespace SharepointSource
                     ' Strips ID prefixes: any run of digits followed by ";#" anywhere in the
                     ' value, and a run of letters followed by ";#" at the start. For example
                     ' "12;#Smith" becomes "Smith" and "3;#Red;#5;#Blue" becomes "Red;#Blue".
-                    Dim commaRegex As New Regex("[0-9]+;#|^[a-zA-z]+;#")
+                    Dim commaRegex As New Regex("[0-9]+;#|^[a-zA-Z]+;#")
 
                     For Each dataChildNode As XmlNode In moreDataElement.ChildNodes
 
@@ -609,7 +609,7 @@ Namespace SharepointSource
                                             Case DataType.DT_I4
                                                 buffer(columnId) = Convert.ToInt32(propertyValue, invariantCulture)
                                             Case DataType.DT_R4
-                                                buffer(columnId) = propertyValue
+                                                buffer(columnId) = Convert.ToSingle(propertyValue, invariantCulture)
                                             Case DataType.DT_BOOL
                                                 ' Only "1" or lower-case "true" give True. The
                                                 ' comparison is ordinal, so "True" gives False.
