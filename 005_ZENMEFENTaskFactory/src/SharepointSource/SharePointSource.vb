@@ -106,7 +106,7 @@ Namespace SharepointSource
         '' View
         Friend ReadOnly Property ViewID() As String
             Get
-                Return Me.ComponentMetaData.CustomPropertyCollection("InputView").Value.ToString()
+                Return Me.ComponentMetaData.CustomPropertyCollection("InputViewID").Value.ToString()
             End Get
         End Property
 
@@ -699,9 +699,9 @@ Namespace SharepointSource
                 Dim namespaces As XmlNamespaceManager = Nothing
 
 
-                ' Numbers and dates below are parsed with the component's locale, not the machine
-                ' culture.
-                Dim culture As CultureInfo = CultureInfo.GetCultureInfo(ComponentMetaData.LocaleID)
+                ' Numbers and dates below are parsed in the list service's invariant format,
+                ' whatever the component's locale or the machine culture.
+                Dim culture As CultureInfo = CultureInfo.InvariantCulture
                 Dim enc As System.Text.Encoding = System.Text.Encoding.GetEncoding(culture.TextInfo.OEMCodePage)
                 Do
 
@@ -838,10 +838,14 @@ Namespace SharepointSource
 
                                         Catch ex As Exception
                                             Dim cancel As Boolean = False
-                                            ' A failed conversion is reported, but the row is
-                                            ' still emitted, with this column left null from the
-                                            ' SetNull pass.
+                                            ' A failed conversion is reported. Unless the column
+                                            ' is set to fail the component, the row is still
+                                            ' emitted, with this column left null from the SetNull
+                                            ' pass.
                                             Me.ErrorSupport.FireErrorWithArgs(-1073548540, cancel, String.Format("Could not retrieve data for column {0}. Error is {1}", currCol.Name, ex.Message))
+                                            If currCol.ErrorRowDisposition = DTSRowDisposition.RD_FailComponent Then
+                                                Throw
+                                            End If
                                         End Try
                                     End If
                                 Next
