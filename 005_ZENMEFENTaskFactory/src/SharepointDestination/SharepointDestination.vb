@@ -241,8 +241,13 @@ Namespace SharepointDestination
                 ' current row, so step back numRows - 1 rows to reach the batch's first row.
                 ' Example: current row 449 with 200 results gives 250. This only works because a
                 ' batch never spans buffers: ProcessInput clears the batch on entry and flushes it
-                ' before returning.
-                buffer.CurrentRow = buffer.CurrentRow - (numRows - 1)
+                ' before returning. After the read loop has ended the buffer is already one past
+                ' the last row, so one more row is stepped back.
+                If buffer.CurrentRow >= buffer.RowCount Then
+                    buffer.CurrentRow = buffer.CurrentRow - numRows
+                Else
+                    buffer.CurrentRow = buffer.CurrentRow - (numRows - 1)
+                End If
             Catch ex As Exception
                 ' If that position can't be set (as on the final flush after NextRow has run past
                 ' the end), use the last numRows rows of the buffer, which is where the trailing
