@@ -130,7 +130,11 @@ Namespace SalesForceConnectionManager
                     ' WebException. Every other failure is rethrown unchanged.
                     If TypeOf ex Is System.Net.WebException Then
                         If CType(ex, System.Net.WebException).Response IsNot Nothing Then
-                            Throw New System.Net.WebException(New System.IO.StreamReader(CType(ex, System.Net.WebException).Response.GetResponseStream).ReadToEnd)
+                            Using errorResponse As System.Net.WebResponse = CType(ex, System.Net.WebException).Response
+                                Using errorReader As New System.IO.StreamReader(errorResponse.GetResponseStream)
+                                    Throw New System.Net.WebException(errorReader.ReadToEnd)
+                                End Using
+                            End Using
                         End If
                     End If
                     Throw
