@@ -110,6 +110,9 @@ Namespace SalesForceConnectionManager
             If mConnection Is Nothing OrElse _propertyChanged Then
                 ' The flag is cleared before the new connection is built and filled in.
                 _propertyChanged = False
+                If mConnection IsNot Nothing Then
+                    mConnection.Close()
+                End If
                 mConnection = New SalesForceConnection(ZENMEFEN.TaskFactory.SharedMethods.IsNet45Installed)
                 With mConnection
                     .Password = mPassword
