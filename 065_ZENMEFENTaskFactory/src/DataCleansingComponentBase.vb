@@ -335,7 +335,7 @@ Public Class DataCleansingComponentBase
                 End If
 
                 'A formatted output that fits into the destination column length passes
-                If pOutDateParam.Value.ToString <> "{{DT_DBTIMESTAMP}}" Then
+                If bValid AndAlso pOutDateParam.Value.ToString <> "{{DT_DBTIMESTAMP}}" Then
                     If pOutDateParam.Value.ToString.Length <= DestCol_Maxlength Then Return True
                 End If
                 If bValid = False Then Return False
@@ -755,11 +755,9 @@ Public Class DataCleansingComponentBase
                 Return DTSValidationStatus.VS_ISCORRUPT
             End If
 
-            ' This is a design-time load without buffer indexes or caches. PreExecute rebuilds the
-            ' list with both.
-            If m_listInputColumns Is Nothing Then
-                PopulateColumnsMetaData(False)
-            End If
+            ' This is a design-time load without buffer indexes or caches, rebuilt on every
+            ' validation so that later edits are checked. PreExecute rebuilds the list with both.
+            PopulateColumnsMetaData(False)
 
             'Validate input columns and parameters
             For Each oCol As DataCleansingInputColumn In m_listInputColumns
@@ -1303,10 +1301,9 @@ Public Class DataCleansingComponentBase
         If m_CurrentColumn.IsValueCached Then
             Select Case m_CurrentColumn.DataType
                 Case DataTypeEnum.DT_NTEXT, DataTypeEnum.DT_TEXT 'Blob...arg!
-                    ' Wide and blob text is turned into bytes with Encoding.Default, the machine's
-                    ' ANSI code page. Characters outside that code page are not kept exactly as
-                    ' they were.
-                    Dim bytes As Byte() = System.Text.Encoding.Default.GetBytes(m_CurrentColumn.Cache.ReplaceSpecifiedCharactersOrWords_RegX_Obj.Replace(CurrentBuffer.GetString(m_CurrentColumn.Cache.InputDataColumnIndex), m_CurrentColumn.Cache.ReplaceSpecifiedCharactersOrWords_ReplacementValue, m_CurrentColumn.Cache.ReplaceSpecifiedCharactersOrWords_MaximumReplacements, 0))
+                    ' Ntext is turned into UTF-16 bytes, and text into bytes with Encoding.Default,
+                    ' the machine's ANSI code page.
+                    Dim bytes As Byte() = If(m_CurrentColumn.DataType = DataTypeEnum.DT_NTEXT, System.Text.Encoding.Unicode, System.Text.Encoding.Default).GetBytes(m_CurrentColumn.Cache.ReplaceSpecifiedCharactersOrWords_RegX_Obj.Replace(CurrentBuffer.GetString(m_CurrentColumn.Cache.InputDataColumnIndex), m_CurrentColumn.Cache.ReplaceSpecifiedCharactersOrWords_ReplacementValue, m_CurrentColumn.Cache.ReplaceSpecifiedCharactersOrWords_MaximumReplacements, 0))
                     ' AddBlobData appends to whatever the blob already holds, so the destination
                     ' blob is reset first. Without the reset, the replaced text would follow the
                     ' original value.
@@ -1553,7 +1550,7 @@ Public Class DataCleansingComponentBase
                     .Static_Key = "NETCASE-STATIC-KEY-PLACEHOLDER"
                     ' The reference file path is read from the machine registry, with
                     ' "NetCase.ref" used when that value name is not set.
-                    .Reference_File_Path = Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Contoso Data\Task Factory", "ProperCaseRefFile", "NetCase.ref").ToString
+                    .Reference_File_Path = If(Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Contoso Data\Task Factory", "ProperCaseRefFile", "NetCase.ref"), "NetCase.ref").ToString
 
                     If sP1Value IsNot Nothing Then .Text_Style = sP1Value.ToString
 
