@@ -1058,7 +1058,9 @@ Public Class DataCleansingComponentBase
             ' error disposition.
             If Not m_CurrentColumn.Cache.DateFormatChange_IsOutput_DateTime AndAlso Not m_CurrentColumn.Cache.DateFormatChange_IsInput_DateTime Then
                 'Convert the string from one format to another
-                If Not String.IsNullOrEmpty(CurrentBuffer.GetString(m_CurrentColumn.Cache.InputDataColumnIndex)) Then
+                If CurrentBuffer.IsNull(m_CurrentColumn.Cache.InputDataColumnIndex) Then
+                    CurrentBuffer.SetNull(GetDestinationBufferColumnIndex)
+                ElseIf Not String.IsNullOrEmpty(CurrentBuffer.GetString(m_CurrentColumn.Cache.InputDataColumnIndex)) Then
                     ' Text to text: the value is parsed exactly with the from format, then
                     ' rendered with the to format under the current culture. Empty text is passed
                     ' through unchanged.
@@ -1859,7 +1861,7 @@ Public Class DataCleansingComponentBase
                     ' character class.
                     sPattern += "\" & chr
                 Else
-                    sPattern = sPattern & "\x" & Asc(chr).ToString("X")
+                    sPattern = sPattern & "\x" & Asc(chr).ToString("X2")
                 End If
             Next
             sSearchCharsList = "([" & sPattern & "])"
@@ -1926,10 +1928,10 @@ Public Class DataCleansingComponentBase
     ''' <remarks>You can update this collection. But all letters must be lower case and there values must be mappable to types that can be assigned to
     ''' System.string or char</remarks>
     Public Function ReplaceEscapeSequence(ByVal s As String) As String
-        ' Example: the four characters "a\tb" become "a", a tab, then "b". The replacements run in
-        ' the order written.
-        Return s.Replace("\t", vbTab).Replace("\n", vbLf).Replace("\r", vbCr).Replace("\'", "'").Replace("\\", "\") _
-                .Replace("\""", """").Replace("\0", vbNullChar).Replace("\v", vbVerticalTab)
+        ' Example: the four characters "a\tb" become "a", a tab, then "b". Each "\\" pair is split
+        ' out first and becomes a single backslash, so "\\n" stays a backslash followed by n.
+        Return String.Join("\", Array.ConvertAll(s.Split(New String() {"\\"}, StringSplitOptions.None), Function(p As String) p.Replace("\t", vbTab).Replace("\n", vbLf).Replace("\r", vbCr).Replace("\'", "'") _
+                .Replace("\""", """").Replace("\0", vbNullChar).Replace("\v", vbVerticalTab)))
     End Function
 
 
