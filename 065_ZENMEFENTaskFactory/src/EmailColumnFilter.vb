@@ -69,17 +69,17 @@ Public Class EmailColumnFilter
                 Return value.ToLower().EndsWith(FilterText.ToLower())
             Case "Equals"
                 Dim intValue As Integer
-                ' An integer value is compared numerically, so "007" equals "7". FilterText must
-                ' then parse as an integer or Convert.ToInt32 throws. Delimited parts are used
-                ' only for non-integer values.
+                ' A FilterText holding the delimiter is split into its parts first. Otherwise an
+                ' integer value is compared numerically, so "007" equals "7", and FilterText must
+                ' then parse as an integer or Convert.ToInt32 throws.
+                If Not String.IsNullOrEmpty(filterDelimeter) Then
+                    If FilterText.ToLower().Contains(filterDelimeter) Then
+                        Return SplitAndCheckFilters(value, filterDelimeter)
+                    End If
+                End If
                 If Integer.TryParse(value, intValue) Then
                     Return intValue = Convert.ToInt32(FilterText)
                 Else
-                    If Not String.IsNullOrEmpty(filterDelimeter) Then
-                        If FilterText.ToLower().Contains(filterDelimeter) Then
-                            Return SplitAndCheckFilters(value, filterDelimeter)
-                        End If
-                    End If
                     Return (value.ToLower() = FilterText.ToLower())
                 End If
             Case "After", "Greater Than"
