@@ -209,6 +209,8 @@ Public Class IMapConnectionManager
 	Public Sub SetCommonProperties()
 		_connection.Port = ServerPort
 		_connection.ReadTimeout = ServerTimeout
+		_connection.Ssl = False
+		_connection.StartTls = False
 		If _encryptionType = Enums.MailEncryptionTypeEnum.SSL Then
 			_connection.Ssl = True
 		ElseIf _encryptionType = Enums.MailEncryptionTypeEnum.TLS Then
@@ -374,9 +376,10 @@ Public Class IMapConnectionManager
 							Return String.Empty
 						End If
 					End If
-					searchCriteria = searchCriteria & "UID """ & columnFilter.FilterText & """"
+					searchCriteria = searchCriteria & "UID " & columnFilter.FilterText
 				Case Else
 			End Select
+			searchCriteria = searchCriteria.TrimEnd()
 		Next
 
 		Return searchCriteria
