@@ -183,8 +183,8 @@ Public MustInherit Class BaseMailConnection
                 Dim attachmentName As String = attachments(attachmentId)
                 Dim uniqueId As String = Guid.NewGuid().ToString()
                 Dim formattedAttachmentName As String = String.Format(CultureInfo.InvariantCulture, "{0}\{1}", uniqueId, attachmentName)
+                If Not email.SaveAttachedFile(attachmentId, attachmentsPath & uniqueId) Then Throw New IOException("Could not save attachment " & attachmentName & ".")
                 formattedAttachmentsNames.Add(attachmentId, attachmentsPath & formattedAttachmentName)
-                email.SaveAttachedFile(attachmentId, attachmentsPath & uniqueId)
             Next
             Return formattedAttachmentsNames
         Catch ex As Exception
@@ -205,8 +205,8 @@ Public MustInherit Class BaseMailConnection
                 Dim attachmentName As String = attachments(attachmentId)
                 Dim uniqueId As String = Guid.NewGuid().ToString()
                 Dim formattedAttachmentName As String = String.Format(CultureInfo.InvariantCulture, "{0}\{1}", uniqueId, attachmentName)
+                If Not email.SaveRelatedItem(attachmentId, attachmentsPath & uniqueId) Then Throw New IOException("Could not save related item " & attachmentName & ".")
                 formattedRelatedNames.Add(attachmentId, attachmentsPath & formattedAttachmentName)
-                email.SaveRelatedItem(attachmentId, attachmentsPath & uniqueId)
             Next
             Return formattedRelatedNames
         Catch ex As Exception
