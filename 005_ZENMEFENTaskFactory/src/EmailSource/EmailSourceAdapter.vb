@@ -333,12 +333,14 @@ Namespace EmailSource
                 Dim regex As New Regex("@@([a-zA-Z0-9_]+)(\s|$)")
                 Dim variableName As String = regex.Match(filterText).Groups(1).Captures(0).Value
 
-                ' If the variable lookup fails, the filter keeps its original text.
+                ' If the variable lookup fails, an error is fired and execution stops.
                 Try
                     Dim variableValue As Object = GetVariableValue(variableName)
 
-                    columnFilter.FilterText = regex.Replace(filterText, variableValue.ToString())
-                Catch
+                    columnFilter.FilterText = regex.Replace(filterText, Function(m As Match) GetVariableValue(m.Groups(1).Value).ToString() & m.Groups(2).Value)
+                Catch ex As Exception
+                    ComponentMetaData.FireError(0, ComponentMetaData.Name, "Could not resolve the variables in the filter: " & ex.Message, "", 0, False)
+                    Throw
                 End Try
             End If
             Return columnFilter
@@ -370,13 +372,13 @@ Namespace EmailSource
                 End If
                 Dim messageList As New List(Of Chilkat.Email)
 
-                ' A failure on one message is reported as information and the loop continues, so
+                ' A failure on one message is reported as a warning and the loop continues, so
                 ' one bad email does not stop the rest.
                 For Each message As EmailMessage In emailMessages
+                    Dim rowAdded As Boolean = False
                     Try
-                        messageList.Add(CType(message.OriginalMessage, Chilkat.Email))
-
                         buffer.AddRow()
+                        rowAdded = True
 
                         buffer.SetString(_mBufferLookup("Body"), message.Body)
                         buffer.SetString(_mBufferLookup("BodyHTML"), message.BodyHTML)
@@ -399,13 +401,16 @@ Namespace EmailSource
                             buffer.SetString(_mBufferLookup("MessageID"), message.MessageID)
                         End If
 
+                        messageList.Add(CType(message.OriginalMessage, Chilkat.Email))
+
                     Catch ex As Exception
-                        If _mDebugMode Then
-                            ComponentMetaData.FireInformation(0, ComponentMetaData.Name, _
-                        "DEBUG (PrimeOutput): Could not download email: " & ex.Message, "", 0, False)
+                        If rowAdded Then buffer.RemoveRow()
+                        If Not _mDebugMode Then
+                            ComponentMetaData.FireWarning(0, ComponentMetaData.Name, _
+                        "DEBUG (PrimeOutput): Could not download email: " & ex.Message, "", 0)
                         Else
-                            ComponentMetaData.FireInformation(0, ComponentMetaData.Name, _
-                        "DEBUG (PrimeOutput): Could not download email: " & ex.ToString, "", 0, False)
+                            ComponentMetaData.FireWarning(0, ComponentMetaData.Name, _
+                        "DEBUG (PrimeOutput): Could not download email: " & ex.ToString, "", 0)
                         End If
 
                     End Try
