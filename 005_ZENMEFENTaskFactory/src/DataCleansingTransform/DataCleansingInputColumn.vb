@@ -140,10 +140,10 @@ Namespace DataCleansingTransform
             Dim pList As String = ""
 
             For Each p In Me.ActionParameters
-                ' Only Value and Description are wrapped in CDATA. The other fields are inserted
-                ' raw, so they must not contain markup characters such as < or &. Value and
+                ' Only Value and Description are wrapped in CDATA. The other text fields are
+                ' XML-escaped, so markup characters such as < or & are kept. Value and
                 ' Description must not contain "]]>".
-                pList &= String.Format("<Parameter><Name>{0}</Name><BindingType>{1}</BindingType><Value><![CDATA[{2}]]></Value><Description><![CDATA[{3}]]></Description><DataType>{4}</DataType><AllowBlank>{5}</AllowBlank><LookupValues>{6}</LookupValues><LookupDel>{7}</LookupDel><IsLookupReadOnly>{8}</IsLookupReadOnly><DisplayName>{9}</DisplayName><AllowedBindingTypes>{10}</AllowedBindingTypes></Parameter>", p.Name, p.BindingType, p.Value, p.Description, p.DataType, p.AllowBlank, p.LookupValues, p.LookupDel, p.IsLookupReadOnly, p.DisplayName, p.AllowedBindingTypes)
+                pList &= String.Format("<Parameter><Name>{0}</Name><BindingType>{1}</BindingType><Value><![CDATA[{2}]]></Value><Description><![CDATA[{3}]]></Description><DataType>{4}</DataType><AllowBlank>{5}</AllowBlank><LookupValues>{6}</LookupValues><LookupDel>{7}</LookupDel><IsLookupReadOnly>{8}</IsLookupReadOnly><DisplayName>{9}</DisplayName><AllowedBindingTypes>{10}</AllowedBindingTypes></Parameter>", EscapeText(p.Name), p.BindingType, p.Value, p.Description, EscapeText(p.DataType), p.AllowBlank, EscapeText(p.LookupValues), EscapeText(p.LookupDel), p.IsLookupReadOnly, EscapeText(p.DisplayName), EscapeText(p.AllowedBindingTypes))
             Next
             If String.IsNullOrEmpty(pList) Then
                 Return ""
@@ -151,6 +151,10 @@ Namespace DataCleansingTransform
                 Return "<ParameterList>" & pList & "</ParameterList>"
             End If
 
+        End Function
+
+        Private Shared Function EscapeText(ByVal value As Object) As String
+            Return System.Security.SecurityElement.Escape(Convert.ToString(value))
         End Function
 
         '' Constructors.
