@@ -187,7 +187,8 @@ Partial Class BaseDataCleansingUIForm
             ' sees OK and accepts the edit value.
             Call OnSaveAction()
             Call ClosePopup()
-        Catch
+        Catch ex As Exception
+            MessageHandler.ShowErrorMessage(ex.Message, "Error", Me, False)
         End Try
     End Sub
 
