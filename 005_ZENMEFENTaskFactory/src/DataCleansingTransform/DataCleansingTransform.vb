@@ -133,10 +133,9 @@ Namespace DataCleansingTransform
                 End If
 
                 ' At design time the list is built without buffer indexes, because BufferManager
-                ' exists only at run time. PreExecute rebuilds it with buffer indexes.
-                If Me._mBufferIndexesToProcess Is Nothing Then
-                    PopulateColumnsMetaData(False)
-                End If
+                ' exists only at run time. It is rebuilt on every validation so that later edits
+                ' are checked. PreExecute rebuilds it with buffer indexes.
+                PopulateColumnsMetaData(False)
 
                 For Each transCol As DataCleansingInputColumn In Me._mBufferIndexesToProcess
 
@@ -242,7 +241,7 @@ Namespace DataCleansingTransform
 
                     ' Validation: Output Date Format string length should be less than output column length.
                     ' Skip validation if output format is "{{DT_DBTIMESTAMP}}" 
-                    If outputDateFormatParams.Value.ToString <> "{{DT_DBTIMESTAMP}}" AndAlso _
+                    If bIsValuationValid AndAlso outputDateFormatParams.Value.ToString <> "{{DT_DBTIMESTAMP}}" AndAlso _
                             outputDateFormatParams.Value.ToString.Length <= out_col_length Then
                         Return (True)
                     Else
@@ -384,7 +383,7 @@ Namespace DataCleansingTransform
             End If
 
             If _mDebugMode Then
-                Me.ComponentMetaData.FireInformation(0, "Net Case Location", Registry.GetValue("HKEY_LOCAL_MACHINE\Software\GarbeNix\Task Factory", "ProperCaseRefFile", "NetCase.ref").ToString, "", 0, False)
+                Me.ComponentMetaData.FireInformation(0, "Net Case Location", If(Registry.GetValue("HKEY_LOCAL_MACHINE\Software\GarbeNix\Task Factory", "ProperCaseRefFile", "NetCase.ref"), "NetCase.ref").ToString, "", 0, False)
             End If
 
             ' Create the index collection for the transformation
@@ -665,7 +664,9 @@ Namespace DataCleansingTransform
                 ' When both are set, no branch matches and the column is left unchanged.
                 If Not Me._mCurrentColumn.Cache.DateFormatChange_IsOutput_DateTime AndAlso Not Me._mCurrentColumn.Cache.DateFormatChange_IsInput_DateTime Then
                     ' String to string
-                    If Not String.IsNullOrEmpty(Me._mCurrentBuffer.GetString(Me._mCurrentColumn.Cache.InputDataColumnIndex)) Then
+                    If Me._mCurrentBuffer.IsNull(Me._mCurrentColumn.Cache.InputDataColumnIndex) Then
+                        Me._mCurrentBuffer.SetNull(Me._mCurrentColIndex)
+                    ElseIf Not String.IsNullOrEmpty(Me._mCurrentBuffer.GetString(Me._mCurrentColumn.Cache.InputDataColumnIndex)) Then
                         ' Text that does not match FromFormat throws, so the row follows the
                         ' input's error disposition.
                         Me._mCurrentBuffer(Me._mCurrentColIndex) = DateTime.ParseExact(Me._mCurrentBuffer.GetString(Me._mCurrentColumn.Cache.InputDataColumnIndex), Me._mCurrentColumn.Cache.DateFormatChange_FromFormat, Nothing).ToString(Me._mCurrentColumn.Cache.DateFormatChange_ToFormat)
@@ -1130,7 +1131,7 @@ Namespace DataCleansingTransform
                     _NetCase.Static_Key = "<NETCASE_LICENSE_KEY>"
                     ' The reference file path comes from the registry. "NetCase.ref" is used when
                     ' the value is absent.
-                    _NetCase.Reference_File_Path = Registry.GetValue("HKEY_LOCAL_MACHINE\Software\GarbeNix\Task Factory", "ProperCaseRefFile", "NetCase.ref").ToString
+                    _NetCase.Reference_File_Path = If(Registry.GetValue("HKEY_LOCAL_MACHINE\Software\GarbeNix\Task Factory", "ProperCaseRefFile", "NetCase.ref"), "NetCase.ref").ToString
 
                     If value01 IsNot Nothing Then
                         _NetCase.Text_Style = value01.ToString
@@ -1513,7 +1514,7 @@ Namespace DataCleansingTransform
                     ElseIf ch = vbTab Then
                         sResult &= "\t"
                     Else
-                        sResult &= "\x" & Asc(ch).ToString("X")
+                        sResult &= "\x" & Asc(ch).ToString("X2")
                     End If
                 Next
                 sChars = "[" & sResult & "]"
@@ -1540,6 +1541,7 @@ Namespace DataCleansingTransform
             ' Words come before the character class, so at any position a whole word is tried
             ' before its single characters. Example: characters "-," and words "N/A|na" give
             ' "(N/A)|(na)|[\x2D\x2C]".
+            If sChars = "" AndAlso sReg2 <> "" Then sReg2 = sReg2.Substring(0, sReg2.Length - 1)
             Return sReg2 & sChars
 
         End Function
@@ -1568,8 +1570,9 @@ Namespace DataCleansingTransform
 
         Public Function ReplaceEscapeSequence(ByVal s As String) As String
             ' Turns two-character escape text into the real character, so the four characters
-            ' "a\tb" become "a", tab, "b". Each Replace works on the output of the one before it.
-            Return s.Replace("\t", vbTab).Replace("\n", vbLf).Replace("\r", vbCr).Replace("\'", "'").Replace("\\", "\").Replace("\""", """").Replace("\0", Chr(0)).Replace("\v", vbVerticalTab)
+            ' "a\tb" become "a", tab, "b". Each "\\" pair is split out first and becomes a single
+            ' backslash, so "\\n" stays a backslash followed by n.
+            Return String.Join("\", Array.ConvertAll(s.Split(New String() {"\\"}, StringSplitOptions.None), Function(p As String) p.Replace("\t", vbTab).Replace("\n", vbLf).Replace("\r", vbCr).Replace("\'", "'").Replace("\""", """").Replace("\0", Chr(0)).Replace("\v", vbVerticalTab)))
         End Function
         Public Function ReplaceKnownPlaceHolders(ByVal s As String) As String
             If Not s Is Nothing Then
