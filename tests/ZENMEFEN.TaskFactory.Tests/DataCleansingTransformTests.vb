@@ -90,6 +90,16 @@ Public Class DataCleansingTransformTests
     End Sub
 
     <Fact>
+    Public Sub DataCleansing_ReplacesWordsWhenNoCharactersAreGiven()
+        Dim h As New PipelineHarness(GetType(DataCleansingTransform.DataCleansingTransform), "Text")
+        h.SetAction("Text", DataCleansingActionEnum.ReplaceSpecifiedCharactersOrWords, "", "darn", "_", "True", "-1")
+
+        Dim rows = h.Run(New Object() {"a darn b"})
+
+        Assert.Equal("a _ b", rows.GetValue(0, 0))
+    End Sub
+
+    <Fact>
     Public Sub Validate_StopsAtTheLicenceCheck()
         Dim h As New PipelineHarness(GetType(NullHandlerTransform.NullHandlerTransform), "Name")
 
