@@ -540,9 +540,7 @@ Public Class TempTableHelper
                         ElseIf IsSizeCheckedGuid(dr("DATA_TYPE").ToString()) Then
                             updateColumnCheck = String.Format(CultureInfo.InvariantCulture, "isnull(a.[{0}], '{1}') <> isnull(b.[{0}], '{1}')  or (a.[{0}] is not null and b.[{0}] is null) or (a.[{0}] is null and b.[{0}] is not null)", updateColumn.DestinationColumn, Guid.Empty.ToString())
                         ElseIf IsNotSizeCheckedComparable(dr("DATA_TYPE").ToString()) Then
-                            ' Plain "<>" yields unknown when either side is null, so a change to
-                            ' or from null in a binary column is not seen.
-                            updateColumnCheck = String.Format(CultureInfo.InvariantCulture, "cast(a.[{0}] as varbinary(max)) <> cast(b.[{1}] as varbinary(max))", updateColumn.DestinationColumn, updateColumn.DestinationColumn)
+                            updateColumnCheck = String.Format(CultureInfo.InvariantCulture, "cast(a.[{0}] as varbinary(max)) <> cast(b.[{0}] as varbinary(max)) or (a.[{0}] is not null and b.[{0}] is null) or (a.[{0}] is null and b.[{0}] is not null)", updateColumn.DestinationColumn)
                         ElseIf IsSizeCheckedDateTime(dr("DATA_TYPE").ToString()) Then
                             If updateMethod = UpsertUpdateMethod.LastUpdateCompare Then
                                 ' Under LastUpdateCompare, a live date is replaced only by a later
