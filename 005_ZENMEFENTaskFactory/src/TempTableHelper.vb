@@ -335,10 +335,11 @@ Public Class TempTableHelper
             End If
 
             ' With identity insert on and no row flag, a NULL identity in a staged row is
-            ' replaced by the next value the live table would issue. Example: IDENT_CURRENT 41
-            ' and IDENT_INCR 1 give 42. The alias keeps the column name in the select list.
+            ' replaced by the next values the live table would issue, one per NULL row. Example:
+            ' IDENT_CURRENT 41 and IDENT_INCR 1 give 42, 43 and so on. The alias keeps the column
+            ' name in the select list.
             If mapping.IsDestinationIdentity AndAlso enableIdentityInsert AndAlso rowFlagColumnSettings Is Nothing Then
-                selectStatement.AppendFormat("isnull(a.[{0}], IDENT_CURRENT('{1}') + IDENT_INCR('{1}')) [{0}]", mapping.DestinationColumn, tableName)
+                selectStatement.AppendFormat("isnull(a.[{0}], IDENT_CURRENT('{1}') + IDENT_INCR('{1}') * ROW_NUMBER() OVER (PARTITION BY a.[{0}] ORDER BY (SELECT NULL))) [{0}]", mapping.DestinationColumn, tableName)
             Else
                 selectStatement.AppendFormat("a.[{0}]", mapping.DestinationColumn)
             End If
@@ -416,7 +417,7 @@ Public Class TempTableHelper
             End If
 
             If mapping.IsDestinationIdentity AndAlso enableIdentityInsert AndAlso rowFlagColumnSettings Is Nothing Then
-                selectStatement.AppendFormat("isnull(a.[{0}], IDENT_CURRENT('{1}') + IDENT_INCR('{1}')) [{0}]", mapping.DestinationColumn, tableName)
+                selectStatement.AppendFormat("isnull(a.[{0}], IDENT_CURRENT('{1}') + IDENT_INCR('{1}') * ROW_NUMBER() OVER (PARTITION BY a.[{0}] ORDER BY (SELECT NULL))) [{0}]", mapping.DestinationColumn, tableName)
             Else
                 selectStatement.AppendFormat("a.[{0}]", mapping.DestinationColumn)
             End If
@@ -614,7 +615,7 @@ Public Class TempTableHelper
                         ElseIf IsColumnGuid(row("DATA_TYPE").ToString()) Then
                             columnResult = String.Format("isnull(a.[{0}], '{1}') <> isnull(b.[{0}], '{1}')  or (a.[{0}] is not null and b.[{0}] is null) or (a.[{0}] is null and b.[{0}] is not null)", column.DestinationColumn, Guid.Empty.ToString())
                         ElseIf IsColumnBinary(row("DATA_TYPE").ToString()) Then
-                            columnResult = String.Format("a.[{0}] <> b.[{0}] or (a.[{0}] is not null and b.[{0}] is null) or (a.[{0}] is null and b.[{0}] is not null)", column.DestinationColumn)
+                            columnResult = String.Format("cast(a.[{0}] as varbinary(max)) <> cast(b.[{0}] as varbinary(max)) or (a.[{0}] is not null and b.[{0}] is null) or (a.[{0}] is null and b.[{0}] is not null)", column.DestinationColumn)
                         ElseIf IsColumnDate(row("DATA_TYPE").ToString()) Then
                             'this option only update if the last update date is greater than upsert date
 
@@ -1086,7 +1087,7 @@ Public Class TempTableHelper
         Dim result As String = String.Empty
 
         If updateMethod = Enums.UpsertUpdateMethod.BulkUpdate Then
-            Return String.Empty
+            Return If(rowFlagColumnSettings IsNot Nothing, GetRowFlagWhereStatement(rowFlagColumnSettings, rowFlagColumnSettings.UpdateValue), String.Empty)
         End If
 
         For Each column As ColumnMapping In updateColumns
@@ -1107,7 +1108,7 @@ Public Class TempTableHelper
                         ElseIf IsColumnGuid(row("DATA_TYPE").ToString()) Then
                             columnResult = String.Format("isnull(a.[{0}], '{1}') <> isnull(b.[{0}], '{1}')", column.DestinationColumn, Guid.Empty.ToString())
                         ElseIf IsColumnBinary(row("DATA_TYPE").ToString()) Then
-                            columnResult = String.Format("a.[{0}] <> b.[{1}]", column.DestinationColumn, column.DestinationColumn)
+                            columnResult = String.Format("cast(a.[{0}] as varbinary(max)) <> cast(b.[{1}] as varbinary(max))", column.DestinationColumn, column.DestinationColumn)
                         ElseIf IsColumnDate(row("DATA_TYPE").ToString()) Then
                             'this option only update if the last update date is greater than upsert date
 
