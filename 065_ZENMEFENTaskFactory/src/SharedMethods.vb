@@ -426,7 +426,7 @@ Partial Public Class SharedMethods
     End Function
 
     Public Shared Function GetVariableName(taskHost As TaskHost, name As String) As Object
-        Return taskHost.Properties(name).Name
+        Return taskHost.Properties(name).GetValue(taskHost)
     End Function
 
     Public Shared Function GetBoolProperty(taskHost As TaskHost, name As String) As Boolean
