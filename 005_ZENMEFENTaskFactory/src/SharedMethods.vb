@@ -709,7 +709,7 @@ Partial Public Class SharedMethods
                 End If
 
                 ' Replace the placeholder in the message with variable value
-                message = Text.RegularExpressions.Regex.Replace(message, m.Value.Replace("$", "\$"), variableValue)
+                message = Text.RegularExpressions.Regex.Replace(message, m.Value.Replace("$", "\$"), variableValue.Replace("$", "$$"))
 
             Else
                 ' Case - Formatter provided... convert variable value to the right type and do string.format if possible else throw error
@@ -733,7 +733,7 @@ Partial Public Class SharedMethods
                 ' variable, the value and the formatter.
                 Try
                     ' Replace the placeholder in the message with variable value using the formatter
-                    message = Text.RegularExpressions.Regex.Replace(message, m.Value.Replace("$", "\$"), String.Format(format, typeCastValue))
+                    message = Text.RegularExpressions.Regex.Replace(message, m.Value.Replace("$", "\$"), String.Format(format, typeCastValue).Replace("$", "$$"))
 
                 Catch ex As Exception
                     Throw New FormatException(String.Format("Could not format variable '{0}' with value '{1}' using formatter '{2}'", variableName, variableValue, variableFormatter))
@@ -795,7 +795,7 @@ Partial Public Class SharedMethods
             End If
 
             ' The token text is used as a regex pattern, so its $ must be escaped.
-            sql = Text.RegularExpressions.Regex.Replace(sql, m.Value.Replace("$", "\$"), variableValue)
+            sql = Text.RegularExpressions.Regex.Replace(sql, m.Value.Replace("$", "\$"), variableValue.Replace("$", "$$"))
         Next
 
         Return sql
@@ -808,13 +808,13 @@ Partial Public Class SharedMethods
             variables.LockOneForRead(variableName, vars)
 
             If Not vars Is Nothing Then
-                Dim value = vars.Item(variableName).Value
-
                 ' The read lock is released before returning so the variable can be locked
-                ' again.
-                vars.Unlock()
-
-                Return value
+                ' again, also when reading the value throws.
+                Try
+                    Return vars.Item(variableName).Value
+                Finally
+                    vars.Unlock()
+                End Try
             Else
                 Throw New Exception(String.Format("Could not retrieve the value for variable '{0}'", variableName))
             End If
@@ -1188,17 +1188,16 @@ Partial Public Class SharedMethods
     Public Shared Function SerializeListObject(Of T)(obj As IEnumerable(Of T)) As String
         Try
             Dim stream = New MemoryStream()
-            ' The serializer is built for List(Of T), so obj must be a List(Of T). Any other
-            ' sequence yields String.Empty, as does every other failure.
+            ' The serializer is built for List(Of T), so any other sequence is copied into one.
             Dim serializer = New XmlSerializer(GetType(List(Of T)))
             Dim xmlWriter = New XmlTextWriter(stream, Encoding.UTF8)
 
-            serializer.Serialize(xmlWriter, obj)
+            serializer.Serialize(xmlWriter, If(obj Is Nothing, Nothing, New List(Of T)(obj)))
 
             stream = CType(xmlWriter.BaseStream, MemoryStream)
             Return UTF8ByteArrayToString(stream.ToArray())
         Catch
-            Return String.Empty
+            Throw
         End Try
     End Function
 
