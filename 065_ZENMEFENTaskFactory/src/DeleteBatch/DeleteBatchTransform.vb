@@ -156,7 +156,7 @@ Namespace DeleteBatch
             If ComponentMetaData.Version < currVersion Then
 
                 '2.1
-                CreateCustomProperty(ComponentMetaData, PROPERTY_NAME_COMMAND_TIMEOUT, String.Empty, "", "", True)
+                CreateCustomProperty(ComponentMetaData, PROPERTY_NAME_COMMAND_TIMEOUT, String.Empty, 60, "", True)
 
 
                 'Add new prop for PT-219 with default as False
