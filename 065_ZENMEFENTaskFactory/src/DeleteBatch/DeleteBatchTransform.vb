@@ -350,6 +350,7 @@ Namespace DeleteBatch
 
                 Return MyBase.Validate()
             Catch ex As Exception
+                ErrorSupport.FireErrorWithArgs(-1073548540, False, ex.Message)
                 Return DTSValidationStatus.VS_ISBROKEN
             End Try
         End Function
