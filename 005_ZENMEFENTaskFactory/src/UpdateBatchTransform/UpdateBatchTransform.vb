@@ -365,6 +365,7 @@ Namespace UpdateBatchTransform
 
                 Return MyBase.Validate()
             Catch ex As Exception
+                ErrorSupport.FireErrorWithArgs(-1073548540, False, ex.Message)
                 Return DTSValidationStatus.VS_ISBROKEN
             End Try
 
