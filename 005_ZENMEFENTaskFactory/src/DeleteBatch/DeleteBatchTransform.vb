@@ -276,8 +276,9 @@ Namespace DeleteBatch
                 End If
                 Return MyBase.Validate()
             Catch ex As Exception
-                ' Any exception during validation, including schema read failures, reports the
-                ' component as broken without a further error message.
+                ' Any exception during validation, including schema read failures, is raised as
+                ' an error and reports the component as broken.
+                ErrorSupport.FireErrorWithArgs(-1073548540, False, ex.Message)
                 Return DTSValidationStatus.VS_ISBROKEN
             End Try
         End Function
