@@ -503,20 +503,19 @@ Namespace UpsertDestinationTask
 
     ''' <summary>
     ''' Acts on the first update mapping whose input column name matches, and then stops.
-    ''' UseAsUpdateMatchColumn takes the key flag of the main mapping. UpdateMethodDestinationColumn
-    ''' is set only when the update mapping has a destination, and it takes the main mapping's
-    ''' destination.
+    ''' UseAsUpdateMatchColumn takes the key flag of the update mapping. UpdateMethodDestinationColumn
+    ''' is set only when the update mapping has a destination, and it takes that destination.
     ''' </summary>
     Private Shared Sub AddUpdateMappingProperties(ByVal mapping As ColumnMapping, ByVal inputColumn As IDTSInputColumn100, ByVal updateMappings As List(Of ColumnMapping))
       For Each updateMapping As ColumnMapping In updateMappings
         If updateMapping.InputColumn = inputColumn.Name Then
-          SharedMethods.CreateCustomPropertyInCollection(inputColumn.CustomPropertyCollection, "UseAsUpdateMatchColumn", "Set to true if the column will be used as a column match during updates", "", "", True, False).Value = mapping.IsKey
+          SharedMethods.CreateCustomPropertyInCollection(inputColumn.CustomPropertyCollection, "UseAsUpdateMatchColumn", "Set to true if the column will be used as a column match during updates", "", "", True, False).Value = updateMapping.IsKey
 
           If String.IsNullOrEmpty(updateMapping.DestinationColumn) Then
             Exit For
           End If
 
-          SharedMethods.CreateCustomPropertyInCollection(inputColumn.CustomPropertyCollection, "UpdateMethodDestinationColumn", "Update Method Destination Column", "", "", True, False).Value = mapping.DestinationColumn
+          SharedMethods.CreateCustomPropertyInCollection(inputColumn.CustomPropertyCollection, "UpdateMethodDestinationColumn", "Update Method Destination Column", "", "", True, False).Value = updateMapping.DestinationColumn
           Return
         End If
       Next
