@@ -205,7 +205,7 @@ Namespace UpsertDestinationTask
 
         If Me.ComponentMetaData.Version = 1 Then
           'add the command timeout property
-          SharedMethods.CreateCustomProperty(ComponentMetaData, "COMMAND_TIMEOUT", String.Empty, "", "", True)
+          SharedMethods.CreateCustomProperty(ComponentMetaData, "COMMAND_TIMEOUT", String.Empty, 0, "", True)
         End If
 
         ' Every check compares against the stored version, which changes only at the end. Each
