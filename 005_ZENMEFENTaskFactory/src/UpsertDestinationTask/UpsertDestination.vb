@@ -189,7 +189,7 @@ Namespace UpsertDestinationTask
                 ' Add upgrade Info
                 If (ComponentMetaData.Version = 1) Then
                     'COMMAND_TIMEOUT
-                    SharedMethods.CreateCustomProperty(ComponentMetaData, "COMMAND_TIMEOUT", String.Empty, "", "", True)
+                    SharedMethods.CreateCustomProperty(ComponentMetaData, "COMMAND_TIMEOUT", String.Empty, 0, "", True)
                 End If
 
                 ' Stored versions 1 to 3 run this step.
