@@ -11,4 +11,13 @@ Public Class SharedMethodsTests
         Assert.Equal("Total: $0.99", message)
     End Sub
 
+    <Fact>
+    Public Sub SerializeListObject_StoresASequenceThatIsNotAList()
+        Dim names As IEnumerable(Of String) = New String() {"Id", "Name"}
+
+        Dim xml = SharedMethods.SerializeListObject(names)
+
+        Assert.Equal(names, SharedMethods.DeserializeListObject(Of String)(xml))
+    End Sub
+
 End Class
