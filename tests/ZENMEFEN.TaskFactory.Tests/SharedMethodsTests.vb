@@ -20,4 +20,23 @@ Public Class SharedMethodsTests
         Assert.Equal(names, SharedMethods.DeserializeListObject(Of String)(xml))
     End Sub
 
+    <Fact>
+    Public Sub ExecuteQueryWithParamsDB_ClosesTheReaderAfterReadingAColumn()
+        Using conn As New System.Data.SQLite.SQLiteConnection("Data Source=:memory:")
+            conn.Open()
+            Using cmd = conn.CreateCommand()
+                cmd.CommandText = "create table t (a integer); insert into t values (7);"
+                cmd.ExecuteNonQuery()
+            End Using
+
+            Assert.Equal(7L, SharedMethods.ExecuteQueryWithParamsDB(conn, False, "select a from t", 0, "a", Nothing))
+
+            ' The next command on the connection needs the table that the reader read.
+            Using cmd = conn.CreateCommand()
+                cmd.CommandText = "drop table t"
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
 End Class
