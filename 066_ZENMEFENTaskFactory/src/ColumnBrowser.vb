@@ -185,7 +185,11 @@ Public Class ColumnBrowser
     End Sub
 
     Public Sub RefreshTreeForUsedCols(ByVal inputFields As List(Of ExpressionEngine.ExpressionFieldInfo))
-        RefreshTreeColumnsAndSize(inputFields, GetColumnRootNode)
+        Dim vColumnsNode As TreeNode = GetColumnRootNode()
+        If vColumnsNode Is Nothing AndAlso Not inputFields Is Nothing Then
+            vColumnsNode = AddTreeNode(Me.tvColumnsAndVars.Nodes, COLUMN_FOLDER, Nothing, "closedfolder", "openfolder", "")
+        End If
+        RefreshTreeColumnsAndSize(inputFields, vColumnsNode)
     End Sub
 
     Private Sub RefreshTreeColumnsAndSize(ByVal inCols As List(Of ExpressionEngine.ExpressionFieldInfo), _
