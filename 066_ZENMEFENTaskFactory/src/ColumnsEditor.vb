@@ -255,7 +255,7 @@ Public Class ColumnsEditor
                     End If
 
                 Case Enums.DataTypeEnum.DT_BYTES
-                    If tempColumn.Length = 0 Then
+                    If tempColumn.Length = 0 OrElse tempColumn.Length > 8000 Then
                         strValidateColmn = strValidateColmn & tempColumn.Name & " has an invalid length. Must be between 1 and 8000." & vbCrLf
                     End If
 
