@@ -232,6 +232,7 @@ Public Class CommonMethods
 	''' Loads enumerations into dropdowns for clean data display.
 	''' </summary>
 	Public Shared Sub LoadComboBoxWithEnum(ByVal comboBox As System.Windows.Forms.ComboBox, ByVal enumType As Type)
+		comboBox.DataSource = Nothing
 		comboBox.Items.Clear()
 		Dim options As New List(Of ListItem)()
 
