@@ -257,11 +257,16 @@ Public Class ConnectionInfo
     End Property
 
     Public Function CpuID() As String
-        Dim mc As ManagementObjectSearcher = _
+        Using mc As ManagementObjectSearcher = _
             New ManagementObjectSearcher("SELECT * FROM Win32_Processor")
-        For Each mo As ManagementObject In mc.Get()
-            Return mo("ProcessorId").ToString()
-        Next
+            Using moc As ManagementObjectCollection = mc.Get()
+                For Each mo As ManagementObject In moc
+                    Using mo
+                        Return mo("ProcessorId").ToString()
+                    End Using
+                Next
+            End Using
+        End Using
 
         Return ""
     End Function
@@ -313,7 +318,7 @@ Public Class ConnectionInfo
             Return System.Text.Encoding.UTF8.GetString(ms.ToArray)
 
         Catch ex As Exception
-            Return ex.Message
+            Throw
         End Try
     End Function
 
