@@ -249,7 +249,8 @@ Public Module ControlsHelper
     ''' <summary>
     ''' Finds the span from the nearest « at or before iCharIndex to the first » at or after it. For
     ''' "a «Name» b" and index 4 this gives iFrom = 2 and iLength = 6. Returns False with iLength =
-    ''' 0 when either bracket is missing.
+    ''' 0 when either bracket is missing, or when a » closes a token before iCharIndex (plain text
+    ''' between two tokens).
     ''' </summary>
     Private Function GetLineLength(ByVal sString As String, ByVal iCharIndex As Int32, ByRef iFrom As Int32, ByRef iLength As Int32) As Boolean
         iFrom = iCharIndex
@@ -273,6 +274,9 @@ Public Module ControlsHelper
                 If sString.Chars(l) = "«"c Then
                     iSpace = l
                     bStartFound = True
+                    Exit For
+                End If
+                If l < iCharIndex AndAlso sString.Chars(l) = "»"c Then
                     Exit For
                 End If
 
