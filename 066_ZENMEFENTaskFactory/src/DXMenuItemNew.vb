@@ -17,16 +17,16 @@ Public Class DXMenuItemNew
     ''' </summary>
     Public Overloads Property Caption() As String
         Get
-            If CType(MyBase.Tag, Integer) = 14 Then
+            If CType(menuItem.Tag, Integer) = 14 Then
                 Return "Is Null"
-            ElseIf CType(MyBase.Tag, Integer) = 15 Then
+            ElseIf CType(menuItem.Tag, Integer) = 15 Then
                 Return "Is Not Null"
             Else
-                Return MyBase.Caption
+                Return menuItem.Caption
             End If
         End Get
         Set(value As String)
-            MyBase.Caption = value
+            menuItem.Caption = value
         End Set
     End Property
 
