@@ -15,13 +15,14 @@ Partial Class BaseDataCleansingActionPicker
 
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(BaseDataCleansingActionPicker))
         Me.GridControl2 = New DevExpress.XtraGrid.GridControl()
         Me.GridView2 = New DevExpress.XtraGrid.Views.Grid.GridView()
         Me.colParaName = New DevExpress.XtraGrid.Columns.GridColumn()
         Me.colParaBindingType = New DevExpress.XtraGrid.Columns.GridColumn()
         Me.RepositoryItemParameterBindingType = New DevExpress.XtraEditors.Repository.RepositoryItemImageComboBox()
-        Me.ImageList1 = New System.Windows.Forms.ImageList()
+        Me.ImageList1 = New System.Windows.Forms.ImageList(Me.components)
         Me.colParaValue = New DevExpress.XtraGrid.Columns.GridColumn()
         Me.RepositoryItemParameterValue = New DevExpress.XtraEditors.Repository.RepositoryItemPopupContainerEdit()
         Me.PopupContainerControl1 = New DevExpress.XtraEditors.PopupContainerControl()
