@@ -389,6 +389,7 @@ Public Class DataCleansingActionGrid
             Else
 
                 Me.CurrentColumn.LineageID = objCacheColumn.LineageID
+                Me.CurrentColumn.DataType = objCacheColumn.DataType
                 Me.CurrentColumn.Name = objCacheColumn.Name
                 Me.CurrentColumn.Length = objCacheColumn.Length
                 Me.CurrentColumn.Scale = objCacheColumn.Scale
