@@ -120,7 +120,7 @@ Public Class DataCleansingActionPicker
             If Me._InputColumn Is Nothing Then Exit Sub
             lblPropInfo.Text = ""
             Dim pActionValue As DataCleansingActionEnum = CInt(Me.cmbAction.EditValue)
-            Me.cmbAction.ToolTip = Me._actionLookup(pActionValue.ToString).Description
+            If Me._actionLookup.ContainsKey(pActionValue.ToString) Then Me.cmbAction.ToolTip = Me._actionLookup(pActionValue.ToString).Description
 
             mParameters = New List(Of DataCleansingActionParameter)
             If Me._actionLookup.ContainsKey(pActionValue.ToString) Then
@@ -196,7 +196,7 @@ Public Class DataCleansingActionPicker
     Private Sub UpdateParameterInfo(ByVal sourceParameter As DataCleansingActionParameter)
         ' The template description from the XML list wins; the parameter's own Description is used
         ' only when no template matches.
-        If Me._parameterValueMemberLookup.ContainsKey(Me.Action.ToString & "_" & sourceParameter.Name) Then
+        If Not sourceParameter Is Nothing AndAlso Me._parameterValueMemberLookup.ContainsKey(Me.Action.ToString & "_" & sourceParameter.Name) Then
             Me.lblPropInfo.Text = "<b>" & sourceParameter.Name & "</b><br>" & Me._parameterValueMemberLookup(Me.Action.ToString & "_" & sourceParameter.Name).Description
         Else
             If Not sourceParameter Is Nothing Then
@@ -312,9 +312,9 @@ Public Class DataCleansingActionPicker
         Dim pParameterBindingType As ParameterTypeEnum = Me.cmbParameterType.EditValue
         If pParameterBindingType = ZENMEFEN.TaskFactory.Enums.ParameterTypeEnum.Column OrElse pParameterBindingType = ZENMEFEN.TaskFactory.Enums.ParameterTypeEnum.Variable Then
             If pParameterBindingType = ZENMEFEN.TaskFactory.Enums.ParameterTypeEnum.Column Then
-                PopulateColumns(Me.CurrentParameter.Value.ToString)
+                PopulateColumns(Convert.ToString(Me.CurrentParameter.Value))
             Else
-                PopulateVariables(Me.CurrentParameter.Value.ToString)
+                PopulateVariables(Convert.ToString(Me.CurrentParameter.Value))
             End If
         Else
             Me.ValueEdit1.UseRadioForBoolean = True
@@ -593,9 +593,10 @@ Public Class DataCleansingActionPicker
     Private Sub cmdView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdView.Click
         Try
             ' The dialog gets the label text with its HTML tags left in.
-            Dim pForm As New CopyMessageForm() With {.Message = Me.lblPropInfo.Text}
+            Using pForm As New CopyMessageForm() With {.Message = Me.lblPropInfo.Text}
 
-            Dim pResult As System.Windows.Forms.DialogResult = pForm.ShowDialog()
+                Dim pResult As System.Windows.Forms.DialogResult = pForm.ShowDialog()
+            End Using
         Catch ex As Exception
 
         End Try
