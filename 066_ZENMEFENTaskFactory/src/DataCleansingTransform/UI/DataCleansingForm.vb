@@ -121,6 +121,7 @@ Public Class DataCleansingForm
                 Continue For
             End Try
             ' Missing parameters are not an error.
+            userSpecifications = ""
             Try
                 ' Get user-specified parameter, if available 
                 userSpecifications = column.CustomPropertyCollection("ActionParameters").Value.ToString()
