@@ -63,7 +63,7 @@ Namespace DataValidationTransform.UI
                     Expression.NonMatches = NonMatchesTextbox.Text
                 Else
                     'Insert a new instance
-                    Expression = New RegularExpressionDefinition(ExpressionNameTextbox.Text, ExpressionTextbox.Text, Guid.NewGuid, NonMatchesTextbox.Text, NonMatchesTextbox.Text)
+                    Expression = New RegularExpressionDefinition(ExpressionNameTextbox.Text, ExpressionTextbox.Text, Guid.NewGuid, NonMatchesTextbox.Text, MatchExamplesTextbox.Text)
                     ' New entries get a fresh Guid and are marked custom.
                     Expression.IsCustom = True
                 End If
