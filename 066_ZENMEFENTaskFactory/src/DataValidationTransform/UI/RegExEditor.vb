@@ -152,6 +152,13 @@ Public Class RegExEditor
         Return 0
     End Function
 
+    Private Sub RebindExpressionsListBox()
+        ExpressionsListBox.DataSource = Nothing
+        ExpressionsListBox.DisplayMember = "Name"
+        ExpressionsListBox.ValueMember = "ID"
+        ExpressionsListBox.DataSource = _regExDefinitions
+    End Sub
+
 #End Region
 
 #Region "Form Event Methods"
@@ -320,7 +327,7 @@ Public Class RegExEditor
 
             If newExp.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                 _regExDefinitions.Add(newExp.Expression)
-                ExpressionsListBox.Refresh()
+                RebindExpressionsListBox()
                 ' New definitions are appended, so the last index is the one just added.
                 ExpressionsListBox.SelectedIndex = _regExDefinitions.Count - 1
             End If
@@ -346,7 +353,7 @@ Public Class RegExEditor
                         _regExDefinitions.Remove(x)
                     End If
 
-                    ExpressionsListBox.Refresh()
+                    RebindExpressionsListBox()
                     ExpressionsListBox.SelectedIndex = 0
                 End If
             End If
