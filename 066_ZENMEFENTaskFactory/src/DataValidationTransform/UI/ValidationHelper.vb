@@ -33,12 +33,12 @@ Namespace DataValidationTransform.UI
 
             Dim sb As New System.Text.StringBuilder(200)
             For Each colmap As ColumnMapping In columnMappings
-                ' Name and ID are escaped. The pattern goes into CDATA as it is, so characters
-                ' like < and & stay literal. The two integers need no escaping.
+                ' Name and ID are escaped. The pattern goes into CDATA, split into sections where
+                ' it contains "]]>", so characters like < and & stay literal. The two integers need no escaping.
                 sb.AppendFormat(mappingElement, _
                                 SecurityElement.Escape(colmap.ColumnName), _
                                 SecurityElement.Escape(colmap.RegExID.ToString), _
-                                colmap.RegularExpression, _
+                                If(colmap.RegularExpression, String.Empty).Replace("]]>", "]]]]><![CDATA[>"), _
                                 colmap.ValidatorColumnOutputID, _
                                 colmap.BufferIndex)
 
