@@ -395,7 +395,7 @@ Public Class DeleteBatchForm
 
     Private Function ValidateTaskProperties() As Boolean
         'the connection manager must be populated
-        If cboDestinationConnectionManager.SelectedItem.ToString() = SelectConnectionManager Then
+        If cboDestinationConnectionManager.SelectedItem Is Nothing OrElse cboDestinationConnectionManager.SelectedItem.ToString() = SelectConnectionManager Then
             MessageHandler.ShowMessage("You must select a connection manager before saving", "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
             Return False
         End If
@@ -432,6 +432,7 @@ Public Class DeleteBatchForm
                 If cboDestinationTableName.SelectedItem IsNot Nothing Then
                     ClearMappingsIfConnectionManagerChanged()
                     GetCurrentTableName()
+                    _currentADOConnectionManagerName = cboDestinationConnectionManager.SelectedItem.ToString()
                     _inputColumns = GetListOfVirtualColumns(_metadata)
                     LoadVirtualColumnsIntoLookupEdit(_inputColumns, InputColumnsLookupEdit)
 
@@ -629,8 +630,11 @@ Public Class DeleteBatchForm
             _metadata.CustomPropertyCollection("DESTINATION_TABLE_NAME").Value = tableName
 
             _instance.AcquireConnections(Nothing)
-            _instance.ReinitializeMetaData()
-            _instance.ReleaseConnections()
+            Try
+                _instance.ReinitializeMetaData()
+            Finally
+                _instance.ReleaseConnections()
+            End Try
 
             'Clear existing columns from combo boxes and listviews
             InputColumnsLookupEdit.DataSource = Nothing
