@@ -294,7 +294,7 @@ Partial Public Class DynamicDataForm
                         If Not oProperty.Value.ToString.Length = 0 Then
                             oProperty.Value = ci.ExternalColumnIdentifer
                         Else
-                            SharedMethods.CreateCustomPropertyInCollection(InputColumn.CustomPropertyCollection, "MappedColumnID", "Mapped column from Nugget", "", "", True, False).Value = ci.ExternalColumnIdentifer
+                            oProperty.Value = ci.ExternalColumnIdentifer
                         End If
                     Else
                         SharedMethods.CreateCustomPropertyInCollection(InputColumn.CustomPropertyCollection, "MappedColumnID", "Mapped column from Nugget", "", "", True, False).Value = ci.ExternalColumnIdentifer
