@@ -42,13 +42,13 @@ Partial Public Class DynamicDataForm
 		If prop IsNot Nothing AndAlso prop.Value.ToString.Length > 0 Then
 			PackagePathTextbox.Text = prop.Value.ToString()
 			_myPackagePath = PackagePathTextbox.Text
-			LoadPackagesMetadataIntoTreeView(True)
 
 
 			prop = SharedMethods.GetCustomPropertyInCollection(_compMetadata.CustomPropertyCollection, "DataFlowNuggetPackagePassword")
 			If prop IsNot Nothing AndAlso prop.Value.ToString.Length > 0 Then
 				Me.PasswordTextbox.Text = prop.Value.ToString()
 			End If
+			LoadPackagesMetadataIntoTreeView(True)
 
 
 			prop = SharedMethods.GetCustomPropertyInCollection(_compMetadata.CustomPropertyCollection, "DataFlowTaskID")
@@ -377,7 +377,12 @@ Partial Public Class DynamicDataForm
 						packagePathFromSQL = PackagePath.Substring(0, index)
 						packageName = PackagePath.Substring(packagePathFromSQL.Length + 1)
 
-						_packageDotx = app.LoadFromSqlServer2(packageName, cm.AcquireConnection(Nothing), Nothing)
+						Dim sqlConn As Object = cm.AcquireConnection(Nothing)
+						Try
+							_packageDotx = app.LoadFromSqlServer2(packageName, sqlConn, Nothing)
+						Finally
+							cm.ReleaseConnection(sqlConn)
+						End Try
 
 					ElseIf myPackageLocation = SSISStorageLocation.SSIS_Catalog Then
 
