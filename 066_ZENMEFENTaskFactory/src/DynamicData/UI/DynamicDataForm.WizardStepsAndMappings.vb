@@ -25,9 +25,10 @@ Partial Class DynamicDataForm
         ' The placeholder entry holds the Integer 0, while task entries hold the host ID string.
         ' selectedTaskId is matched against those IDs.
         items.Add(New ListItem With {.Value = 0, .Text = "<Choose Data Flow Task>"})
-        For Each host As TaskHost In executables
+        For Each child As Executable In executables
+            Dim host As TaskHost = TryCast(child, TaskHost)
             ' Only tasks whose inner object is a data flow pipeline are offered.
-            If TypeOf host.InnerObject Is MainPipe Then
+            If host IsNot Nothing AndAlso TypeOf host.InnerObject Is MainPipe Then
                 Dim item As New ListItem With {.Value = host.ID, .Text = host.Name}
                 items.Add(item)
             End If
