@@ -339,10 +339,8 @@ Public Class EmailSourceForm
 
     Next
 
-    ' An empty ID means no stored connection, so the placeholder at index 0 is shown.
-    If selectedConnectionManager.Length > 0 Then
-      EmailConnectionManagerComboBox.SelectedItem = selectedConnectionManager
-    Else
+    ' An empty ID, or one that matches no listed connection, shows the placeholder at index 0.
+    If selectedConnectionManager.Length = 0 OrElse EmailConnectionManagerComboBox.SelectedIndex < 2 Then
       EmailConnectionManagerComboBox.SelectedIndex = 0
     End If
   End Sub
@@ -465,6 +463,7 @@ Public Class EmailSourceForm
   Private Sub EmailConnectionManagerComboBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EmailConnectionManagerComboBox.SelectedIndexChanged
     ' Picking the create entry opens the SSIS connection dialog. A created connection reloads the
     ' list with that connection selected.
+    If EmailConnectionManagerComboBox.SelectedItem Is Nothing Then Exit Sub
     If EmailConnectionManagerComboBox.SelectedItem.ToString() = CreateNewConnectionManager Then
       Dim connectionService As IDtsConnectionService = TryCast(mServiceProvider.GetService(GetType(IDtsConnectionService)), IDtsConnectionService)
       If connectionService IsNot Nothing Then
