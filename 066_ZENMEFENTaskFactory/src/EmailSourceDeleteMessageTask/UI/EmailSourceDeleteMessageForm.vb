@@ -30,6 +30,7 @@ Public Class EmailSourceDeleteMessageForm
             IsFreeTask = False
             ' Add any initialization after the InitializeComponent() call.
             _taskHost = taskHost
+            _packageDTS = taskHost
             _connections = connections
             _serviceProvider = serviceProvider
             _connectionService = connectionService
@@ -163,7 +164,7 @@ Public Class EmailSourceDeleteMessageForm
             ' Picking the create item opens the new-connection dialog. Reloading the list then
             ' selects the new connection, so this handler fires again with a different item and
             ' does not loop.
-            If EmailConnectionManagerComboBox.SelectedItem.ToString() = "<Create New Email Connection>" Then
+            If EmailConnectionManagerComboBox.SelectedItem IsNot Nothing AndAlso EmailConnectionManagerComboBox.SelectedItem.ToString() = "<Create New Email Connection>" Then
                 Dim cService As IDtsConnectionService = TryCast(_serviceProvider.GetService(GetType(IDtsConnectionService)), IDtsConnectionService)
                 If cService IsNot Nothing Then
                     Dim list As ArrayList = cService.CreateConnection("EmailConnectionManager")
@@ -213,7 +214,7 @@ Public Class EmailSourceDeleteMessageForm
     Private Function ValidateTask() As String
         Dim errors As String = String.Empty
 
-        If EmailConnectionManagerComboBox.SelectedItem.ToString = SelectConnectionManager Then
+        If EmailConnectionManagerComboBox.SelectedItem.ToString = SelectConnectionManager OrElse EmailConnectionManagerComboBox.SelectedItem.ToString = "<Create New Email Connection>" Then
             errors &= "Please select a connection manager" & Environment.NewLine
         End If
 
