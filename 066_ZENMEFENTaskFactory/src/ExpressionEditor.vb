@@ -45,8 +45,8 @@ Public Class ExpressionEditor
             ' Save the settings...
             _uiParent = parent
             Me._allColumns = allColumns
-            ' curExpCol is dereferenced here before any of the later Nothing checks.
-            DisableExpressionTesting = curExpCol.DisableExpressionTest
+            ' curExpCol may be Nothing here, as the later checks also allow.
+            DisableExpressionTesting = curExpCol IsNot Nothing AndAlso curExpCol.DisableExpressionTest
             iterationCount.Value = 1
 
             ' Clear the columns in the grid
@@ -208,6 +208,7 @@ Public Class ExpressionEditor
             ' Populate grid
             ValidateAndPopulateGrid()
         Catch ex As Exception
+            MessageHandler.ShowErrorMessageSimple(ex, False, "Error", Nothing)
         End Try
     End Sub
 
@@ -226,7 +227,7 @@ Public Class ExpressionEditor
             PopulateInputGrid(origCopy)
             SetMessage("<color=darkgreen>Expression parsed and validated successfully!!!</color>", "")
         Else
-            SetMessage("<color=red>Validation failed</color>", IIf(ex Is Nothing, String.Empty, ex.ToString()).ToString())
+            SetMessage("<color=red>Validation failed</color>", Convert.ToString(ex))
         End If
     End Sub
 
@@ -234,11 +235,12 @@ Public Class ExpressionEditor
         Me.lblMsg.Visible = True
         Me.lblMsg.AllowHtmlString = True
         Me.lblMsg.Text = msg
-        ' errMsg only decides the result box colour: red when present, black when empty. The
-        ' message itself goes to lblMsg.
+        ' errMsg decides the result box colour: red when present, black when empty. A present
+        ' errMsg is also shown in the result box, while the message itself goes to lblMsg.
         If String.IsNullOrEmpty(errMsg) Then
             txtResult.ForeColor = Color.Black
         Else
+            txtResult.Text = errMsg
             txtResult.ForeColor = Color.Red
         End If
     End Sub
@@ -502,7 +504,7 @@ Public Class ExpressionEditor
     End Sub
 
     ' Copy
-    Private Sub OnCopyClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles CommonToolbar1.OnPasteClick
+    Private Sub OnCopyClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles CommonToolbar1.OnCopyClick
         Try
             If Me.appModeInitialize Then
                 Exit Sub
