@@ -122,10 +122,19 @@ Public Class MappedColumnsBaseForm
         Dim sql As String = String.Format(CultureInfo.InvariantCulture, "select * from {0} where 1=0", SharedMethods.FixTableName(tableName))
 
 
-        Dim command As DbCommand = SharedMethods.GetCommand(manager, sql, GetSqlConnectionFromConnectionManager(manager), 0)
-        ' KeyInfo adds the IsKey information and SchemaOnly stops any rows from being read. The
-        ' schema table has one row per column.
-        Return command.ExecuteReader(CommandBehavior.KeyInfo Or CommandBehavior.SchemaOnly).GetSchemaTable
+        Dim connection As DbConnection = GetSqlConnectionFromConnectionManager(manager)
+        Try
+            Dim command As DbCommand = SharedMethods.GetCommand(manager, sql, connection, 0)
+            ' KeyInfo adds the IsKey information and SchemaOnly stops any rows from being read. The
+            ' schema table has one row per column.
+            Using reader As DbDataReader = command.ExecuteReader(CommandBehavior.KeyInfo Or CommandBehavior.SchemaOnly)
+                Return reader.GetSchemaTable
+            End Using
+        Finally
+            If connection IsNot Nothing AndAlso connection.State = ConnectionState.Open Then
+                connection.Close()
+            End If
+        End Try
 
     End Function
 
@@ -159,8 +168,18 @@ Public Class MappedColumnsBaseForm
 
         Dim sql As String = String.Format(CultureInfo.InvariantCulture, "select * from {0} where 1=0", SharedMethods.FixTableName(tableName))
 
-        Dim command As DbCommand = SharedMethods.GetCommand(manager, sql, GetSqlConnectionFromConnectionManager(manager), 0)
-        Dim schemaTable As DataTable = command.ExecuteReader(CommandBehavior.KeyInfo Or CommandBehavior.SchemaOnly).GetSchemaTable
+        Dim connection As DbConnection = GetSqlConnectionFromConnectionManager(manager)
+        Dim schemaTable As DataTable = Nothing
+        Try
+            Dim command As DbCommand = SharedMethods.GetCommand(manager, sql, connection, 0)
+            Using reader As DbDataReader = command.ExecuteReader(CommandBehavior.KeyInfo Or CommandBehavior.SchemaOnly)
+                schemaTable = reader.GetSchemaTable
+            End Using
+        Finally
+            If connection IsNot Nothing AndAlso connection.State = ConnectionState.Open Then
+                connection.Close()
+            End If
+        End Try
         Dim identityField As String = GetIdentityField(schemaTable)
 
         If Not (schemaTable Is Nothing) Then
