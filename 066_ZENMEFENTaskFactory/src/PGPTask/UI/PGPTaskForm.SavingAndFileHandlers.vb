@@ -59,9 +59,9 @@ Partial Public Class PGPTaskForm
                 SharedMethods.SetValue(Executable, "PrivateKeyRing", SignaturePrivateKeyFileCombobox.SelectedItem)
                 SharedMethods.SetValue(Executable, "PrivateKeyRingIsVariable", SignaturePrivateKeyRingIsVariable.Checked)
                 SharedMethods.SetValue(Executable, "Password", SignaturePrivateKeyPassword.Text)
-                ' EditValue must be set here, because ToString on Nothing throws. It is filled by
+                ' EditValue may be Nothing here, in which case an empty string is stored. It is filled by
                 ' LoadPrivateKey when a private key ring is chosen.
-                SharedMethods.SetValue(Executable, "SelectedKeys", SignaturePrivateKeyLookupEdit.EditValue.ToString)
+                SharedMethods.SetValue(Executable, "SelectedKeys", Convert.ToString(SignaturePrivateKeyLookupEdit.EditValue))
                 SharedMethods.SetValue(Executable, "OverwriteExistingFile", SignatureDestinationOverwriteFile.Checked)
                 SharedMethods.SetValue(Executable, "OutputAsAscii", SignatureDestinationOutputAsAscii.Checked)
                 SharedMethods.SetValue(Executable, "IncludeFileData", SignatureDestinationIncludeFileData.Checked)
