@@ -174,9 +174,15 @@ Public Class PlaceholderSourceForm
 
         Dim columns = ColumnsEditor1.GetColumns()
 
-        ' The output is emptied first so it holds exactly the editor's columns. Columns deleted in
+        ' Output columns missing from the editor are removed first so it holds exactly the editor's columns. Columns deleted in
         ' the editor are not kept.
-        outputCol.RemoveAll()
+        For i As Integer = outputCol.Count - 1 To 0 Step -1
+            Dim keep As Boolean = False
+            For Each editorCol As OutputColumnForPlaceholder In columns
+                If editorCol.ID = outputCol(i).ID Then keep = True
+            Next
+            If Not keep Then outputCol.RemoveObjectByIndex(i)
+        Next
 
         For Each col In columns
             ' Search the output columns to see if the column is already there
