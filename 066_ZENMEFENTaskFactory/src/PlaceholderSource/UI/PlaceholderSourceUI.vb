@@ -27,7 +27,7 @@ Namespace PlaceholderSource.UI
 
         Public Function Edit(ByVal parentWindow As System.Windows.Forms.IWin32Window, ByVal variables As Microsoft.SqlServer.Dts.Runtime.Variables, ByVal connections As Microsoft.SqlServer.Dts.Runtime.Connections) As Boolean Implements Microsoft.SqlServer.Dts.Pipeline.Design.IDtsComponentUI.Edit
 
-            Dim frm As New PlaceholderSourceForm(connections, variables, m_componentMetaData, m_serviceProvider)
+            Using frm As New PlaceholderSourceForm(connections, variables, m_componentMetaData, m_serviceProvider)
 
             ' True tells the designer the component was changed. Cancel or closing the window
             ' returns False, so nothing is reported as edited.
@@ -36,6 +36,7 @@ Namespace PlaceholderSource.UI
             Else
                 Return False
             End If
+            End Using
         End Function
 
         Public Sub Help(ByVal parentWindow As System.Windows.Forms.IWin32Window) Implements Microsoft.SqlServer.Dts.Pipeline.Design.IDtsComponentUI.Help
