@@ -192,7 +192,7 @@ Public Class FTPBrowser
     End Sub
 
     Private Sub BrowserListBox_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BrowserImageList.DoubleClick
-        Dim Selectedval As String = BrowserImageList.SelectedValue.ToString
+        Dim Selectedval As String = Convert.ToString(BrowserImageList.SelectedValue)
 
         Select Case (Selectedval)
             Case String.Empty
@@ -244,7 +244,7 @@ Public Class FTPBrowser
     End Sub
 
     Private Sub OKButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OKButton.Click
-        Dim Selectedval As String = BrowserImageList.SelectedValue.ToString()
+        Dim Selectedval As String = Convert.ToString(BrowserImageList.SelectedValue)
 
         Select Case Selectedval
             Case String.Empty
