@@ -403,7 +403,7 @@ Public Class SalesForceDestinationForm
     Private Sub LoadBindingProperties()
 
         BatchSizeTextbox.Text = _dtsObject.CustomPropertyCollection("BatchSize").Value.ToString
-        Dim sfObject As String = IIf(_dtsObject.CustomPropertyCollection("DestinationObjectName").Value IsNot Nothing, _dtsObject.CustomPropertyCollection("DestinationObjectName").Value.ToString, String.Empty).ToString
+        Dim sfObject As String = If(_dtsObject.CustomPropertyCollection("DestinationObjectName").Value IsNot Nothing, _dtsObject.CustomPropertyCollection("DestinationObjectName").Value.ToString, String.Empty)
         If Not String.IsNullOrEmpty(sfObject) Then
 
             'Make sure its in the combobox.. its possible with a different connection it isnt there
@@ -754,6 +754,7 @@ Public Class SalesForceDestinationForm
             End If
 
             Dim testConnection As SalesForceConnection = GetRuntimeConnection()
+            If testConnection IsNot Nothing Then testConnection.Close()
         Catch
             MessageHandler.ShowMessage("Please choose a connection", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             Exit Sub
@@ -774,6 +775,8 @@ Public Class SalesForceDestinationForm
             End If
         Catch ex As Exception
             MessageHandler.ShowErrorMessage(ex.Message, "Error", Nothing, False)
+        Finally
+            _isRefreshingComboboxes = False
         End Try
 
     End Sub
@@ -912,7 +915,7 @@ Public Class SalesForceDestinationForm
                     DeleteWarningLabel.Visible = False
 
                     If Not String.IsNullOrEmpty(SFObject) Then
-                        If SFObject = LEAD_OBJECT OrElse SFObject = CASE_OBJECT Then
+                        If SFObject.ToLower = LEAD_OBJECT OrElse SFObject.ToLower = CASE_OBJECT Then
                             AssignmentRulesComboBoxEdit.Enabled = True
                         End If
                     End If
@@ -929,7 +932,7 @@ Public Class SalesForceDestinationForm
                         ObjectComboBox.Enabled = True
                         DeleteWarningLabel.Visible = False
                         If Not String.IsNullOrEmpty(SFObject) Then
-                            If SFObject = LEAD_OBJECT OrElse SFObject = CASE_OBJECT OrElse SFObject = ACCOUNT_OBJECT Then
+                            If SFObject.ToLower = LEAD_OBJECT OrElse SFObject.ToLower = CASE_OBJECT OrElse SFObject.ToLower = ACCOUNT_OBJECT Then
                                 AssignmentRulesComboBoxEdit.Enabled = True
                             End If
                         End If
