@@ -283,6 +283,7 @@ Partial Public Class SalesForceSourceForm
             ' The font is scaled by 125 / DpiX unless DPI is 120. At 96 DPI an 8.25 pt font
             ' becomes about 10.74 pt.
             If g.DpiX <> 120 Then Me.Font = New System.Drawing.Font(Me.Font.FontFamily, Me.Font.Size * 125 / g.DpiX)
+            g.Dispose()
 
             ' Suppresses ObjectComboBox_SelectedIndexChanged while saved settings load, so
             ' selecting the saved object does not rebuild and overwrite the saved query. It is
@@ -422,6 +423,15 @@ Partial Public Class SalesForceSourceForm
 
         While Not _quit
             For record As Integer = 0 To qr.records.Length - 1
+                Dim recordColumns As Dictionary(Of String, Int32) = getHeaderRow(qr.records(record).Any, sql)
+                If (recordColumns IsNot Nothing) Then
+                    For Each col As String In recordColumns.Keys
+                        If (Not headerColumns.ContainsKey(col)) Then
+                            headerColumns.Add(col, headerColumns.Count)
+                            _tbl.Columns.Add(col)
+                        End If
+                    Next
+                End If
                 Dim _r As DataRow = _tbl.NewRow
                 getRowData(qr.records(record).Any, sql, headerColumns, _r)
                 _tbl.Rows.Add(_r)
@@ -783,7 +793,11 @@ Partial Public Class SalesForceSourceForm
                 ' metadata against them. The warning label notes that an object with zero rows
                 ' cannot yield metadata.
                 CType(pipelinComponenttWrapper, IDTSDesigntimeComponent100).AcquireConnections(Nothing)
-                CType(pipelinComponenttWrapper, IDTSDesigntimeComponent100).ReinitializeMetaData()
+                Try
+                    CType(pipelinComponenttWrapper, IDTSDesigntimeComponent100).ReinitializeMetaData()
+                Finally
+                    CType(pipelinComponenttWrapper, IDTSDesigntimeComponent100).ReleaseConnections()
+                End Try
             End If
 
             ' Reached only when every step above succeeded; any exception keeps the dialog open.
