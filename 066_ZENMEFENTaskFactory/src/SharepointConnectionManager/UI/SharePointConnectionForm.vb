@@ -18,7 +18,7 @@ Public Class SharePointConnectionForm
     End Property
     ''' <summary>
     ''' Must be called before the form is shown. Load reads from the stored connection manager, and
-    ''' any error there is swallowed.
+    ''' any error there is reported and saving is turned off.
     ''' </summary>
     Public Sub Initialize(ByVal connectionManager As ConnectionManager, ByVal serviceProvider As IServiceProvider, ByVal connections As Connections)
         Me._connectionManager = connectionManager
@@ -91,7 +91,8 @@ Public Class SharePointConnectionForm
             CommonMethods.LoadComboBoxWithEnum(DeploymentTypeLookupEdit, GetType(SharepointDeploymentType), "Choose Deployment")
             LoadFromConnectionManager()
         Catch ex As Exception
-
+            OkButton.Enabled = False
+            MessageHandler.ShowErrorMessage("Could not load the connection manager: " & ex.Message, "Error", Nothing, False)
         End Try
     End Sub
 
