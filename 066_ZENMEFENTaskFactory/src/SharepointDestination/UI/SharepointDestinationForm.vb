@@ -107,6 +107,10 @@ Public Class SharepointDestinationForm
             Return Nothing
         End Try
 
+        If cm Is Nothing Then
+            Return Nothing
+        End If
+
         ' DirectCast throws if the manager's inner object is not a SharepointConnectionManager.
         Dim spConnectionManager As ZENMEFEN.TaskFactory.SharepointConnectionManager.SharepointConnectionManager = DirectCast(cm.InnerObject, ZENMEFEN.TaskFactory.SharepointConnectionManager.SharepointConnectionManager)
         Dim returnedConnection As SharePointConnection = DirectCast(spConnectionManager.AcquireConnection(Nothing), SharePointConnection)
@@ -597,6 +601,7 @@ Public Class SharepointDestinationForm
             ' server.
             _designTimeInstance.AcquireConnections(Nothing)
             _designTimeInstance.ReinitializeMetaData()
+            _designTimeInstance.ReleaseConnections()
 
             ' Cleared so LoadInputColumnsComboBox rebuilds the lookup instead of skipping.
             Me.InputColumnsLookupEdit.DataSource = Nothing
