@@ -160,7 +160,7 @@ Public Class SharepointSourceForm : Inherits BaseForm
 
                     If (ci Is Nothing) Then Return
 
-                    Dim chkRect As New Rectangle(ci.Bounds.Left + 3, vi.Bounds.Top + 3, 12, 12)
+                    Dim chkRect As New Rectangle(ci.Bounds.Left + 3, ci.Bounds.Top + 3, 12, 12)
 
                     If chkRect.Contains(pt) Then
                         ' All ticked unticks everything. None or some ticked ticks everything, so
@@ -1043,7 +1043,7 @@ Public Class SharepointSourceForm : Inherits BaseForm
                 ' Strips every "digits;#" or "letters;#" prefix from the whole serialized rowset
                 ' text before it is parsed, not only from lookup columns. For example "12;#Sales"
                 ' becomes "Sales".
-                Dim rgx As New Regex("[0-9]+;#|[a-zA-z]+;#")
+                Dim rgx As New Regex("[0-9]+;#|[a-zA-Z]+;#")
                 stringReader = New IO.StringReader(rgx.Replace(dsvalues, ""))
             Else
                 stringReader = New IO.StringReader(dsvalues)
