@@ -280,7 +280,8 @@ Public Partial Class SurrogateKeyTransformForm
                         errorMessage += "Please enter the increment." & Environment.NewLine
                     Else
                         ' Validate that increment cannot be negative
-                        If Convert.ToInt32(Me.IncrementTextbox.Text.Trim.Length) < 0 Then
+                        Dim incrementValue As Integer = 0
+                        If Integer.TryParse(Me.IncrementTextbox.Text.Trim, incrementValue) AndAlso incrementValue < 0 Then
                             errorMessage += "The increment cannot be negative." & Environment.NewLine
                         End If
                     End If
@@ -354,10 +355,12 @@ Public Partial Class SurrogateKeyTransformForm
         Else
             IncrementRadioGroup.EditValue = "Text"
         End If
-        If IncrementSource.Value.ToString = "Variable" Then
-            IncrementVariableCombobox.SelectedItem = Increment.Value
-        Else
-            IncrementTextbox.Text = Increment.Value.ToString
+        If Increment IsNot Nothing AndAlso Increment.Value IsNot Nothing Then
+            If IncrementRadioGroup.EditValue.ToString = "Variable" Then
+                IncrementVariableCombobox.SelectedItem = Increment.Value
+            Else
+                IncrementTextbox.Text = Increment.Value.ToString
+            End If
         End If
         Dim Seed As IDTSCustomProperty100 = _MetaData.CustomPropertyCollection("KeySeed")
         If Not Seed Is Nothing Then
@@ -371,10 +374,12 @@ Public Partial Class SurrogateKeyTransformForm
         Else
             SeedRadioGroup.EditValue = "Text"
         End If
-        If SeedSource.Value.ToString = "Variable" Then
-            SeedVariableComboBox.SelectedItem = Seed.Value
-        Else
-            SeedTextbox.Text = Seed.Value.ToString
+        If Seed IsNot Nothing AndAlso Seed.Value IsNot Nothing Then
+            If SeedRadioGroup.EditValue.ToString = "Variable" Then
+                SeedVariableComboBox.SelectedItem = Seed.Value
+            Else
+                SeedTextbox.Text = Seed.Value.ToString
+            End If
         End If
 
 
@@ -793,6 +798,10 @@ Public Partial Class SurrogateKeyTransformForm
                         System.Windows.Forms.MessageBox.Show(String.Format("Table '{0}' created!", shortTableName))
                     Catch ex As Exception
                         System.Windows.Forms.MessageBox.Show("Could not create table: " & ex.Message)
+                    Finally
+                        If connection.State = ConnectionState.Open Then
+                            connection.Close()
+                        End If
                     End Try
 
                 End If
