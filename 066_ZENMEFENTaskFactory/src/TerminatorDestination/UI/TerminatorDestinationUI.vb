@@ -22,10 +22,11 @@ Namespace TerminatorDestination.UI
         ''' Only OK returns True; any other dialog result returns False.
         ''' </summary>
         Public Function [Edit](ByVal parentWindow As IWin32Window, ByVal variables As Variables, ByVal connections As Connections) As Boolean Implements IDtsComponentUI.Edit
-            Dim destinationForm As New TerminatorDestinationForm(connections, variables, Me._dataflowTask, Me._services)
-            If destinationForm.ShowDialog(parentWindow) = DialogResult.OK Then
-                Return True
-            End If
+            Using destinationForm As New TerminatorDestinationForm(connections, variables, Me._dataflowTask, Me._services)
+                If destinationForm.ShowDialog(parentWindow) = DialogResult.OK Then
+                    Return True
+                End If
+            End Using
             Return False
         End Function
 
