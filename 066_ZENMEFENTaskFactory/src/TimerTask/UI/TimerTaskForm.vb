@@ -38,6 +38,7 @@ Public Class TimerTaskForm
         Try
             IsFreeTask = True
             Me._taskHost = taskHost
+            Me.pkg = taskHost
             Me._connections = connections
             Me._serviceProvider = serviceProvider
             Me._connectionService = connectionService
