@@ -545,6 +545,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
             End If
 
             If Me.GetConnManagerNoPrompt IsNot Nothing Then
+                loadedTableList = True
                 FillInputColumnsGrid()
                 MappingsGroup.Enabled = True
             End If
@@ -690,15 +691,18 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
                 Me.componentMetaData.CustomPropertyCollection("DESTINATION_TABLE_NAME").Value = tableName
                 'Reinitialize the component metadata
                 CType(Me.componentWrapper, IDTSDesigntimeComponent100).AcquireConnections(Nothing)
-                CType(Me.componentWrapper, IDTSDesigntimeComponent100).ReinitializeMetaData()
-                CType(Me.componentWrapper, IDTSDesigntimeComponent100).ReleaseConnections()
+                Try
+                    CType(Me.componentWrapper, IDTSDesigntimeComponent100).ReinitializeMetaData()
+                Finally
+                    CType(Me.componentWrapper, IDTSDesigntimeComponent100).ReleaseConnections()
+                End Try
 
                 ' Clears the lookup's data source before the grid is rebound to the refreshed
                 ' mappings.
                 InputColumnsLookupEdit.DataSource = Nothing
 
                 'Get the destination schema table from the table name...
-                Me.destinationExternalColumns = GetDestinationSchemaTableColumns(tableName, Me.cboDestinationConnectionManager.SelectedItem.ToString, Me.ConnectionManagers)
+                Me.destinationExternalColumns = GetDestinationSchemaTableColumns(SharedMethods.FixTableName(tableName), Me.cboDestinationConnectionManager.SelectedItem.ToString, Me.ConnectionManagers)
                 'External destination column collection must have already been updated.
                 Me.columnMappings = RefreshColumnMappingsFromMetadata(componentMetaData, columnMappings, Me.destinationExternalColumns)
 
