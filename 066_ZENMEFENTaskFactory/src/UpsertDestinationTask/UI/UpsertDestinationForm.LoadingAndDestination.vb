@@ -261,6 +261,7 @@ Namespace UpsertDestinationTask.UI
                 If virtualInputCollection Is Nothing OrElse virtualInputCollection.Count = 0 Then
                     MessageHandler.ShowMessage("You must add an input with at least one column before using the upsert destination task.", "Add Input", MessageBoxButtons.OK, MessageBoxIcon.Error, Nothing)
                     Me.Close()
+                    Exit Sub
                 End If
 
                 ' Every path through this handler reaches the HideLoading call in Finally, so the
