@@ -271,7 +271,7 @@ Namespace UpsertDestinationTask.UI
         ''' </summary>
         ''' <remarks></remarks>
         Protected Sub RemoveMappedInputColumnsNotInUse(virtualInput As IDTSVirtualInput100, input As IDTSInput100)
-            ' Any failure stops the remaining removals without reporting it.
+            ' A column that cannot be set to ignored is skipped, and the remaining removals go on.
             Try
                 ' Lineage IDs are collected first because setting a column to ignored removes it
                 ' from the collection being enumerated.
@@ -290,12 +290,16 @@ Namespace UpsertDestinationTask.UI
                 Next
 
                 For Each lineageId As Integer In removeInputColumns
-                    Dim vInputColumn =
-                            virtualInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(lineageId)
+                    Try
+                        Dim vInputColumn =
+                                virtualInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(lineageId)
 
-                    Dim inputColumn =
-                            _parentInstance.SetUsageType(input.ID, virtualInput,
-                                                         vInputColumn.LineageID, DTSUsageType.UT_IGNORED)
+                        Dim inputColumn =
+                                _parentInstance.SetUsageType(input.ID, virtualInput,
+                                                             vInputColumn.LineageID, DTSUsageType.UT_IGNORED)
+                    Catch ex As Exception
+
+                    End Try
                 Next
             Catch ex As Exception
 
