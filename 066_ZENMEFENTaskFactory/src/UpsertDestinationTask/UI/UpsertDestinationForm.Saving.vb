@@ -57,10 +57,10 @@ Namespace UpsertDestinationTask.UI
                         Return False
                     End If
                 End If
-                'Bulk Update
-            ElseIf updateMDMethod = Enums.UpsertUpdateMethod.BulkUpdate Then
-                ' An empty mapping list blocks saving for this method. Other update methods allow
-                ' it.
+                'Column compare
+            ElseIf updateMDMethod = Enums.UpsertUpdateMethod.ColumnCompare Then
+                ' An empty mapping list blocks saving for the column-compare method. Bulk Update
+                ' allows it.
                 If MDColumnMappings.Count = 0 Then
                     Dim res As DialogResult = MessageHandler.ShowMessage("Please select the columns that you would like to compare as part of the update process or change the Update Method to Bulk Update.", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                     Me.XtraTabControl1.SelectedTabPage = Me.UpdateMethodTabPage
