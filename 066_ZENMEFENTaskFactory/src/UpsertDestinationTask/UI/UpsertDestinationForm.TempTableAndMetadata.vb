@@ -239,8 +239,11 @@ Partial Public Class UpsertDestinationForm
             ' Connections are held only for the reinitialize call. Nothing means no transaction is
             ' passed.
             _compUtil.AcquireConnections(Nothing)
-            _compUtil.ReinitializeMetaData()
-            _compUtil.ReleaseConnections()
+            Try
+                _compUtil.ReinitializeMetaData()
+            Finally
+                _compUtil.ReleaseConnections()
+            End Try
 
             _externalTableColumns = GetDestinationSchemaTableColumns(tableName,
                                                                      cboDestinationConnectionManager.SelectedItem.ToString,
@@ -248,7 +251,7 @@ Partial Public Class UpsertDestinationForm
             ' The existing mappings are passed in with the fresh columns, and the result replaces
             ' them.
             _columnMappings = RefreshColumnMappingsFromMetadata(_component, _columnMappings, _externalTableColumns)
-            LoadColumns(cboDestinationTableName.SelectedItem.ToString())
+            LoadColumns(tableName)
 
         Catch ex As Exception
             MessageHandler.ShowMessage(
