@@ -37,7 +37,7 @@ Public Class UpsertDestinationUI : Implements IDtsComponentUI
     Public Function Edit(ByVal parentWindow As System.Windows.Forms.IWin32Window, ByVal variables As Variables, _
                          ByVal connections As Connections) As Boolean Implements IDtsComponentUI.Edit
 
-        Dim editor As New UpsertDestinationForm( _
+        Using editor As New UpsertDestinationForm( _
             connections, _
             variables, _
             Me.component, _
@@ -48,6 +48,7 @@ Public Class UpsertDestinationUI : Implements IDtsComponentUI
         If editor.ShowDialog(parentWindow) = System.Windows.Forms.DialogResult.OK Then
             Return True
         End If
+        End Using
 
         Return False
 
