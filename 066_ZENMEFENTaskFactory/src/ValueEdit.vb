@@ -158,6 +158,7 @@ Public Class ValueEdit
             Case "SYSTEM.CHAR" 'System.Char
                 Return Convert.ToChar(oVal)
             Case "SYSTEM.DATETIME" 'System.DateTime
+                If String.IsNullOrEmpty(Convert.ToString(oVal)) Then Return Nothing
                 Return Convert.ToDateTime(oVal)
             Case "SYSTEM.DBNULL" 'System.DBNull
                 Return DBNull.Value
@@ -207,9 +208,9 @@ Public Class ValueEdit
 
             Dim cbo As ComboBoxEdit = CType(_oEditControl, ComboBoxEdit)
 
-            ' When no list item is selected, the method falls through and returns Nothing.
+            ' When no list item is selected, the text in the editor is returned.
             If cbo.SelectedItem Is Nothing Then
-                ' Nothing
+                Return cbo.Text
             Else
                 Return cbo.SelectedItem
             End If
