@@ -413,10 +413,9 @@ Public Class XmlDestinationForm
     End Function
 
     ''' <summary>
-    ''' Matches only a row whose OutputOrder is exactly currentColumnOrderValue + 1, because the
-    ''' bound starts there and can only shrink. With orders 3 and 5 and a current value of 3,
-    ''' Nothing is returned. When several rows share the matching value, the last one in list order
-    ''' wins.
+    ''' Returns the row with the smallest OutputOrder above currentColumnOrderValue, or Nothing when
+    ''' there is none. With orders 3 and 5 and a current value of 3, the row at 5 is returned. When
+    ''' several rows share the matching value, the last one in list order wins.
     ''' </summary>
     Private Function GetNextonTheListColumnOrderValue(ByVal currentColumnOrderValue As Integer) As XmlDestinationRow
 
@@ -424,7 +423,7 @@ Public Class XmlDestinationForm
 
         Dim selectedRow As XmlDestinationRow = Nothing
 
-        Dim searchCriteria As Integer = currentColumnOrderValue + 1
+        Dim searchCriteria As Integer = Integer.MaxValue
 
         For Each row As XmlDestinationRow In CurrentDataSource
             If row.OutputOrder > currentColumnOrderValue Then
@@ -443,8 +442,8 @@ Public Class XmlDestinationForm
     End Function
 
     ''' <summary>
-    ''' Mirror of GetNextonTheListColumnOrderValue. It matches only an OutputOrder of exactly
-    ''' currentColumnOrderValue - 1, the last match in list order wins, and otherwise it returns
+    ''' Mirror of GetNextonTheListColumnOrderValue. It matches the largest OutputOrder below
+    ''' currentColumnOrderValue, the last match in list order wins, and otherwise it returns
     ''' Nothing.
     ''' </summary>
     Private Function GetPreviousColumnOrderValue(ByVal currentColumnOrderValue As Integer) As XmlDestinationRow
@@ -453,7 +452,7 @@ Public Class XmlDestinationForm
 
         Dim selectedRow As XmlDestinationRow = Nothing
 
-        Dim searchCriteria As Integer = currentColumnOrderValue - 1
+        Dim searchCriteria As Integer = Integer.MinValue
 
         For Each row As XmlDestinationRow In CurrentDataSource
             If row.OutputOrder < currentColumnOrderValue Then
