@@ -242,7 +242,7 @@ Public Class MessageHandler
                 versiontext = assembly.GetName.Version.ToString
             End If
 
-            Call ErrorReporting.ExceptionDialog.ShowException(New ErrorReporting.ExceptionArgs(prompt, "Error", "Task Factory", versiontext, sCallStack, bAddErrorODButton, sEmailTitle, sEmailBody))
+            Call ErrorReporting.ExceptionDialog.ShowException(New ErrorReporting.ExceptionArgs(prompt, title, "Task Factory", versiontext, sCallStack, bAddErrorODButton, sEmailTitle, sEmailBody))
         Catch ex As Exception
             ShowErrorMessageSimple(prompt, False, title, Nothing)
         End Try
