@@ -28,7 +28,7 @@ Public Module ParserUtil
     Public Function IsSSISDataTypeNumeric(ByVal dt As Enums.SSISDataType) As Boolean
         Dim b As Boolean = True
         Select Case dt
-            Case Enums.SSISDataType.DT_I2, Enums.SSISDataType.DT_I4, Enums.SSISDataType.DT_CY, Enums.SSISDataType.DT_DECIMAL, Enums.SSISDataType.DT_I1, Enums.SSISDataType.DT_UI1, Enums.SSISDataType.DT_UI2, Enums.SSISDataType.DT_UI4, Enums.SSISDataType.DT_I8, Enums.SSISDataType.DT_UI8, Enums.SSISDataType.DT_NUMERIC
+            Case Enums.SSISDataType.DT_I2, Enums.SSISDataType.DT_I4, Enums.SSISDataType.DT_CY, Enums.SSISDataType.DT_DECIMAL, Enums.SSISDataType.DT_I1, Enums.SSISDataType.DT_UI1, Enums.SSISDataType.DT_UI2, Enums.SSISDataType.DT_UI4, Enums.SSISDataType.DT_I8, Enums.SSISDataType.DT_UI8, Enums.SSISDataType.DT_NUMERIC, Enums.SSISDataType.DT_R4, Enums.SSISDataType.DT_R8
             Case Else
                 b = False
         End Select
@@ -68,7 +68,7 @@ Public Module ParserUtil
     Public Function IsSSISDataTypeDateTime(ByVal dt As Enums.SSISDataType) As Boolean
         Dim b As Boolean = True
         Select Case dt
-            Case Enums.SSISDataType.DT_DBTIMESTAMP, Enums.SSISDataType.DT_DATE, Enums.SSISDataType.DT_DBTIMESTAMP2
+            Case Enums.SSISDataType.DT_DBTIMESTAMP, Enums.SSISDataType.DT_DATE, Enums.SSISDataType.DT_DBTIMESTAMP2, Enums.SSISDataType.DT_DBDATE
             Case Else
                 b = False
         End Select
@@ -338,7 +338,7 @@ Public Module ParserUtil
             Case Enums.SSISDataType.DT_WSTR
                 returnDataType = TypeCode.String
             Case Enums.SSISDataType.DT_I1
-                returnDataType = TypeCode.Byte
+                returnDataType = TypeCode.SByte
             Case Enums.SSISDataType.DT_I2
                 returnDataType = TypeCode.Int16
             Case Enums.SSISDataType.DT_I4
@@ -346,7 +346,7 @@ Public Module ParserUtil
             Case Enums.SSISDataType.DT_I8
                 returnDataType = TypeCode.Int64
             Case Enums.SSISDataType.DT_UI1
-                returnDataType = TypeCode.UInt16
+                returnDataType = TypeCode.Byte
             Case Enums.SSISDataType.DT_UI2
                 returnDataType = TypeCode.UInt16
             Case Enums.SSISDataType.DT_UI4
@@ -623,7 +623,7 @@ Public Module ParserUtil
             Case "DT_NUMERIC"
                 sCast = "(" & dtISName & "," & PrecisionOrLen & "," & Scale & ")({0})"
             Case "DT_DECIMAL"
-                sCast = "(" & dtISName & "," & PrecisionOrLen & ")({0})"
+                sCast = "(" & dtISName & "," & Scale & ")({0})"
             Case "DT_TEXT"
                 sCast = "(" & dtISName & ",1252)({0})"
             Case "DT_TEXT"
