@@ -448,7 +448,11 @@ Partial Public Class AsmGen
             sb.AppendLine("     Return value")
             sb.AppendLine("  End Function")
             sb.AppendLine("    Private Function SetVariable(ByVal varName As String, ByVal value As Object) As Object")
-            sb.AppendLine("        Dim variables As IDTSVariablesXX = Nothing")
+            If Me.IsDataFlowExpression Then
+                sb.AppendLine("        Dim variables As IDTSVariablesXX = Nothing")
+            Else
+                sb.AppendLine("        Dim variables As Microsoft.SqlServer.Dts.Runtime.Variables = Nothing")
+            End If
             sb.AppendLine("        Try")
             sb.AppendLine("            Vars.LockOneForWrite(varName, variables)")
             sb.AppendLine("            Dim valueConverted As Object=value")
