@@ -185,6 +185,7 @@ Module CharacterFunctions
                 caller.RaiseOnTokenConvertWarning("Case-insensitive replace not supported in SSIS")
                 newSyntax = caller.GetNewSyntax_Generic(tknFun, "REPLACE", convertedArgSyntax, argMissmatch)
             End If
+            If Not argMissmatch Then newSyntax = String.Format("REPLACE({0},{1},{2})", newArgInspectedList(1), newArgInspectedList(2), newArgInspectedList(3))
         Else
             newSyntax = caller.GetNewSyntax_Generic(tknFun, tknFun.RawString, _
                     convertedArgSyntax, False)
@@ -459,6 +460,9 @@ Module CharacterFunctions
                                                           convertedArgSyntax(0))
 
                 NormalizePCDatePartFormatToISDatePart(caller, convertedArgSyntax)
+                Dim datePartArg As Object = convertedArgSyntax(2)
+                convertedArgSyntax(2) = convertedArgSyntax(0)
+                convertedArgSyntax(0) = datePartArg
 
                 newSyntax = caller.GetNewSyntax_Generic(tknFun, "DATEPART", _
                 convertedArgSyntax, argMissMatch)
@@ -482,7 +486,7 @@ Module CharacterFunctions
 
         Dim _arg As String = convertedArgSyntax(2).ToString.Trim
         Dim prefix As Char = _arg(0)
-        _arg = _arg.Replace(prefix, ControlChars.Tab)
+        _arg = _arg.Replace(prefix, ControlChars.Tab).Trim(ControlChars.Tab)
         Dim rp As String = ""
 
         Select Case _arg.ToUpper
@@ -514,7 +518,7 @@ Module CharacterFunctions
                 Return False
         End Select
 
-        convertedArgSyntax(2) = rp.Replace(ControlChars.Tab, prefix)
+        convertedArgSyntax(2) = String.Format("{0}{1}{0}", prefix, rp)
         Return True
     End Function
 
