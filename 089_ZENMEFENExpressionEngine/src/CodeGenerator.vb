@@ -238,10 +238,10 @@ Friend Class CodeGenerator
         If Not _parameterCommonAdded Then
             sb.AppendLine("    Private __CachedDBConnections As New Hashtable")
             sb.AppendLine("    Private Function GetCachedDBConnection(cm As Microsoft.SqlServer.Dts.Runtime.ConnectionManager, sql As String) As IDbConnection")
-            ' The cache key joins the connection manager ID with the hash of the SQL object.
-            ' Each distinct pair therefore opens and keeps its own connection for the life of
-            ' the generated object.
-            sb.AppendLine("        Dim key As String = cm.ID & sql.GetHashCode()")
+            ' The cache key is the connection manager ID alone. Each connection manager therefore
+            ' opens and keeps one connection for the life of the generated object, whatever
+            ' the SQL text.
+            sb.AppendLine("        Dim key As String = cm.ID")
             sb.AppendLine("        If __CachedDBConnections.ContainsKey(key)=False Then")
             sb.AppendLine("            Dim dbconn As IDbConnection = ZENMEFEN.TaskFactory.SharedMethods.GetConnectionFromConnectionManager(cm)")
             sb.AppendLine("            __CachedDBConnections.Add(key, dbconn)")
