@@ -275,6 +275,10 @@ Friend NotInheritable Class EngineHelperInternal
             Return Nothing
         End If
 
+        If pattern.Length = 0 Then
+            Return 0
+        End If
+
         ' Loop through all instances of the string 'text'.
         Dim count As Integer = 0
         Dim i As Integer = 0
@@ -363,7 +367,7 @@ Friend NotInheritable Class EngineHelperInternal
     ''' to the same data type. The first element of the array can be a boolean flag, which is then skipped.
     ''' </summary>
     Public Shared Function x_GREATEST_OR_LEAST(ByVal returnMax As Boolean, ByVal ParamArray args As Object()) As Object
-        Dim ignoreCase As Boolean
+        Dim ignoreCase As Boolean = True
 
         ' Check whether this array contains the boolean flag for setting case-insensitive comparisons
         Dim start As Integer = 0
@@ -374,8 +378,9 @@ Friend NotInheritable Class EngineHelperInternal
         If flagExists Then
             start = 1
             len = args.Length - 1
+            ignoreCase = CBool(args(0))
 
-            If len > 1 Then
+            If len >= 1 Then
                 max = args(1)
             End If
         Else
@@ -390,7 +395,7 @@ Friend NotInheritable Class EngineHelperInternal
             If item Is Nothing Then
                 Return Nothing
             ElseIf TypeOf item Is String Then
-                result = [String].Compare(item, max, Not ignoreCase)
+                result = [String].Compare(item, max, ignoreCase)
             ElseIf x_IsNumericType(item) Then
                 Dim val = CDbl(item)
 
@@ -586,6 +591,9 @@ Friend NotInheritable Class EngineHelperInternal
                     len = (pos + 1)
                 Else
                     pos = value.IndexOf(searchval, pos, len, compType)
+                    If pos < 0 Then
+                        Return 0
+                    End If
                     pos = pos + searchval.Length
                     len = value.Length - pos
                 End If
@@ -714,12 +722,12 @@ Friend NotInheritable Class EngineHelperInternal
             ' Round off to the left of the decimal point
             Dim factor As Double = Math.Pow(10, numDigits * -1) ' numDigits is -ve here
 
-            Return Math.Truncate(Math.Truncate(num) / factor) * factor
+            Return Math.Round(CDbl(num) / factor, If(isBankersRound, MidpointRounding.ToEven, MidpointRounding.AwayFromZero)) * factor
         Else
             If isBankersRound Then
-                Return Math.Round(num, numDigits, MidpointRounding.AwayFromZero)
-            Else
                 Return Math.Round(num, numDigits)
+            Else
+                Return Math.Round(num, numDigits, MidpointRounding.AwayFromZero)
             End If
         End If
     End Function
@@ -1132,7 +1140,7 @@ Friend NotInheritable Class EngineHelperInternal
 
             startPosition = val.Length + startPosition
 
-            If (((startPosition * -1) + length) > val.Length) Then
+            If ((startPosition + length) > val.Length) Then
                 length = -999
             End If
 
@@ -1315,7 +1323,9 @@ Friend NotInheritable Class EngineHelperInternal
         Dim dt As Date = CDate(dtval)
 
         Select Case partformat.ToUpper
-            Case "YYYY", "Y", "YY", "YYY"
+            Case "Y"
+                Return dt.ToString("yyyy").Substring(3, 1)
+            Case "YYYY", "YY", "YYY"
                 Return dt.ToString(partformat.ToLower)
             Case "D", "DD", "DY", "DAY"
                 Return dt.Day
@@ -1598,6 +1608,7 @@ Friend NotInheritable Class EngineHelperInternal
             Msg.Attachments.Dispose()
             Msg.Dispose()
             Msg = Nothing
+            SmtpMail.Dispose()
         End Try
 
         Return True
@@ -1606,9 +1617,11 @@ Friend NotInheritable Class EngineHelperInternal
     ' Determines whether the file is in use or not
     Public Shared Function x_FileInUse(ByVal path As String) As Boolean
         Try
-            Using objStream As New IO.FileStream(path, IO.FileMode.OpenOrCreate)
+            Using objStream As New IO.FileStream(path, IO.FileMode.Open)
             End Using
 
+            Return False
+        Catch fnfEx As System.IO.FileNotFoundException
             Return False
         Catch ioEx As System.IO.IOException
             Return True
