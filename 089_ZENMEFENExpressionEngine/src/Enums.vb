@@ -29,10 +29,10 @@ Public Module Enums
 
        Public Enum enumOperator
            opPlus = 0
-           opMinus = 0
-           opMultiply = 0
-           opDevide = 0
-           opAppend = 0
+           opMinus = 1
+           opMultiply = 2
+           opDevide = 3
+           opAppend = 4
        End Enum
 
        ''' <summary>
