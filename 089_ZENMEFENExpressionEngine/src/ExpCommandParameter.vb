@@ -40,8 +40,8 @@ Public Class ExpCommandParameter
 
         ' CByte throws an OverflowException for a scale outside 0 to 255.
         Scale = CByte(pScale)
-        ' A String parameter takes pPrec as its length; any other type takes it as precision.
-        If DbType = Data.DbType.String Then
+        ' A string or binary parameter takes pPrec as its length; any other type takes it as precision.
+        If DbType = Data.DbType.String OrElse DbType = Data.DbType.AnsiString OrElse DbType = Data.DbType.StringFixedLength OrElse DbType = Data.DbType.AnsiStringFixedLength OrElse DbType = Data.DbType.Binary Then
             Size = pPrec
         Else
             Precision = pPrec
