@@ -57,15 +57,15 @@ Public Class ExpressionAssert
         Else
             ' Byte arrays are compared element by element, and their UTF-8 text goes in the
             ' failure message.
-            If TypeOf resultVal Is Byte() Then
-                Dim sValue1 As String = System.Text.Encoding.UTF8.GetString(DirectCast(Value1, Byte()))
-                Dim sresultVal As String = System.Text.Encoding.UTF8.GetString(DirectCast(resultVal, Byte()))
+            If TypeOf resultVal Is Byte() OrElse TypeOf Value1 Is Byte() Then
+                Dim sValue1 As String = GetString(Value1)
+                Dim sresultVal As String = GetString(resultVal)
 
-                If Not ByteArrayCompare(resultVal, Value1) Then
+                If Not (TypeOf resultVal Is Byte() AndAlso TypeOf Value1 Is Byte()) OrElse Not ByteArrayCompare(resultVal, Value1) Then
                     Throw New Exception(Message & "ByArray not Equal. Expected [ByteToStr:" & sValue1 & "] but returned [ByteToStr:" & sresultVal & "]")
                 End If
             Else
-                If resultVal <> Value1 Then
+                If resultVal Is Nothing OrElse resultVal <> Value1 Then
                     Throw New Exception(Message & "Expected [" & GetString(Value1) & "] but returned [" & GetString(resultVal) & "]")
                 End If
             End If
