@@ -114,6 +114,7 @@ Public Class ExpressionFieldInfo
         Set(ByVal value As Object)
             ' "NULL" in any letter case sets the explicit-null flag. A plain Nothing only
             ' clears the value, which lets GetTestValue generate a sample.
+            _IsNullSet = False
             If value IsNot Nothing AndAlso value.ToString.ToUpper = "NULL" Then
                 _IsNullSet = True
                 _TestValue = Nothing
@@ -155,7 +156,7 @@ Public Class ExpressionFieldInfo
             If String.IsNullOrEmpty(Me.SourceComponent) Then
                 Return quotedName
             Else
-                Return String.Format("[{0}].[{1}]", SourceComponent, quotedName)
+                Return String.Format("[{0}].[{1}]", SourceComponent, Name)
             End If
         End Get
     End Property
