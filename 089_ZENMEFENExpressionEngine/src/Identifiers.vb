@@ -638,7 +638,7 @@ Public Module Identifiers
                 Case Enums.enumTokenType.operator_not
                     newSyntaxCompiled = "!"
                 Case Enums.enumTokenType.operator_concat
-                    newSyntax = "&&"
+                    newSyntax = "+"
                     newSyntaxCompiled = "+"
                 Case Else
                     newSyntaxCompiled = tkn.RawString
