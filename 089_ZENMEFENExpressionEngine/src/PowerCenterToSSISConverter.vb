@@ -965,6 +965,9 @@ IgnorePrefixValidation:
                     End If
                 End If
 
+            ElseIf lineageID = -4 AndAlso (testMode OrElse dftExprFlag) Then
+                ' A repeated -4 placeholder still needs its own single occurrence quoted.
+                retExp = retExp.Substring(0, matchStr.Index + idxSeparator) & Replace(retExp, matchStr.Value, String.Concat("""", colName, """"), matchStr.Index + idxSeparator + 1, 1)
             End If 'placeholder duplicacy check
         Next ''Column loop
 
@@ -973,6 +976,7 @@ IgnorePrefixValidation:
             ' restore test input values , so that the user values are not lost
             RestoreTestValues(retColUsage, tempColumnInputUsage, keepOldTestValues)
             RestoreTestValues(retVarUsage, tempVarInputUsage, keepOldTestValues)
+            RestoreTestValues(retConnUsage, tempConnInputUsage, keepOldTestValues)
         End If
         Return retExp
     End Function
