@@ -6,8 +6,9 @@ Imports System
 Friend Module SpecialFunctions
 
     ''' <summary>
-    ''' Rewrites an IIF call from its already converted arguments. For IS Expression, exactly
-    ''' three arguments are required and any other count goes to the generic mismatch handler.
+    ''' Rewrites an IIF call from its already converted arguments. For IS Expression, or an
+    ''' undefined target, exactly three arguments are required and any other count goes to the
+    ''' generic mismatch handler.
     ''' VB.NET and C# accept two or three. Example: IIF(a,b,c) becomes (a ? b : c) in IS
     ''' Expression.
     ''' </summary>
@@ -16,7 +17,7 @@ Friend Module SpecialFunctions
         Dim result As String
         Dim tokens As System.Collections.ArrayList = caller.SplitAgrs(tknFun, convertedArgSyntax, 3)
 
-        If tokens.Count <> 3 AndAlso caller.TargetLanguage = enumExpressionLanguage.ISExpression Then
+        If tokens.Count <> 3 AndAlso caller.TargetLanguage <> enumExpressionLanguage.VBNet AndAlso caller.TargetLanguage <> enumExpressionLanguage.CSharp Then
             result = caller.GetNewSyntax_Generic_ArgMisMatch(tknFun, tknFun.RawString, convertedArgSyntax, True, 3, tokens.Count)
         Else
 
