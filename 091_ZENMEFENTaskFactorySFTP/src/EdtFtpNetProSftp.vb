@@ -256,6 +256,9 @@ Public Class EdtFtpNetProSftp
             Catch ex As ObjectDisposedException
                 Me.WaitAndResumeTransfer(ex)
             Catch ex As System.IO.IOException
+                If Not IsLocalFileReadable(localFile) Then
+                    Throw
+                End If
                 Me.WaitAndResumeTransfer(ex)
             Catch ex As Exception
                 If ex.Message.Contains("An existing connection was forcibly closed") Then
@@ -266,6 +269,16 @@ Public Class EdtFtpNetProSftp
             End Try
         End While
     End Sub
+
+    Private Shared Function IsLocalFileReadable(ByVal localFile As String) As Boolean
+        Try
+            Using stream As System.IO.FileStream = System.IO.File.OpenRead(localFile)
+            End Using
+            Return True
+        Catch
+            Return False
+        End Try
+    End Function
 
     ''' <summary>
     ''' An ASCII transfer cannot be resumed, so this throws SftpActionFailedException, which
@@ -478,7 +491,7 @@ Public Class EdtFtpNetProSftp
         If (remoteFile.Contains("/")) Then
             ' A path such as "in/data.csv" has its last slash at index 2. It splits into the
             ' folder "in" and the name "data.csv", and the folder is entered before the check.
-            If (remoteFile.LastIndexOf("/"c) > 1) Then
+            If (remoteFile.LastIndexOf("/"c) > 0) Then
                 'get current dir
                 ReturningDir = _secureFtpConnection.ServerDirectory
                 Dim remoteDir As String
