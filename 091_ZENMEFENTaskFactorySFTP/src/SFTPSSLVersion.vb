@@ -8,5 +8,5 @@ Public Enum SFTPSSLVersion
     SSL3 = 0
     TLS1 = 1
     <Description("TLS 1.1")> TLS1_1 = 3
-    <Description("TLS 1.2")> TLS1_2 = 3
+    <Description("TLS 1.2")> TLS1_2 = 4
 End Enum
