@@ -308,7 +308,12 @@ Partial Public Class AdvancedExecutePackageForm
                         sqlServer = pkgPath.Substring(0, pkgPath.IndexOf("\"))
                         additionalPathStart = sqlServer.Length + 1
                         pkgPathWithNoSqlServer = pkgPath.Substring(additionalPathStart)
-                        targetPackage = dtsApp.LoadFromSqlServer2(pkgPathWithNoSqlServer, cm.AcquireConnection(Nothing), Nothing)
+                        Dim serverConnection As Object = cm.AcquireConnection(Nothing)
+                        Try
+                            targetPackage = dtsApp.LoadFromSqlServer2(pkgPathWithNoSqlServer, serverConnection, Nothing)
+                        Finally
+                            cm.ReleaseConnection(serverConnection)
+                        End Try
                     End If
                     passwordEntered = True
                 Catch ex As Exception
@@ -430,7 +435,8 @@ Partial Public Class AdvancedExecutePackageForm
         Try
             ' Takes the part after "::". For "User::Counter", IndexOf is 4, so the start is 6 and
             ' the length is 13 - 4 - 2 = 7, giving "Counter". Items are always built as
-            ' Namespace::Name, so the separator is present.
+            ' Namespace::Name, so the separator is present whenever an item is selected.
+            If Me.TargetPackageVariableCombobox.Text.IndexOf("::") < 0 Then Exit Sub
             Dim sourceObjectName As String = Me.TargetPackageVariableCombobox.Text.Substring(TargetPackageVariableCombobox.Text.IndexOf("::") + 2, TargetPackageVariableCombobox.Text.Length - TargetPackageVariableCombobox.Text.IndexOf("::") - 2)
             ' The child variable is looked up by its bare name, without namespace; a failed lookup
             ' lands in the Catch and shows the full exception.
@@ -544,6 +550,13 @@ Partial Public Class AdvancedExecutePackageForm
 
     Private Sub LoadConnections()
         Me.SourceConnectionCombobox.Properties.Items.Clear()
+        Me.TargetConnectionCombobox.Properties.Items.Clear()
+
+        If targetPackage IsNot Nothing Then
+            For Each childConnection As ConnectionManager In targetPackage.Connections
+                Me.TargetConnectionCombobox.Properties.Items.Add(childConnection.Name)
+            Next
+        End If
 
         ' Parent connections fill the source list, which is cleared first so reloads do not
         ' duplicate entries.
@@ -656,7 +669,7 @@ Partial Public Class AdvancedExecutePackageForm
             ' Same lazy load as the child variable list.
             If targetPackage Is Nothing Then
                 LoadTargetPackage(True)
-                TargetPackageVariableCombobox.ShowPopup()
+                TargetConnectionCombobox.ShowPopup()
             End If
         Catch ex As Exception
 
