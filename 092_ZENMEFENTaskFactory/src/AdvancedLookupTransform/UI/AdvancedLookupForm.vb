@@ -447,7 +447,10 @@ Public Class AdvancedLookupForm
             ' DataType as the cache column, so a DT_I4 column cannot take a DT_WSTR cache column.
             ' Length is not compared.
             If outputColumn.ColumnAction <> "Add New Output" AndAlso outputColumn.ColumnAction <> "Ignore Output" Then
-                For Each idtsInputColumn As IDTSInputColumn100 In mMetaData.InputCollection(0).InputColumnCollection
+                If cacheColumn Is Nothing Then
+                    Return String.Format("Cache column '{0}' no longer exists in the cache. Please set its column action to 'Ignore Output' or choose a different cache column.", outputColumn.ColumnName)
+                End If
+                For Each idtsInputColumn As IDTSVirtualInputColumn100 In mMetaData.InputCollection(0).GetVirtualInput().VirtualInputColumnCollection
                     If outputColumn.ColumnAction = idtsInputColumn.Name AndAlso cacheColumn Is Nothing Then
                         Return String.Format("Cache column '{0}' no longer exists in the cache connection. Please choose a different cache column for '{1}' or set the column action to 'Ignore Output'", outputColumn.ColumnName, idtsInputColumn.Name)
                     End If
