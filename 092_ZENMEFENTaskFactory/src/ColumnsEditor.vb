@@ -151,7 +151,7 @@ Public Class ColumnsEditor
             Me.GridView1.RefreshData()
 
         Catch ex As Exception
-
+            MessageHandler.ShowMessage("An error occurred while changing the data type: " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         End Try
     End Sub
 
@@ -193,7 +193,7 @@ Public Class ColumnsEditor
                     'Decimal
                     If c.Precision = 0 Then errorMessage &= c.Name & " has an invalid precision. Must be between greater than 0. Default is 18." & vbNewLine
                 Case ZENMEFEN.ExpressionEngine.Engine.Enums.DataTypeEnum.ByteString 'Character Binary
-                    If c.Length = 0 Then errorMessage &= c.Name & " has an invalid length. Must be between 1 and 8000." & vbNewLine
+                    If c.Length = 0 OrElse c.Length > 8000 Then errorMessage &= c.Name & " has an invalid length. Must be between 1 and 8000." & vbNewLine
                 Case ZENMEFEN.ExpressionEngine.Engine.Enums.DataTypeEnum.String
                     If c.CodePage = 0 Then errorMessage &= c.Name & " has an invalid code page. Default is 1252." & vbNewLine
                     If c.Length <> 0 Then errorMessage &= c.Name & " has an invalid length. Must be 0." & vbNewLine
