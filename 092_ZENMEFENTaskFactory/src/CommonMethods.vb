@@ -36,7 +36,7 @@ Public Class CommonMethods
 
     Public Shared Function GetTablesFromDatabase(ByVal SqlConnection As System.Data.Common.DbConnection) As DataRow()
         ' Only base tables are kept, ordered by schema and then by name.
-        Dim tableRows() As DataRow = SqlConnection.GetSchema("Tables").Select("table_type='TABLE'", "table_schema, table_name")
+        Dim tableRows() As DataRow = SqlConnection.GetSchema("Tables").Select("table_type='TABLE' OR table_type='BASE TABLE'", "table_schema, table_name")
 
         ' When there are no tables the user is told, and Nothing is returned rather than an empty
         ' array, so callers must test for Nothing.
@@ -209,6 +209,7 @@ Public Class CommonMethods
     ''' displayed text comes from Text.
     ''' </summary>
     Public Shared Sub LoadComboBoxWithEnum(ByVal comboBox As ComboBox, ByVal enumType As Type)
+        comboBox.DataSource = Nothing
         comboBox.Items.Clear()
         Dim list As List(Of ListItem) = New List(Of ListItem)
 
