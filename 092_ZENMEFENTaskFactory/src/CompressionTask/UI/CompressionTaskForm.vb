@@ -64,6 +64,7 @@ Public Class CompressionTaskForm
         Try
             IsFreeTask = False
             mTaskHost = taskHost
+            dtsContainer = taskHost
             mConnections = connections
             mServiceProvider = serviceProvider
             mConnectionService = connectionService
