@@ -257,6 +257,7 @@ Public Class ConnectionInfo
                 Me.EncryptedPassword = En(Me.Password, machineKey)
             End If
         Catch ex As Exception
+            Me.EncryptedPassword = Nothing
         End Try
     End Sub
 
@@ -292,15 +293,20 @@ Public Class ConnectionInfo
         Dim wmiquery As String = "SELECT * FROM " & wminame
 
         ' Define search object based on query
-        Dim searchProcedure As New _
+        Using searchProcedure As New _
           ManagementObjectSearcher(wmiquery)
 
-        ' Process each object (should be only one) in the collection
+            ' Process each object (should be only one) in the collection
 
-        For Each item As ManagementObject In searchProcedure.Get()
-            cpuInfo = item(wmiproperty).ToString()
-            Exit For
-        Next
+            Using results As ManagementObjectCollection = searchProcedure.Get()
+                For Each item As ManagementObject In results
+                    Using item
+                        cpuInfo = item(wmiproperty).ToString()
+                    End Using
+                    Exit For
+                Next
+            End Using
+        End Using
         ' Return the hardware value
         CpuID = cpuInfo
 
@@ -321,7 +327,7 @@ Public Class ConnectionInfo
             cs.FlushFinalBlock()
             En = Convert.ToBase64String(ms.ToArray())
         Catch ex As Exception
-            En = ex.Message
+            En = Nothing
         End Try
     End Function
 
@@ -343,7 +349,7 @@ Public Class ConnectionInfo
             cs.FlushFinalBlock()
             De = Encoding.UTF8.GetString(ms.ToArray())
         Catch ex As Exception
-            De = ex.Message
+            De = Nothing
         End Try
 
     End Function
