@@ -244,6 +244,8 @@ Module ControlsHelper
                     startDummy = i
                     startFounded = True
                     Exit For
+                ElseIf i < index AndAlso text.Chars(i) = Convert.ToChar(187) Then
+                    Exit For
                 End If
             Next i
 
