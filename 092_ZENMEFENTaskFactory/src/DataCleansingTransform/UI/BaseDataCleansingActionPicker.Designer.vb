@@ -26,7 +26,8 @@ Partial Class BaseDataCleansingActionPicker
         Me.colParaName = New DevExpress.XtraGrid.Columns.GridColumn
         Me.colParaBindingType = New DevExpress.XtraGrid.Columns.GridColumn
         Me.RepositoryItemParameterBindingType = New DevExpress.XtraEditors.Repository.RepositoryItemImageComboBox
-        Me.ImageList1 = New System.Windows.Forms.ImageList
+        Me.components = New System.ComponentModel.Container
+        Me.ImageList1 = New System.Windows.Forms.ImageList(Me.components)
         Me.colParaValue = New DevExpress.XtraGrid.Columns.GridColumn
         Me.RepositoryItemParameterValue = New DevExpress.XtraEditors.Repository.RepositoryItemPopupContainerEdit
         Me.PopupContainerControl1 = New DevExpress.XtraEditors.PopupContainerControl
