@@ -162,7 +162,7 @@ Public Class BaseDataCleansingActionPicker
       End If
       lblPropInfo.Text = ""
       mAction = CType(cmbAction.EditValue, DataCleansingActionEnum)
-      Me.cmbAction.ToolTip = Me.mActionLookup(mAction.ToString).Description
+      If Me.mActionLookup.ContainsKey(mAction.ToString) Then Me.cmbAction.ToolTip = Me.mActionLookup(mAction.ToString).Description Else Me.cmbAction.ToolTip = ""
       Dim params As New List(Of DataCleansingActionParameter)
       ' Parameters are cloned rather than bound directly, keeping grid edits away from the
       ' definitions in mActionLookup.
