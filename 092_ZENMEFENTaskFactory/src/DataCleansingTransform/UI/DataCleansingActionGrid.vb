@@ -47,7 +47,7 @@ Public Class DataCleansingActionGrid
     End Sub
 
     Public Sub InitializeMembers(ByVal pComponentMetadata As IDTSComponentMetaData100, ByVal pVariables As Variables)
-        mComponentMetadata = mComponentMetadata
+        mComponentMetadata = pComponentMetadata
         mVariables = pVariables
         DataCleansingActionPicker1.InitializeMembers(pComponentMetadata, pVariables)
     End Sub
@@ -265,6 +265,7 @@ Public Class DataCleansingActionGrid
                 CurrentColumn.Scale = curIDTSInputColumn100.Scale
                 CurrentColumn.Precision = curIDTSInputColumn100.Precision
                 CurrentColumn.CodePage = curIDTSInputColumn100.CodePage
+                CurrentColumn.DataType = curIDTSInputColumn100.DataType
 
             End If
 
