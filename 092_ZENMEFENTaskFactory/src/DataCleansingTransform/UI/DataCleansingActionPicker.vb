@@ -99,9 +99,8 @@ Public Class DataCleansingActionPicker
             Dim lAction As DataCleansingActionEnum = cmbAction.EditValue
 
 
-            ' The indexer throws for an action missing from the lookup; the outer Try swallows it
-            ' and the grid keeps its previous parameters.
-            cmbAction.ToolTip = mActionLookup(lAction.ToString).Description
+            ' An action missing from the lookup gets an empty tooltip and an empty parameter list.
+            cmbAction.ToolTip = If(mActionLookup.ContainsKey(lAction.ToString), mActionLookup(lAction.ToString).Description, "")
             'Clone new instance of parameters from the definition
             Dim lParams As New List(Of DataCleansingActionParameter)
             If mActionLookup.ContainsKey(lAction.ToString) Then
@@ -266,9 +265,9 @@ Public Class DataCleansingActionPicker
         If lParameterType = ParameterTypeEnum.Column OrElse lParameterType = ParameterTypeEnum.Variable Then
             'Lookup column/variable
             If lParameterType = ParameterTypeEnum.Column Then
-                PopulateColumns(CurrentParameter.Value.ToString)
+                PopulateColumns(Convert.ToString(CurrentParameter.Value))
             Else
-                PopulateVariables(CurrentParameter.Value.ToString)
+                PopulateVariables(Convert.ToString(CurrentParameter.Value))
             End If
         Else
             'Values editor
