@@ -107,6 +107,7 @@ Public Class DataCleansingForm
                     ' We'll throw this error when there are columns without the "Action" property set.  It's OK though.
                     Continue For
                 End Try
+                actionParametersString = ""
                 Try
                     actionParametersString = inputColumn.CustomPropertyCollection("ActionParameters").Value.ToString
                 Catch ex As Exception
