@@ -16,7 +16,7 @@ Public Class DataCleansingTransformUI
     End Sub
 
     Public Function Edit(ByVal parentWindow As System.Windows.Forms.IWin32Window, ByVal variables As Microsoft.SqlServer.Dts.Runtime.Variables, ByVal connections As Microsoft.SqlServer.Dts.Runtime.Connections) As Boolean Implements Microsoft.SqlServer.Dts.Pipeline.Design.IDtsComponentUI.Edit
-        Dim f As New DataCleansingForm(connections, variables, metaData, mServiceProvider)
+        Using f As New DataCleansingForm(connections, variables, metaData, mServiceProvider)
         ' Only OK counts as a change. Cancel or closing the dialog returns False, which tells the
         ' designer nothing was edited.
         If f.ShowDialog(parentWindow) = Windows.Forms.DialogResult.OK Then
@@ -24,6 +24,7 @@ Public Class DataCleansingTransformUI
         Else
             Return False
         End If
+        End Using
     End Function
 
     Public Sub Help(ByVal parentWindow As System.Windows.Forms.IWin32Window) Implements Microsoft.SqlServer.Dts.Pipeline.Design.IDtsComponentUI.Help
