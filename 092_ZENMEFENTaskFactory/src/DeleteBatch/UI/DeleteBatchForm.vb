@@ -188,6 +188,9 @@ Public Class DeleteBatchForm
 		If cboDestinationTableName.SelectedItem IsNot Nothing Then
 			mPreviousSelectedDestinationTableName = cboDestinationTableName.SelectedItem.ToString
 		End If
+		If cboDestinationConnectionManager.SelectedItem IsNot Nothing Then
+			mPreviousSelectedDestinationManager = cboDestinationConnectionManager.SelectedItem.ToString
+		End If
 	End Sub
 
 	Private Sub ClearPreviousColumnMappingsIfFormValuesChanged()
@@ -294,7 +297,7 @@ Public Class DeleteBatchForm
 						If column.IsKey Then
 							' A key row must have an input column, since the delete needs a value
 							' for every key.
-							Throw New Exception("The selected key column '" + column.InputColumn + "' cannot have its destination set to <ignore>")
+							Throw New Exception("The selected key column '" + column.DestinationColumn + "' cannot have its destination set to <ignore>")
 						End If
 
 						If (Not String.IsNullOrEmpty(column.InputColumnID)) Then
