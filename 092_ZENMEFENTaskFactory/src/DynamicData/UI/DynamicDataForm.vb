@@ -155,6 +155,7 @@ Partial Public Class DynamicDataForm
                         PackagePathTextbox.Text = folderList.SelectedPath
                         LoadTargetPackage()
                     End If
+                    cm.ReleaseConnection(folderList.ConnectionInfo.ConnectionManager)
                     ' The path is recorded even when the folder dialog is cancelled, so leaving
                     ' the box afterwards does not trigger a reload.
                     mCurrentPath = PackagePathTextbox.Text
@@ -336,7 +337,7 @@ Partial Public Class DynamicDataForm
             If mStartOutput Is Nothing Then Return
             LoadFlowletInputLookupEdit(True)
             LoadInputsGrid()
-            LoadOutputsGrid()
+            LoadOutputsGrid(Nothing, True)
             LoadFlowletVariablesCombobox(True)
             LoadVariablesGrid()
             LoadFlowletConnectionManagersCombobox(True)
@@ -349,6 +350,9 @@ Partial Public Class DynamicDataForm
     Private Sub LoadStartAndEndPoints(ByVal dataFlowTaskid As String)
         Try
             If targetPackage IsNot Nothing Then
+                mStartOutput = Nothing
+                mEndInput = Nothing
+                mInputMappings = Nothing
                 Dim packageExecutables As Executables = targetPackage.Executables
                 ' "0" is the Value of the "<Choose Data Flow Task>" entry added by
                 ' LoadDataFlowTasksLookupEdit, so it means no task was chosen.
@@ -388,7 +392,7 @@ Partial Public Class DynamicDataForm
                 If mEndInput Is Nothing Then
                     Throw New Exception("Could not find the terminator destination component in " + th.Name + ". Choose another data flow task that contains the terminator destination.")
                 End If
-                mSetDataflowTask = True
+                mSetDataflowTask = ChooseDataFlowTaskLookupEdit.EditValue IsNot Nothing
             End If
         Catch ex As Exception
             mSetDataflowTask = False
@@ -409,14 +413,15 @@ Partial Public Class DynamicDataForm
         If dataFlowNuggetProperty IsNot Nothing AndAlso dataFlowNuggetProperty.Value.ToString().Length > 0 Then
             PackagePathTextbox.Text = dataFlowNuggetProperty.Value.ToString()
             mCurrentPath = PackagePathTextbox.Text
-            ' LoadTargetPackage clears the task choice and the grids, so the saved task and
-            ' mappings are restored after it.
-            LoadTargetPackage()
 
             Dim dataFlowNuggetPasswordProperty As IDTSCustomProperty100 = SharedMethods.GetCustomPropertyInCollection(mMetaData.CustomPropertyCollection, "DataFlowNuggetPackagePassword")
             If dataFlowNuggetPasswordProperty IsNot Nothing AndAlso dataFlowNuggetPasswordProperty.Value.ToString().Length > 0 Then
                 PasswordTextbox.Text = dataFlowNuggetPasswordProperty.Value.ToString()
             End If
+
+            ' LoadTargetPackage clears the task choice and the grids, so the saved task and
+            ' mappings are restored after it.
+            LoadTargetPackage()
 
             'DataFlowTaskID
             Dim dataFlowTaskIdProperty As IDTSCustomProperty100 = SharedMethods.GetCustomPropertyInCollection(mMetaData.CustomPropertyCollection, "DataFlowTaskID")
@@ -693,7 +698,12 @@ OutputColumnWasNameChanged:
                         Dim serverName = pkgFileName.Substring(0, pkgFileName.IndexOf("\"))
                         Dim packagePath = pkgFileName.Substring(serverName.Length + 1)
 
-                        targetPackage = pkgApp.LoadFromSqlServer2(packagePath, cm.AcquireConnection(Nothing), Nothing)
+                        Dim rawConnection As Object = cm.AcquireConnection(Nothing)
+                        Try
+                            targetPackage = pkgApp.LoadFromSqlServer2(packagePath, rawConnection, Nothing)
+                        Finally
+                            cm.ReleaseConnection(rawConnection)
+                        End Try
                     End If
 
                     Dim packageExecutables = targetPackage.Executables
