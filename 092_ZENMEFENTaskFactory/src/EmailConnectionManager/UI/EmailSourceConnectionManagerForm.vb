@@ -161,10 +161,10 @@ Public Class EmailSourceConnectionManagerForm
 
     Private Sub TestButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TestButton.Click
 
-        Dim connection As BaseMailConnection = Me.GetConnection()
-        Dim mailAccountType As MailAccountTypeEnum = CInt(AccountTypeComboBox.GetColumnValue(AccountTypeComboBox.Properties.Columns(0)))
-
         Try
+
+            Dim connection As BaseMailConnection = Me.GetConnection()
+            Dim mailAccountType As MailAccountTypeEnum = CInt(AccountTypeComboBox.GetColumnValue(AccountTypeComboBox.Properties.Columns(0)))
 
             Dim infoMessage As String = String.Empty
 
