@@ -83,6 +83,7 @@ Public Class EmailSourceDeleteMessageForm
             Me.mServiceProvider = serviceProvider
             Me.mConnectionService = connectionService
             Me.mDtsVariableService = variableService
+            Me.dtsContainer = taskHost
 
         Catch error_ As Exception
             ' Errors while storing the arguments are shown but do not stop construction, so later
@@ -219,7 +220,7 @@ Public Class EmailSourceDeleteMessageForm
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         ' CONNECTION MANAGER
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-        If EmailConnectionManagerComboBox.SelectedItem.ToString = SelectConnectionManager Then
+        If EmailConnectionManagerComboBox.SelectedItem.ToString = SelectConnectionManager OrElse EmailConnectionManagerComboBox.SelectedItem.ToString = "<Create New Email Connection>" Then
             resultText &= "Please select a connection manager" & Environment.NewLine
         End If
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
