@@ -171,6 +171,12 @@ Public Class ErrorOutputDescriptionForm
             ' properties of the input column. The empty Catch covers an input column that no
             ' longer exists.
             If CBool(row.Cells(IsUsedIndex).Value) = False Then
+                For Each mapped As VirtualInputColumn In _virtualColumns.Collection
+                    If mapped.InputId = inputId AndAlso mapped.InputColumnLineageId = lineageId AndAlso mapped.OutputColumnLineageId > 0 Then
+                        _metaData.OutputCollection(0).OutputColumnCollection.RemoveObjectByID( _
+                            _metaData.OutputCollection(0).OutputColumnCollection.GetOutputColumnByLineageID(mapped.OutputColumnLineageId).ID)
+                    End If
+                Next
                 RemoveColumnIfExists(oldName)
 
                 Try
@@ -187,6 +193,7 @@ Public Class ErrorOutputDescriptionForm
                 ' Rows are matched to virtual columns on both input ID and lineage ID, the same
                 ' pair CheckUniqueName uses to recognise a row as itself.
                 If vcol.InputId <> inputId OrElse vcol.InputColumnLineageId <> lineageId Then Continue For
+                vcol.OutputColumnIsUsed = True
 
                 ' A positive output lineage ID means this input column is already mapped, so only
                 ' the existing output column is renamed to the current alias.
@@ -202,6 +209,9 @@ Public Class ErrorOutputDescriptionForm
                         dtsOutputColumn.SetDataTypeProperties(CType(vcol.DataType, Global.Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType), vcol.Length, vcol.Precision, vcol.Scale, vcol.CodePage)
                         'map the new output column ID to the input column
                         Try
+                            ' The column is taken into the input first, so that it has an input column to
+                            ' hold the property.
+                            _metaData.Instantiate().SetUsageType(inputId, _metaData.InputCollection.GetObjectByID(inputId).GetVirtualInput(), lineageId, DTSUsageType.UT_READONLY)
                             Dim propCollection As IDTSCustomPropertyCollection100 = _metaData.InputCollection.GetObjectByID(inputId). _
                                  InputColumnCollection.GetInputColumnByLineageID(lineageId).CustomPropertyCollection
                             Dim prop = SharedMethods.CreateCustomPropertyInCollection(propCollection, "Output Lineage ID", "", "", "", True, False)
@@ -212,6 +222,7 @@ Public Class ErrorOutputDescriptionForm
                             prop.Value = dtsOutputColumn.LineageID
 
                         Catch ex As Exception
+                            Throw
                         End Try
 
                         ' Each pair of input ID and lineage ID is matched at most once, so the
