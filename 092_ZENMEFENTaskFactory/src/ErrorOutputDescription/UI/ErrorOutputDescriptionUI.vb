@@ -24,12 +24,11 @@ Namespace ErrorOutputDescription.UI
 #Region "View Methods"
         Public Function Edit(ByVal parentWindow As System.Windows.Forms.IWin32Window, ByVal vars As Microsoft.SqlServer.Dts.Runtime.Variables, ByVal cons As Microsoft.SqlServer.Dts.Runtime.Connections) As Boolean Implements IDtsComponentUI.Edit
 
-            Dim form As New ErrorOutputDescriptionForm(_md)
+            Using form As New ErrorOutputDescriptionForm(_md)
             
-            form.ShowDialog(parentWindow)
-
-            Dim editedOK As Boolean = True
-            Return editedOK
+                Dim editedOK As Boolean = (form.ShowDialog(parentWindow) = System.Windows.Forms.DialogResult.OK)
+                Return editedOK
+            End Using
         End Function
 
         Public Sub Initialize(ByVal dtsComponentMetadata As IDTSComponentMetaData100, ByVal serviceProvider As IServiceProvider) Implements IDtsComponentUI.Initialize
