@@ -78,7 +78,9 @@ Public Class ExpressionEditor
                     ' Keeps the current highlighting definition and turns highlighting off, so
                     ' simple mode edits plain text. The saved definition is restored the next time
                     ' the form loads in full mode.
-                    Me._syntaxDef = IIf(Me.txtExpr.Document.Parser.SyntaxDefinition Is Nothing, Nothing, Me.txtExpr.Document.Parser.SyntaxDefinition)
+                    If Not Me.txtExpr.Document.Parser.SyntaxDefinition Is Nothing Then
+                        Me._syntaxDef = Me.txtExpr.Document.Parser.SyntaxDefinition
+                    End If
                     Dim nullSyntDef As SyntaxDefinition = Nothing
                     Me.txtExpr.Document.Parser.Init(nullSyntDef)
                     ControlsHelper.LoadSyntaxBox(curExpCol.Expression, Me.txtExpr, "", True, False)
@@ -188,7 +190,7 @@ Public Class ExpressionEditor
             Me.ValidateAndPopulateGrid()
 
         Catch ex As Exception
-
+            MessageHandler.ShowErrorMessageSimple(ex, False, "Error", Nothing)
         End Try
     End Sub
 
@@ -207,7 +209,7 @@ Public Class ExpressionEditor
             Me.PopulateInputGrid(Me.cloneOutCol)
             Me.SetMessage("<color=darkgreen>Expression parsed and validated successfully!!!</color>", "")
         Else
-            Me.SetMessage("<color=red>Validation failed</color>", msg.ToString)
+            Me.SetMessage("<color=red>Validation failed</color>", Convert.ToString(msg))
         End If
 
     End Sub
@@ -452,7 +454,7 @@ Public Class ExpressionEditor
         End Try
     End Sub
 
-    Private Sub CommonToolbar1_OnCopyClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles CommonToolbar1.OnPasteClick
+    Private Sub CommonToolbar1_OnCopyClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles CommonToolbar1.OnCopyClick
         Try
             If Me._loading Then
                 Exit Sub
