@@ -122,6 +122,7 @@ Imports System.Text.RegularExpressions
                 IntializeControls()
 
                 _taskHost = taskHost
+                variableContainer = taskHost
                 _connections = connections
                 _serviceProvider = serviceProvider
                 _connectionService = connectionService
