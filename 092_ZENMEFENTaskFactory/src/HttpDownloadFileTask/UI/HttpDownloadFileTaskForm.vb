@@ -74,6 +74,8 @@ Public Class HttpDownloadFileTaskForm
             Me.mServiceProvider = serviceProvider
             Me.mConnectionService = connectionService
             Me.mDtsVariableService = variableService
+            Me.dtsContainer = taskHost
+            Me.parentWindow = Me
         Catch ex As Exception
             MessageHandler.ShowErrorMessage(ex.Message, "Error", Me, False)
         End Try
@@ -584,6 +586,7 @@ Public Class HttpDownloadFileTaskForm
             If (builder.DialogResult = DialogResult.OK) Then
                 FileToDownloadExpressionTextbox.Text = builder.Expression
             End If
+            builder.Dispose()
             builder = Nothing
 
         Catch ex As Exception
@@ -646,6 +649,7 @@ Public Class HttpDownloadFileTaskForm
             If (builder.DialogResult = DialogResult.OK) Then
                 LocalFileExpressionTextbox.Text = builder.Expression
             End If
+            builder.Dispose()
             builder = Nothing
 
         Catch ex As Exception
