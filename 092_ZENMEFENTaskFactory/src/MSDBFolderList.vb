@@ -70,9 +70,9 @@ Public Class MSDBFolderList
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
 
         If tvMSDBFolderList.SelectedNode IsNot Nothing Then
-            ' Only package nodes, which carry the "ssis" image key, close the dialog. Selecting a
-            ' folder or the root only shows a message.
-            If tvMSDBFolderList.SelectedNode.ImageKey = "ssis" Then
+            ' When packages are shown, only package nodes, which carry the "ssis" image key, close
+            ' the dialog; selecting a folder or the root then only shows a message.
+            If Not m_ShowPackage OrElse tvMSDBFolderList.SelectedNode.ImageKey = "ssis" Then
                 Me.DialogResult = Windows.Forms.DialogResult.OK
                 Me.Close()
             Else
@@ -118,8 +118,8 @@ Public Class MSDBFolderList
 
             Windows.Forms.Application.DoEvents()
 
-            ' OK becomes usable once any node exists, but the click handler still rejects
-            ' non-package nodes.
+            ' OK becomes usable once any node exists, but when packages are shown the click
+            ' handler still rejects non-package nodes.
             cmdOK.Enabled = tvMSDBFolderList.Nodes.Count > 0
 
             If tvMSDBFolderList.Nodes.Count > 0 Then
