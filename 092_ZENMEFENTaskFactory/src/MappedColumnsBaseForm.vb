@@ -144,12 +144,13 @@ Public Class MappedColumnsBaseForm
 
                 Return sqlConnection
             Catch ex As Exception
-                ' Only an exception whose message contains this code is rethrown as a login
+                ' An exception whose message contains this code is rethrown as a login
                 ' failure. Every other exception, including the one thrown just above, is
-                ' discarded, and the function returns Nothing. Callers must handle Nothing.
+                ' rethrown as it is.
                 If ex.Message.Contains("0x80131904") Then
                     Throw New Exception(String.Format("Failed to login into connection using the {0} connection manager", manager.Name))
                 End If
+                Throw
             End Try
         End If
 
@@ -173,14 +174,25 @@ Public Class MappedColumnsBaseForm
                                           FixTableName(tableName))
 
         'Execute the query
-        Dim destinationMetadata As DataTable = GetCommand(manager, sql, _
-                                                          GetSqlConnectionFromConnectionManager(manager), 0). _
-                                               ExecuteReader(CommandBehavior.SchemaOnly Or _
-                                                             CommandBehavior.KeyInfo). _
-                                               GetSchemaTable()
+        Dim destinationMetadata As DataTable = GetSchemaTableFromQuery(manager, sql)
 
         'Return the destination schema table
         Return destinationMetadata
+    End Function
+
+    Private Function GetSchemaTableFromQuery(ByVal manager As ConnectionManager, ByVal sql As String) As DataTable
+        Dim sqlConnection As DbConnection = GetSqlConnectionFromConnectionManager(manager)
+        Try
+            Using command As IDbCommand = GetCommand(manager, sql, sqlConnection, 0)
+                Using reader As IDataReader = command.ExecuteReader(CommandBehavior.SchemaOnly Or CommandBehavior.KeyInfo)
+                    Return reader.GetSchemaTable()
+                End Using
+            End Using
+        Finally
+            If sqlConnection IsNot Nothing AndAlso sqlConnection.State = ConnectionState.Open Then
+                sqlConnection.Close()
+            End If
+        End Try
     End Function
 
     ''' <summary>
@@ -225,9 +237,7 @@ Public Class MappedColumnsBaseForm
 
         ' Same schema-only query as GetDestinationSchemaTable.
         Dim sql As String = String.Format("select * from {0} where 1=0", FixTableName(tableName))
-        Dim destinationMetadata As DataTable = GetCommand(manager, sql, GetSqlConnectionFromConnectionManager(manager), 0). _
-                                               ExecuteReader(CommandBehavior.SchemaOnly Or CommandBehavior.KeyInfo). _
-                                               GetSchemaTable()
+        Dim destinationMetadata As DataTable = GetSchemaTableFromQuery(manager, sql)
         ' Resolved once, since every row of the schema table shares the same columns.
         Dim IdentityColumn As String = GetIdentityColumnName(destinationMetadata)
 
@@ -343,7 +353,7 @@ Public Class MappedColumnsBaseForm
             Finally
                 ' This runs whether or not loading failed, so the acquired connection is not left
                 ' open.
-                If sqlConnection.State = ConnectionState.Open Then
+                If sqlConnection IsNot Nothing AndAlso sqlConnection.State = ConnectionState.Open Then
                     sqlConnection.Close()
                 End If
             End Try
@@ -548,8 +558,8 @@ Public Class MappedColumnsBaseForm
 
     Protected Function GetIdentityColumnsFromSchema(ByVal destinationMetaDataTable As DataTable) As DataRow()
         Dim IdentityColumn As String = GetIdentityColumnName(destinationMetaDataTable)
-        ' Returns the rows whose identity flag equals 1, or an empty array when there are none.
-        Return destinationMetaDataTable.Select(String.Format("{0}=1", IdentityColumn))
+        ' Returns the rows whose identity flag is set, or an empty array when there are none.
+        Return destinationMetaDataTable.Rows.Cast(Of DataRow)().Where(Function(r) Not IsDBNull(r(IdentityColumn)) AndAlso Convert.ToBoolean(r(IdentityColumn))).ToArray()
     End Function
     Protected Function IsDestinationColumnIdentity(ByVal identityRows As DataRow(), ByVal columnName As String) As Boolean
         If identityRows Is Nothing Then
