@@ -270,7 +270,9 @@ Namespace PGPTask.UI
                     Next
                 Next
 
-                Me.EncryptionPublicKeyFileCombobox.SelectedItem = SharedMethods.GetProperty(mTaskHost, "PublicKeyRing").ToString
+                If SharedMethods.GetProperty(mTaskHost, "PublicKeyRing") IsNot Nothing Then
+                    Me.EncryptionPublicKeyFileCombobox.SelectedItem = SharedMethods.GetProperty(mTaskHost, "PublicKeyRing").ToString
+                End If
             End If
 
         End Sub
