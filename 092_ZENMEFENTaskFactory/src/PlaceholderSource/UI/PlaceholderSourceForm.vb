@@ -76,9 +76,9 @@ Public Class PlaceholderSourceForm
 
             ' Errors from either load step are shown but do not stop construction, so the form can
             ' open with partial data.
-            LoadSavedProperties()
-
             LoadGridWithColumns()
+
+            LoadSavedProperties()
 
         Catch ex As Exception
             MessageHandler.ShowErrorMessage(SharedMethods.GetDataflowException(ex, mMetaData), "Error", Me, False)
@@ -186,11 +186,19 @@ Public Class PlaceholderSourceForm
     End Sub
 
     Private Sub SaveOutputColumns()
-        ' All existing output columns are cleared first, so columns deleted in the grid do not
+        ' Output columns no longer in the grid are removed first, so columns deleted in the grid do not
         ' survive the save.
-        mMetaData.OutputCollection(0).OutputColumnCollection.RemoveAll()
-
         Dim columns As List(Of OutputColumnForPlaceholder) = ColumnsEditor1.GetColumns()
+        Dim keptIDs As New List(Of Integer)
+        For Each gridCol As OutputColumnForPlaceholder In columns
+            keptIDs.Add(gridCol.ID)
+        Next
+        Dim outCols As IDTSOutputColumnCollection100 = mMetaData.OutputCollection(0).OutputColumnCollection
+        For i As Integer = outCols.Count - 1 To 0 Step -1
+            If Not keptIDs.Contains(outCols(i).ID) Then
+                outCols.RemoveObjectByID(outCols(i).ID)
+            End If
+        Next
         For Each col As OutputColumnForPlaceholder In columns
 
             Dim dtsCol As IDTSOutputColumn100 = Nothing
