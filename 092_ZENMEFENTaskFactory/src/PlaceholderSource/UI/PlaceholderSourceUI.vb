@@ -30,12 +30,13 @@ Namespace PlaceholderSource.UI
         ''' and the settings were saved. Cancel or closing the window returns False.
         ''' </summary>
         Public Function Edit(ByVal parentWindow As System.Windows.Forms.IWin32Window, ByVal variables As Microsoft.SqlServer.Dts.Runtime.Variables, ByVal connections As Microsoft.SqlServer.Dts.Runtime.Connections) As Boolean Implements Microsoft.SqlServer.Dts.Pipeline.Design.IDtsComponentUI.Edit
-            Dim task As New PlaceholderSourceForm(connections, variables, metaData, mServiceProvider)
-            If task.ShowDialog(parentWindow) = Windows.Forms.DialogResult.OK Then
-                Return True
-            Else
-                Return False
-            End If
+            Using task As New PlaceholderSourceForm(connections, variables, metaData, mServiceProvider)
+                If task.ShowDialog(parentWindow) = Windows.Forms.DialogResult.OK Then
+                    Return True
+                Else
+                    Return False
+                End If
+            End Using
 
         End Function
 
