@@ -143,6 +143,8 @@ Start:      For Each connection As ConnectionManager In mConnections
     Private Sub SavePropertiesToConnectionManager()
 
         Dim connectionName As String = GetConnectionName()
+        Dim timeout As Integer = Convert.ToInt32(TimeoutTextbox.Text)
+        Dim transferBufferSize As Integer = Convert.ToInt32(TransferBufferSizeTextbox.Text)
 
         With mConnectionManager
             .Properties("Name").SetValue(mConnectionManager, connectionName)
@@ -153,10 +155,10 @@ Start:      For Each connection As ConnectionManager In mConnections
             .Properties("Port").SetValue(mConnectionManager, Convert.ToInt32(PortTextbox.Text))
             .Properties("Username").SetValue(mConnectionManager, UsernameTextbox.Text)
             .Properties("Password").SetValue(mConnectionManager, PasswordTextbox.Text)
-            ' Timeout is parsed here without a prior check in ValidateForm. A non-numeric value
-            ' throws FormatException, which SaveButton_Click catches and reports while the dialog
-            ' stays open.
-            .Properties("Timeout").SetValue(mConnectionManager, Convert.ToInt32(TimeoutTextbox.Text))
+            ' Timeout is parsed above, before any property is written, without a prior check in
+            ' ValidateForm. A non-numeric value throws FormatException, which SaveButton_Click
+            ' catches and reports while the dialog stays open.
+            .Properties("Timeout").SetValue(mConnectionManager, timeout)
             .Properties("DefaultRemoteDirectory").SetValue(mConnectionManager, DefaultRemoteDirectoryTextbox.Text)
             .Properties("UseProxy").SetValue(mConnectionManager, UseProxyCheckbox.Checked)
             .Properties("ProxyType").SetValue(mConnectionManager, ProxyTypeComboBox.GetColumnValue(ProxyTypeComboBox.Properties.Columns(0)))
@@ -174,7 +176,7 @@ Start:      For Each connection As ConnectionManager In mConnections
 
             .Properties("ProxyUsername").SetValue(mConnectionManager, ProxyUsernameTextbox.Text)
             .Properties("ProxyPassword").SetValue(mConnectionManager, ProxyPasswordTextbox.Text)
-            .Properties("TransferBufferSize").SetValue(mConnectionManager, Convert.ToInt32(TransferBufferSizeTextbox.Text))
+            .Properties("TransferBufferSize").SetValue(mConnectionManager, transferBufferSize)
             .Properties("UseBinaryTransfer").SetValue(mConnectionManager, BinaryTransferCheckbox.Checked)
             .Properties("UsePassiveMode").SetValue(mConnectionManager, PassiveModeCheckbox.Checked)
             .Properties("IgnoreServerIP").SetValue(mConnectionManager, IgnoreServerIPCheckbox.Checked)
@@ -256,6 +258,7 @@ Start:      For Each connection As ConnectionManager In mConnections
             ' radio EditValue is assigned there before any items exist, and changing the
             ' connection type in load can touch Items(1) before these items are added.
             AddAuthenticationModes()
+            ConnectionTypeComboBox_EditValueChanged(ConnectionTypeComboBox, EventArgs.Empty)
         Catch ex As Exception
             ' A load failure is reported but the form still opens, possibly with only some fields
             ' filled.
