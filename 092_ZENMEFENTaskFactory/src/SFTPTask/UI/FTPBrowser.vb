@@ -15,6 +15,7 @@ Public Class FTPBrowser
     Private _currentFileName As String = String.Empty
     Private _selectedPath As String = String.Empty
     Private _browserMode As BrowserTypeEnum = BrowserTypeEnum.Files_And_Folders
+    Private _openedConnection As Boolean = False
 
     Public ReadOnly Property SelectedPath() As String
         Get
@@ -51,6 +52,7 @@ Public Class FTPBrowser
             ' Connects only when not already connected, so an open session is reused.
             If Not _connection.IsConnected Then
                 _connection.Connect()
+                _openedConnection = True
             End If
         End If
     End Sub
@@ -69,6 +71,13 @@ Public Class FTPBrowser
         Catch ex As Exception
             MessageHandler.ShowErrorMessage(ex.Message, "Error occurred", Me, False)
         End Try
+    End Sub
+
+    Private Sub FTPBrowser_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        ' A session opened by the browser is closed however the dialog ends.
+        If _openedConnection AndAlso Not _connection Is Nothing AndAlso _connection.IsConnected Then
+            _connection.Disconnect()
+        End If
     End Sub
 
     Private Sub InitializeBrowser(ByVal initialPath As String)
