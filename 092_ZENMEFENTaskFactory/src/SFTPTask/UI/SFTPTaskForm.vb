@@ -116,6 +116,8 @@ Public Class SFTPTaskForm
 
         IncludeRemoteSubdirectoriesCheckbox.Enabled = False
         IncludeRemoteSubDirectoriesLabel.Enabled = False
+        IncludeLocalSubdirectoriesCheckbox.Enabled = False
+        IncludeLocalSubdirectoriesLabel.Enabled = False
 
         LocalFileFilterLabel.Enabled = False
         LocalFileFilterTextbox.Enabled = False
@@ -275,7 +277,7 @@ Public Class SFTPTaskForm
                 LocalGroupControl.Enabled = False
                 mBrowserType = FTPBrowser.BrowserTypeEnum.Files_And_Folders
                 RemoteDirectoryTextbox.Tag = strRemoteFileTooltip
-                RemoteDirectoryVariableComboBox.Tag = strRemoteFileTooltip
+                RemoteDirectoryVariableComboBox.Tag = strRemoteFileVariableTooltip
             Case Else
                 Me.RemoteDirectoryLabel.Text = ("Remote directory:")
                 RemoteDirectoryTextbox.Tag = strRemoteDirectoryLeaveBlankTooltip
@@ -448,7 +450,7 @@ Public Class SFTPTaskForm
             End If
         End If
 
-        If currentAction = Enums.TaskActionEnum.GET_FILES_LIST_FROM_REMOTE_DIRECTORY Then
+        If currentAction = Enums.TaskActionEnum.GET_FILES_LIST_FROM_REMOTE_DIRECTORY OrElse currentAction = Enums.TaskActionEnum.GET_FILES_LIST_FROM_DIRECTORY_INCLUDE_SUBDIRECTORIES Then
             If FileExistsVariableCombobox.SelectedItem.ToString = Me.SelectNewVariable OrElse FileExistsVariableCombobox.SelectedItem.ToString = Me.CreateNewVariable Then
                 strValidation &= "Select the variable that will contain the result of the get files list" & Environment.NewLine
             End If
