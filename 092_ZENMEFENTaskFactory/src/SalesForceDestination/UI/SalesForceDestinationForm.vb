@@ -361,9 +361,10 @@ Public Class SalesForceDestinationForm
                 DeleteWarningLabel.Visible = True
             End If
 
-            _isLoadingForm = False
         Catch ex As Exception
             MessageHandler.ShowErrorMessage(ex.Message, "Error", Nothing, False)
+        Finally
+            _isLoadingForm = False
         End Try
     End Sub
 
@@ -373,6 +374,7 @@ Public Class SalesForceDestinationForm
             Dim sForceConnection As SalesForceConnection = SalesForceConnectionManager.SharedMethods.GetConnectionFromConnectionManager(manager)
 
             If sForceConnection IsNot Nothing Then
+              Try
                 Dim service As SforceService = GetSForceService(sForceConnection)
 
                 If service IsNot Nothing Then
@@ -391,6 +393,9 @@ Public Class SalesForceDestinationForm
                         _assignmentRulesDictionary.Add(manager.Name, items)
                     End If
                 End If
+              Finally
+                sForceConnection.Close()
+              End Try
             End If
         End If
     End Sub
@@ -398,7 +403,7 @@ Public Class SalesForceDestinationForm
     'all from meta data
     Private Sub LoadCustomProperties()
         BatchSizeTextbox.Text = _metaData.CustomPropertyCollection("BatchSize").Value.ToString()
-        Dim objectName As String = IIf(_metaData.CustomPropertyCollection("DestinationObjectName").Value IsNot Nothing, _metaData.CustomPropertyCollection("DestinationObjectName").Value.ToString(), String.Empty).ToString
+        Dim objectName As String = If(_metaData.CustomPropertyCollection("DestinationObjectName").Value IsNot Nothing, _metaData.CustomPropertyCollection("DestinationObjectName").Value.ToString(), String.Empty).ToString
 
         If Not String.IsNullOrEmpty(objectName) Then
             ' The saved object becomes the only item, so the form opens without calling the
@@ -523,7 +528,7 @@ Public Class SalesForceDestinationForm
             Return False
         End If
 
-        propertyValue = IIf(_metaData.CustomPropertyCollection(propertyName) IsNot Nothing, _metaData.CustomPropertyCollection(propertyName).Value.ToString(), Nothing).ToString()
+        propertyValue = If(_metaData.CustomPropertyCollection(propertyName) IsNot Nothing AndAlso _metaData.CustomPropertyCollection(propertyName).Value IsNot Nothing, _metaData.CustomPropertyCollection(propertyName).Value.ToString(), Nothing)
 
         If propertyValue Is Nothing Then
             Return False
@@ -765,7 +770,10 @@ Public Class SalesForceDestinationForm
             Else
                 ' Called only to test that a connection can be acquired. Any exception is reported
                 ' as a missing connection.
-                GetSForceConnectionManager()
+                Dim testConnection As SalesForceConnection = GetSForceConnectionManager()
+                If testConnection IsNot Nothing Then
+                    testConnection.Close()
+                End If
             End If
 
         Catch ex As Exception
@@ -787,10 +795,11 @@ Public Class SalesForceDestinationForm
                 End If
 
                 ObjectComboBox.ShowPopup()
-                _isLoadingDropdown = False
             End If
         Catch ex As Exception
             MessageHandler.ShowErrorMessage(ex.Message, "Error", Nothing, False)
+        Finally
+            _isLoadingDropdown = False
         End Try
 
 
@@ -934,8 +943,8 @@ Public Class SalesForceDestinationForm
                 ObjectComboBox.Enabled = True
                 DeleteWarningLabel.Visible = False
                 If Not String.IsNullOrEmpty(selectedObject) Then
-                    ' Matches only the lowercase names "lead" and "case" as written.
-                    If selectedObject = LeadString OrElse selectedObject = CaseString Then
+                    ' The name is compared in lower case, so "Lead" and "LEAD" also match.
+                    If selectedObject.ToLower = LeadString OrElse selectedObject.ToLower = CaseString Then
                         AssignmentRulesComboBoxEdit.Enabled = True
                     End If
                 End If
@@ -954,7 +963,7 @@ Public Class SalesForceDestinationForm
                     ObjectComboBox.Enabled = True
                     DeleteWarningLabel.Visible = False
                     If Not String.IsNullOrEmpty(selectedObject) Then
-                        If selectedObject = LeadString OrElse selectedObject = CaseString OrElse selectedObject = AccountString Then
+                        If selectedObject.ToLower = LeadString OrElse selectedObject.ToLower = CaseString OrElse selectedObject.ToLower = AccountString Then
                             AssignmentRulesComboBoxEdit.Enabled = True
                         End If
                     End If
@@ -1074,6 +1083,7 @@ Public Class SalesForceDestinationForm
 
         If ObjectComboBox.SelectedItem Is Nothing Then
             MessageHandler.ShowMessage("Please choose an object first", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+            Exit Sub
         End If
 
         If ConnectionComboBox.SelectedItem.ToString = SelectConnectionManager Then
