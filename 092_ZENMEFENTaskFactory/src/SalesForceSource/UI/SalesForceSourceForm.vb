@@ -290,6 +290,9 @@ Public Class SalesForceSourceForm
     Private Sub BuildSQLQueryFromObject(ByVal objectType As String)
 
         Dim x As DescribeSObjectResult = Me.GetSObject(objectType)
+        If x Is Nothing Then
+            Exit Sub
+        End If
 
         'reset the syntaxbox
         ControlsHelper.LoadSyntaxBox(String.Empty, Me.SyntaxBoxControl1, String.Empty, False, False)
@@ -331,6 +334,7 @@ Public Class SalesForceSourceForm
             If g.DpiX <> 120 Then
                 Me.Font = New Font(Me.Font.FontFamily, Me.Font.Size * 125 / g.DpiX)
             End If
+            g.Dispose()
             ' This flag stops ObjectComboBox.SelectedIndexChanged from rebuilding the query while
             ' the saved object name is restored, which would overwrite the saved QueryStatement.
             isLoadingForm = True
@@ -557,8 +561,8 @@ Public Class SalesForceSourceForm
                 '<sf:foo><records><sf:bar/><sf:baz/></records></sf:foo>
                 Dim fieldInfo As IDictionary(Of String, String) = GetChildParentRelationshipFieldInfo(element, query)
 
-                ' An empty but non-null result writes nothing for this element.
-                If fieldInfo IsNot Nothing Then
+                ' An empty result falls back to the element's own local name as a single column.
+                If fieldInfo IsNot Nothing AndAlso fieldInfo.Count > 0 Then
                     For Each kvp As KeyValuePair(Of String, String) In fieldInfo
                         Dim columnName As String = kvp.Key
                         Dim columnValue As String = kvp.Value
@@ -803,7 +807,11 @@ Public Class SalesForceSourceForm
                 ' The custom properties above are written first so that the component is
                 ' reinitialized against the new query, object and connection.
                 mDesignTimeComponent.AcquireConnections(Nothing)
-                mDesignTimeComponent.ReinitializeMetaData()
+                Try
+                    mDesignTimeComponent.ReinitializeMetaData()
+                Finally
+                    mDesignTimeComponent.ReleaseConnections()
+                End Try
 
             End If
             Me.DialogResult = Windows.Forms.DialogResult.OK
@@ -887,7 +895,12 @@ Public Class SalesForceSourceForm
 
                 'check for an existing object name in script, otherwise just set the combox to the first item
                 If Not String.IsNullOrEmpty(mMetaData.CustomPropertyCollection("SalesForceObjectName").Value.ToString()) Then
-                    Me.ObjectComboBox.SelectedItem = mMetaData.CustomPropertyCollection("SalesForceObjectName").Value.ToString()
+                    isLoadingForm = True
+                    Try
+                        Me.ObjectComboBox.SelectedItem = mMetaData.CustomPropertyCollection("SalesForceObjectName").Value.ToString()
+                    Finally
+                        isLoadingForm = False
+                    End Try
                 End If
 
                 Me.ObjectComboBox.ShowPopup()
