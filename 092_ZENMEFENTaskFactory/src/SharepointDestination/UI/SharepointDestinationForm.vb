@@ -44,6 +44,10 @@ Public Class SharepointDestinationForm
             Return Nothing
         End Try
 
+        If local_ConnectionManager Is Nothing Then
+            Return Nothing
+        End If
+
         Dim connection As SharePointConnection
         connection = CType(CType(local_ConnectionManager.InnerObject, ZENMEFEN.TaskFactory.SharepointConnectionManager.SharepointConnectionManager).AcquireConnection(Nothing), SharePointConnection)
         ' Connecting right away makes connection errors appear when the connection is chosen, not
