@@ -211,7 +211,7 @@ Namespace SharepointSource.UI
                 ' both in step.
                 If info IsNot Nothing Then
                     'Invoke the Check All command if the check box has been clicked
-                    Dim rect As New Rectangle(info.Bounds.Left + 3, vi.Bounds.Top + 3, 12, 12)
+                    Dim rect As New Rectangle(info.Bounds.Left + 3, info.Bounds.Top + 3, 12, 12)
                     If rect.Contains(p) Then
                         If IsAllSelected(GridView1) Then
                             CheckOrUncheckRows(False)
@@ -359,8 +359,11 @@ Namespace SharepointSource.UI
                 ' rebuild. LoadOutputRows(True) discards unsaved ticks.
                 SaveProperties()
                 _mDesignTimeComponent.AcquireConnections(Nothing)
-                _mDesignTimeComponent.ReinitializeMetaData()
-                _mDesignTimeComponent.ReleaseConnections()
+                Try
+                    _mDesignTimeComponent.ReinitializeMetaData()
+                Finally
+                    _mDesignTimeComponent.ReleaseConnections()
+                End Try
                 StepsListbox.Enabled = True
                 LoadOutputRows(True)
                 AddFilterColumns()
@@ -680,7 +683,7 @@ Namespace SharepointSource.UI
         ''' digit, such as the space from _x0020_, stays encoded.
         ''' </summary>
         Private Function ConvertHexNameToNormalColumns(ByVal xml As String) As String
-            Dim xmlEncodingName As String = "_x([0-9]+)_"
+            Dim xmlEncodingName As String = "_x([0-9A-F]+)_"
             Dim re As New Regex(xmlEncodingName, RegexOptions.IgnoreCase)
             Dim matches As MatchCollection = re.Matches(xml)
             If matches.Count = 0 Then
