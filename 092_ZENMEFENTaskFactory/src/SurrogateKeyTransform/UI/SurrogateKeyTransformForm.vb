@@ -172,9 +172,9 @@ Public Class SurrogateKeyTransformForm
 
                     Catch ex As Exception
                         ' Any exception from GetConnectionFromConnectionManager, including the
-                        ' minimum version check, ends up here with this one message, and its own
-                        ' text is not shown.
-                        errorMessages += "Could not find get a connection from the connection manager."
+                        ' minimum version check, ends up here, and its own text is added to this
+                        ' message.
+                        errorMessages += "Could not find get a connection from the connection manager. The error returned was '" & ex.Message & "'." & Environment.NewLine
                     End Try
 
                 End If
@@ -353,11 +353,11 @@ Public Class SurrogateKeyTransformForm
         End If
 
         '   Increment Variable
-        If myIncrementSource.Value.ToString = "Variable" Then
+        If Not myIncrement Is Nothing AndAlso Not myIncrement.Value Is Nothing AndAlso IncrementRadioGroup.EditValue.ToString = "Variable" Then
             ' The stored value is selected as an item, so it shows only if the variable list holds
             ' a matching entry.
             IncrementVariableCombobox.SelectedItem = myIncrement.Value
-        Else
+        ElseIf Not myIncrement Is Nothing AndAlso Not myIncrement.Value Is Nothing Then
             IncrementTextbox.Text = myIncrement.Value.ToString
         End If
 
@@ -377,9 +377,9 @@ Public Class SurrogateKeyTransformForm
         End If
 
         '   Seed Variables
-        If mySeedSource.Value.ToString = "Variable" Then
+        If Not mySeed Is Nothing AndAlso Not mySeed.Value Is Nothing AndAlso SeedRadioGroup.EditValue.ToString = "Variable" Then
             SeedVariableComboBox.SelectedItem = mySeed.Value
-        Else
+        ElseIf Not mySeed Is Nothing AndAlso Not mySeed.Value Is Nothing Then
             SeedTextbox.Text = mySeed.Value.ToString
         End If
 
@@ -774,11 +774,15 @@ Public Class SurrogateKeyTransformForm
                     MessageBox.Show(String.Format("Table '{0}' created!", tableOnly))
                 Catch ex As Exception
                     MessageBox.Show("Could not create table: " & ex.Message)
+                Finally
+                    If request.State = ConnectionState.Open Then
+                        request.Close()
+                    End If
                 End Try
             End If
 
         Catch ex As Exception
-            MessageHandler.ShowErrorMessage("Error Occurred", ex.Message, Nothing, False)
+            MessageHandler.ShowErrorMessage(ex.Message, "Error Occurred", Nothing, False)
         End Try
     End Sub
 
