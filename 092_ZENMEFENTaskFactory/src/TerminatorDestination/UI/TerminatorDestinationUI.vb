@@ -31,9 +31,10 @@ Public Class TerminatorDestinationUI
     ''' </summary>
     Public Function Edit(ByVal parentWindow As System.Windows.Forms.IWin32Window, ByVal variables As Microsoft.SqlServer.Dts.Runtime.Variables, ByVal connections As Microsoft.SqlServer.Dts.Runtime.Connections) As Boolean Implements Microsoft.SqlServer.Dts.Pipeline.Design.IDtsComponentUI.Edit
 
-        Dim dlg As New TerminatorDestinationForm(connections, variables, metaData, mServiceProvider)
         Dim retVal As DialogResult
-        retVal = dlg.ShowDialog(parentWindow)
+        Using dlg As New TerminatorDestinationForm(connections, variables, metaData, mServiceProvider)
+            retVal = dlg.ShowDialog(parentWindow)
+        End Using
 
         ' Only OK returns True, which tells the designer the component was changed; Cancel or
         ' closing the dialog returns False.
