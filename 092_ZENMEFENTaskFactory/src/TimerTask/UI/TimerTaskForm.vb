@@ -370,6 +370,7 @@ Public Class TimerTaskForm
             ' variable.
             If Me.DateTimeVariableComboBox.SelectedItem.ToString = Me.CreateNewVariable Then
                 mDtsVariableService = TryCast(mServiceProvider.GetService(GetType(IDtsVariableService)), IDtsVariableService)
+                Me.dtsContainer = mTaskHost
                 Dim newVar As Variable = mDtsVariableService.PromptAndCreateVariable(Me.parentWindow, Me.dtsContainer)
                 If newVar IsNot Nothing Then
                     Me.LoadVariablesIntoComboBox(Me.DateTimeVariableComboBox, newVar.Name, mTaskHost.Variables, TypeCode.DateTime)
