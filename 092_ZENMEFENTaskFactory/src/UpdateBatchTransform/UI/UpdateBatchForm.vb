@@ -217,6 +217,9 @@ Public Class UpdateBatchForm
             ' and drop mappings made for the old table.
             mPreviousSelectedDestinationTableName = Me.cboDestinationTableName.SelectedItem.ToString
         End If
+        If Not Me.cboDestinationConnectionManager.SelectedItem Is Nothing Then
+            mPreviousSelectedDestinationManager = Me.cboDestinationConnectionManager.SelectedItem.ToString
+        End If
     End Sub
 
     ' Clears the column mappings if the user change the table name after
@@ -681,10 +684,13 @@ Public Class UpdateBatchForm
 
             ' refresh metadata
             DirectCast(mDesignTimeComponent, IDTSDesigntimeComponent100).AcquireConnections(Nothing)
-            ' ReinitializeMetaData reads the connection and table name written just above. It must
-            ' run between AcquireConnections and ReleaseConnections.
-            DirectCast(mDesignTimeComponent, IDTSDesigntimeComponent100).ReinitializeMetaData()
-            DirectCast(mDesignTimeComponent, IDTSDesigntimeComponent100).ReleaseConnections()
+            Try
+                ' ReinitializeMetaData reads the connection and table name written just above. It must
+                ' run between AcquireConnections and ReleaseConnections.
+                DirectCast(mDesignTimeComponent, IDTSDesigntimeComponent100).ReinitializeMetaData()
+            Finally
+                DirectCast(mDesignTimeComponent, IDTSDesigntimeComponent100).ReleaseConnections()
+            End Try
 
             ' Clear the input column information from the GUI (cache)
             InputColumnsLookupEdit.DataSource = Nothing
