@@ -87,9 +87,13 @@ Namespace UpsertDestinationTask.UI
             FailBeforeScriptCheckbox.Checked = _
                Convert.ToBoolean(mMetaData.CustomPropertyCollection("Fail Component If Before Script Throws Exception").Value)
 
-            ControlsHelper.LoadSyntaxBox(mMetaData.CustomPropertyCollection("Before Script").Value.ToString, BeforeScriptTextbox, "ZENMEFEN.TaskFactory.SQLServer7_SQL.syn", True, True)
+            If mMetaData.CustomPropertyCollection("Before Script").Value IsNot Nothing Then
+                ControlsHelper.LoadSyntaxBox(mMetaData.CustomPropertyCollection("Before Script").Value.ToString, BeforeScriptTextbox, "ZENMEFEN.TaskFactory.SQLServer7_SQL.syn", True, True)
+            End If
 
-            ControlsHelper.LoadSyntaxBox(mMetaData.CustomPropertyCollection("After Script").Value.ToString, AfterScriptTextBox, "ZENMEFEN.TaskFactory.SQLServer7_SQL.syn", True, True)
+            If mMetaData.CustomPropertyCollection("After Script").Value IsNot Nothing Then
+                ControlsHelper.LoadSyntaxBox(mMetaData.CustomPropertyCollection("After Script").Value.ToString, AfterScriptTextBox, "ZENMEFEN.TaskFactory.SQLServer7_SQL.syn", True, True)
+            End If
 
             Dim commandTimeoutProperty As IDTSCustomProperty100 = mMetaData.CustomPropertyCollection("COMMAND_TIMEOUT")
             If commandTimeoutProperty IsNot Nothing AndAlso commandTimeoutProperty.Value IsNot Nothing Then
@@ -114,7 +118,9 @@ Namespace UpsertDestinationTask.UI
                     ' the selection.
                     TableVariableCombobox.SelectedIndex = TableVariableCombobox.FindStringExact(variableProperty.Value.ToString)
 
-                    mPreviousSelectedDestinationTableName = mVariables(variableProperty.Value).Value.ToString
+                    If TableVariableCombobox.SelectedIndex >= 0 Then
+                        mPreviousSelectedDestinationTableName = mVariables(variableProperty.Value).Value.ToString
+                    End If
                 End If
             End If
 
