@@ -158,9 +158,10 @@ Namespace UpsertDestinationTask.UI
                         End If
                     End If
                 Catch ex As Exception
-                    ' An exception here only shows this message. The function does not return
-                    ' False, so saving goes on.
+                    ' An exception here shows this message and the function returns False, so
+                    ' nothing is saved.
                     MessageHandler.ShowMessage("Could not validate the row flag settings. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                    Return False
                 End Try
             End If
 
@@ -466,7 +467,7 @@ Namespace UpsertDestinationTask.UI
 
                 If (cboDestinationTableName.SelectedItem.ToString = "<Create New Table...>") Then
 
-                    Dim lCreateNewTableForm As New CreateNewTableForm(GetSelectedConnectionManager(), mMetaData, mServiceProvider)
+                    Using lCreateNewTableForm As New CreateNewTableForm(GetSelectedConnectionManager(), mMetaData, mServiceProvider)
 
                     ' If the dialog is cancelled, the combo stays on "<Create New Table...>" and
                     ' nothing is reloaded.
@@ -487,6 +488,7 @@ Namespace UpsertDestinationTask.UI
 
                         LoadColumnMappingsAndMetadataTables(lNewTableNameCreated)
                     End If
+                    End Using
                 Else
                     ' Clearing the cache forces a fresh fetch of the destination columns, even
                     ' when the same table is selected again.
