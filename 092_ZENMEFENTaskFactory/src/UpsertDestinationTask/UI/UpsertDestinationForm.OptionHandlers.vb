@@ -468,7 +468,7 @@ Namespace UpsertDestinationTask.UI
                     Dim newVariable As Variable = variableService.PromptAndCreateVariable(Me, container, "TableName", "User", GetType(String))
 
                     If newVariable IsNot Nothing Then
-                        LoadVariablesIntoComboBox(mVariables, TableVariableCombobox, GetStringTypeCodes(), newVariable.Name)
+                        LoadVariablesIntoComboBox(mVariables, TableVariableCombobox, GetStringTypeCodes(), String.Format("{0}::{1}", newVariable.Namespace, newVariable.Name))
                     Else
                         TableVariableCombobox.SelectedIndex = 0
                     End If
