@@ -68,8 +68,11 @@ Namespace UpsertDestinationTask.UI
 
                 'Need to reacquire connections in order to reinitialize metadata
                 mDesignTimeComponent.AcquireConnections(Nothing)
-                mDesignTimeComponent.ReinitializeMetaData()
-                mDesignTimeComponent.ReleaseConnections()
+                Try
+                    mDesignTimeComponent.ReinitializeMetaData()
+                Finally
+                    mDesignTimeComponent.ReleaseConnections()
+                End Try
 
                 'Updates the external metadata columns for the input columns combo box
                 mExternalColumnsCopy = GetDestinationSchemaTableColumns(name, _
