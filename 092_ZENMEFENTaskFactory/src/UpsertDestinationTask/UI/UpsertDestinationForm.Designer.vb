@@ -330,7 +330,7 @@ Partial Class UpsertDestinationForm
         '
         'IconPictureBox
         '
-        Me.IconPictureBox.Location = New System.Drawing.Point(4647, 5)
+        Me.IconPictureBox.Location = New System.Drawing.Point(647, 5)
         Me.IconPictureBox.Margin = New System.Windows.Forms.Padding(4)
         Me.IconPictureBox.Size = New System.Drawing.Size(33, 34)
         '
