@@ -856,7 +856,7 @@ Public Class XmlDestinationForm
             If ca IsNot Nothing Then
                 ' The hit box is built from the same offsets used to draw the header checkbox in
                 ' GridView1_CustomDrawColumnHeader.
-                Dim checkBoxBounds As Rectangle = New Rectangle(ca.Bounds.Left + 3, vi.Bounds.Top + 3, 12, 12)
+                Dim checkBoxBounds As Rectangle = New Rectangle(ca.Bounds.Left + 3, ca.Bounds.Top + 3, 12, 12)
                 If checkBoxBounds.Contains(p) Then
                     If (IsAllSelected(Me.GridView1)) Then
                         CheckOrUncheckRows(False)
