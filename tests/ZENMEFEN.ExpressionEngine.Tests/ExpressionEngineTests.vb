@@ -98,4 +98,9 @@ Public Class ExpressionEngineTests
 
         Assert.Equal({"Invalid column or identifier [Weight]. Make sure column exists and it is selected in the input columns list."}, converter.Errors.Cast(Of String).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub RoundTakesAHalfAwayFromZero()
+        Assert.Equal(3.0, CDbl(Evaluate("ROUND(Price / 4)", Enums.SSISDataType.DT_R8, New Dictionary(Of String, Object) From {{"Price", 10}})))
+    End Sub
 End Class
