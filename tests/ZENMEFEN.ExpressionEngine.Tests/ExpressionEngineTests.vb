@@ -103,4 +103,9 @@ Public Class ExpressionEngineTests
     Public Sub RoundTakesAHalfAwayFromZero()
         Assert.Equal(3.0, CDbl(Evaluate("ROUND(Price / 4)", Enums.SSISDataType.DT_R8, New Dictionary(Of String, Object) From {{"Price", 10}})))
     End Sub
+
+    <Fact>
+    Public Sub RoundToHundredsRoundsAnUpperHalfUp()
+        Assert.Equal(1300.0, CDbl(Evaluate("ROUND(Price, -2)", Enums.SSISDataType.DT_R8, New Dictionary(Of String, Object) From {{"Price", 1260}})))
+    End Sub
 End Class
