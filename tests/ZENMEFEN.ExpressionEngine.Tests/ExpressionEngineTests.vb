@@ -108,4 +108,9 @@ Public Class ExpressionEngineTests
     Public Sub RoundToHundredsRoundsAnUpperHalfUp()
         Assert.Equal(1300.0, CDbl(Evaluate("ROUND(Price, -2)", Enums.SSISDataType.DT_R8, New Dictionary(Of String, Object) From {{"Price", 1260}})))
     End Sub
+
+    <Fact>
+    Public Sub SubstrFromTheEndStopsAtTheLastCharacter()
+        Assert.Equal("ef", Evaluate("SUBSTR(Name, -2, 5)", Enums.SSISDataType.DT_WSTR, New Dictionary(Of String, Object) From {{"Name", "abcdef"}}))
+    End Sub
 End Class
