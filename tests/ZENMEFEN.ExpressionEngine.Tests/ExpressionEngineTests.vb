@@ -113,4 +113,12 @@ Public Class ExpressionEngineTests
     Public Sub SubstrFromTheEndStopsAtTheLastCharacter()
         Assert.Equal("ef", Evaluate("SUBSTR(Name, -2, 5)", Enums.SSISDataType.DT_WSTR, New Dictionary(Of String, Object) From {{"Name", "abcdef"}}))
     End Sub
+
+    <Fact>
+    Public Sub IifWithoutFalsePartGivesZeroForAFloatColumn()
+        Dim result = Evaluate("IIF(Price > 100, 1.5)", Enums.SSISDataType.DT_R8, New Dictionary(Of String, Object) From {{"Price", 6}})
+
+        Assert.NotNull(result)
+        Assert.Equal(0.0, CDbl(result))
+    End Sub
 End Class
