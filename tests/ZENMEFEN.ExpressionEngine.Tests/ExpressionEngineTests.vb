@@ -121,4 +121,9 @@ Public Class ExpressionEngineTests
         Assert.NotNull(result)
         Assert.Equal(0.0, CDbl(result))
     End Sub
+
+    <Fact>
+    Public Sub GreatestWithCaseFlagAndOneValueReturnsTheValue()
+        Assert.Equal("abc", Evaluate("GREATEST(TRUE, Name)", Enums.SSISDataType.DT_WSTR, New Dictionary(Of String, Object) From {{"Name", "abc"}}))
+    End Sub
 End Class
