@@ -126,4 +126,9 @@ Public Class ExpressionEngineTests
     Public Sub GreatestWithCaseFlagAndOneValueReturnsTheValue()
         Assert.Equal("abc", Evaluate("GREATEST(TRUE, Name)", Enums.SSISDataType.DT_WSTR, New Dictionary(Of String, Object) From {{"Name", "abc"}}))
     End Sub
+
+    <Fact>
+    Public Sub DatePartYGivesTheLastDigitOfTheYear()
+        Assert.Equal("6", Evaluate("GET_DATE_PART(TO_DATE('2016-06-15'), 'Y')", Enums.SSISDataType.DT_WSTR, New Dictionary(Of String, Object)))
+    End Sub
 End Class
