@@ -131,4 +131,9 @@ Public Class ExpressionEngineTests
     Public Sub DatePartYGivesTheLastDigitOfTheYear()
         Assert.Equal("6", Evaluate("GET_DATE_PART(TO_DATE('2016-06-15'), 'Y')", Enums.SSISDataType.DT_WSTR, New Dictionary(Of String, Object)))
     End Sub
+
+    <Fact>
+    Public Sub VariableSetTwiceInOneExpressionEvaluates()
+        Assert.Equal(3, CInt(Evaluate("SETVARIABLE($$Count, 1) + SETVARIABLE($$Count, 2)", Enums.SSISDataType.DT_I4, New Dictionary(Of String, Object))))
+    End Sub
 End Class
