@@ -136,4 +136,13 @@ Public Class ExpressionEngineTests
     Public Sub VariableSetTwiceInOneExpressionEvaluates()
         Assert.Equal(3, CInt(Evaluate("SETVARIABLE($$Count, 1) + SETVARIABLE($$Count, 2)", Enums.SSISDataType.DT_I4, New Dictionary(Of String, Object))))
     End Sub
+
+    <Fact>
+    Public Sub NegativeTestValueOfASignedByteColumnIsKept()
+        Dim fld As New ExpressionFieldInfo("Delta", 13, Enums.SSISDataType.DT_I1, 0, 0, 0, "")
+
+        fld.TestValueStr = "-5"
+
+        Assert.Equal(CSByte(-5), fld.GetTestValue())
+    End Sub
 End Class
