@@ -145,4 +145,13 @@ Public Class ExpressionEngineTests
 
         Assert.Equal(CSByte(-5), fld.GetTestValue())
     End Sub
+
+    <Fact>
+    Public Sub AssertOfZeroFailsOnANullResult()
+        Dim check As New ExpressionAssert(0, ExpressionAssertAction.Equal) With {.Message = "Total: "}
+
+        Dim ex = Assert.Throws(Of Exception)(Function() check.Assert(Nothing))
+
+        Assert.Equal("Total: Expected [0] but returned [<NULL>]", ex.Message)
+    End Sub
 End Class
