@@ -154,4 +154,18 @@ Public Class ExpressionEngineTests
 
         Assert.Equal("Total: Expected [0] but returned [<NULL>]", ex.Message)
     End Sub
+
+    <Fact>
+    Public Sub ConnectionTestValueIsKeptWhenTheExpressionIsConvertedAgain()
+        Dim converter = NewConverter()
+        Dim fld As New ExpressionFieldInfo("Result", 0, Enums.SSISDataType.DT_WSTR, 100, 0, 0, "QUERYVALUE(@@[Src], 'select 1')")
+        converter.ConvertSyntax(New ExpressionParser(), fld, Enums.enumExpressionLanguage.ifPowerCenter, Enums.enumExpressionLanguage.ifSSIS)
+        Dim cols As List(Of ExpressionFieldInfo) = Nothing, vars As List(Of ExpressionFieldInfo) = Nothing, conns As List(Of ExpressionFieldInfo) = Nothing
+        PowerCenterToSSISConverter.ReplaceExpressionWithBufferIndex(fld.ExpressionWithPlaceholders, cols, vars, conns, True, Enums.enumExpressionLanguage.ifSSIS, True, converter, Nothing, True)
+        conns.Single().TestValue = "Data Source=db1"
+
+        PowerCenterToSSISConverter.ReplaceExpressionWithBufferIndex(fld.ExpressionWithPlaceholders, cols, vars, conns, True, Enums.enumExpressionLanguage.ifSSIS, True, converter, Nothing, True)
+
+        Assert.Equal("Data Source=db1", conns.Single().TestValue)
+    End Sub
 End Class
