@@ -635,8 +635,11 @@ Namespace AdvancedExecutePackageTask
                             Else
                                 If targetMapping.Contains("$Package") Then
                                     targetMapping = targetMapping.Replace("$Package::", "")
+                                    pkg.Parameters.Item(targetMapping).Value = GetSourceMappingVariableValue(sourceMapping, variableDispenser, environment)
+                                Else
+                                    targetMapping = targetMapping.Replace("$Project::", "")
+                                    pkg.Project.Parameters.Item(targetMapping).Value = GetSourceMappingVariableValue(sourceMapping, variableDispenser, environment)
                                 End If
-                                pkg.Parameters.Item(targetMapping).Value = GetSourceMappingVariableValue(sourceMapping, variableDispenser, environment)
                             End If
                         End If
                     Catch ex As Exception
