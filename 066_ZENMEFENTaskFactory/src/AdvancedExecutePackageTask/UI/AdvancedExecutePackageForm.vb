@@ -586,7 +586,12 @@ Public Class AdvancedExecutePackageForm
                             ' Substring throw, which ends in the error message below.
                             Dim folder As String = pathToPackage.Substring(0, pathToPackage.IndexOf("\"))
                             Dim packagePath As String = pathToPackage.Substring(folder.Length + 1)
-                            m_app = app.LoadFromSqlServer2(packagePath, connectionManager.AcquireConnection(Nothing), Nothing)
+                            Dim serverConnection As Object = connectionManager.AcquireConnection(Nothing)
+                            Try
+                                m_app = app.LoadFromSqlServer2(packagePath, serverConnection, Nothing)
+                            Finally
+                                connectionManager.ReleaseConnection(serverConnection)
+                            End Try
                         End If
                     End If
 
