@@ -57,6 +57,7 @@ Namespace CompressionTask.UI
             Try
                 Me.IsFreeTask = False
                 _taskHost = taskHost
+                _container = taskHost
                 _connections = connections
                 _serviceProvider = serviceProvider
                 _connectionService = connectionService
