@@ -54,6 +54,8 @@ Public Class HttpDownloadFileTaskForm
             Me._serviceProvider = serviceProvider
             Me._connectionService = connectionService
             Me._variableService = variableService
+            Me._container = taskHost
+            Me._parentWindow = Me
         Catch ex As Exception
             MessageHandler.ShowErrorMessage(ex.Message, "Error", Me, False)
         End Try
@@ -550,6 +552,7 @@ Public Class HttpDownloadFileTaskForm
                 'Set Expression
                 FileToDownloadExpressionTextbox.Text = builder.Expression
             End If
+            builder.Dispose()
             builder = Nothing 'Clean up expression builder
         Catch ex As Exception
             MessageHandler.ShowErrorMessage(ex.Message, "Error occurred", Me, False)
@@ -608,6 +611,7 @@ Public Class HttpDownloadFileTaskForm
                 'Set Expression
                 LocalFileExpressionTextbox.Text = builder.Expression
             End If
+            builder.Dispose()
             builder = Nothing 'Clean up expression builder
         Catch ex As Exception
             MessageHandler.ShowErrorMessage(ex.Message, "Error occurred", Me, False)
