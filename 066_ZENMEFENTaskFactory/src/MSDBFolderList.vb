@@ -80,9 +80,10 @@ Public Class MSDBFolderList
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
         ' With nothing selected the click does nothing and the form stays open.
         If (Not Me.tvMSDBFolderList.SelectedNode Is Nothing) Then
-            ' Only package nodes carry the "ssis" key. Folder, root, catalog and project nodes
-            ' keep the dialog open even though AfterSelect may already have changed SelectedPath.
-            If tvMSDBFolderList.SelectedNode.ImageKey = "ssis" Then
+            ' When packages are shown, only package nodes carry the "ssis" key. Folder, root,
+            ' catalog and project nodes then keep the dialog open even though AfterSelect may
+            ' already have changed SelectedPath.
+            If Not Me.ShowPackage OrElse tvMSDBFolderList.SelectedNode.ImageKey = "ssis" Then
                 Me.DialogResult = Windows.Forms.DialogResult.OK
                 Me.Close()
             Else
@@ -330,8 +331,8 @@ Public Class MSDBFolderList
                 t = enumAllPackages.Current
 
                 If t.Flags = DTSPackageInfoFlags.Package Then
-                    ' When ShowPackage is False no "ssis" node is ever added here, so OK cannot
-                    ' accept any node.
+                    ' When ShowPackage is False no "ssis" node is added here, and OK accepts the
+                    ' selected folder.
                     If Me.ShowPackage Then
 
                         tn = New TreeNode(t.Name)
