@@ -133,4 +133,33 @@ Public Class EdtFtpNetProSftpTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub UploadFile_OfALocalFileThatCannotBeRead_FailsInsteadOfRetrying()
+        Dim localFile = IO.Path.GetTempFileName()
+        Try
+            Using server As New LoopbackFtpServer(New Dictionary(Of String, String()) From {{"/", {}}}),
+                  writing As New IO.FileStream(localFile, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None)
+                Dim connection = ConnectionTo(server)
+                Dim failure As Exception = Nothing
+                Dim upload As New Threading.Thread(
+                    Sub()
+                        Try
+                            connection.UploadFile(localFile, "data.csv")
+                        Catch ex As Exception
+                            failure = ex
+                        End Try
+                    End Sub) With {.IsBackground = True}
+
+                upload.Start()
+
+                ' Each retry waits 10 seconds, so an upload that is still running after 25 has
+                ' retried at least twice.
+                Assert.True(upload.Join(TimeSpan.FromSeconds(25)), "the upload is still retrying")
+                Assert.IsAssignableFrom(Of IO.IOException)(failure)
+            End Using
+        Finally
+            IO.File.Delete(localFile)
+        End Try
+    End Sub
+
 End Class
