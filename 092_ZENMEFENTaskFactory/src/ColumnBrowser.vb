@@ -141,11 +141,13 @@ Public Class ColumnBrowser
     End Sub
 
     ''' <summary>
-    ''' Expects LoadColumns to have run; GetColumnRootNode returns Nothing when LoadUI got no
-    ''' columns.
+    ''' Adds the Columns root first when LoadUI got no columns, so GetColumnRootNode finds it.
     ''' </summary>
     Public Sub RefreshTreeForUsedCols(ByVal inputFields As List(Of ExpressionFieldInfo))
         Dim columnRootNode = GetColumnRootNode()
+        If columnRootNode Is Nothing AndAlso inputFields IsNot Nothing Then
+            columnRootNode = ControlsHelper.AddTreeNode(Me.tvColumnsAndVars.Nodes, Me.ROOT_NODE_COLUMNS, Nothing, "closedfolder", "openfolder", "")
+        End If
         RefreshTreeForUsedFields(inputFields, columnRootNode)
     End Sub
 
