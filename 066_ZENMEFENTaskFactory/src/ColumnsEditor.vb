@@ -132,7 +132,7 @@ Public Class ColumnsEditor
     ''' <param name="e">Event arguments</param>
     Private Sub DataTypeGridLookupEdit_EditValueChanged(sender As Object, e As EventArgs) Handles DataTypeGridLookupEdit.EditValueChanged
         Try
-            ' Any exception in this handler is swallowed, for example when no column object is
+            ' Any exception in this handler is reported, for example when no column object is
             ' behind the focused row. The cell then keeps its earlier values.
             Dim currentColumn As OutputColumnForPlaceholder = GridView1.GetRow(GridView1.FocusedRowHandle)
 
@@ -190,7 +190,7 @@ Public Class ColumnsEditor
             ' refresh redraws them.
             GridView1.RefreshData()
         Catch ex As Exception
-
+            MessageHandler.ShowMessage("An error occurred while changing the data type: " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
         End Try
     End Sub
 
