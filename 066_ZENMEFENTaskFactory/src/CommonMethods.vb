@@ -40,9 +40,9 @@ Public Class CommonMethods
 	''' Gets a list of tables (as DataRows) from a database.
 	''' </summary>
 	Public Shared Function GetTablesFromDatabase(ByVal SqlConnection As DbConnection) As DataRow()
-		' Keeps only rows typed 'TABLE', so views are left out. Rows are ordered by schema, then
-		' name.
-		Dim rows As DataRow() = SqlConnection.GetSchema("Tables").[Select]("table_type='TABLE'", "table_schema, table_name")
+		' Keeps only rows typed 'TABLE' (OLE DB) or 'BASE TABLE' (ADO.NET SQL), so views are left
+		' out. Rows are ordered by schema, then name.
+		Dim rows As DataRow() = SqlConnection.GetSchema("Tables").[Select]("table_type='TABLE' OR table_type='BASE TABLE'", "table_schema, table_name")
 		' An empty result shows a message and returns Nothing, not an empty array, so callers must
 		' check for Nothing.
 		If rows.Length > 0 Then
