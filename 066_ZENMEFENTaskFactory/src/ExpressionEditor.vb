@@ -76,8 +76,11 @@ Public Class ExpressionEditor
                     End Select
 
                     ' Keep the current highlighting definition before Init(Nothing) clears it for
-                    ' plain-text editing. The advanced branch restores it on a later LoadUI call.
-                    _savedSyntaxDefinition = txtExpr.Document.Parser.SyntaxDefinition
+                    ' plain-text editing. The advanced branch restores it on a later LoadUI call. A
+                    ' second simple load finds none and keeps the one saved before.
+                    If txtExpr.Document.Parser.SyntaxDefinition IsNot Nothing Then
+                        _savedSyntaxDefinition = txtExpr.Document.Parser.SyntaxDefinition
+                    End If
                     Dim sdef As Alsing.SourceCode.SyntaxDefinition = Nothing
                     txtExpr.Document.Parser.Init(sdef)
 
