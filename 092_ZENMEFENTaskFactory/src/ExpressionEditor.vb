@@ -51,7 +51,7 @@ Public Class ExpressionEditor
 
             Me._parent = parent
             Me._allColumns = allColumns
-            Me.DisableExpressionTesting = curExpCol.DisableExpressionTest
+            Me.DisableExpressionTesting = curExpCol IsNot Nothing AndAlso curExpCol.DisableExpressionTest
 
             Me.iterationCount.Value = 1
             Me.GridControl1.DataSource = Nothing
@@ -215,8 +215,8 @@ Public Class ExpressionEditor
     End Sub
 
     ''' <summary>
-    ''' errMsg only decides the colour of the result box; the label shows msg as HTML with colour
-    ''' tags.
+    ''' errMsg decides the colour of the result box and, when present, is shown in it; the label
+    ''' shows msg as HTML with colour tags.
     ''' </summary>
     Public Sub SetMessage(ByVal msg As String, ByVal errMsg As String)
         Me.lblMsg.Visible = True
@@ -225,6 +225,7 @@ Public Class ExpressionEditor
         If String.IsNullOrEmpty(errMsg) Then
             Me.txtResult.ForeColor = Color.Black
         Else
+            Me.txtResult.Text = errMsg
             Me.txtResult.ForeColor = Color.Red
         End If
 
