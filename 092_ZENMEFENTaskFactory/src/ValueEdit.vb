@@ -92,8 +92,9 @@ Public Class ValueEdit
     End Function
     Public Shared Function GetTypedValue(ByVal oVal As Object, ByVal sTypeName As String) As Object
         Dim oReturn As Object
-        ' There is no SYSTEM.OBJECT case, so an Object type name yields a string. Convert gives 0,
-        ' False or DateTime.MinValue for Nothing, and throws on unparsable or out-of-range text.
+        ' There is no SYSTEM.OBJECT case, so an Object type name yields a string. Convert gives 0
+        ' or False for Nothing, and throws on unparsable or out-of-range text. A date from Nothing
+        ' or empty text gives Nothing.
         Select Case sTypeName.ToUpper
             Case "SYSTEM.BOOLEAN"
                 oReturn = Convert.ToBoolean(oVal)
@@ -102,6 +103,7 @@ Public Class ValueEdit
             Case "SYSTEM.CHAR"
                 oReturn = Convert.ToChar(oVal)
             Case "SYSTEM.DATETIME"
+                If String.IsNullOrEmpty(Convert.ToString(oVal)) Then Return Nothing
                 oReturn = Convert.ToDateTime(oVal)
             Case "SYSTEM.DBNULL"
                 ' DBNull and Empty ignore the input value.
@@ -145,7 +147,7 @@ Public Class ValueEdit
             Dim ctlCB As ComboBoxEdit
             ctlCB = CType(_EditControl, ComboBoxEdit)
             If ctlCB.SelectedItem Is Nothing Then
-                Return Nothing
+                Return ctlCB.Text
             End If
             Return ctlCB.SelectedItem
         ElseIf TypeOf _EditControl Is DevExpress.XtraEditors.CheckEdit Then
