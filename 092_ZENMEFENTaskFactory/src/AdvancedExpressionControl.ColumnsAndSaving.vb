@@ -155,8 +155,8 @@ Partial Public Class AdvancedExpressionControl
     Private Sub LoadColumnsWithVariableAction()
         Dim deserializeExpressionColumns As List(Of ExpressionColumn)
 
-        ' A failed deserialization is ignored, so the variable columns are simply missing from
-        ' the grid, and the load continues.
+        ' A failed deserialization is reported to the user. The variable columns are then missing
+        ' from the grid, and the load continues.
         Try
             deserializeExpressionColumns = ExpressionBaseUtil.DeSerializeVariableColumns(mMetaData)
 
@@ -169,6 +169,7 @@ Partial Public Class AdvancedExpressionControl
             Next
 
         Catch ex As System.Exception
+            MessageHandler.ShowErrorMessage(ex, "Error", Nothing, False)
         End Try
 
     End Sub
