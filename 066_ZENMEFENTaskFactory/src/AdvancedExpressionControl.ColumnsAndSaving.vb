@@ -274,7 +274,7 @@ Partial Public Class AdvancedExpressionControl
     Private Sub PopulateGridFromModelObject()
 
         Try
-            ' Exceptions are swallowed. Items added before a failure stay in the grid.
+            ' Exceptions are reported. Items added before a failure stay in the grid.
             Dim variables As List(Of ExpressionColumn) = ExpressionBaseUtil.DeSerializeVariableColumns(m_dataFlowComponent)
             If variables Is Nothing Then
                 Exit Sub
@@ -286,7 +286,7 @@ Partial Public Class AdvancedExpressionControl
 
 
         Catch ex As Exception
-
+            MessageHandler.ShowErrorMessage(ex, "Error", Nothing, False)
         End Try
 
 
