@@ -584,7 +584,7 @@ Partial Public Class AdvancedExpressionControl
             successflag = False
             Return Nothing
         Else
-            If (showResult = True) Then MessageHandler.ShowMessage((execResult.ToString), "Test Result (Using Placeholder Values)", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information, Nothing)
+            If (showResult = True) Then MessageHandler.ShowMessage((Convert.ToString(execResult)), "Test Result (Using Placeholder Values)", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information, Nothing)
             successflag = True
             Return execResult
         End If
