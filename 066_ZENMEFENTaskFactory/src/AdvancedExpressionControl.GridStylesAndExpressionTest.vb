@@ -339,7 +339,7 @@ Partial Public Class AdvancedExpressionControl
             Return Nothing
         Else
             If showResult Then
-                MessageHandler.ShowMessage(expResult.ToString, "Test Result (Using Placeholder Values)", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
+                MessageHandler.ShowMessage(Convert.ToString(expResult), "Test Result (Using Placeholder Values)", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, Nothing)
             End If
             successflag = True
             Return expResult
