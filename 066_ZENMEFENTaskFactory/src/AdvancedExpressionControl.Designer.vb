@@ -680,7 +680,7 @@ Partial Public Class AdvancedExpressionControl
         '
         Me.upDownMaxWarnings.Location = New System.Drawing.Point(127, 112)
         Me.upDownMaxWarnings.Maximum = New Decimal(New Integer() {10000, 0, 0, 0})
-        Me.upDownMaxWarnings.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
+        Me.upDownMaxWarnings.Minimum = New Decimal(New Integer() {0, 0, 0, 0})
         Me.upDownMaxWarnings.Name = "upDownMaxWarnings"
         Me.upDownMaxWarnings.Size = New System.Drawing.Size(76, 20)
         Me.upDownMaxWarnings.TabIndex = 12
