@@ -6,12 +6,12 @@ Public Class DXMenuItemNew
 
     Public Property Caption() As String
         Get
-            ' Tag must be Nothing or convertible to Integer. Nothing becomes 0 and falls back to
-            ' the base caption.
-            Return If(CInt(Me.Tag) = 14, "Is Null", If(CInt(Me.Tag) = 15, "Is Not Null", MyBase.Caption))
+            ' The wrapped item's Tag must be Nothing or convertible to Integer. Nothing becomes 0
+            ' and falls back to the wrapped item's caption.
+            Return If(CInt(menuItem.Tag) = 14, "Is Null", If(CInt(menuItem.Tag) = 15, "Is Not Null", menuItem.Caption))
         End Get
         Set(ByVal value As String)
-            MyBase.Caption = value
+            menuItem.Caption = value
         End Set
     End Property
 
@@ -20,7 +20,7 @@ Public Class DXMenuItemNew
     End Sub
 
     ''' <summary>
-    ''' Image reads and writes the wrapped item, unlike Caption.
+    ''' Image, like Caption, reads and writes the wrapped item.
     ''' </summary>
     Public Property Image() As Image
         Get
