@@ -20,4 +20,14 @@ Public Class ExpressionControlAndHelpersTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ColumnsEditorRefusesABinaryColumnLongerThan8000Bytes()
+        Using editor As New ZENMEFEN.TaskFactory.ColumnsEditor()
+            editor.SetColumns(New List(Of ZENMEFEN.TaskFactory.OutputColumnForPlaceholder) From {
+                New ZENMEFEN.TaskFactory.OutputColumnForPlaceholder() With {.Name = "Photo", .DataType = ZENMEFEN.TaskFactory.Enums.DataTypeEnum.DT_BYTES, .Length = 9000}})
+
+            Assert.Contains("Photo has an invalid length", editor.ValidateColumns())
+        End Using
+    End Sub
+
 End Class
