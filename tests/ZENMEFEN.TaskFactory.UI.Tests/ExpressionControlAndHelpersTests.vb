@@ -30,4 +30,9 @@ Public Class ExpressionControlAndHelpersTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ValueEditGivesNoDateForAnEmptyDateText()
+        Assert.Null(ZENMEFEN.TaskFactory.ValueEdit.GetTypedValue("", "System.DateTime"))
+    End Sub
+
 End Class
