@@ -230,7 +230,8 @@ Public Class ConnectionInfo
                 Me.EncryptedPassword = EncryptString(Me.Password, machineHash)
             End If
         Catch ex As Exception
-            'Do nothing as we just won't write the password
+            ' We just won't write the password, nor keep one encrypted earlier
+            Me.EncryptedPassword = Nothing
         End Try
     End Sub
 
@@ -292,7 +293,7 @@ Public Class ConnectionInfo
             Return Convert.ToBase64String(ms.ToArray)
 
         Catch ex As Exception
-            Return ex.Message
+            Throw
         End Try
     End Function
 
