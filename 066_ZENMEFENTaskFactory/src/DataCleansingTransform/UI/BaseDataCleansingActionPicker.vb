@@ -272,7 +272,7 @@ Public Class BaseDataCleansingActionPicker
 
         ' The catalogue description for this action and parameter is preferred over the
         ' parameter's own.
-        If Me.mParameterLookup.ContainsKey(Action.ToString & "_" & pParameter.Name) Then
+        If Not pParameter Is Nothing AndAlso Me.mParameterLookup.ContainsKey(Action.ToString & "_" & pParameter.Name) Then
             Me.lblPropInfo.Text = "<b>" & pParameter.Name & "</b>" & "<br>" & Me.mParameterLookup(Action.ToString & "_" & pParameter.Name).Description
         ElseIf Not pParameter Is Nothing Then
             Me.lblPropInfo.Text = "<b>" & pParameter.Name & "</b>" & "<br>" & pParameter.Description
@@ -772,10 +772,11 @@ Public Class BaseDataCleansingActionPicker
 
     Private Sub cmdView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdView.Click
         Try
-            Dim frmMessageForm As New ZENMEFEN.TaskFactory.CopyMessageForm
+            Using frmMessageForm As New ZENMEFEN.TaskFactory.CopyMessageForm
             Dim result As DialogResult
             frmMessageForm.Message = Me.lblPropInfo.Text
             result = frmMessageForm.ShowDialog
+            End Using
         Catch
         End Try
 
