@@ -536,9 +536,10 @@ Public Class DataCleansingActionPicker
     Private Sub cmdView_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdView.Click
         Try
             ' The label text is passed with its HTML tags, so the dialog shows the raw markup.
-            Dim sForm As New CopyMessageForm
+            Using sForm As New CopyMessageForm
             sForm.Message = Me.lblPropInfo.Text
             sForm.ShowDialog()
+            End Using
         Catch ex As Exception
         End Try
     End Sub
