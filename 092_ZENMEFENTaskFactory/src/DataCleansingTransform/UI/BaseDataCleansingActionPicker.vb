@@ -631,11 +631,12 @@ Public Class BaseDataCleansingActionPicker
   Private Sub cmdView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdView.Click
     Dim s As String
     Try
-      Dim f As New CopyMessageForm
+      Using f As New CopyMessageForm
       ' The copy form receives the raw label text, including its HTML tags.
       s = Me.lblPropInfo.Text
       f.Message = s
       f.ShowDialog()
+      End Using
     Catch ex As Exception
     End Try
   End Sub
