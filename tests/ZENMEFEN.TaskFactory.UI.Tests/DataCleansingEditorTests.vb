@@ -1,0 +1,100 @@
+Imports Microsoft.SqlServer.Dts.Pipeline.Design
+Imports ZENMEFEN.TaskFactory.Enums
+
+''' <summary>
+''' The Data Cleansing Transform's editor: what it saves back into the component's input columns, and the action
+''' picker that its grid opens for a column.
+''' </summary>
+Public Class DataCleansingEditorTests
+
+    ''' <summary>
+    ''' The transform in a data flow, fed by an upstream output of string columns, each of them read by the transform,
+    ''' as the designer leaves it once the columns are chosen.
+    ''' </summary>
+    Private Shared Function AddTransform(ParamArray columnNames As String()) As IDTSComponentMetaData100
+        Dim pipe As New MainPipeClass()
+        Dim upstream = pipe.ComponentMetaDataCollection.New().OutputCollection.New()
+        For Each name In columnNames
+            Dim column = upstream.OutputColumnCollection.New()
+            column.Name = name
+            column.SetDataTypeProperties(Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_WSTR, 100, 0, 0, 0)
+        Next
+        Dim component = pipe.ComponentMetaDataCollection.New()
+        component.ComponentClassID = GetType(ZENMEFEN.TaskFactory.DataCleansingTransform.DataCleansingTransform).AssemblyQualifiedName
+        Dim wrapper = component.Instantiate()
+        wrapper.ProvideComponentProperties()
+        pipe.PathCollection.New().AttachPathAndPropagateNotifications(upstream, component.InputCollection(0))
+        Dim input = component.InputCollection(0)
+        Dim virtualInput = input.GetVirtualInput()
+        For Each name In columnNames
+            wrapper.SetUsageType(input.ID, virtualInput, virtualInput.VirtualInputColumnCollection(name).LineageID, DTSUsageType.UT_READWRITE)
+        Next
+        Return component
+    End Function
+
+    ''' <summary>Gives an input column a custom property, as an earlier save of the editor left it.</summary>
+    Private Shared Sub SetProperty(ByVal column As IDTSInputColumn100, ByVal name As String, ByVal value As Object)
+        Dim [property] = column.CustomPropertyCollection.New()
+        [property].Name = name
+        [property].Value = value
+    End Sub
+
+    ''' <summary>
+    ''' Opens the editor modally as the designer does and, once it shows, lets the user's part run on it; returns what
+    ''' Edit returns and the texts of any other form that came up (closed so that the test never hangs).
+    ''' </summary>
+    Private Shared Function RunEditor(ByVal editor As IDtsComponentUI, ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
+        Dim package As New Package()
+        Dim seen As New List(Of String)
+        Dim ticks As Integer = 0
+        Dim acted As Boolean = False
+        Using timer As New Timer() With {.Interval = 100}
+            AddHandler timer.Tick,
+                Sub()
+                    ticks += 1
+                    For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
+                        If TypeOf open Is ZENMEFEN.TaskFactory.DataCleansingTransform.UI.DataCleansingForm Then
+                            If Not acted Then
+                                acted = True
+                                Dim target = open
+                                target.BeginInvoke(New MethodInvoker(Sub() userPart(target)))
+                            ElseIf ticks > 30 Then
+                                open.Close()
+                            End If
+                        ElseIf open.Visible Then
+                            seen.Add(open.Text)
+                            open.Close()
+                        End If
+                    Next
+                End Sub
+            timer.Start()
+            Dim result = editor.Edit(Nothing, package.Variables, package.Connections)
+            timer.Stop()
+            messages = String.Join(Environment.NewLine, seen)
+            Return result
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub EditorSavesNoParametersForAColumnWithoutThemThatFollowsAColumnWithParameters()
+        Dim component = AddTransform("Name", "City")
+        Dim name = component.InputCollection(0).InputColumnCollection("Name")
+        SetProperty(name, "Action", CInt(DataCleansingActionEnum.TrimCharacters))
+        SetProperty(name, "ActionParameters", "<ParameterList><Parameter><Name>TrimCharacters</Name><BindingType>Direct</BindingType><Value>*</Value></Parameter></ParameterList>")
+        ' A column saved with an action that takes no parameters, and no ActionParameters property.
+        Dim city = component.InputCollection(0).InputColumnCollection("City")
+        SetProperty(city, "Action", CInt(DataCleansingActionEnum.TrimEx))
+        Dim editor As IDtsComponentUI = New ZENMEFEN.TaskFactory.DataCleansingTransform.UI.DataCleansingTransformUI()
+        editor.Initialize(component, Nothing)
+        Dim messages As String = Nothing
+
+        Dim saved = RunEditor(editor,
+            Sub(form) DirectCast(form.Controls.Find("Save_Button", True).Single(), DevExpress.XtraEditors.SimpleButton).PerformClick(), messages)
+
+        Assert.True(saved, messages)
+        Assert.Equal(DataCleansingActionEnum.TrimEx, CType(city.CustomPropertyCollection("Action").Value, DataCleansingActionEnum))
+        Assert.Equal("", CStr(city.CustomPropertyCollection("ActionParameters").Value))
+        Assert.Contains("<Value>*</Value>", CStr(name.CustomPropertyCollection("ActionParameters").Value))
+    End Sub
+
+End Class
