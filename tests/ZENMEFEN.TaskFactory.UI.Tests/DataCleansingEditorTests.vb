@@ -97,4 +97,22 @@ Public Class DataCleansingEditorTests
         Assert.Contains("<Value>*</Value>", CStr(name.CustomPropertyCollection("ActionParameters").Value))
     End Sub
 
+    <Fact>
+    Public Sub PickerDropsThePreviousActionsParametersWhenNoActionIsChosen()
+        Using host As New Form()
+            Dim picker As New ZENMEFEN.TaskFactory.DataCleansingTransform.UI.DataCleansingActionPicker()
+            host.Controls.Add(picker)
+            host.Show()
+            picker.InputColumn = New ZENMEFEN.TaskFactory.DataCleansingTransform.DataCleansingInputColumn() With {.Name = "City"}
+            Dim actions = DirectCast(picker.Controls.Find("cmbAction", True).Single(), DevExpress.XtraEditors.LookUpEdit)
+
+            actions.EditValue = DataCleansingActionEnum.ProperCase
+            Assert.NotEmpty(picker.ActionParameters)
+            ' "<No Action>" has no entry in the action list and takes no parameters.
+            actions.EditValue = DataCleansingActionEnum.NoAction
+
+            Assert.Null(picker.ActionParameters)
+        End Using
+    End Sub
+
 End Class
