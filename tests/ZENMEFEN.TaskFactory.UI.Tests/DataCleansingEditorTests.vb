@@ -115,4 +115,23 @@ Public Class DataCleansingEditorTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub PickerListsTheInputColumnsForAColumnParameterThatHasNoValueYet()
+        Dim component = AddTransform("Name", "City")
+        Using host As New Form()
+            Dim picker As New ZENMEFEN.TaskFactory.DataCleansingTransform.UI.DataCleansingActionPicker()
+            host.Controls.Add(picker)
+            host.Show()
+            picker.InitializeMembers(component, Nothing)
+            picker.InputColumn = New ZENMEFEN.TaskFactory.DataCleansingTransform.DataCleansingInputColumn() With {.Name = "City"}
+            ' A column-bound parameter saved with no column selected.
+            picker.CurrentParameter = New ZENMEFEN.TaskFactory.DataCleansingTransform.DataCleansingActionParameter(ParameterTypeEnum.Column, "Source", "System.String", Nothing, False)
+
+            picker.OnPopupEditValue()
+
+            Dim choices = DirectCast(picker.Controls.Find("lstVariablsOrColumns", True).Single(), DevExpress.XtraEditors.ImageComboBoxEdit)
+            Assert.Equal({"Name", "City"}, choices.Properties.Items.Cast(Of DevExpress.XtraEditors.Controls.ImageComboBoxItem)().Select(Function(item) item.Description).ToArray())
+        End Using
+    End Sub
+
 End Class
