@@ -40,10 +40,10 @@ Public Class PlaceholderSourceForm
             m_ComponentMetaData = metaData
             m_serviceProvider = serviceProvider
 
-            ' Runs before InitializeLayout. If it throws, the existing columns are not loaded into
-            ' the editor, and the error message is shown instead.
-            LoadExistingTotalRowsSetting()
+            ' Runs after InitializeLayout, so the existing columns are in the editor even when a
+            ' stored TotalRows outside the control's range throws and the error message is shown.
             InitializeLayout()
+            LoadExistingTotalRowsSetting()
 
         Catch ex As Exception
             MessageHandler.ShowErrorMessage(SharedMethods.GetDataflowException(ex, m_ComponentMetaData), "Error", Me, False)
