@@ -23,6 +23,7 @@ Public Class FTPBrowser
     Private _FileName As String = String.Empty
     Private _SelectedPath As String = String.Empty
     Private _browserMode As BrowserTypeEnum = BrowserTypeEnum.Files_And_Folders
+    Private _openedConnection As Boolean = False
 
     ''' <summary>
     ''' Stays empty until CloseForm runs, so a cancelled dialog returns an empty string.
@@ -71,6 +72,7 @@ Public Class FTPBrowser
         If Not _connection Is Nothing Then
             If Not _connection.IsConnected Then
                 _connection.Connect()
+                _openedConnection = True
             End If
         End If
     End Sub
@@ -91,6 +93,13 @@ Public Class FTPBrowser
             'message
             MessageHandler.ShowErrorMessage(ex.Message, "Error occurred", Me, False)
         End Try
+    End Sub
+
+    Private Sub FTPBrowser_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        ' A session opened by the browser is closed however the dialog ends.
+        If _openedConnection AndAlso Not _connection Is Nothing AndAlso _connection.IsConnected Then
+            _connection.Disconnect()
+        End If
     End Sub
 
     ''' <summary>
@@ -238,8 +247,8 @@ Public Class FTPBrowser
 
         'Close the connection
         _connection.Disconnect()
-        ' Setting DialogResult closes the modal form; Cancel closes through its button without
-        ' disconnecting.
+        ' Setting DialogResult closes the modal form; Cancel closes through its button, and
+        ' FTPBrowser_FormClosed then disconnects a session the browser opened.
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
