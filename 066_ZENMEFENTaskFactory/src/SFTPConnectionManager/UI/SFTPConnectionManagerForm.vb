@@ -148,6 +148,10 @@ TryAgain:
     Private Sub SaveToConnectionManager()
 
         Dim newName As String = GetConnectionManagerName()
+        ' Parsed before any property is written, so a non-numeric value leaves the connection
+        ' manager unchanged.
+        Dim timeout As Integer = Convert.ToInt32(TimeoutTextbox.Text)
+        Dim transferBufferSize As Integer = Convert.ToInt32(TransferBufferSizeTextbox.Text)
 
         With currentConnectionManager
             .Properties("Name").SetValue(currentConnectionManager, newName)
@@ -158,7 +162,7 @@ TryAgain:
             .Properties("Port").SetValue(currentConnectionManager, Convert.ToInt32(PortTextbox.Text))
             .Properties("Username").SetValue(currentConnectionManager, UsernameTextbox.Text)
             .Properties("Password").SetValue(currentConnectionManager, PasswordTextbox.Text)
-            .Properties("Timeout").SetValue(currentConnectionManager, Convert.ToInt32(TimeoutTextbox.Text))
+            .Properties("Timeout").SetValue(currentConnectionManager, timeout)
             .Properties("DefaultRemoteDirectory").SetValue(currentConnectionManager, DefaultRemoteDirectoryTextbox.Text)
             .Properties("UseProxy").SetValue(currentConnectionManager, UseProxyCheckbox.Checked)
             ' This is saved even when the proxy is off, so the stored value may be Nothing.
@@ -179,7 +183,7 @@ TryAgain:
 
             .Properties("ProxyUsername").SetValue(currentConnectionManager, ProxyUsernameTextbox.Text)
             .Properties("ProxyPassword").SetValue(currentConnectionManager, ProxyPasswordTextbox.Text)
-            .Properties("TransferBufferSize").SetValue(currentConnectionManager, Convert.ToInt32(TransferBufferSizeTextbox.Text))
+            .Properties("TransferBufferSize").SetValue(currentConnectionManager, transferBufferSize)
             .Properties("UseBinaryTransfer").SetValue(currentConnectionManager, BinaryTransferCheckbox.Checked)
             .Properties("UsePassiveMode").SetValue(currentConnectionManager, PassiveModeCheckbox.Checked)
             .Properties("IgnoreServerIP").SetValue(currentConnectionManager, IgnoreServerIPCheckbox.Checked)
