@@ -129,8 +129,8 @@ Public Class SFTPTaskForm
   ''' <summary>
   ''' Each control is first put back to its default state. The branch for the current action then
   ''' enables what that action uses, so a new action must enable its controls explicitly. The
-  ''' IncludeLocalSubdirectories controls and the visibility of the remote overwrite controls are
-  ''' not reset here. They keep whatever an earlier branch set unless the current branch sets them.
+  ''' visibility of the remote overwrite controls is not reset here. It keeps whatever an earlier
+  ''' branch set unless the current branch sets it.
   ''' </summary>
   Private Sub SetVisibleControls()
     LeaveBlankLabel.Visible = False
@@ -143,6 +143,8 @@ Public Class SFTPTaskForm
     SelectVariableLabel.Enabled = False
     IncludeRemoteSubdirectoriesCheckbox.Enabled = False
     IncludeRemoteSubDirectoriesLabel.Enabled = False
+    IncludeLocalSubdirectoriesCheckbox.Enabled = False
+    IncludeLocalSubdirectoriesLabel.Enabled = False
     LocalFileFilterLabel.Enabled = False
     LocalFileFilterTextbox.Enabled = False
     LocalGroupControl.Enabled = True
@@ -290,7 +292,7 @@ Public Class SFTPTaskForm
       LocalGroupControl.Enabled = False
       m_BrowserType = FTPBrowser.BrowserTypeEnum.Files_And_Folders
       RemoteDirectoryTextbox.Tag = enterTheFileText
-      RemoteDirectoryVariableComboBox.Tag = enterTheFileText
+      RemoteDirectoryVariableComboBox.Tag = selectVariableFileText
     Else
       RemoteDirectoryLabel.Text = "Remote directory:"
       RemoteDirectoryTextbox.Tag = enterTheDirectoryOptionalText
@@ -423,7 +425,7 @@ Public Class SFTPTaskForm
         emptyFields += "Select the variable that will contain the result of the file check" & Environment.NewLine
       End If
     End If
-    If action = TaskActionEnum.Get_list_of_files Then
+    If action = TaskActionEnum.Get_list_of_files OrElse action = TaskActionEnum.Get_list_of_files_with_metadata Then
       If FileExistsVariableCombobox.SelectedItem.ToString = SelectNewVariable OrElse FileExistsVariableCombobox.SelectedItem.ToString = CreateNewVariable Then
         emptyFields += "Select the variable that will contain the result of the get files list" & Environment.NewLine
       End If
