@@ -1202,7 +1202,7 @@ Public Class XmlDestinationForm
 
                 ' The 3-pixel offset and 12x12 size mirror the box drawn in
                 ' GridView1_CustomDrawColumnHeader; change both together.
-                Dim chBounds As Rectangle = New Rectangle(ci.Bounds.Left + 3, view.Bounds.Top + 3, 12, 12)
+                Dim chBounds As Rectangle = New Rectangle(ci.Bounds.Left + 3, ci.Bounds.Top + 3, 12, 12)
                 If chBounds.Contains(ptClick) Then
                     ' When all rows are included the box shows as checked, so a click excludes
                     ' everything; otherwise a click includes everything.
