@@ -303,11 +303,10 @@ Public Class XmlDestinationForm
     Private Function GetNextRowInOutputOrder(ByVal currentOrder As Integer) As XmlDestinationRow
         Dim rows As List(Of XmlDestinationRow) = CType(Me.GridControl1.DataSource, List(Of XmlDestinationRow))
         Dim rowToReturn As XmlDestinationRow = Nothing
-        Dim maxOrder As Integer = (currentOrder + 1)
+        Dim maxOrder As Integer = Integer.MaxValue
         For Each row As XmlDestinationRow In rows
-            ' The window is (currentOrder, currentOrder + 1], so only a row whose order is exactly
-            ' currentOrder + 1 qualifies. If the orders have a gap, Nothing is returned and the
-            ' Down button does nothing.
+            ' The row with the smallest order above currentOrder is returned, so a gap in the
+            ' orders is skipped. Nothing is returned only when no row comes later.
             If (row.OutputOrder > currentOrder AndAlso row.OutputOrder <= maxOrder) Then
                 maxOrder = row.OutputOrder
                 rowToReturn = row
@@ -319,9 +318,9 @@ Public Class XmlDestinationForm
     Private Function GetPreviousRowInOutputOrder(ByVal currentOrder As Integer) As XmlDestinationRow
         Dim rows As List(Of XmlDestinationRow) = CType(Me.GridControl1.DataSource, List(Of XmlDestinationRow))
         Dim rowToReturn As XmlDestinationRow = Nothing
-        ' This mirrors GetNextRowInOutputOrder. Only a row with order exactly currentOrder - 1 is
-        ' returned, so a gap below the current row leaves the Up button without effect.
-        Dim minOrder As Integer = (currentOrder - 1)
+        ' This mirrors GetNextRowInOutputOrder. The row with the largest order below currentOrder
+        ' is returned, so a gap below the current row is skipped.
+        Dim minOrder As Integer = Integer.MinValue
         For Each row As XmlDestinationRow In rows
             If (row.OutputOrder < currentOrder AndAlso row.OutputOrder >= minOrder) Then
                 minOrder = row.OutputOrder
