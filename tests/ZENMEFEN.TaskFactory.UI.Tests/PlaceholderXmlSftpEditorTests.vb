@@ -1,0 +1,103 @@
+Imports Microsoft.SqlServer.Dts.Pipeline
+Imports Microsoft.SqlServer.Dts.Pipeline.Design
+
+''' <summary>
+''' The Placeholder Source, Placeholder Transform, XML Destination and SFTP editors, opened as the designer opens
+''' them: what they save back, or refuse to save, after the user's part.
+''' </summary>
+Public Class PlaceholderXmlSftpEditorTests
+
+    ''' <summary>Creates the component in a data flow, as the designer does when it is dropped on the surface.</summary>
+    Private Shared Function AddComponent(ByVal pipe As MainPipeClass, ByVal componentType As Type) As IDTSComponentMetaData100
+        Dim component = pipe.ComponentMetaDataCollection.New()
+        component.ComponentClassID = componentType.AssemblyQualifiedName
+        component.Instantiate().ProvideComponentProperties()
+        Return component
+    End Function
+
+    ''' <summary>The editor class the component's DtsPipelineComponent attribute names, made in the UI assembly.</summary>
+    Private Shared Function EditorFor(ByVal component As IDTSComponentMetaData100, ByVal componentType As Type) As IDtsComponentUI
+        Dim attribute = DirectCast(componentType.GetCustomAttributes(GetType(DtsPipelineComponentAttribute), False).Single(), DtsPipelineComponentAttribute)
+        Dim uiAssembly = GetType(ZENMEFEN.TaskFactory.BaseForm).Assembly
+        Dim editor = DirectCast(Activator.CreateInstance(uiAssembly.GetType(attribute.UITypeName.Split(","c)(0).Trim(), True)), IDtsComponentUI)
+        editor.Initialize(component, Nothing)
+        Return editor
+    End Function
+
+    ''' <summary>
+    ''' Opens the editor modally and, once it shows, lets the user's part run on it; returns what the editor returns
+    ''' and the texts of any message box that came up (closed so that the test never hangs).
+    ''' </summary>
+    Private Shared Function Run(ByVal showEditor As Func(Of Boolean), ByVal editorType As Type, ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
+        Dim seen As New List(Of String)
+        Dim ticks As Integer = 0
+        Dim acted As Boolean = False
+        Dim editorForm As Form = Nothing
+        Using timer As New Timer() With {.Interval = 100}
+            AddHandler timer.Tick,
+                Sub()
+                    ticks += 1
+                    Dim othersOpen = False
+                    For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
+                        If editorForm Is Nothing AndAlso editorType.IsInstanceOfType(open) Then
+                            editorForm = open
+                        ElseIf open IsNot editorForm Then
+                            seen.Add(open.Text & ": " & AllText(open))
+                            othersOpen = othersOpen OrElse open.Visible
+                            open.Close()
+                        End If
+                    Next
+                    If editorForm IsNot Nothing AndAlso Not acted AndAlso Not othersOpen Then
+                        acted = True
+                        Dim target = editorForm
+                        target.BeginInvoke(New MethodInvoker(Sub() userPart(target)))
+                    ElseIf ticks > 30 Then
+                        For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
+                            open.Close()
+                        Next
+                    End If
+                End Sub
+            timer.Start()
+            Dim result = showEditor()
+            timer.Stop()
+            messages = String.Join(Environment.NewLine, seen)
+            Return result
+        End Using
+    End Function
+
+    Private Shared Function AllText(ByVal control As Control) As String
+        Return String.Join(" ", control.Controls.Cast(Of Control)().Select(Function(c) c.Text & " " & AllText(c)))
+    End Function
+
+    Private Shared Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T
+        Return DirectCast(form.Controls.Find(name, True).Single(), T)
+    End Function
+
+    ''' <summary>A Placeholder Source holding one output column, "Amount".</summary>
+    Private Shared Function PlaceholderSourceWithOneColumn() As IDTSComponentMetaData100
+        Dim component = AddComponent(New MainPipeClass(), GetType(ZENMEFEN.TaskFactory.PlaceholderSource.PlaceholderSource))
+        Dim amount = component.OutputCollection(0).OutputColumnCollection.New()
+        amount.Name = "Amount"
+        amount.SetDataTypeProperties(Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_I4, 0, 0, 0, 0)
+        Return component
+    End Function
+
+    <Fact>
+    Public Sub PlaceholderSourceEditorKeepsTheIdOfAnUnchangedOutputColumn()
+        Dim component = PlaceholderSourceWithOneColumn()
+        Dim before = component.OutputCollection(0).OutputColumnCollection(0).ID
+        Dim editor = EditorFor(component, GetType(ZENMEFEN.TaskFactory.PlaceholderSource.PlaceholderSource))
+        Dim messages As String = Nothing
+
+        Dim saved = Run(Function() editor.Edit(Nothing, New Package().Variables, New Package().Connections), GetType(ZENMEFEN.TaskFactory.BaseForm),
+            Sub(form) Find(Of Button)(form, "btnOK").PerformClick(), messages)
+
+        Assert.True(saved, messages)
+        ' Downstream components map the column by its ID (and lineage), so OK without changes must keep it.
+        Dim columns = component.OutputCollection(0).OutputColumnCollection
+        Assert.Equal(1, columns.Count)
+        Assert.Equal(before, columns(0).ID)
+        Assert.Equal("Amount", columns(0).Name)
+    End Sub
+
+End Class
