@@ -100,4 +100,19 @@ Public Class PlaceholderXmlSftpEditorTests
         Assert.Equal("Amount", columns(0).Name)
     End Sub
 
+    <Fact>
+    Public Sub PlaceholderSourceEditorKeepsTheOutputColumnsWhenTheStoredRowCountIsOutOfRange()
+        Dim component = PlaceholderSourceWithOneColumn()
+        ' A row count below the editor's lowest value makes loading it fail.
+        component.CustomPropertyCollection("TotalRows").Value = -1
+        Dim editor = EditorFor(component, GetType(ZENMEFEN.TaskFactory.PlaceholderSource.PlaceholderSource))
+        Dim messages As String = Nothing
+
+        Dim saved = Run(Function() editor.Edit(Nothing, New Package().Variables, New Package().Connections), GetType(ZENMEFEN.TaskFactory.BaseForm),
+            Sub(form) Find(Of Button)(form, "btnOK").PerformClick(), messages)
+
+        Assert.True(saved, messages)
+        Assert.Equal("Amount", component.OutputCollection(0).OutputColumnCollection.Cast(Of IDTSOutputColumn100)().Single().Name)
+    End Sub
+
 End Class
