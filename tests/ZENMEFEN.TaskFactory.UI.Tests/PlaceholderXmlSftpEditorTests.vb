@@ -115,4 +115,16 @@ Public Class PlaceholderXmlSftpEditorTests
         Assert.Equal("Amount", component.OutputCollection(0).OutputColumnCollection.Cast(Of IDTSOutputColumn100)().Single().Name)
     End Sub
 
+    <Fact>
+    Public Sub PlaceholderTransformEditorReportsNoEditWhenCancelled()
+        Dim component = AddComponent(New MainPipeClass(), GetType(ZENMEFEN.TaskFactory.PlaceholderTransform.PlaceholderTransform))
+        Dim editor = EditorFor(component, GetType(ZENMEFEN.TaskFactory.PlaceholderTransform.PlaceholderTransform))
+        Dim messages As String = Nothing
+
+        Dim edited = Run(Function() editor.Edit(Nothing, New Package().Variables, New Package().Connections), GetType(ZENMEFEN.TaskFactory.BaseForm),
+            Sub(form) Find(Of Button)(form, "CancelButton").PerformClick(), messages)
+
+        Assert.False(edited, messages)
+    End Sub
+
 End Class
