@@ -127,4 +127,45 @@ Public Class PlaceholderXmlSftpEditorTests
         Assert.False(edited, messages)
     End Sub
 
+    <Fact>
+    Public Sub XmlDestinationEditorMovesAColumnDownPastAGapInTheOrder()
+        Dim package As New Package()
+        Dim output = package.Connections.Add("FILE")
+        output.Name = "Output.xml"
+        Dim pipe As New MainPipeClass()
+        Dim upstream = pipe.ComponentMetaDataCollection.New().OutputCollection.New()
+        For Each name In {"Id", "Name", "City"}
+            Dim column = upstream.OutputColumnCollection.New()
+            column.Name = name
+            column.SetDataTypeProperties(Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_WSTR, 50, 0, 0, 0)
+        Next
+        Dim componentType = GetType(ZENMEFEN.TaskFactory.XMLDestination.XmlDestination)
+        Dim component = AddComponent(pipe, componentType)
+        pipe.PathCollection.New().AttachPathAndPropagateNotifications(upstream, component.InputCollection(0))
+        component.RuntimeConnectionCollection("ConnectionManager").ConnectionManagerID = output.ID
+        ' The orders saved before an upstream column between them was removed: 1, 3 and 5.
+        Dim ids = upstream.OutputColumnCollection.Cast(Of IDTSOutputColumn100)().Select(Function(c) c.LineageID).ToList()
+        component.CustomPropertyCollection("ColumnOrder").Value = String.Format("<rows><row lineageid=""{0}"" order=""1""></row><row lineageid=""{1}"" order=""3""></row><row lineageid=""{2}"" order=""5""></row></rows>", ids(0), ids(1), ids(2))
+        Dim editor = EditorFor(component, componentType)
+        Dim messages As String = Nothing
+
+        Dim saved = Run(Function() editor.Edit(Nothing, package.Variables, package.Connections), GetType(ZENMEFEN.TaskFactory.BaseForm),
+            Sub(form)
+                Dim grid = Find(Of DevExpress.XtraGrid.GridControl)(form, "GridControl1")
+                Dim view = DirectCast(grid.MainView, DevExpress.XtraGrid.Views.Grid.GridView)
+                Dim rows = DirectCast(grid.DataSource, List(Of ZENMEFEN.TaskFactory.XmlDestination.UI.XmlDestinationRow))
+                view.FocusedRowHandle = rows.FindIndex(Function(r) r.InputColumn = "Id")
+                ' The row's "Move Down" button.
+                Dim buttons = grid.RepositoryItems.OfType(Of DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit)().Single(Function(r) r.Buttons.Count = 2)
+                buttons.RaiseButtonClick(buttons, New DevExpress.XtraEditors.Controls.ButtonPressedEventArgs(buttons.Buttons.Cast(Of DevExpress.XtraEditors.Controls.EditorButton)().Single(Function(b) "Down".Equals(b.Tag))))
+                Find(Of Button)(form, "btnSave").PerformClick()
+            End Sub, messages)
+
+        Assert.True(saved, messages)
+        Dim order = System.Xml.Linq.XElement.Parse(CStr(component.CustomPropertyCollection("ColumnOrder").Value)).Elements("row").ToDictionary(Function(r) CInt(r.Attribute("lineageid")), Function(r) CInt(r.Attribute("order")))
+        Assert.Equal(3, order(ids(0)))
+        Assert.Equal(1, order(ids(1)))
+        Assert.Equal(5, order(ids(2)))
+    End Sub
+
 End Class
