@@ -168,4 +168,42 @@ Public Class PlaceholderXmlSftpEditorTests
         Assert.Equal(5, order(ids(2)))
     End Sub
 
+    ''' <summary>The designer's services: the package's connections.</summary>
+    Private NotInheritable Class Services
+        Implements IServiceProvider
+        Private ReadOnly _connections As Microsoft.SqlServer.Dts.Runtime.Design.DtsConnectionService
+        Public Sub New(ByVal package As Package)
+            _connections = New Microsoft.SqlServer.Dts.Runtime.Design.DtsConnectionService(package.Connections)
+        End Sub
+        Public Function GetService(ByVal serviceType As Type) As Object Implements IServiceProvider.GetService
+            If serviceType Is GetType(Microsoft.SqlServer.Dts.Runtime.Design.IDtsConnectionService) Then Return _connections
+            If serviceType Is GetType(Microsoft.SqlServer.Dts.Runtime.Design.IDtsVariableService) Then Return New Microsoft.SqlServer.Dts.Runtime.Design.DtsVariableService()
+            Return Nothing
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub SftpConnectionEditorWritesNothingWhenTheTimeoutIsNotANumber()
+        Dim package As New Package()
+        Dim manager = package.Connections.Add(GetType(ZENMEFEN.TaskFactory.SFTPConnectionManager.SFTPConnectionManager).AssemblyQualifiedName)
+        manager.Properties("ConnectionType").SetValue(manager, ZENMEFEN.TaskFactory.Enums.ConnectionTypeEnum.SFTP__SSH_FTP_LEGACY)
+        manager.Properties("Host").SetValue(manager, "files.example.org")
+        Dim editor As New ZENMEFEN.TaskFactory.SFTPConnectionManager.UI.SFTPConnectionManagerUI()
+        editor.Initialize(manager, New Services(package))
+        Dim messages As String = Nothing
+
+        Dim saved = Run(Function() editor.Edit(Nothing, package.Connections, Nothing), GetType(ZENMEFEN.TaskFactory.SFTPConnectionManager.UI.SFTPConnectionManagerForm),
+            Sub(form)
+                Find(Of Control)(form, "HostTextbox").Text = "other.example.org"
+                Find(Of Control)(form, "TimeoutTextbox").Text = "soon"
+                ' The error box comes up and the user then cancels the dialog.
+                Find(Of Button)(form, "SaveButton").PerformClick()
+                Find(Of Button)(form, "btnCancelButton").PerformClick()
+            End Sub, messages)
+
+        Assert.False(saved)
+        Assert.Contains("Could not save the connection manager", messages)
+        Assert.Equal("files.example.org", manager.Properties("Host").GetValue(manager))
+    End Sub
+
 End Class
