@@ -206,4 +206,27 @@ Public Class PlaceholderXmlSftpEditorTests
         Assert.Equal("files.example.org", manager.Properties("Host").GetValue(manager))
     End Sub
 
+    <Fact>
+    Public Sub SftpTaskEditorRefusesTheFileListWithMetadataWithoutAResultVariable()
+        Dim package As New Package()
+        Dim manager = package.Connections.Add(GetType(ZENMEFEN.TaskFactory.SFTPConnectionManager.SFTPConnectionManager).AssemblyQualifiedName)
+        manager.Name = "Files"
+        Dim host = DirectCast(package.Executables.Add(GetType(ZENMEFEN.TaskFactory.SFTPTask.SFTPTask).AssemblyQualifiedName), TaskHost)
+        host.Variables.Add("Listing", False, "User", New Object())
+        host.Properties("TaskAction").SetValue(host, ZENMEFEN.TaskFactory.Enums.TaskActionEnum.Get_list_of_files_with_metadata)
+        host.Properties("RemoteFTPConnectionName").SetValue(host, manager.ID)
+        host.Properties("RemoteDirectoryOrFile").SetValue(host, "/in")
+        Dim editor As New ZENMEFEN.TaskFactory.SFTPTask.UI.SFTPTaskUI()
+        editor.Initialize(host, New Services(package))
+        Dim messages As String = Nothing
+
+        ' The result variable is left on its "select" entry.
+        Dim saved = Run(Function() DirectCast(editor.GetView(), Form).ShowDialog() = DialogResult.OK, GetType(ZENMEFEN.TaskFactory.BaseForm),
+            Sub(form) Find(Of Button)(form, "SaveButton").PerformClick(), messages)
+
+        Assert.False(saved)
+        Assert.Contains("Information:", messages)
+        Assert.Equal("", host.Properties("ResultVariable").GetValue(host))
+    End Sub
+
 End Class
