@@ -284,7 +284,7 @@ Public Class DeleteBatchForm
                     Else
                         'Make sure a key is not ignored
                         If mapping.IsKey Then
-                            Throw New Exception("The selected key column '" & mapping.InputColumn & "' cannot have its destination set to <ignore>")
+                            Throw New Exception("The selected key column '" & mapping.DestinationColumn & "' cannot have its destination set to <ignore>")
                         End If
                         'It's being ignored - remove any potential mapping properties
                         If Not String.IsNullOrEmpty(mapping.InputColumnID) Then
@@ -364,8 +364,12 @@ Public Class DeleteBatchForm
 
             For Each id As Integer In inputColumnsForRemoval
                 'reset the column so that the ExternalMetadataColumn is removed and all properties reset
-                Dim virtualColumn As IDTSVirtualInputColumn100 = virtualInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(id)
-                Dim input_column As IDTSInputColumn100 = _instance.SetUsageType(input.ID, virtualInput, virtualColumn.LineageID, DTSUsageType.UT_IGNORED)
+                Try
+                    Dim virtualColumn As IDTSVirtualInputColumn100 = virtualInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(id)
+                    Dim input_column As IDTSInputColumn100 = _instance.SetUsageType(input.ID, virtualInput, virtualColumn.LineageID, DTSUsageType.UT_IGNORED)
+                Catch
+                    ' a column that cannot be reset is skipped; the rest are still reset
+                End Try
             Next
         Catch ex As Exception
             'ignore errors
@@ -531,6 +535,7 @@ Public Class DeleteBatchForm
 
             'something has changed
             If GetConn() IsNot Nothing Then
+                _populateTablesDropDown = True
                 ShowControls()
                 MappingsGroup.Enabled = True
             End If
@@ -579,8 +584,8 @@ Public Class DeleteBatchForm
                 Exit Sub
             End If
 
-            ' Tables are fetched from the server only once. The flag is cleared before loading,
-            ' and later clicks reuse the filled list.
+            ' Tables are fetched from the server on the first click and again after the connection
+            ' changes. The flag is cleared before loading, and later clicks reuse the filled list.
             If cboDestinationTableName.Items.Count = 0 OrElse _populateTablesDropDown Then
                 _populateTablesDropDown = False
                 LoadTablesFromConnectionManagerIntoCombobox(GetConn(), cboDestinationTableName, False)
