@@ -305,7 +305,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
                         'Check to see if the key column is ignored. Throw error if so. 
 
                         If mapping.IsKey Then
-                            Throw New Exception("The selected key column '" & mapping.InputColumn & "' cannot have its destination set to <ignore>")
+                            Throw New Exception("The selected key column '" & mapping.DestinationColumn & "' cannot have its destination set to <ignore>")
                         End If
 
                         'No input column is set on this mapping so remove any associations that my exist for this destination column externalmetadatacolumn.
@@ -392,8 +392,12 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
             Next
 
             For Each lineageID As Integer In noKeyList
-                Dim vColumn As IDTSVirtualInputColumn100 = vInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(lineageID)
-                Dim ignoredColumn As IDTSInputColumn100 = CType(Me.componentWrapper, IDTSDesigntimeComponent100).SetUsageType(TargetInputColumn.ID, vInput, vColumn.LineageID, DTSUsageType.UT_IGNORED)
+                Try
+                    Dim vColumn As IDTSVirtualInputColumn100 = vInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(lineageID)
+                    Dim ignoredColumn As IDTSInputColumn100 = CType(Me.componentWrapper, IDTSDesigntimeComponent100).SetUsageType(TargetInputColumn.ID, vInput, vColumn.LineageID, DTSUsageType.UT_IGNORED)
+                Catch
+                    'A column that cannot be set to ignored is skipped; the rest are still set.
+                End Try
             Next
 
 
@@ -404,12 +408,11 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
 
     ''' <summary>
     ''' Besides checking the connection, this writes the connection, table, timeout and transaction
-    ''' settings into the component. It returns False only when the placeholder connection is
-    ''' selected.
+    ''' settings into the component. It returns False only when no connection or the placeholder
+    ''' connection is selected.
     ''' </summary>
     Private Function ValidateInput() As Boolean
-        ' Throws when nothing is selected. OKButton_Click catches it and shows the message.
-        If Me.cboDestinationConnectionManager.SelectedItem.ToString = SelectConnectionManager Then
+        If Me.cboDestinationConnectionManager.SelectedItem Is Nothing OrElse Me.cboDestinationConnectionManager.SelectedItem.ToString = SelectConnectionManager Then
             MessageHandler.ShowMessage("You must select a connection manager before saving", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return False
         End If
@@ -448,6 +451,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
                         ' The comparison must come before the cache update on the next line.
                         CheckIfNeedToRefreshMappingsGrid()
                         CacheInputTableFromDropDown()
+                        selectedConnectionManagerID = Me.cboDestinationConnectionManager.SelectedItem.ToString
                         Me.inputSchemaList = GetListOfVirtualColumns(Me.componentMetaData)
                         LoadVirtualColumnsIntoLookupEdit(Me.inputSchemaList, Me.InputColumnsLookupEdit)
                         If Not Me.cboDestinationTableName.SelectedItem Is Nothing AndAlso Me.cboDestinationTableName.SelectedItem.ToString.Length > 0 Then
