@@ -346,8 +346,12 @@ Public Class DeleteBatchForm
 			Next
 
 			For Each id As Integer In inputColIDsForDeletion
-				Dim virtualCol = virtualInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(id)
-				CType(mDesignTimeComponent, IDTSDesigntimeComponent100).SetUsageType(input.ID, virtualInput, virtualCol.LineageID, DTSUsageType.UT_IGNORED)
+				Try
+					Dim virtualCol = virtualInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(id)
+					CType(mDesignTimeComponent, IDTSDesigntimeComponent100).SetUsageType(input.ID, virtualInput, virtualCol.LineageID, DTSUsageType.UT_IGNORED)
+				Catch
+					' A column that cannot be set to ignored is skipped; the rest are still removed.
+				End Try
 			Next id
 
 		Catch ex As Exception
@@ -379,7 +383,7 @@ Public Class DeleteBatchForm
 	Private Function SaveFormProperties() As Boolean
 
 		'Test that the destination connection manager has been set
-		If cboDestinationConnectionManager.SelectedItem.ToString = SelectConnectionManager Then
+		If cboDestinationConnectionManager.SelectedItem Is Nothing OrElse cboDestinationConnectionManager.SelectedItem.ToString = SelectConnectionManager Then
 			MessageHandler.ShowMessage("You must select a connection manager before saving", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
 			Return False
 		End If
@@ -516,6 +520,7 @@ Public Class DeleteBatchForm
 			End If
 
 			If GetSelectedConnectionManager() IsNot Nothing Then
+				mTablesNeedRefreshed = True
 				ChangeFormToShowDestinationOptions()
 				MappingsGroup.Enabled = True
 			End If
@@ -568,8 +573,8 @@ Public Class DeleteBatchForm
 				Exit Sub
 			End If
 
-			' The table list is loaded on demand: on the first click, or after the saved name was
-			' the only entry.
+			' The table list is loaded on demand: on the first click, after the saved name was the
+			' only entry, or after the connection changed.
 			If cboDestinationTableName.Items.Count = 0 OrElse mTablesNeedRefreshed Then
 				mTablesNeedRefreshed = False
 
@@ -630,8 +635,11 @@ Public Class DeleteBatchForm
 
 			'refresh the metadata
 			CType(mDesignTimeComponent, IDTSDesigntimeComponent100).AcquireConnections(Nothing)
-			CType(mDesignTimeComponent, IDTSDesigntimeComponent100).ReinitializeMetaData()
-			CType(mDesignTimeComponent, IDTSDesigntimeComponent100).ReleaseConnections()
+			Try
+				CType(mDesignTimeComponent, IDTSDesigntimeComponent100).ReinitializeMetaData()
+			Finally
+				CType(mDesignTimeComponent, IDTSDesigntimeComponent100).ReleaseConnections()
+			End Try
 
 
 			'reset the input column dropdown cells
