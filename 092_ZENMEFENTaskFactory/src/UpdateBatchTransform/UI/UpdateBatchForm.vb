@@ -359,7 +359,7 @@ Public Class UpdateBatchForm
                         ' row is rejected because the update would have no match condition for
                         ' that key.
                         If mapping.IsKey Then
-                            Throw New Exception("The selected key column '" & mapping.InputColumn & "' cannot have its destination set to <ignore>")
+                            Throw New Exception("The selected key column '" & mapping.DestinationColumn & "' cannot have its destination set to <ignore>")
                         Else
                             If Not String.IsNullOrEmpty(mapping.InputColumnID) Then
                                 Try
@@ -411,8 +411,12 @@ Public Class UpdateBatchForm
             Next
 
             For Each inputColumnLineageID As Integer In inputColumnsToRemove
-                Dim virtualInputColumn As IDTSVirtualInputColumn100 = virtualInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(inputColumnLineageID)
-                DirectCast(mDesignTimeComponent, IDTSDesigntimeComponent100).SetUsageType(input.ID, virtualInput, virtualInputColumn.LineageID, DTSUsageType.UT_IGNORED)
+                Try
+                    Dim virtualInputColumn As IDTSVirtualInputColumn100 = virtualInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(inputColumnLineageID)
+                    DirectCast(mDesignTimeComponent, IDTSDesigntimeComponent100).SetUsageType(input.ID, virtualInput, virtualInputColumn.LineageID, DTSUsageType.UT_IGNORED)
+                Catch
+                    ' A column that cannot be set to ignored is skipped; the rest are still removed.
+                End Try
             Next
         Catch ex As Exception
             ' Do nothing
@@ -422,7 +426,7 @@ Public Class UpdateBatchForm
     ' Save method for form level properties
     Private Function SaveFormProperties() As Boolean
         ' Do we have a valid connection manager?
-        If Me.cboDestinationConnectionManager.SelectedItem.ToString = SelectConnectionManager Then
+        If Me.cboDestinationConnectionManager.SelectedItem Is Nothing OrElse Me.cboDestinationConnectionManager.SelectedItem.ToString = SelectConnectionManager Then
             ' The placeholder entry is selected, so there is no connection to save. False makes
             ' btnSave_Click stop before the mappings are touched.
             MessageHandler.ShowMessage("You must select a connection manager before saving", "Information", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Information, Nothing)
@@ -586,6 +590,7 @@ Public Class UpdateBatchForm
             ' The table combo and mappings group are enabled only once the selected name resolves
             ' to a connection manager.
             If Not GetSelectedConnectionManager() Is Nothing Then
+                mTablesNeedRefreshed = True
                 ChangeFormToShowDestinationOptions()
                 Me.MappingsGroup.Enabled = True
             End If
@@ -632,8 +637,8 @@ Public Class UpdateBatchForm
                 Return
             End If
 
-            ' The table list is fetched on the first click, or on the first click after the dialog
-            ' opened with only the saved name in the list.
+            ' The table list is fetched on the first click, on the first click after the dialog
+            ' opened with only the saved name in the list, or after the connection changed.
             If cboDestinationTableName.Items.Count = 0 OrElse mTablesNeedRefreshed Then
                 mTablesNeedRefreshed = False
                 LoadTablesFromConnectionManagerIntoCombobox(Me.GetSelectedConnectionManager(), cboDestinationTableName, False)
