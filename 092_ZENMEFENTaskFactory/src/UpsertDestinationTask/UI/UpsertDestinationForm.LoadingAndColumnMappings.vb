@@ -210,8 +210,9 @@ Namespace UpsertDestinationTask.UI
                     MessageHandler.ShowMessage _
                     ("You must add an input with at least one column before using the upsert destination task.", _
                                      "Add Input", MessageBoxButtons.OK, MessageBoxIcon.Error, Nothing)
-                    ' Close does not leave this method, so the remaining load steps still run.
+                    ' Close does not leave this method, so Exit Sub skips the load steps below.
                     Me.Close()
+                    Exit Sub
                 End If
 
                 BaseForm.ShowLoading("", "")
@@ -308,6 +309,9 @@ Namespace UpsertDestinationTask.UI
 
             If Me.cboDestinationTableName.SelectedItem IsNot Nothing Then
                 mPreviousSelectedDestinationTableName = cboDestinationTableName.SelectedItem.ToString
+            End If
+            If cboDestinationConnectionManager.SelectedItem IsNot Nothing Then
+                mPreviousSelectedDestinationManager = cboDestinationConnectionManager.SelectedItem.ToString
             End If
 
         End Sub
@@ -572,12 +576,17 @@ Namespace UpsertDestinationTask.UI
                 Next
 
                 For Each lineageId As Integer In tmpMapping
-                    Dim columnToRemove As IDTSVirtualInputColumn100 = virtualInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(lineageId)
+                    Try
+                        Dim columnToRemove As IDTSVirtualInputColumn100 = virtualInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(lineageId)
 
-                    DirectCast( _
-                            mDesignTimeComponent, _
-                            IDTSDesigntimeComponent100).SetUsageType _
-                        (input.ID, virtualInput, columnToRemove.LineageID, DTSUsageType.UT_IGNORED)
+                        DirectCast( _
+                                mDesignTimeComponent, _
+                                IDTSDesigntimeComponent100).SetUsageType _
+                            (input.ID, virtualInput, columnToRemove.LineageID, DTSUsageType.UT_IGNORED)
+                    Catch
+                        ' A column that cannot be set to ignored is skipped; the rest are still
+                        ' removed.
+                    End Try
 
                 Next
 
