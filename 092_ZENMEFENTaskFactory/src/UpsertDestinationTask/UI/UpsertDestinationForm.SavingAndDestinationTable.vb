@@ -42,7 +42,7 @@ Namespace UpsertDestinationTask.UI
         ''' </summary>
         Private Function SaveFormProperties() As Boolean
 
-            If cboDestinationConnectionManager.SelectedItem.ToString = SelectConnectionManager Then
+            If cboDestinationConnectionManager.SelectedItem Is Nothing OrElse cboDestinationConnectionManager.SelectedItem.ToString = SelectConnectionManager Then
                 MessageHandler.ShowMessage("You must select a connection manager before saving", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 Return False
             End If
