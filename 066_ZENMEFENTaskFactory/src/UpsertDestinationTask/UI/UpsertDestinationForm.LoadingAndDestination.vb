@@ -134,10 +134,13 @@ Namespace UpsertDestinationTask.UI
             FailAfterScriptCheckbox.Checked = Convert.ToBoolean(_metadata.CustomPropertyCollection("Fail Component If After Script Throws Exception").Value)
             FailBeforeScriptCheckbox.Checked = Convert.ToBoolean(_metadata.CustomPropertyCollection("Fail Component If Before Script Throws Exception").Value)
 
-            ' ToString on the Value requires both script properties to hold a value, even if it is
-            ' empty.
-            ControlsHelper.LoadSyntaxBox(_metadata.CustomPropertyCollection("Before Script").Value.ToString(), BeforeScriptTextbox, "ZENMEFEN.TaskFactory.SQLServer7_SQL.syn", True, True)
-            ControlsHelper.LoadSyntaxBox(_metadata.CustomPropertyCollection("After Script").Value.ToString(), AfterScriptTextBox, "ZENMEFEN.TaskFactory.SQLServer7_SQL.syn", True, True)
+            ' A script property that holds no value leaves its box at the default.
+            If _metadata.CustomPropertyCollection("Before Script").Value IsNot Nothing Then
+                ControlsHelper.LoadSyntaxBox(_metadata.CustomPropertyCollection("Before Script").Value.ToString(), BeforeScriptTextbox, "ZENMEFEN.TaskFactory.SQLServer7_SQL.syn", True, True)
+            End If
+            If _metadata.CustomPropertyCollection("After Script").Value IsNot Nothing Then
+                ControlsHelper.LoadSyntaxBox(_metadata.CustomPropertyCollection("After Script").Value.ToString(), AfterScriptTextBox, "ZENMEFEN.TaskFactory.SQLServer7_SQL.syn", True, True)
+            End If
 
             customProperty = _metadata.CustomPropertyCollection("COMMAND_TIMEOUT")
             If Not customProperty Is Nothing AndAlso Not customProperty.Value Is Nothing Then
@@ -164,8 +167,10 @@ Namespace UpsertDestinationTask.UI
                     ' In variable mode the table name is the variable's current value, so it
                     ' replaces the saved DESTINATION_TABLE_NAME. The grid refresh below and the
                     ' change checks in UpdateColumnMap then compare against this value, not the
-                    ' variable's name.
-                    _destinationTableName = _variables.Item(customProperty.Value).Value.ToString()
+                    ' variable's name. A variable that no longer exists keeps the saved name.
+                    If TableVariableCombobox.SelectedIndex >= 0 Then
+                        _destinationTableName = _variables.Item(customProperty.Value).Value.ToString()
+                    End If
                 End If
             End If
 
