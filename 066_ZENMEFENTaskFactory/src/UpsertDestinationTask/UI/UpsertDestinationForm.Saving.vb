@@ -20,7 +20,7 @@ Namespace UpsertDestinationTask.UI
             ' Everything up to the access mode check is validation only. Each failure shows a
             ' message, may switch tabs, and returns False before any property is written, so a
             ' rejected save changes nothing on the component.
-            If (cboDestinationConnectionManager.SelectedItem.ToString = SelectConnectionManager) Then
+            If (cboDestinationConnectionManager.SelectedItem Is Nothing OrElse cboDestinationConnectionManager.SelectedItem.ToString = SelectConnectionManager) Then
                 Dim res As DialogResult = MessageHandler.ShowMessage("You must select a connection manager before saving", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
                 Return False
             End If
@@ -100,9 +100,8 @@ Namespace UpsertDestinationTask.UI
                     Me.XtraTabControl1.SelectedTabPage = Me.RowFlagTabPage
                     Return False
                 End If
-                ' A failure inside this block only shows a message. It does not return False, so
-                ' validation falls through and the save still goes ahead with the row flag values
-                ' as typed.
+                ' A failure inside this block shows a message and returns False, so nothing is
+                ' saved.
                 Try
                     Dim virtualInputColumn As IDTSVirtualInputColumn100 = ComponentMetaDataSource.InputCollection(0).GetVirtualInput().VirtualInputColumnCollection(RowFlagColumnCombobox.SelectedItem.ToString)
                     ' Only these integer types get the numeric check. Each value must parse as
@@ -136,6 +135,7 @@ Namespace UpsertDestinationTask.UI
                     End If
                 Catch ex As Exception
                     MessageHandler.ShowMessage("Could not validate the row flag settings. Error was " & ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
+                    Return False
                 End Try
             End If
             ' In Variable access mode the placeholder entry counts as no variable chosen.
