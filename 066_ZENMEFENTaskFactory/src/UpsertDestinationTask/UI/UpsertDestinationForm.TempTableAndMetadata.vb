@@ -47,7 +47,7 @@ Partial Public Class UpsertDestinationForm
                 If newVariable IsNot Nothing Then
                     'Reload variables comboboxes.
                     LoadVariablesIntoComboBox(_variables, TableVariableCombobox, GetStringTypeCodes(),
-                                              newVariable.Name)
+                                              String.Format("{0}::{1}", newVariable.Namespace, newVariable.Name))
                 Else
                     ' If the prompt is cancelled, the selection goes back to the first entry.
                     TableVariableCombobox.SelectedIndex = 0
