@@ -48,7 +48,7 @@ Partial Public Class UpsertDestinationForm
 
             If cboDestinationTableName.SelectedItem.ToString = "<Create New Table...>" Then
                 ' create new table. Popup interface for creating new table.
-                Dim ui As New CreateNewTableForm(DestinationConnectionManager(), _componentMetaData, _serviceProvider)
+                Using ui As New CreateNewTableForm(DestinationConnectionManager(), _componentMetaData, _serviceProvider)
 
                 If ui.ShowDialog() = DialogResult.OK Then
                     Dim tableName As String = ui.NewTableName
@@ -66,6 +66,7 @@ Partial Public Class UpsertDestinationForm
                     _destinationColumns = Nothing
                     SetDestinationTableName(tableName)
                 End If
+                End Using
             Else
                 ' The cached destination columns belong to the previous table and are dropped
                 ' before the new one is set.
