@@ -20,8 +20,9 @@ Namespace UpdateBatchTransform.UI
         ''' Initialize must run first. Only OK returns True; any other dialog result returns False.
         ''' </summary>
         Public Function [Edit](ByVal parentWindow As IWin32Window, ByVal variables As Variables, ByVal connections As Connections) As Boolean Implements IDtsComponentUI.Edit
-            Dim editorForm As New UpdateBatchForm(connections, variables, Me._metaData, Me._services)
-            Return editorForm.ShowDialog(parentWindow) = DialogResult.OK
+            Using editorForm As New UpdateBatchForm(connections, variables, Me._metaData, Me._services)
+                Return editorForm.ShowDialog(parentWindow) = DialogResult.OK
+            End Using
         End Function
 
         Public Sub Help(ByVal parentWindow As IWin32Window) Implements IDtsComponentUI.Help
