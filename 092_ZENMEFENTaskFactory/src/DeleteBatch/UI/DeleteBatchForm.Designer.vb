@@ -90,7 +90,7 @@ Partial Class DeleteBatchForm
 		'
 		'IconPictureBox
 		'
-		Me.IconPictureBox.Location = New System.Drawing.Point(730, 5)
+		Me.IconPictureBox.Location = New System.Drawing.Point(558, 5)
 		'
 		'cboDestinationTableName
 		'
@@ -201,6 +201,7 @@ Partial Class DeleteBatchForm
 		Me.CommandTimeoutTextbox.Location = New System.Drawing.Point(183, 77)
 		Me.CommandTimeoutTextbox.Name = "CommandTimeoutTextbox"
 		Me.CommandTimeoutTextbox.Properties.Mask.EditMask = "\d+"
+		Me.CommandTimeoutTextbox.Properties.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.RegEx
 		Me.CommandTimeoutTextbox.Size = New System.Drawing.Size(37, 20)
 		Me.CommandTimeoutTextbox.TabIndex = 14
 		Me.CommandTimeoutTextbox.Tag = "The number of seconds before the process times out."
