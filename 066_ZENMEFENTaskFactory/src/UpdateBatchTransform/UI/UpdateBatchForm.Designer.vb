@@ -87,7 +87,7 @@ Partial Class UpdateBatchForm
         '
         'IconPictureBox
         '
-        Me.IconPictureBox.Location = New System.Drawing.Point(1280, 5)
+        Me.IconPictureBox.Location = New System.Drawing.Point(553, 5)
         '
         'btnSave
         '
