@@ -85,7 +85,7 @@ Partial Class UpdateBatchForm
         '
         'IconPictureBox
         '
-        Me.IconPictureBox.Location = New System.Drawing.Point(1280, 5)
+        Me.IconPictureBox.Location = New System.Drawing.Point(553, 5)
         '
         'btnSave
         '
@@ -168,6 +168,7 @@ Partial Class UpdateBatchForm
         Me.CommandTimeoutTextbox.Location = New System.Drawing.Point(183, 79)
         Me.CommandTimeoutTextbox.Name = "CommandTimeoutTextbox"
         Me.CommandTimeoutTextbox.Properties.Mask.EditMask = "\d+"
+        Me.CommandTimeoutTextbox.Properties.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.RegEx
         Me.CommandTimeoutTextbox.Size = New System.Drawing.Size(37, 20)
         Me.CommandTimeoutTextbox.TabIndex = 11
         Me.CommandTimeoutTextbox.Tag = "The number of seconds before the process times out."
