@@ -223,7 +223,7 @@ Partial Public Class UpsertDestinationForm
         '
         'IconPictureBox
         '
-        Me.IconPictureBox.Location = New System.Drawing.Point(5202, 5)
+        Me.IconPictureBox.Location = New System.Drawing.Point(647, 5)
         Me.IconPictureBox.Margin = New System.Windows.Forms.Padding(4)
         Me.IconPictureBox.Size = New System.Drawing.Size(33, 34)
         '
@@ -433,6 +433,7 @@ Partial Public Class UpsertDestinationForm
         Me.CommandTimeoutTextbox.Location = New System.Drawing.Point(163, 25)
         Me.CommandTimeoutTextbox.Name = "CommandTimeoutTextbox"
         Me.CommandTimeoutTextbox.Properties.Mask.EditMask = "\d+"
+        Me.CommandTimeoutTextbox.Properties.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.RegEx
         Me.CommandTimeoutTextbox.Size = New System.Drawing.Size(37, 20)
         Me.CommandTimeoutTextbox.TabIndex = 7
         Me.CommandTimeoutTextbox.Tag = "Enter the command timeout"
