@@ -527,6 +527,7 @@ Partial Class UpsertDestinationForm
         Me.CommandTimeoutTextbox.Location = New System.Drawing.Point(163, 25)
         Me.CommandTimeoutTextbox.Name = "CommandTimeoutTextbox"
         Me.CommandTimeoutTextbox.Properties.Mask.EditMask = "\d+"
+        Me.CommandTimeoutTextbox.Properties.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.RegEx
         Me.CommandTimeoutTextbox.Size = New System.Drawing.Size(37, 20)
         Me.CommandTimeoutTextbox.TabIndex = 7
         Me.CommandTimeoutTextbox.Tag = "Enter the command timeout"
