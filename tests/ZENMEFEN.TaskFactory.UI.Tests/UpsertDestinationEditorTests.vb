@@ -100,4 +100,16 @@ Public Class UpsertDestinationEditorTests
         Assert.True("45" = timeout, messages)
     End Sub
 
+    <Fact>
+    Public Sub EditorOpensWithTheSavedSettingsWhenTheTableVariableNoLongerExists()
+        _component.CustomPropertyCollection("AccessMode").Value = ZENMEFEN.TaskFactory.Enums.UpsertAccessModeEnum.TableFromVariable
+        _component.CustomPropertyCollection("OpenRowsetVariable").Value = "User::TableName"
+        _component.CustomPropertyCollection("UPSERT_METHOD").Value = ZENMEFEN.TaskFactory.Enums.UpsertMethod.RowFlagCompare
+        Dim messages As String = Nothing
+
+        Dim upsertMethod = ShownText("UpsertMethodCombobox", messages)
+
+        Assert.True("Row Flag Compare - Upsert based on a column flag data" = upsertMethod, messages)
+    End Sub
+
 End Class
