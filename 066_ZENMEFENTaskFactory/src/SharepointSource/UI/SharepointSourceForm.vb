@@ -351,8 +351,11 @@ Public Class SharepointSourceForm : Inherits BaseForm
             SetProperties()
             ' call the Sharepoint source component to let it refresh its output to match the external data
             Me.componentUI.AcquireConnections(Nothing)
-            Me.componentUI.ReinitializeMetaData()
-            Me.componentUI.ReleaseConnections()
+            Try
+                Me.componentUI.ReinitializeMetaData()
+            Finally
+                Me.componentUI.ReleaseConnections()
+            End Try
             StepsListbox.Enabled = True
             LoadOutputRows(True)
             FilterData(True)
@@ -1109,13 +1112,12 @@ Public Class SharepointSourceForm : Inherits BaseForm
     End Sub
 
     ''' <summary>
-    ''' Turns XML name escapes back into characters. The pattern only matches decimal digits, but
-    ''' the digits are parsed as hex. For example "_x0030_" is 0x30, which becomes '0'. Codes that
-    ''' contain A-F are never matched. Codes that decode to something other than a letter or digit
-    ''' are left encoded, so "_x0020_" (a space) stays as is.
+    ''' Turns XML name escapes back into characters. The code is read as hexadecimal. For example
+    ''' "_x0030_" is 0x30, which becomes '0', and "_x004A_" becomes 'J'. Codes that decode to
+    ''' something other than a letter or digit are left encoded, so "_x0020_" (a space) stays as is.
     ''' </summary>
     Private Function ReplaceHexWithChar(ByVal s As String) As String
-        Dim pattern As String = "_x([0-9]+)_"
+        Dim pattern As String = "_x([0-9A-F]+)_"
         Dim regEx As New Regex(pattern, RegexOptions.IgnoreCase)
         Dim matches As MatchCollection = regEx.Matches(s)
         If matches.Count = 0 Then
