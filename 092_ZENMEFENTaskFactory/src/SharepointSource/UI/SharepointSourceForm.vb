@@ -627,7 +627,7 @@ Namespace SharepointSource.UI
                 If RemoveIdsFromResultsCheckbox.Checked Then
                     ' Removes prefixes of the form "12;#", as the checkbox tooltip describes. The
                     ' match runs over the whole XML text, not only field values.
-                    Dim re As New Regex("[0-9]+;#|[a-zA-z]+;#")
+                    Dim re As New Regex("[0-9]+;#|[a-zA-Z]+;#")
                     sr = New StringReader(re.Replace(xmlString, ""))
                 Else
                     sr = New StringReader(xmlString)
