@@ -528,6 +528,7 @@ Public Class SharepointDestinationForm
             ' rebuilds the external columns from them.
             mDesignTimeComponent.AcquireConnections(Nothing)
             mDesignTimeComponent.ReinitializeMetaData()
+            mDesignTimeComponent.ReleaseConnections()
 
             'input columns
             Me.InputColumnsLookupEdit.DataSource = Nothing
