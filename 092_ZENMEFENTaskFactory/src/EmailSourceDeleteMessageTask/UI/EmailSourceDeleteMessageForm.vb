@@ -161,7 +161,7 @@ Public Class EmailSourceDeleteMessageForm
             ' Choosing this entry opens the connection dialog. The list is then rebuilt and the
             ' new manager is selected by name. That raises this event again, but with a real name,
             ' so it does not loop.
-            If Me.EmailConnectionManagerComboBox.SelectedItem.ToString = "<Create New Email Connection>" Then
+            If Me.EmailConnectionManagerComboBox.SelectedItem IsNot Nothing AndAlso Me.EmailConnectionManagerComboBox.SelectedItem.ToString = "<Create New Email Connection>" Then
                 Dim connectionService As Design.IDtsConnectionService = TryCast(mServiceProvider.GetService(GetType(Design.IDtsConnectionService)), Design.IDtsConnectionService)
                 If connectionService IsNot Nothing Then
                     Dim listOfConnections As ArrayList = connectionService.CreateConnection("EmailConnectionManager")
