@@ -135,8 +135,8 @@ Public Class SharePointConnectionForm
 
     ''' <summary>
     ''' The deployment combo must be filled before LoadPropertiesFromConnectionManager sets its
-    ''' EditValue. Any exception here is swallowed, so the fields keep their designer defaults, such
-    ''' as a timeout of 60.
+    ''' EditValue. Any exception here is reported and saving is turned off, so fields left blank by
+    ''' the failed load cannot overwrite the stored settings.
     ''' </summary>
     Private Sub SalesForceConnectionForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
@@ -145,7 +145,8 @@ Public Class SharePointConnectionForm
             LoadPropertiesFromConnectionManager()
 
         Catch ex As Exception
-
+            Me.OkButton.Enabled = False
+            MessageHandler.ShowErrorMessage("Could not load the connection manager: " & ex.Message, "Error", Nothing, False)
         End Try
     End Sub
 
