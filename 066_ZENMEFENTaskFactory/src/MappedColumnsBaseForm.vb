@@ -86,8 +86,8 @@ Public Class MappedColumnsBaseForm
     End Function
 
     ''' <summary>
-    ''' Returns Nothing for managers that are not SQL Server ADO.NET ones, or when acquiring fails
-    ''' without the login code. The caller owns the returned connection;
+    ''' Returns Nothing for managers that are not SQL Server ADO.NET ones. A failure to acquire is
+    ''' thrown to the caller. The caller owns the returned connection;
     ''' LoadTablesFromConnectionManagerIntoCombobox closes it in its Finally block.
     ''' </summary>
     Protected Function GetSqlConnectionFromConnectionManager(ByVal manager As Microsoft.SqlServer.Dts.Runtime.ConnectionManager) As System.Data.Common.DbConnection
@@ -101,12 +101,12 @@ Public Class MappedColumnsBaseForm
                     Return sqlConnection
                 End If
             Catch ex As Exception
-                ' Only failures whose message carries this code reach the caller, reworded as a
-                ' login failure naming the manager. Every other failure falls through to Return
-                ' Nothing.
+                ' Failures whose message carries this code are reworded as a login failure naming
+                ' the manager. Every other failure is rethrown as it is.
                 If ex.Message.Contains("0x80131904") Then
                     Throw New Exception(String.Format(CultureInfo.InvariantCulture, "Failed to login into connection using the {0} connection manager", manager.Name))
                 End If
+                Throw
             End Try
 
         End If
@@ -240,8 +240,9 @@ Public Class MappedColumnsBaseForm
     End Function
 
     ''' <summary>
-    ''' Does nothing when manager is Nothing, and the combo keeps its old items. Errors are shown in
-    ''' a message box, not thrown. The connection is closed only if it is open.
+    ''' Does nothing when manager is Nothing, and the combo keeps its old items. A failure to acquire
+    ''' the connection is thrown; later errors are shown in a message box, not thrown. The
+    ''' connection is closed only if it is open.
     ''' </summary>
     Protected Sub LoadTablesFromConnectionManagerIntoCombobox(ByVal manager As Microsoft.SqlServer.Dts.Runtime.ConnectionManager, ByVal comboBox As System.Windows.Forms.ComboBox, Optional ByVal includeNewTableOption As Boolean = False)
         If manager IsNot Nothing Then
