@@ -349,10 +349,10 @@ Public Class SalesForceDestinationForm
                 DeleteWarningLabel.Visible = True
             End If
 
-            _hasLoaded = False
-
         Catch ex As Exception
             MessageHandler.ShowErrorMessage(ex.Message, "Error", Nothing, False)
+        Finally
+            _hasLoaded = False
         End Try
     End Sub
 
@@ -372,27 +372,31 @@ Public Class SalesForceDestinationForm
 
         If connection Is Nothing Then Return
 
-        Dim service = CreateRuntimeSoapClient(connection)
+        Try
+            Dim service = CreateRuntimeSoapClient(connection)
 
-        If service Is Nothing Then Return
+            If service Is Nothing Then Return
 
-        Dim queryResult As QueryResult = service.query(ASSIGNMENT_RULES_QUERY)
+            Dim queryResult As QueryResult = service.query(ASSIGNMENT_RULES_QUERY)
 
-        If queryResult Is Nothing Then Return
+            If queryResult Is Nothing Then Return
 
-        If queryResult.records Is Nothing Then Return
+            If queryResult.records Is Nothing Then Return
 
-        If Not queryResult.records.Any() Then Return
+            If Not queryResult.records.Any() Then Return
 
-        Dim assignmentRules = New List(Of AssignmentRule)()
-        For Each rule As sObject In queryResult.records
-            Dim myRule As AssignmentRule = Nothing
-            If AssignmentRule.TryParse(rule, myRule) Then
-                assignmentRules.Add(myRule)
-            End If
-        Next
+            Dim assignmentRules = New List(Of AssignmentRule)()
+            For Each rule As sObject In queryResult.records
+                Dim myRule As AssignmentRule = Nothing
+                If AssignmentRule.TryParse(rule, myRule) Then
+                    assignmentRules.Add(myRule)
+                End If
+            Next
 
-        _runTimeAssignmentRules.Add(SalesForceConnection.Name, assignmentRules)
+            _runTimeAssignmentRules.Add(SalesForceConnection.Name, assignmentRules)
+        Finally
+            connection.Close()
+        End Try
     End Sub
 
 
@@ -531,7 +535,7 @@ Public Class SalesForceDestinationForm
         If String.IsNullOrEmpty(propertyName.Trim) Then
             Return False
         End If
-        Value = IIf(_dtsObject.CustomPropertyCollection(propertyName) IsNot Nothing, _dtsObject.CustomPropertyCollection(propertyName).Value.ToString, Nothing).ToString
+        Value = If(_dtsObject.CustomPropertyCollection(propertyName) IsNot Nothing AndAlso _dtsObject.CustomPropertyCollection(propertyName).Value IsNot Nothing, _dtsObject.CustomPropertyCollection(propertyName).Value.ToString, Nothing)
         If Value Is Nothing Then
             Return False
         End If
