@@ -471,18 +471,16 @@ Partial Public Class SalesForceSourceForm
                         ' An element with several children and no records child is a nested
                         ' record; its matched fields go into their own "Type.Field" columns.
                         Dim d As IDictionary(Of String, String) = getKeyValuesFromElement(element, columnName)
-                        If (d IsNot Nothing) Then
+                        If (d IsNot Nothing AndAlso d.Count > 0) Then
                             For Each key As KeyValuePair(Of String, String) In d
                                 Dim index As Integer = colNames(key.Key)
                                 myRow(index) = key.Value
                             Next
-                            ' An empty dictionary also lands here and writes nothing, while
-                            ' getHeaderRow gives such an element its own column, so that column
-                            ' stays blank.
                             Continue For
                         End If
-                        ' Nothing means the element had no xsi:type or no sf:type, so the whole
-                        ' element is stored under its own name.
+                        ' Nothing means the element had no xsi:type or no sf:type, and an empty
+                        ' dictionary means none of its fields is in the query; as in getHeaderRow,
+                        ' the whole element is then stored under its own name.
                         Dim colVal As String = getValueFromElement(element, New String() {element.LocalName})
                         Dim objIndex As Integer = colNames(element.LocalName)
                         myRow(objIndex) = colVal
@@ -889,7 +887,13 @@ Partial Public Class SalesForceSourceForm
 
             LoadSalesForceObjects(selectedConnectionManager)
             If (Not String.IsNullOrEmpty(TaskUIMetaDatasss.CustomPropertyCollection("SalesForceObjectName").Value.ToString)) Then
-                ObjectComboBox.SelectedItem = TaskUIMetaDatasss.CustomPropertyCollection("SalesForceObjectName").Value.ToString
+                ' Reselecting the saved object must not rebuild and overwrite the saved query.
+                _isFormLoading = True
+                Try
+                    ObjectComboBox.SelectedItem = TaskUIMetaDatasss.CustomPropertyCollection("SalesForceObjectName").Value.ToString
+                Finally
+                    _isFormLoading = False
+                End Try
             End If
             ObjectComboBox.ShowPopup()
         Catch ex As Exception
