@@ -449,9 +449,9 @@ Public Class SalesForceSourceForm
     ''' </summary>
     Private Function BuildTableFromQueryResults(ByVal service As SforceService, ByVal previewRows As Integer, ByVal sqlWithVariablesReplaced As String, ByVal queryResults As QueryResult) As DataTable
         Dim dt As New DataTable
-        ' Columns are taken from the first record only. Every later record must produce the same
-        ' keys, because BuildPreviewTableRow indexes the dictionary directly and an unknown name
-        ' throws.
+        ' Columns are taken from the first record, and a later record whose relationship fields
+        ' give other names adds its new columns before its row is filled, because
+        ' BuildPreviewTableRow indexes the dictionary directly and an unknown name throws.
         Dim columnNameDictionary As Dictionary(Of String, Integer) = BuildColumnNameDictionary(queryResults.records(0).Any, sqlWithVariablesReplaced)
 
         'setup all the columns for the dataset
@@ -465,6 +465,15 @@ Public Class SalesForceSourceForm
         ' the next batch is fetched with the query locator.
         Do Until queryMoreRows
             For Each record As sObject In queryResults.records
+                Dim recordColumns As Dictionary(Of String, Integer) = BuildColumnNameDictionary(record.Any, sqlWithVariablesReplaced)
+                If recordColumns IsNot Nothing Then
+                    For Each col As String In recordColumns.Keys
+                        If Not columnNameDictionary.ContainsKey(col) Then
+                            columnNameDictionary.Add(col, columnNameDictionary.Count)
+                            dt.Columns.Add(col)
+                        End If
+                    Next
+                End If
                 Dim dataRow As DataRow = dt.NewRow
                 BuildPreviewTableRow(record.Any, sqlWithVariablesReplaced, columnNameDictionary, dataRow)
                 dt.Rows.Add(dataRow)
