@@ -77,6 +77,12 @@ Public Class EmailSourceEditorTests
         Return DirectCast(form.Controls.Find(name, True).Single(), T)
     End Function
 
+    ''' <summary>Picks an item in the drop-down list of a combo box, as a click of the user does.</summary>
+    Private Shared Sub PickInList(ByVal edit As DevExpress.XtraEditors.ComboBoxEdit, ByVal item As String)
+        Dim list = edit.Controls.OfType(Of ComboBox)().Single()
+        list.SelectedIndex = list.Items.IndexOf(item)
+    End Sub
+
     <Fact>
     Public Sub EmailSourceEditorShowsTheSavedConnectionAndSavesItAgain()
         Dim package = PackageWithMailConnection()
@@ -100,6 +106,28 @@ Public Class EmailSourceEditorTests
         Assert.Equal("Mail", shown)
         Assert.True(saved, messages)
         Assert.Equal(mail.ID, component.RuntimeConnectionCollection("EmailConnection").ConnectionManagerID)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteMessageEditorCreatesTheMessageIdsVariableInTheTaskAndSavesIt()
+        Dim package = PackageWithMailConnection()
+        Dim host = DirectCast(package.Executables.Add(GetType(ZENMEFEN.TaskFactory.EmailSourceDeleteMessageTask.EmailSourceDeleteMessageTask).AssemblyQualifiedName), TaskHost)
+        Dim editor As New ZENMEFEN.TaskFactory.EmailSourceDeleteMessageTask.UI.EmailSourceDeleteMessageTaskUI()
+        editor.Initialize(host, New Services(package))
+        Dim messages As String = Nothing
+
+        Dim saved = Run(Function() DirectCast(editor.GetView(), Form).ShowDialog() = DialogResult.OK,
+            Sub(form)
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "EmailConnectionManagerComboBox").SelectedItem = "Mail"
+                ' Picked in the list as the user does, the create entry creates the variable and selects it.
+                PickInList(Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "MessageIdsVariableComboBox"), "<Create New Variable...>")
+                Find(Of Button)(form, "OKButton").PerformClick()
+            End Sub, messages)
+
+        Assert.True(saved, messages)
+        Assert.True(host.Variables.Contains("Messages"), messages)
+        Assert.Equal("Mail", host.Properties("MailConnection").GetValue(host))
+        Assert.Equal("User::Messages", host.Properties("MessageIDsVariable").GetValue(host))
     End Sub
 
 End Class
