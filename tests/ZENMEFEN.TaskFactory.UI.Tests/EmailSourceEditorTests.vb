@@ -30,9 +30,11 @@ Public Class EmailSourceEditorTests
 
     ''' <summary>
     ''' Shows the editor modally and, once no other box is open, lets the user's part run on it; returns what
-    ''' showing it returns and the texts of any box that came up (closed so that the test never hangs).
+    ''' showing it returns and the texts of any box that came up (closed so that the test never hangs). The
+    ''' editor is the first form of editorType that opens (a BaseForm unless told).
     ''' </summary>
-    Private Shared Function Run(ByVal showEditor As Func(Of Boolean), ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
+    Friend Shared Function Run(ByVal showEditor As Func(Of Boolean), ByVal userPart As Action(Of Form), ByRef messages As String, Optional ByVal editorType As Type = Nothing) As Boolean
+        editorType = If(editorType, GetType(ZENMEFEN.TaskFactory.BaseForm))
         Dim seen As New List(Of String)
         Dim ticks As Integer = 0
         Dim acted As Boolean = False
@@ -43,7 +45,7 @@ Public Class EmailSourceEditorTests
                     ticks += 1
                     Dim othersOpen = False
                     For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
-                        If editorForm Is Nothing AndAlso TypeOf open Is ZENMEFEN.TaskFactory.BaseForm Then
+                        If editorForm Is Nothing AndAlso editorType.IsInstanceOfType(open) Then
                             editorForm = open
                         ElseIf open IsNot editorForm Then
                             seen.Add(open.Text & ": " & AllText(open))
@@ -56,7 +58,10 @@ Public Class EmailSourceEditorTests
                         Dim target = editorForm
                         target.BeginInvoke(New MethodInvoker(Sub() userPart(target)))
                     ElseIf ticks > 30 Then
+                        ' A field that fails its validation (e.g. one left blank by a failed load) must not hold the
+                        ' dialog open.
                         For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
+                            AddHandler open.FormClosing, Sub(closing, e) e.Cancel = False
                             open.Close()
                         Next
                     End If
@@ -73,7 +78,7 @@ Public Class EmailSourceEditorTests
         Return String.Join(" ", control.Controls.Cast(Of Control)().Select(Function(c) c.Text & " " & AllText(c)))
     End Function
 
-    Private Shared Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T
+    Friend Shared Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T
         Return DirectCast(form.Controls.Find(name, True).Single(), T)
     End Function
 
