@@ -269,8 +269,8 @@ Public Partial Class SurrogateKeyTransformForm
 
                     Catch ex As Exception
                         ' Reached when the version check or acquiring the connection throws. The
-                        ' table test is then skipped.
-                        errorMessage += "Could not find get a connection from the connection manager."
+                        ' table test is then skipped, and the error's own text is added.
+                        errorMessage += "Could not find get a connection from the connection manager. The error returned was '" & ex.Message & "'." & Environment.NewLine
                     End Try
                 End If
 
@@ -809,7 +809,7 @@ Public Partial Class SurrogateKeyTransformForm
             End If
 
         Catch ex As Exception
-            MessageHandler.ShowErrorMessage("Error Occurred", ex.Message, Nothing, False)
+            MessageHandler.ShowErrorMessage(ex.Message, "Error Occurred", Nothing, False)
         End Try
 
     End Sub
