@@ -9,12 +9,13 @@ Namespace ErrorOutputDescription.UI
 
 #Region "Pipeline Component UI Implementation Public Members"
         ''' <summary>
-        ''' Returns True whatever the dialog result is, so Cancel is reported the same as OK.
+        ''' Returns True only when the dialog closes with OK, so Cancel reports no change.
         ''' </summary>
         Public Function Edit(ByVal parentWindow As System.Windows.Forms.IWin32Window, ByVal vars As Microsoft.SqlServer.Dts.Runtime.Variables, ByVal cons As Microsoft.SqlServer.Dts.Runtime.Connections) As Boolean Implements Microsoft.SqlServer.Dts.Pipeline.Design.IDtsComponentUI.Edit
-            Dim frmErrorOutputDestionUI As New ErrorOutputDescriptionForm(compMetadata)
-            Dim dlgResult As DialogResult = frmErrorOutputDestionUI.ShowDialog(parentWindow)
-            Edit = True
+            Using frmErrorOutputDestionUI As New ErrorOutputDescriptionForm(compMetadata)
+                Dim dlgResult As DialogResult = frmErrorOutputDestionUI.ShowDialog(parentWindow)
+                Edit = (dlgResult = DialogResult.OK)
+            End Using
         End Function
 
         ''' <summary>
