@@ -144,10 +144,10 @@ Public Class ErrorOutputDescriptionForm
     End Sub
 
     ''' <summary>
-    ''' Syncs one output column per grid row. Unchecked rows lose the output column named by their
-    ''' alias, and their input column loses all custom properties. Checked rows rename their
-    ''' existing output column to the alias, or create a new one typed like the source column when
-    ''' no column has that name yet.
+    ''' Syncs one output column per grid row. Unchecked rows lose their linked output column and
+    ''' the one named by their alias, and their input column loses all custom properties. Checked
+    ''' rows rename their existing output column to the alias, or create a new one typed like the
+    ''' source column when no column has that name yet.
     ''' </summary>
     Private Sub UpdateProperties()
         For Each row As DataGridViewRow In Me.dataInputOutput.Rows
@@ -158,6 +158,11 @@ Public Class ErrorOutputDescriptionForm
             Dim inputID As Integer = CInt(row.Cells(Me.InputLineageIDColumn).Value)
 
             If CBool(row.Cells(0).Value) = False Then
+                For Each vc As VirtualInputColumn In Me.VirtualInputColumns.Collection
+                    If vc.InputId = inputID AndAlso vc.InputColumnLineageId = inputColumnLineageId AndAlso vc.OutputColumnLineageId > 0 Then
+                        Me.Input_OutputMetadata.OutputCollection(0).OutputColumnCollection.RemoveObjectByID(Me.Input_OutputMetadata.OutputCollection(0).OutputColumnCollection.GetOutputColumnByLineageID(vc.OutputColumnLineageId).ID)
+                    End If
+                Next
                 Me.CheckRemoveOutputColumn(aliasValue)
 
                 ' Any failure here is ignored, so the remaining rows are still processed.
@@ -170,6 +175,7 @@ Public Class ErrorOutputDescriptionForm
                 For Each vc As VirtualInputColumn In Me.VirtualInputColumns.Collection
                     If vc.InputId <> inputID Then Continue For
                     If vc.InputColumnLineageId <> inputColumnLineageId Then Continue For
+                    vc.OutputColumnIsUsed = True
 
                     If vc.OutputColumnLineageId > 0 Then
                         Me.Input_OutputMetadata.OutputCollection(0).OutputColumnCollection.GetOutputColumnByLineageID(vc.OutputColumnLineageId).Name = CStr(row.Cells(2).Value)
@@ -182,6 +188,9 @@ Public Class ErrorOutputDescriptionForm
                             outputColumn.Name = CStr(row.Cells(2).Value)
                             outputColumn.SetDataTypeProperties(vc.DataType, vc.Length, vc.Precision, vc.Scale, vc.CodePage)
                             Try
+                                ' The column is taken into the input first, so that it has an input column to
+                                ' hold the property.
+                                Me.Input_OutputMetadata.Instantiate().SetUsageType(inputID, Me.Input_OutputMetadata.InputCollection.GetObjectByID(inputID).GetVirtualInput(), inputColumnLineageId, DTSUsageType.UT_READONLY)
                                 Dim inputcustomproperties = Me.Input_OutputMetadata.InputCollection.GetObjectByID(inputID).InputColumnCollection.GetInputColumnByLineageID(inputColumnLineageId).CustomPropertyCollection
                                 Dim prop = SharedMethods.CreateCustomPropertyInCollection(inputcustomproperties, "Output Lineage ID", String.Empty, Nothing, String.Empty, True, False)
                                 prop.ContainsID = True
@@ -190,6 +199,7 @@ Public Class ErrorOutputDescriptionForm
                                 ' remapped. For example, lineage 57 is stored as "#57".
                                 prop.Value = String.Format("#{0}", outputColumn.LineageID)
                             Catch ex As Exception
+                                Throw
                             End Try
                         Else
                             vc.OutputColumnIsUsed = True
