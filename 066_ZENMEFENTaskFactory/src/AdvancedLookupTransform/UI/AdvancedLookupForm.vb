@@ -483,7 +483,7 @@ Public Class AdvancedLookupForm : Inherits BaseForm
             If col.ColumnAction <> "Add New Output" AndAlso col.ColumnAction <> "Ignore Output" Then
 
                 'Make Sure Data Types Match
-                For Each column As IDTSInputColumn100 In _metaData.InputCollection(0).InputColumnCollection
+                For Each column As IDTSVirtualInputColumn100 In _metaData.InputCollection(0).GetVirtualInput.VirtualInputColumnCollection
                     If col.ColumnAction = column.Name Then
                         If cacheCol Is Nothing Then
                             Return String.Format("Cache column '{0}' no longer exists in the cache connection. Please choose a different cache column for '{1}' or set the column action to 'Ignore Output'", col.ColumnName, column.Name)
