@@ -746,9 +746,9 @@ OutputColumnWasNameChanged:
         Dim executableEnumerator As ExecutableEnumerator = packageExecutables.GetEnumerator()
 
         While (executableEnumerator.MoveNext())
-            Dim th As TaskHost = executableEnumerator.Current()
+            Dim th As TaskHost = TryCast(executableEnumerator.Current(), TaskHost)
 
-            If (TypeOf th.InnerObject Is MainPipe) Then
+            If (th IsNot Nothing AndAlso TypeOf th.InnerObject Is MainPipe) Then
                 Dim li As New ListItem With {.Value = th.ID, .Text = th.Name}
                 sourceOutputs.Add(li)
             End If
