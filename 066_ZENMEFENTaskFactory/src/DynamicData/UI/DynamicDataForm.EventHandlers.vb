@@ -121,6 +121,7 @@ Partial Public Class DynamicDataForm
                             Me.PackagePathTextbox.Text = ssisPackageManager.SelectedPath
                             LoadPackage(True)
                         End If
+                        conn.ReleaseConnection(ssisPackageManager.ConnectionInfo.ConnectionManager)
                         ' This runs even when the browser is cancelled, and records whatever text
                         ' the box holds.
                         sOriginalPackagePath = PackagePathTextbox.Text
@@ -348,7 +349,7 @@ Partial Public Class DynamicDataForm
                 'Indicate to everyone that our nugget is now the proud parent of a real component
                 LoadInputGrid(True)
                 LoadGridFromXDocument()
-                LoadOutputGrid(Nothing, False)
+                LoadOutputGrid(Nothing, True)
                 LoadVariablesGrid(True)
                 LoadConnectionManagersGrid(Nothing, False)
                 LoadPropertiesGrid(True)
@@ -375,6 +376,8 @@ Partial Public Class DynamicDataForm
 
                 ' The executables are looked up by the value of the selected item.
                 Dim tskTaskHost = CType(ex(PackageString), TaskHost)
+                PlaceHolderSource = Nothing
+                TerminatorDestination = Nothing
 
                 If TypeOf tskTaskHost.InnerObject Is MainPipe Then
                     Dim MainPipe = CType(tskTaskHost.InnerObject, Microsoft.SqlServer.Dts.Pipeline.Wrapper.MainPipe)
