@@ -389,7 +389,9 @@ Partial Public Class PGPTaskForm
 				Next
 
 				'update public key value
-				EncryptionPublicKeyFileCombobox.SelectedItem = SharedMethods.GetProperty(_task, "PublicKeyRing").ToString
+				If SharedMethods.GetProperty(_task, "PublicKeyRing") IsNot Nothing Then
+					EncryptionPublicKeyFileCombobox.SelectedItem = SharedMethods.GetProperty(_task, "PublicKeyRing").ToString
+				End If
 
 			End If
 		End If
