@@ -72,4 +72,27 @@ Public Class DataValidationEditorTests
         Assert.Equal("12a45", dialog.Expression.NonMatches)
     End Sub
 
+    <Fact>
+    Public Sub RegExEditorListsAndSelectsAnExpressionJustAdded()
+        Dim editor As New RegExEditor()
+        Dim messages As String = Nothing
+        Dim selected As String = Nothing
+        Dim listed As New List(Of String)
+
+        ShowWithSteps(Sub() editor.ShowDialog(),
+            New List(Of KeyValuePair(Of Type, Action(Of Form))) From {
+                New KeyValuePair(Of Type, Action(Of Form))(GetType(RegExEditor),
+                    Sub(form)
+                        Find(Of Button)(form, "AddNewExpressionButton").PerformClick()
+                        Dim list = Find(Of ListBox)(form, "ExpressionsListBox")
+                        selected = list.GetItemText(list.SelectedItem)
+                        listed.AddRange(list.Items.Cast(Of Object)().Select(Function(item) list.GetItemText(item)))
+                        form.Close()
+                    End Sub),
+                New KeyValuePair(Of Type, Action(Of Form))(GetType(AddNewExpression), AddressOf FillAndSave)}, messages)
+
+        Assert.True(selected = "Digits only", "Selected: " & selected & Environment.NewLine & messages)
+        Assert.Contains("Digits only", listed)
+    End Sub
+
 End Class
