@@ -1,0 +1,120 @@
+Imports Microsoft.SqlServer.Dts.Pipeline.Design
+
+''' <summary>
+''' The Data Flow Nugget editor opened as the designer opens it, on a component that names a nugget package saved as
+''' a .dtsx file.
+''' </summary>
+Public Class DataFlowNuggetEditorTests
+
+    ''' <summary>
+    ''' Runs Edit and, once the editor shows, the user's part on it; any other form that comes up (a message box) is
+    ''' recorded in messages and closed, so that the test never hangs.
+    ''' </summary>
+    Private Shared Function RunEditor(ByVal editor As IDtsComponentUI, ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
+        Dim package As New Package()
+        Dim seen As New List(Of String)
+        Dim ticks As Integer = 0
+        Dim editorForm As Form = Nothing
+        Dim acted As Boolean = False
+        Using timer As New Timer() With {.Interval = 100}
+            AddHandler timer.Tick,
+                Sub()
+                    ticks += 1
+                    Dim othersOpen = False
+                    For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
+                        If editorForm Is Nothing AndAlso TypeOf open Is ZENMEFEN.TaskFactory.BaseForm Then
+                            editorForm = open
+                        ElseIf open IsNot editorForm Then
+                            seen.Add(open.Text)
+                            othersOpen = othersOpen OrElse open.Visible
+                            open.Close()
+                        End If
+                    Next
+                    ' The user's part waits until no box that came up while the editor loads is open.
+                    If editorForm IsNot Nothing AndAlso Not acted AndAlso Not othersOpen Then
+                        acted = True
+                        Dim target = editorForm
+                        target.BeginInvoke(New MethodInvoker(Sub() userPart(target)))
+                    ElseIf ticks > 30 Then
+                        ' A dialog result ends a modal loop even where Close alone does not.
+                        For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
+                            open.DialogResult = DialogResult.Cancel
+                            open.Close()
+                        Next
+                    End If
+                End Sub
+            timer.Start()
+            Dim result = editor.Edit(Nothing, package.Variables, package.Connections)
+            timer.Stop()
+            messages = String.Join(Environment.NewLine, seen)
+            Return result
+        End Using
+    End Function
+
+    Private Shared Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T
+        Return DirectCast(form.Controls.Find(name, True).Single(), T)
+    End Function
+
+    ''' <summary>Adds a component that the managed component host runs, naming its class as the designer does.</summary>
+    Private Shared Function AddHostedComponent(ByVal pipe As MainPipe, ByVal name As String, ByVal typeName As String) As IDTSComponentMetaData100
+        Dim component = pipe.ComponentMetaDataCollection.New()
+        component.Name = name
+        component.ComponentClassID = "{2E42D45B-F83C-400F-8D77-61DDE6A7DF29}"
+        Dim userType = component.CustomPropertyCollection.New()
+        userType.Name = "UserComponentTypeName"
+        userType.Value = typeName & ", ZENMEFEN.TaskFactory140, Version=1.0.0.0, Culture=neutral, PublicKeyToken=47acf905d0337c39"
+        Return component
+    End Function
+
+    <Fact>
+    Public Sub TheEditorRestoresTheSavedDataFlowOfAPackageThatAlsoHoldsASequenceContainer()
+        ' The nugget package: a sequence container beside the data flow that runs from a Placeholder Source to a
+        ' Terminator Destination.
+        Dim nugget As New Package()
+        DirectCast(nugget.Executables.Add("STOCK:SEQUENCE"), DtsContainer).Name = "Prepare"
+        Dim dataFlow = DirectCast(nugget.Executables.Add("STOCK:PipelineTask"), TaskHost)
+        dataFlow.Name = "Load Rows"
+        Dim flow = DirectCast(dataFlow.InnerObject, MainPipe)
+        Dim source = AddHostedComponent(flow, "Placeholder Source", "ZENMEFEN.TaskFactory.PlaceholderSource.PlaceholderSource")
+        Dim sourceOutput = source.OutputCollection.New()
+        Dim id = sourceOutput.OutputColumnCollection.New()
+        id.Name = "Id"
+        id.SetDataTypeProperties(Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_I4, 0, 0, 0, 0)
+        Dim terminator = AddHostedComponent(flow, "Terminator Destination", "ZENMEFEN.TaskFactory.TerminatorDestination.TerminatorDestination")
+        Dim terminatorInput = terminator.InputCollection.New()
+        flow.PathCollection.New().AttachPathAndPropagateNotifications(sourceOutput, terminatorInput)
+        terminatorInput.InputColumnCollection.New().LineageID = id.LineageID
+        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "nugget-" & Guid.NewGuid().ToString("N") & ".dtsx")
+        Dim app As New Microsoft.SqlServer.Dts.Runtime.Application()
+        app.SaveToXml(path, nugget, Nothing)
+        Try
+            ' The Data Flow Nugget component as saved with that package and its data flow chosen.
+            Dim pipe As New MainPipeClass()
+            Dim component = pipe.ComponentMetaDataCollection.New()
+            component.ComponentClassID = GetType(ZENMEFEN.TaskFactory.DynamicData.DataFlowNugget).AssemblyQualifiedName
+            component.Instantiate().ProvideComponentProperties()
+            component.CustomPropertyCollection("DataFlowNuggetPackage").Value = path
+            component.CustomPropertyCollection("DataFlowTaskID").Value = dataFlow.ID
+            Dim editor As New ZENMEFEN.TaskFactory.DynamicData.UI.DynamicDataUI()
+            editor.Initialize(component, Nothing)
+            Dim messages As String = Nothing
+            Dim offered As New List(Of String)
+            Dim chosen As Object = Nothing
+
+            RunEditor(editor,
+                Sub(form)
+                    Dim tasks = Find(Of DevExpress.XtraEditors.LookUpEdit)(form, "ChooseDataFlowTaskLookupEdit")
+                    If tasks.Properties.DataSource IsNot Nothing Then offered.AddRange(DirectCast(tasks.Properties.DataSource, IEnumerable(Of ZENMEFEN.TaskFactory.ListItem)).Select(Function(item) item.Text))
+                    chosen = tasks.EditValue
+                    form.Close()
+                End Sub, messages)
+
+            Assert.True(offered.Contains("Load Rows"), messages)
+            Assert.DoesNotContain("Prepare", offered)
+            Assert.Equal(dataFlow.ID, Convert.ToString(chosen))
+        Finally
+            IO.File.Delete(path)
+        End Try
+    End Sub
+
+End Class
