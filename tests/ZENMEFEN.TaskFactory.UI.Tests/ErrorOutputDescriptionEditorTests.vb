@@ -109,4 +109,23 @@ Public Class ErrorOutputDescriptionEditorTests
         Assert.False(edited, messages)
     End Sub
 
+    <Fact>
+    Public Sub CheckingAColumnLinksItsNewOutputColumnToTheInputColumn()
+        Dim dataFlow As TaskHost = Nothing
+        Dim component = AddComponent(dataFlow)
+        Dim messages As String = Nothing
+
+        Dim saved = RunEditor(component, dataFlow,
+            Sub(form)
+                Find(Of DataGridView)(form, "dataInputOutput").Rows(0).Cells(0).Value = True
+                Find(Of Button)(form, "btnOK").PerformClick()
+            End Sub, messages)
+
+        Assert.True(saved, messages)
+        Dim output = component.OutputCollection(0).OutputColumnCollection.Cast(Of IDTSOutputColumn100)().Single(Function(c) c.Name = "Amount")
+        ' The runtime finds the output column of each input column through this property.
+        Dim link = component.InputCollection(0).InputColumnCollection.Cast(Of IDTSInputColumn100)().Single(Function(c) c.Name = "Amount").CustomPropertyCollection("Output Lineage ID")
+        Assert.Equal("#" & output.LineageID, Convert.ToString(link.Value))
+    End Sub
+
 End Class
