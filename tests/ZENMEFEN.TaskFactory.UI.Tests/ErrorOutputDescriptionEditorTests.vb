@@ -128,4 +128,32 @@ Public Class ErrorOutputDescriptionEditorTests
         Assert.Equal("#" & output.LineageID, Convert.ToString(link.Value))
     End Sub
 
+    <Fact>
+    Public Sub UncheckingAColumnWhoseAliasWasEditedRemovesItsOutputColumn()
+        Dim dataFlow As TaskHost = Nothing
+        Dim component = AddComponent(dataFlow)
+        Dim messages As String = Nothing
+        ' The column is first taken into the output under its own name.
+        Dim saved = RunEditor(component, dataFlow,
+            Sub(form)
+                Find(Of DataGridView)(form, "dataInputOutput").Rows(0).Cells(0).Value = True
+                Find(Of Button)(form, "btnOK").PerformClick()
+            End Sub, messages)
+        Assert.True(saved, messages)
+        Assert.Contains("Amount", OutputColumnNames(component))
+
+        ' Then its alias is changed and the column is left out again, in one session.
+        saved = RunEditor(component, dataFlow,
+            Sub(form)
+                Dim row = Find(Of DataGridView)(form, "dataInputOutput").Rows(0)
+                row.Cells(2).Value = "Amount Paid"
+                row.Cells(0).Value = False
+                Find(Of Button)(form, "btnOK").PerformClick()
+            End Sub, messages)
+
+        Assert.True(saved, messages)
+        Assert.DoesNotContain("Amount", OutputColumnNames(component))
+        Assert.DoesNotContain("Amount Paid", OutputColumnNames(component))
+    End Sub
+
 End Class
