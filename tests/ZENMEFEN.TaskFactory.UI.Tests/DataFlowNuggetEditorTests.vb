@@ -117,4 +117,60 @@ Public Class DataFlowNuggetEditorTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Adds a data flow that runs from a Placeholder Source through a component with an asynchronous output, whose
+    ''' one column the Terminator Destination takes.
+    ''' </summary>
+    Private Shared Function AddNuggetDataFlow(ByVal nugget As Package, ByVal name As String, ByVal columnName As String) As TaskHost
+        Dim dataFlow = DirectCast(nugget.Executables.Add("STOCK:PipelineTask"), TaskHost)
+        dataFlow.Name = name
+        Dim flow = DirectCast(dataFlow.InnerObject, MainPipe)
+        Dim sourceOutput = AddHostedComponent(flow, "Placeholder Source", "ZENMEFEN.TaskFactory.PlaceholderSource.PlaceholderSource").OutputCollection.New()
+        Dim aggregate = flow.ComponentMetaDataCollection.New()
+        aggregate.Name = "Aggregate"
+        flow.PathCollection.New().AttachPathAndPropagateNotifications(sourceOutput, aggregate.InputCollection.New())
+        Dim aggregateOutput = aggregate.OutputCollection.New()
+        Dim column = aggregateOutput.OutputColumnCollection.New()
+        column.Name = columnName
+        column.SetDataTypeProperties(Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_I4, 0, 0, 0, 0)
+        Dim terminatorInput = AddHostedComponent(flow, "Terminator Destination", "ZENMEFEN.TaskFactory.TerminatorDestination.TerminatorDestination").InputCollection.New()
+        flow.PathCollection.New().AttachPathAndPropagateNotifications(aggregateOutput, terminatorInput)
+        Dim taken = terminatorInput.InputColumnCollection.New()
+        taken.LineageID = column.LineageID
+        taken.Name = columnName
+        Return dataFlow
+    End Function
+
+    <Fact>
+    Public Sub ChoosingAnotherDataFlowSavesTheOutputColumnsOfItsTerminator()
+        Dim nugget As New Package()
+        Dim first = AddNuggetDataFlow(nugget, "Load Totals", "Total")
+        Dim second = AddNuggetDataFlow(nugget, "Load Codes", "Code")
+        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "nugget-" & Guid.NewGuid().ToString("N") & ".dtsx")
+        Dim app As New Microsoft.SqlServer.Dts.Runtime.Application()
+        app.SaveToXml(path, nugget, Nothing)
+        Try
+            Dim pipe As New MainPipeClass()
+            Dim component = pipe.ComponentMetaDataCollection.New()
+            component.ComponentClassID = GetType(ZENMEFEN.TaskFactory.DynamicData.DataFlowNugget).AssemblyQualifiedName
+            component.Instantiate().ProvideComponentProperties()
+            component.CustomPropertyCollection("DataFlowNuggetPackage").Value = path
+            component.CustomPropertyCollection("DataFlowTaskID").Value = first.ID
+            Dim editor As New ZENMEFEN.TaskFactory.DynamicData.UI.DynamicDataUI()
+            editor.Initialize(component, Nothing)
+            Dim messages As String = Nothing
+
+            Dim saved = RunEditor(editor,
+                Sub(form)
+                    Find(Of DevExpress.XtraEditors.LookUpEdit)(form, "ChooseDataFlowTaskLookupEdit").EditValue = second.ID
+                    Find(Of Button)(form, "OKButton").PerformClick()
+                End Sub, messages)
+
+            Assert.True(saved, messages)
+            Assert.Equal({"Code"}, component.OutputCollection(0).OutputColumnCollection.Cast(Of IDTSOutputColumn100)().Select(Function(c) c.Name).ToArray())
+        Finally
+            IO.File.Delete(path)
+        End Try
+    End Sub
+
 End Class
