@@ -39,42 +39,6 @@ Public Class DataCleansingEditorTests
         [property].Value = value
     End Sub
 
-    ''' <summary>
-    ''' Opens the editor modally as the designer does and, once it shows, lets the user's part run on it; returns what
-    ''' Edit returns and the texts of any other form that came up (closed so that the test never hangs).
-    ''' </summary>
-    Private Shared Function RunEditor(ByVal editor As IDtsComponentUI, ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
-        Dim package As New Package()
-        Dim seen As New List(Of String)
-        Dim ticks As Integer = 0
-        Dim acted As Boolean = False
-        Using timer As New Timer() With {.Interval = 100}
-            AddHandler timer.Tick,
-                Sub()
-                    ticks += 1
-                    For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
-                        If TypeOf open Is ZENMEFEN.TaskFactory.DataCleansingTransform.UI.DataCleansingForm Then
-                            If Not acted Then
-                                acted = True
-                                Dim target = open
-                                target.BeginInvoke(New MethodInvoker(Sub() userPart(target)))
-                            ElseIf ticks > 30 Then
-                                open.Close()
-                            End If
-                        ElseIf open.Visible Then
-                            seen.Add(open.Text)
-                            open.Close()
-                        End If
-                    Next
-                End Sub
-            timer.Start()
-            Dim result = editor.Edit(Nothing, package.Variables, package.Connections)
-            timer.Stop()
-            messages = String.Join(Environment.NewLine, seen)
-            Return result
-        End Using
-    End Function
-
     <Fact>
     Public Sub EditorSavesNoParametersForAColumnWithoutThemThatFollowsAColumnWithParameters()
         Dim component = AddTransform("Name", "City")
@@ -88,7 +52,7 @@ Public Class DataCleansingEditorTests
         editor.Initialize(component, Nothing)
         Dim messages As String = Nothing
 
-        Dim saved = RunEditor(editor,
+        Dim saved = EditorTests.RunEditor(editor,
             Sub(form) DirectCast(form.Controls.Find("Save_Button", True).Single(), DevExpress.XtraEditors.SimpleButton).PerformClick(), messages)
 
         Assert.True(saved, messages)

@@ -1,59 +1,8 @@
-Imports Microsoft.SqlServer.Dts.Pipeline.Design
-
 ''' <summary>
 ''' The Data Flow Nugget editor opened as the designer opens it, on a component that names a nugget package saved as
 ''' a .dtsx file.
 ''' </summary>
 Public Class DataFlowNuggetEditorTests
-
-    ''' <summary>
-    ''' Runs Edit and, once the editor shows, the user's part on it; any other form that comes up (a message box) is
-    ''' recorded in messages and closed, so that the test never hangs.
-    ''' </summary>
-    Private Shared Function RunEditor(ByVal editor As IDtsComponentUI, ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
-        Dim package As New Package()
-        Dim seen As New List(Of String)
-        Dim ticks As Integer = 0
-        Dim editorForm As Form = Nothing
-        Dim acted As Boolean = False
-        Using timer As New Timer() With {.Interval = 100}
-            AddHandler timer.Tick,
-                Sub()
-                    ticks += 1
-                    Dim othersOpen = False
-                    For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
-                        If editorForm Is Nothing AndAlso TypeOf open Is ZENMEFEN.TaskFactory.BaseForm Then
-                            editorForm = open
-                        ElseIf open IsNot editorForm Then
-                            seen.Add(open.Text)
-                            othersOpen = othersOpen OrElse open.Visible
-                            open.Close()
-                        End If
-                    Next
-                    ' The user's part waits until no box that came up while the editor loads is open.
-                    If editorForm IsNot Nothing AndAlso Not acted AndAlso Not othersOpen Then
-                        acted = True
-                        Dim target = editorForm
-                        target.BeginInvoke(New MethodInvoker(Sub() userPart(target)))
-                    ElseIf ticks > 30 Then
-                        ' A dialog result ends a modal loop even where Close alone does not.
-                        For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
-                            open.DialogResult = DialogResult.Cancel
-                            open.Close()
-                        Next
-                    End If
-                End Sub
-            timer.Start()
-            Dim result = editor.Edit(Nothing, package.Variables, package.Connections)
-            timer.Stop()
-            messages = String.Join(Environment.NewLine, seen)
-            Return result
-        End Using
-    End Function
-
-    Private Shared Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T
-        Return DirectCast(form.Controls.Find(name, True).Single(), T)
-    End Function
 
     ''' <summary>Adds a component that the managed component host runs, naming its class as the designer does.</summary>
     Private Shared Function AddHostedComponent(ByVal pipe As MainPipe, ByVal name As String, ByVal typeName As String) As IDTSComponentMetaData100
@@ -89,10 +38,7 @@ Public Class DataFlowNuggetEditorTests
         app.SaveToXml(path, nugget, Nothing)
         Try
             ' The Data Flow Nugget component as saved with that package and its data flow chosen.
-            Dim pipe As New MainPipeClass()
-            Dim component = pipe.ComponentMetaDataCollection.New()
-            component.ComponentClassID = GetType(ZENMEFEN.TaskFactory.DynamicData.DataFlowNugget).AssemblyQualifiedName
-            component.Instantiate().ProvideComponentProperties()
+            Dim component = EditorTests.AddComponent(GetType(ZENMEFEN.TaskFactory.DynamicData.DataFlowNugget))
             component.CustomPropertyCollection("DataFlowNuggetPackage").Value = path
             component.CustomPropertyCollection("DataFlowTaskID").Value = dataFlow.ID
             Dim editor As New ZENMEFEN.TaskFactory.DynamicData.UI.DynamicDataUI()
@@ -101,9 +47,9 @@ Public Class DataFlowNuggetEditorTests
             Dim offered As New List(Of String)
             Dim chosen As Object = Nothing
 
-            RunEditor(editor,
+            EditorTests.RunEditor(editor,
                 Sub(form)
-                    Dim tasks = Find(Of DevExpress.XtraEditors.LookUpEdit)(form, "ChooseDataFlowTaskLookupEdit")
+                    Dim tasks = EditorTests.Find(Of DevExpress.XtraEditors.LookUpEdit)(form, "ChooseDataFlowTaskLookupEdit")
                     If tasks.Properties.DataSource IsNot Nothing Then offered.AddRange(DirectCast(tasks.Properties.DataSource, IEnumerable(Of ZENMEFEN.TaskFactory.ListItem)).Select(Function(item) item.Text))
                     chosen = tasks.EditValue
                     form.Close()
@@ -150,20 +96,17 @@ Public Class DataFlowNuggetEditorTests
         Dim app As New Microsoft.SqlServer.Dts.Runtime.Application()
         app.SaveToXml(path, nugget, Nothing)
         Try
-            Dim pipe As New MainPipeClass()
-            Dim component = pipe.ComponentMetaDataCollection.New()
-            component.ComponentClassID = GetType(ZENMEFEN.TaskFactory.DynamicData.DataFlowNugget).AssemblyQualifiedName
-            component.Instantiate().ProvideComponentProperties()
+            Dim component = EditorTests.AddComponent(GetType(ZENMEFEN.TaskFactory.DynamicData.DataFlowNugget))
             component.CustomPropertyCollection("DataFlowNuggetPackage").Value = path
             component.CustomPropertyCollection("DataFlowTaskID").Value = first.ID
             Dim editor As New ZENMEFEN.TaskFactory.DynamicData.UI.DynamicDataUI()
             editor.Initialize(component, Nothing)
             Dim messages As String = Nothing
 
-            Dim saved = RunEditor(editor,
+            Dim saved = EditorTests.RunEditor(editor,
                 Sub(form)
-                    Find(Of DevExpress.XtraEditors.LookUpEdit)(form, "ChooseDataFlowTaskLookupEdit").EditValue = second.ID
-                    Find(Of Button)(form, "OKButton").PerformClick()
+                    EditorTests.Find(Of DevExpress.XtraEditors.LookUpEdit)(form, "ChooseDataFlowTaskLookupEdit").EditValue = second.ID
+                    EditorTests.Find(Of Button)(form, "OKButton").PerformClick()
                 End Sub, messages)
 
             Assert.True(saved, messages)

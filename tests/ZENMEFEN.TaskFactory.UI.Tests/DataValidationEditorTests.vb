@@ -46,16 +46,12 @@ Public Class DataValidationEditorTests
         messages = String.Join(Environment.NewLine, seen)
     End Sub
 
-    Private Shared Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T
-        Return DirectCast(form.Controls.Find(name, True).Single(), T)
-    End Function
-
     Private Shared Sub FillAndSave(ByVal form As Form)
-        Find(Of Control)(form, "ExpressionNameTextbox").Text = "Digits only"
-        Find(Of Control)(form, "ExpressionTextbox").Text = "^\d+$"
-        Find(Of Control)(form, "MatchExamplesTextbox").Text = "12345"
-        Find(Of Control)(form, "NonMatchesTextbox").Text = "12a45"
-        Find(Of Button)(form, "SaveButton").PerformClick()
+        EditorTests.Find(Of Control)(form, "ExpressionNameTextbox").Text = "Digits only"
+        EditorTests.Find(Of Control)(form, "ExpressionTextbox").Text = "^\d+$"
+        EditorTests.Find(Of Control)(form, "MatchExamplesTextbox").Text = "12345"
+        EditorTests.Find(Of Control)(form, "NonMatchesTextbox").Text = "12a45"
+        EditorTests.Find(Of Button)(form, "SaveButton").PerformClick()
     End Sub
 
     <Fact>
@@ -83,8 +79,8 @@ Public Class DataValidationEditorTests
             New List(Of KeyValuePair(Of Type, Action(Of Form))) From {
                 New KeyValuePair(Of Type, Action(Of Form))(GetType(RegExEditor),
                     Sub(form)
-                        Find(Of Button)(form, "AddNewExpressionButton").PerformClick()
-                        Dim list = Find(Of ListBox)(form, "ExpressionsListBox")
+                        EditorTests.Find(Of Button)(form, "AddNewExpressionButton").PerformClick()
+                        Dim list = EditorTests.Find(Of ListBox)(form, "ExpressionsListBox")
                         selected = list.GetItemText(list.SelectedItem)
                         listed.AddRange(list.Items.Cast(Of Object)().Select(Function(item) list.GetItemText(item)))
                         form.Close()

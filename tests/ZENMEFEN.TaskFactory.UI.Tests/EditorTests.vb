@@ -14,9 +14,9 @@ Public Class EditorTests
         Environment.SetEnvironmentVariable("PATH", shim & IO.Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
     End Sub
 
-    ''' <summary>Creates the component in a data flow, as the designer does when it is dropped on the surface.</summary>
-    Private Shared Function AddComponent(ByVal componentType As Type) As IDTSComponentMetaData100
-        Dim pipe As New MainPipeClass()
+    ''' <summary>Creates the component in a data flow (new unless given), as the designer does when it is dropped.</summary>
+    Friend Shared Function AddComponent(ByVal componentType As Type, Optional ByVal pipe As MainPipe = Nothing) As IDTSComponentMetaData100
+        pipe = If(pipe, New MainPipeClass())
         Dim component = pipe.ComponentMetaDataCollection.New()
         component.ComponentClassID = componentType.AssemblyQualifiedName
         component.Instantiate().ProvideComponentProperties()
@@ -24,7 +24,7 @@ Public Class EditorTests
     End Function
 
     ''' <summary>The editor class the component's DtsPipelineComponent attribute names, made in the UI assembly.</summary>
-    Private Shared Function EditorFor(ByVal componentType As Type) As IDtsComponentUI
+    Friend Shared Function EditorFor(ByVal componentType As Type) As IDtsComponentUI
         Dim attribute = DirectCast(componentType.GetCustomAttributes(GetType(DtsPipelineComponentAttribute), False).Single(), DtsPipelineComponentAttribute)
         Dim parts = attribute.UITypeName.Split(","c)
         Assert.Equal("ZENMEFEN.TaskFactory140.UI", parts(1).Trim())
@@ -36,18 +36,18 @@ Public Class EditorTests
     ''' Opens the editor modally and, once it shows, lets the user's part run on it; returns what Edit returns and
     ''' the texts of any message box that came up (closed so that the test never hangs).
     ''' </summary>
-    Private Shared Function RunEditor(ByVal editor As IDtsComponentUI, ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
+    Friend Shared Function RunEditor(ByVal editor As IDtsComponentUI, ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
         Dim package As New Package()
         Return Run(Function() editor.Edit(Nothing, package.Variables, package.Connections), userPart, messages)
     End Function
 
     ''' <summary>The same for a task's editor form, shown as the designer shows the view it gets.</summary>
-    Private Shared Function RunForm(ByVal view As Form, ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
+    Friend Shared Function RunForm(ByVal view As Form, ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
         Return Run(Function() view.ShowDialog() = DialogResult.OK, userPart, messages)
     End Function
 
     ''' <summary>The editor is the first form of editorType that opens (a BaseForm unless told).</summary>
-    Private Shared Function Run(ByVal showEditor As Func(Of Boolean), ByVal userPart As Action(Of Form), ByRef messages As String, Optional ByVal editorType As Type = Nothing) As Boolean
+    Friend Shared Function Run(ByVal showEditor As Func(Of Boolean), ByVal userPart As Action(Of Form), ByRef messages As String, Optional ByVal editorType As Type = Nothing) As Boolean
         editorType = If(editorType, GetType(ZENMEFEN.TaskFactory.BaseForm))
         Dim seen As New List(Of String)
         Dim ticks As Integer = 0
@@ -76,7 +76,10 @@ Public Class EditorTests
                         Dim target = editorForm
                         target.BeginInvoke(New MethodInvoker(Sub() userPart(target)))
                     ElseIf ticks > 30 Then
+                        ' A field that fails its validation (e.g. one left blank by a failed load) must not hold the
+                        ' dialog open.
                         For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
+                            AddHandler open.FormClosing, Sub(closing, e) e.Cancel = False
                             open.Close()
                         Next
                     End If
@@ -93,7 +96,7 @@ Public Class EditorTests
         Return String.Join(" ", control.Controls.Cast(Of Control)().Select(Function(c) c.Text & " " & AllText(c)))
     End Function
 
-    Private Shared Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T
+    Friend Shared Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T
         Return DirectCast(form.Controls.Find(name, True).Single(), T)
     End Function
 
@@ -195,16 +198,19 @@ Public Class EditorTests
         Assert.Equal(7D, Convert.ToDecimal(component.CustomPropertyCollection("MaxWarnings").Value))
     End Sub
 
-    ''' <summary>The designer's services: the package's connections and variables.</summary>
-    Private NotInheritable Class Services
-        Implements IServiceProvider
+    ''' <summary>The designer's services: the package's connections and variables, and the data flow if given.</summary>
+    Friend NotInheritable Class Services
+        Implements IServiceProvider, Microsoft.SqlServer.Dts.Design.IDtsPipelineEnvironmentService
         Private ReadOnly _connections As Microsoft.SqlServer.Dts.Runtime.Design.DtsConnectionService
-        Public Sub New(ByVal package As Package)
+        Public ReadOnly Property PipelineTaskHost As TaskHost Implements Microsoft.SqlServer.Dts.Design.IDtsPipelineEnvironmentService.PipelineTaskHost
+        Public Sub New(ByVal package As Package, Optional ByVal dataFlow As TaskHost = Nothing)
             _connections = New Microsoft.SqlServer.Dts.Runtime.Design.DtsConnectionService(package.Connections)
+            PipelineTaskHost = dataFlow
         End Sub
         Public Function GetService(ByVal serviceType As Type) As Object Implements IServiceProvider.GetService
             If serviceType Is GetType(Microsoft.SqlServer.Dts.Runtime.Design.IDtsConnectionService) Then Return _connections
             If serviceType Is GetType(Microsoft.SqlServer.Dts.Runtime.Design.IDtsVariableService) Then Return New Microsoft.SqlServer.Dts.Runtime.Design.DtsVariableService()
+            If serviceType Is GetType(Microsoft.SqlServer.Dts.Design.IDtsPipelineEnvironmentService) AndAlso PipelineTaskHost IsNot Nothing Then Return Me
             Return Nothing
         End Function
     End Class

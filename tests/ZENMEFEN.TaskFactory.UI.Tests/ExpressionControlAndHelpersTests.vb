@@ -7,13 +7,6 @@ Imports Microsoft.SqlServer.Dts.Pipeline.Design
 ''' </summary>
 Public Class ExpressionControlAndHelpersTests
 
-    Shared Sub New()
-        ' The expression control compiles its expressions on OK; Mono's VB code provider runs "vbnc", which stubs/vbnc
-        ' hands on to the SDK's compiler.
-        Dim shim = IO.Path.GetFullPath(IO.Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "..", "stubs", "vbnc"))
-        Environment.SetEnvironmentVariable("PATH", shim & IO.Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
-    End Sub
-
     <Fact>
     Public Sub ColumnBrowserShowsTheUsedColumnsAfterALoadWithNoColumnList()
         Dim package As New Package()
@@ -42,61 +35,9 @@ Public Class ExpressionControlAndHelpersTests
         Assert.Null(ZENMEFEN.TaskFactory.ValueEdit.GetTypedValue("", "System.DateTime"))
     End Sub
 
-    Private Shared Function AllText(ByVal control As Control) As String
-        Return String.Join(" ", control.Controls.Cast(Of Control)().Select(Function(c) c.Text & " " & AllText(c)))
-    End Function
-
-    ''' <summary>
-    ''' Opens the Advanced Derived Column editor on the component as the designer does, lets userPart act on the open
-    ''' form, and returns what Edit returns with the texts of any other form that came up (closed so that the test
-    ''' never hangs).
-    ''' </summary>
-    Private Shared Function EditDerivedColumn(ByVal component As IDTSComponentMetaData100, ByVal userPart As Action(Of Form), ByRef messages As String) As Boolean
-        Dim editor As IDtsComponentUI = New ZENMEFEN.TaskFactory.AdvancedDerivedColumnTransform.UI.AdvancedDerivedColumnUI()
-        editor.Initialize(component, Nothing)
-        Dim package As New Package()
-        Dim seen As New List(Of String)
-        Dim editorForm As Form = Nothing
-        Dim acted As Boolean = False
-        Dim ticks As Integer = 0
-        Using timer As New Timer() With {.Interval = 100}
-            AddHandler timer.Tick,
-                Sub()
-                    ticks += 1
-                    Dim othersOpen = False
-                    For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
-                        If editorForm Is Nothing AndAlso TypeOf open Is ZENMEFEN.TaskFactory.BaseForm Then
-                            editorForm = open
-                        ElseIf open IsNot editorForm Then
-                            seen.Add(open.Text & ": " & AllText(open))
-                            othersOpen = othersOpen OrElse open.Visible
-                            open.Close()
-                        End If
-                    Next
-                    If editorForm IsNot Nothing AndAlso Not acted AndAlso Not othersOpen Then
-                        acted = True
-                        Dim target = editorForm
-                        target.BeginInvoke(New MethodInvoker(Sub() userPart(target)))
-                    ElseIf ticks > 30 Then
-                        For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
-                            open.Close()
-                        Next
-                    End If
-                End Sub
-            timer.Start()
-            Dim saved = editor.Edit(Nothing, package.Variables, package.Connections)
-            timer.Stop()
-            messages = String.Join(Environment.NewLine, seen)
-            Return saved
-        End Using
-    End Function
-
     <Fact>
     Public Sub DerivedColumnEditorKeepsAStoredWarningLimitOfZero()
-        Dim pipe As New MainPipeClass()
-        Dim component = pipe.ComponentMetaDataCollection.New()
-        component.ComponentClassID = GetType(ZENMEFEN.TaskFactory.AdvancedDerivedColumnTransform.AdvancedDerivedColumnTransform).AssemblyQualifiedName
-        component.Instantiate().ProvideComponentProperties()
+        Dim component = EditorTests.AddComponent(GetType(ZENMEFEN.TaskFactory.AdvancedDerivedColumnTransform.AdvancedDerivedColumnTransform))
         Dim label = component.OutputCollection(0).OutputColumnCollection.New()
         label.Name = "Label"
         label.SetDataTypeProperties(Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_WSTR, 50, 0, 0, 0)
@@ -109,9 +50,12 @@ Public Class ExpressionControlAndHelpersTests
         Dim maxWarnings = component.CustomPropertyCollection.New()
         maxWarnings.Name = "MaxWarnings"
         maxWarnings.Value = 0
+        ' The editor compiles its expressions on OK with stubs/vbnc, which EditorTests' shared constructor puts on the PATH.
+        Dim editor As IDtsComponentUI = New ZENMEFEN.TaskFactory.AdvancedDerivedColumnTransform.UI.AdvancedDerivedColumnUI()
+        editor.Initialize(component, Nothing)
         Dim messages As String = Nothing
 
-        Dim saved = EditDerivedColumn(component,
+        Dim saved = EditorTests.RunEditor(editor,
             Sub(form) DirectCast(form.Controls.Find("OKButton", True).Single(), DevExpress.XtraEditors.SimpleButton).PerformClick(),
             messages)
 

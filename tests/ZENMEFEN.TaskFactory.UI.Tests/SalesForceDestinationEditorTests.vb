@@ -7,24 +7,20 @@ Public Class SalesForceDestinationEditorTests
     <Fact>
     Public Sub EditorLoadsTheSavedSettingsOfAComponentWhoseObjectNameIsUnset()
         Dim componentType = GetType(ZENMEFEN.TaskFactory.SalesForceDestination.SalesForceDestination)
-        Dim pipe As New MainPipeClass()
-        Dim component = pipe.ComponentMetaDataCollection.New()
-        component.ComponentClassID = componentType.AssemblyQualifiedName
-        component.Instantiate().ProvideComponentProperties()
+        Dim component = EditorTests.AddComponent(componentType)
         component.CustomPropertyCollection("DestinationObjectName").Value = Nothing
         component.CustomPropertyCollection("Monitor the bulk batch and wait for results").Value = True
         component.CustomPropertyCollection("DestinationMode").Value = ZENMEFEN.TaskFactory.Enums.SalesForceDestinationMode.Bulk
         Dim editor As New ZENMEFEN.TaskFactory.SalesForceDestination.UI.SalesForceDestinationUI()
         editor.Initialize(component, Nothing)
-        Dim package As New Package()
         Dim messages As String = Nothing
         Dim monitorShown As Boolean = False
         Dim modeShown As Object = Nothing
 
-        EmailSourceEditorTests.Run(Function() editor.Edit(Nothing, package.Variables, package.Connections),
+        EditorTests.RunEditor(editor,
             Sub(form)
-                monitorShown = EmailSourceEditorTests.Find(Of CheckBox)(form, "MonitorBulkResultsCheckbox").Checked
-                modeShown = EmailSourceEditorTests.Find(Of DevExpress.XtraEditors.LookUpEdit)(form, "ProcessModeLookupEdit").EditValue
+                monitorShown = EditorTests.Find(Of CheckBox)(form, "MonitorBulkResultsCheckbox").Checked
+                modeShown = EditorTests.Find(Of DevExpress.XtraEditors.LookUpEdit)(form, "ProcessModeLookupEdit").EditValue
                 form.Close()
             End Sub, messages)
 

@@ -17,11 +17,11 @@ Public Class SharePointConnectionEditorTests
         editor.Initialize(manager, Nothing)
         Dim messages As String = Nothing
 
-        EmailSourceEditorTests.Run(Function() editor.Edit(Nothing, package.Connections, Nothing),
+        EditorTests.Run(Function() editor.Edit(Nothing, package.Connections, Nothing),
             Sub(form)
                 ' The server address is the one field that the dialog requires.
-                EmailSourceEditorTests.Find(Of Control)(form, "ServerURLTextbox").Text = "https://other.example.org"
-                EmailSourceEditorTests.Find(Of Button)(form, "OkButton").PerformClick()
+                EditorTests.Find(Of Control)(form, "ServerURLTextbox").Text = "https://other.example.org"
+                EditorTests.Find(Of Button)(form, "OkButton").PerformClick()
             End Sub, messages, GetType(ZENMEFEN.TaskFactory.SharepointConnectionManager.UI.SharePointConnectionForm))
 
         Assert.Equal("bob", manager.Properties("ProxyUserName").GetValue(manager))

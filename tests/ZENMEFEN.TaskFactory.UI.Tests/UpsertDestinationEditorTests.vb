@@ -1,5 +1,3 @@
-Imports Microsoft.SqlServer.Dts.Pipeline
-Imports Microsoft.SqlServer.Dts.Pipeline.Design
 Imports ZENMEFEN.TaskFactory.UpsertDestinationTask
 
 ''' <summary>
@@ -20,9 +18,7 @@ Public Class UpsertDestinationEditorTests
         Dim id = upstream.OutputColumnCollection.New()
         id.Name = "Id"
         id.SetDataTypeProperties(Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_I4, 0, 0, 0, 0)
-        _component = pipe.ComponentMetaDataCollection.New()
-        _component.ComponentClassID = GetType(UpsertDestination).AssemblyQualifiedName
-        _component.Instantiate().ProvideComponentProperties()
+        _component = EditorTests.AddComponent(GetType(UpsertDestination), pipe)
         pipe.PathCollection.New().AttachPathAndPropagateNotifications(upstream, _component.InputCollection(0))
         _component.RuntimeConnectionCollection("DestinationConnection").ConnectionManagerID = target.ID
         _component.CustomPropertyCollection("DESTINATION_TABLE_NAME").Value = "dbo.Target"
@@ -37,56 +33,16 @@ Public Class UpsertDestinationEditorTests
     ''' that came up (closed so that the test never hangs).
     ''' </summary>
     Private Function ShownText(ByVal controlName As String, ByRef messages As String) As String
-        Dim attribute = DirectCast(GetType(UpsertDestination).GetCustomAttributes(GetType(DtsPipelineComponentAttribute), False).Single(), DtsPipelineComponentAttribute)
-        Dim uiType = GetType(ZENMEFEN.TaskFactory.BaseForm).Assembly.GetType(attribute.UITypeName.Split(","c)(0).Trim(), True)
-        Dim editor = DirectCast(Activator.CreateInstance(uiType), IDtsComponentUI)
+        Dim editor = EditorTests.EditorFor(GetType(UpsertDestination))
         editor.Initialize(_component, Nothing)
-
         Dim shown As String = Nothing
-        Dim seen As New List(Of String)
-        Dim ticks As Integer = 0
-        Dim acted As Boolean = False
-        Dim editorForm As Form = Nothing
-        Using timer As New Timer() With {.Interval = 100}
-            AddHandler timer.Tick,
-                Sub()
-                    ticks += 1
-                    Dim othersOpen = False
-                    For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
-                        If editorForm Is Nothing AndAlso TypeOf open Is ZENMEFEN.TaskFactory.BaseForm Then
-                            editorForm = open
-                        ElseIf open IsNot editorForm Then
-                            seen.Add(open.Text & ": " & AllText(open))
-                            othersOpen = othersOpen OrElse open.Visible
-                            open.Close()
-                        End If
-                    Next
-                    ' A box shown while the editor loads holds its Load up: act only once no such box is open.
-                    If editorForm IsNot Nothing AndAlso Not acted AndAlso Not othersOpen Then
-                        acted = True
-                        Dim target = editorForm
-                        target.BeginInvoke(New MethodInvoker(
-                            Sub()
-                                If Not target.Visible Then Return
-                                shown = target.Controls.Find(controlName, True).Single().Text
-                                DirectCast(target.Controls.Find("btnCancelNew", True).Single(), DevExpress.XtraEditors.SimpleButton).PerformClick()
-                            End Sub))
-                    ElseIf ticks > 30 Then
-                        For Each open As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
-                            open.Close()
-                        Next
-                    End If
-                End Sub
-            timer.Start()
-            editor.Edit(Nothing, _package.Variables, _package.Connections)
-            timer.Stop()
-        End Using
-        messages = String.Join(Environment.NewLine, seen)
+        EditorTests.Run(Function() editor.Edit(Nothing, _package.Variables, _package.Connections),
+            Sub(form)
+                If Not form.Visible Then Return
+                shown = EditorTests.Find(Of Control)(form, controlName).Text
+                EditorTests.Find(Of DevExpress.XtraEditors.SimpleButton)(form, "btnCancelNew").PerformClick()
+            End Sub, messages)
         Return shown
-    End Function
-
-    Private Shared Function AllText(ByVal control As Control) As String
-        Return String.Join(" ", control.Controls.Cast(Of Control)().Select(Function(c) c.Text & " " & AllText(c)))
     End Function
 
     <Fact>
