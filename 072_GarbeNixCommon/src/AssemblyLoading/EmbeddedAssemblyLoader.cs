@@ -6,7 +6,7 @@ using System.Management;
 using System.Reflection;
 using System.Windows;
 
-namespace A
+namespace AssemblyLoading
 {
   /// <summary>
   /// Runs its static constructor once per AppDomain. It hooks resource and assembly resolution so

@@ -1,4 +1,4 @@
-namespace A
+namespace AssemblyLoading
 {
     using System;
 
