@@ -295,7 +295,7 @@ namespace GarbeNix.Common.Collections.Generic
                                 parent.Left = child;
                                 // The new node went in on the left, so node's balance moves +1. A
                                 // right insert moves it -1.
-                                AdjustBalance1(node, 1);
+                                AdjustBalanceAfterInsert(node, 1);
                                 return;
                             }
                             node = left;
@@ -308,7 +308,7 @@ namespace GarbeNix.Common.Collections.Generic
                                 Node parent = node;
                                 Node child = new Node {Key = key, Value = value, Parent = node};
                                 parent.Right = child;
-                                AdjustBalance1(node, -1);
+                                AdjustBalanceAfterInsert(node, -1);
                                 return;
                             }
                             node = right;
@@ -412,7 +412,7 @@ namespace GarbeNix.Common.Collections.Generic
         }
 
         // Re-balance the tree after inserting a node.
-        private void AdjustBalance1(Node node, int addend)
+        private void AdjustBalanceAfterInsert(Node node, int addend)
         {
             Node parent;
 
