@@ -39,15 +39,15 @@ namespace GarbeNix.Common.Rest
                 jsonReader = new JsonTextReader(reader);
                 // The untyped deserialize yields a JObject for an object at the top and a JArray
                 // for an array, so the type test below picks the parse route.
-                object o = new JsonSerializer().Deserialize(jsonReader);
-                if (o.GetType() == typeof(JObject))
+                object deserialized = new JsonSerializer().Deserialize(jsonReader);
+                if (deserialized.GetType() == typeof(JObject))
                 {
-                    return ParseObject((JObject)o, queries, rootElement); // Single object result or array ($)
+                    return ParseObject((JObject)deserialized, queries, rootElement); // Single object result or array ($)
                 }
 
                 // Any top-level value that is not an object is cast to JArray, so a bare scalar
                 // reply throws InvalidCastException here.
-                return ParseArray((JArray)o, queries);
+                return ParseArray((JArray)deserialized, queries);
             }
             finally
             {
@@ -89,8 +89,8 @@ namespace GarbeNix.Common.Rest
                 jsonReader = new JsonTextReader(reader);
                 // A reply that deserializes to null gives null here rather than throwing, and a
                 // path that matches nothing also gives null.
-                JToken o = ((JToken)new JsonSerializer().Deserialize(jsonReader))?.SelectToken(tokenPath);
-                return o?.ToObject<object>() ?? null;
+                JToken token = ((JToken)new JsonSerializer().Deserialize(jsonReader))?.SelectToken(tokenPath);
+                return token?.ToObject<object>() ?? null;
             }
             finally
             {
@@ -126,74 +126,74 @@ namespace GarbeNix.Common.Rest
 
             // Each array element becomes one record, so a three-element array gives three
             // dictionaries even when no query matches.
-            foreach (JToken a in array)
+            foreach (JToken element in array)
             {
-                Dictionary<string, object> r = new Dictionary<string, object>();
+                Dictionary<string, object> row = new Dictionary<string, object>();
                 // Every query key is added to every record, with null for a path that finds
                 // nothing, so callers can index by key without checking.
                 foreach (KeyValuePair<string, string> query in queries)
                 {
-                    object value = a.SelectToken(query.Value)?.ToObject<object>();
-                    r.Add(query.Key, value);
+                    object value = element.SelectToken(query.Value)?.ToObject<object>();
+                    row.Add(query.Key, value);
                 }
 
-                result.Add(r);
+                result.Add(row);
             }
 
             return result;
         }
 
         [System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Design", "CA1002:DoNotExposeGenericLists")]
-        private static IList<Dictionary<string, object>> ParseObject(JObject o, Dictionary<string, string> queries, string rootElement)
+        private static IList<Dictionary<string, object>> ParseObject(JObject jsonObject, Dictionary<string, string> queries, string rootElement)
         {
             // A root path switches to the nested lookup, and an empty or null root reads the
             // queries against the whole object.
             if (!string.IsNullOrEmpty(rootElement))
             {
-                return ParseComplexObject(o, queries, rootElement);
+                return ParseComplexObject(jsonObject, queries, rootElement);
             }
 
-            return ParseSimpleObject(o, queries); // The base of the token is an object
+            return ParseSimpleObject(jsonObject, queries); // The base of the token is an object
         }
 
         [System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Design", "CA1002:DoNotExposeGenericLists")]
-        private static IList<Dictionary<string, object>> ParseComplexObject(JObject o, Dictionary<string, string> queries, string rootElement)
+        private static IList<Dictionary<string, object>> ParseComplexObject(JObject jsonObject, Dictionary<string, string> queries, string rootElement)
         {
             IList<Dictionary<string, object>> result = new List<Dictionary<string, object>>();
-            JToken obj = o.SelectToken(rootElement);
+            JToken root = jsonObject.SelectToken(rootElement);
             // A root path that matches nothing gives an empty list, not an error.
-            if (obj == null)
+            if (root == null)
             {
                 return result;
             }
 
             // A root that points at an array is treated like a top-level array, giving one record
             // per element.
-            if (obj is JArray array)
+            if (root is JArray array)
             {
                 return ParseArray(array, queries);
             }
 
-            Dictionary<string, object> r = new Dictionary<string, object>();
+            Dictionary<string, object> row = new Dictionary<string, object>();
             foreach (KeyValuePair<string, string> query in queries)
             {
-                object value = obj.SelectToken(query.Value)?.ToObject<object>();
-                r.Add(query.Key, value);
+                object value = root.SelectToken(query.Value)?.ToObject<object>();
+                row.Add(query.Key, value);
             }
 
-            result.Add(r);
+            result.Add(row);
 
             return result;
         }
 
         [System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Design", "CA1002:DoNotExposeGenericLists")]
-        private static IList<Dictionary<string, object>> ParseSimpleObject(JObject o, Dictionary<string, string> queries)
+        private static IList<Dictionary<string, object>> ParseSimpleObject(JObject jsonObject, Dictionary<string, string> queries)
         {
             IList<Dictionary<string, object>> result = new List<Dictionary<string, object>>();
             // ToDictionary and Add both throw ArgumentException on a duplicate key, but the source
             // dictionary's keys are already unique.
-            Dictionary<string, object> r = queries.ToDictionary(query => query.Key, query => o.SelectToken(query.Value)?.ToObject<object>());
-            result.Add(r);
+            Dictionary<string, object> row = queries.ToDictionary(query => query.Key, query => jsonObject.SelectToken(query.Value)?.ToObject<object>());
+            result.Add(row);
 
             return result;
         }

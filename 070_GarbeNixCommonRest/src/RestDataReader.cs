@@ -268,25 +268,25 @@ namespace GarbeNix.Common.Rest
         public object GetValue(int i)
         {
             var value = GetValueFromIndex(i);
-            var t = GetFieldType(i);
+            var fieldType = GetFieldType(i);
 
             // Null or empty text becomes DBNull for every column except strings. For example, ""
             // in an Int32 column gives DBNull, while "" in a String column stays "".
-            if (string.IsNullOrEmpty(Convert.ToString(value, CultureInfo.InvariantCulture)) && t != typeof(string))
+            if (string.IsNullOrEmpty(Convert.ToString(value, CultureInfo.InvariantCulture)) && fieldType != typeof(string))
             {
                 return DBNull.Value;
             }
 
             // Guid is handled separately because Convert.ChangeType cannot turn a string into a
             // Guid.
-            if (t == typeof(Guid))
+            if (fieldType == typeof(Guid))
             {
                 return new Guid(value.ToString());
             }
 
             // Uses the invariant culture, so "1.5" reads as 1.5 under any thread culture. The
             // typed getters below use the current culture instead.
-            return Convert.ChangeType(value, t, CultureInfo.InvariantCulture);
+            return Convert.ChangeType(value, fieldType, CultureInfo.InvariantCulture);
         }
 
         private object GetValueFromIndex(int i)

@@ -70,17 +70,17 @@ namespace GarbeNix.Common.Rest.Unpackers
                 stringReader = new StringReader(CleanByteOrderMark(packedData));
                 reader = new JsonTextReader(stringReader);
 
-                var s = new JsonSerializer();
+                var serializer = new JsonSerializer();
 
                 // A top-level value that is not an object or an array is not a JToken, so null is
                 // returned for it.
-                var jToken = s.Deserialize(reader) as JToken;
-                var t = jToken?.SelectToken(tokenPath);
+                var jToken = serializer.Deserialize(reader) as JToken;
+                var token = jToken?.SelectToken(tokenPath);
 
                 // Primitive tokens become plain .NET values; for example, the JSON number 42
                 // becomes an Int64. GetValue in the reader later converts that value to the column
                 // type.
-                return t?.ToObject<object>();
+                return token?.ToObject<object>();
             }
             finally
             {
@@ -119,13 +119,13 @@ namespace GarbeNix.Common.Rest.Unpackers
                 stringReader = new StringReader(CleanByteOrderMark(packedData));
                 reader = new JsonTextReader(stringReader);
 
-                var s = new JsonSerializer();
-                var j = s.Deserialize(reader);
+                var serializer = new JsonSerializer();
+                var deserialized = serializer.Deserialize(reader);
 
                 // Anything that is not a JObject is cast to JArray, so the top level must be an
                 // object or an array. For an array, rootElement is ignored and each element
                 // becomes a row.
-                return j.GetType() != typeof(JObject) ? ParseArray((JArray)j, queries) : ParseObject((JObject)j, queries, rootElement);
+                return deserialized.GetType() != typeof(JObject) ? ParseArray((JArray)deserialized, queries) : ParseObject((JObject)deserialized, queries, rootElement);
             }
             finally
             {
@@ -163,10 +163,10 @@ namespace GarbeNix.Common.Rest.Unpackers
         }
 
         [SuppressMessage("Microsoft.Usage", "CA2201:DoNotRaiseReservedExceptionTypes")]
-        private static IList<Dictionary<String, object>> ParseComplexObject(JObject o, Dictionary<String, String> queries, string rootElement)
+        private static IList<Dictionary<String, object>> ParseComplexObject(JObject jsonObject, Dictionary<String, String> queries, string rootElement)
         {
             List<Dictionary<String, object>> packedData = new List<Dictionary<string, object>>();
-            var root = o.SelectTokens(rootElement);
+            var root = jsonObject.SelectTokens(rootElement);
 
             if (root == null)
             {
@@ -183,7 +183,7 @@ namespace GarbeNix.Common.Rest.Unpackers
                 return ParseArray((JArray)elements.First(), queries).ToList();
             }
 
-            foreach (var t in elements)
+            foreach (var element in elements)
             {
                 Dictionary<String, object> items = new Dictionary<string, object>();
 
@@ -191,7 +191,7 @@ namespace GarbeNix.Common.Rest.Unpackers
                 {
                     try
                     {
-                        var value = t.SelectToken(query.Value)?.ToObject<object>();
+                        var value = element.SelectToken(query.Value)?.ToObject<object>();
 
                         items.Add(query.Key, value);
                     }
@@ -209,19 +209,19 @@ namespace GarbeNix.Common.Rest.Unpackers
             return packedData;
         }
 
-        private static IList<Dictionary<String, object>> ParseObject(JObject o, Dictionary<String, String> queries, String rootElement)
+        private static IList<Dictionary<String, object>> ParseObject(JObject jsonObject, Dictionary<String, String> queries, String rootElement)
         {
             // A null or empty root path treats the whole object as one row.
-            return !string.IsNullOrEmpty(rootElement) ? ParseComplexObject(o, queries, rootElement) : ParseSimpleObject(o, queries);
+            return !string.IsNullOrEmpty(rootElement) ? ParseComplexObject(jsonObject, queries, rootElement) : ParseSimpleObject(jsonObject, queries);
         }
 
-        private static IList<Dictionary<string, object>> ParseSimpleObject(JObject o, Dictionary<string, string> queries)
+        private static IList<Dictionary<string, object>> ParseSimpleObject(JObject jsonObject, Dictionary<string, string> queries)
         {
             List<Dictionary<String, object>> packedData = new List<Dictionary<string, object>>();
 
             // Produces exactly one row, keyed by column name, with null for each token that is not
             // found.
-            Dictionary<string, object> items = queries.ToDictionary(query => query.Key, query => o.SelectToken(query.Value)?.ToObject<object>());
+            Dictionary<string, object> items = queries.ToDictionary(query => query.Key, query => jsonObject.SelectToken(query.Value)?.ToObject<object>());
             packedData.Add(items);
 
             return packedData;
