@@ -40,7 +40,7 @@ internal sealed class Program
         string productCode = null, version = null, pathToExe = null, outputPath = null, productVersion = null, downloadPath = null;
         bool restart = false, isHelp = false;
 
-        var p = new OptionSet
+        var options = new OptionSet
         {
             {"productcode=", a => productCode = a },
             {"productversion=", a => version = a },
@@ -51,7 +51,7 @@ internal sealed class Program
             {"help", a => isHelp = a != null },
         };
 
-        p.Parse(args);
+        options.Parse(args);
 
 
 
@@ -200,13 +200,13 @@ internal sealed class Program
                 }
             }
 
-            ProcessStartInfo pi = new ProcessStartInfo(@"msiexec", string.Format(
+            ProcessStartInfo startInfo = new ProcessStartInfo(@"msiexec", string.Format(
                 CultureInfo.InvariantCulture, @"-i ""{0}"" {1}", installerPath, logParam));
 
-            pi.CreateNoWindow = true;
+            startInfo.CreateNoWindow = true;
 
             Output(ConsoleColor.White, string.Format(CultureInfo.InvariantCulture, "Executing - \"{0}\"", installerPath));
-            var process = Process.Start(pi);
+            var process = Process.Start(startInfo);
 
             process.WaitForExit();
 
@@ -256,10 +256,10 @@ internal sealed class Program
 
         try
         {
-            var webClient = new Downloader();
-            webClient.DownloadProgressChanged += WebClient_DownloadProgressChanged;
+            var downloader = new Downloader();
+            downloader.DownloadProgressChanged += Downloader_DownloadProgressChanged;
             Output(ConsoleColor.White, string.Format(CultureInfo.InvariantCulture, "Downloading file: {0} to directory: {1}", fileUrl, localFilePath));
-            webClient.DownloadFile(fileUrl, localFilePath);
+            downloader.DownloadFile(fileUrl, localFilePath);
             Output(ConsoleColor.White, string.Format(CultureInfo.InvariantCulture, "Download complete. LocalPath: {0}", localFilePath));
         }
         catch (Exception ex)
@@ -274,7 +274,7 @@ internal sealed class Program
     /// <summary>
     /// Writes the download progress to the console.
     /// </summary>
-    private static void WebClient_DownloadProgressChanged(object sender, DownloadProgressEventArgs e)
+    private static void Downloader_DownloadProgressChanged(object sender, DownloadProgressEventArgs e)
     {
         Console.Write("Download progress: {0}% of {1:0.00} MB...\r",
        e.ProgressPercentage, (e.TotalBytesToReceive / 1024.0 / 1024.0));
