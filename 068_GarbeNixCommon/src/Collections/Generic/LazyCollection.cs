@@ -111,8 +111,7 @@ namespace GarbeNix.Common.Collections.Generic
             return Enumerable.Empty<T>().GetEnumerator();
          }
 
-         System.Collections.Generic.IEnumerator<T> enumerator = this._list.GetEnumerator();
-         return enumerator;
+         return this._list.GetEnumerator();
       }
 
       System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator()
