@@ -160,8 +160,7 @@ namespace GarbeNix.Common.Sql
             {
                 // The "B" format wraps the GUID in braces, as in
                 // '{00000000-0000-0000-0000-000000000000}' for the empty GUID.
-                var guidValue = $"'{((Guid)value).ToString("B")}'";
-                return guidValue;
+                return $"'{((Guid)value).ToString("B")}'";
             }
 
             var str = value as string;
