@@ -90,7 +90,7 @@ namespace GarbeNix.Common.Rest
                 // A reply that deserializes to null gives null here rather than throwing, and a
                 // path that matches nothing also gives null.
                 JToken token = ((JToken)new JsonSerializer().Deserialize(jsonReader))?.SelectToken(tokenPath);
-                return token?.ToObject<object>() ?? null;
+                return token?.ToObject<object>();
             }
             finally
             {

@@ -46,17 +46,15 @@ namespace GarbeNix.Common.Rest
             // the choice is never revisited.
             if (IsNet45Installed())
             {
-                WebRequest temp = Create(uri);
                 // The as-cast leaves the field null for a non-HTTP scheme, and later members would
                 // then throw a NullReferenceException.
-                _webRequest = temp as HttpWebRequest;
+                _webRequest = Create(uri) as HttpWebRequest;
             }
             else
             {
                 // Tls12WebRequestCreate is used on runtimes without a 4.5 release so that the
                 // request still has a TLS-capable path.
-                WebRequest temp = new Tls12WebRequestCreate().Create(uri);
-                _tlsRequest = temp as Tls12WebRequest;
+                _tlsRequest = new Tls12WebRequestCreate().Create(uri) as Tls12WebRequest;
             }
         }
 
