@@ -25,9 +25,9 @@ namespace GarbeNix.Common.Sql
             // unreadable file leaves the list empty.
             try
             {
-                var temp = new ServerNameList();
-                temp.LoadContentFrom(_saveFileName);
-                _foundSqlServerNames.AddRange(temp);
+                var savedNames = new ServerNameList();
+                savedNames.LoadContentFrom(_saveFileName);
+                _foundSqlServerNames.AddRange(savedNames);
             }
             catch (IOException)
             {} //File probably doesn't exist, and that's okay.
@@ -96,10 +96,10 @@ namespace GarbeNix.Common.Sql
                     _instance.Value._foundSqlServerNames.Add(serverName);
                     try
                     {
-                        var temp = new ServerNameList(_instance.Value._foundSqlServerNames);
+                        var namesToSave = new ServerNameList(_instance.Value._foundSqlServerNames);
                         // The file is rewritten only when a new name was added; save failures
                         // leave the in-memory list as it is.
-                        temp.SaveContentTo(_saveFileName);
+                        namesToSave.SaveContentTo(_saveFileName);
                     }
                     catch (IOException)
                     {} //Meh, that didn't work. No biggie though.
@@ -176,8 +176,8 @@ namespace GarbeNix.Common.Sql
             {
                 // The list is saved after the callbacks run and outside the lock, from a copy
                 // taken under the lock.
-                var temp = new ServerNameList(Servers);
-                temp.SaveContentTo(_saveFileName);
+                var namesToSave = new ServerNameList(Servers);
+                namesToSave.SaveContentTo(_saveFileName);
             }
             catch (IOException)
             {} //Meh, that didn't work. No biggie though.

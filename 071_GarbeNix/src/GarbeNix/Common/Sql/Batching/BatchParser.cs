@@ -171,10 +171,10 @@ namespace GarbeNix.Common.Sql.Batching
                     char last = '\0';
                     foreach (char c in line)
                     {
-                        char tmp = last;
+                        char previous = last;
                         last = c;
 
-                        if (last == '*' && tmp == '/' && !inSingle && !inDouble && !inLine)
+                        if (last == '*' && previous == '/' && !inSingle && !inDouble && !inLine)
                         {
                             inMulti = true;
                             curBatch.Append(last);
@@ -182,7 +182,7 @@ namespace GarbeNix.Common.Sql.Batching
                             continue;
                         }
 
-                        if (last == '/' && tmp == '*' && !inSingle && !inDouble && !inLine)
+                        if (last == '/' && previous == '*' && !inSingle && !inDouble && !inLine)
                         {
                             inMulti = false;
                             curBatch.Append(last);
@@ -190,7 +190,7 @@ namespace GarbeNix.Common.Sql.Batching
                             continue;
                         }
 
-                        if (last == '-' && tmp == '-' && !inSingle && !inDouble && !inMulti)
+                        if (last == '-' && previous == '-' && !inSingle && !inDouble && !inMulti)
                         {
                             inLine = true;
                             curBatch.Append(last);

@@ -122,11 +122,11 @@ namespace GarbeNix.Common.Sql.Batching
                 char last = '\0';
                 foreach (char c in curLine)
                 {
-                    char tmp = last;
+                    char previous = last;
                     last = c;
 
                     // must be before '/' check since comment could be '/*/*/'
-                    if ('*' == last && '/' == tmp && !inSingle && !inDouble && !inLine)
+                    if ('*' == last && '/' == previous && !inSingle && !inDouble && !inLine)
                     {
                         inMulti = true;
                         currBatch.Append(last);
@@ -134,7 +134,7 @@ namespace GarbeNix.Common.Sql.Batching
                         continue;
                     }
 
-                    if ('/' == last && '*' == tmp && !inSingle && !inDouble && !inLine)
+                    if ('/' == last && '*' == previous && !inSingle && !inDouble && !inLine)
                     {
                         inMulti = false;
                         currBatch.Append(last);
@@ -142,7 +142,7 @@ namespace GarbeNix.Common.Sql.Batching
                         continue;
                     }
 
-                    if ('-' == last && '-' == tmp && !inSingle && !inDouble && !inMulti)
+                    if ('-' == last && '-' == previous && !inSingle && !inDouble && !inMulti)
                     {
                         inLine = true;
                         currBatch.Append(last);

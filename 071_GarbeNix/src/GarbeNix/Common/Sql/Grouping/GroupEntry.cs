@@ -75,11 +75,11 @@ namespace GarbeNix.Common.Sql.Grouping
 
         public XElement ToXElement()
         {
-            var x = new XElement("Registrations");
-            Registrations.Each(registration => x.Add(new XElement("Registration", registration)));
+            var registrationsElement = new XElement("Registrations");
+            Registrations.Each(registration => registrationsElement.Add(new XElement("Registration", registration)));
 
             return new XElement("Group",
-                x,
+                registrationsElement,
                 GroupName.ToXAttribute("groupName"),
                 Folded.ToXAttribute("folded")
                 );
