@@ -669,16 +669,16 @@ namespace GarbeNix.Common.Collections.Generic
 
             // A new collection is built with the same comparer and swapped in only after it is
             // filled, so an exception while adding leaves the current items in place.
-            var tmp = Comparer != null
+            var newItems = Comparer != null
                           ? new KeyedValueCollection<TKey, KeyValuePair<TKey, TValue>>(x => x.Key, Comparer)
                           : new KeyedValueCollection<TKey, KeyValuePair<TKey, TValue>>(x => x.Key);
 
             foreach (KeyValuePair<TKey, TValue> pair in keyValuePairs)
             {
-                tmp.Add(pair);
+                newItems.Add(pair);
             }
 
-            _items = tmp;
+            _items = newItems;
 
             var eventArgs = new NotifyKeyedCollectionChangedEventArgs<TKey, TValue>(NotifyCollectionChangedAction.Reset);
             OnCollectionChanged(eventArgs);
