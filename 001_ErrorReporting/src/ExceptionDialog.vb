@@ -46,7 +46,7 @@ Public Class ExceptionDialog
             exceptionDialog.cmdSendError.Visible = exceptionArgs.IsSubmitErrorButtonVisible
             exceptionDialog.ShowDialog()
         Finally
-            If exceptionDialog IsNot Nothing Then CType(exceptionDialog, IDisposable).Dispose()
+            If exceptionDialog IsNot Nothing Then exceptionDialog.Dispose()
         End Try
 
     End Sub
