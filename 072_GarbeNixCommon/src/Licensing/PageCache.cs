@@ -48,7 +48,7 @@ namespace Licensing
             {
                 return (this._length > 0)
                         ? DiffStatus.Matched
-                        : (this._length == -1) ? DiffStatus.NoMatch : DiffStatus.Unknown;
+                        : (this._length == NoMatch) ? DiffStatus.NoMatch : DiffStatus.Unknown;
             }
         }
 
@@ -67,7 +67,7 @@ namespace Licensing
         public void Invalidate()
         {
             this.StartIndex = -1;
-            this._length = -1;
+            this._length = NoMatch;
         }
 
         /// <summary>
