@@ -47,9 +47,9 @@ namespace GarbeNix.Common.Helper
 
         /// <summary>
         /// Layout inside the GZip data is an Int32 length followed by the bytes; Decompress uses
-        /// the length to know how many bytes to take. A null array throws at b.Length.
+        /// the length to know how many bytes to take. A null array throws at bytes.Length.
         /// </summary>
-        private static byte[] CompressToByteArray(byte[] b)
+        private static byte[] CompressToByteArray(byte[] bytes)
         {
             using (var memoryStream = new MemoryStream())
             {
@@ -59,17 +59,17 @@ namespace GarbeNix.Common.Helper
                 using (var gzipStream = new GZipStream(memoryStream, CompressionMode.Compress, true))
                 using (var bw = new BinaryWriter(gzipStream))
                 {
-                    bw.Write(b.Length);
-                    bw.Write(b);
+                    bw.Write(bytes.Length);
+                    bw.Write(bytes);
                 }
 
                 return memoryStream.ToArray();
             }
         }
 
-        private static byte[] Decompress(byte[] b)
+        private static byte[] Decompress(byte[] compressedBytes)
         {
-            using (var memoryStream = new MemoryStream(b))
+            using (var memoryStream = new MemoryStream(compressedBytes))
             using (var gzipStream = new GZipStream(memoryStream, CompressionMode.Decompress, true))
             using (var br = new BinaryReader(gzipStream))
             {
