@@ -375,17 +375,17 @@ namespace GarbeNix.Common.Sql.RowStoreGrid
             var minLength = Math.Min(left.Length, right.Length);
             for (var i = 0; i < minLength; i++)
             {
-                var l = left[i];
-                var r = right[i];
-                if (l != r)
+                var leftChar = left[i];
+                var rightChar = right[i];
+                if (leftChar != rightChar)
                 {
                     // At the first differing position a space sorts before any other character;
                     // for example, "a b" comes before "aab".
-                    if (l == ' ')
+                    if (leftChar == ' ')
                     {
                         return -1;
                     }
-                    else if (r == ' ')
+                    else if (rightChar == ' ')
                     {
                         return 1;
                     }
@@ -393,7 +393,7 @@ namespace GarbeNix.Common.Sql.RowStoreGrid
                     // Other characters compare by their ordinal UTF-16 value, so the comparison is
                     // case sensitive and ignores culture; for example, 'B' (66) sorts before 'a'
                     // (97).
-                    var diff = l.CompareTo(r);
+                    var diff = leftChar.CompareTo(rightChar);
                     if (diff != 0)
                     {
                         return diff;
