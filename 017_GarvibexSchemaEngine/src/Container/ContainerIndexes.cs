@@ -412,7 +412,7 @@ namespace Garvibex.SchemaEngine.Container
                 // Only standalone objects go into TypedObjects. Sub-entries such as columns,
                 // parameters, comments, role members, bindings and dependency rows are left out,
                 // so lookups by subclass return objects only.
-                TypedObjects.Add((SysEntry)se);
+                TypedObjects.Add(se);
                 // ReSharper disable MergeCastWithTypeCheck
                 if (!((se is SysServerPrincipal) || (se is SysDatabasePrincipal)))
                     // ReSharper restore MergeCastWithTypeCheck
