@@ -1,3 +1,0 @@
-namespace Garvibex.SchemaEngine.SchemaElements.Concrete
-{
-}
