@@ -281,124 +281,124 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 				differenceFields = null;
 				return false;
 			}
-			Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate sysCertificate = entry as Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate;
-			System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField> list = null;
-			bool result = true;
+			Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate otherCertificate = entry as Garvibex.SchemaEngine.SchemaElements.Concrete.SysCertificate;
+			System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField> differences = null;
+			bool isEqual = true;
 			if (!options.IgnoreObjectPrincipals)
 			{
-				string classedObjectName = this.Container.GetClassedObjectName(Garvibex.SchemaEngine.Enumerations.DatabaseObjectClass.DatabasePrincipal, this._principalID);
-				string classedObjectName2 = sysCertificate.Container.GetClassedObjectName(Garvibex.SchemaEngine.Enumerations.DatabaseObjectClass.DatabasePrincipal, sysCertificate._principalID);
-				if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(classedObjectName, classedObjectName2, options.UseCaseSensitiveMatching))
+				string thisPrincipalName = this.Container.GetClassedObjectName(Garvibex.SchemaEngine.Enumerations.DatabaseObjectClass.DatabasePrincipal, this._principalID);
+				string otherPrincipalName = otherCertificate.Container.GetClassedObjectName(Garvibex.SchemaEngine.Enumerations.DatabaseObjectClass.DatabasePrincipal, otherCertificate._principalID);
+				if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(thisPrincipalName, otherPrincipalName, options.UseCaseSensitiveMatching))
 				{
-					if (list == null)
+					if (differences == null)
 					{
-						list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
+						differences = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 					}
-					list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("PrincipalID", "principal_id", classedObjectName, classedObjectName2, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
-					result = false;
+					differences.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("PrincipalID", "principal_id", thisPrincipalName, otherPrincipalName, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+					isEqual = false;
 				}
 			}
-			if (this._privateKeyEncryptionType != sysCertificate._privateKeyEncryptionType)
+			if (this._privateKeyEncryptionType != otherCertificate._privateKeyEncryptionType)
 			{
-				if (list == null)
+				if (differences == null)
 				{
-					list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
+					differences = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 				}
-				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("PrivateKeyEncryptionType", "private_key_encryption_type", this._privateKeyEncryptionType.ToString(), sysCertificate._privateKeyEncryptionType.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
-				result = false;
+				differences.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("PrivateKeyEncryptionType", "private_key_encryption_type", this._privateKeyEncryptionType.ToString(), otherCertificate._privateKeyEncryptionType.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+				isEqual = false;
 			}
-			if (this._isActiveForBeginDialog != sysCertificate._isActiveForBeginDialog)
+			if (this._isActiveForBeginDialog != otherCertificate._isActiveForBeginDialog)
 			{
-				if (list == null)
+				if (differences == null)
 				{
-					list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
+					differences = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 				}
-				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("IsActiveForBeginDialog", "is_active_for_begin_dialog", this._isActiveForBeginDialog.ToString(), sysCertificate._isActiveForBeginDialog.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
-				result = false;
+				differences.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("IsActiveForBeginDialog", "is_active_for_begin_dialog", this._isActiveForBeginDialog.ToString(), otherCertificate._isActiveForBeginDialog.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+				isEqual = false;
 			}
-			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(this._issuerName, sysCertificate._issuerName, options.UseCaseSensitiveMatching))
+			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(this._issuerName, otherCertificate._issuerName, options.UseCaseSensitiveMatching))
 			{
-				if (list == null)
+				if (differences == null)
 				{
-					list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
+					differences = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 				}
-				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("IssuerName", "issuer_name", this._issuerName, sysCertificate._issuerName, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
-				result = false;
+				differences.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("IssuerName", "issuer_name", this._issuerName, otherCertificate._issuerName, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+				isEqual = false;
 			}
-			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(this._certSerialNumber, sysCertificate._certSerialNumber, options.UseCaseSensitiveMatching))
+			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(this._certSerialNumber, otherCertificate._certSerialNumber, options.UseCaseSensitiveMatching))
 			{
-				if (list == null)
+				if (differences == null)
 				{
-					list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
+					differences = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 				}
-				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("CertSerialNumber", "cert_serial_number", this._certSerialNumber, sysCertificate._certSerialNumber, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
-				result = false;
+				differences.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("CertSerialNumber", "cert_serial_number", this._certSerialNumber, otherCertificate._certSerialNumber, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+				isEqual = false;
 			}
-			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareBytes(this._sid, sysCertificate._sid))
+			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareBytes(this._sid, otherCertificate._sid))
 			{
-				if (list == null)
+				if (differences == null)
 				{
-					list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
+					differences = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 				}
-				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("Sid", "sid", (this._sid == null) ? string.Empty : System.BitConverter.ToString(this._sid), (sysCertificate._sid == null) ? string.Empty : System.BitConverter.ToString(sysCertificate._sid), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
-				result = false;
+				differences.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("Sid", "sid", (this._sid == null) ? string.Empty : System.BitConverter.ToString(this._sid), (otherCertificate._sid == null) ? string.Empty : System.BitConverter.ToString(otherCertificate._sid), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+				isEqual = false;
 			}
-			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(this._stringSid, sysCertificate._stringSid, options.UseCaseSensitiveMatching))
+			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(this._stringSid, otherCertificate._stringSid, options.UseCaseSensitiveMatching))
 			{
-				if (list == null)
+				if (differences == null)
 				{
-					list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
+					differences = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 				}
-				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("StringSid", "string_sid", this._stringSid, sysCertificate._stringSid, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
-				result = false;
+				differences.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("StringSid", "string_sid", this._stringSid, otherCertificate._stringSid, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+				isEqual = false;
 			}
-			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(this._subject, sysCertificate._subject, options.UseCaseSensitiveMatching))
+			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(this._subject, otherCertificate._subject, options.UseCaseSensitiveMatching))
 			{
-				if (list == null)
+				if (differences == null)
 				{
-					list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
+					differences = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 				}
-				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("Subject", "subject", this._subject, sysCertificate._subject, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
-				result = false;
+				differences.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("Subject", "subject", this._subject, otherCertificate._subject, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+				isEqual = false;
 			}
-			if (this._expiryDate != sysCertificate._expiryDate)
+			if (this._expiryDate != otherCertificate._expiryDate)
 			{
-				if (list == null)
+				if (differences == null)
 				{
-					list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
+					differences = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 				}
-				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("ExpiryDate", "expiry_date", this._expiryDate.ToString(), sysCertificate._expiryDate.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
-				result = false;
+				differences.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("ExpiryDate", "expiry_date", this._expiryDate.ToString(), otherCertificate._expiryDate.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+				isEqual = false;
 			}
-			if (this._startDate != sysCertificate._startDate)
+			if (this._startDate != otherCertificate._startDate)
 			{
-				if (list == null)
+				if (differences == null)
 				{
-					list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
+					differences = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 				}
-				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("StartDate", "start_date", this._startDate.ToString(), sysCertificate._startDate.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
-				result = false;
+				differences.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("StartDate", "start_date", this._startDate.ToString(), otherCertificate._startDate.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+				isEqual = false;
 			}
-			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareBytes(this._thumbprint, sysCertificate._thumbprint))
+			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareBytes(this._thumbprint, otherCertificate._thumbprint))
 			{
-				if (list == null)
+				if (differences == null)
 				{
-					list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
+					differences = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 				}
-				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("Thumbprint", "thumbprint", this._thumbprint.ToString(), sysCertificate._thumbprint.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
-				result = false;
+				differences.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("Thumbprint", "thumbprint", this._thumbprint.ToString(), otherCertificate._thumbprint.ToString(), Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+				isEqual = false;
 			}
-			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(this._attestedBy, sysCertificate._attestedBy, options.UseCaseSensitiveMatching))
+			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(this._attestedBy, otherCertificate._attestedBy, options.UseCaseSensitiveMatching))
 			{
-				if (list == null)
+				if (differences == null)
 				{
-					list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
+					differences = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 				}
-				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("AttestedBy", "attested_by", this._attestedBy, sysCertificate._attestedBy, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
-				result = false;
+				differences.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("AttestedBy", "attested_by", this._attestedBy, otherCertificate._attestedBy, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+				isEqual = false;
 			}
-			differenceFields = list;
-			return result;
+			differenceFields = differences;
+			return isEqual;
 		}
 		[System.Xml.Serialization.XmlIgnore]
 		internal override System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> ReferencedObjectsInternal
@@ -561,7 +561,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 				throw new System.ArgumentException("Options must be a valid GenerationOptions structure", "options");
 			}
 			System.Text.StringBuilder stringBuilder = new System.Text.StringBuilder(256);
-			System.Collections.Generic.List<Garvibex.SchemaEngine.Generation.ScriptGenerationWarning> list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Generation.ScriptGenerationWarning>(0);
+			System.Collections.Generic.List<Garvibex.SchemaEngine.Generation.ScriptGenerationWarning> warnings = new System.Collections.Generic.List<Garvibex.SchemaEngine.Generation.ScriptGenerationWarning>(0);
 			switch (generationType)
 			{
 			case Garvibex.SchemaEngine.Enumerations.ScriptGenerationType.Drop:
@@ -573,11 +573,11 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			case Garvibex.SchemaEngine.Enumerations.ScriptGenerationType.CreatePostRestore:
 				stringBuilder.Append("CREATE CERTIFICATE ");
 				stringBuilder.AppendLine(GarbeNix.Common.Sql.StringExtensions.DelimitSqlIdentifier(this._name));
-				string classedObjectName = this.Container.GetClassedObjectName(Garvibex.SchemaEngine.Enumerations.DatabaseObjectClass.DatabasePrincipal, this._principalID);
-				if (!string.IsNullOrEmpty(classedObjectName))
+				string principalName = this.Container.GetClassedObjectName(Garvibex.SchemaEngine.Enumerations.DatabaseObjectClass.DatabasePrincipal, this._principalID);
+				if (!string.IsNullOrEmpty(principalName))
 				{
 					stringBuilder.Append("AUTHORIZATION ");
-					stringBuilder.AppendLine(GarbeNix.Common.Sql.StringExtensions.DelimitSqlIdentifier(classedObjectName));
+					stringBuilder.AppendLine(GarbeNix.Common.Sql.StringExtensions.DelimitSqlIdentifier(principalName));
 				}
 				if (this._privateKeyEncryptionType == Garvibex.SchemaEngine.Enumerations.SchemaElements.PrivateKeyEncryptionType.KeyIsEncryptedByAUserDefinedPassword)
 				{
@@ -598,7 +598,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 				}
 				stringBuilder.AppendLine(string.Empty);
 				stringBuilder.Append(this._isActiveForBeginDialog ? "ACTIVE FOR BEGIN_DIALOG = ON" : "ACTIVE FOR BEGIN_DIALOG = OFF");
-				list.Add(new Garvibex.SchemaEngine.Generation.ScriptGenerationWarning(Garvibex.SchemaEngine.Enumerations.ScriptGenerationWarningLevel.Critical, string.Format(System.Globalization.CultureInfo.CurrentCulture, Garvibex.SchemaEngine.Properties.Strings.SysCertificate_Certificates_cannot_be_scripted_accurately_due_to_the_limited_access_to_the_meta_data__Manual_intervention_will_be_required_for_certficate__0__, new object[]
+				warnings.Add(new Garvibex.SchemaEngine.Generation.ScriptGenerationWarning(Garvibex.SchemaEngine.Enumerations.ScriptGenerationWarningLevel.Critical, string.Format(System.Globalization.CultureInfo.CurrentCulture, Garvibex.SchemaEngine.Properties.Strings.SysCertificate_Certificates_cannot_be_scripted_accurately_due_to_the_limited_access_to_the_meta_data__Manual_intervention_will_be_required_for_certficate__0__, new object[]
 				{
 					this.ObjectDesriptiveName
 				}), this));
@@ -607,7 +607,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			return new Garvibex.SchemaEngine.Generation.ScriptStorage(new string[]
 			{
 				stringBuilder.ToString()
-			}, list, this, serverVersion, generationType);
+			}, warnings, this, serverVersion, generationType);
 		}
 		public override string GetPresenceCheckSql(Garvibex.SchemaEngine.Enumerations.DatabaseServerVersion serverVersion)
 		{
