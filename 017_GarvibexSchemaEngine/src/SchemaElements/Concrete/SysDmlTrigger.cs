@@ -185,13 +185,13 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
             SysDmlTrigger comparisonObject = entry as SysDmlTrigger;
             List<SchemaDifferenceField> compareFields = null;
             bool returnValue = true;
-            string name = Container.GetQualifiedObjectName(_parentObjectID);
-            string name2 = comparisonObject.Container.GetQualifiedObjectName(comparisonObject._parentObjectID);
-            if (!ComparisonHelper.CompareString(name, name2, options.UseCaseSensitiveMatching))
+            string thisParentName = Container.GetQualifiedObjectName(_parentObjectID);
+            string otherParentName = comparisonObject.Container.GetQualifiedObjectName(comparisonObject._parentObjectID);
+            if (!ComparisonHelper.CompareString(thisParentName, otherParentName, options.UseCaseSensitiveMatching))
             {
                 if (compareFields == null)
                     compareFields = new List<SchemaDifferenceField>();
-                compareFields.Add(new SchemaDifferenceField("ParentObjectID", "parent_object_id", name, name2, FieldDifferenceType.MainEntry));
+                compareFields.Add(new SchemaDifferenceField("ParentObjectID", "parent_object_id", thisParentName, otherParentName, FieldDifferenceType.MainEntry));
                 returnValue = false;
             }
             if (!options.IgnoreWithNoCheck && (_isDisabled != comparisonObject._isDisabled))
@@ -259,13 +259,13 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
             }
             if (!options.IgnoreObjectExecuteAsPrincipals)
             {
-                string name3 = Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, _executeAsPrincipalID);
-                string name4 = comparisonObject.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, comparisonObject._executeAsPrincipalID);
-                if (!ComparisonHelper.CompareString(name3, name4, options.UseCaseSensitiveMatching))
+                string thisExecuteAsPrincipalName = Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, _executeAsPrincipalID);
+                string otherExecuteAsPrincipalName = comparisonObject.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, comparisonObject._executeAsPrincipalID);
+                if (!ComparisonHelper.CompareString(thisExecuteAsPrincipalName, otherExecuteAsPrincipalName, options.UseCaseSensitiveMatching))
                 {
                     if (compareFields == null)
                         compareFields = new List<SchemaDifferenceField>();
-                    compareFields.Add(new SchemaDifferenceField("ExecuteAsPrincipalID", "execute_as_principal_id", name3, name4, FieldDifferenceType.MainEntry));
+                    compareFields.Add(new SchemaDifferenceField("ExecuteAsPrincipalID", "execute_as_principal_id", thisExecuteAsPrincipalName, otherExecuteAsPrincipalName, FieldDifferenceType.MainEntry));
                     returnValue = false;
                 }
 

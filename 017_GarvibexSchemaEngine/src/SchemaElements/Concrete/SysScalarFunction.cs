@@ -382,22 +382,22 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 
 			if (!options.IgnoreObjectPrincipals)
 			{
-				string containerName = Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, _principalID);
-				string testValue = obj.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, obj._principalID);
-				if (!ComparisonHelper.CompareString(containerName, testValue, options.UseCaseSensitiveMatching))
+				string thisPrincipalName = Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, _principalID);
+				string otherPrincipalName = obj.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, obj._principalID);
+				if (!ComparisonHelper.CompareString(thisPrincipalName, otherPrincipalName, options.UseCaseSensitiveMatching))
 				{
 					if (fieldList == null) { fieldList = new List<SchemaDifferenceField>(); }
-					fieldList.Add(new SchemaDifferenceField("PrincipalID", "principal_id", containerName, testValue, FieldDifferenceType.MainEntry));
+					fieldList.Add(new SchemaDifferenceField("PrincipalID", "principal_id", thisPrincipalName, otherPrincipalName, FieldDifferenceType.MainEntry));
 					returnValue = false;
 				}
 			}
 
-			string containerName2 = Container.GetClassedObjectName(DatabaseObjectClass.Schema, _schemaID);
-			string testValue2 = obj.Container.GetClassedObjectName(DatabaseObjectClass.Schema, obj._schemaID);
-			if (!ComparisonHelper.CompareString(containerName2, testValue2, options.UseCaseSensitiveMatching))
+			string thisSchemaName = Container.GetClassedObjectName(DatabaseObjectClass.Schema, _schemaID);
+			string otherSchemaName = obj.Container.GetClassedObjectName(DatabaseObjectClass.Schema, obj._schemaID);
+			if (!ComparisonHelper.CompareString(thisSchemaName, otherSchemaName, options.UseCaseSensitiveMatching))
 			{
 				if (fieldList == null) { fieldList = new List<SchemaDifferenceField>(); }
-				fieldList.Add(new SchemaDifferenceField("SchemaID", "schema_id", containerName2, testValue2, FieldDifferenceType.MainEntry));
+				fieldList.Add(new SchemaDifferenceField("SchemaID", "schema_id", thisSchemaName, otherSchemaName, FieldDifferenceType.MainEntry));
 				returnValue = false;
 			}
 
@@ -445,12 +445,12 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 
 			if (!options.IgnoreObjectExecuteAsPrincipals)
 			{
-				string containerName3 = Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, _executeAsPrincipalID);
-				string testValue3 = obj.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, obj._executeAsPrincipalID);
-				if (!ComparisonHelper.CompareString(containerName3, testValue3, options.UseCaseSensitiveMatching))
+				string thisExecuteAsPrincipalName = Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, _executeAsPrincipalID);
+				string otherExecuteAsPrincipalName = obj.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, obj._executeAsPrincipalID);
+				if (!ComparisonHelper.CompareString(thisExecuteAsPrincipalName, otherExecuteAsPrincipalName, options.UseCaseSensitiveMatching))
 				{
 					if (fieldList == null) { fieldList = new List<SchemaDifferenceField>(); }
-					fieldList.Add(new SchemaDifferenceField("ExecuteAsPrincipalID", "execute_as_principal_id", containerName3, testValue3, FieldDifferenceType.MainEntry));
+					fieldList.Add(new SchemaDifferenceField("ExecuteAsPrincipalID", "execute_as_principal_id", thisExecuteAsPrincipalName, otherExecuteAsPrincipalName, FieldDifferenceType.MainEntry));
 					returnValue = false;
 				}
 			}

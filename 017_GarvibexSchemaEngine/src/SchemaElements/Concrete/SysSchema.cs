@@ -165,12 +165,12 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 
 			if (!options.IgnoreObjectPrincipals)
 			{
-				string containerName = Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, _principalID);
-				string testValue = obj.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, obj._principalID);
-				if (!ComparisonHelper.CompareString(containerName, testValue, options.UseCaseSensitiveMatching))
+				string thisPrincipalName = Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, _principalID);
+				string otherPrincipalName = obj.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, obj._principalID);
+				if (!ComparisonHelper.CompareString(thisPrincipalName, otherPrincipalName, options.UseCaseSensitiveMatching))
 				{
 					if (fieldList == null) { fieldList = new List<SchemaDifferenceField>(); }
-					fieldList.Add(new SchemaDifferenceField("PrincipalID", "principal_id", containerName, testValue, FieldDifferenceType.MainEntry));
+					fieldList.Add(new SchemaDifferenceField("PrincipalID", "principal_id", thisPrincipalName, otherPrincipalName, FieldDifferenceType.MainEntry));
 					returnValue = false;
 				}
 			}

@@ -137,20 +137,20 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			bool stillMatches = true;
 			if(!options.IgnoreObjectPrincipals)
 			{
-				string sourceValue1 = this.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, _principalID);
-				string sourceValue2 = objectToCompare.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, objectToCompare._principalID);
-				if(!ComparisonHelper.CompareString(sourceValue1, sourceValue2, options.UseCaseSensitiveMatching))
+				string thisPrincipalName = this.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, _principalID);
+				string otherPrincipalName = objectToCompare.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, objectToCompare._principalID);
+				if(!ComparisonHelper.CompareString(thisPrincipalName, otherPrincipalName, options.UseCaseSensitiveMatching))
 				{
-					if(differences == null)		differences = new List<SchemaDifferenceField>();	differences.Add(new SchemaDifferenceField("PrincipalID", "principal_id",sourceValue1,sourceValue2, FieldDifferenceType.MainEntry));
+					if(differences == null)		differences = new List<SchemaDifferenceField>();	differences.Add(new SchemaDifferenceField("PrincipalID", "principal_id",thisPrincipalName,otherPrincipalName, FieldDifferenceType.MainEntry));
 					stillMatches = false;
 				}
 			}
 			
-			string sourceValue3 = this.Container.GetClassedObjectName(DatabaseObjectClass.Schema, _schemaID);
-			string sourceValue4 = objectToCompare.Container.GetClassedObjectName(DatabaseObjectClass.Schema, objectToCompare._schemaID);
-			if(!ComparisonHelper.CompareString(sourceValue3, sourceValue4, options.UseCaseSensitiveMatching))
+			string thisSchemaName = this.Container.GetClassedObjectName(DatabaseObjectClass.Schema, _schemaID);
+			string otherSchemaName = objectToCompare.Container.GetClassedObjectName(DatabaseObjectClass.Schema, objectToCompare._schemaID);
+			if(!ComparisonHelper.CompareString(thisSchemaName, otherSchemaName, options.UseCaseSensitiveMatching))
 			{
-				if(differences == null)		differences = new List<SchemaDifferenceField>();	differences.Add(new SchemaDifferenceField("SchemaID", "schema_id",sourceValue3,sourceValue4, FieldDifferenceType.MainEntry));
+				if(differences == null)		differences = new List<SchemaDifferenceField>();	differences.Add(new SchemaDifferenceField("SchemaID", "schema_id",thisSchemaName,otherSchemaName, FieldDifferenceType.MainEntry));
 				stillMatches = false;
 			}
 			if(ComparisonHelper.CompareText(_definition, objectToCompare._definition, options, false, this, objectToCompare))
@@ -190,11 +190,11 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 			}
 			if(!options.IgnoreObjectExecuteAsPrincipals)
 			{
-				string sourceValue1 = this.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, _executeAsPrincipalID);
-				string sourceValue2 = objectToCompare.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, objectToCompare._executeAsPrincipalID);
-				if(!ComparisonHelper.CompareString(sourceValue1, sourceValue2, options.UseCaseSensitiveMatching))
+				string thisExecuteAsPrincipalName = this.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, _executeAsPrincipalID);
+				string otherExecuteAsPrincipalName = objectToCompare.Container.GetClassedObjectName(DatabaseObjectClass.DatabasePrincipal, objectToCompare._executeAsPrincipalID);
+				if(!ComparisonHelper.CompareString(thisExecuteAsPrincipalName, otherExecuteAsPrincipalName, options.UseCaseSensitiveMatching))
 				{
-					if(differences == null)		differences = new List<SchemaDifferenceField>();	differences.Add(new SchemaDifferenceField("ExecuteAsPrincipalID", "execute_as_principal_id",sourceValue1,sourceValue2, FieldDifferenceType.MainEntry));
+					if(differences == null)		differences = new List<SchemaDifferenceField>();	differences.Add(new SchemaDifferenceField("ExecuteAsPrincipalID", "execute_as_principal_id",thisExecuteAsPrincipalName,otherExecuteAsPrincipalName, FieldDifferenceType.MainEntry));
 					stillMatches = false;
 				}
 			}
