@@ -291,10 +291,10 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete {
 					sb.Append("CREATE REMOTE SERVICE BINDING ");
 					sb.AppendLine(_name.DelimitSqlIdentifier());
 					
-					string principalTMP01 = Container.GetClassedObjectName(Enumerations.DatabaseObjectClass.DatabasePrincipal, _principalID);
-					if (!String.IsNullOrEmpty(principalTMP01)) {
+					string principalName = Container.GetClassedObjectName(Enumerations.DatabaseObjectClass.DatabasePrincipal, _principalID);
+					if (!String.IsNullOrEmpty(principalName)) {
 						sb.Append("AUTHORIZATION ");
-						sb.AppendLine(principalTMP01.DelimitSqlIdentifier());
+						sb.AppendLine(principalName.DelimitSqlIdentifier());
 					}
 					
 					sb.Append("TO SERVICE N'");
