@@ -341,7 +341,7 @@ namespace GarbeNix.UI.Sql.Views
             {
                 // Load failures are shown to the user instead of propagating out of the expand
                 // event.
-                ErrorDialog.Show(ex.Message, string.Empty, Strings.Error, (System.Windows.Forms.Control)null);
+                ErrorDialog.Show(ex.Message, string.Empty, Strings.Error, null);
             }
         }
 
@@ -357,7 +357,7 @@ namespace GarbeNix.UI.Sql.Views
             }
             catch (Exception ex)
             {
-                ErrorDialog.Show(ex.Message, string.Empty, Strings.Error, (System.Windows.Forms.Control)null);
+                ErrorDialog.Show(ex.Message, string.Empty, Strings.Error, null);
             }
         }
 
