@@ -405,13 +405,13 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 		{
 			get
 			{
-				System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> list = new System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>();
-				Garvibex.SchemaEngine.SchemaElements.SysEntry classedObject = this.Container.GetClassedObject(Garvibex.SchemaEngine.Enumerations.DatabaseObjectClass.DatabasePrincipal, this._principalID);
-				if (classedObject != null)
+				System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> referencedObjects = new System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry>();
+				Garvibex.SchemaEngine.SchemaElements.SysEntry principal = this.Container.GetClassedObject(Garvibex.SchemaEngine.Enumerations.DatabaseObjectClass.DatabasePrincipal, this._principalID);
+				if (principal != null)
 				{
-					list.Add(classedObject);
+					referencedObjects.Add(principal);
 				}
-				return list;
+				return referencedObjects;
 			}
 		}
 		[System.Xml.Serialization.XmlIgnore]

@@ -56,20 +56,20 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 				differenceFields = null;
 				return false;
 			}
-			Garvibex.SchemaEngine.SchemaElements.Concrete.SysCollation sysCollation = entry as Garvibex.SchemaEngine.SchemaElements.Concrete.SysCollation;
-			System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField> list = null;
-			bool result = true;
-			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(this._name, sysCollation._name, options.UseCaseSensitiveMatching))
+			Garvibex.SchemaEngine.SchemaElements.Concrete.SysCollation otherCollation = entry as Garvibex.SchemaEngine.SchemaElements.Concrete.SysCollation;
+			System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField> differences = null;
+			bool isEqual = true;
+			if (!Garvibex.SchemaEngine.Comparison.ComparisonHelper.CompareString(this._name, otherCollation._name, options.UseCaseSensitiveMatching))
 			{
-				if (list == null)
+				if (differences == null)
 				{
-					list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
+					differences = new System.Collections.Generic.List<Garvibex.SchemaEngine.Comparison.SchemaDifferenceField>();
 				}
-				list.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("Name", "name", this._name, sysCollation._name, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
-				result = false;
+				differences.Add(new Garvibex.SchemaEngine.Comparison.SchemaDifferenceField("Name", "name", this._name, otherCollation._name, Garvibex.SchemaEngine.Enumerations.FieldDifferenceType.MainEntry));
+				isEqual = false;
 			}
-			differenceFields = list;
-			return result;
+			differenceFields = differences;
+			return isEqual;
 		}
 		[System.Xml.Serialization.XmlIgnore]
 		internal override System.Collections.Generic.List<Garvibex.SchemaEngine.SchemaElements.SysEntry> ReferencedObjectsInternal
@@ -226,11 +226,11 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 				throw new System.ArgumentException("Options must be a valid GenerationOptions structure", "options");
 			}
 			System.Text.StringBuilder schema = new System.Text.StringBuilder(256);
-			System.Collections.Generic.List<Garvibex.SchemaEngine.Generation.ScriptGenerationWarning> list = new System.Collections.Generic.List<Garvibex.SchemaEngine.Generation.ScriptGenerationWarning>(0);
+			System.Collections.Generic.List<Garvibex.SchemaEngine.Generation.ScriptGenerationWarning> warnings = new System.Collections.Generic.List<Garvibex.SchemaEngine.Generation.ScriptGenerationWarning>(0);
 			return new Garvibex.SchemaEngine.Generation.ScriptStorage(new string[]
 			{
 				schema.ToString()
-			}, list, this, serverVersion, generationType);
+			}, warnings, this, serverVersion, generationType);
 		}
 		public override string GetPresenceCheckSql(Garvibex.SchemaEngine.Enumerations.DatabaseServerVersion serverVersion)
 		{
