@@ -7,10 +7,12 @@ namespace GarbeNix.UI.Panels
     public sealed class FlowLayout : Panel
     {
         /// <summary>
-        /// The margin from the panel's left and top edges. The gap between controls and between
-        /// rows is a separate literal 12.
+        /// The margin from the panel's left and top edges.
         /// </summary>
         private const int MinimumX = 12;
+        /// <summary>
+        /// The gap between controls and between rows.
+        /// </summary>
         private const int PaddingLength = 12;
 
         public FlowLayout()
@@ -46,7 +48,7 @@ namespace GarbeNix.UI.Panels
                 if (x > MinimumX && control.Width + x > maximumWidthAcrossRow)
                 {
                     x = MinimumX;
-                    y += rowHeight + 12;
+                    y += rowHeight + PaddingLength;
                     rowHeight = 0;
                     rowX = 0;
                     rowY++;
@@ -70,7 +72,7 @@ namespace GarbeNix.UI.Panels
                 }
 
                 rowX++;
-                x += control.Width + 12;
+                x += control.Width + PaddingLength;
                 rowHeight = Math.Max(rowHeight, control.Height);
             }
 
