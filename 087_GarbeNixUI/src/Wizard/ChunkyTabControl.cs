@@ -535,8 +535,7 @@ namespace GarbeNix.UI.Wizard
             get
             {
                 var buttonRect = ChangeModeButtonRect;
-                var extraBtnRect = new Rectangle(_extraButtonsMargin.Left, buttonRect.Bottom + ButtonSpacing, ExtraButtonSize.Width, ExtraButtonSize.Height);
-                return extraBtnRect;
+                return new Rectangle(_extraButtonsMargin.Left, buttonRect.Bottom + ButtonSpacing, ExtraButtonSize.Width, ExtraButtonSize.Height);
             }
         }
 

@@ -31,8 +31,7 @@ namespace GarbeNix.UI.Activities
             {
                 if (!Directory.Exists(path)) return Enumerable.Empty<string>();
 
-                var directories = Directory.GetDirectories(path, "*.*");
-                return directories;
+                return Directory.GetDirectories(path, "*.*");
             };
 
             GetDirectoryFiles = path => Directory.GetFiles(path, "*.*");
