@@ -300,8 +300,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 					break;
 			}
 
-			ScriptStorage returnData = new ScriptStorage(new string[] { builder.ToString() }, warnings, this, serverVersion, generationType);
-			return returnData;
+			return new ScriptStorage(new string[] { builder.ToString() }, warnings, this, serverVersion, generationType);
 		}
 
 		/// <summary>Gets a SQL statement to test the existence of this object.</summary>
@@ -432,8 +431,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 		{
 			get
 			{
-				List<SysEntry> returnList = new List<SysEntry>();
-				return returnList;
+				return new List<SysEntry>();
 			}
 		}
 
@@ -520,8 +518,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 					break;
 			}
 
-			ScriptStorage returnData = new ScriptStorage(new string[] { builder.ToString() }, warnings, this, serverVersion, generationType);
-			return returnData;
+			return new ScriptStorage(new string[] { builder.ToString() }, warnings, this, serverVersion, generationType);
 		}
 
 		/// <summary>Gets a SQL statement to test the existence of this object.</summary>

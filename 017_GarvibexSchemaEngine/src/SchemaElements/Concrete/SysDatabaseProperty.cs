@@ -876,8 +876,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
         {
             get
             {
-                List<SysEntry> entries = new List<SysEntry>();
-                return entries;
+                return new List<SysEntry>();
             }
         }
  

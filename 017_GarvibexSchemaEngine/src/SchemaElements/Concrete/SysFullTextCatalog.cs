@@ -533,8 +533,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 
             }
 
-            ScriptStorage retVer = new ScriptStorage(new string[] { retVal.ToString() }, warnings, this, serverVersion, generationType);
-            return retVer;
+            return new ScriptStorage(new string[] { retVal.ToString() }, warnings, this, serverVersion, generationType);
         }
 
         /// <summary>
