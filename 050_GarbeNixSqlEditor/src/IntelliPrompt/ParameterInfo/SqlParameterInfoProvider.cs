@@ -791,9 +791,8 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.ParameterInfo
         {
             if (overloads != null)
             {
-                var session = new SqlParameterInfoSession(overloads, functionParameterAccelerationEntity,
+                return new SqlParameterInfoSession(overloads, functionParameterAccelerationEntity,
                     displayOffset, caretOffset);
-                return session;
             }
             return null;
         }
