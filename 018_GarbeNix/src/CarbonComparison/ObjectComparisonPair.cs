@@ -188,8 +188,7 @@ namespace CarbonComparison
 			if (leftObject == null)
 				throw new ArgumentNullException("leftObject");
 
-			// The cast picks the constructor overload, since a bare null would be ambiguous.
-			var leftProperties = leftObject.Properties.Select(x => new PropertyComparisonPair(x, (ICarbonProperty)null));
+			var leftProperties = leftObject.Properties.Select(x => new PropertyComparisonPair(x, null));
 			var leftReferences = leftObject.References
 				.Select(x => new CarbonReferenceComparisonPair(x, null));
 
@@ -207,7 +206,7 @@ namespace CarbonComparison
 				throw new ArgumentNullException("rightObject");
 
 			IEnumerable<PropertyComparisonPair> rightProperties =
-				rightObject.Properties.Select(x => new PropertyComparisonPair((ICarbonProperty)null, x));
+				rightObject.Properties.Select(x => new PropertyComparisonPair(null, x));
 			IEnumerable<CarbonReferenceComparisonPair> rightReferences =
 				rightObject.References.Select(x => new CarbonReferenceComparisonPair(null, x));
 

@@ -245,9 +245,7 @@ namespace GarbeNix.CarbonFramework
       ReadReferenceSet(root);
       ReadObjectChildren(root);
 
-      // The cast calls the ICarbonObject version of CalculateChecksum, which may be implemented
-      // explicitly.
-      if (((ICarbonObject)root).CalculateChecksum() != expectedChecksum) throw new InvalidDataException("Carbon Tree did not have the expected checksum.");
+      if (root.CalculateChecksum() != expectedChecksum) throw new InvalidDataException("Carbon Tree did not have the expected checksum.");
 
       return root;
     }
@@ -416,7 +414,7 @@ namespace GarbeNix.CarbonFramework
       int count = ReadCount();
 
       for (int i = 0; i < count; i++)
-        ((Tree<CarbonPatchObject>)patchObject).Add(ReadPatchObject());
+        patchObject.Add(ReadPatchObject());
 
       return patchObject;
     }

@@ -109,9 +109,7 @@ namespace GarbeNix.CarbonFramework
 
         public static bool operator ==(CompressedCarbonProperty left, CompressedCarbonProperty right)
         {
-            // The cast selects Equals(ICarbonProperty) so the comparison by type name and value is
-            // used rather than boxing into Equals(object).
-            return left.Equals((ICarbonProperty) right);
+            return left.Equals(right);
         }
 
         public static bool operator !=(CompressedCarbonProperty left, CompressedCarbonProperty right)
