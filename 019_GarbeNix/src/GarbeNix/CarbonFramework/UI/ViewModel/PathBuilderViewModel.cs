@@ -918,7 +918,7 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
             }
 
             _carbonTreeRootItems
-                .SelectMany(root => ((ICarbonObject)root).GetAllDescendents())
+                .SelectMany(root => root.GetAllDescendents())
                 .Where(filter)
                 .Each(objects.Add);
 
@@ -957,7 +957,7 @@ namespace GarbeNix.CarbonFramework.UI.ViewModel
             var distinctTypes = new HashSet<string>();
             _carbonTreeRootItems.Each(
                 rootNode =>
-                    ((ICarbonObject)rootNode).GetAllDescendents()
+                    rootNode.GetAllDescendents()
                     .Select(desc => desc.ObjectType)
                     .Each(type => distinctTypes.Add(type)));
 

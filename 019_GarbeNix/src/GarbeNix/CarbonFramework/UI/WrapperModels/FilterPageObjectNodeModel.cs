@@ -130,7 +130,7 @@ namespace GarbeNix.CarbonFramework.UI.WrapperModels
             {
                 // Exactly one of _object and _node is non-null, depending on which constructor
                 // ran.
-                return _object ?? _node as ICarbonObjectNameTree;
+                return _object ?? _node;
             }
         }
 

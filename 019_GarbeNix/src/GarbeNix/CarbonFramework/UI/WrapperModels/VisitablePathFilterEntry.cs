@@ -34,7 +34,7 @@ namespace GarbeNix.CarbonFramework.UI.WrapperModels
         /// </summary>
         /// <param name="object">Carbon Object that the new instance is assigned.</param>
         public VisitablePathFilterEntry(ICarbonObject @object)
-            : base((ICarbonObjectNameTree)@object)
+            : base(@object)
         {
         }
         #endregion 
