@@ -143,7 +143,7 @@ namespace GarbeNix.DataGeneration.Factories
             // A fresh instance is built and filled from the XML so the shared imported generator
             // is never changed by deserialization.
             var instance = supportedType.CreateNewInstance();
-            ((IXElementSerializable)instance).FromXElement(element);
+            instance.FromXElement(element);
             return instance;
         }
     }

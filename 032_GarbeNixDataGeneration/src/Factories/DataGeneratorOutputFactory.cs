@@ -89,7 +89,7 @@ namespace GarbeNix.DataGeneration.Factories
             if (output != null)
             {
                 // Now pass the element to the output to handle the rest of it.
-                ((IXElementSerializable)output).FromXElement(element);
+                output.FromXElement(element);
             }
 
             return output;
@@ -169,7 +169,7 @@ namespace GarbeNix.DataGeneration.Factories
             if (settings != null)
             {
                 // Now pass the element to the output to handle the rest of it.
-                ((IXElementSerializable)settings).FromXElement(element);
+                settings.FromXElement(element);
             }
 
             return settings;

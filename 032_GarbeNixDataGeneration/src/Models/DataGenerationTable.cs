@@ -133,14 +133,14 @@ namespace GarbeNix.DataGeneration.Models
             {
                 foreach (var newColumn in e.NewItems.OfType<IDataGenerationColumn>())
                 {
-                    ((INotifyPropertyChanged)newColumn).PropertyChanged += ColumnOnPropertyChanged;
+                    newColumn.PropertyChanged += ColumnOnPropertyChanged;
                 }
             }
             if (e.OldItems != null)
             {
                 foreach (var oldColumn in e.OldItems.OfType<IDataGenerationColumn>())
                 {
-                    ((INotifyPropertyChanged)oldColumn).PropertyChanged -= ColumnOnPropertyChanged;
+                    oldColumn.PropertyChanged -= ColumnOnPropertyChanged;
                     // Removed columns lose their parent link, so later events from them are
                     // ignored by ColumnOnPropertyChanged.
                     oldColumn.ParentTable = null;

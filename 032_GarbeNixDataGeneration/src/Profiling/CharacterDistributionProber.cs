@@ -36,7 +36,7 @@ namespace GarbeNix.DataGeneration.Profiling
         }
 
         public CharacterDistributionProber() 
-            : base(c => (Double)c, UniqueTypeId, ProberName)
+            : base(c => c, UniqueTypeId, ProberName)
         {
         }
         

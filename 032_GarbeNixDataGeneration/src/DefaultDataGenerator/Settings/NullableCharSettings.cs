@@ -90,9 +90,8 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
             get { return _maxValue; }
             set
             {
-                // Nullable chars are compared through int? so two nulls are equal and a null never
-                // equals a value.
-                if ((int?)value == (int?)_maxValue)
+                // Two nulls are equal and a null never equals a value.
+                if (value == _maxValue)
                 {
                     return;
                 }
@@ -113,7 +112,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
             get { return _minValue; }
             set
             {
-                if ((int?) value == (int?) _minValue)
+                if (value == _minValue)
                 {
                     return;
                 }
@@ -265,7 +264,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 
             // Produce a value
             // Deal with the case where the min and max are the same
-            if (((int?) MinValue) == ((int?) MaxValue))
+            if (MinValue == MaxValue)
             {
                 // Returning early also avoids Random.Next with equal bounds, which would always
                 // give that one value anyway.
