@@ -120,7 +120,7 @@ namespace GarbeNix.Common.Providers.Ssas2016 {
             if(calcMeasureGroup.Count > 0) {
                 calcMeasureGroup.Properties.Set("Count", calcMeasureGroup.Count);
 
-                ((ICollection<ICarbonObject>)carbonObject).Add(calcMeasureGroup);
+                carbonObject.Add(calcMeasureGroup);
             }
         }
 
