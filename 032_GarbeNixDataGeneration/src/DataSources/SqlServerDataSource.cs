@@ -514,8 +514,7 @@ namespace GarbeNix.DataGeneration.DataSources
                 sbc.Close();
                 // The count comes from the DataTable after WriteToServer returns, not from the
                 // server. A failed write throws before this line.
-                var threadWriteCount = dataTable.Rows.Count;
-                return threadWriteCount;
+                return dataTable.Rows.Count;
             }
         }
 
@@ -590,8 +589,7 @@ namespace GarbeNix.DataGeneration.DataSources
 
                 sbc.WriteToServer(dataTable);
                 sbc.Close();
-                var threadWriteCount = dataTable.Rows.Count;
-                return threadWriteCount;
+                return dataTable.Rows.Count;
             }
         }
 

@@ -99,12 +99,11 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator
 
 		public object Clone()
 		{
-			var thisParameters = new DefaultDataGeneratorOutput
+			return new DefaultDataGeneratorOutput
 				{
 					Name = Name,
 					Settings = Settings != null ? (IDataGeneratorOutputSettings)Settings.Clone() : null
 				};
-			return thisParameters;
 		}
 
 		public void FromXElement(XElement element)
