@@ -37,9 +37,9 @@ namespace GarbeNix.DocxPressConnector.Helper
                 }
                 catch (System.Net.WebException webEx)
                 {
-                    var httpWebres = webEx.Response as System.Net.HttpWebResponse;
+                    var httpResponse = webEx.Response as System.Net.HttpWebResponse;
 
-                    if (httpWebres != null && httpWebres.StatusCode == System.Net.HttpStatusCode.NotFound)
+                    if (httpResponse != null && httpResponse.StatusCode == System.Net.HttpStatusCode.NotFound)
                     {
                         dataServicesAddress = hostAddress + (hostAddress.EndsWith("/", StringComparison.Ordinal) ? "DocxPressServerDataServices/" : "/DocxPressServerDataServices/");
                     }
@@ -80,9 +80,9 @@ namespace GarbeNix.DocxPressConnector.Helper
                         }
                         catch (System.Net.WebException webEx)
                         {
-                            var httpWebres = webEx.Response as System.Net.HttpWebResponse;
+                            var httpResponse = webEx.Response as System.Net.HttpWebResponse;
 
-                            if (httpWebres != null && httpWebres.StatusCode == System.Net.HttpStatusCode.NotFound)
+                            if (httpResponse != null && httpResponse.StatusCode == System.Net.HttpStatusCode.NotFound)
                             {
                                 // A 404 here becomes Guid.Empty, which cannot equal the expected
                                 // feature id, so it is reported as the wrong kind of service and

@@ -16,10 +16,10 @@ namespace GarbeNix.DocxPressConnector.TransferObjects
 
             // Indentation is three spaces per level, so level 2 gives six spaces. A level of zero
             // or less gives no indentation.
-            var sLevel = level > 0 ? new String(' ', level * 3) : String.Empty;
+            var indent = level > 0 ? new String(' ', level * 3) : String.Empty;
 
-            this.ObjectName = !String.IsNullOrEmpty(model.ObjectName) ? sLevel + model.ObjectName : String.Empty;
-            this.ObjectType = !String.IsNullOrEmpty(model.ObjectType) ? sLevel + model.ObjectType : String.Empty;
+            this.ObjectName = !String.IsNullOrEmpty(model.ObjectName) ? indent + model.ObjectName : String.Empty;
+            this.ObjectType = !String.IsNullOrEmpty(model.ObjectType) ? indent + model.ObjectType : String.Empty;
 
             // The flags are computed from the final strings, so a null or empty source value
             // yields an empty string and false.
