@@ -357,10 +357,10 @@ namespace GarbeNix.DataGeneration.GeneratorInterfaces
 					{
 						if (t.IsFaulted)
 						{
-							var ex = t.Exception?.Flatten().GetBaseException().Message ??
+							var errorMessage = t.Exception?.Flatten().GetBaseException().Message ??
 										Strings.An_unknown_error_occurred_while_attempting_to_load_the_ADO_NET_providers;
 							Messenger.Default.Send(
-								new NonfatalErrorMessage(Strings.ProblemLoadingProviders, ex, string.Empty),
+								new NonfatalErrorMessage(Strings.ProblemLoadingProviders, errorMessage, string.Empty),
 								this.InstanceId);
 							return;
 						}

@@ -156,20 +156,20 @@ namespace GarbeNix.DataGeneration.Profiling
         /// which gives 6. Both numbers must be positive; a zero or negative weight makes the loop
         /// never end.
         /// </summary>
-        private static int GetGreatestCommonDivisor(int num1, int num2)
+        private static int GetGreatestCommonDivisor(int first, int second)
         {
-            while (num1 != num2)
+            while (first != second)
             {
-                if (num1 > num2)
+                if (first > second)
                 {
-                    num1 -= num2;
+                    first -= second;
                 }
-                if (num2 > num1)
+                if (second > first)
                 {
-                    num2 -= num1;
+                    second -= first;
                 }
             }
-            return num1;
+            return first;
         }
 
         private void Prepare()
