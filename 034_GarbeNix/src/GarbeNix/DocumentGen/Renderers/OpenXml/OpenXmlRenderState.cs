@@ -147,7 +147,6 @@ namespace GarbeNix.DocumentGen.Renderers.OpenXml {
     public DocumentFormat.OpenXml.Wordprocessing.Drawing CreateImage(System.Drawing.Image image, String repeatKey) {
       if (image == null) throw new ArgumentNullException("image");
       var relId = GetImagePart(image, repeatKey);
-      var id = relId;
       // Gives each drawing a unique DocProperties id, even when the image part itself is shared.
       _currentImageId++;
       // Scales pixels by 10000 to get EMUs, so a 300-pixel-wide image becomes 3,000,000 EMUs. This
@@ -182,7 +181,7 @@ namespace GarbeNix.DocumentGen.Renderers.OpenXml {
                           new Pictures.BlipFill(
                               new Blip(
                                   new BlipExtensionList(
-                                      new BlipExtension { Uri = "{28A0092B-C50C-407E-A947-70E740481C1C}" })) { Embed = id, CompressionState = BlipCompressionValues.Print },
+                                      new BlipExtension { Uri = "{28A0092B-C50C-407E-A947-70E740481C1C}" })) { Embed = relId, CompressionState = BlipCompressionValues.Print },
                               new Stretch(new FillRectangle())),
                           new Pictures.ShapeProperties(
                               new MediaPictures.Transform2D(

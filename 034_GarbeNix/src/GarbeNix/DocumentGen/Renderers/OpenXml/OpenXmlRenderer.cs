@@ -107,11 +107,11 @@ namespace GarbeNix.DocumentGen.Renderers.OpenXml
          {
             throw new ArgumentNullException("paragraphObject");
          }
-			var x = paragraphObject.ParentObject.ObjectType;
+			var parentType = paragraphObject.ParentObject.ObjectType;
          // This condition must match the one in PreRender(Paragraph) exactly. A bare segment
          // inside a paragraph or list item writes into the existing parent and pushed nothing, so
          // it must pop nothing; any mismatch unbalances the parent stack.
-         if(!paragraphObject.IsBareSegment || ((x != DocumentObjectType.Paragraph) && (x != DocumentObjectType.ListItem)))
+         if(!paragraphObject.IsBareSegment || ((parentType != DocumentObjectType.Paragraph) && (parentType != DocumentObjectType.ListItem)))
          {
             RenderState.RemoveParent();
          }
@@ -266,11 +266,11 @@ namespace GarbeNix.DocumentGen.Renderers.OpenXml
             throw new ArgumentNullException("paragraphObject");
          }
 
-			var x = paragraphObject.ParentObject.ObjectType;
+			var parentType = paragraphObject.ParentObject.ObjectType;
 			// A bare segment nested in a paragraph or list item adds its run to the enclosing
 			// element instead of opening a new Word paragraph. Every other paragraph pushes a new
 			// one, which PostRender(Paragraph) later pops.
-			if(!paragraphObject.IsBareSegment || ((x != DocumentObjectType.Paragraph) && (x != DocumentObjectType.ListItem)))
+			if(!paragraphObject.IsBareSegment || ((parentType != DocumentObjectType.Paragraph) && (parentType != DocumentObjectType.ListItem)))
          {
             RenderState.AddParent(WordDocumentBuilder.CreateEmptyParagraph());
          }
