@@ -55,11 +55,11 @@ namespace CarbonComparison
         /// <summary>
         /// Gets the name.
         /// </summary>
-        /// <param name="oType">The <see cref="int"/> to use when looking up the <see cref="ObjectType"/> name.</param>
+        /// <param name="typeKey">The <see cref="int"/> to use when looking up the <see cref="ObjectType"/> name.</param>
         /// <returns> The <see cref="ObjectType"/> by name.</returns>
-        public static string GetName(int oType)
+        public static string GetName(int typeKey)
         {
-            return TypeNameLookup.GetName(oType);
+            return TypeNameLookup.GetName(typeKey);
         }
 
         /// <summary>
