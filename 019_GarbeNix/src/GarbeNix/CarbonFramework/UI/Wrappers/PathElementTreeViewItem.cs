@@ -15,7 +15,7 @@ namespace GarbeNix.CarbonFramework.UI.Wrappers
     {
         private const string ElementDescriptionSeparator = "-";
         private const PathElementPadding ElementPaddingDefault = PathElementPadding.None;
-        private const bool IncludeDesriptionInDisplayStringDefault = true;
+        private const bool IncludeDescriptionInDisplayStringDefault = true;
         private const bool IsDragDropableDefault = true;
         private const string Whitespace = " ";
         private readonly string _elementDescription;
@@ -35,7 +35,7 @@ namespace GarbeNix.CarbonFramework.UI.Wrappers
             _elementDescription = String.Empty;
             _elementPadding = ElementPaddingDefault;
             IsDragDroppable = IsDragDropableDefault;
-            IncludeDescriptionInDisplayString = IncludeDesriptionInDisplayStringDefault;
+            IncludeDescriptionInDisplayString = IncludeDescriptionInDisplayStringDefault;
         }
 
         private PathElementTreeViewItem(string elementString, string elementDescription)
