@@ -14,10 +14,10 @@ namespace GarbeNix.DataGeneration.Models.DataGenerationDataSources
         /// Fixed type identifier passed to the base as Id, the same for every instance.
         /// </summary>
         private const string PredefinedDataGenerationDataSourceId = "{7067F65D-DF17-4269-9898-54F95EA5829E}";
-        private const string PredefinedourceElementName = "PredefinedSource";
+        private const string PredefinedSourceElementName = "PredefinedSource";
 
         public PredefinedDataGenerationDataSource()
-            : base(PredefinedourceElementName, new Guid(PredefinedDataGenerationDataSourceId))
+            : base(PredefinedSourceElementName, new Guid(PredefinedDataGenerationDataSourceId))
         {
         }
 
