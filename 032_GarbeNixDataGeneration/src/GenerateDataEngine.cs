@@ -187,8 +187,7 @@ namespace GarbeNix.DataGeneration
                             continue;
                         }
 
-                        var cachedItem = item;
-                        if ( !dataGenerationTablesAndAssociatedTree.Any( x => x.Value == cachedItem.Value && !x.Key.IsProcessed && ( x.Key.DataGenerators != null ) && x.Key.DataGenerators.Contains( externalDataSource ) ) )
+                        if ( !dataGenerationTablesAndAssociatedTree.Any( x => x.Value == item.Value && !x.Key.IsProcessed && ( x.Key.DataGenerators != null ) && x.Key.DataGenerators.Contains( externalDataSource ) ) )
                         {
                             dataGeneratorCount.Remove( externalDataSource );
                             externalDataSource.ClearData();

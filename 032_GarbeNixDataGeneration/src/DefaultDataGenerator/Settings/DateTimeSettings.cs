@@ -259,8 +259,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
                 return;
             }
 
-            var args = e.PropertyName;
-            if ( args == DataGenerationColumnPropertyName && DataGenerationColumn != null )
+            if ( e.PropertyName == DataGenerationColumnPropertyName && DataGenerationColumn != null )
             {
                 MaxValue = DataGenerationColumn.DateTimeMaxLimit;
                 // Chained assignment gives the explicit value and the minimum the same column
