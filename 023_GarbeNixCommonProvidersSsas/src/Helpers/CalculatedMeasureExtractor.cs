@@ -161,8 +161,7 @@ namespace GarbeNix.Common.Providers.Ssas.Helpers
                         // kept in the buffer.
                         if (bracketStack.Count == 0 && buffer.Length > 0)
                         {
-                            string result = buffer.ToString();
-                            yield return result;
+                            yield return buffer.ToString();
                             buffer.Length = 0;
                             continue;
                         }
