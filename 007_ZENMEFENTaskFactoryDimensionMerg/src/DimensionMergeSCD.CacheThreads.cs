@@ -63,7 +63,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge {
                     }
 
                     #region Get Next WorkUnit
-                    //Added per TT 11217, workaround for off chance threading issues were causing an enumeration error
+                    //Workaround for off chance threading issues were causing an enumeration error
                     //So exception would terminate thread, but MergeSCD does not realize no work actually happened
                     wu = _threadMatchKeysManager.GetWorkUnit();
                     try {
@@ -89,11 +89,11 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge {
                         _threadExceptions.Add(ex);
                         throw new Exception("Internal error in MatchKeys getting next workunit.", ex);
                     }
-                    #endregion //Added per TT 11217
+                    #endregion
 
                     // Outer guard around the whole key analysis. Every inner step reports its own
                     // message first and then rethrows, so this catch wraps that exception again.
-                    try { //Another try to catch unexpected type exceptions, #TTCDR7279
+                    try { //Another try to catch unexpected type exceptions
                         #region Analyze Keys
 
                         //Analyze keys
