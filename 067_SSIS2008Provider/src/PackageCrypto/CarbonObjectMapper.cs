@@ -80,9 +80,9 @@ namespace PackageCrypto
                 // ParameterNames, ParameterTypes and ParameterDescriptions are read at the same
                 // index, so all three must be at least ParameterCount long.
                 CarbonObject parameter = new CarbonObject("Parameter" + i, "EventInfoParameters");
-                ((ICarbonObject)parameter).Properties.Set("Name", configuration.ParameterNames[i]);
-                ((ICarbonObject)parameter).Properties.Set(new CarbonProperty("TypeCode", typeof(System.TypeCode), configuration.ParameterTypes[i].ToString()));
-                ((ICarbonObject)parameter).Properties.Set("Description", configuration.ParameterDescriptions[i]);
+                parameter.Properties.Set("Name", configuration.ParameterNames[i]);
+                parameter.Properties.Set(new CarbonProperty("TypeCode", typeof(System.TypeCode), configuration.ParameterTypes[i].ToString()));
+                parameter.Properties.Set("Description", configuration.ParameterDescriptions[i]);
                 carbonObject.Add(parameter);
             }
 
@@ -241,7 +241,7 @@ namespace PackageCrypto
         public static ICarbonObject MapPropertyExpression(PropertyExpression expression)
         {
             CarbonObject carbonObject = new CarbonObject("Expression","Expression");
-            ICarbonPropertySet carbonProperties = ((ICarbonObject)carbonObject).Properties;
+            ICarbonPropertySet carbonProperties = carbonObject.Properties;
             carbonProperties.Set("Property", expression.Property);
             carbonProperties.Set("Expression", expression.Expression);
             return carbonObject;
