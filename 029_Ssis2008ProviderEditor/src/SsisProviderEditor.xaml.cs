@@ -90,8 +90,8 @@ namespace Ssis2008Provider.Editor
             _packagesOption.DirtyValue = new List<FileSystemObject> { SourceSelector.SelectedLocation };
 
             var filterWindow = _filterProviderOption.CreateFilterEditor();
-            var showDialog = filterWindow.ShowDialog();
-            if (showDialog.HasValue && showDialog.Value)
+            var dialogResult = filterWindow.ShowDialog();
+            if (dialogResult.HasValue && dialogResult.Value)
             {
                 _filterProviderOption.DirtyValue = filterWindow.ViewModel.FilterProvider;
             }
