@@ -1628,7 +1628,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
 
             public RenderContext(Package owningPackage)
             {
-                _renderer = new SequenceNode();
+                _renderer = new Ssis2012PackageRenderer();
                 _owningPackage = owningPackage;
                 DataFlowImages = new Dictionary<Guid, string>();
                 DataFlowAnnotations = new Dictionary<Guid, IList<string>>();

@@ -3,9 +3,9 @@ namespace App
     /// <summary>
     /// Adds no members of its own, so all behaviour comes from PackageRendererBase.
     /// </summary>
-    internal class SequenceNode : PackageRendererBase
+    internal class Ssis2012PackageRenderer : PackageRendererBase
     {
-		public SequenceNode()
+		public Ssis2012PackageRenderer()
 		{
 		}
     }
