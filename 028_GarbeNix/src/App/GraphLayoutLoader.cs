@@ -141,7 +141,7 @@ namespace App
         /// </summary>
         private static void ApplyDataFlowLayout(IDictionary<Guid, SsisItem> tasks, XElement document)
         {
-            foreach (var dataFlow in tasks.Values.OfType<SsisTaskItemDetails>().ToList())
+            foreach (var dataFlow in tasks.Values.OfType<SsisDataFlowTask>().ToList())
             {
                 var graphLayout = document.Elements("TaskHost").Where(x =>
                 {

@@ -42,7 +42,7 @@ namespace App
 
 						if (pipeline != null)
 						{
-							SsisTaskItemDetails dataflow = new SsisTaskItemDetails(tasks, executable, application);
+							SsisDataFlowTask dataflow = new SsisDataFlowTask(tasks, executable, application);
 
 							foreach (IDTSComponentMetaData100 metadata in pipeline.ComponentMetaDataCollection)
 							{								

@@ -1155,7 +1155,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
             // Data flows with no items are skipped entirely. Images and annotations are keyed by
             // the data flow's Guid id, and CreateTaskHost later looks them up with the parsed
             // TaskHost.ID.
-            foreach (var dataFlow in taskLookup.Values.OfType<SsisTaskItemDetails>().Where(dataFlow => dataFlow.Items.Any()))
+            foreach (var dataFlow in taskLookup.Values.OfType<SsisDataFlowTask>().Where(dataFlow => dataFlow.Items.Any()))
             {
                 if (context.DataFlowImages != null)
                 {

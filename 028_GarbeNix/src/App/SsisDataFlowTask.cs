@@ -8,11 +8,11 @@ namespace App
     /// A task item that also collects nested items and annotation text, each in a list that starts
     /// empty.
     /// </summary>
-    internal class SsisTaskItemDetails : SsisTaskItem
+    internal class SsisDataFlowTask : SsisTaskItem
     {
         private IList<SsisItem> items;
         private IList<string> annotations;
-        public SsisTaskItemDetails(IList<SsisItem> owningList, object task, Application application)
+        public SsisDataFlowTask(IList<SsisItem> owningList, object task, Application application)
             : base(owningList, task, application)
         {
             this.Items = new List<SsisItem>();
