@@ -77,14 +77,12 @@ namespace GarbeNix.Common.Providers.Ssrs.Views
             // if there are none.
             var webServers = SsrsMonitoringConsoleProfileManager.SsrsMonitoringConsoleProfile.ReportWebServices != null ? new ObservableCollection<Webserver>(SsrsMonitoringConsoleProfileManager.SsrsMonitoringConsoleProfile.ReportWebServices) : new ObservableCollection<Webserver>();
             // Passes this view's token so that server actions from the dialog come back here.
-            var v = new ReportingWebserverSettings(webServers, ViewModelInstanceId);
-            v.ShowDialog();
+            new ReportingWebserverSettings(webServers, ViewModelInstanceId).ShowDialog();
         }
 
         private void DeployReports(DeployReportsMessage message)
         {
-            var v = new ImpactAnalysisView(message.SourceServer, message.TargetServer, message.ReportsToDeploy, message.TargetPath, ViewModelInstanceId);
-            v.ShowDialog();
+            new ImpactAnalysisView(message.SourceServer, message.TargetServer, message.ReportsToDeploy, message.TargetPath, ViewModelInstanceId).ShowDialog();
         }
 
         private void LeftTreeView_OnSelectionChanged(object sender, SelectionChangeEventArgs e)
