@@ -433,19 +433,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			// the upsert, against the same id.
 			foreach (string attributeName in Dynamics2011Service.SpecialAttributes)
 			{
-				OrganizationRequest organizationRequest2 = this.CreateSpecialAttributeRequest(attributeName, entity, id);
-				if (organizationRequest2 != null)
+				OrganizationRequest specialAttributeRequest = this.CreateSpecialAttributeRequest(attributeName, entity, id);
+				if (specialAttributeRequest != null)
 				{
 					if (executeMultipleAction == null)
 					{
-						executeMultipleAction = new ExecuteMultipleAction(organizationRequest2, "");
+						executeMultipleAction = new ExecuteMultipleAction(specialAttributeRequest, "");
 						executeMultipleAction.Entity = entity;
 						executeMultipleAction.Action = "Upsert";
 						executeMultipleAction.Id = new Guid?(id);
 					}
 					else
 					{
-						executeMultipleAction.ChildRequests.Add(organizationRequest2);
+						executeMultipleAction.ChildRequests.Add(specialAttributeRequest);
 					}
 				}
 			}
@@ -655,10 +655,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 					// The new id is read from the "id" result. Only the statecode special request
 					// follows, and it runs as a separate call after the write.
 					guid = (Guid)this.organizationClient.Execute(organizationRequest)["id"];
-					OrganizationRequest organizationRequest2 = this.CreateSpecialAttributeRequest("statecode", entity, guid);
-					if (organizationRequest2 != null)
+					OrganizationRequest specialAttributeRequest = this.CreateSpecialAttributeRequest("statecode", entity, guid);
+					if (specialAttributeRequest != null)
 					{
-						OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest2);
+						OrganizationResponse organizationResponse = this.organizationClient.Execute(specialAttributeRequest);
 					}
 				}
 				result = guid;
@@ -1736,10 +1736,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			// them throws and leaves the upsert already applied.
 			foreach (string attributeName in Dynamics2011Service.SpecialAttributes)
 			{
-				OrganizationRequest organizationRequest2 = this.CreateSpecialAttributeRequest(attributeName, entity, result);
-				if (organizationRequest2 != null)
+				OrganizationRequest specialAttributeRequest = this.CreateSpecialAttributeRequest(attributeName, entity, result);
+				if (specialAttributeRequest != null)
 				{
-					this.organizationClient.Execute(organizationRequest2);
+					this.organizationClient.Execute(specialAttributeRequest);
 				}
 			}
 			return result;
@@ -1946,16 +1946,16 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 					Id = id
 				};
 				organizationRequest["EntityMoniker"] = entityReference;
-				OptionSetValue optionSetValue = new OptionSetValue
+				OptionSetValue stateValue = new OptionSetValue
 				{
 					Value = state
 				};
-				organizationRequest["State"] = optionSetValue;
-				OptionSetValue optionSetValue2 = new OptionSetValue
+				organizationRequest["State"] = stateValue;
+				OptionSetValue statusValue = new OptionSetValue
 				{
 					Value = status
 				};
-				organizationRequest["Status"] = optionSetValue2;
+				organizationRequest["Status"] = statusValue;
 				return organizationRequest;
 			}
 			case 2:
@@ -1967,27 +1967,27 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 					Id = id
 				};
 				organizationRequest["Target"] = entity;
-				OptionSetValue optionSetValue3 = new OptionSetValue
+				OptionSetValue statusValue = new OptionSetValue
 				{
 					Value = status
 				};
-				organizationRequest["Status"] = optionSetValue3;
+				organizationRequest["Status"] = statusValue;
 				return organizationRequest;
 			}
 			case 3:
 			{
 				organizationRequest.RequestName = "ActivateAccount";
-				Entity entity2 = new Entity
+				Entity entity = new Entity
 				{
 					LogicalName = "account",
 					Id = id
 				};
-				organizationRequest["Target"] = entity2;
-				OptionSetValue optionSetValue4 = new OptionSetValue
+				organizationRequest["Target"] = entity;
+				OptionSetValue statusValue = new OptionSetValue
 				{
 					Value = status
 				};
-				organizationRequest["Status"] = optionSetValue4;
+				organizationRequest["Status"] = statusValue;
 				return organizationRequest;
 			}
 			case 4:
@@ -2056,16 +2056,16 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 								Id = id
 							};
 							organizationRequest["EntityMoniker"] = entityReference;
-							OptionSetValue optionSetValue = new OptionSetValue
+							OptionSetValue stateValue = new OptionSetValue
 							{
 								Value = Convert.ToInt32(stateCode)
 							};
-							organizationRequest["State"] = optionSetValue;
-							OptionSetValue optionSetValue2 = new OptionSetValue
+							organizationRequest["State"] = stateValue;
+							OptionSetValue statusValue = new OptionSetValue
 							{
 								Value = Convert.ToInt32(entityPropertyValue)
 							};
-							organizationRequest["Status"] = optionSetValue2;
+							organizationRequest["Status"] = statusValue;
 							result = organizationRequest;
 						}
 					}
