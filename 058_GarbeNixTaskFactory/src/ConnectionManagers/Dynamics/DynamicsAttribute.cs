@@ -166,7 +166,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         {
             get
             {
-                // part of a fix for #10187 - don't advertise the primary key as being updatable as this is what is causing the import to 
+                // Don't advertise the primary key as being updatable as this is what is causing the import to 
                 // often times crash as the destination wants to update the primary key
                 return (mDynamicsAttributeMetadata.ValidForUpdate.Value == true
                         || mDynamicsAttributeMetadata.AttributeType.Value == AttributeType.PrimaryKey)
