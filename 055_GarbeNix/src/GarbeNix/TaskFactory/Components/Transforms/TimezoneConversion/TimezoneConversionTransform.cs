@@ -442,12 +442,12 @@ namespace GarbeNix.TaskFactory.Components.Transforms.TimezoneConversion
         protected override void UpgradeComponent(int version)
         {
             int currentVersion = ((DtsPipelineComponentAttribute)Attribute.GetCustomAttribute(this.GetType(), typeof(DtsPipelineComponentAttribute), false)).CurrentVersion;
-            int version2 = ComponentMetaData.Version;
-            if (currentVersion != version2)
+            int metadataVersion = ComponentMetaData.Version;
+            if (currentVersion != metadataVersion)
             {
                 // Older metadata is missing the database path property, so it is added before the
                 // version is stamped.
-                if (version2 <= 1)
+                if (metadataVersion <= 1)
                 {
                     IDTSCustomProperty100 timezoneDatabasePath = ComponentMetaData.CustomPropertyCollection.New();
                     timezoneDatabasePath.Name = "TimeZone Database Path";
