@@ -237,8 +237,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             }
             catch (Exception)
             {
-                bool refire;
-                base.ErrorSupport.FireErrorWithArgs(-1071611878, out refire, new object[]
+                bool cancel;
+                base.ErrorSupport.FireErrorWithArgs(-1071611878, out cancel, new object[]
                 {
                     "OracleConnection"
                 });
@@ -247,8 +247,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             IDTSConnectionManager100 connMgr = runtimeConnection.ConnectionManager;
             if (connMgr == null)
             {
-                bool refire2;
-                base.ErrorSupport.FireErrorWithArgs(-1071611877, out refire2, new object[]
+                bool cancel;
+                base.ErrorSupport.FireErrorWithArgs(-1071611877, out cancel, new object[]
                 {
                     runtimeConnection.ConnectionManagerID
                 });
@@ -267,8 +267,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 OracleConn = pmcConnectionManager.AcquireConnection(transaction) as DbConnection;
                 if (OracleConn == null)
                 {
-                    bool refire3;
-                    this.ErrorSupport.FireErrorWithArgs(-1071611874, out refire3, new object[] { "DBConnection", "Oracle Upsert Destination", pmcConnectionManager.CreationName });
+                    bool cancel;
+                    this.ErrorSupport.FireErrorWithArgs(-1071611874, out cancel, new object[] { "DBConnection", "Oracle Upsert Destination", pmcConnectionManager.CreationName });
                     throw new PipelineComponentHResultException(-1071611876);
                 }
             }
@@ -280,8 +280,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                     ErrorMessage += "\n\nInner exception:" + ex.InnerException.Message;
                 }
 
-                bool refire3;
-                base.ErrorSupport.FireErrorWithArgs(-1073548540, out refire3, new object[] { ErrorMessage });
+                bool cancel;
+                base.ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, new object[] { ErrorMessage });
                 throw new PipelineComponentHResultException(-1071611876);
             }
         }
@@ -549,8 +549,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             }
             catch (Exception)
             {
-                bool refire = false;
-                ComponentMetaData.FireError(50, ComponentMetaData.Name, "Failed to retrieve table metadata", string.Empty, 0, out refire);
+                bool cancel = false;
+                ComponentMetaData.FireError(50, ComponentMetaData.Name, "Failed to retrieve table metadata", string.Empty, 0, out cancel);
             }
 
             return false;
@@ -794,21 +794,21 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 return "The column mappings where not saved. You must map columns in the UI for Upsert to run.";
 
             var upsertMethod = UpsertMethod.Standard;
-            IDTSCustomProperty100 prop1 = ComponentMetaData.CustomPropertyCollection[@"UpsertMethod"];
-            if (prop1 != null)
-                if (prop1.Value != null)
-                    upsertMethod = (UpsertMethod)prop1.Value;
+            IDTSCustomProperty100 upsertMethodProperty = ComponentMetaData.CustomPropertyCollection[@"UpsertMethod"];
+            if (upsertMethodProperty != null)
+                if (upsertMethodProperty.Value != null)
+                    upsertMethod = (UpsertMethod)upsertMethodProperty.Value;
 
             if (upsertMethod == UpsertMethod.RowFlagCompare)
             {
-                IDTSCustomProperty100 prop2 = ComponentMetaData.CustomPropertyCollection[@"RowFlagColumn"];
-                // prop2.Value is converted with ToString without a null check.
-                if (prop2 == null || String.IsNullOrEmpty(prop2.Value.ToString()))
+                IDTSCustomProperty100 rowFlagColumnProperty = ComponentMetaData.CustomPropertyCollection[@"RowFlagColumn"];
+                // rowFlagColumnProperty.Value is converted with ToString without a null check.
+                if (rowFlagColumnProperty == null || String.IsNullOrEmpty(rowFlagColumnProperty.Value.ToString()))
                     return "The Row Flag Column needs to be defined";
                 else
                 {
-                    if (ComponentBase.FindUpstreamVirtualInputColumnByName(ComponentMetaData, prop2.Value.ToString()) == null)
-                        return "The Row Flag Column [" + prop2.Value + "] not found in the input columns";
+                    if (ComponentBase.FindUpstreamVirtualInputColumnByName(ComponentMetaData, rowFlagColumnProperty.Value.ToString()) == null)
+                        return "The Row Flag Column [" + rowFlagColumnProperty.Value + "] not found in the input columns";
                 }
             }
 
@@ -848,26 +848,26 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             var DestinationTableName = string.Empty;
             if (accessMode == UpsertAccessModeEnum.Table)
             {
-                IDTSCustomProperty100 prop2 = ComponentMetaData.CustomPropertyCollection[@"DestinationTableName"];
-                if (MetadataHelpers.DoesPropertyHaveValue(prop2))
+                IDTSCustomProperty100 tableNameProperty = ComponentMetaData.CustomPropertyCollection[@"DestinationTableName"];
+                if (MetadataHelpers.DoesPropertyHaveValue(tableNameProperty))
                 {
-                    DestinationTableName = prop2.Value.ToString();
+                    DestinationTableName = tableNameProperty.Value.ToString();
                 }
             }
             else
             {
-                IDTSCustomProperty100 prop2 = ComponentMetaData.CustomPropertyCollection[@"OpenRowsetVariable"];
-                if (MetadataHelpers.DoesPropertyHaveValue(prop2))
+                IDTSCustomProperty100 tableNameVariableProperty = ComponentMetaData.CustomPropertyCollection[@"OpenRowsetVariable"];
+                if (MetadataHelpers.DoesPropertyHaveValue(tableNameVariableProperty))
                 {
-                    DestinationTableName = GetVariableValue<string>(prop2.Value.ToString());
+                    DestinationTableName = GetVariableValue<string>(tableNameVariableProperty.Value.ToString());
                 }
             }
 
-            IDTSCustomProperty100 prop1 = ComponentMetaData.CustomPropertyCollection[@"UpsertMethod"];
+            IDTSCustomProperty100 upsertMethodProperty = ComponentMetaData.CustomPropertyCollection[@"UpsertMethod"];
             var upsertMethod = UpsertMethod.Standard;
-            if (prop1 != null)
-                if (prop1.Value != null)
-                    upsertMethod = (UpsertMethod)prop1.Value;
+            if (upsertMethodProperty != null)
+                if (upsertMethodProperty.Value != null)
+                    upsertMethod = (UpsertMethod)upsertMethodProperty.Value;
 
             IDTSCustomProperty100 propActIns = ComponentMetaData.CustomPropertyCollection[@"ActionInsert"];
             if (propActIns != null)
@@ -1252,8 +1252,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                     }
                     catch (Exception innerEx)
                     {
-                        bool r1 = false;
-                        ComponentFireInformation(0, ComponentMetaData.Name, $"Could not rollback transaction. Error was {innerEx.Message}", string.Empty, 0, ref r1);
+                        bool fireAgain = false;
+                        ComponentFireInformation(0, ComponentMetaData.Name, $"Could not rollback transaction. Error was {innerEx.Message}", string.Empty, 0, ref fireAgain);
                     }
                 }
 
