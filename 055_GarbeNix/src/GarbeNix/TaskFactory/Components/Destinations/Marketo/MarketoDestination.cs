@@ -634,17 +634,17 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Marketo
             output.ExclusionGroup = 1;
 
             //Add the success columns
-            var outputcol2 = output.OutputColumnCollection.New();
-            outputcol2.Name = "Id";
-            outputcol2.SetDataTypeProperties(DataType.DT_WSTR, 40, 0, 0, 0);
+            var idColumn = output.OutputColumnCollection.New();
+            idColumn.Name = "Id";
+            idColumn.SetDataTypeProperties(DataType.DT_WSTR, 40, 0, 0, 0);
 
-            var outputcol3 = output.OutputColumnCollection.New();
-            outputcol3.Name = "Status";
-            outputcol3.SetDataTypeProperties(DataType.DT_WSTR, 10, 0, 0, 0);
+            var statusColumn = output.OutputColumnCollection.New();
+            statusColumn.Name = "Status";
+            statusColumn.SetDataTypeProperties(DataType.DT_WSTR, 10, 0, 0, 0);
 
-            var outputcol4 = output.OutputColumnCollection.New();
-            outputcol4.Name = "StatusReason";
-            outputcol4.SetDataTypeProperties(DataType.DT_WSTR, 255, 0, 0, 0);
+            var statusReasonColumn = output.OutputColumnCollection.New();
+            statusReasonColumn.Name = "StatusReason";
+            statusReasonColumn.SetDataTypeProperties(DataType.DT_WSTR, 255, 0, 0, 0);
 
             ComponentMetaData.UsesDispositions = true;
             ComponentMetaData.ValidateExternalMetadata = true;

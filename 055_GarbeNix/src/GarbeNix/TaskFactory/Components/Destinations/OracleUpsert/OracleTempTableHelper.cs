@@ -638,19 +638,19 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             string tableWithoutOwner = string.Empty;
             GetTableAndOwner(tableName, out tableWithoutOwner, out owner);
 
-            string statement = string.Format("select cc.owner, cc.constraint_name, cc.column_name, cc.position from all_constraints c join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) where c.constraint_type = 'U' and c.table_name = '{0}' and c.owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA'))",
+            string uniqueConstraintQuery = string.Format("select cc.owner, cc.constraint_name, cc.column_name, cc.position from all_constraints c join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) where c.constraint_type = 'U' and c.table_name = '{0}' and c.owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA'))",
             tableWithoutOwner.ToUpper().Replace("'", "''"), owner.ToUpper().Replace("'", "''"));
 
-            string statement2 = string.Format("select cc.owner, cc.constraint_name, cc.column_name, cc.position from all_constraints c join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) where c.constraint_type = 'P' and c.status = 'ENABLED' and c.table_name = '{0}' and c.owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA'))",
+            string primaryKeyQuery = string.Format("select cc.owner, cc.constraint_name, cc.column_name, cc.position from all_constraints c join all_cons_columns cc on (c.owner = cc.owner and c.constraint_name = cc.constraint_name) where c.constraint_type = 'P' and c.status = 'ENABLED' and c.table_name = '{0}' and c.owner = nvl('{1}', sys_context('USERENV', 'CURRENT_SCHEMA'))",
             tableWithoutOwner.ToUpper().Replace("'", "''"), owner.ToUpper().Replace("'", "''"));
 
             // The primary-key query runs only when no unique constraint is found. Either one is
             // enough to return true.
-            DataTable dt = GetDataTableFromBulkCopyWrapper(statement);
-            if (dt == null || dt.Rows.Count == 0)
+            DataTable uniqueConstraintColumns = GetDataTableFromBulkCopyWrapper(uniqueConstraintQuery);
+            if (uniqueConstraintColumns == null || uniqueConstraintColumns.Rows.Count == 0)
             {
-                DataTable dt2 = GetDataTableFromBulkCopyWrapper(statement2);
-                if (dt2 == null || dt2.Rows.Count == 0)
+                DataTable primaryKeyColumns = GetDataTableFromBulkCopyWrapper(primaryKeyQuery);
+                if (primaryKeyColumns == null || primaryKeyColumns.Rows.Count == 0)
                 {
                     return false;
                 }

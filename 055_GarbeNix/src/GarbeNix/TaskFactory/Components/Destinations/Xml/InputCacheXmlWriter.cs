@@ -165,14 +165,14 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
                     MappingType = MappingData.MappingTypeEnum.Data
                 };
             }
-            var split2 = attribute.Value.Split('|');
+            var split = attribute.Value.Split('|');
             return new MappingData
             {
-                Mapping = GetEvaluatedValue(split2[0]),
+                Mapping = GetEvaluatedValue(split[0]),
                 MappingType = MappingData.MappingTypeEnum.Data,
-                DefaultValue = split2[2],
-                FixedValue = split2[3],
-                UseValue = split2[1]
+                DefaultValue = split[2],
+                FixedValue = split[3],
+                UseValue = split[1]
             };
         }
 
@@ -419,10 +419,10 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
 
             foreach (var i in xElement.Elements())
             {
-                string temp2 = string.Empty;
+                string childData = string.Empty;
                 try
                 {
-                    temp2 = HandleData(i, dataProvider);
+                    childData = HandleData(i, dataProvider);
                 }
                 catch (KeyNotFoundException ex)
                 {
@@ -433,15 +433,15 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
                 }
                 // An empty, non-required child is skipped. A required one is written with empty
                 // content.
-                if (!string.IsNullOrEmpty(temp2) || RequiredAttrInSubTree(i))
+                if (!string.IsNullOrEmpty(childData) || RequiredAttrInSubTree(i))
                 {
-                    if (temp2 == null)
-                        temp2 = string.Empty;
+                    if (childData == null)
+                        childData = string.Empty;
 
                     if (!elementHasNoChildrenWithAttributesCauseRequired)
                         elementHasNoChildrenWithAttributesCauseRequired = CeaseAndDesist(xElement);
 
-                    WriteElementWithData(i, temp2);
+                    WriteElementWithData(i, childData);
                 }
 
                 // Before descending, the parent is opened only if some descendant has a mapped

@@ -148,21 +148,21 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.MergeStatementB
             // yield "cond1 and cond2".
             IEnumerable<FactTableMapping> filteredMappings = mappings.Where(m => m.IsKey);
 
-            string retval1 = string.Empty;
+            string joinCondition = string.Empty;
 
-            foreach (FactTableMapping retValue in filteredMappings)
+            foreach (FactTableMapping keyMapping in filteredMappings)
             {
-                if (retval1.Length > 0)
+                if (joinCondition.Length > 0)
                 {
-                    retval1 += " and ";
+                    joinCondition += " and ";
                 }
 
-                string retval = this.BuildNullSafeComparison(retValue.DestinationColumn, tableDefinition, retValue.AliasedSourceName);
+                string comparison = this.BuildNullSafeComparison(keyMapping.DestinationColumn, tableDefinition, keyMapping.AliasedSourceName);
 
-                retval1 += retval;
+                joinCondition += comparison;
             }
 
-            return retval1;
+            return joinCondition;
         }
 
         /// <summary>
