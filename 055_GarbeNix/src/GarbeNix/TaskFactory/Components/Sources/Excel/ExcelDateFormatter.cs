@@ -94,7 +94,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
                     // Replacing at match.Index keeps every later match index valid because the
                     // replacement has the same length as the token.
                     StringBuilder sb = new StringBuilder(format);
-                    StringBuilder sb1 = sb.Remove(match.Index, match.Length);
+                    sb.Remove(match.Index, match.Length);
                     sb.Insert(match.Index, match.Value.ToUpper());
 
                     format = sb.ToString();
@@ -102,8 +102,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
                 else if (match.Value == "mmm" || match.Value == "mmmm" || match.Value == "mmmmm")
                 {
                     StringBuilder sb = new StringBuilder(format);
-                    StringBuilder sb1 = sb.Remove(match.Index, match.Length);
-                    StringBuilder sb2 = sb.Insert(match.Index, match.Value.ToUpper());
+                    sb.Remove(match.Index, match.Length);
+                    sb.Insert(match.Index, match.Value.ToUpper());
 
                     format = sb.ToString();
                 }
