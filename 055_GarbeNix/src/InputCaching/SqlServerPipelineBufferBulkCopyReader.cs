@@ -316,7 +316,7 @@ namespace InputCaching
     /// <returns>The value of the specified column.</returns>
     public double GetDouble(int i)
     {
-      return (double)0d;
+      return 0d;
     }
 
     /// <summary>

@@ -282,7 +282,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
 
             _isUrlBasedCursor =
                 MetadataHelpers.GetCustomPropertyValueInCollection(ComponentMetaData.CustomPropertyCollection,
-                    "Is Cursor Url Based", (bool)false);
+                    "Is Cursor Url Based", false);
 
             var connectionHeaders =
                 MetadataHelpers.GetCustomPropertyValueInCollection(ComponentMetaData.CustomPropertyCollection,
@@ -632,7 +632,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 string.Empty, true);
 
             MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
-                "Show Advanced Settings In UI", "Sets whether to show the advanced settings in the UI or not", (bool)false, string.Empty,
+                "Show Advanced Settings In UI", "Sets whether to show the advanced settings in the UI or not", false, string.Empty,
                 true);
 
             MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
@@ -667,7 +667,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 string.Empty, true);
 
             MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
-                "Is Cursor Url Based", "Is the cursor token being used a URL?", (bool)false,
+                "Is Cursor Url Based", "Is the cursor token being used a URL?", false,
                 string.Empty, true);
 
 
@@ -793,7 +793,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                         string.Empty, true);
 
                     MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
-                        "Is Cursor Url Based", "Is the cursor token being used a URL?", (bool) false,
+                        "Is Cursor Url Based", "Is the cursor token being used a URL?", false,
                         string.Empty, true);
                 }
 
