@@ -637,10 +637,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
             DocumentLibraryNodeCollection nodes = new DocumentLibraryNodeCollection();
 
 
-            XmlNamespaceManager tmpNsManager2 = new XmlNamespaceManager(ndResults.OwnerDocument.NameTable);
-            tmpNsManager2.AddNamespace("rs", "urn:schemas-microsoft-com:rowset");
+            XmlNamespaceManager nsManager = new XmlNamespaceManager(ndResults.OwnerDocument.NameTable);
+            nsManager.AddNamespace("rs", "urn:schemas-microsoft-com:rowset");
 
-            foreach (XmlNode node in ((XmlElement)ndResults.SelectSingleNode("//rs:data", tmpNsManager2)).ChildNodes)
+            foreach (XmlNode node in ((XmlElement)ndResults.SelectSingleNode("//rs:data", nsManager)).ChildNodes)
             {
                 if (node.Attributes != null)
                 {
@@ -679,10 +679,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
             XmlNode ndResults = _document.GetListItems(listName, viewName, query, viewFields, rowLimit, queryOptions, webId);
 
             // Add a namespace for the results:
-            XmlNamespaceManager tmpNsManager2 = new XmlNamespaceManager(ndResults.OwnerDocument.NameTable);
-            tmpNsManager2.AddNamespace("rs", "urn:schemas-microsoft-com:rowset");
+            XmlNamespaceManager nsManager = new XmlNamespaceManager(ndResults.OwnerDocument.NameTable);
+            nsManager.AddNamespace("rs", "urn:schemas-microsoft-com:rowset");
 
-            XmlNode ndListItems = ndResults.SelectSingleNode("//rs:data", tmpNsManager2);
+            XmlNode ndListItems = ndResults.SelectSingleNode("//rs:data", nsManager);
 
             // Remove all the column values the view doesn't contain:
             string viewFieldsString = viewFields.InnerXml;
