@@ -90,10 +90,10 @@ namespace GarbeNix.TaskFactory.Components.Sources.Facebook
                 // or the cast throws and is reported through the catch below.
                 _connection = (ISocialConnection)connectionManager.AcquireConnection(null);
             }
-            catch (Exception ex1)
+            catch (Exception ex)
             {
                 bool cancel;
-                ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, new object[] { ex1.Message });
+                ErrorSupport.FireErrorWithArgs(-1073548540, out cancel, new object[] { ex.Message });
                 throw new PipelineComponentHResultException(-1071611876);
             }
         }
