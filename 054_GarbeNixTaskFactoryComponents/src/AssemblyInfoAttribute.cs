@@ -1,6 +1,6 @@
 using System;
 
-namespace A
+namespace GarbeNix.TaskFactory.Components
 {
   internal class AssemblyInfoAttribute : System.Attribute
   {

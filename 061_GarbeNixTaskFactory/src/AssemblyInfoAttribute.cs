@@ -1,6 +1,6 @@
 using System;
 
-namespace A
+namespace GarbeNix.TaskFactory
 {
     internal class AssemblyInfoAttribute : Attribute
     {
