@@ -20,8 +20,7 @@ namespace GarbeNix.TaskFactory
                 XmlSerializer xmlSerializer = new XmlSerializer(typeof(List<T>));
                 XmlTextWriter xmlWriter = new XmlTextWriter(inMemoryStream, Encoding.UTF8);
                 xmlSerializer.Serialize(xmlWriter, obj);
-                string retVal = UTF8ByteArrayToString(inMemoryStream.ToArray());
-                return retVal;
+                return UTF8ByteArrayToString(inMemoryStream.ToArray());
 
             }
             catch
@@ -46,16 +45,14 @@ namespace GarbeNix.TaskFactory
         static string UTF8ByteArrayToString(Byte[] characters)
         {
             UTF8Encoding encoding = new UTF8Encoding();
-            String constructedString = encoding.GetString(characters);
-            return (constructedString);
+            return encoding.GetString(characters);
         }
 
 
         static Byte[] StringToUTF8ByteArray(String pXmlString)
         {
             UTF8Encoding encoding = new UTF8Encoding();
-            Byte[] byteArray = encoding.GetBytes(pXmlString);
-            return byteArray;
+            return encoding.GetBytes(pXmlString);
         }
     }
 

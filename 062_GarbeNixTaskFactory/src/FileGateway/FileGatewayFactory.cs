@@ -15,8 +15,7 @@ namespace GarbeNix.TaskFactory.FileGateway
         /// </summary>
         public static Type GetFileReaderSettingsType(FileType type)
         {
-            Type readerSettingsType = typeof(CsvFileReaderSettings);
-            return readerSettingsType;
+            return typeof(CsvFileReaderSettings);
         }
 
         /// <summary>
