@@ -193,8 +193,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             var requestMethod = httpMethod;
             // A null URL or parameter list is rejected above, so the builder always gets both.
             var urlWithParameters = BuildUrlWithParameterQueryString(url, parameters);
-            var results = GetApiWebRequestString(requestMethod, urlWithParameters, postData, contentType);
-            return results;
+            return GetApiWebRequestString(requestMethod, urlWithParameters, postData, contentType);
         }
 
         #endregion

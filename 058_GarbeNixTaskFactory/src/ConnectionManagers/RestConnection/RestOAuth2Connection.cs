@@ -115,8 +115,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
         {
             get
             {
-                var format = (Enums.ApiReturnFormat)base.ApiReturnFormat;
-                return format;
+                return (Enums.ApiReturnFormat)base.ApiReturnFormat;
             }
             set
             {

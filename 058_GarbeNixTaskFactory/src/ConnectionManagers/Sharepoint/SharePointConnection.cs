@@ -595,8 +595,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
 
         public XmlNode UpdateListItems(string listName, XmlNode updatesXml)
         {
-            XmlNode results = _document.UpdateListItems(listName, updatesXml);
-            return results;
+            return _document.UpdateListItems(listName, updatesXml);
         }
 
         public List<XmlElement> GetListAndViewFieldsElements(string listName, string viewName)
