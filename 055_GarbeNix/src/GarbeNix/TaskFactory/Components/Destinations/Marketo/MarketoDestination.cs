@@ -481,15 +481,15 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Marketo
 
         protected override void SetupForExecute()
         {
-            _batchSize = Convert.ToInt32(GetCustomPropertyValueInCollection<int>(ComponentMetaData.CustomPropertyCollection, "Batch Size", 300));
-            _action = Convert.ToString(GetCustomPropertyValueInCollection<string>(ComponentMetaData.CustomPropertyCollection, "Action", string.Empty));
-            _destinationObjectEndpoint = Convert.ToString(GetCustomPropertyValueInCollection<string>(ComponentMetaData.CustomPropertyCollection, "Destination Object Endpoint", string.Empty));
-            _destinationObjectName = Convert.ToString(GetCustomPropertyValueInCollection<string>(ComponentMetaData.CustomPropertyCollection, "Destination Object", string.Empty));
+            _batchSize = GetCustomPropertyValueInCollection<int>(ComponentMetaData.CustomPropertyCollection, "Batch Size", 300);
+            _action = GetCustomPropertyValueInCollection<string>(ComponentMetaData.CustomPropertyCollection, "Action", string.Empty);
+            _destinationObjectEndpoint = GetCustomPropertyValueInCollection<string>(ComponentMetaData.CustomPropertyCollection, "Destination Object Endpoint", string.Empty);
+            _destinationObjectName = GetCustomPropertyValueInCollection<string>(ComponentMetaData.CustomPropertyCollection, "Destination Object", string.Empty);
 
             var customMappings = GetCustomFieldMappingsFromCustomProp();
             // Dictionary.Add throws if the parameters already contain an "action" key.
             customMappings.Add("action", _action);
-            var deleteBy = Convert.ToString(GetCustomPropertyValueInCollection<string>(ComponentMetaData.CustomPropertyCollection, "DeleteBy", "dedupeFields"));
+            var deleteBy = GetCustomPropertyValueInCollection<string>(ComponentMetaData.CustomPropertyCollection, "DeleteBy", "dedupeFields");
             // deleteBy is sent only when deleting non-lead objects. Lead deletes are sent without
             // it.
             if (_action == "delete")
