@@ -1052,7 +1052,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
                     if (privilegeType == MetadataService.PrivilegeType.None ||
                         (entityMetaData.IsImportable.Value) ||
-                        (_HaveAttribute(entityMetaData.Privileges, privilegeType)) ||
+                        (_HavePrivilege(entityMetaData.Privileges, privilegeType)) ||
                         (_HaveGenericAttribute(dynamicsEntityMetadata.Name)))
                     {
                         arrayList.Add(dynamicsEntityMetadata.Name);
@@ -1073,10 +1073,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             { return item.Equals(entityName, StringComparison.OrdinalIgnoreCase); });
         }
 
-        private bool _HaveAttribute(MetadataService.SecurityPrivilegeMetadata[] array, MetadataService.PrivilegeType description)
+        private bool _HavePrivilege(MetadataService.SecurityPrivilegeMetadata[] privileges, MetadataService.PrivilegeType privilegeType)
         {
-            return Array.Exists(array, delegate (MetadataService.SecurityPrivilegeMetadata item)
-            { return item.PrivilegeType.Value == description; });
+            return Array.Exists(privileges, delegate (MetadataService.SecurityPrivilegeMetadata item)
+            { return item.PrivilegeType.Value == privilegeType; });
         }
 
         /// <summary>
