@@ -1596,7 +1596,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		public ArrayList GetAttributes(string entityName)
 		{
-			ArrayList arrayList = new ArrayList();
+			ArrayList attributes = new ArrayList();
 			OrganizationRequest organizationRequest = new OrganizationRequest
 			{
 				RequestName = "RetrieveEntity",
@@ -1607,9 +1607,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			};
 			foreach (AttributeMetadata attributeMetadata in ((EntityMetadata)this.organizationClient.Execute(organizationRequest)["EntityMetadata"]).Attributes)
 			{
-				arrayList.Add(new DynamicsAttribute2011(attributeMetadata));
+				attributes.Add(new DynamicsAttribute2011(attributeMetadata));
 			}
-			return arrayList;
+			return attributes;
 		}
 
 		public string GetPrimaryIdAttribute(string entityName)
@@ -1637,7 +1637,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		public ArrayList GetEntityNames(int privilegeTypeCode)
 		{
-			ArrayList arrayList = new ArrayList();
+			ArrayList entityNames = new ArrayList();
 			Dictionary<string, DynamicsConnection.DynamicsEntityMetadata> entityMetadataByName = this.connection._GetEntityMetadata();
 			PrivilegeType privilegeType = (PrivilegeType)privilegeTypeCode;
 			foreach (DynamicsConnection.DynamicsEntityMetadata entityInfo in entityMetadataByName.Values)
@@ -1653,9 +1653,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 						continue;
 					}
 				}
-				arrayList.Add(entityInfo.Name);
+				entityNames.Add(entityInfo.Name);
 			}
-			return arrayList;
+			return entityNames;
 		}
 
 		internal Dictionary<int, string> GetEntityTypeCodes()
@@ -1675,12 +1675,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		public string[] GetOrganizationNames()
 		{
-			ArrayList arrayList = new ArrayList();
+			ArrayList organizationNames = new ArrayList();
 			foreach (OrganizationDetail organizationDetail in this.organizations)
 			{
-				arrayList.Add(organizationDetail.FriendlyName);
+				organizationNames.Add(organizationDetail.FriendlyName);
 			}
-			return (string[])arrayList.ToArray(typeof(string));
+			return (string[])organizationNames.ToArray(typeof(string));
 		}
 
 		/// <summary>
@@ -2165,16 +2165,16 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		public static bool IsSpecialKeyAttribute(string entityName, string attributeName)
 		{
-			Hashtable hashtable = new Hashtable();
-			hashtable["account"] = new string[]
+			Hashtable keyAttributesByEntity = new Hashtable();
+			keyAttributesByEntity["account"] = new string[]
 			{
 				"accountid"
 			};
-			hashtable["product"] = new string[]
+			keyAttributesByEntity["product"] = new string[]
 			{
 				"productid"
 			};
-			hashtable["systemuser"] = new string[]
+			keyAttributesByEntity["systemuser"] = new string[]
 			{
 				"systemuserid"
 			};
@@ -2182,14 +2182,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			// ignoring case.
 			entityName = entityName.ToLower();
 			bool result;
-			if (!hashtable.Contains(entityName))
+			if (!keyAttributesByEntity.Contains(entityName))
 			{
 				result = false;
 			}
 			else
 			{
-				string[] array = (string[])hashtable[entityName];
-				result = Array.Exists<string>(array, (string name) => name.Equals(attributeName, System.StringComparison.OrdinalIgnoreCase));
+				string[] keyAttributes = (string[])keyAttributesByEntity[entityName];
+				result = Array.Exists<string>(keyAttributes, (string name) => name.Equals(attributeName, System.StringComparison.OrdinalIgnoreCase));
 			}
 			return result;
 		}
@@ -2212,8 +2212,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		public static bool IsIgnoredAttribute(string entityName, string attributeName)
 		{
-			Hashtable hashtable = new Hashtable();
-			hashtable[cc07b326f18754de09ff6c029026486c9.cf42c948d075ff8a0193cc3d03cbf8845(55069)] = new string[]
+			Hashtable ignoredAttributesByEntity = new Hashtable();
+			ignoredAttributesByEntity[cc07b326f18754de09ff6c029026486c9.cf42c948d075ff8a0193cc3d03cbf8845(55069)] = new string[]
 			{
 				cc07b326f18754de09ff6c029026486c9.cf42c948d075ff8a0193cc3d03cbf8845(55088),
 				cc07b326f18754de09ff6c029026486c9.cf42c948d075ff8a0193cc3d03cbf8845(55115),
@@ -2230,14 +2230,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			}
 			else
 			{
-				if (!hashtable.Contains(entityName))
+				if (!ignoredAttributesByEntity.Contains(entityName))
 				{
 					result = false;
 				}
 				else
 				{
-					string[] array = (string[])hashtable[entityName];
-					result = Array.Exists<string>(array, (string name) => name.Equals(attributeName, System.StringComparison.OrdinalIgnoreCase));
+					string[] ignoredAttributes = (string[])ignoredAttributesByEntity[entityName];
+					result = Array.Exists<string>(ignoredAttributes, (string name) => name.Equals(attributeName, System.StringComparison.OrdinalIgnoreCase));
 				}
 			}
 			return result;
