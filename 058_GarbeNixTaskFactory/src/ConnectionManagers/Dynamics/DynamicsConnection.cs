@@ -340,14 +340,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         /// </summary>
         public string[] GetOrganizations()
         {
-            ArrayList arrayList = new ArrayList();
+            ArrayList organizationNames = new ArrayList();
             if (CRMVersion == VersionEnum.Crm4)
             {
                 if (_orgList != null)
                 {
                     foreach (DiscoveryService.OrganizationDetail detail in _orgList)
                     {
-                        arrayList.Add(detail.FriendlyName);
+                        organizationNames.Add(detail.FriendlyName);
                     }
                 }
             }
@@ -356,7 +356,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 return _connectionManagerHelper2011.GetOrganizationNames();
             }
 
-            return (string[])arrayList.ToArray(typeof(string));
+            return (string[])organizationNames.ToArray(typeof(string));
         }
 
         private void _ConnectPremise()
@@ -1035,7 +1035,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         /// </summary>
         public string[] GetEntityList(int privilege)
         {
-            ArrayList arrayList = new ArrayList();
+            ArrayList entityNames = new ArrayList();
 
             if (!IsConnected())
             {
@@ -1055,16 +1055,16 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                         (_HavePrivilege(entityMetaData.Privileges, privilegeType)) ||
                         (_HaveGenericAttribute(dynamicsEntityMetadata.Name)))
                     {
-                        arrayList.Add(dynamicsEntityMetadata.Name);
+                        entityNames.Add(dynamicsEntityMetadata.Name);
                     }
                 }
             }
             else
             {
-                arrayList = _connectionManagerHelper2011.GetEntityNames(privilege);
+                entityNames = _connectionManagerHelper2011.GetEntityNames(privilege);
             }
 
-            return (string[])arrayList.ToArray(typeof(string));
+            return (string[])entityNames.ToArray(typeof(string));
         }
 
         internal bool _HaveGenericAttribute(string entityName)
@@ -2161,7 +2161,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
         public IDynamicsAttribute[] GetEntityAttributes(string entity)
         {
-            ArrayList arrayList = new ArrayList();
+            ArrayList attributes = new ArrayList();
             if (!IsConnected())
             {
                 throw new Exception("<unreadable:57025>");
@@ -2177,15 +2177,15 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 MetadataService.RetrieveEntityResponse response = (MetadataService.RetrieveEntityResponse)_metadataProxy.Execute(request);
                 foreach (MetadataService.AttributeMetadata attribute in response.EntityMetadata.Attributes)
                 {
-                    arrayList.Add(new DynamicsAttribute(attribute));
+                    attributes.Add(new DynamicsAttribute(attribute));
                 }
             }
             else
             {
-                arrayList = _connectionManagerHelper2011.GetAttributes(entity);
+                attributes = _connectionManagerHelper2011.GetAttributes(entity);
             }
 
-            return (IDynamicsAttribute[])arrayList.ToArray(typeof(IDynamicsAttribute));
+            return (IDynamicsAttribute[])attributes.ToArray(typeof(IDynamicsAttribute));
         }
 
         public string GetEntityPrimaryKey(string entity)
@@ -2215,7 +2215,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         /// </summary>
         public IDynamicsAttribute[] GetFetchAttributes(string fetchXML, bool getLinkEntity = true)
         {
-            ArrayList arrayList = new ArrayList();
+            ArrayList selectedAttributes = new ArrayList();
             if (!IsConnected())
             {
                 throw new Exception("<unreadable:57245>");
@@ -2228,7 +2228,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             XmlNodeList attributeNodes = entityElement.SelectNodes("<unreadable:57383>");
             if (attributeNodes.Count == 0)
             {
-                arrayList.AddRange(entityAttributes);
+                selectedAttributes.AddRange(entityAttributes);
             }
             else
             {
@@ -2242,7 +2242,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 {
                     if (_ContainsAttributeName(attributeNames, attribute.Name))
                     {
-                        arrayList.Add(attribute);
+                        selectedAttributes.Add(attribute);
                     }
                 }
             }
@@ -2274,13 +2274,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                             // Sets FetchName on the instance returned by GetEntityAttributes,
                             // which is requested fresh for each link.
                             attribute.FetchName = fetchName;
-                            arrayList.Add(attribute);
+                            selectedAttributes.Add(attribute);
                         }
                     }
                 }
             }
 
-            return (IDynamicsAttribute[])arrayList.ToArray(typeof(IDynamicsAttribute));
+            return (IDynamicsAttribute[])selectedAttributes.ToArray(typeof(IDynamicsAttribute));
         }
 
         /// <summary>
@@ -2334,14 +2334,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         /// </summary>
         private Hashtable[] _Fetch(string fetchXML)
         {
-            ArrayList arrayList = new ArrayList();
+            ArrayList records = new ArrayList();
             int pageNumber = 1;
 
             XmlDocument doc = new XmlDocument { XmlResolver = null };
             // The first page goes out with an empty cookie; later pages reuse the cookie returned
             // by the previous response.
             doc.LoadXml(ExecuteFetch(string.Format(fetchXML, pageNumber, string.Empty)));
-            arrayList.AddRange(_ConstructHashTableFromDocument(doc));
+            records.AddRange(_ConstructHashTableFromDocument(doc));
 
             // Get the more records flag - as long as it is true, we need to
             // loop through and get all records; this also allows us to get
@@ -2356,10 +2356,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                     // the page just loaded.
                     doc.LoadXml(ExecuteFetch(string.Format(fetchXML, pageNumber,
                         doc.DocumentElement.Attributes["paging-cookie"].InnerXml)));
-                    arrayList.AddRange(_ConstructHashTableFromDocument(doc));
+                    records.AddRange(_ConstructHashTableFromDocument(doc));
                 }
             }
-            return (Hashtable[])arrayList.ToArray(typeof(Hashtable));
+            return (Hashtable[])records.ToArray(typeof(Hashtable));
         }
 
         /// <summary>
