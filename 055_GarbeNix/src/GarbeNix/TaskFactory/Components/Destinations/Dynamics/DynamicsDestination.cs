@@ -1009,9 +1009,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Dynamics
                 customProperty.Name = "AttributeProperty";
                 customProperty.Value = dynamicsAttribute.DynamicsAttributeType;
 
-                var customProperty2 = column.CustomPropertyCollection.New();
-                customProperty2.Name = "ReferenceProperty";
-                customProperty2.Value = dynamicsAttribute.Reference;
+                var referenceProperty = column.CustomPropertyCollection.New();
+                referenceProperty.Name = "ReferenceProperty";
+                referenceProperty.Value = dynamicsAttribute.Reference;
             }
 
             // Step 3: Performed the appropriate mapping strategy based on whether the package

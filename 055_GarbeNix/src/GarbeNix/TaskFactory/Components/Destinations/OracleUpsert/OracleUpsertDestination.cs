@@ -1185,9 +1185,9 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
             AddErrorOutput("Error Output", this.ComponentMetaData.InputCollection[0].ID, 1);
 
-            var col1 = ComponentMetaData.OutputCollection[0].OutputColumnCollection.New();
-            col1.Name = "ErrorDescription";
-            col1.SetDataTypeProperties(DataType.DT_WSTR, 1024, 0, 0, 0);
+            var errorDescriptionColumn = ComponentMetaData.OutputCollection[0].OutputColumnCollection.New();
+            errorDescriptionColumn.Name = "ErrorDescription";
+            errorDescriptionColumn.SetDataTypeProperties(DataType.DT_WSTR, 1024, 0, 0, 0);
 
             ComponentMetaData.UsesDispositions = true;
             ComponentMetaData.ValidateExternalMetadata = true;
@@ -1266,8 +1266,8 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 }
                 catch(Exception innerEx)
                 {
-                    bool bool2 = false;
-                    ComponentFireInformation(0, ComponentMetaData.Name, $"Could not delete temp table '{this.tthelper.TempTableName}'. Error was {innerEx.Message}", string.Empty, 0, ref bool2);
+                    bool fireAgain = false;
+                    ComponentFireInformation(0, ComponentMetaData.Name, $"Could not delete temp table '{this.tthelper.TempTableName}'. Error was {innerEx.Message}", string.Empty, 0, ref fireAgain);
                 }
 
                 throw;

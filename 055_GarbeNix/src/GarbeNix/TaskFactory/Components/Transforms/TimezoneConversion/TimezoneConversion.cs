@@ -34,14 +34,14 @@ namespace GarbeNix.TaskFactory.Components.Transforms.TimezoneConversion
                 throw new ArgumentException("toTimezone cannot be null or empty string.");
             }
 
-            DateTimeZone timeZone1 = null;
-            DateTimeZone timeZone2 = null;
+            DateTimeZone fromZone = null;
+            DateTimeZone toZone = null;
 
             try
             {
                 // Unknown ids give null. Any exception is rethrown as an ArgumentException with
                 // the same text, so callers see one kind of error.
-                timeZone1 = _timeZones.GetZoneOrNull(fromTimezone);
+                fromZone = _timeZones.GetZoneOrNull(fromTimezone);
             }
                 
             catch (Exception)
@@ -51,14 +51,14 @@ namespace GarbeNix.TaskFactory.Components.Transforms.TimezoneConversion
 
                 
 
-            if (timeZone1 == null)
+            if (fromZone == null)
             {
                 throw new ArgumentException(string.Format("There was a problem locating the from time zone with the value of '{0}'. Please check the spelling of the time zone.", fromTimezone));
             }
 
             try
             {
-                timeZone2 = _timeZones.GetZoneOrNull(toTimezone);
+                toZone = _timeZones.GetZoneOrNull(toTimezone);
             }
                 
             catch (Exception)
@@ -66,7 +66,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.TimezoneConversion
                 throw new ArgumentException(string.Format("There was a problem locating the to time zone with the value of '{0}'. Please check the spelling of the time zone.", toTimezone));
             }
 
-            if (timeZone2 == null)
+            if (toZone == null)
             {
                 throw new ArgumentException(string.Format("There was a problem locating the to time zone with the value of '{0}'. Please check the spelling of the time zone.", toTimezone));
             }
@@ -77,12 +77,12 @@ namespace GarbeNix.TaskFactory.Components.Transforms.TimezoneConversion
 
             // AtLeniently never throws. An ambiguous time (clocks going back) maps to the earlier
             // offset. A skipped time (clocks going forward) is moved later past the gap.
-            var date1 = timeZone1.AtLeniently(LocalDateTime.FromDateTime(dateToConvert));
+            var fromZonedDateTime = fromZone.AtLeniently(LocalDateTime.FromDateTime(dateToConvert));
             // The result has DateTimeKind.Unspecified. It holds the wall-clock time in the to
             // zone.
             return
-                Instant.FromDateTimeOffset(date1.ToDateTimeOffset())
-                    .InZone(timeZone2)
+                Instant.FromDateTimeOffset(fromZonedDateTime.ToDateTimeOffset())
+                    .InZone(toZone)
                     .ToDateTimeUnspecified();
         }
     }

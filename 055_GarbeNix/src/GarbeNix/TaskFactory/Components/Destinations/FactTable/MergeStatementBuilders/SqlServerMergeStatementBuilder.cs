@@ -173,10 +173,10 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.MergeStatementB
         internal string BuildUpdateClause(IList<FactTableMapping> mappings)
         {
             StringBuilder updateStatement = new StringBuilder(100);
-            List<string> additionalFilters1 = new List<string>();
+            List<string> keyColumns = new List<string>();
 
-            const string stringFormat = "WHEN MATCHED {0} THEN {1}";
-            const string stringFormat1 = "update set {0} ";
+            const string whenMatchedFormat = "WHEN MATCHED {0} THEN {1}";
+            const string updateSetFormat = "update set {0} ";
             // Mappings whose destination is the "<ignore>" marker are skipped for updates.
             foreach (FactTableMapping mapping in mappings.Where(m => m.DestinationColumn != "<ignore>"))
             {
@@ -184,7 +184,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.MergeStatementB
                 // columns are skipped because they cannot be assigned.
                 if (mapping.IsKey)
                 {
-                    additionalFilters1.Add(mapping.DestinationColumn);
+                    keyColumns.Add(mapping.DestinationColumn);
                 }
                 else
                 {
@@ -213,11 +213,11 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.MergeStatementB
                 return string.Empty;
             }
 
-            string updateStatementString = string.Format(System.Globalization.CultureInfo.InvariantCulture, stringFormat1, updateStatement);
+            string updateStatementString = string.Format(System.Globalization.CultureInfo.InvariantCulture, updateSetFormat, updateStatement);
 
             string additionalFilters = string.Empty;
 
-            return string.Format(System.Globalization.CultureInfo.InvariantCulture, stringFormat, additionalFilters, updateStatementString );
+            return string.Format(System.Globalization.CultureInfo.InvariantCulture, whenMatchedFormat, additionalFilters, updateStatementString );
 
 
         }
