@@ -454,12 +454,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
 		public ExecuteMultipleAction CreateInsertAction(IDynamicsEntity entity, bool bypassPlugins, string primaryKey)
 		{
-			ExecuteMultipleAction result = null;
-			result = this.CreateSpecialInsertAction(entity);
-			ExecuteMultipleAction result2;
-			if (result != null)
+			ExecuteMultipleAction insertAction = null;
+			insertAction = this.CreateSpecialInsertAction(entity);
+			ExecuteMultipleAction result;
+			if (insertAction != null)
 			{
-				result2 = result;
+				result = insertAction;
 			}
 			else
 			{
@@ -479,16 +479,16 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 					{
 						organizationRequest["BypassCustomPluginExecution"] = false;
 					}
-					result = new ExecuteMultipleAction(organizationRequest, "id");
-					result.Entity = entity;
-					result2 = result;
+					insertAction = new ExecuteMultipleAction(organizationRequest, "id");
+					insertAction.Entity = entity;
+					result = insertAction;
 				}
 				else
 				{
-					result2 = null;
+					result = null;
 				}
 			}
-			return result2;
+			return result;
 		}
 
 		/// <summary>
@@ -553,14 +553,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			}
 			// This runs even when no duplicates were found, and then sends an empty batch.
 			this.ExecuteMultiple(ref executeMultipleCollection);
-			foreach (System.Collections.Generic.KeyValuePair<int, ExecuteMultipleAction> keyValuePair2 in executeMultipleCollection.GetActions())
+			foreach (System.Collections.Generic.KeyValuePair<int, ExecuteMultipleAction> retried in executeMultipleCollection.GetActions())
 			{
 				// The retry's outcome goes back to the action that queued it, even when two rows
 				// match the same existing record. Its entity and error fields are replaced.
-				ExecuteMultipleAction executeMultipleAction2 = originalActions[keyValuePair2.Value];
-				executeMultipleAction2.Entity = keyValuePair2.Value.Entity;
-				executeMultipleAction2.ErrorCode = keyValuePair2.Value.ErrorCode;
-				executeMultipleAction2.ErrorMessage = keyValuePair2.Value.ErrorMessage;
+				ExecuteMultipleAction originalAction = originalActions[retried.Value];
+				originalAction.Entity = retried.Value.Entity;
+				originalAction.ErrorCode = retried.Value.ErrorCode;
+				originalAction.ErrorMessage = retried.Value.ErrorMessage;
 			}
 		}
 
@@ -1859,29 +1859,29 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 			}
 			else
 			{
-				object entityPropertyValue2 = entity.GetEntityPropertyValue("ownertypecode");
-				if (entityPropertyValue2 == null)
+				object ownerTypeCode = entity.GetEntityPropertyValue("ownertypecode");
+				if (ownerTypeCode == null)
 				{
 					// When ownertypecode is absent it defaults to 8, which picks "systemuser". Any
 					// other value assigns to "team".
-					entityPropertyValue2 = 8;
+					ownerTypeCode = 8;
 				}
 				OrganizationRequest organizationRequest = new OrganizationRequest
 				{
 					RequestName = "AssignRequest"
 				};
-				EntityReference entityReference = new EntityReference
+				EntityReference assigneeReference = new EntityReference
 				{
-					LogicalName = ((Convert.ToInt32(entityPropertyValue2) == 8) ? "systemuser" : "team"),
+					LogicalName = ((Convert.ToInt32(ownerTypeCode) == 8) ? "systemuser" : "team"),
 					Id = new Guid(entityPropertyValue.ToString())
 				};
-				organizationRequest["Assignee"] = entityReference;
-				EntityReference entityReference2 = new EntityReference
+				organizationRequest["Assignee"] = assigneeReference;
+				EntityReference targetReference = new EntityReference
 				{
 					LogicalName = entity.Name,
 					Id = id
 				};
-				organizationRequest["Target"] = entityReference2;
+				organizationRequest["Target"] = targetReference;
 				result = organizationRequest;
 			}
 			return result;
