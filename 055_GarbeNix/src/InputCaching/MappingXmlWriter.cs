@@ -225,12 +225,12 @@ namespace InputCaching
         {
             // A "#n" column placeholder is checked before "@@name" variables, so a value
             // containing both is treated as a column mapping.
-            Regex mapVariablePattern = new Regex("#[0-9]+");
+            Regex mapColumnPattern = new Regex("#[0-9]+");
             if (checkAttr != null)
             {
                 if (!string.IsNullOrEmpty(checkAttr.Value))
                 {
-                    if (mapVariablePattern.IsMatch(checkAttr.Value))
+                    if (mapColumnPattern.IsMatch(checkAttr.Value))
                     {
                         if (checkAttr.Value.Contains('|'))
                         {
@@ -249,8 +249,8 @@ namespace InputCaching
                 {
                     // Only the first "@@name" in the value is used. Names may hold letters,
                     // digits, '_' and ':'.
-                    Regex mapVariablePattern2 = new Regex("@@([a-zA-Z0-9_:]+)");
-                    MatchCollection matches = mapVariablePattern2.Matches(checkAttr.Value);
+                    Regex mapVariablePattern = new Regex("@@([a-zA-Z0-9_:]+)");
+                    MatchCollection matches = mapVariablePattern.Matches(checkAttr.Value);
                     if (matches.Count > 0)
                     {
                         if (checkAttr.Value.Contains('|'))
@@ -634,8 +634,8 @@ namespace InputCaching
             //Check all element attributes
             foreach (var item in pObj.Attributes())
             {
-                var mapVariablePattern = getMapping(item);
-                if (mapVariablePattern != null)
+                var binding = getMapping(item);
+                if (binding != null)
                 {
                     if (!hasElementAttributes)
                     {
@@ -645,13 +645,13 @@ namespace InputCaching
                         hasElementAttributes = true;
                     }
 
-                    string val = mapVariablePattern.MappingType == ValueBinding.MappingKind.Literal ? targetMapper.GetMappedValue(mapVariablePattern.Mapping) : FetchVariableValue(mapVariablePattern.Mapping);
+                    string val = binding.MappingType == ValueBinding.MappingKind.Literal ? targetMapper.GetMappedValue(binding.Mapping) : FetchVariableValue(binding.Mapping);
 
-                    if (!string.IsNullOrEmpty(mapVariablePattern.DefaultValue) && val == null)
+                    if (!string.IsNullOrEmpty(binding.DefaultValue) && val == null)
                     {
                         //Add default value if base value is empty.
                         writer.WriteStartAttribute(item.Name.LocalName);
-                        writer.WriteString(mapVariablePattern.DefaultValue);
+                        writer.WriteString(binding.DefaultValue);
                         writer.WriteEndAttribute();
                     }
                     else if (val != null)
