@@ -580,15 +580,15 @@ namespace InputCaching
                 // Set column names correctly in the table  // Position is out of metadata object so we have to do this manually
                 m_DestAdapter.AddColumnMapping(m_FieldCount - 1, sys.Key);
 
-                DataType colDataType2 = colSys.DataType;
-                bool colIsLarge2 = false;
-                DataType bufferDataType2 = ePipe.ConvertBufferDataTypeToFitManaged(colDataType2, ref colIsLarge2);
+                DataType flagColumnDataType = colSys.DataType;
+                bool flagColumnIsLarge = false;
+                DataType flagBufferDataType = ePipe.ConvertBufferDataTypeToFitManaged(flagColumnDataType, ref flagColumnIsLarge);
 
                 // set the type to the data record type
-                m_ColumnDataRecordTypes[(m_FieldCount - 1)] = ePipe.BufferTypeToDataRecordType(bufferDataType2);
+                m_ColumnDataRecordTypes[(m_FieldCount - 1)] = ePipe.BufferTypeToDataRecordType(flagBufferDataType);
 
                 //set the column type
-                m_ColumnIsLarge[(m_FieldCount - 1)] = colIsLarge2;
+                m_ColumnIsLarge[(m_FieldCount - 1)] = flagColumnIsLarge;
                 if (dest.BufferManager != null)
                 {
                     // Sets the Column Index for looking up values

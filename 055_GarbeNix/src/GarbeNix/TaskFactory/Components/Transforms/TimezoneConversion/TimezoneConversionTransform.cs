@@ -399,26 +399,26 @@ namespace GarbeNix.TaskFactory.Components.Transforms.TimezoneConversion
         {
             while (buffer.NextRow())
             {
-                string timezone1;
+                string originalTimezone;
                 if (_originalTimezoneSource == TimeZoneSourceEnum.Column)
                 {
                     // The cast assumes a string column. A null zone cell passes null on to
                     // ConvertTimezone.
-                    timezone1 = (string)buffer[_outputOriginalTimezoneIndex];
+                    originalTimezone = (string)buffer[_outputOriginalTimezoneIndex];
                 }
                 else
                 {
-                    timezone1 = _originalTimezoneValue;
+                    originalTimezone = _originalTimezoneValue;
                 }
 
-                string timezone2;
+                string convertedTimezone;
                 if (_convertedTimezoneSource == TimeZoneSourceEnum.Column)
                 {
-                    timezone2 = (string)buffer[_outputConvertedTimezoneIndex];
+                    convertedTimezone = (string)buffer[_outputConvertedTimezoneIndex];
                 }
                 else
                 {
-                    timezone2 = _convertedTimezoneValue;
+                    convertedTimezone = _convertedTimezoneValue;
                 }
 
                 if (buffer[_outputSourceDateIndex] == null)
@@ -427,7 +427,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.TimezoneConversion
                 }
                 else
                 {
-                    DateTime converted = _timezoneConversion.ConvertTimezone(timezone1, timezone2, (DateTime)buffer[_outputSourceDateIndex]);
+                    DateTime converted = _timezoneConversion.ConvertTimezone(originalTimezone, convertedTimezone, (DateTime)buffer[_outputSourceDateIndex]);
                     buffer[_outputColumnIndex] = converted;
                 }
                 
