@@ -118,17 +118,17 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.AzureStorage
             // Root element is named after the runtime type, which LoadFromXML checks on the way
             // back in.
             XmlElement componentElement = doc.CreateElement(string.Empty, typeName, string.Empty);
-            XmlNode xmlNode = doc.AppendChild(componentElement);
+            doc.AppendChild(componentElement);
 
             XmlAttribute uriAttribute = doc.CreateAttribute("ConnectionString");
             uriAttribute.Value = this.ConnectionString;
-            XmlAttribute att = componentElement.Attributes.Append(uriAttribute);
+            componentElement.Attributes.Append(uriAttribute);
 
             // The key is written only when set, and as a sensitive element so the package's
             // protection level governs how it is stored.
             if (!string.IsNullOrEmpty(this._passedInAccountKey))
             {
-                XmlNode createElement = componentElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, AzureStorageConnectionManager._accountKey, this._passedInAccountKey));
+                componentElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, AzureStorageConnectionManager._accountKey, this._passedInAccountKey));
             }
         }
 

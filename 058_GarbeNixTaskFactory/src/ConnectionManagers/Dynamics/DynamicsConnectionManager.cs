@@ -284,17 +284,17 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
         public void SaveToXML(XmlDocument doc, IDTSInfoEvents events)
         {
             XmlElement connectionElement = doc.CreateElement(string.Empty, ConnectionNode, string.Empty);
-            XmlNode connectionNode = doc.AppendChild(connectionElement);
+            doc.AppendChild(connectionElement);
 
             XmlAttribute connectionStringAttribute = doc.CreateAttribute(ConnectionStringAttribute);
             connectionStringAttribute.Value = ConnectionString;
-            XmlAttribute connectionAttribute = connectionElement.Attributes.Append(connectionStringAttribute);
+            connectionElement.Attributes.Append(connectionStringAttribute);
             if (!string.IsNullOrEmpty(_serverPassword))
 
                 connectionElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, "ServerPassword", _serverPassword));
             if (!string.IsNullOrEmpty(_proxyPassword))
             {
-                XmlNode propertyNode = connectionElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, "ProxyPassword", _proxyPassword));
+                connectionElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, "ProxyPassword", _proxyPassword));
             }
 
 

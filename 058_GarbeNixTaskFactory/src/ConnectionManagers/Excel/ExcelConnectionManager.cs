@@ -99,12 +99,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Excel
 
             XmlElement nodeMain = doc.CreateElement(string.Empty, nodeName, string.Empty);
 
-            XmlNode origDoc = doc.AppendChild(nodeMain);
+            doc.AppendChild(nodeMain);
 
             XmlAttribute nodeAttribute = doc.CreateAttribute("ConnectionString");
             nodeAttribute.Value = this.ConnectionString;
 
-            XmlAttribute originalNode = nodeMain.Attributes.Append(nodeAttribute);
+            nodeMain.Attributes.Append(nodeAttribute);
         }
         #endregion
 

@@ -141,7 +141,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Hadoop
             var rootElement = doc.CreateElement(string.Empty, "HadoopConnectionManager", string.Empty);
             // The root element is appended directly to the document passed in, with only the
             // connection string stored as an attribute.
-            var rootNode = doc.AppendChild(rootElement);
+            doc.AppendChild(rootElement);
  
             // store connection string attribute
             var attri = doc.CreateAttribute("ConnectionString");

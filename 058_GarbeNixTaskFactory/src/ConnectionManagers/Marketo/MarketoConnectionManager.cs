@@ -201,7 +201,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Marketo
 
             var rootElement = doc.CreateElement(string.Empty, className, string.Empty);
             // The root element is appended directly to the document passed in.
-            var rootNode = doc.AppendChild(rootElement);
+            doc.AppendChild(rootElement);
             // store connection string attribute
             var attri = doc.CreateAttribute("ConnectionString");
             attri.Value = ConnectionString;
@@ -211,11 +211,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Marketo
             // empty defaults.
             if (!string.IsNullOrEmpty(_hostPassword))
             {
-                var pwdNode = rootElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, PasswordPropertyName, _hostPassword));
+                rootElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, PasswordPropertyName, _hostPassword));
             }
             if (!string.IsNullOrEmpty(_proxyPassword))
             {
-                var pwdNode = rootElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, ProxyPasswordPropertyName, _proxyPassword));
+                rootElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, ProxyPasswordPropertyName, _proxyPassword));
             }
         }
 

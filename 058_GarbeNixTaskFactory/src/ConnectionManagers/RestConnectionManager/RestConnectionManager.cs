@@ -195,7 +195,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager
 
             cs.Value = this.ConnectionString;
 
-            XmlAttribute cs2 = element.Attributes.Append(cs);
+            element.Attributes.Append(cs);
 
             XmlAttribute headersAttribute = doc.CreateAttribute("Headers");
             // This cast needs the Headers getter to return a List<Header>.
@@ -204,12 +204,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager
 
             if (!string.IsNullOrEmpty(this.password))
             {
-                XmlNode passwordNode = element.AppendChild(PropertyPersister.CreateSensitiveElement(doc, PasswordProperty, this.password));
+                element.AppendChild(PropertyPersister.CreateSensitiveElement(doc, PasswordProperty, this.password));
             }
 
             if (!string.IsNullOrEmpty(this.proxyPassword))
             {
-                XmlNode proxyPasswordNode = element.AppendChild(PropertyPersister.CreateSensitiveElement(doc, ProxyProperty, this.proxyPassword));
+                element.AppendChild(PropertyPersister.CreateSensitiveElement(doc, ProxyProperty, this.proxyPassword));
             }
         }
 

@@ -204,11 +204,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuth2ConnectionManager
         {
             String mgrName = this.GetType().Name;
             XmlElement connElem = doc.CreateElement(string.Empty, mgrName, string.Empty);
-            XmlNode root = doc.AppendChild(connElem);
+            doc.AppendChild(connElem);
 
             XmlAttribute connAttr = doc.CreateAttribute("ConnectionString");
             connAttr.Value = ConnectionString;
-            var appendedAttr = connElem.Attributes.Append(connAttr);
+            connElem.Attributes.Append(connAttr);
 
             XmlAttribute HeaderNode = doc.CreateAttribute("Headers");
             HeaderNode.Value = ListToXmlSerializer.SerializeListObject((List<Header>)Headers);
@@ -216,13 +216,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuth2ConnectionManager
 
             XmlAttribute refreshHeaderNode = doc.CreateAttribute("RefreshTokenHeaders");
             refreshHeaderNode.Value = ListToXmlSerializer.SerializeListObject((List<Header>)RefreshTokenHeaders);
-            var refreshHeaders = connElem.Attributes.Append(refreshHeaderNode);
+            connElem.Attributes.Append(refreshHeaderNode);
 
             // Secrets are written only when non-empty, as protected elements. Load then leaves the
             // field at whatever value it already held.
             if (!string.IsNullOrEmpty(_ApiSecret))
             {
-                var xE = connElem.AppendChild(PropertyPersister.CreateSensitiveElement(doc, "ApiSecret", _ApiSecret));
+                connElem.AppendChild(PropertyPersister.CreateSensitiveElement(doc, "ApiSecret", _ApiSecret));
             }
 
             if (!string.IsNullOrEmpty(_ProxyPassword))

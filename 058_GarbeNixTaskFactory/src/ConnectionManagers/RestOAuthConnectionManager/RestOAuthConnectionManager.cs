@@ -236,25 +236,25 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuthConnectionManager
             string nodeName = GetType().Name;
             XmlElement mainNode = doc.CreateElement(string.Empty, nodeName, string.Empty);
 
-            XmlNode rootNode = doc.AppendChild(mainNode);
+            doc.AppendChild(mainNode);
 
             XmlAttribute connectionInfo = doc.CreateAttribute("ConnectionString");
             connectionInfo.Value = ConnectionString;
-            XmlAttribute rootAttribute = mainNode.Attributes.Append(connectionInfo);
+            mainNode.Attributes.Append(connectionInfo);
 
             XmlAttribute headersInfo = doc.CreateAttribute("Headers");
             headersInfo.Value = ListToXmlSerializer.SerializeListObject(Headers);
-            XmlAttribute headersAttribute = mainNode.Attributes.Append(headersInfo);
+            mainNode.Attributes.Append(headersInfo);
 
             // Secrets are written only when non-empty, as sensitive elements through
             // PropertyPersister so they are protected apart from the plain connection string.
             if (!String.IsNullOrEmpty(_apiSecret))
             {
-                XmlNode authNode = mainNode.AppendChild(PropertyPersister.CreateSensitiveElement(doc, ApiSecretPropertyName, _apiSecret));
+                mainNode.AppendChild(PropertyPersister.CreateSensitiveElement(doc, ApiSecretPropertyName, _apiSecret));
             }
             if (!String.IsNullOrEmpty(_tokenSecret))
             {
-                XmlNode tokenNode = mainNode.AppendChild(PropertyPersister.CreateSensitiveElement(doc, TokenSecretPropertyName, _tokenSecret));
+                mainNode.AppendChild(PropertyPersister.CreateSensitiveElement(doc, TokenSecretPropertyName, _tokenSecret));
             }
             if (!String.IsNullOrEmpty(_proxyPassword))
             {

@@ -224,25 +224,25 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth
 
             //Container for the attributes to be stored
             XmlElement parentElement = doc.CreateElement(String.Empty, elementName, String.Empty);
-            XmlNode parentNode = doc.AppendChild(parentElement);
+            doc.AppendChild(parentElement);
 
             XmlAttribute attr = doc.CreateAttribute(Properties.Resources.LmCsConnectionStringAttributeName);
             attr.Value = this.ConnectionString;
-            XmlAttribute xmlAttribute = parentElement.Attributes.Append(attr);
+            parentElement.Attributes.Append(attr);
 
             // Empty secrets are not written, so after a reload they keep whatever the connection
             // string supplied.
             if (!String.IsNullOrEmpty(_ApiSecret))
             {
-                XmlNode configNode = parentElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, SocialOAuthConnectionManager._ApiSecretName, _ApiSecret));
+                parentElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, SocialOAuthConnectionManager._ApiSecretName, _ApiSecret));
             }
             if (!String.IsNullOrEmpty(_tokenSecret))
             {
-                XmlNode configNode = parentElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, SocialOAuthConnectionManager._tokenSecretName, _tokenSecret));
+                parentElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, SocialOAuthConnectionManager._tokenSecretName, _tokenSecret));
             }
             if (!String.IsNullOrEmpty(_proxyPassword))
             {
-                XmlNode configNode = parentElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, SocialOAuthConnectionManager._proxyPropertyName, _proxyPassword));
+                parentElement.AppendChild(PropertyPersister.CreateSensitiveElement(doc, SocialOAuthConnectionManager._proxyPropertyName, _proxyPassword));
             }
         }
 
