@@ -204,14 +204,14 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
                 // At this point there is enough information to create the import target
                 _reader = new ExcelDataReader();
 
-                var assemblyPath = typeof(ExcelDataReader).Assembly.FullName;
-                var ns = typeof(ExcelDataReader).FullName;
+                var readerAssemblyName = typeof(ExcelDataReader).Assembly.FullName;
+                var readerTypeName = typeof(ExcelDataReader).FullName;
 
                 // The reader is created inside _appDomain and used through a proxy. FinalizeInput
                 // unloads that domain under the same condition.
                 _reader = (ExcelDataReader)_appDomain.CreateInstanceAndUnwrap(
-                    assemblyName: assemblyPath,
-                    typeName: ns,
+                    assemblyName: readerAssemblyName,
+                    typeName: readerTypeName,
                     ignoreCase: false,
                     bindingAttr: System.Reflection.BindingFlags.Default,
                     binder: null,
