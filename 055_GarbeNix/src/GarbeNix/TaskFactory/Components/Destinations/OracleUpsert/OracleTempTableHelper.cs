@@ -1078,14 +1078,14 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 case "RAW":
                     if (!Convert.IsDBNull(dr["DATA_LENGTH"]))
                     {
-                        string b = string.Empty;
+                        string lengthSemantics = string.Empty;
                         if (!Convert.IsDBNull(dr["CHAR_USED"]))
                         {
                             format = "({0} {1})";
                             // CHAR_USED "C" means character length semantics. Any other value
                             // gives BYTE. For example, a 20-character column becomes "(20 CHAR)".
-                            b = ((dr["CHAR_USED"].ToString() == "C") ? "CHAR" : "BYTE");
-                            return string.Format(format, dr["DATA_LENGTH"], b);
+                            lengthSemantics = ((dr["CHAR_USED"].ToString() == "C") ? "CHAR" : "BYTE");
+                            return string.Format(format, dr["DATA_LENGTH"], lengthSemantics);
                         }
                         return string.Format(format, dr["DATA_LENGTH"]);
                     }
