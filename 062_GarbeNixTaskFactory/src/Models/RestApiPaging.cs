@@ -8,10 +8,7 @@ namespace GarbeNix.TaskFactory.Models
     public class RestApiPaging
     {
         private string _pagingToken;
-        /// <summary>
-        /// Holds a string value, not a flag, despite the field name.
-        /// </summary>
-        private string _isFinished;
+        private string _isFinishedPagingValue;
         private string _pagingQueryStringValue;
         private bool _isPagingTokenUrl;
 
@@ -27,8 +24,8 @@ namespace GarbeNix.TaskFactory.Models
 
         public string IsFinishedPagingValue 
         { 
-            get { return this._isFinished;  }
-            set { this._isFinished = value; }
+            get { return this._isFinishedPagingValue;  }
+            set { this._isFinishedPagingValue = value; }
         }
 
         public string PagingQueryStringValue 
