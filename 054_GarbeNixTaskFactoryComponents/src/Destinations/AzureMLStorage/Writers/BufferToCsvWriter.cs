@@ -38,16 +38,15 @@ namespace GarbeNix.TaskFactory.Components.Destinations.AzureMLStorage.Writers
 
             while (buffer.NextRow())
             {
-                // Despite its name, "first" is true after the first column, and it controls
-                // writing the comma separator.
-                bool first = false;
+                // True after the first column; it controls writing the comma separator.
+                bool needsSeparator = false;
                 foreach (var column in _columns)
                 {
-                    if (first)
+                    if (needsSeparator)
                     {
                         sb.Append(",");
                     }
-                    first = true;
+                    needsSeparator = true;
 
                     if (buffer.IsNull(column.BufferIndex))
                     {
