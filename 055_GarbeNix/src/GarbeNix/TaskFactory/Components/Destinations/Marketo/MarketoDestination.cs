@@ -959,7 +959,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Marketo
         //enumerate all the columns into our dictionary for use with json.net
         Dictionary<string, string> ReadBuffer(PipelineBuffer buffer)
         {
-            var temp = new Dictionary<string, string>();
+            var rowValues = new Dictionary<string, string>();
             var count = _inputColumnNames.Length;
             for (var i = 0; i <= count - 1; i++)
             {
@@ -1018,11 +1018,11 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Marketo
                                     break;
                             }
                         }
-                        temp.Add(_inputColumnNames[i], value);
+                        rowValues.Add(_inputColumnNames[i], value);
                     }
                 }
             }
-            return temp;
+            return rowValues;
         }
         #endregion
 

@@ -599,10 +599,10 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
         private void WriteSimpleElement(XElement xElement, IInputCacheDataProvider dataProvider)
         {
             var elementHasNoChildrenWithAttributesCauseRequired = WriteAttributesWithContexts(xElement, dataProvider);
-            var temp = string.Empty;
+            var elementData = string.Empty;
             try
             {
-                temp = HandleData(xElement, dataProvider);
+                elementData = HandleData(xElement, dataProvider);
             }
             catch (KeyNotFoundException ex)
             {
@@ -612,10 +612,10 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
                         ex.Message, xElement.Name));
             }
 
-            if (!string.IsNullOrEmpty(temp) || RequiredAttrInSubTree(xElement))
+            if (!string.IsNullOrEmpty(elementData) || RequiredAttrInSubTree(xElement))
             {
-                if (temp == null)
-                    temp = string.Empty;
+                if (elementData == null)
+                    elementData = string.Empty;
 
                 if (!elementHasNoChildrenWithAttributesCauseRequired)
                 {
@@ -629,7 +629,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
                     }
                     elementHasNoChildrenWithAttributesCauseRequired = true;
                 }
-                output.WriteString(temp);
+                output.WriteString(elementData);
             }
             if (elementHasNoChildrenWithAttributesCauseRequired)
             {

@@ -157,7 +157,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.AzureMLStorage
             _azureStorageConnection = null;
 
             IDTSRuntimeConnection100 connection;
-            IDTSConnectionManager100 temp=null;
+            IDTSConnectionManager100 connectionManager=null;
 
             try
             {
@@ -172,9 +172,9 @@ namespace GarbeNix.TaskFactory.Components.Sources.AzureMLStorage
                 throw new PipelineComponentHResultException(-1071611878);
             }
 
-            temp = connection.ConnectionManager;
+            connectionManager = connection.ConnectionManager;
 
-            if (temp == null)
+            if (connectionManager == null)
             {
                 bool cancel;
                 this.ErrorSupport.FireErrorWithArgs(-1071611877, out cancel, new object[] { connection.ConnectionManagerID });
@@ -183,7 +183,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.AzureMLStorage
 
             try
             {
-                _azureStorageConnection = (IAzureStorageConnection)temp.AcquireConnection(null);
+                _azureStorageConnection = (IAzureStorageConnection)connectionManager.AcquireConnection(null);
             }
             catch (Exception ex)
             {
