@@ -1,6 +1,6 @@
 using System;
 
-namespace A
+namespace AssemblyMetadata
 {
     /// <summary>
     /// Attribute that takes a descriptive string for the assembly; the value is not stored.
