@@ -1,6 +1,6 @@
 using System;
 
-namespace A
+namespace AssemblyMetadata
 {
     internal class AssemblyInfoAttribute : Attribute
     {
