@@ -617,20 +617,20 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                 {
                     List<DevExpress.Utils.Menu.DXMenuItem> list = new List<DevExpress.Utils.Menu.DXMenuItem>();
 
-                    foreach (DevExpress.Utils.Menu.DXMenuItem item1 in ((DevExpress.Utils.Menu.DXSubMenuItem)e.Menu).Items)
+                    foreach (DevExpress.Utils.Menu.DXMenuItem menuItem in ((DevExpress.Utils.Menu.DXSubMenuItem)e.Menu).Items)
                     {
-                        if (ShouldItemBeExcludedFromClauseMenu(item1))
+                        if (ShouldItemBeExcludedFromClauseMenu(menuItem))
                         {
-                            list.Add(item1);
+                            list.Add(menuItem);
                         }
 
                     }
 
                     // Items are collected first and removed afterwards, because removing them
                     // while enumerating the menu would change the collection during the loop.
-                    foreach (var item2 in list)
+                    foreach (var excludedItem in list)
                     {
-                        ((DevExpress.Utils.Menu.DXSubMenuItem)e.Menu).Items.Remove(item2);
+                        ((DevExpress.Utils.Menu.DXSubMenuItem)e.Menu).Items.Remove(excludedItem);
                     }
 
                 }
@@ -639,29 +639,29 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                 {
                     List<DevExpress.Utils.Menu.DXMenuItem> list = new List<DevExpress.Utils.Menu.DXMenuItem>();
 
-                    foreach (DevExpress.Utils.Menu.DXMenuItem item1 in ((DevExpress.Utils.Menu.DXSubMenuItem)e.Menu).Items)
+                    foreach (DevExpress.Utils.Menu.DXMenuItem menuItem in ((DevExpress.Utils.Menu.DXSubMenuItem)e.Menu).Items)
                     {
-                        if (item1.Caption == "Is blank")
+                        if (menuItem.Caption == "Is blank")
                         {
-                            item1.Caption = "Is null";
-                            item1.Tag = DevExpress.Data.Filtering.Helpers.ClauseType.IsNull;
+                            menuItem.Caption = "Is null";
+                            menuItem.Tag = DevExpress.Data.Filtering.Helpers.ClauseType.IsNull;
                         }
 
-                        if (item1.Caption == "Is not blank")
+                        if (menuItem.Caption == "Is not blank")
                         {
-                            item1.Caption = "Is not null";
-                            item1.Tag = DevExpress.Data.Filtering.Helpers.ClauseType.IsNotNull;
+                            menuItem.Caption = "Is not null";
+                            menuItem.Tag = DevExpress.Data.Filtering.Helpers.ClauseType.IsNotNull;
                         }
 
-                        if (ShouldItemBeExcludedFromClauseMenu(item1))
+                        if (ShouldItemBeExcludedFromClauseMenu(menuItem))
                         {
-                            list.Add(item1);
+                            list.Add(menuItem);
                         }
                     }
 
-                    foreach (var item2 in list)
+                    foreach (var excludedItem in list)
                     {
-                        ((DevExpress.Utils.Menu.DXSubMenuItem)e.Menu).Items.Remove(item2);
+                        ((DevExpress.Utils.Menu.DXSubMenuItem)e.Menu).Items.Remove(excludedItem);
                     }
 
                 }
