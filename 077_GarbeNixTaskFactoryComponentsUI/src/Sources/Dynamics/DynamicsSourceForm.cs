@@ -1374,7 +1374,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                                     // case, so the case labels must match the class names exactly.
                                     // Any other operand, such as a bare property or a nested
                                     // unary, falls to the null and not-null branch.
-                                    var operandType = (oper.Operand as DevExpress.Data.Filtering.CriteriaOperator).GetType().Name.ToUpper();
+                                    var operandType = oper.Operand.GetType().Name.ToUpper();
 
                                     switch (operandType)
                                     {
@@ -1498,7 +1498,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
 
                 string prop = string.Empty;
 
-                var operandType = (oper.Operand as DevExpress.Data.Filtering.CriteriaOperator).GetType().Name.ToUpper();
+                var operandType = oper.Operand.GetType().Name.ToUpper();
 
                 switch (operandType)
                 {
