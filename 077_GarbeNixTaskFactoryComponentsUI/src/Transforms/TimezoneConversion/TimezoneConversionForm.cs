@@ -184,7 +184,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.TimezoneConversion
                             var result = regex.Match(line);
                             if (result != null && result.Groups.Count > 1)
                             {
-                                autoTextCollection.Add(result.Groups[1].Value.ToString());
+                                autoTextCollection.Add(result.Groups[1].Value);
                             }
                         }
                     }

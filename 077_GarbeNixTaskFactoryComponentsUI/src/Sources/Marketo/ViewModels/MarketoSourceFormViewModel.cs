@@ -361,7 +361,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Marketo.ViewModels
             var matches = regx.Matches(url);
             if (matches.Count > 0)
             {
-                var match = matches[0].Groups[1].Value.ToString();
+                var match = matches[0].Groups[1].Value;
                 endPoint = endPoint.Replace("YOUR_REST_ID", match);
                 return endPoint;
             }
