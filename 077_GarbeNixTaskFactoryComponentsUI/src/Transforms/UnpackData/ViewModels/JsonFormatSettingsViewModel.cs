@@ -192,9 +192,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
                 // property left on the column.
                 outputColumn.CustomPropertyCollection.RemoveAll();
 
-                var t = outputColumn.CustomPropertyCollection.New();
-                t.Name = "Token Path";
-                t.Value = col.ColumnMetadata.ToString();
+                var pathProperty = outputColumn.CustomPropertyCollection.New();
+                pathProperty.Name = "Token Path";
+                pathProperty.Value = col.ColumnMetadata.ToString();
             }
         }
 

@@ -225,9 +225,9 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
                 // property left on the column.
                 outputColumn.CustomPropertyCollection.RemoveAll();
 
-                var t = outputColumn.CustomPropertyCollection.New();
-                t.Name = "Element XPath Query";
-                t.Value = col.ColumnMetadata.ToString();
+                var pathProperty = outputColumn.CustomPropertyCollection.New();
+                pathProperty.Name = "Element XPath Query";
+                pathProperty.Value = col.ColumnMetadata.ToString();
             }
         }
 
