@@ -133,10 +133,10 @@ namespace GarbeNix.TaskFactory.Tasks.UI.FileGatewayTask.Views
         {
             try
             {
-                var r = RowValidationRulesFilter.FilterDescriptors.ToList();
+                var rowRules = RowValidationRulesFilter.FilterDescriptors.ToList();
                 RowValidationRulesFilter.ItemPropertyDefinitions.Clear();
                 RowValidationRulesFilter.ItemPropertyDefinitions.AddRange(_viewModel.ColumnFilters);
-                RowValidationRulesFilter.FilterDescriptors.AddRange(r);
+                RowValidationRulesFilter.FilterDescriptors.AddRange(rowRules);
             }
             catch
             {
