@@ -167,7 +167,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels {
                     column.Precision = currentExternalColumn.Precision;
                     column.Scale = currentExternalColumn.Scale;
                     if (invalidExternalColumn != null) {
-                        column.InvaliExternalMetadataColumnId = invalidExternalColumn.ID;
+                        column.InvalidExternalMetadataColumnId = invalidExternalColumn.ID;
                     }
                     if (invalidOutputColumn != null) {
                         column.InvalidOutputLineageId = invalidOutputColumn.LineageID;
@@ -458,7 +458,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels {
             IDTSOutput100 invalidOutput = _metaData.OutputCollection[1];
             foreach (FileExternalOutputColumn column in _deletedColumns) {
                 RemoveExternalColumn(output.ExternalMetadataColumnCollection, column.ExternalColumnId);
-                RemoveExternalColumn(invalidOutput.ExternalMetadataColumnCollection, column.InvaliExternalMetadataColumnId);
+                RemoveExternalColumn(invalidOutput.ExternalMetadataColumnCollection, column.InvalidExternalMetadataColumnId);
                 RemoveColumnFromOutput(output, column.OutputColumnLineageId);
                 RemoveColumnFromOutput(invalidOutput, column.InvalidOutputLineageId);
             }
@@ -510,12 +510,12 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels {
                 // The invalid-rows output keeps its own external column with its own ID. A column
                 // loaded without a same-named column on the invalid output has this ID at 0, so
                 // that column is created here.
-                if (fileExColumn.InvaliExternalMetadataColumnId == 0) {
+                if (fileExColumn.InvalidExternalMetadataColumnId == 0) {
                     IDTSExternalMetadataColumn100 externalInvalidColumn = CreateExternalMetaDataColumn(invalidOutput, fileExColumn);
-                    fileExColumn.InvaliExternalMetadataColumnId = externalInvalidColumn.ID;
+                    fileExColumn.InvalidExternalMetadataColumnId = externalInvalidColumn.ID;
                 }
                 else {
-                    IDTSExternalMetadataColumn100 externalInvalidColumn = invalidOutput.ExternalMetadataColumnCollection.GetObjectByID(fileExColumn.InvaliExternalMetadataColumnId);
+                    IDTSExternalMetadataColumn100 externalInvalidColumn = invalidOutput.ExternalMetadataColumnCollection.GetObjectByID(fileExColumn.InvalidExternalMetadataColumnId);
                     UpdateExternalColumnProperties(externalInvalidColumn, fileExColumn);
                 }
                 // Column-level custom properties are written only to the main output's external
@@ -528,7 +528,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels {
                     outputColumn.ExternalMetadataColumnID = fileExColumn.ExternalColumnId;
 
                     IDTSOutputColumn100 invalidOutputColumn = SaveOutputColumn(invalidOutput, fileExColumn, fileExColumn.InvalidOutputLineageId);
-                    invalidOutputColumn.ExternalMetadataColumnID = fileExColumn.InvaliExternalMetadataColumnId;
+                    invalidOutputColumn.ExternalMetadataColumnID = fileExColumn.InvalidExternalMetadataColumnId;
                 }
                 else {
                     RemoveColumnFromOutput(output, fileExColumn.OutputColumnLineageId);

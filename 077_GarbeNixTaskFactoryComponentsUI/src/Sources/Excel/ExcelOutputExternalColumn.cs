@@ -24,6 +24,6 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel
         public int InvalidOutputLineageId { get; set; }
 
         [Browsable(false)]
-        public int InvaliExternalMetadataColumnId { get; set; }
+        public int InvalidExternalMetadataColumnId { get; set; }
     }
 }

@@ -562,7 +562,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
                     // creating duplicates.
                     if (externalColumn1 != null)
                     {
-                        columnMapping.InvaliExternalMetadataColumnId = externalColumn1.ID;
+                        columnMapping.InvalidExternalMetadataColumnId = externalColumn1.ID;
                     }
 
                     if (outputColumn1 != null)
@@ -865,7 +865,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
             foreach (var column in _deletedColumns)
             {
                 RemoveExternalColumn(output0.ExternalMetadataColumnCollection, column.ExternalColumnId);
-                RemoveExternalColumn(output1.ExternalMetadataColumnCollection, column.InvaliExternalMetadataColumnId);
+                RemoveExternalColumn(output1.ExternalMetadataColumnCollection, column.InvalidExternalMetadataColumnId);
                 RemoveColumnFromOutput(output0, column.OutputColumnLineageId);
                 RemoveColumnFromOutput(output1, column.InvalidOutputLineageId);
             }
@@ -921,14 +921,14 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
                     UpdateExternalColumnProperties(externalColumn0, fileExColumn);
                 }
 
-                if (fileExColumn.InvaliExternalMetadataColumnId == 0)
+                if (fileExColumn.InvalidExternalMetadataColumnId == 0)
                 {
                     var externalColumn1 = CreateExternalMetaDataColumn(output1, fileExColumn);
-                    fileExColumn.InvaliExternalMetadataColumnId = externalColumn1.ID;
+                    fileExColumn.InvalidExternalMetadataColumnId = externalColumn1.ID;
                 }
                 else
                 {
-                    var externalColumn1 = output1.ExternalMetadataColumnCollection.GetObjectByID(fileExColumn.InvaliExternalMetadataColumnId);
+                    var externalColumn1 = output1.ExternalMetadataColumnCollection.GetObjectByID(fileExColumn.InvalidExternalMetadataColumnId);
                     UpdateExternalColumnProperties(externalColumn1, fileExColumn);
                 }
 
@@ -943,7 +943,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Excel.ViewModels
 
                     SaveOutputColumn(output0, fileExColumn, fileExColumn.OutputColumnLineageId).ExternalMetadataColumnID = fileExColumn.ExternalColumnId;
 
-                    SaveOutputColumn(output1, fileExColumn, fileExColumn.InvalidOutputLineageId).ExternalMetadataColumnID = fileExColumn.InvaliExternalMetadataColumnId;
+                    SaveOutputColumn(output1, fileExColumn, fileExColumn.InvalidOutputLineageId).ExternalMetadataColumnID = fileExColumn.InvalidExternalMetadataColumnId;
                 }
                 else
                 {

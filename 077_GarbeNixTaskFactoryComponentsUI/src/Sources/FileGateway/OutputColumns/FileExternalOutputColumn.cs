@@ -27,7 +27,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.OutputColumns
         public int InvalidOutputLineageId { get; set; }
 
         [Browsable(false)]
-        public int InvaliExternalMetadataColumnId { get; set; }
+        public int InvalidExternalMetadataColumnId { get; set; }
 
         #endregion
 

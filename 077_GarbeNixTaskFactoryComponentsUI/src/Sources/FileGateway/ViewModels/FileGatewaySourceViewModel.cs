@@ -320,7 +320,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
 
                     if (invalidExternalColumn != null)
                     {
-                        outputColumn.InvaliExternalMetadataColumnId = invalidExternalColumn.ID;
+                        outputColumn.InvalidExternalMetadataColumnId = invalidExternalColumn.ID;
                     }
 
                     if (invalidOutputColumn != null)
@@ -549,7 +549,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
             foreach (FileExternalOutputColumn column in _deletedColumns)
             {
                 RemoveExternalColumn(output.ExternalMetadataColumnCollection, column.ExternalColumnId);
-                RemoveExternalColumn(invalidOut.ExternalMetadataColumnCollection, column.InvaliExternalMetadataColumnId);
+                RemoveExternalColumn(invalidOut.ExternalMetadataColumnCollection, column.InvalidExternalMetadataColumnId);
                 RemoveColumnFromOutput(output, column.OutputColumnLineageId);
                 RemoveColumnFromOutput(invalidOut, column.InvalidOutputLineageId);
             }
@@ -605,14 +605,14 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
                     UpdateExternalColumnProperties(externalColumn, fileExColumn);
                 }
 
-                if (fileExColumn.InvaliExternalMetadataColumnId == 0)
+                if (fileExColumn.InvalidExternalMetadataColumnId == 0)
                 {
                     var invalidExCol = CreateExternalMetaDataColumn(invalidOut, fileExColumn);
-                    fileExColumn.InvaliExternalMetadataColumnId = invalidExCol.ID;
+                    fileExColumn.InvalidExternalMetadataColumnId = invalidExCol.ID;
                 }
                 else
                 {
-                    IDTSExternalMetadataColumn100 invalidExCol = invalidOut.ExternalMetadataColumnCollection.GetObjectByID(fileExColumn.InvaliExternalMetadataColumnId);
+                    IDTSExternalMetadataColumn100 invalidExCol = invalidOut.ExternalMetadataColumnCollection.GetObjectByID(fileExColumn.InvalidExternalMetadataColumnId);
                     UpdateExternalColumnProperties(invalidExCol, fileExColumn);
                 }
 
@@ -623,7 +623,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels
                 if (fileExColumn.IncludeInOutput)
                 {
                     SaveOutputColumn(output, fileExColumn, fileExColumn.OutputColumnLineageId).ExternalMetadataColumnID = fileExColumn.ExternalColumnId;
-                    SaveOutputColumn(invalidOut, fileExColumn, fileExColumn.InvalidOutputLineageId).ExternalMetadataColumnID = fileExColumn.InvaliExternalMetadataColumnId;
+                    SaveOutputColumn(invalidOut, fileExColumn, fileExColumn.InvalidOutputLineageId).ExternalMetadataColumnID = fileExColumn.InvalidExternalMetadataColumnId;
                 }
                 else
                 {
