@@ -40,7 +40,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI.FileGateway
 
         #endregion
 
-        #region IDtsTaeskUI Members
+        #region IDtsTaskUI Members
 
         public void Delete(IWin32Window parentWindow)
         {

@@ -21,7 +21,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI.SharepointDocumentsTask
 
         #endregion
 
-        #region IDtsTaeskUI Members
+        #region IDtsTaskUI Members
 
         public void Delete(IWin32Window parentWindow)
         {
