@@ -8,10 +8,10 @@ Imports Microsoft.SqlServer.Dts.Pipeline
 Friend Class BulkWriter
     Implements IDisposable
 
-    Private _reader As A.SqlPipelineBufferBulkCopyReader
+    Private _reader As SqlPipelineBufferBulkCopyReader
 
     Public Sub Init(component As PipelineComponent, tableOrViewName As String, Optional rowFlagSettings As RowFlagColumnSettings = Nothing, Optional errorColumnIndex As Integer = -1)
-        _reader = New A.SqlPipelineBufferBulkCopyReader()
+        _reader = New SqlPipelineBufferBulkCopyReader()
         _reader.SetupWriter(component, tableOrViewName, rowFlagSettings, errorColumnIndex)
     End Sub
 
@@ -33,10 +33,10 @@ End Class
 Friend Class RowByRowWriter
     Implements IDisposable
 
-    Private _reader As A.OfflineRowsDataReader
+    Private _reader As OfflineRowsDataReader
 
     Public Sub Init(component As PipelineComponent, tableOrViewName As String, Optional rowFlagSettings As RowFlagColumnSettings = Nothing, Optional errorColumnIndex As Integer = -1)
-        _reader = New A.OfflineRowsDataReader()
+        _reader = New OfflineRowsDataReader()
         _reader.SetupWriter(component, tableOrViewName, rowFlagSettings, errorColumnIndex)
     End Sub
 

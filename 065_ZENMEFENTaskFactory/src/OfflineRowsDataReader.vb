@@ -1,5 +1,4 @@
 Imports ZENMEFEN.TaskFactory
-Namespace Global.A
 Class OfflineRowsDataReader
     Inherits SqlPipelineBufferBulkCopyReader
 
@@ -78,4 +77,3 @@ Class OfflineRowsDataReader
 
 End Class
 
-End Namespace

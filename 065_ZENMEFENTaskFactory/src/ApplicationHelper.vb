@@ -4,7 +4,6 @@ Imports Microsoft.SqlServer.Dts.Runtime
 Imports System.Runtime.InteropServices
 Imports System.ComponentModel
 
-Namespace Global.A
 ''' <summary>
 ''' Wraps the package that receives connections copied from another package.
 ''' </summary>
@@ -139,4 +138,3 @@ Class ApplicationHelper
         Return newVariable
     End Function
 End Class
-End Namespace

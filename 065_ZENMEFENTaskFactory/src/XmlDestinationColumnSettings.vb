@@ -1,7 +1,6 @@
 Imports ZENMEFEN.TaskFactory
 Imports Microsoft.SqlServer.Dts.Runtime.Wrapper
 
-Namespace Global.A
 ''' <summary>
 ''' Name, type, length, element flag, key flag and lineage are fixed at construction. The output
 ''' options below can change afterwards.
@@ -159,4 +158,3 @@ Friend Class XmlDestinationColumnSettings
     Private ReadOnly _isKey As Boolean
 
 End Class
-End Namespace

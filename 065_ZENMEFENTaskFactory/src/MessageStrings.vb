@@ -1,5 +1,4 @@
 Imports ZENMEFEN.TaskFactory
-Namespace Global.A
 ''' <summary>
 ''' Friend, so this is visible only inside this assembly and to the test assembly named in
 ''' InternalsVisibleTo.
@@ -32,4 +31,3 @@ Friend Class MessageStrings
     Public Const StyleDescription As String = "Whether this column is represented as an element or attribute"
 
 End Class
-End Namespace

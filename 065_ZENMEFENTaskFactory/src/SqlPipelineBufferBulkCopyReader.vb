@@ -16,7 +16,6 @@ Imports Microsoft.SqlServer.Dts.Runtime.Wrapper
 Imports Microsoft.SqlServer.Dts.Pipeline
 Imports Microsoft.SqlServer.Dts.Pipeline.Wrapper
 
-Namespace Global.A
 
 #Region "Data Records"
     ''' <summary>
@@ -761,4 +760,3 @@ Namespace Global.A
 #End Region
 
 
-End Namespace
