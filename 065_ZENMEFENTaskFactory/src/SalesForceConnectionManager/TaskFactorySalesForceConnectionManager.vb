@@ -477,12 +477,12 @@ Namespace SalesForceConnectionManager
     End Class
 End Namespace
 
-Namespace Global.A
+Namespace SalesForceConnectionManager
     ''' <summary>
     ''' Wraps another WebRequest and gzip-compresses the request body. Responses and all other
     ''' members pass straight to the inner request.
     ''' </summary>
-    Class MyWebRequest
+    Class GzipWebRequest
         Inherits WebRequest
         Private innerRequest As WebRequest
         Private myCompressionStream As Stream
