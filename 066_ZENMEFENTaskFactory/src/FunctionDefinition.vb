@@ -1,5 +1,4 @@
 Imports ZENMEFEN.TaskFactory
-Namespace Global.A
     ''' <summary>
     ''' Help entry for one expression function; Children and RelatedFunctions hold further entries.
     ''' </summary>
@@ -53,4 +52,3 @@ Namespace Global.A
 
 
     End Class
-End Namespace

@@ -1,7 +1,6 @@
 Imports ZENMEFEN.TaskFactory
 Imports Microsoft.SqlServer.Dts.Runtime.Wrapper
 
-Namespace Global.A
 ''' <summary>
 ''' Pairs a column name with its SSIS wrapper data type.
 ''' </summary>
@@ -11,4 +10,3 @@ Friend Class ColumnTypeInfo
     Public Property DataType As DataType
 
 End Class
-End Namespace

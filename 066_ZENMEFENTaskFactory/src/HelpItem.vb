@@ -1,5 +1,4 @@
 Imports ZENMEFEN.TaskFactory
-Namespace Global.A
     ''' <summary>
     ''' Shared base for help entries: a name plus its description text.
     ''' </summary>
@@ -16,4 +15,3 @@ Namespace Global.A
         Public Sub New()
         End Sub
     End Class
-End Namespace

@@ -1,5 +1,4 @@
 Imports ZENMEFEN.TaskFactory
-Namespace Global.A
 ''' <summary>
 ''' A ColumnBase that can also carry a lineage ID and a pipeline custom property collection.
 ''' </summary>
@@ -33,4 +32,3 @@ Friend Class IDTSInput2
         Me.IDTSCustomPropertyCollection100 = ipcp
     End Sub
 End Class
-End Namespace

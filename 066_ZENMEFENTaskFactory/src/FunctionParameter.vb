@@ -1,5 +1,4 @@
 Imports ZENMEFEN.TaskFactory
-Namespace Global.A
     ''' <summary>
     ''' Help entry for one function argument; type, default and remarks are stored as given.
     ''' </summary>
@@ -18,4 +17,3 @@ Namespace Global.A
         End Sub
 
     End Class
-End Namespace
