@@ -2,10 +2,10 @@ Imports ZENMEFEN.TaskFactory
 ''' <summary>
 ''' A ColumnBase that can also carry a lineage ID and a pipeline custom property collection.
 ''' </summary>
-Friend Class IDTSInput2
+Friend Class PipelineColumnInfo
     Inherits ZENMEFEN.TaskFactory.ColumnBase
 
-    Public IDTSCustomPropertyCollection100 As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSCustomPropertyCollection100
+    Public CustomPropertyCollection As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSCustomPropertyCollection100
     Public ComponentID As Integer
     Public lineageID As Integer
     Public Name As String
@@ -23,12 +23,12 @@ Friend Class IDTSInput2
     End Sub
 
     ''' <summary>
-    ''' This is the only constructor that sets lineageID and IDTSCustomPropertyCollection100. No
+    ''' This is the only constructor that sets lineageID and CustomPropertyCollection. No
     ''' constructor sets ComponentID, Name or value.
     ''' </summary>
     Public Sub New(ByVal inputName As String, ByVal inputDataType As Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType, ByVal inputLength As Integer, ByVal inputPrecision As Integer, ByVal inputScale As Integer, ByVal inputCodePage As Integer, ByVal id As Integer, ByVal ipcp As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSCustomPropertyCollection100)
         MyBase.New(inputName, inputDataType, inputLength, inputPrecision, inputScale, inputCodePage)
         Me.lineageID = id
-        Me.IDTSCustomPropertyCollection100 = ipcp
+        Me.CustomPropertyCollection = ipcp
     End Sub
 End Class
