@@ -18,17 +18,17 @@ Friend Class PipelineColumnInfo
 
     End Sub
 
-    Public Sub New(ByVal inputName As String, ByVal inputDataType As Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType, ByVal inputLength As Integer, ByVal inputPrecision As Integer, ByVal inputScale As Integer, ByVal inputCodePage As Integer)
-        MyBase.New(inputName, inputDataType, inputLength, inputPrecision, inputScale, inputCodePage)
+    Public Sub New(ByVal inputName As String, ByVal inputDataType As Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType, ByVal inputLength As Integer, ByVal inputCodePage As Integer, ByVal inputScale As Integer, ByVal inputPrecision As Integer)
+        MyBase.New(inputName, inputDataType, inputLength, inputCodePage, inputScale, inputPrecision)
     End Sub
 
     ''' <summary>
     ''' This is the only constructor that sets lineageID and CustomPropertyCollection. No
     ''' constructor sets ComponentID, Name or value.
     ''' </summary>
-    Public Sub New(ByVal inputName As String, ByVal inputDataType As Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType, ByVal inputLength As Integer, ByVal inputPrecision As Integer, ByVal inputScale As Integer, ByVal inputCodePage As Integer, ByVal id As Integer, ByVal ipcp As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSCustomPropertyCollection100)
-        MyBase.New(inputName, inputDataType, inputLength, inputPrecision, inputScale, inputCodePage)
-        Me.lineageID = id
-        Me.CustomPropertyCollection = ipcp
+    Public Sub New(ByVal inputName As String, ByVal inputDataType As Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType, ByVal inputLength As Integer, ByVal inputCodePage As Integer, ByVal inputScale As Integer, ByVal inputPrecision As Integer, ByVal inputLineageID As Integer, ByVal inputCustomProperties As Microsoft.SqlServer.Dts.Pipeline.Wrapper.IDTSCustomPropertyCollection100)
+        MyBase.New(inputName, inputDataType, inputLength, inputCodePage, inputScale, inputPrecision)
+        Me.lineageID = inputLineageID
+        Me.CustomPropertyCollection = inputCustomProperties
     End Sub
 End Class
