@@ -1780,21 +1780,21 @@ Partial Public Class ExpressionBaseComponent
 
         sColList1 = sColList1.Trim().Trim(","c)
 
-        Dim flag As Boolean
+        Dim validationFailed As Boolean
 
         ' Only the grouped columns are checked. Extra sorted upstream columns are ignored, but
         ' each grouped column must have exactly the expected SortKeyPosition.
         For Each colKeyPos As KeyValuePair(Of Integer, Integer) In exprSortedInput
             If Not sortedInput.ContainsKey(colKeyPos.Key) Then
-                flag = True
+                validationFailed = True
                 Exit For
             End If
             If sortedInput(colKeyPos.Key) <> exprSortedInput(colKeyPos.Key) Then
-                flag = True
+                validationFailed = True
                 Exit For
             End If
         Next
-        If flag Then
+        If validationFailed Then
             Dim strErr As String
             If String.IsNullOrEmpty(sColList) Then
                 strErr = "- The following column(s) [" & sColList1 & "] are grouped but not sorted in the upstream." & vbCrLf & _
