@@ -795,11 +795,11 @@ Class DynamicFlowProtoPackageBuilder
 #Region "Copy Components"
 
     Private Sub AssignReEngineeredPackageVariables(ByVal context As ProtoPackageContext)
-        Dim flag = 0
+        Dim failedPasses = 0
         ' At most two passes run. A DtsRuntimeException or COMException reloads the clone package
         ' from its file and restarts the loop; if the second pass fails too, the exception is
         ' rethrown.
-        While flag < 2
+        While failedPasses < 2
             Try
                 For Each variable As Variable In context.CloneTaskHost.Variables.OfType(Of Variable)()
                     ' System variables and $Project variables are never copied or renamed.
@@ -824,15 +824,15 @@ Class DynamicFlowProtoPackageBuilder
                                 Dim packageString As String = NewOldPackage.InnerXml
 
                                 'update the Variable Names when embedded within package
-                                Dim data2 As Regex = New Regex("\""([a-zA-Z0-9-_]+::)?(" & variable.Name & ")\""")
+                                Dim quotedNamePattern As Regex = New Regex("\""([a-zA-Z0-9-_]+::)?(" & variable.Name & ")\""")
                                 ' Rewrites quoted references and keeps any namespace prefix: with
                                 ' a clone variable Rows mapped to a root variable Count,
                                 ' "User::Rows" becomes "User::Count" and "Rows" becomes "Count".
-                                Dim newPackageString As String = data2.Replace(packageString, """$1" & rootVariable.Name & """")
-                                Dim data3 As Regex = New Regex(">([a-zA-Z0-9-_]+::)?(" & variable.Name & ")<")
+                                Dim newPackageString As String = quotedNamePattern.Replace(packageString, """$1" & rootVariable.Name & """")
+                                Dim elementTextPattern As Regex = New Regex(">([a-zA-Z0-9-_]+::)?(" & variable.Name & ")<")
                                 ' The same rewrite for element text: >User::Rows< becomes
                                 ' >User::Count<.
-                                newPackageString = data3.Replace(newPackageString, ">$1" & rootVariable.Name & "<")
+                                newPackageString = elementTextPattern.Replace(newPackageString, ">$1" & rootVariable.Name & "<")
 
                                 NewOldPackage.InnerXml = newPackageString
                                 newTask.LoadFromXML(NewOldPackage, Nothing)
@@ -847,13 +847,13 @@ Class DynamicFlowProtoPackageBuilder
                     End If
                 Next
             Catch ex As DtsRuntimeException
-                flag = flag + 1
-                If flag >= 2 Then Throw
+                failedPasses = failedPasses + 1
+                If failedPasses >= 2 Then Throw
                 context.ReloadPackage()
                 Continue While
             Catch ex As COMException
-                flag = flag + 1
-                If flag >= 2 Then Throw
+                failedPasses = failedPasses + 1
+                If failedPasses >= 2 Then Throw
                 context.ReloadPackage()
                 Continue While
             End Try
