@@ -971,7 +971,7 @@ Namespace DecryptConfigurationTask
                                 dt.Load(dbCmd.ExecuteReader)
                                 Return dt
                             Else
-                                Dim num As Integer = dbCmd.ExecuteNonQuery()
+                                dbCmd.ExecuteNonQuery()
                             End If
                         End Using
 

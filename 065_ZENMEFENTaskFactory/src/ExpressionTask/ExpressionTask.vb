@@ -313,7 +313,7 @@ Namespace ExpressionTask
                         Case enumExpressionTaskAction.ExecuteFunction
                             ' Runs the compiled function; no variable is written. Actions not
                             ' listed here, such as SetVariableProperty, do nothing at this step.
-                            Dim obj As Object = col.MethodDelegateNoArgs.Invoke()
+                            col.MethodDelegateNoArgs.Invoke()
                     End Select
 
                 Next
