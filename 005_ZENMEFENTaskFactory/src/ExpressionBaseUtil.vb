@@ -112,8 +112,8 @@ Public Module ExpressionBaseUtil
         ' task object.
         SortExpressionList(gridoutputColumns)
         SharedMethods.SetValue(mTaskHost, "VariableColumns", SerializeVariableColumnsToXml(gridoutputColumns))
-        Dim obj As ZENMEFEN.TaskFactory.ExpressionTask.ExpressionTask = mTaskHost.InnerObject
-        obj.ExpressionColumns = gridoutputColumns
+        Dim task As ZENMEFEN.TaskFactory.ExpressionTask.ExpressionTask = mTaskHost.InnerObject
+        task.ExpressionColumns = gridoutputColumns
     End Sub
 
     ''' <summary>
