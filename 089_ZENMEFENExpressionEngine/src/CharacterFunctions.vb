@@ -554,10 +554,10 @@ Module CharacterFunctions
         ' cannot match them again. The Xa..Xj flags are only ever set True, never reset, so
         ' callers must start them False. Replace with CompareMethod.Text matches
         ' case-insensitively.
-        Dim str1 As String = "<?aaa?>"
-        Dim str2 As String = "<?xxx?>"
-        Dim str3 As String = "<?yyy?>"
-        Dim str4 As String = "<?zzz?>"
+        Dim shortDayNameMarker As String = "<?aaa?>"
+        Dim monthNameMarker As String = "<?xxx?>"
+        Dim dayOfMonthMarker As String = "<?yyy?>"
+        Dim fullDayNameMarker As String = "<?zzz?>"
 
 
         funName = funName.ToUpper()
@@ -598,23 +598,23 @@ Module CharacterFunctions
         If format.IndexOf("DD", 0, StringComparison.InvariantCultureIgnoreCase) >= 0 Then
 
             If flag_TO_DATE AndAlso format.Trim.Length > 2 Then
-                ' Both branches hide DD behind str3. Whether it ends as "d" or "dd" is decided at
-                ' the restore step.
-                format = Replace(format, "dd", str3, Compare:=CompareMethod.Text)
+                ' Both branches hide DD behind dayOfMonthMarker. Whether it ends as "d" or "dd" is
+                ' decided at the restore step.
+                format = Replace(format, "dd", dayOfMonthMarker, Compare:=CompareMethod.Text)
             Else
-                format = Replace(format, "DD", str3, Compare:=CompareMethod.Text)
+                format = Replace(format, "DD", dayOfMonthMarker, Compare:=CompareMethod.Text)
             End If
         End If
         'DAY
         If format.IndexOf("DAY", 0, StringComparison.InvariantCultureIgnoreCase) >= 0 Then
-            format = Replace(format, "DAY", str4, Compare:=CompareMethod.Text)
+            format = Replace(format, "DAY", fullDayNameMarker, Compare:=CompareMethod.Text)
         End If
         'DY
         If format.IndexOf("DY", 0, StringComparison.InvariantCultureIgnoreCase) >= 0 Then
             If flag_TO_DATE Then
                 caller.RaiseOnTokenConvertError("DY format specifier not supported")
             Else
-                format = Replace(format, "DY", str1, Compare:=CompareMethod.Text)
+                format = Replace(format, "DY", shortDayNameMarker, Compare:=CompareMethod.Text)
             End If
         End If
         'D 
@@ -622,7 +622,7 @@ Module CharacterFunctions
             If flag_TO_DATE Then
                 ' In TO_DATE, D means day of month. Otherwise it is marked as day of week with
                 ' DTPART_D.
-                format = Replace(format, "D", str3, Compare:=CompareMethod.Text)
+                format = Replace(format, "D", dayOfMonthMarker, Compare:=CompareMethod.Text)
             Else
                 format = Replace(format, "D", DTPART_D, Compare:=CompareMethod.Text)
                 Xb = True
@@ -632,12 +632,12 @@ Module CharacterFunctions
         ' The placeholders are restored here: DY becomes "ddd" (short weekday name) and DAY
         ' becomes "dddd" (full name). TO_DATE days become "d", which .NET parsing accepts with one
         ' or two digits; other functions get "dd".
-        format = Replace(format, str1, "ddd")
-        format = Replace(format, str4, "dddd")
+        format = Replace(format, shortDayNameMarker, "ddd")
+        format = Replace(format, fullDayNameMarker, "dddd")
         If flag_TO_DATE Then
-            format = Replace(format, str3, "d")
+            format = Replace(format, dayOfMonthMarker, "d")
         Else
-            format = Replace(format, str3, "dd")
+            format = Replace(format, dayOfMonthMarker, "dd")
         End If
 
 
@@ -725,7 +725,7 @@ Module CharacterFunctions
 
         ' MMM in any case is hidden so the "mm" pass cannot cut it, and it is restored as "MMM"
         ' afterwards.
-        format = Replace(format, "mmm", str2, Compare:=CompareMethod.Text)
+        format = Replace(format, "mmm", monthNameMarker, Compare:=CompareMethod.Text)
         If flag_TO_DATE AndAlso format.Trim.Length > 2 Then
             format = Replace(format, "mm", "M", Compare:=CompareMethod.Text)
 
@@ -733,7 +733,7 @@ Module CharacterFunctions
             format = Replace(format, "mm", "MM", Compare:=CompareMethod.Text)
         End If
 
-        format = Replace(format, str2, "MMM", Compare:=CompareMethod.Text)
+        format = Replace(format, monthNameMarker, "MMM", Compare:=CompareMethod.Text)
 
         ' MI becomes minutes only after the month pass; otherwise the new "mm" would be turned
         ' into months.
