@@ -100,7 +100,7 @@ Public Class AdvancedExecuteProcessTask
             End If
             Execute = DTSExecResult.Success
         Catch ex As Exception
-            componentEvents.FireError(CInt(0), "Execute", ex.Message, String.Empty, 0)
+            componentEvents.FireError(0, "Execute", ex.Message, String.Empty, 0)
             Execute = DTSExecResult.Failure
         End Try
 
@@ -339,7 +339,7 @@ Public Class AdvancedExecuteProcessTask
 
         ' An empty step list fails validation, although Execute alone would accept it.
         If _processSteps Is Nothing OrElse _processSteps.Length = 0 Then
-            componentEvents.FireError(CInt(0), "Validate", "Please fill in the steps for this task.", String.Empty, 0)
+            componentEvents.FireError(0, "Validate", "Please fill in the steps for this task.", String.Empty, 0)
             Return DTSExecResult.Failure
         End If
 
@@ -351,7 +351,7 @@ Public Class AdvancedExecuteProcessTask
             Try
                 Dim PKGLocation As String = SharedMethods.ReplaceVariablesInMessage(p.StepCommand, m_variableDispenser)
             Catch ex As Exception
-                componentEvents.FireError(CInt(0), "Validate", "Could not validate the steps. Error is: " + ex.Message, String.Empty, 0)
+                componentEvents.FireError(0, "Validate", "Could not validate the steps. Error is: " + ex.Message, String.Empty, 0)
                 Return DTSExecResult.Failure
             End Try
         Next

@@ -1447,7 +1447,7 @@ Public Class SalesForceDestination
 
         ' Bulk job log messages are passed on only in debug mode.
         If _sendDebugMessages Then
-            ComponentMetaData.FireInformation(CInt(0), ComponentMetaData.Name, messageText, "", CInt(0), False)
+            ComponentMetaData.FireInformation(0, ComponentMetaData.Name, messageText, "", 0, False)
         End If
     End Sub
 
