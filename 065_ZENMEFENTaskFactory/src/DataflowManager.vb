@@ -280,8 +280,7 @@ Public Class DynamicFlowHelper
         Dim startBracket As Integer = refIdToken.IndexOf("[", StringComparison.Ordinal)
         Dim endBracket As Integer = refIdToken.IndexOf("]", StringComparison.Ordinal)
         ' The length excludes both brackets: end minus start minus one.
-        Dim columnName = refIdToken.Substring(startBracket + 1, endBracket - startBracket - 1)
-        Return columnName
+        Return refIdToken.Substring(startBracket + 1, endBracket - startBracket - 1)
     End Function
 
     ''' <summary>

@@ -87,8 +87,7 @@ Partial Public Class SharedMethods
                                                 Optional ByVal typeconverter As String = "",
                                                 Optional ByVal showinexpressionlist As Boolean = True) As IDTSCustomProperty100
 
-        Dim customProperty As IDTSCustomProperty100 = CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection, customPropertyName, description, defaultValue, typeconverter, showinexpressionlist)
-        Return customProperty
+        Return CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection, customPropertyName, description, defaultValue, typeconverter, showinexpressionlist)
 
     End Function
 

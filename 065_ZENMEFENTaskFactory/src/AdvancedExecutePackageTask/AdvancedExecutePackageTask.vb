@@ -1114,8 +1114,7 @@ Namespace AdvancedExecutePackageTask
         End Function
 
         Private Function FindColumnByName(inputColumns As IDTSInputColumnCollection100, columnName As String) As IDTSInputColumn100
-            Dim column = inputColumns.OfType(Of IDTSInputColumn100).FirstOrDefault(Function(c) c.IdentificationString = columnName)
-            Return column
+            Return inputColumns.OfType(Of IDTSInputColumn100).FirstOrDefault(Function(c) c.IdentificationString = columnName)
         End Function
 
         Private Function FindVirtualInputByName(inputColumns As IDTSVirtualInputColumnCollection100, columnName As String) As IDTSVirtualInputColumn100
@@ -1126,8 +1125,7 @@ Namespace AdvancedExecutePackageTask
             Dim columnNameWithoutQuotes As String = If(quotedMatch IsNot Nothing, quotedMatch.Value.Trim(""""c), String.Empty)
             ' Matching is case-insensitive and checks the identification string, then the name,
             ' then the unquoted name.
-            Dim column = inputColumns.OfType(Of IDTSVirtualInputColumn100).FirstOrDefault(Function(c) (String.Compare(c.IdentificationString, columnName, StringComparison.InvariantCultureIgnoreCase) = 0 OrElse String.Compare(c.Name, columnName, StringComparison.InvariantCultureIgnoreCase) = 0 OrElse String.Compare(c.Name, columnNameWithoutQuotes, StringComparison.InvariantCultureIgnoreCase) = 0))
-            Return column
+            Return inputColumns.OfType(Of IDTSVirtualInputColumn100).FirstOrDefault(Function(c) (String.Compare(c.IdentificationString, columnName, StringComparison.InvariantCultureIgnoreCase) = 0 OrElse String.Compare(c.Name, columnName, StringComparison.InvariantCultureIgnoreCase) = 0 OrElse String.Compare(c.Name, columnNameWithoutQuotes, StringComparison.InvariantCultureIgnoreCase) = 0))
         End Function
 
         Private Sub UpdateParameters(parentPackage As Package, childPackage As Package)

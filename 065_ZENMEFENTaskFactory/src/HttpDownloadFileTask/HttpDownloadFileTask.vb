@@ -351,8 +351,7 @@ Namespace HttpDownloadFileTask
 
                 If variables IsNot Nothing Then
                     Try
-                        Dim value As String = variables(Name).Value.ToString()
-                        Return value
+                        Return variables(Name).Value.ToString()
                     Finally
                         ' The lock is released once the value has been copied to a string, so others
                         ' can write the variable again.

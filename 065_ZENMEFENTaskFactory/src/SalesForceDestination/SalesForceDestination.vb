@@ -62,8 +62,7 @@ Public Class SalesForceDestination
 
     Friend ReadOnly Property UpsertExternalIdColumn As String
         Get
-            Dim upsertExternalID As String = Convert.ToString(ComponentMetaData.CustomPropertyCollection!UpsertExternalID.Value, CultureInfo.InvariantCulture)
-            Return upsertExternalID
+            Return Convert.ToString(ComponentMetaData.CustomPropertyCollection!UpsertExternalID.Value, CultureInfo.InvariantCulture)
         End Get
     End Property
     Private WithEvents _bulkJob As SalesForceBulkJob

@@ -152,8 +152,7 @@ Public Class TimerTask
         End If
 
         ' Base validation is reached only when none of the mode checks above failed.
-        Dim result = MyBase.Validate(connections, variableDispenser, componentEvents, log)
-        Return result
+        Return MyBase.Validate(connections, variableDispenser, componentEvents, log)
     End Function
 
 #End Region
