@@ -185,8 +185,7 @@ Public Class DynamicFlowHelper
     ''' </summary>
     Public Shared Function GetColumnNameFromRefID(refId As String) As String
         Dim splitParts As String() = refId.Split(New String() {"."}, StringSplitOptions.None)
-        Dim col As String = GetIndexValue(splitParts(2))
-        Return col
+        Return GetIndexValue(splitParts(2))
     End Function
 
     ''' <summary>

@@ -743,8 +743,7 @@ Public Class SharePointConnection
 
         Dim attachmentCollection = Me.mLists.GetAttachmentCollection(listName, id)
         Dim xmlAttachmentCollection = XElement.Parse(attachmentCollection.OuterXml)
-        Dim attachmentURLS = xmlAttachmentCollection.Elements().Select(Function(r) r.Value).ToList()
-        Return attachmentURLS
+        Return xmlAttachmentCollection.Elements().Select(Function(r) r.Value).ToList()
     End Function
 
     Public Sub DownloadFile(ByVal localFilePath As String, ByVal fileToDownloadUrl As String)

@@ -35,8 +35,7 @@ Public Class Benchmark
     Public Shared Function TimeTaken(dt1 As DateTime, dt2 As DateTime) As String
         Dim T = (dt2 - dt1)
         Dim elapsedtime = CDbl((T.TotalMilliseconds / 1000))
-        Dim elapsed As String = Math.Round(elapsedtime, 3) & vbTab & " sec (Ticks: " & T.Ticks & ")"
-        Return elapsed
+        Return Math.Round(elapsedtime, 3) & vbTab & " sec (Ticks: " & T.Ticks & ")"
     End Function
 
 End Class
@@ -543,8 +542,7 @@ Class SqlPipelineBufferBulkCopyReader
         Get
             DoesColumnExist(i)
             Dim indexIntoBuffer As Integer = _mColumnIndexes(i)
-            Dim columnValue As Object = GetColumnValue(indexIntoBuffer)
-            Return columnValue
+            Return GetColumnValue(indexIntoBuffer)
         End Get
     End Property 'Item
 

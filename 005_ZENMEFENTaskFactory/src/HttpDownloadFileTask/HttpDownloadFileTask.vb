@@ -398,8 +398,7 @@ Public Class HttpDownloadFileTask
                 ' The value is copied to a string before unlocking, so the read lock is held only
                 ' for this read.
                 Try
-                    Dim varName As String = lockedVariableCollection(variableName).Value.ToString
-                    Return varName
+                    Return lockedVariableCollection(variableName).Value.ToString
                 Finally
                     lockedVariableCollection.Unlock()
                 End Try
