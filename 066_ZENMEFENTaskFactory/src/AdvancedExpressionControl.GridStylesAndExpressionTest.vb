@@ -106,8 +106,7 @@ Partial Public Class AdvancedExpressionControl
     ''' Returns the ExpressionColumn bound to the row that is identified by the rowHandle.
     ''' </summary>
     Function GetRowData(rowHandle As Integer) As ExpressionColumn
-        Dim row As ExpressionColumn = CType(GridView1.GetRow(rowHandle), ExpressionColumn)
-        Return row
+        Return CType(GridView1.GetRow(rowHandle), ExpressionColumn)
     End Function
 
     ''' <summary>

@@ -127,8 +127,7 @@ Partial Public Class AdvancedExpressionControl
 
         Dim gvExpressions As GridView = Me.GridView1
 
-        Dim exprCol As ExpressionColumn = CType(gvExpressions.GetRow(gvExpressions.FocusedRowHandle), ExpressionColumn)
-        Return exprCol
+        Return CType(gvExpressions.GetRow(gvExpressions.FocusedRowHandle), ExpressionColumn)
 
     End Function
 

@@ -676,8 +676,7 @@ Public Class BaseForm
         ' Returns Nothing after showing an information box when the table query fails, so callers
         ' must accept Nothing.
         Try
-            Dim rows As DataRow() = CommonMethods.GetTablesFromDatabase(connection)
-            Return rows
+            Return CommonMethods.GetTablesFromDatabase(connection)
         Catch ex As Exception
             Dim result = MessageHandler.ShowMessage("Could not load tables. Error was " + ex.Message, "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
             Return Nothing

@@ -448,8 +448,7 @@ Public Class MappedColumnsBaseForm
 
         Dim identityField As String = GetIdentityField(destinationMetaDataTable)
         ' Builds a filter such as "IsAutoIncrement=1" to keep only the identity rows.
-        Dim rows As DataRow() = destinationMetaDataTable.Select(String.Format(CultureInfo.InvariantCulture, "{0}=1", identityField))
-        Return rows
+        Return destinationMetaDataTable.Select(String.Format(CultureInfo.InvariantCulture, "{0}=1", identityField))
 
     End Function
 

@@ -144,8 +144,7 @@ Namespace DataValidationTransform.UI
             ' The manifest resource name must match the embedded name exactly. If it does not, the
             ' stream is Nothing and the StreamReader above throws.
             Dim xmlPath As String = "ZENMEFEN.TaskFactory.Expression.xml"
-            Dim sampleXML As System.IO.Stream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(xmlPath)
-            Return sampleXML
+            Return System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(xmlPath)
         End Function
 
     End Module

@@ -110,8 +110,7 @@ Public Class ErrorOutputDescriptionForm
         ' Returns the output column's ID, not its lineage ID, and searches only the first output.
         ' A result of 0 means no column has that exact name, and callers treat that as absent.
         Dim col As IDTSOutputColumn100 = Me.Input_OutputMetadata.OutputCollection(0).OutputColumnCollection.Cast(Of IDTSOutputColumn100).FirstOrDefault(Function(c) c.Name = columnName)
-        Dim lineageID As Integer = If(col IsNot Nothing, col.ID, 0)
-        Return lineageID
+        Return If(col IsNot Nothing, col.ID, 0)
     End Function
 
     Private Sub CheckRemoveOutputColumn(ByVal columnName As String)

@@ -118,8 +118,7 @@ Namespace ExpressionTask.UI
         ''' reason.
         ''' </summary>
         Private Function ValidateExpression() As String
-            Dim err As String = String.Empty
-            Return err
+            Return String.Empty
         End Function
 
         Private Sub btnExpressionsMenu_Click(ByVal sender As Object, ByVal e As EventArgs)
