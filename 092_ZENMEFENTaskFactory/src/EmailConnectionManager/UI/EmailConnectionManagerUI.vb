@@ -28,8 +28,7 @@ Namespace EmailConnectionManager.UI
         ''' connectionUIArg is not used. Returns True only when the user closes the form with OK.
         ''' </summary>
         Public Function Edit(ByVal parentWindow As System.Windows.Forms.IWin32Window, ByVal connections As Microsoft.SqlServer.Dts.Runtime.Connections, ByVal connectionUIArg As Microsoft.SqlServer.Dts.Runtime.Design.ConnectionManagerUIArgs) As Boolean Implements Microsoft.SqlServer.Dts.Runtime.Design.IDtsConnectionManagerUI.Edit
-            Dim result As Boolean = EditEmailConnection(parentWindow, connections)
-            Return result
+            Return EditEmailConnection(parentWindow, connections)
         End Function
 
         Public Sub Initialize(ByVal connectionManager As Microsoft.SqlServer.Dts.Runtime.ConnectionManager, ByVal serviceProvider As System.IServiceProvider) Implements Microsoft.SqlServer.Dts.Runtime.Design.IDtsConnectionManagerUI.Initialize

@@ -26,8 +26,7 @@ Namespace ErrorOutputDescription.UI
 
             Using form As New ErrorOutputDescriptionForm(_md)
             
-                Dim editedOK As Boolean = (form.ShowDialog(parentWindow) = System.Windows.Forms.DialogResult.OK)
-                Return editedOK
+                Return form.ShowDialog(parentWindow) = System.Windows.Forms.DialogResult.OK
             End Using
         End Function
 

@@ -33,8 +33,7 @@ Namespace SalesForceConnectionManager.UI
         Public Function Edit(ByVal parentWindow As System.Windows.Forms.IWin32Window, ByVal connections As Microsoft.SqlServer.Dts.Runtime.Connections, ByVal connectionUIArg As Microsoft.SqlServer.Dts.Runtime.Design.ConnectionManagerUIArgs) As Boolean Implements Microsoft.SqlServer.Dts.Runtime.Design.IDtsConnectionManagerUI.Edit
 
             ' The connectionUIArg argument is not used; the same dialog handles edit and create.
-            Dim res As Boolean = EditConnection(parentWindow, connections)
-            Return res
+            Return EditConnection(parentWindow, connections)
 
         End Function
 

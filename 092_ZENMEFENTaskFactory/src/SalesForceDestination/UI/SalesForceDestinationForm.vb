@@ -64,8 +64,7 @@ Public Class SalesForceDestinationForm
     ''' The connection's Connect result must be an SforceService, or the cast throws.
     ''' </summary>
     Private Function GetSForceService(connection As SalesForceConnection) As SforceService
-        Dim result As SforceService = DirectCast(connection.Connect(), SforceService)
-        Return result
+        Return DirectCast(connection.Connect(), SforceService)
     End Function
 
     ''' <summary>
