@@ -1180,8 +1180,7 @@ Namespace AdvancedExecutePackageTask
         End Function
 
         Private Function FindColumn(ByVal columnCollection As IDTSInputColumnCollection100, columnId As String) As IDTSInputColumn100
-            Dim returnValue As IDTSInputColumn100 = (From x In columnCollection.OfType(Of IDTSInputColumn100)() Where x.IdentificationString = columnId).FirstOrDefault()
-            Return returnValue
+            Return (From x In columnCollection.OfType(Of IDTSInputColumn100)() Where x.IdentificationString = columnId).FirstOrDefault()
         End Function
 
         ''' <summary>
