@@ -11,9 +11,7 @@ Public Module ParserUtil
     ''' </summary>
     Public Function FindAllColumnPlaceholders(ByVal expression As String) As MatchCollection
         Dim regExp As New Regex("<<%(.*?)%>>", RegexOptions.IgnoreCase)
-        Dim matchCol As MatchCollection
-        matchCol = regExp.Matches(expression)
-        Return matchCol
+        Return regExp.Matches(expression)
     End Function
 
     ''' <summary>
