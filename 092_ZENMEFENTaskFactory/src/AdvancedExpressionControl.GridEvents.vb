@@ -461,9 +461,7 @@ Partial Public Class AdvancedExpressionControl
     End Sub
 
     Public Function GetRowData(ByVal rowHandle As Integer) As ExpressionColumn
-        Dim cExpressionRow As ExpressionColumn
-        cExpressionRow = DirectCast(GridView1.GetRow(rowHandle), ExpressionColumn)
-        Return cExpressionRow
+        Return DirectCast(GridView1.GetRow(rowHandle), ExpressionColumn)
     End Function
 
     Public Function GetRowDisplayText(ByVal rowHandle As Integer, ByRef retLengthStr As String, ByRef retPrecisionStr As String, _
