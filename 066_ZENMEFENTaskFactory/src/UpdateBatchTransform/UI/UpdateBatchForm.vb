@@ -429,13 +429,13 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
         ' Empty text is saved as 0. The Validating handler stops non-numeric or negative text from
         ' leaving the box.
         If Me.CommandTimeoutTextbox.Text.Length > 0 Then
-            Dim c As IDTSCustomProperty100 = Me.componentWrapper.SetComponentProperty("COMMAND_TIMEOUT", Me.CommandTimeoutTextbox.Text)
+            Me.componentWrapper.SetComponentProperty("COMMAND_TIMEOUT", Me.CommandTimeoutTextbox.Text)
         Else
             Me.componentWrapper.SetComponentProperty("COMMAND_TIMEOUT", 0)
         End If
         ' The checkbox is labelled "Turn off internal transaction", so Checked = True means the
         ' internal transaction is turned off.
-        Dim t3 As IDTSCustomProperty100 = Me.componentWrapper.SetComponentProperty("TURN_OFF_INTERNAL_TRANSACTION", Me.CommitTransactionCheckbox.Checked)
+        Me.componentWrapper.SetComponentProperty("TURN_OFF_INTERNAL_TRANSACTION", Me.CommitTransactionCheckbox.Checked)
         Return True
     End Function
 

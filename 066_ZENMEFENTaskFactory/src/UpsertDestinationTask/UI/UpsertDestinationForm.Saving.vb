@@ -149,29 +149,29 @@ Namespace UpsertDestinationTask.UI
                 ComponentMetaDataSource.RuntimeConnectionCollection("DestinationConnection").ConnectionManagerID = ConnectionsClass(cboDestinationConnectionManager.SelectedItem.ToString).ID
             End If
             If (Not cboDestinationTableName.SelectedItem Is Nothing) Then
-                Dim customProperty As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("DESTINATION_TABLE_NAME", cboDestinationTableName.SelectedItem.ToString)
+                DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("DESTINATION_TABLE_NAME", cboDestinationTableName.SelectedItem.ToString)
             End If
-            Dim customPropertyInsertRowsCount As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("INSERT_ROWS_COUNT_VARIABLE", InsertRowCountVariableComboBox.SelectedItem)
+            DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("INSERT_ROWS_COUNT_VARIABLE", InsertRowCountVariableComboBox.SelectedItem)
 
-            Dim customPropertyUpdateRowsCount As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("UPDATE_ROWS_COUNT_VARIABLE", UpdateRowCountVariableComboBox.SelectedItem)
+            DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("UPDATE_ROWS_COUNT_VARIABLE", UpdateRowCountVariableComboBox.SelectedItem)
 
 
-            Dim customPropertyEnableIdentityInsert As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ENABLE_IDENTITY_INSERT", chkEnableIdentityInsert.Checked)
+            DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ENABLE_IDENTITY_INSERT", chkEnableIdentityInsert.Checked)
             DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("UPDATE_METHOD", updateMDMethod)
 
-            Dim customPropertyAllowInserts As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ACTION_INSERT", InsertActionCheckbox.Checked)
-            Dim customPropertyAllowUpdates As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ACTION_UPDATE", UpdateActionCheckbox.Checked)
-            Dim customPropertyTurnOffInternalTransaction As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("TURN_OFF_INTERNAL_TRANSACTION", CommitTransactionCheckbox.Checked)
-            Dim customPropertyUseMergeStatement As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Use Merge Statement", UseMergeStatementCheckbox.Checked)
-            Dim customPropertyFailComponentForAfterScriptExceptions As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Fail Component If After Script Throws Exception", FailAfterScriptCheckbox.Checked)
+            DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ACTION_INSERT", InsertActionCheckbox.Checked)
+            DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ACTION_UPDATE", UpdateActionCheckbox.Checked)
+            DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("TURN_OFF_INTERNAL_TRANSACTION", CommitTransactionCheckbox.Checked)
+            DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Use Merge Statement", UseMergeStatementCheckbox.Checked)
+            DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Fail Component If After Script Throws Exception", FailAfterScriptCheckbox.Checked)
             DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Fail Component If Before Script Throws Exception", FailBeforeScriptCheckbox.Checked)
-            Dim customPropertyBeforeSCript As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Before Script", BeforeScriptTextbox.Document.Text)
-            Dim customPropertyAfterSCript As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("After Script", AfterScriptTextBox.Document.Text)
+            DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Before Script", BeforeScriptTextbox.Document.Text)
+            DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("After Script", AfterScriptTextBox.Document.Text)
             DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Table Hint", TableHintTextbox.Text)
 
             ' An empty timeout box is saved as 0. Any other text is stored as typed.
             If CommandTimeoutTextbox.Text.Length > 0 Then
-                Dim customPropertyCommandTimeout As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("COMMAND_TIMEOUT", CommandTimeoutTextbox.Text)
+                DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("COMMAND_TIMEOUT", CommandTimeoutTextbox.Text)
             Else
                 DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("COMMAND_TIMEOUT", 0)
             End If
@@ -182,17 +182,17 @@ Namespace UpsertDestinationTask.UI
             End If
 
 
-            Dim customProperty6 As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("UPSERT_METHOD", updateMethod)
-            Dim customproperty7 As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("AccessMode", CType(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value, Enums.UpsertAccessModeEnum))
+            DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("UPSERT_METHOD", updateMethod)
+            DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("AccessMode", CType(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value, Enums.UpsertAccessModeEnum))
             ' The variable name is written only in Variable mode. In other modes any earlier value
             ' is left in place.
             If (CType(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value, Enums.UpsertAccessModeEnum) = Enums.UpsertAccessModeEnum.TableFromVariable) Then
                 DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("OpenRowsetVariable", TableVariableCombobox.SelectedItem)
             End If
-            Dim customProperty8 As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Use Custom Temp Table", UseCustomTempTableCheckbox.Checked)
+            DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Use Custom Temp Table", UseCustomTempTableCheckbox.Checked)
             ' Unchecking clears the stored definition so that an old one is not kept.
             If UseCustomTempTableCheckbox.Checked Then
-                Dim customProperty9 As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Custom Temp Table Definition", TempTableSyntaxBox.Document.Text)
+                DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Custom Temp Table Definition", TempTableSyntaxBox.Document.Text)
             Else
                 DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("Custom Temp Table Definition", String.Empty)
             End If
@@ -201,11 +201,11 @@ Namespace UpsertDestinationTask.UI
             ' cmbErrorHandling.
             If updateMethod = Enums.UpsertMethod.RowFlagCompare Then
                 ComponentMetaDataSource.InputCollection(0).ErrorRowDisposition = DTSRowDisposition.RD_RedirectRow
-                Dim customProperty11 As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ROW_FLAG_COLUMN", RowFlagColumnCombobox.SelectedItem)
-                Dim customproperty12 As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ROW_FLAG_COLUMN_INSERT_VALUE", InsertValueForRowFlagTextbox.Text)
+                DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ROW_FLAG_COLUMN", RowFlagColumnCombobox.SelectedItem)
+                DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ROW_FLAG_COLUMN_INSERT_VALUE", InsertValueForRowFlagTextbox.Text)
                 DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ROW_FLAG_COLUMN_UPDATE_VALUE", UpdateValueForRowFlagTextbox.Text)
-                Dim customproperty13 As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ROW_FLAG_COLUMN_DELETE_VALUE", DeleteValueForRowFlagTextbox.Text)
-                Dim customproperty14 As IDTSCustomProperty100 = DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ROW_FLAG_COLUMN_REJECT_VALUE", RejectValueForRowFlagTextbox.Text)
+                DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ROW_FLAG_COLUMN_DELETE_VALUE", DeleteValueForRowFlagTextbox.Text)
+                DirectCast(DesignTimeComponent, IDTSDesigntimeComponent100).SetComponentProperty("ROW_FLAG_COLUMN_REJECT_VALUE", RejectValueForRowFlagTextbox.Text)
             Else
                 ComponentMetaDataSource.InputCollection(0).ErrorRowDisposition = SelectedErrorRowDisposition
             End If
