@@ -404,20 +404,20 @@ Public Class PGPMethods
                         Dim cData As Org.BouncyCastle.Bcpg.OpenPgp.PgpCompressedData = DirectCast(pgpObject, Org.BouncyCastle.Bcpg.OpenPgp.PgpCompressedData)
                         pgpFact = New Org.BouncyCastle.Bcpg.OpenPgp.PgpObjectFactory(cData.GetDataStream())
                     ElseIf TypeOf pgpObject Is Org.BouncyCastle.Bcpg.OpenPgp.PgpOnePassSignatureList Then
-                        Dim p1 As Org.BouncyCastle.Bcpg.OpenPgp.PgpOnePassSignatureList = DirectCast(pgpObject, Org.BouncyCastle.Bcpg.OpenPgp.PgpOnePassSignatureList)
-                        For pointer As Integer = 0 To p1.Count - 1
-                            p1(pointer).Encode(asciiStream)
+                        Dim onePassSignatures As Org.BouncyCastle.Bcpg.OpenPgp.PgpOnePassSignatureList = DirectCast(pgpObject, Org.BouncyCastle.Bcpg.OpenPgp.PgpOnePassSignatureList)
+                        For pointer As Integer = 0 To onePassSignatures.Count - 1
+                            onePassSignatures(pointer).Encode(asciiStream)
                         Next
 
                     ElseIf TypeOf pgpObject Is Org.BouncyCastle.Bcpg.OpenPgp.PgpLiteralData Then
-                        Dim p2 As Org.BouncyCastle.Bcpg.OpenPgp.PgpLiteralData = DirectCast(pgpObject, Org.BouncyCastle.Bcpg.OpenPgp.PgpLiteralData)
-                        Using os As IO.Stream = pgpLiteralDataGenerator.Open(asciiStream, Org.BouncyCastle.Bcpg.OpenPgp.PgpLiteralData.Binary, p2.FileName, p2.ModificationTime, New Byte(65535) {})
-                            Org.BouncyCastle.Utilities.IO.Streams.PipeAll(p2.GetInputStream(), os)
+                        Dim literalData As Org.BouncyCastle.Bcpg.OpenPgp.PgpLiteralData = DirectCast(pgpObject, Org.BouncyCastle.Bcpg.OpenPgp.PgpLiteralData)
+                        Using os As IO.Stream = pgpLiteralDataGenerator.Open(asciiStream, Org.BouncyCastle.Bcpg.OpenPgp.PgpLiteralData.Binary, literalData.FileName, literalData.ModificationTime, New Byte(65535) {})
+                            Org.BouncyCastle.Utilities.IO.Streams.PipeAll(literalData.GetInputStream(), os)
                         End Using
                     ElseIf TypeOf pgpObject Is Org.BouncyCastle.Bcpg.OpenPgp.PgpSignatureList Then
-                        Dim p3 As Org.BouncyCastle.Bcpg.OpenPgp.PgpSignatureList = DirectCast(pgpObject, Org.BouncyCastle.Bcpg.OpenPgp.PgpSignatureList)
-                        For pointer As Integer = 0 To p3.Count - 1
-                            p3(pointer).Encode(asciiStream)
+                        Dim signatures As Org.BouncyCastle.Bcpg.OpenPgp.PgpSignatureList = DirectCast(pgpObject, Org.BouncyCastle.Bcpg.OpenPgp.PgpSignatureList)
+                        For pointer As Integer = 0 To signatures.Count - 1
+                            signatures(pointer).Encode(asciiStream)
                         Next
                     End If
                     pgpObject = pgpFact.NextPgpObject()
