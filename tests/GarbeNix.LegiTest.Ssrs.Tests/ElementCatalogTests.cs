@@ -22,7 +22,7 @@ namespace GarbeNix.LegiTest.Ssrs.Tests
                 Assert.Equal(ExecuteReportAction.UniqueActionTypeId, action.UniqueTypeId);
                 var wizard = Assert.Single(catalog.TestSuiteWizardFactories);
                 Assert.Same(SsrsTestCategory.Instance, wizard.TestCategory);
-                Assert.Equal("AssemblyAttributes.SsrsTestSuiteWizard", wizard.CreateWizard().GetType().FullName);
+                Assert.Equal("GarbeNix.LegiTest.Ssrs.SsrsTestSuiteWizard", wizard.CreateWizard().GetType().FullName);
             }
         }
     }

@@ -7,7 +7,7 @@ using GarbeNix.Common.Providers.Ssrs;
 using GarbeNix.UI.Sql.Properties;
 using System.Xml.Linq;
 
-namespace AssemblyAttributes
+namespace GarbeNix.LegiTest.Ssrs
 {
     internal class SsrsParameterListOptionEditor : IComposedOptionEditor<IList<SsrsReportParameter>>
     {

@@ -5,9 +5,8 @@ using GarbeNix.LegiTest.Core.Assertions;
 using GarbeNix.LegiTest.Core.Composition;
 using GarbeNix.LegiTest.Core.Schema;
 using GarbeNix.LegiTest.Core.Categories;
-using GarbeNix.LegiTest.Ssrs;
 
-namespace AssemblyAttributes
+namespace GarbeNix.LegiTest.Ssrs
 {
     /// <summary>
     /// A wizard for creating tests for Microsoft SQL Server Reporting Services, enabling a test to run a report and

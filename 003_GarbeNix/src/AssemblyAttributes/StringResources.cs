@@ -1,6 +1,6 @@
 // Resource accessor for the texts of the SSRS wizard (StringResources.resx); the callers use it and no part
 // declares it.
-namespace AssemblyAttributes
+namespace GarbeNix.LegiTest.Ssrs
 {
     using System.Globalization;
     using System.Resources;

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.ComponentModel.Composition;
-using AssemblyAttributes;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Composition;
 

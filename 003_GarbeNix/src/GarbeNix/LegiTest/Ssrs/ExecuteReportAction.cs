@@ -2,7 +2,6 @@ using System;
 using System.CodeDom;
 using System.Collections.Generic;
 using System.Linq;
-using AssemblyAttributes;
 using GarbeNix.Common.Helper;
 using GarbeNix.Common.Options;
 using GarbeNix.Common.Providers.Ssrs;

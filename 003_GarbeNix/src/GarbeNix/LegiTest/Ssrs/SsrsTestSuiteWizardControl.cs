@@ -1,6 +1,5 @@
 using System.Windows;
 using System.Collections.Generic;
-using AssemblyAttributes;
 using GarbeNix.LegiTest.Contracts.Core;
 using GarbeNix.LegiTest.Core.Wizards;
 using GarbeNix.UI.VisualStudioExtensibility.Helper;

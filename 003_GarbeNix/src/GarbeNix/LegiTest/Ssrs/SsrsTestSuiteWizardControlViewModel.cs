@@ -6,7 +6,6 @@ using System.Linq;
 using System.Linq.Expressions;
 using System.Xml;
 using System.Xml.XPath;
-using AssemblyAttributes;
 using GalaSoft.MvvmLight;
 using GarbeNix.Common.Helper;
 using GarbeNix.Common.Providers.Ssrs;
