@@ -350,9 +350,7 @@ private readonly ISsisSourceProvider _sourceProvider = new SsisSourceProvider(ne
             // on to the reader.
             var package = _sourceProvider.LoadPackage(location, out project) as Package;
 
-            var root = SsisReader.ReadPackage(package, filterProvider);
-
-            return root;
+            return SsisReader.ReadPackage(package, filterProvider);
         }
 
         /// <summary>

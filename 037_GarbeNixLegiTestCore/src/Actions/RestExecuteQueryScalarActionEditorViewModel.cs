@@ -481,13 +481,12 @@ namespace GarbeNix.LegiTest.Core.Actions
             _restConnection.TimeoutSeconds = TimeoutSeconds;
             // The address, body, content type and every header value are resolved through the
             // action's parameterization before sending.
-            string results = _restConnection.GetApiWebRequestString(
+            return _restConnection.GetApiWebRequestString(
                 (WebRequestMethod) HttpMethod.Item,
                 _action.GetParameterizedValue(() => EndpointUrl),
                 _action.GetParameterizedValue(() => PostData),
                 _action.GetParameterizedValue(() => ContentType),
                 HeadersViewModel.Headers.Select(ProcessHeaderParameterization).ToList());
-            return results;
         }
 
         private void SetTestResults(object unpackResult)

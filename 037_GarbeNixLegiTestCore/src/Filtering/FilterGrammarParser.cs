@@ -68,9 +68,7 @@ namespace GarbeNix.LegiTest.Core.Filtering
 
             // Parsing can succeed and still fail here when the root expression is not one of the
             // requested kinds, for example a LIKE where a BETWEEN was expected.
-            var parsedNode = Validate(parsedTree.Root, expectedNodeTypes);
-
-            return parsedNode;
+            return Validate(parsedTree.Root, expectedNodeTypes);
         }
 
         /// <summary>

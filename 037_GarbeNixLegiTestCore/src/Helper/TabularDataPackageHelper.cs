@@ -30,8 +30,7 @@ namespace GarbeNix.LegiTest.Core.Helper
             }
 
             string json = File.ReadAllText(packageFile);
-            TabularDataPackage package = TabularDataTypeHelper.DeserializeObject<TabularDataPackage>(json);
-            return package;
+            return TabularDataTypeHelper.DeserializeObject<TabularDataPackage>(json);
         }
 
         public static IList<GridColumn> GetResourceColumns(string packageFile, string resourcePath)

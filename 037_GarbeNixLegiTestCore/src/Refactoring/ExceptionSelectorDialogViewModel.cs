@@ -397,8 +397,7 @@ namespace GarbeNix.LegiTest.Core.Refactoring
 			// only starts checked for types in the initial selection.
 			_recentExceptionList.Where(x => x != null).Select(x =>
 			{
-				var result = new TypeItem(x) { IsChecked = _selectedTypes.Contains(x) };
-				return result;
+				return new TypeItem(x) { IsChecked = _selectedTypes.Contains(x) };
 			}).OrderBy(x => x.Text).Each(RecentItems.Add);
 		}
 

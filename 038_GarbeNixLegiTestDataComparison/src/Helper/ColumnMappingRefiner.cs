@@ -40,12 +40,11 @@ namespace GarbeNix.LegiTest.DataComparison.Helper
                 return columnIndex;
             }
 
-            var index = typeHandlers.Select((handler, i) => new { handler, i })
+            return typeHandlers.Select((handler, i) => new { handler, i })
                 .Where(x => string.Equals(x.handler.ColumnName, columnName, StringComparison.OrdinalIgnoreCase))
                 .Select(x => x.i)
                 .DefaultIfEmpty(columnIndex)
                 .First();
-            return index;
         }
     }
 }

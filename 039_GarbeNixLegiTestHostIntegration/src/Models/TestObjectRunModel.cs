@@ -16,8 +16,7 @@ namespace GarbeNix.LegiTest.HostIntegration.Models {
     public DateTime? EndTime { get; set; }
     public Double RunTimeInSeconds {
       get {
-        var result = TestObjectRunModel.CalculateRunTime(this.StartTime, this.EndTime);
-        return result;
+        return TestObjectRunModel.CalculateRunTime(this.StartTime, this.EndTime);
       }
     }
     /// <summary>
@@ -28,8 +27,7 @@ namespace GarbeNix.LegiTest.HostIntegration.Models {
       if (endTime == null)
         return 0;
 
-      var result = (endTime.Value - startTime).TotalSeconds;
-      return result;
+      return (endTime.Value - startTime).TotalSeconds;
     }
     public TestObjectStatus TestObjectStatus { get; set; }
     public Int64 TestObjectId { get; set; }

@@ -72,9 +72,7 @@ namespace GarbeNix.LegiTest.TestResults.Models.Models
         /// </summary>
         public static byte[] CompressArray(byte[] array)
         {
-            byte[] converted = Encoding.UTF8.GetBytes(ArrayCompression.CompressToBase64String(array));
-
-            return converted;
+            return Encoding.UTF8.GetBytes(ArrayCompression.CompressToBase64String(array));
         }
 
         /// <summary>
@@ -83,9 +81,7 @@ namespace GarbeNix.LegiTest.TestResults.Models.Models
         /// </summary>
         public static byte[] DecompressArray(byte[] compressedBytes)
         {
-            var returnArray = ArrayCompression.DecompressFromBase64String(Encoding.UTF8.GetString(compressedBytes));
-
-            return returnArray;
+            return ArrayCompression.DecompressFromBase64String(Encoding.UTF8.GetString(compressedBytes));
         }
     }
 }
