@@ -136,7 +136,7 @@ namespace GarbeNix.LegiTest.Core.Actions {
             // The Regex is built only so its constructor can reject a malformed pattern with an
             // ArgumentException. The object itself is discarded, which is why the CA1806 warning
             // is suppressed on this method.
-            var foo = new Regex( pattern );
+            var patternRegex = new Regex( pattern );
           } catch ( ArgumentException ) {
             errors.Add( "Pattern specified is not valid" );
           }
