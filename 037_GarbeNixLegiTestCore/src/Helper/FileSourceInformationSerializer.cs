@@ -11,7 +11,7 @@ namespace GarbeNix.LegiTest.Core.Helper
     public static class FileSourceInformationSerializer
     {
         /// <summary>
-        /// WriteColumnList writes the literal 2, so this constant and that write must stay equal.
+        /// The column list format version that WriteColumnList writes.
         /// </summary>
         private const int ColumnSerializationVersion = 2;
         private const int ColumnsHeader = 43295234;
@@ -37,7 +37,7 @@ namespace GarbeNix.LegiTest.Core.Helper
             if (writer == null) throw new System.ArgumentNullException("writer");
 
             writer.Write(ColumnsHeader);
-            writer.Write(2);
+            writer.Write(ColumnSerializationVersion);
             writer.Write(columns.Count);
             foreach (var c in columns)
             {
