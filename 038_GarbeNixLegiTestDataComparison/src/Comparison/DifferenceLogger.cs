@@ -272,9 +272,9 @@ namespace GarbeNix.LegiTest.DataComparison.Comparison
             {
                 // Values outside 0..DifferenceRowDescriptionLimitMax are clamped rather than
                 // rejected. For example, -5 becomes 0 and 80 becomes 50.
-                if (value < 0)
+                if (value < DifferenceRowDescriptionLimitMin)
                 {
-                    _differenceRowDescriptionLimit = 0;
+                    _differenceRowDescriptionLimit = DifferenceRowDescriptionLimitMin;
                 }
                 else if (value > DifferenceRowDescriptionLimitMax)
                 {
