@@ -303,7 +303,7 @@ namespace GarbeNix.LegiTest.Core.Assertions
             // that order is not relied on.
             result.Add(UniqueTypeId.ToXAttribute("uniqueTypeId"));
             result.Add(CreationParameters.ToXElement());
-            result.Add(((IXElementSerializable)ErrorConfiguration).ToXElement());
+            result.Add(ErrorConfiguration.ToXElement());
 
             // The annotations element is left out when the list is empty; loading must therefore
             // accept a missing element.
@@ -343,7 +343,7 @@ namespace GarbeNix.LegiTest.Core.Assertions
             // Each stored annotation is read into a fresh instance and added to the existing list,
             // which fires the change notification for each item.
             element.DeserializeChildElements(AnnotationsElementName, Annotations, x => new Annotation());
-            ((IXElementSerializable)ErrorConfiguration).FromXElement(element);
+            ErrorConfiguration.FromXElement(element);
 
             // Subclass data is read only after all shared base state has been restored, so it can
             // depend on that state.

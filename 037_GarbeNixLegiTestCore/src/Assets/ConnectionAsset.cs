@@ -247,7 +247,7 @@ namespace GarbeNix.LegiTest.Core.Assets
         {
             // Only the first grid is returned. It is null when no grid is loaded or when the first
             // result is not a RowStoreGrid.Grid.
-            return GridCollectionLoader.LoadGrid(EffectiveProviderInvariantName, EffectiveConnectionString, query, diskBased, timeout).FirstOrDefault() as GarbeNix.Common.Sql.RowStoreGrid.Grid;
+            return GridCollectionLoader.LoadGrid(EffectiveProviderInvariantName, EffectiveConnectionString, query, diskBased, timeout).FirstOrDefault();
         }
 
         /// <summary>

@@ -40,7 +40,7 @@ namespace GarbeNix.LegiTest.Core.Assets
             // FileInformation and that is filled only when the content is read.
             if (OwningCollection != null && !IsContentLoaded)
             {
-                OwningCollection.ReadContentFor((ITestAsset)this);
+                OwningCollection.ReadContentFor(this);
             }
             return ValidationResultFactory.Create(errors =>
             {

@@ -277,7 +277,7 @@ namespace GarbeNix.LegiTest.Core.Assets
             // The name is captured before renaming, so a rename forced by the target collection
             // can be detected below.
             var oldName = Name;
-            ((ICollection<ITestAsset>)OwningCollection).Remove(this);
+            OwningCollection.Remove(this);
 
             // The asset is renamed to avoid a clash in the target before it is added. The asset
             // file name depends on the name, so the file may need to move again.

@@ -28,29 +28,29 @@ namespace GarbeNix.LegiTest.Core.Helper {
         public IAnnotationTarget Target => _target;
 
         /// <inheritdoc />
-        public Guid UniqueId => ((INamedComponent)Target).UniqueId;
+        public Guid UniqueId => Target.UniqueId;
 
         string INamedComponent.Name {
             // Every name member forwards to the target, so renaming the node renames the test
             // object it is attached to.
-            get => ((INamedComponent)Target).Name;
-            set => ((INamedComponent)Target).Name = value;
+            get => Target.Name;
+            set => Target.Name = value;
         }
 
         public string OldName {
-            get => ((INamedComponent)Target).OldName;
-            set => ((INamedComponent)Target).OldName = value;
+            get => Target.OldName;
+            set => Target.OldName = value;
         }
 
         /// <summary>
         /// These members cast Target to INamedComponent, so a target that does not implement it
         /// throws InvalidCastException on access.
         /// </summary>
-        public string ComponentTypeName => ((INamedComponent)Target).ComponentTypeName;
+        public string ComponentTypeName => Target.ComponentTypeName;
 
         public bool EditingName {
-            get => ((INamedComponent)Target).EditingName;
-            set => ((INamedComponent)Target).EditingName = value;
+            get => Target.EditingName;
+            set => Target.EditingName = value;
         }
 
         /// <summary>

@@ -32,7 +32,7 @@ namespace GarbeNix.LegiTest.Core.Helper
 
         private static object UniqueIdOf(GarbeNix.LegiTest.Contracts.Core.ITestResource obj)
         {
-            return obj.EmittingElement == null ? null : (object)((Contracts.Core.INamedComponent)obj.EmittingElement).UniqueId;
+            return obj.EmittingElement == null ? null : (object)obj.EmittingElement.UniqueId;
         }
 
         /// <summary>
@@ -50,7 +50,7 @@ namespace GarbeNix.LegiTest.Core.Helper
             return (obj.ResourceKey == null ? 0 : obj.ResourceKey.GetHashCode())
                     ^ (obj.TypeName == null ? 0 : obj.TypeName.GetHashCode())
                     ^ (obj.TypeFriendlyName == null ? 0 : obj.TypeFriendlyName.GetHashCode())
-                    ^ (obj.EmittingElement == null ? 0 : ((Contracts.Core.INamedComponent)obj.EmittingElement).UniqueId.GetHashCode());
+                    ^ (obj.EmittingElement == null ? 0 : obj.EmittingElement.UniqueId.GetHashCode());
         }
     }
 }

@@ -264,7 +264,7 @@ namespace GarbeNix.LegiTest.Core.Refactoring
             // Walk the imported items tree and remap all asset ids in option usages.
             foreach (ITestElement element in importableItems.SelectMany(x => x.GetAllElements()).ToList())
             {
-                foreach (TestAssetPickerOption option in ((IEditableElement)element).CreationParameters.OfType<TestAssetPickerOption>())
+                foreach (TestAssetPickerOption option in element.CreationParameters.OfType<TestAssetPickerOption>())
                 {
                     Guid newAssetId;
                     if (uniqueIdMapping.TryGetValue(option.Value, out newAssetId))

@@ -146,7 +146,7 @@ namespace GarbeNix.LegiTest.Core.Schema
                 // Only the first row is kept, in a grid compatible with the source, so the stored
                 // and serialized sample is at most one row.
                 _sampleGrid = sampleGrid.CreateCompatibleGrid(sampleGrid.Take(1).ToList());
-                _columns = ((IDataGrid)sampleGrid).TypeHandlers.Select(x => new GridColumn(x.ColumnIndex, x.ColumnName, x.ColumnType.ToString())).ToList();
+                _columns = sampleGrid.TypeHandlers.Select(x => new GridColumn(x.ColumnIndex, x.ColumnName, x.ColumnType.ToString())).ToList();
             }
 
             // An empty column set means the schema is still unknown, so an update is requested.

@@ -373,15 +373,15 @@ namespace GarbeNix.LegiTest.Core.Schema
             // Element order here defines the saved XML layout; the condition flag is written as an
             // attribute even though it sits among the child elements.
             var result = new XElement(TestGroupElementName,
-                ((IEnumerable<ICoverageTarget>)CoverageTargets).ToXElement(CoverageTargetsElementName),
-                ((IEnumerable<IAnnotation>)Annotations).ToXElement(AnnotationsElementName),
+                CoverageTargets.ToXElement(CoverageTargetsElementName),
+                Annotations.ToXElement(AnnotationsElementName),
                 ((GarbeNix.Common.Serialization.IXElementSerializable)Assets).ToXElement(AssetsElementName),
                 ConditionFlag.ToXAttribute(ConditionFlagAttributeName),
-                ((IEnumerable<ITestStepAction>)GroupInitializationSteps).ToXElement(GroupInitializationStepsElementName),
-                ((IEnumerable<ITestStepAction>)TestInitializationSteps).ToXElement(TestInitializationStepsElementName),
-                ((IEnumerable<ITest>)Tests).ToXElement(TestsElementName),
-                ((IEnumerable<ITestStepAction>)TestTeardownSteps).ToXElement(TestTeardownStepsElementName),
-                ((IEnumerable<ITestStepAction>)GroupTeardownSteps).ToXElement(GroupTeardownStepsElementName));
+                GroupInitializationSteps.ToXElement(GroupInitializationStepsElementName),
+                TestInitializationSteps.ToXElement(TestInitializationStepsElementName),
+                Tests.ToXElement(TestsElementName),
+                TestTeardownSteps.ToXElement(TestTeardownStepsElementName),
+                GroupTeardownSteps.ToXElement(GroupTeardownStepsElementName));
 
             // Base object data is added after the group content.
             AddToXElement(result);

@@ -37,20 +37,20 @@ namespace App.Validation
 			while (container != null)
 			{
 				container.Assets.OfType<IGridDataProvider>().Each(x => connections.Add(new ConnectionWrapper(x)));
-				container = ((ITestObject)container).Parent as ITestAssetContainer;
+				container = container.Parent as ITestAssetContainer;
 			}
 
 			// Finds elements whose picker options point at this asset, then collects every asset
 			// id those elements reference.
 			var referencingElements = new HashSet<ITestElement>(testSuite.GetAllElements().Where(element =>
-				((IEditableElement)element).CreationParameters.OfType<TestAssetPickerOption>()
-					.Any(assetOption => ((Option<Guid>)assetOption).Value == ((INamedComponent)asset).UniqueId)));
+				element.CreationParameters.OfType<TestAssetPickerOption>()
+					.Any(assetOption => assetOption.Value == asset.UniqueId)));
 
 			var referencedAssetIds = new HashSet<Guid>(referencingElements.SelectMany(element =>
-				((IEditableElement)element).CreationParameters.OfType<TestAssetPickerOption>()
-					.Select(option => ((Option<Guid>)option).Value)));
+				element.CreationParameters.OfType<TestAssetPickerOption>()
+					.Select(option => option.Value)));
 
-			return SelectConnection(connections, referencedAssetIds, ((INamedComponent)asset).UniqueId);
+			return SelectConnection(connections, referencedAssetIds, asset.UniqueId);
 		}
 
 		private static ConnectionSelector SelectConnection(IList<ConnectionWrapper> connections,

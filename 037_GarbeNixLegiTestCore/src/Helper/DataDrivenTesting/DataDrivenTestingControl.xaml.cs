@@ -128,7 +128,7 @@ namespace GarbeNix.LegiTest.Core.Helper.DataDrivenTesting
 
             if (result.HasValue && result.Value)
             {
-                ((ITestAssetContainer)TargetSuite).Assets.Add(dataProvider);
+                TargetSuite.Assets.Add(dataProvider);
                 ViewModel.AddConnection(dataProvider);
             }
         }
