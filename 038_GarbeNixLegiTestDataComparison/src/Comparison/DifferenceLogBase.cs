@@ -208,7 +208,7 @@ namespace GarbeNix.LegiTest.DataComparison.Comparison
             }
 
             // Version.
-            writer.Write((int)SerializationVersion);
+            writer.Write(SerializationVersion);
 
             this.Manifest.Serialize(writer);
             writer.WriteList(this.LeftTypeHandlers, TypeHandlerFactory.Write);
