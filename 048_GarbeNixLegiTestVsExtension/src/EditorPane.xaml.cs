@@ -753,14 +753,14 @@ namespace GarbeNix.LegiTest.VsExtension
 							break;
 						case tagVSQuerySaveResult.QSR_SaveOK:
 						{
-							hr = ((IVsUIShell) GetService(typeof (SVsUIShell))).SaveDocDataToFile(dwSave, (IPersistFileFormat) this, _fileName, out pbstrMkDocumentNew, out pfSaveCanceled);
+							hr = ((IVsUIShell) GetService(typeof (SVsUIShell))).SaveDocDataToFile(dwSave, this, _fileName, out pbstrMkDocumentNew, out pfSaveCanceled);
 							if (ErrorHandler.Failed(hr))
 								return hr;
 						}
 							break;
 						case tagVSQuerySaveResult.QSR_ForceSaveAs:
 							// The file has to be saved under a new name
-							hr = ((IVsUIShell) GetService(typeof (SVsUIShell))).SaveDocDataToFile(VSSAVEFLAGS.VSSAVE_SaveAs, (IPersistFileFormat) this, _fileName, out pbstrMkDocumentNew, out pfSaveCanceled);
+							hr = ((IVsUIShell) GetService(typeof (SVsUIShell))).SaveDocDataToFile(VSSAVEFLAGS.VSSAVE_SaveAs, this, _fileName, out pbstrMkDocumentNew, out pfSaveCanceled);
 							if (ErrorHandler.Failed(hr))
 								return hr;
 							break;
@@ -779,7 +779,7 @@ namespace GarbeNix.LegiTest.VsExtension
 					}
 
 					// This is a Save As operation, should not be tracking as the file is reopened after the save.
-					hr = ((IVsUIShell)GetService(typeof(SVsUIShell))).SaveDocDataToFile(dwSave, (IPersistFileFormat)this, _fileName, out pbstrMkDocumentNew, out pfSaveCanceled);
+					hr = ((IVsUIShell)GetService(typeof(SVsUIShell))).SaveDocDataToFile(dwSave, this, _fileName, out pbstrMkDocumentNew, out pfSaveCanceled);
 					if (ErrorHandler.Failed(hr)) return hr;
 					break;
 				default:

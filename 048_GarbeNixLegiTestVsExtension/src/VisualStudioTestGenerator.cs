@@ -138,7 +138,7 @@ namespace GarbeNix.LegiTest.VsExtension
             if (testSuite.Parameters.HasValues)
             {
                 TestSuiteParameterSet testSuiteParameterSet = new TestSuiteParameterSet();
-                testSuiteParameterSet.FromXElement(((IXElementSerializable)testSuite.Parameters).ToXElement());
+                testSuiteParameterSet.FromXElement(testSuite.Parameters.ToXElement());
                 // The settings are tied to this suite's id so they are applied only to this suite.
                 testSuiteParameterSet.ApplicableTestSuiteId = new Guid?(testSuite.UniqueId);
                 testSuiteParameterSet.SaveContentTo(Path.Combine(targetFolder.FullName, "parameters.legitestSettings"));

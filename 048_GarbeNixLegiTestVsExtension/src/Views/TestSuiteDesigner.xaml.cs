@@ -207,7 +207,7 @@ namespace GarbeNix.LegiTest.VsExtension.Views
                             break;
                         case TestObjectType.Asset:
                             {
-                                if (((ITestAssetContainer) test).Assets.Select(x => x.UniqueId).Contains(testObject.UniqueId))
+                                if (test.Assets.Select(x => x.UniqueId).Contains(testObject.UniqueId))
                                 {
                                     _viewModel.SelectedArea = "Assets";
                                     listbox = TestAssetsListBox;
@@ -244,7 +244,7 @@ namespace GarbeNix.LegiTest.VsExtension.Views
                         _viewModel.SelectedArea = "GroupTeardown";
                         listbox = SelectedTestGroupGroupTeardownStepsListBox;
                     }
-                    else if (((ITestAssetContainer)group).Assets.Select(x => x.UniqueId).Contains(testObject.UniqueId))
+                    else if (group.Assets.Select(x => x.UniqueId).Contains(testObject.UniqueId))
                     {
                         _viewModel.SelectedArea = "Assets";
                         listbox = GroupAssetsListBox;
@@ -258,7 +258,7 @@ namespace GarbeNix.LegiTest.VsExtension.Views
                         return;
                     }
 
-                    if (((ITestAssetContainer)suite).Assets.Select(x => x.UniqueId).Contains(testObject.UniqueId))
+                    if (suite.Assets.Select(x => x.UniqueId).Contains(testObject.UniqueId))
                     {
                         _viewModel.SelectedArea = "Assets";
                         listbox = SuiteAssetsListBox;
@@ -1260,7 +1260,7 @@ namespace GarbeNix.LegiTest.VsExtension.Views
             group.TestInitializationSteps.Each(x => x.IsEnabled = enabled);
             group.TestTeardownSteps.Each(x => x.IsEnabled = enabled);
             group.GroupTeardownSteps.Each(x => x.IsEnabled = enabled);
-            ((ITestAssetContainer)group).Assets.Each(x => x.IsEnabled = enabled);
+            group.Assets.Each(x => x.IsEnabled = enabled);
 
             // Without recursion only the group's own steps and assets change, which is how
             // ancestors are enabled for a single test.
@@ -1288,7 +1288,7 @@ namespace GarbeNix.LegiTest.VsExtension.Views
             });
             test.Assertions.Each(x => x.IsEnabled = enabled);
             test.TeardownSteps.Each(x => x.IsEnabled = enabled);
-            ((ITestAssetContainer)test).Assets.Each(x => x.IsEnabled = enabled);
+            test.Assets.Each(x => x.IsEnabled = enabled);
 
             // Disabling, or enabling a test whose parent is already enabled, stops here. Enabling
             // a test under a disabled group enables each ancestor without recursion, so sibling
