@@ -54,9 +54,6 @@ namespace GarbeNix.LegiTest.Ssis
 
       public override IEnumerable<CodeStatement> CreateStatements(ITestSuiteContainer container, IGenerationContext context)
       {
-         // The cast always succeeds here, since this method runs on an ExecutePackageAction.
-         var thisAsAction = this as ExecutePackageAction;
-
          #region Actual code...
 
          // The generated test calls into the SSIS provider types, so the test project needs a
@@ -66,7 +63,7 @@ namespace GarbeNix.LegiTest.Ssis
          // Emits statements declaring the "package" and "actionProvider" variables that the
          // generated Execute call below refers to by name; renaming either side breaks the
          // generated code.
-         foreach (var statement in PackageHolder.GetResourceWithActionProvider(context, thisAsAction.PackageHolderKey, "package", "actionProvider"))
+         foreach (var statement in PackageHolder.GetResourceWithActionProvider(context, PackageHolderKey, "package", "actionProvider"))
          {
             yield return statement;
          }
@@ -77,7 +74,7 @@ namespace GarbeNix.LegiTest.Ssis
          yield return new CodeVariableDeclarationStatement(typeof(bool), "executionResult", new CodeMethodInvokeExpression(new CodeVariableReferenceExpression("actionProvider"), "Execute", new CodeVariableReferenceExpression("package"), new CodeDirectionExpression(FieldDirection.Out, new CodeVariableReferenceExpression("messages"))));
          
          var resultReference = new CodeVariableReferenceExpression("executionResult");
-         if (thisAsAction.FailOnPackageFailure)
+         if (FailOnPackageFailure)
          {
             var failMessage = new CodeBinaryOperatorExpression(new CodePrimitiveExpression("Package execution failed: "), CodeBinaryOperatorType.Add, new CodeVariableReferenceExpression("messages"));
             foreach (var statement in container.GenerationTarget.AssertEmitter.True(UniqueId, Name, Strings.ExecutePackageAction_CreateStatements_Package_Execution_Result, resultReference, new CodePrimitiveExpression(true), resultReference, failMessage))
@@ -88,7 +85,7 @@ namespace GarbeNix.LegiTest.Ssis
 
          // The store is emitted whether or not the assert is, so later steps can read the success
          // flag even when failing the test is turned off.
-         yield return context.TestResources.Store(thisAsAction.TargetResourceKey, resultReference);
+         yield return context.TestResources.Store(TargetResourceKey, resultReference);
 
          #endregion
       }
