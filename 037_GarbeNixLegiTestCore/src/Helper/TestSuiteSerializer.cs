@@ -276,7 +276,7 @@ namespace GarbeNix.LegiTest.Core.Helper
             // The name used for the asset path is the one read from the content, not the file
             // name; the returned value of LoadContentFromString is not used.
             var o = new TestSuite();
-            TestSuite loaded = o.LoadContentFromString(testSuiteContent);
+            o.LoadContentFromString(testSuiteContent);
 
             string assetPath = GenerateAssetPathFrom(testSuiteFileName, o.Name);
             o.GetAllAssetCollections().Each(x => x.AssetPath = assetPath);

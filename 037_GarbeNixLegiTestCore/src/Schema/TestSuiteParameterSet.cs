@@ -165,10 +165,9 @@ namespace GarbeNix.LegiTest.Core.Schema
 
             foreach (var newParameter in parameters)
             {
-                var p = newParameter;
                 // Names match without regard to case. Only the first existing match is considered,
                 // so duplicates that are already present are left as they are.
-                AddOrReplaceItem(Parameters, x => string.Equals(x.Name, p.Name, StringComparison.OrdinalIgnoreCase), p,
+                AddOrReplaceItem(Parameters, x => string.Equals(x.Name, newParameter.Name, StringComparison.OrdinalIgnoreCase), newParameter,
                                  replaceExistingValues);
             }
         }
@@ -186,11 +185,10 @@ namespace GarbeNix.LegiTest.Core.Schema
 
             foreach (var newMapping in mappings)
             {
-                var m = newMapping;
                 AddOrReplaceItem(Mappings,
-                                 x => x.TargetElementId == m.TargetElementId &&
-                                      string.Equals(x.TargetPropertyName, m.TargetPropertyName,
-                                                    StringComparison.OrdinalIgnoreCase), m, replaceExistingValues);
+                                 x => x.TargetElementId == newMapping.TargetElementId &&
+                                      string.Equals(x.TargetPropertyName, newMapping.TargetPropertyName,
+                                                    StringComparison.OrdinalIgnoreCase), newMapping, replaceExistingValues);
             }
         }
 
