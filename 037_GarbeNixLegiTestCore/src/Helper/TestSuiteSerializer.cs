@@ -275,13 +275,13 @@ namespace GarbeNix.LegiTest.Core.Helper
         {
             // The name used for the asset path is the one read from the content, not the file
             // name; the returned value of LoadContentFromString is not used.
-            var o = new TestSuite();
-            o.LoadContentFromString(testSuiteContent);
+            var suite = new TestSuite();
+            suite.LoadContentFromString(testSuiteContent);
 
-            string assetPath = GenerateAssetPathFrom(testSuiteFileName, o.Name);
-            o.GetAllAssetCollections().Each(x => x.AssetPath = assetPath);
+            string assetPath = GenerateAssetPathFrom(testSuiteFileName, suite.Name);
+            suite.GetAllAssetCollections().Each(x => x.AssetPath = assetPath);
 
-            return ProcessDeserializedTestSuite(o, loadAssetContent);
+            return ProcessDeserializedTestSuite(suite, loadAssetContent);
         }
 
         private static string GenerateAssetPathFrom(string testSuiteFileName, string name)

@@ -411,7 +411,7 @@ namespace GarbeNix.LegiTest.Core.Schema
 
                 // The original text is kept so that invalid Liquid syntax leaves the value
                 // untouched. The "%" pass below still runs on that unchanged text.
-                var v = value;
+                var originalValue = value;
                 try
                 {
                     value = Template.Parse(value).Render(Hash.FromDictionary(testValues));
@@ -419,7 +419,7 @@ namespace GarbeNix.LegiTest.Core.Schema
                 catch (LiquidException)
                 {
                     // The template, itself, isn't valid for liquid syntax. We want to silently ignore this.
-                    value = v;
+                    value = originalValue;
                 }
             }
 
