@@ -22,7 +22,7 @@ namespace GarbeNix.LegiTest.Core.Elements
                 // Static, so one dictionary is shared by every test of the generated class.
                 CodeMemberField @field = new CodeMemberField(Type, Name) { Attributes = MemberAttributes.Static };
                 // The index returned by Add is not used.
-                int i = @field.Comments.Add(new CodeCommentStatement(Strings.GroupTestResources_FieldDeclaration_Test_resources_set_up_by_group_initialization__used_to_initialize_the_test_resources_before_each_test));
+                @field.Comments.Add(new CodeCommentStatement(Strings.GroupTestResources_FieldDeclaration_Test_resources_set_up_by_group_initialization__used_to_initialize_the_test_resources_before_each_test));
                 return @field;
             }
         }

@@ -21,7 +21,7 @@ namespace GarbeNix.LegiTest.Core.Elements
                 // No Static attribute, so each test class instance holds its own dictionary,
                 // unlike the group resources.
                 CodeMemberField @field = new CodeMemberField(Type, Name);
-                int i = @field.Comments.Add(new CodeCommentStatement(Strings.TestResources_FieldDeclaration_Test_resources_used_for_passing_resources_between_steps));
+                @field.Comments.Add(new CodeCommentStatement(Strings.TestResources_FieldDeclaration_Test_resources_used_for_passing_resources_between_steps));
                 return @field;
             }
         }

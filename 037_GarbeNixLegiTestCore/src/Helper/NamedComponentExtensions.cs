@@ -57,8 +57,6 @@ namespace GarbeNix.LegiTest.Core.Helper
 
         public static string GetUniqueString(string desiredValue, IEnumerable<string> existingValues)
         {
-            var newValue = desiredValue;
-
             var currentValue = desiredValue;
             var duplicateNameTrimmings = DuplicateNameTrimmer.Matches(desiredValue).OfType<Match>().FirstOrDefault();
             if (duplicateNameTrimmings != null)

@@ -159,7 +159,7 @@ namespace GarbeNix.LegiTest.Core.Helper
             var diff = new XmlDiff(expectedXml, actualXml);
             // The success flag is decided by XmlCompareResult from whether the diff list is empty,
             // not by this return value.
-            var matches = diff.CompareDocuments(diffOptions);
+            diff.CompareDocuments(diffOptions);
 
             return new XmlCompareResult(diff.DiffNodeList);
         }
