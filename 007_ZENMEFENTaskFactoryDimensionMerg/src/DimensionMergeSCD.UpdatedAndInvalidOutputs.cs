@@ -691,7 +691,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
             IDTSOutputColumn100 outputColumn = SSISUtility.FindColumnByName(_config.Output_InvalidInput, invalidInputSourceColumn.Name);
             if (outputColumn != null)
             {
-                int iInvalidInputSource = 0;
+                int iInvalidInputSource;
                 try
                 {
                     // The buffer index comes from the column's lineage ID in the output buffer,
@@ -716,7 +716,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
             IDTSOutputColumn100 outputColumnErrDesc = SSISUtility.FindColumnByName(_config.Output_InvalidInput, invalidInputErrorDescColumn.Name);
             if (outputColumnErrDesc != null)
             {
-                int iInvalidInputErrorDesc = 0;
+                int iInvalidInputErrorDesc;
                 try
                 {
                     iInvalidInputErrorDesc = base.BufferManager.FindColumnByLineageID(_config.Output_InvalidInput.Buffer, outputColumnErrDesc.LineageID);

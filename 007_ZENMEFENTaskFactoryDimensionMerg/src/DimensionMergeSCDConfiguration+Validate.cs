@@ -319,7 +319,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                     if (scd2CurrentColumn == null
                             && (scd2EffectiveDateColumn == null || scd2ExpiryDateColumn == null))
                     {
-                        string activeType = "";
+                        string activeType;
                         if (scd2EffectiveDateColumn == null)
                         {
                             activeType = SCDColumnType.SCD2EffectiveDate.Name;
