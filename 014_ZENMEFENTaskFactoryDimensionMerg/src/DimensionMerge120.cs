@@ -28,7 +28,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
             object arg,
             IFormatProvider formatProvider)
         {
-            int radix = 0; byte[] bValue; string result;
+            int radix; byte[] bValue; string result;
             // Determine the output format to use.
             string formatUpper = string.Empty;
             if (!string.IsNullOrEmpty(format))

@@ -453,7 +453,6 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
         {
             if (e.Data.GetDataPresent(typeof(string)))
             {
-                object o = e.Data.GetData(typeof(string));
                 // Only a drop accepted as a link by DragOver goes on to change mappings.
                 if (e.Effect == DragDropEffects.Link)
                 {
@@ -611,7 +610,6 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
         {
             if (e.Data.GetDataPresent(typeof(string)))
             {
-                object o = e.Data.GetData(typeof(string));
                 if (e.Effect == DragDropEffects.Link)
                 {
                     // Convert screen coordinates to the grid's client area before hit testing.
@@ -626,8 +624,6 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                         // Dropping onto the second grid means the dragged name is a first-table
                         // column and the target row is a second-table column.
                         BeforeMappingEventArgs args = new BeforeMappingEventArgs(
-                            _firstTableColumns[source], _secondTableColumns[destination]);
-                        AfterMappingEventArgs afterArgs = new AfterMappingEventArgs(
                             _firstTableColumns[source], _secondTableColumns[destination]);
 
                         // if dragged from source, need to make sure removing is allowed before checking destination.
