@@ -315,7 +315,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
             SSISUtility.CustomProperty.SerializeProperty(writer, "Name", _name, (string)null);
             // The lineage is written as text with a leading "#" and compared against "-1" as the
             // default, unlike the other integer fields.
-            SSISUtility.CustomProperty.SerializeProperty(writer, "LineageID", string.Format("#{0}", _lineageID), ((int)-1).ToString());
+            SSISUtility.CustomProperty.SerializeProperty(writer, "LineageID", string.Format("#{0}", _lineageID), (-1).ToString());
             SSISUtility.CustomProperty.SerializeProperty(writer, "DataType", (int)_dataType, (int)ColumnInformation.DEFAULT_DATATYPE);
             SSISUtility.CustomProperty.SerializeProperty(writer, "Length", _length, ColumnInformation.DEFAULT_FIELDLENGTH);
             SSISUtility.CustomProperty.SerializeProperty(writer, "Precision", _precision, ColumnInformation.DEFAULT_PRECISION);
