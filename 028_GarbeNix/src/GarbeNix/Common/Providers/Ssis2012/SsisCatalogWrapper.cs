@@ -514,7 +514,6 @@ namespace GarbeNix.Common.Providers.Ssis2012
       }
 
       // The project is left open, so that the returned package stays usable.
-      object associatedProject;
       return LoadPackageWithConnections(
         catalogServerName,
         catalogName,
@@ -524,7 +523,7 @@ namespace GarbeNix.Common.Providers.Ssis2012
         projectPassword,
         connectTimeoutInSeconds,
         null,
-        out associatedProject).Package;
+        out _).Package;
     }
 
     /// <summary>
