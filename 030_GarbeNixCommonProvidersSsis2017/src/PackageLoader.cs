@@ -125,8 +125,7 @@ namespace GarbeNix.Common.Providers.Ssis2017
         {
             // The project is never retained through this overload, so the out value stays null and
             // is dropped.
-            object associatedProject;
-            return LoadPackage(fileSystemObject, connectTimeoutInSeconds, out associatedProject, dtsEvents, false);
+            return LoadPackage(fileSystemObject, connectTimeoutInSeconds, out _, dtsEvents, false);
         }
 
         /// <summary>
