@@ -153,9 +153,7 @@ namespace GarbeNix.Common.Providers.Ssrs
                     // items, so it would add each file a second time under the project node.
                     if (extension != ".RPTPROJ")
                     {
-                        ReportProcessorInfo extensionData;
-
-                        if (_knownExtensions.TryGetValue(extension, out extensionData))
+                        if (_knownExtensions.TryGetValue(extension, out _))
                         {
                             ProcessFileLocation(directory, file.FullName, preFilterProvider, message, referenceResolver);
                         }

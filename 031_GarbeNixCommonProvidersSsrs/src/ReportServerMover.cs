@@ -608,19 +608,16 @@ namespace GarbeNix.Common.Providers.Ssrs
 
 		private static void CopySsrsObject( ReportingService2010SoapClient targetClient, CatalogItemCopyInfo copyInfo, byte[] definition, bool isSharePoint )
 		{
-			Warning[] warnings;
-			CatalogItem item;
 			// In native mode an empty parent folder means the root "/". In SharePoint mode
 			// TargetPath is passed through unchanged.
 			string folderPath = (string.IsNullOrWhiteSpace(copyInfo.TargetPath) && !isSharePoint) ? "/" : copyInfo.TargetPath;
-			targetClient.CreateCatalogItem(null, copyInfo.ItemType.ToString(), copyInfo.TargetName, folderPath, copyInfo.OverwriteExisting, definition, new Property[0], out item, out warnings);
+			targetClient.CreateCatalogItem(null, copyInfo.ItemType.ToString(), copyInfo.TargetName, folderPath, copyInfo.OverwriteExisting, definition, new Property[0], out _, out _);
 		}
 
 		private static void CopyDataSource( ReportingService2010SoapClient targetClient, CatalogItemCopyInfo copyInfo, DataSourceDefinition definition, bool isSharePoint )
 		{
-			CatalogItem item;
 			string folderPath = (string.IsNullOrWhiteSpace(copyInfo.TargetPath) && !isSharePoint) ? "/" : copyInfo.TargetPath;
-			targetClient.CreateDataSource(null, copyInfo.TargetName, folderPath, copyInfo.OverwriteExisting, definition, new Property[0], out item);
+			targetClient.CreateDataSource(null, copyInfo.TargetName, folderPath, copyInfo.OverwriteExisting, definition, new Property[0], out _);
 		}
 
 		private static IEnumerable<ReportMetadata> ResolveDependencies(ReportingService2010SoapClient client, ReportMetadata reportMetadata)

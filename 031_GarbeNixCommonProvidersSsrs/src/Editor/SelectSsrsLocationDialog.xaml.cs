@@ -55,7 +55,7 @@ namespace GarbeNix.Common.Providers.Ssrs.Editor
 
             // Sets a native window handle as the owner, so the dialog centres on it and stays
             // modal to it.
-            var interopHelper = new WindowInteropHelper(dialog) { Owner = owner };
+            new WindowInteropHelper(dialog) { Owner = owner };
             var result = dialog.ShowDialog();
             // Returns null when the user closes or cancels the dialog, so callers cannot tell a
             // cancel from an empty location.
