@@ -91,7 +91,7 @@ namespace GarbeNix.TaskFactory
         {
             // The returned value is never used. A property without a setter, or a value of the
             // wrong type, throws from InvokeMember.
-            var ret = o.GetType().InvokeMember(
+            o.GetType().InvokeMember(
                 property,
                 BindingFlags.Instance | BindingFlags.Public
                     | BindingFlags.NonPublic | BindingFlags.SetProperty,

@@ -140,7 +140,7 @@ namespace GarbeNix.TaskFactory
 			XmlAttribute attr = doc.CreateAttribute("Sensitive");
 			attr.Value = "1";
 
-			XmlAttribute a = node.Attributes.Append(attr);
+			node.Attributes.Append(attr);
 			return node;
 		}
 
@@ -161,7 +161,6 @@ namespace GarbeNix.TaskFactory
 			if (node == null) throw new System.ArgumentNullException("node", "node cannot be null");
 
 			Type objType = obj.GetType();
-			string objTypeName = objType.Name;
 
 			// Get the object's properties 
             System.Reflection.PropertyInfo[] props = objType.GetProperties();
