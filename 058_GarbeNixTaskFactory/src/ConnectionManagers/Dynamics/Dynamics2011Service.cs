@@ -658,7 +658,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 					OrganizationRequest specialAttributeRequest = this.CreateSpecialAttributeRequest("statecode", entity, guid);
 					if (specialAttributeRequest != null)
 					{
-						OrganizationResponse organizationResponse = this.organizationClient.Execute(specialAttributeRequest);
+						this.organizationClient.Execute(specialAttributeRequest);
 					}
 				}
 				result = guid;
@@ -966,7 +966,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 					Id = new Guid(entityPropertyValue.ToString())
 				};
 				organizationRequest["Target"] = entityReference;
-				OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
+				this.organizationClient.Execute(organizationRequest);
 			}
 		}
 
@@ -1067,7 +1067,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "teamid"));
 			}
 			organizationRequest["State"] = new Guid(propertyValue.ToString());
-			OrganizationResponse organizationResponse = ((OrganizationService.OrganizationServiceClient)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService)).Execute(organizationRequest);
+			((OrganizationService.OrganizationServiceClient)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService)).Execute(organizationRequest);
 		}
 
 		private ExecuteMultipleAction CreateAccountDeleteAction(IDynamicsEntity entity)
@@ -1141,7 +1141,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "productid"));
 			}
 			organizationRequest["State"] = new Guid(propertyValue.ToString());
-			OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
+			this.organizationClient.Execute(organizationRequest);
 		}
 
 		private ExecuteMultipleAction CreateSystemUserDeleteAction(IDynamicsEntity entity)
@@ -1189,7 +1189,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				throw new System.Exception(string.Format(PropertyNotFoundMessage, "teamid"));
 			}
 			organizationRequest["State"] = new Guid(propertyValue.ToString());
-			OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
+			this.organizationClient.Execute(organizationRequest);
 		}
 
 		public string FetchXml(string query, IDynamicsAttribute[] attributes)
@@ -1730,7 +1730,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 				{
 					organizationRequest["BypassCustomPluginExecution"] = false;
 				}
-				OrganizationResponse organizationResponse = this.organizationClient.Execute(organizationRequest);
+				this.organizationClient.Execute(organizationRequest);
 			}
 			// Special-attribute requests run one at a time after the upsert. A failure in one of
 			// them throws and leaves the upsert already applied.

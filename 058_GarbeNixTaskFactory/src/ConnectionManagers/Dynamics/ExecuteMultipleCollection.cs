@@ -63,7 +63,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
         public void Remove(int key)
         {
-            bool status = actions.Remove(key);
+            actions.Remove(key);
         }
 
         /// <summary>

@@ -86,7 +86,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Excel
             {
                 // Assumes infoEvents is not null here; a null value would throw from inside the
                 // catch.
-                bool cancel = infoEvents.FireError(0, "Load From XML", ex.ToString(), string.Empty, 0);
+                infoEvents.FireError(0, "Load From XML", ex.ToString(), string.Empty, 0);
             }
         }
 

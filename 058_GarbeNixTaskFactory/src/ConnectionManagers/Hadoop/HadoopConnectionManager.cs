@@ -146,7 +146,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Hadoop
             // store connection string attribute
             var attri = doc.CreateAttribute("ConnectionString");
             attri.Value = ConnectionString;
-            var attribute = rootElement.Attributes.Append(attri);
+            rootElement.Attributes.Append(attri);
         }
 
         /// <summary>

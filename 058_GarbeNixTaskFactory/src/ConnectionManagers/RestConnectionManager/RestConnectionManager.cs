@@ -173,7 +173,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager
             }
             catch (Exception ex)
             {
-                bool cancel = infoEvents.FireError(0, "Load Issues: ", ex.ToString(), "", 0);
+                infoEvents.FireError(0, "Load Issues: ", ex.ToString(), "", 0);
             }
 
         }

@@ -212,7 +212,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestOAuth2ConnectionManager
 
             XmlAttribute HeaderNode = doc.CreateAttribute("Headers");
             HeaderNode.Value = ListToXmlSerializer.SerializeListObject((List<Header>)Headers);
-            var headers = connElem.Attributes.Append(HeaderNode);
+            connElem.Attributes.Append(HeaderNode);
 
             XmlAttribute refreshHeaderNode = doc.CreateAttribute("RefreshTokenHeaders");
             refreshHeaderNode.Value = ListToXmlSerializer.SerializeListObject((List<Header>)RefreshTokenHeaders);

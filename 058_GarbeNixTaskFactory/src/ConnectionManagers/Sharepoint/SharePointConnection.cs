@@ -381,7 +381,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
 
             FieldInformation[] info = new FieldInformation[0];
             byte[] returnValue;
-            uint results = _service.GetItem(fileToDownloadUrl, out info, out returnValue);
+            _service.GetItem(fileToDownloadUrl, out info, out returnValue);
 
             // The check-out happens after the content is fetched and before the null check, so a
             // missing file can still be checked out before the FileNotFoundException is thrown.
@@ -402,7 +402,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
             byte[] data = File.ReadAllBytes(localFilePath);
             FieldInformation[] info = new FieldInformation[0];
             CopyResult[] result;
-            uint results = _service.CopyIntoItems(String.Format(@"{0}", localFilePath), new[] { remoteFileUrlAndName }, info, data, out result);
+            _service.CopyIntoItems(String.Format(@"{0}", localFilePath), new[] { remoteFileUrlAndName }, info, data, out result);
 
             // Only the first result is checked, since exactly one destination URL is sent.
             if (result != null)
@@ -417,7 +417,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
             if (checkInFile)
             {
                 // The file is checked in with the minor check-in value "0" and an empty comment.
-                var resultCheckIn = _document.CheckInFile(remoteFileUrlAndName, String.Empty, SharePointConnection.MinorCheckin);
+                _document.CheckInFile(remoteFileUrlAndName, String.Empty, SharePointConnection.MinorCheckin);
             }
         }
 
@@ -697,7 +697,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
                         string checkForAttributeString = "<FieldRef Name='" + attribute.Name.Replace("ows_", String.Empty) + "' />";
                         if (!viewFieldsString.Contains(checkForAttributeString))
                         {
-                            XmlAttribute removedAttribute = node.Attributes.Remove(attribute);
+                            node.Attributes.Remove(attribute);
                         }
                     }
                 }

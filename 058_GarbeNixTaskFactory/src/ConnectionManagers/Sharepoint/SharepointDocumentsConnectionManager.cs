@@ -61,22 +61,22 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
         {
             string validatingType = this.GetType().Name;
             System.Xml.XmlElement docElem = doc.CreateElement(string.Empty, validatingType, string.Empty);
-            System.Xml.XmlNode newElem = doc.AppendChild(docElem);
+            doc.AppendChild(docElem);
 
             System.Xml.XmlAttribute cSAttribute = doc.CreateAttribute("ConnectionString");
             cSAttribute.Value = this.ConnectionString;
-            System.Xml.XmlAttribute newAttr = docElem.Attributes.Append(cSAttribute);
+            docElem.Attributes.Append(cSAttribute);
 
             // Empty passwords are not written, so a reload keeps the value already in the field.
             if (!string.IsNullOrEmpty(_sharepointPassword))
             {
-                System.Xml.XmlNode sharepointPassNode = docElem.AppendChild(
+                docElem.AppendChild(
                     PropertyPersister.CreateSensitiveElement(doc, "Sharepoint_Password", this._sharepointPassword));
             }
 
             if (!string.IsNullOrEmpty(_proxyPassword))
             {
-                System.Xml.XmlNode proxyPassNode = docElem.AppendChild(
+                docElem.AppendChild(
                     PropertyPersister.CreateSensitiveElement(doc, "Proxy_Password", this._proxyPassword));
             }
         }
@@ -209,7 +209,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
             // Checks only emptiness; the URL format is not checked here.
             if (this._sharepointUrl.Length == 0)
             {
-                bool retVal = infoEvents.FireError(0, "SharedDocumentsTF Connection manager",
+                infoEvents.FireError(0, "SharedDocumentsTF Connection manager",
                                                    "Server URL is empty.", "", 0);
                 // An empty URL ends validation with Canceled, so later checks and the base
                 // validation are skipped.
@@ -222,7 +222,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Sharepoint
                 // Canceled, even though the message says the proxy will be disabled.
                 if (this._proxyHost.Length == 0)
                 {
-                    bool retVal = infoEvents.FireError(0, "SharedDocumentsTF Connection manager",
+                    infoEvents.FireError(0, "SharedDocumentsTF Connection manager",
                                                        "Proxy server is empty. Proxy will be disabled.", "", 0);
                     return Microsoft.SqlServer.Dts.Runtime.DTSExecResult.Canceled;
                 }

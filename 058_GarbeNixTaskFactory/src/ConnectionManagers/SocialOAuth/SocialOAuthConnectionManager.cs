@@ -214,7 +214,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth
             {
                 // Errors are reported through FireError and swallowed, leaving any properties set
                 // before the failure in place.
-                bool cancel = infoEvents.FireError(0, Properties.Resources.LmCsConnectionTitle, ex.ToString(), String.Empty, 0);
+                infoEvents.FireError(0, Properties.Resources.LmCsConnectionTitle, ex.ToString(), String.Empty, 0);
             }
         }
 
