@@ -880,7 +880,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             foreach (DynamicsEntityMetadata dynamicsEntityMetadata in _GetEntityMetadata().Values)
             {
                 MetadataService.EntityMetadata entityMetadata = (MetadataService.EntityMetadata)dynamicsEntityMetadata.entityMetadata;
-                entityNamesByTypeCode[(int)entityMetadata.ObjectTypeCode.Value] = dynamicsEntityMetadata.Name;
+                entityNamesByTypeCode[entityMetadata.ObjectTypeCode.Value] = dynamicsEntityMetadata.Name;
             }
             return entityNamesByTypeCode;
         }
@@ -2440,7 +2440,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
             // Premise is value 0, so an explicit Premise argument can never override an existing
             // ServerType here.
-            ServerType = (int)serverType == 0 ? ServerType : serverType;
+            ServerType = serverType == 0 ? ServerType : serverType;
             ServerHost = string.IsNullOrEmpty(serverHost) ? ServerHost : serverHost;
             ServerUser = string.IsNullOrEmpty(serverUserName) ? ServerUser : serverUserName;
             ServerPassword = string.IsNullOrEmpty(serverPassword) ? ServerPassword : serverPassword;
