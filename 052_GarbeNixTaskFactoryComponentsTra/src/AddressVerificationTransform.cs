@@ -735,7 +735,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.AddressVerification
 
             // New components redirect unverifiable addresses to the unverified output unless the
             // property is changed.
-            IDTSCustomProperty100 unverifiedBehavior = MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection, "Unverifiable Address Behavior", string.Empty, UnverifiedAddressBehavior.RedirectUnverifiedToUnverifiedOutput, typeof(UnverifiedAddressBehavior).AssemblyQualifiedName, false);
+            MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection, "Unverifiable Address Behavior", string.Empty, UnverifiedAddressBehavior.RedirectUnverifiedToUnverifiedOutput, typeof(UnverifiedAddressBehavior).AssemblyQualifiedName, false);
 
         }
 
@@ -1289,7 +1289,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.AddressVerification
         private bool DoesColumnExist(string propertyNameOfColumn)
         {
             int lineageId;
-            bool success = int.TryParse(MetadataHelpers.GetCustomPropertyValueInCollection(ComponentMetaData.CustomPropertyCollection, propertyNameOfColumn, "").Replace("#", ""), out lineageId);
+            int.TryParse(MetadataHelpers.GetCustomPropertyValueInCollection(ComponentMetaData.CustomPropertyCollection, propertyNameOfColumn, "").Replace("#", ""), out lineageId);
 
             // Unmapped optional columns such as Address2 or Firm Name pass this check. Required
             // ones are enforced in Validate before this call.
