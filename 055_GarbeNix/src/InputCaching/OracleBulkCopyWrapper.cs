@@ -58,7 +58,7 @@ namespace InputCaching
 			// ColumnMappings is cast to CollectionBase, so the provider's mapping collection has
 			// to derive from it.
 			CollectionBase colMappings = (CollectionBase) Common.GetPropertyViaReflection(oracleBulkCopy, "ColumnMappings");
-			object mapping = colMappings.GetType().InvokeMember("Add", 
+			colMappings.GetType().InvokeMember("Add", 
 				BindingFlags.Instance | BindingFlags.Public | BindingFlags.InvokeMethod, 
 				null, 
 				colMappings,

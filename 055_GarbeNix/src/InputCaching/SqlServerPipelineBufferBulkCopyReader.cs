@@ -157,7 +157,7 @@ namespace InputCaching
           SourceOrdinal = i
         };
 
-        SqlBulkCopyColumnMapping addedBulkCopyMapping = _sqlBulkCopy.ColumnMappings.Add(bulkCopyMapping);
+        _sqlBulkCopy.ColumnMappings.Add(bulkCopyMapping);
         _columnTypes[i] = mapping.DataRecordType;
         _isType64Bits[i] = mapping.IsType64Bit;
         _bufferIndexes[i] = mapping.BufferIndex;

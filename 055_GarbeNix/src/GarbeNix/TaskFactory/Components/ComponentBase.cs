@@ -577,7 +577,7 @@ namespace GarbeNix.TaskFactory.Components
 
 			foreach (IDTSVirtualInputColumn100 virtualColumn in virtualInput.VirtualInputColumnCollection)
 			{
-				IDTSInputColumn100 col = SetUsageType(inputMain.ID, virtualInput, virtualColumn.LineageID,
+				SetUsageType(inputMain.ID, virtualInput, virtualColumn.LineageID,
 					DTSUsageType.UT_READONLY);
 			}
 		}

@@ -316,10 +316,10 @@ namespace GarbeNix.TaskFactory.Components.Destinations.AzureMLStorage
 
         private void CreateCustomProperties()
         {
-            IDTSCustomProperty100 containerProperty = this.CreateCustomProperty<string>("Container Name", "The azure storage container where the file will be stored", string.Empty, string.Empty, true);
-            IDTSCustomProperty100 mlEndpointProperty = this.CreateCustomProperty<string>("Metadata Url", "The url for metadata of the azure ml web service", string.Empty, string.Empty, true);
-            IDTSCustomProperty100 blobFileName = this.CreateCustomProperty<string>("Blob File Name", "Name of the blob file", string.Empty, string.Empty, true);
-            IDTSCustomProperty100 delimiter = this.CreateCustomProperty<bool>("Include Header", "Set to true if the generated file will include header definition", true, string.Empty, true);
+            this.CreateCustomProperty<string>("Container Name", "The azure storage container where the file will be stored", string.Empty, string.Empty, true);
+            this.CreateCustomProperty<string>("Metadata Url", "The url for metadata of the azure ml web service", string.Empty, string.Empty, true);
+            this.CreateCustomProperty<string>("Blob File Name", "Name of the blob file", string.Empty, string.Empty, true);
+            this.CreateCustomProperty<bool>("Include Header", "Set to true if the generated file will include header definition", true, string.Empty, true);
         
         }
     

@@ -350,7 +350,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
                 "Indicated if the first row of data contains the column names",
                 true);
 
-            var existingData = this.CreateCustomProperty<ExistingDataOption>(
+            this.CreateCustomProperty<ExistingDataOption>(
                 "Existing Data Option",
                 "Indicates which option to use to write the sheet data when existing data is in the destination sheet",
                 ExistingDataOption.Clear,
@@ -358,18 +358,18 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Excel
 
             // The default written here is false, but the CreateTable property getter falls back to
             // true when the property is absent.
-            var createTable = this.CreateCustomProperty<bool>(
+            this.CreateCustomProperty<bool>(
                 "Create Table",
                 "Use this option to create a table based on the data written to the spreadsheet",
                 false);
             
-            var tableName = this.CreateCustomProperty<string>(
+            this.CreateCustomProperty<string>(
                 "Table Name",
                 "The name of the table being created",
                 string.Empty);
 
             // The default here is false, but the getter falls back to true.
-            var createTableAutoFilter = this.CreateCustomProperty<bool>(
+            this.CreateCustomProperty<bool>(
                 "Create Table Auto Filters",
                 "Indicates whether to create the table with auto filters",
                 false);

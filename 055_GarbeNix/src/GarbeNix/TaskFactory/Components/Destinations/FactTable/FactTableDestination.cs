@@ -119,7 +119,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
         private void CreateCustomProperties()
         {
             //the table in the database to upsert data to
-            IDTSCustomProperty100 tableNameProp = CreateCustomProperty<string>(
+            CreateCustomProperty<string>(
                 DestinationTableNameProperty,
                 "The table where the data will be upserted",
                 string.Empty,
@@ -136,45 +136,41 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
             lookupsProp.ContainsID = true;
 
             //debug mode
-            IDTSCustomProperty100 tempTableFilePathProperty = CreateCustomProperty<string>(
+            CreateCustomProperty<string>(
                 TempTableDebugFilePathProperty,
                 "Set this path if you would like to see the data in the temp table after all of the lookups have been executed",
                 string.Empty,
                 string.Empty,
                 true);
-            IDTSCustomProperty100 executeInsertsProperty = CreateCustomProperty<bool>(
+            CreateCustomProperty<bool>(
                 ExecuteInsertsProperty,
                 "Execute inserts into the fact table",
                 true,
                 string.Empty,
                 true);
-            IDTSCustomProperty100 executeUpdatesProperty = CreateCustomProperty<bool>(
+            CreateCustomProperty<bool>(
                 ExecuteUpdatesProperty,
                 "Execute updates into the fact table",
                 true,
                 string.Empty,
                 true);
 
-            IDTSCustomProperty100 scriptBeforeProperty =
-                CreateCustomProperty<string>(ScriptBeforeProperty,
+            CreateCustomProperty<string>(ScriptBeforeProperty,
                     "The sql script to run before each buffer is processed.",
                     string.Empty,
                     string.Empty,
                     true);
-            IDTSCustomProperty100 scriptAfterProperty =
-                CreateCustomProperty<string>(ScriptAfterProperty,
+            CreateCustomProperty<string>(ScriptAfterProperty,
                     "The sql script to run after each buffer is processed.",
                     string.Empty,
                     string.Empty,
                     true);
-            IDTSCustomProperty100 failOnScriptErrorAfterProperty =
-                CreateCustomProperty<bool>(FailOnScriptErrorAfterProperty,
+            CreateCustomProperty<bool>(FailOnScriptErrorAfterProperty,
                     "Set to true if you want the component to fail if the after script throws an exception.",
                     false,
                     string.Empty,
                     true);
-            IDTSCustomProperty100 failOnScriptErrorBeforeProperty =
-                CreateCustomProperty<bool>(FailOnScriptErrorBeforeProperty,
+            CreateCustomProperty<bool>(FailOnScriptErrorBeforeProperty,
                     "Set to true if you want the component to fail if the before script throws an exception.",
                     false,
                     string.Empty,
@@ -1058,7 +1054,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
             {
                 if (metadataVersion <= 1)
                 {
-                    IDTSCustomProperty100 tempTableFilePathProperty = CreateCustomProperty<string>(
+                    CreateCustomProperty<string>(
                        "Temporary Table Debug File Path",
                        "Set this path if you would like to see the data in the temp table after all of the lookups have been executed",
                        string.Empty,
@@ -1068,13 +1064,13 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
 
                 if (metadataVersion <= 2)
                 {
-                    IDTSCustomProperty100 executeInsertsProperty = CreateCustomProperty<bool>(
+                    CreateCustomProperty<bool>(
                         "Execute Inserts",
                         "Execute inserts into the fact table",
                         true,
                         string.Empty,
                         true);
-                    IDTSCustomProperty100 executeUpdatesProperty = CreateCustomProperty<bool>(
+                    CreateCustomProperty<bool>(
                         "Execute Updates",
                         "Execute updates into the fact table",
                         true,
@@ -1099,26 +1095,22 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable
 
                 if (metadataVersion <= 4)
                 {
-                    IDTSCustomProperty100 scriptBeforeProperty =
-                        CreateCustomProperty<string>("Before Script",
+                    CreateCustomProperty<string>("Before Script",
                         "The sql script to run before each buffer is processed.",
                         string.Empty,
                         string.Empty,
                         true);
-                    IDTSCustomProperty100 scriptAfterProperty =
-                        CreateCustomProperty<string>("After Script",
+                    CreateCustomProperty<string>("After Script",
                             "The sql script to run after each buffer is processed.",
                             string.Empty,
                             string.Empty,
                             true);
-                    IDTSCustomProperty100 failOnScriptErrorAfterProperty =
-                        CreateCustomProperty<bool>("Fail Component If After Script Throws Exception",
+                    CreateCustomProperty<bool>("Fail Component If After Script Throws Exception",
                             "Set to true if you want the component to fail if the after script throws an exception.",
                             false,
                             string.Empty,
                             true);
-                    IDTSCustomProperty100 failOnScriptErrorBeforeProperty =
-                        CreateCustomProperty<bool>("Fail Component If Before Script Throws Exception",
+                    CreateCustomProperty<bool>("Fail Component If Before Script Throws Exception",
                             "Set to true if you want the component to fail if the before script throws an exception.",
                             false,
                             string.Empty,

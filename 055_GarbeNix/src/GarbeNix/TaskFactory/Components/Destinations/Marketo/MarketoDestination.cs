@@ -598,16 +598,16 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Marketo
 
 			   
             // Destination Object
-            var metadataDef =       CreateCustomProperty<string>("Destination Object", "The object where the data will be sent", string.Empty, string.Empty, true);
-            var metadataEndpointDef = CreateCustomProperty<string>("Destination Object Endpoint", "The endpoint where the data will be sent", string.Empty, string.Empty, true);
-            var metaDataEndpoingParams = CreateCustomProperty<string>("Destination Object Parameters", "The parameters of the object where the data will be sent.", string.Empty, string.Empty, true);
-            var batchSize = CreateCustomProperty<int>("Batch Size", "The number of records to send per batch.", 300, string.Empty, true);
-            var metaDataDescribeEndpointDef = CreateCustomProperty<string>("Destination Object Describe Endpoint", "The endpoint used to describe the destination object.", string.Empty, string.Empty, true);
-            var metaDataDescribeEndpointRootJsonPathDef = CreateCustomProperty<string>("Destination Object Describe Endpoint Root Json Path", "The root json path used to describe the destination object.", string.Empty, string.Empty, true);
+            CreateCustomProperty<string>("Destination Object", "The object where the data will be sent", string.Empty, string.Empty, true);
+            CreateCustomProperty<string>("Destination Object Endpoint", "The endpoint where the data will be sent", string.Empty, string.Empty, true);
+            CreateCustomProperty<string>("Destination Object Parameters", "The parameters of the object where the data will be sent.", string.Empty, string.Empty, true);
+            CreateCustomProperty<int>("Batch Size", "The number of records to send per batch.", 300, string.Empty, true);
+            CreateCustomProperty<string>("Destination Object Describe Endpoint", "The endpoint used to describe the destination object.", string.Empty, string.Empty, true);
+            CreateCustomProperty<string>("Destination Object Describe Endpoint Root Json Path", "The root json path used to describe the destination object.", string.Empty, string.Empty, true);
 
-            var CustomProp_Action = CreateCustomProperty<string>("Action", "The action to perform against the destination object.", string.Empty, string.Empty, true);
-            var CustomProp_DeleteBy = CreateCustomProperty<string>("DeleteBy", "The mode in which data is deleted from destination object.", string.Empty, string.Empty, true);
-            var roundTripPauseInSeconds = CreateCustomProperty<int>("Round Trip Pause In Seconds", "The number of seconds to wait between subsequent calls when using paging / cursor", 0, string.Empty, true);
+            CreateCustomProperty<string>("Action", "The action to perform against the destination object.", string.Empty, string.Empty, true);
+            CreateCustomProperty<string>("DeleteBy", "The mode in which data is deleted from destination object.", string.Empty, string.Empty, true);
+            CreateCustomProperty<int>("Round Trip Pause In Seconds", "The number of seconds to wait between subsequent calls when using paging / cursor", 0, string.Empty, true);
 			
             //input (ext metadata)
             var input = ComponentMetaData.InputCollection.New();
@@ -1091,7 +1091,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Marketo
                 if (ComponentMetaData.Version < 2)
                 {
                     //add the properties 
-                    var roundTripPauseInSeconds = CreateCustomProperty<int>("Round Trip Pause In Seconds", "The number of seconds to wait between subsequent calls when using paging / cursor", 0, string.Empty, true);
+                    CreateCustomProperty<int>("Round Trip Pause In Seconds", "The number of seconds to wait between subsequent calls when using paging / cursor", 0, string.Empty, true);
                 }
 
                 ComponentMetaData.Version = latestVersion;

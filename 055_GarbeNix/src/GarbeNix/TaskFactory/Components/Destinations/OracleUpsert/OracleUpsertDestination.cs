@@ -90,127 +90,127 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
         void SetupCustomProperties()
         {
-            var destinationTableNameProperty = this.CreateCustomProperty("DestinationTableName",
+            this.CreateCustomProperty("DestinationTableName",
                                                                                 "The table where the data will be upserted",
                                                                                 string.Empty,
                                                                                 string.Empty,
                                                                                 true);
-            var identityInsertProperty = this.CreateCustomProperty("EnabledIdentityInsert",
+            this.CreateCustomProperty("EnabledIdentityInsert",
                                                                                 "Set to true if data will be inserted into the identity column.",
                                                                                 false,
                                                                                 string.Empty,
                                                                                 true);
-            var debugModeProperty = this.CreateCustomProperty("DebugMode",
+            this.CreateCustomProperty("DebugMode",
                                                                                 "Set to true if extra debug information should be outputed.",
                                                                                 false,
                                                                                 string.Empty,
                                                                                 true);
-            var insertRowsCountProperty = this.CreateCustomProperty("InsertRowsCountVariable",
+            this.CreateCustomProperty("InsertRowsCountVariable",
                                                                                 "The name of the variable that will contain the number of rows inserted into the destination table (Does not work in BulkUpdate mode).",
                                                                                 string.Empty,
                                                                                 string.Empty,
                                                                                 true);
-            var updateRowsCountProperty = this.CreateCustomProperty("UpdateRowsCountVariable",
+            this.CreateCustomProperty("UpdateRowsCountVariable",
                                                                                 "The name of the variable that will contain the number of rows updated in the destination table (Does not work in BulkUpdateMode).",
                                                                                 string.Empty,
                                                                                 string.Empty,
                                                                                 true);
-            var commandTimeoutProperty = this.CreateCustomProperty("CommandTimeout",
+            this.CreateCustomProperty("CommandTimeout",
                                                                                 "The number of seconds before a timeout error will occur in both the BulkCopy and the Merge statement execution. 0 is unlimited.",
                                                                                 0,
                                                                                 string.Empty,
                                                                                 true);
-            var updateMethodProperty = this.CreateCustomProperty("UpdateMethod",
+            this.CreateCustomProperty("UpdateMethod",
                                                                                 "The method in which to update the rows in the destination table.",
                                                                                 UpsertUpdateMethod.BulkUpdate,
                                                                                 typeof(UpsertUpdateMethod).AssemblyQualifiedName,
                                                                                 true);
-            var actionUpdateProperty = this.CreateCustomProperty("ActionUpdate",
+            this.CreateCustomProperty("ActionUpdate",
                                                                                 "Set to true if updates will be executed against the destination table.",
                                                                                 true,
                                                                                 string.Empty,
                                                                                 true);
-            var actionInsertProperty = this.CreateCustomProperty("ActionInsert",
+            this.CreateCustomProperty("ActionInsert",
                                                                                 "Set to true if inserts will be executed against the destination table.",
                                                                                 true,
                                                                                 string.Empty,
                                                                                 true);
-            var postUpdateColumnProperty = this.CreateCustomProperty("PostUpdateColumn",
+            this.CreateCustomProperty("PostUpdateColumn",
                                                                                 "The name of the column that will receive an updated value when the update has occurred.",
                                                                                 string.Empty,
                                                                                 string.Empty,
                                                                                 true);
-            var internalTransactionProperty = this.CreateCustomProperty("TurnOffInternalTransaction",
+            this.CreateCustomProperty("TurnOffInternalTransaction",
                                                                                 "Set to true if the upsert internal database transaction should be turned off.",
                                                                                 false,
                                                                                 string.Empty,
                                                                                 true);
-            var rowFlagColumnProperty = this.CreateCustomProperty("RowFlagColumn",
+            this.CreateCustomProperty("RowFlagColumn",
                                                                                 "The name of the column that contains the value of the row flag comparison.",
                                                                                 string.Empty,
                                                                                 string.Empty,
                                                                                 true);
-            var rowFlagInsertProperty = this.CreateCustomProperty("RowFlagColumnInsertValue",
+            this.CreateCustomProperty("RowFlagColumnInsertValue",
                                                                                 "The value contained in the RowFlagColumn property to indicate an insert.",
                                                                                 string.Empty,
                                                                                 string.Empty,
                                                                                 true);
-            var rowFlagDeleteProperty = this.CreateCustomProperty("RowFlagColumnDeleteValue",
+            this.CreateCustomProperty("RowFlagColumnDeleteValue",
                                                                                 "The value contained in the RowFlagColumn property to indicate an update.",
                                                                                 string.Empty,
                                                                                 string.Empty,
                                                                                 true);
-            var rowFlagRejectProperty = this.CreateCustomProperty("RowFlagColumnRejectValue",
+            this.CreateCustomProperty("RowFlagColumnRejectValue",
                                                                                 "The value contained in the RowFlagColumn property to indicate an rejected row.",
                                                                                 string.Empty,
                                                                                 string.Empty,
                                                                                 true);
-            var rowFlagUpdateProperty = this.CreateCustomProperty("RowFlagColumnUpdateValue",
+            this.CreateCustomProperty("RowFlagColumnUpdateValue",
                                                                                 "The value contained in the RowFlagColumn property to indicate an update.",
                                                                                 string.Empty,
                                                                                 string.Empty,
                                                                                 true);
-            var accessModeProperty = this.CreateCustomProperty("AccessMode",
+            this.CreateCustomProperty("AccessMode",
                                                                                 "The method in which to retrieve the name of the destination table.",
                                                                                 UpsertAccessModeEnum.Table,
                                                                                 typeof(UpsertAccessModeEnum).AssemblyQualifiedName,
                                                                                 true);
-            var openRowsetVariableProperty = this.CreateCustomProperty("OpenRowsetVariable",
+            this.CreateCustomProperty("OpenRowsetVariable",
                                                                                 "The name of the variable that contains the name of the destination table.",
                                                                                 string.Empty,
                                                                                 string.Empty,
                                                                                 true);
-            var upsertMethodProperty = this.CreateCustomProperty("UpsertMethod",
+            this.CreateCustomProperty("UpsertMethod",
                                                                                 "The method in which to execute the upsert methods.",
                                                                                 UpsertMethod.Standard,
                                                                                 typeof(UpsertMethod).AssemblyQualifiedName,
                                                                                 true);
-            var batchSizeProperty = this.CreateCustomProperty("BulkCopyBatchSize",
+            this.CreateCustomProperty("BulkCopyBatchSize",
                                                                                 "The number of records processed per batch during the bulk copy process. 500 is the default. 0 is unlimited.",
                                                                                 500,
                                                                                 string.Empty,
                                                                                 true);
-            var beforeScriptProperty = this.CreateCustomProperty("Before Script",
+            this.CreateCustomProperty("Before Script",
                                                                                 "The sql script to run before each buffer is processed.",
                                                                                 string.Empty,
                                                                                 string.Empty,
                                                                                 true);
-            var afterScriptProperty = this.CreateCustomProperty("After Script",
+            this.CreateCustomProperty("After Script",
                                                                                 "The sql script to run after each buffer is processed.",
                                                                                 string.Empty,
                                                                                 string.Empty,
                                                                                 true);
-            var failAfterScriptProperty = this.CreateCustomProperty("Fail Component If After Script Throws Exception",
+            this.CreateCustomProperty("Fail Component If After Script Throws Exception",
                                                                                 "Set to true if you want the component to fail if the after script throws an exception.",
                                                                                 false,
                                                                                 string.Empty,
                                                                                 true);
-            var failBeforeScriptProperty = this.CreateCustomProperty("Fail Component If Before Script Throws Exception",
+            this.CreateCustomProperty("Fail Component If Before Script Throws Exception",
                                                                                 "Set to true if you want the component to fail if the before script throws an exception.",
                                                                                 false,
                                                                                 string.Empty,
                                                                                 true);
-            var rebuildIndexesProperty = this.CreateCustomProperty("Rebuild Temp Table Indexes",
+            this.CreateCustomProperty("Rebuild Temp Table Indexes",
                                                                                 "Set to true if you want the component to rebuild temp table indexes after each buffer.",
                                                                                 false,
                                                                                 string.Empty,
@@ -1466,7 +1466,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
             // The command gets no transaction, so the script runs outside OracleTrans even though
             // it shares the connection.
             var cmd = Common.GetCommand(GetConnectionManager("OracleConnection"), script, OracleConn, CommandTimeout);
-            var recordsAffected = cmd.ExecuteNonQuery();
+            cmd.ExecuteNonQuery();
         }
         #endregion
 
@@ -1512,7 +1512,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                     if (bTransactionAcquired == false && TurnOffInternalTransaction == false)
                         cmd.Transaction = OracleTrans;
 
-                    var recordsAffected = cmd.ExecuteNonQuery();
+                    cmd.ExecuteNonQuery();
                 }
             }
         }
@@ -1641,7 +1641,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 if (metadataVersion <= 1)
                 {
                     //New Properties Added
-                    var batchSizeProperty = this.CreateCustomProperty("BulkCopyBatchSize",
+                    this.CreateCustomProperty("BulkCopyBatchSize",
                                                                                 "The number of records processed per batch during the bulk copy process. 500 is the default. 0 is unlimited.",
                                                                                 500,
                                                                                 string.Empty,
@@ -1649,22 +1649,22 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 }
                 if (metadataVersion <= 2)
                 {
-                    var beforeScriptProperty = this.CreateCustomProperty("Before Script",
+                    this.CreateCustomProperty("Before Script",
                                                                                     "The sql script to run before each buffer is processed.",
                                                                                     string.Empty,
                                                                                     string.Empty,
                                                                                     true);
-                    var afterScriptProperty = this.CreateCustomProperty("After Script",
+                    this.CreateCustomProperty("After Script",
                                                                                     "The sql script to run after each buffer is processed.",
                                                                                     string.Empty,
                                                                                     string.Empty,
                                                                                     true);
-                    var failAfterScriptProperty = this.CreateCustomProperty("Fail Component If After Script Throws Exception",
+                    this.CreateCustomProperty("Fail Component If After Script Throws Exception",
                                                                                     "Set to true if you want the component to fail if the after script throws an exception.",
                                                                                     false,
                                                                                     string.Empty,
                                                                                     true);
-                    var failBeforeScriptProperty = this.CreateCustomProperty("Fail Component If Before Script Throws Exception",
+                    this.CreateCustomProperty("Fail Component If Before Script Throws Exception",
                                                                                     "Set to true if you want the component to fail if the before script throws an exception.",
                                                                                     false,
                                                                                     string.Empty,
@@ -1674,7 +1674,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
                 // property existed gets it here; one that already has it keeps it.
                 if (metadataVersion <= 3)
                 {
-                    var rebuildIndexesProperty = this.CreateCustomProperty("Rebuild Temp Table Indexes",
+                    this.CreateCustomProperty("Rebuild Temp Table Indexes",
                                                                                     "Set to true if you want the component to rebuild temp table indexes after each buffer.",
                                                                                     false,
                                                                                     string.Empty,

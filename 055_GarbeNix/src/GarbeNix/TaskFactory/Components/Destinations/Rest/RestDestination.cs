@@ -494,7 +494,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Rest
 
                 if (inputColumn == null)
                 {
-                    var message = messages.AppendFormat("Could not find column named '{0}' being used in '{1}'.", columnName, area);
+                    messages.AppendFormat("Could not find column named '{0}' being used in '{1}'.", columnName, area);
                 }
             }
             return messages.ToString();
@@ -575,11 +575,11 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Rest
             // headers carry column references.
             this.CreateCustomProperty("End Point", "The endpoint url", string.Empty, string.Empty, true).ContainsID = true;
             this.CreateCustomProperty("Post Body", "The body of the request", string.Empty, string.Empty, true).ContainsID = true;
-            var contentType = this.CreateCustomProperty("Content Type", "The content-type header value", string.Empty, string.Empty, true);
+            this.CreateCustomProperty("Content Type", "The content-type header value", string.Empty, string.Empty, true);
             this.CreateCustomProperty("Execution Timeout", "The number of seconds to wait before stopping execution of the REST execution", 0, string.Empty, true);
-            var numberOfRetries = this.CreateCustomProperty("Number Of Retries", "The number of times to retry before failing the component", 0, string.Empty, true);
-            var validStatusCodes = this.CreateCustomProperty("Valid Status Codes", "Pipe delimited valid status codes (e.g. 200|405)", "200", string.Empty, true);
-            var cookieContainerVariable = this.CreateCustomProperty("Cookies Container Variable", "The variable to track the cookies container.", string.Empty, string.Empty, true);
+            this.CreateCustomProperty("Number Of Retries", "The number of times to retry before failing the component", 0, string.Empty, true);
+            this.CreateCustomProperty("Valid Status Codes", "Pipe delimited valid status codes (e.g. 200|405)", "200", string.Empty, true);
+            this.CreateCustomProperty("Cookies Container Variable", "The variable to track the cookies container.", string.Empty, string.Empty, true);
 
             // The stored value is the enum member. HttpMethod reads it back as an int and defaults
             // to Post.
@@ -664,12 +664,12 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Rest
 
             if (metaDataVersion <= 1)
             {
-                var numberOfRetries = this.CreateCustomProperty("Number Of Retries", "The number of times to retry before failing the component", 0, string.Empty, true);
+                this.CreateCustomProperty("Number Of Retries", "The number of times to retry before failing the component", 0, string.Empty, true);
             }
 
             if (metaDataVersion <= 2)
             {
-                var cookieContainerVariable = this.CreateCustomProperty("Cookies Container Variable", "The variable to track the cookies container.", string.Empty, string.Empty, true);
+                this.CreateCustomProperty("Cookies Container Variable", "The variable to track the cookies container.", string.Empty, string.Empty, true);
             }
 
             // The stored version is set last, after all missing properties have been added.

@@ -545,13 +545,13 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
             connectionMgr.Description = "Connection to the outputted xml file";
 
             this.CreateCustomProperty("XSD", "The XSD to use as a template for the XML document.", string.Empty, string.Empty, true).ContainsID = true;
-            var propOutputEncoding = this.CreateCustomProperty("Output Encoding", "Output encoding format", OutputEncoding.UTF8, typeof(OutputEncoding).AssemblyQualifiedName, true);
+            this.CreateCustomProperty("Output Encoding", "Output encoding format", OutputEncoding.UTF8, typeof(OutputEncoding).AssemblyQualifiedName, true);
             this.CreateCustomProperty("Use Pretty Formatting", "Use this option to output the xml with linebreaks and indentation", true, string.Empty, true);
-            var propGuidSortAlgorithm = this.CreateCustomProperty("Guid Sort Algorithm", "The sort algorithm used to sort guid keys", GarbeNix.TaskFactory.Components.ColumnComparers.GuidColumnComparer.GuidSortAlgorithm.SqlGuid, typeof(GarbeNix.TaskFactory.Components.ColumnComparers.GuidColumnComparer.GuidSortAlgorithm).AssemblyQualifiedName, true);
+            this.CreateCustomProperty("Guid Sort Algorithm", "The sort algorithm used to sort guid keys", GarbeNix.TaskFactory.Components.ColumnComparers.GuidColumnComparer.GuidSortAlgorithm.SqlGuid, typeof(GarbeNix.TaskFactory.Components.ColumnComparers.GuidColumnComparer.GuidSortAlgorithm).AssemblyQualifiedName, true);
             this.CreateCustomProperty("Check Characters", "Gets or sets a value that indicates whether the XML writer should check to ensure that all characters in the document conform to the \"2.2 Characters\" section of the W3C XML 1.0 Recommendation.", true, string.Empty, true);
-            var propOmiteXmlDeclaration = this.CreateCustomProperty("Omit Xml Declaration", "Indicates whether to omit an XML declaration.", false, string.Empty, true);
+            this.CreateCustomProperty("Omit Xml Declaration", "Indicates whether to omit an XML declaration.", false, string.Empty, true);
             this.CreateCustomProperty("New Line Handling", "Set the New Line Handling for the xml writer: https://msdn.microsoft.com/en-us/library/system.xml.xmlwritersettings.newlinehandling(v=vs.110).aspx", XmlNewLineHandling.Replace, string.Empty, true).TypeConverter = typeof(XmlNewLineHandling).AssemblyQualifiedName;
-            var propNewLineOnAttributes = this.CreateCustomProperty("New Line On Attributes", "Indicates whether to add newline to each attribute.", false, string.Empty, true);
+            this.CreateCustomProperty("New Line On Attributes", "Indicates whether to add newline to each attribute.", false, string.Empty, true);
         }
 
 
@@ -793,14 +793,14 @@ namespace GarbeNix.TaskFactory.Components.Destinations.Xml
             {
                 if (actualVersion <= 1)
                 {
-                    var propGuidSortAlgorithm = this.CreateCustomProperty("Guid Sort Algorithm", "The sort algorithm used to sort guid keys", GarbeNix.TaskFactory.Components.ColumnComparers.GuidColumnComparer.GuidSortAlgorithm.SqlGuid, typeof(GarbeNix.TaskFactory.Components.ColumnComparers.GuidColumnComparer.GuidSortAlgorithm).AssemblyQualifiedName, true);
+                    this.CreateCustomProperty("Guid Sort Algorithm", "The sort algorithm used to sort guid keys", GarbeNix.TaskFactory.Components.ColumnComparers.GuidColumnComparer.GuidSortAlgorithm.SqlGuid, typeof(GarbeNix.TaskFactory.Components.ColumnComparers.GuidColumnComparer.GuidSortAlgorithm).AssemblyQualifiedName, true);
                 }
                 if (actualVersion <= 2)
                 {
-                    var pCheckCharactersMapping = this.CreateCustomProperty("Check Characters", "Gets or sets a value that indicates whether the XML writer should check to ensure that all characters in the document conform to the \"2.2 Characters\" section of the W3C XML 1.0 Recommendation.", true, string.Empty, true);
-                    var propOmiteXmlDeclaration = this.CreateCustomProperty("Omit Xml Declaration", "Indicates whether to omit an XML declaration.", false, string.Empty, true);
+                    this.CreateCustomProperty("Check Characters", "Gets or sets a value that indicates whether the XML writer should check to ensure that all characters in the document conform to the \"2.2 Characters\" section of the W3C XML 1.0 Recommendation.", true, string.Empty, true);
+                    this.CreateCustomProperty("Omit Xml Declaration", "Indicates whether to omit an XML declaration.", false, string.Empty, true);
                     this.CreateCustomProperty("New Line Handling", "Set the New Line Handling for the xml writer: https://msdn.microsoft.com/en-us/library/system.xml.xmlwritersettings.newlinehandling(v=vs.110).aspx", XmlNewLineHandling.Replace, string.Empty, true).TypeConverter = typeof(XmlNewLineHandling).AssemblyQualifiedName;
-                    var propNewLineOnAttributes = this.CreateCustomProperty("New Line On Attributes", "Indicates whether to add newline to each attribute.", false, string.Empty, true);
+                    this.CreateCustomProperty("New Line On Attributes", "Indicates whether to add newline to each attribute.", false, string.Empty, true);
 
                 }
 

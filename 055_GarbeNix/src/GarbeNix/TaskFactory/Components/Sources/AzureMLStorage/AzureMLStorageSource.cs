@@ -251,7 +251,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.AzureMLStorage
             AddCustomProperties();
 
             //  Add output column
-            IDTSOutput100 output = ComponentMetaData.OutputCollection.New();
+            ComponentMetaData.OutputCollection.New();
             ComponentMetaData.OutputCollection[0].Name = "Azure ML Source Output";
             // External metadata records the web service schema, so ReinitializeMetaData can keep
             // user-selected columns when the schema is refreshed.
@@ -292,18 +292,18 @@ namespace GarbeNix.TaskFactory.Components.Sources.AzureMLStorage
 
         private void AddCustomProperties()
         {
-            IDTSCustomProperty100 metaDataUrlProperty = CreateCustomProperty(Constants.MetadataUrl, "The url for metadata of the azure ml web service",
+            CreateCustomProperty(Constants.MetadataUrl, "The url for metadata of the azure ml web service",
                 string.Empty, string.Empty, true);
 
-            IDTSCustomProperty100 storageContainer = CreateCustomProperty(Constants.StorageContainer,
+            CreateCustomProperty(Constants.StorageContainer,
                 "The azure storage container where the file will be retrieved from",
                 string.Empty, string.Empty, true);
 
-            IDTSCustomProperty100 blobName = CreateCustomProperty(Constants.BlobFileName,
+            CreateCustomProperty(Constants.BlobFileName,
                 "Name of the blob file",
                 string.Empty, string.Empty, true);
 
-            IDTSCustomProperty100 skipFirstRow = CreateCustomProperty(Constants.SkipFirstRow, "Set to true if the file being downloaded has header definition that needs to be skipped", true, string.Empty, true);
+            CreateCustomProperty(Constants.SkipFirstRow, "Set to true if the file being downloaded has header definition that needs to be skipped", true, string.Empty, true);
         }
 
         protected override void PostProcessInputColumn(IDTSInputColumn100 currentInputColumn, DTSUsageType usageType)

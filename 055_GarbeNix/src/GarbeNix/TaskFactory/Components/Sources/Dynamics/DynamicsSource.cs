@@ -848,14 +848,14 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
             prop.TypeConverter = typeof(DynamicsQueryType).AssemblyQualifiedName;
             prop.ExpressionType = DTSCustomPropertyExpressionType.CPET_NOTIFY;
 
-            prop = MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
+            MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
                 "Metadata Fetch Xml",
                 "The xml used to fetch the metadata.",
                 string.Empty,
                 string.Empty,
                 true);
 
-            prop = MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
+            MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
                 "Query Entity",
                 "The underlying entity used by the saved query.",
                 string.Empty,
@@ -901,7 +901,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
                 MetadataHelpers.CreateCustomPropertyInCollection<bool>(ComponentMetaData.CustomPropertyCollection,
               "Get Changes", "Get the changes for an entity", false, string.Empty, true);
 
-                var changesVar = MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
+                MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
                   "Changes Token Variable", "The variable that will contain the tracking changes token.", string.Empty, string.Empty, true);
             }
 
@@ -913,13 +913,13 @@ namespace GarbeNix.TaskFactory.Components.Sources.Dynamics
                 // queries.
                 qTypeProp.Value = DynamicsQueryType.Entity; // fix the value to be set in the designer as entity
 
-                var metadataXml = MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
+                MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
                 "Metadata Fetch Xml", "The xml used to fetch the metadata.", string.Empty, string.Empty, true);
             }
 
             if (packageVersion < 3)
             {
-                var qEntityProp = MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
+                MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
                     "Query Entity", "The underlying entity used by the saved query.", string.Empty, string.Empty, true);
             }
 

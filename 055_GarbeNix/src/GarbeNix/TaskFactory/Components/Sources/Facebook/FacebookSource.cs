@@ -297,13 +297,13 @@ namespace GarbeNix.TaskFactory.Components.Sources.Facebook
 			runtimeConnection.Description = "Task Factory Social OAuth Connection";
 
 			// Create endpoint
-			var endPointProperty = MetadataHelpers.CreateCustomPropertyInCollection(this.ComponentMetaData.CustomPropertyCollection, "End Point", "The end point used to retrieve data from the Facebook API", string.Empty, string.Empty, true);
-			var browseEndPointProperty = MetadataHelpers.CreateCustomPropertyInCollection(this.ComponentMetaData.CustomPropertyCollection, "Selected End Point", "The end point selected in the UI. This is not used by the facebook source to retrieve data.", string.Empty, string.Empty, true);
-			var endPointParametersProperty = MetadataHelpers.CreateCustomPropertyInCollection(this.ComponentMetaData.CustomPropertyCollection, "End Point Parameters", "Parameters used to build the query string used to retrieve data from the Facebook API", string.Empty, string.Empty, true);
-			var rootTokenPathProperty = MetadataHelpers.CreateCustomPropertyInCollection(this.ComponentMetaData.CustomPropertyCollection, "Root Token Path", "The root json path used as a starting point when outputting data", string.Empty, string.Empty, true);
+			MetadataHelpers.CreateCustomPropertyInCollection(this.ComponentMetaData.CustomPropertyCollection, "End Point", "The end point used to retrieve data from the Facebook API", string.Empty, string.Empty, true);
+			MetadataHelpers.CreateCustomPropertyInCollection(this.ComponentMetaData.CustomPropertyCollection, "Selected End Point", "The end point selected in the UI. This is not used by the facebook source to retrieve data.", string.Empty, string.Empty, true);
+			MetadataHelpers.CreateCustomPropertyInCollection(this.ComponentMetaData.CustomPropertyCollection, "End Point Parameters", "Parameters used to build the query string used to retrieve data from the Facebook API", string.Empty, string.Empty, true);
+			MetadataHelpers.CreateCustomPropertyInCollection(this.ComponentMetaData.CustomPropertyCollection, "Root Token Path", "The root json path used as a starting point when outputting data", string.Empty, string.Empty, true);
 
 			// Create the Output
-			var output = this.ComponentMetaData.OutputCollection.New();
+			this.ComponentMetaData.OutputCollection.New();
 			this.ComponentMetaData.OutputCollection[0].Name = "Facebook Source Output";
 
 			// Needed because of the dynamic nature of this component.

@@ -202,41 +202,41 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
             //
 
             // Source File
-            var prop = CreateCustomProperty<string>("Source File",
+            CreateCustomProperty<string>("Source File",
                     "The path to the file to be processed",
                     String.Empty,
                     String.Empty,
                     true);
 
             // File Type (defines the type of File to expect -- CSV, Excel, XML, etc)
-            var fileType = CreateCustomProperty<FileType>("File Type",
+            CreateCustomProperty<FileType>("File Type",
                 "The type of file to be processed",
                 FileType.Csv,
                 typeof(FileType).AssemblyQualifiedName,
                 true);
 
             // File Properties Validation Rules (serialized FileValidationRule that defines the rules for validating the file itself)
-            var filePropertiesValidationRules = CreateCustomProperty<string>("File Properties Validation Rules",
+            CreateCustomProperty<string>("File Properties Validation Rules",
                 "Serialized validation rules for the file properties",
                 String.Empty,
                 String.Empty,
                 true);
 
-            var rowValidationRules = CreateCustomProperty<string>("Row Validation Rules",
+            CreateCustomProperty<string>("Row Validation Rules",
                 "Serialized validation rules for the rows",
                 String.Empty,
                 String.Empty,
                 true);
 
             // Reader Settings (serialized values needed to open the specific filetype)
-            var readerSettings = CreateCustomProperty<string>("File Reader Settings",
+            CreateCustomProperty<string>("File Reader Settings",
                 "Serialized reader settings for the file",
                 String.Empty,
                 String.Empty,
                 true);
 
             // Invalid Row Disposition (defines actions when reading invalid rows from a file
-            var invalidRowDisposition = CreateCustomProperty<DTSRowDisposition>("Invalid Row Disposition",
+            CreateCustomProperty<DTSRowDisposition>("Invalid Row Disposition",
                 "The disposition to use when an invalid row is detected",
                 DTSRowDisposition.RD_RedirectRow,
                 typeof(DTSRowDisposition).AssemblyQualifiedName,

@@ -272,7 +272,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop
             MetadataHelpers.CreateCustomPropertyInCollection(this.ComponentMetaData.CustomPropertyCollection, "File Name", string.Empty, string.Empty, string.Empty, true);
 
 
-            var fileTypeProperty = MetadataHelpers.CreateCustomPropertyInCollection(this.ComponentMetaData.CustomPropertyCollection, "File Type", string.Empty,
+            MetadataHelpers.CreateCustomPropertyInCollection(this.ComponentMetaData.CustomPropertyCollection, "File Type", string.Empty,
                     FileTypeEnum.Delimited, typeof(FileTypeEnum).AssemblyQualifiedName, true);
 
             //create output

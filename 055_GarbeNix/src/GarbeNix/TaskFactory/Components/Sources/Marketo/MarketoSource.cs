@@ -351,43 +351,43 @@ namespace GarbeNix.TaskFactory.Components.Sources.Marketo
             connection.Name = "MarketoConnection";
             connection.Description = "Task Factory Marketo Connection";
 
-            var endPoint = MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
+            MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
                                                                             "End Point",
                                                                             "The end point used to retrieve data from the Marketo API",
                                                                             string.Empty, string.Empty, true);
 
-            var selectedEndPoint = MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
+            MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
                                                                             "Selected End Point",
                                                                             "The end point selected in the UI. This is not used by the Marketo source to retrieve data.",
                                                                             string.Empty, string.Empty, true);
 
-            var endPointParameters = MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
+            MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
                                                                                       "End Point Parameters",
                                                                                       "Parameters used to build the query string used to retrieve data from the Marketo API",
                                                                                       string.Empty, string.Empty, true);
 
 
-            var rootJsonPath = MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
+            MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
                                                                                 "Root Token Path",
                                                                                 "The root json path used as a starting point when outputting data",
                                                                                 string.Empty, string.Empty, true);
 
-            var pagingToken = MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
+            MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
                                                                                 "Paging Token Variable",
                                                                                 "The variable used to retrieve the paging token from the server before calling an endpoint that requires a paging token.",
                                                                                 string.Empty, string.Empty, true);
 
-            var tokenEndPoint = MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
+            MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
                                                                                 "Paging Token Endpoint",
                                                                                 "The endpoint used to retrieve the paging token from the server before calling an endpoint that requires a paging token.",
                                                                                 string.Empty, string.Empty, true);
 
-            var roundTripPauseSeconds = MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
+            MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
                                                                                           "Round Trip Pause In Seconds",
                                                                                           "The number of seconds to wait between subsequent calls when using paging / cursor",
                                                                                           0, string.Empty, true);
             
-            var output = ComponentMetaData.OutputCollection.New();
+            ComponentMetaData.OutputCollection.New();
             ComponentMetaData.OutputCollection[0].Name = "Marketo Source Output";
 
             // The columns are defined by hand from JSON paths, so there is no external metadata to
@@ -430,7 +430,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Marketo
                 // matching SetupComponent.
                 if (metaVersion < 1)
                 {
-                    var roundTripPauseSeconds = MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
+                    MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection,
                                                                                           "Round Trip Pause In Seconds",
                                                                                           "The number of seconds to wait between subsequent calls when using paging / cursor",
                                                                                           0, string.Empty, true);

@@ -415,8 +415,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
             connection.Name = "RestConnection";
             connection.Description = "Task Factory Rest Connection";
 
-            IDTSCustomProperty100 customProp =
-                MetadataHelpers.CreateCustomPropertyInCollection(
+            MetadataHelpers.CreateCustomPropertyInCollection(
                     this.ComponentMetaData.CustomPropertyCollection,
                     EndPoint,
                     "The end point used to retrieve data from the Rest API",
@@ -437,15 +436,14 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 string.Empty,
                 string.Empty,
                 true);
-            IDTSCustomProperty100 showAdvanced =
-                MetadataHelpers.CreateCustomPropertyInCollection(
+            MetadataHelpers.CreateCustomPropertyInCollection(
                     this.ComponentMetaData.CustomPropertyCollection,
                     ShowAdvanced,
                     "Sets whether to show the advanced settings in the UI or not",
                     false,
                     string.Empty,
                     true);
-            IDTSCustomProperty100 resultFormat = MetadataHelpers.CreateCustomPropertyInCollection(
+            MetadataHelpers.CreateCustomPropertyInCollection(
                 this.ComponentMetaData.CustomPropertyCollection,
                 ResultFormat,
                 "The format (json or xml) in which the results from the rest call are returned.",
@@ -459,7 +457,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 string.Empty,
                 string.Empty,
                 true);
-            IDTSCustomProperty100 cursorTokenFromQueryString = MetadataHelpers.CreateCustomPropertyInCollection(
+            MetadataHelpers.CreateCustomPropertyInCollection(
                 this.ComponentMetaData.CustomPropertyCollection,
                 CursorTokenFromQueryString,
                 "The query string parameter used to defined the cursor value of a result set.",
@@ -487,7 +485,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 string.Empty,
                 string.Empty,
                 true);
-            IDTSCustomProperty100 contentType = MetadataHelpers.CreateCustomPropertyInCollection(
+            MetadataHelpers.CreateCustomPropertyInCollection(
                 this.ComponentMetaData.CustomPropertyCollection,
                 ContentType,
                 "The content type of the post data.",
@@ -501,14 +499,14 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 false,
                 string.Empty,
                 true);
-            IDTSCustomProperty100 headers = MetadataHelpers.CreateCustomPropertyInCollection(
+            MetadataHelpers.CreateCustomPropertyInCollection(
                 this.ComponentMetaData.CustomPropertyCollection,
                 Headers,
                 "Headers to add to the rest api call",
                 string.Empty,
                 string.Empty,
                 true);
-            IDTSCustomProperty100 executionTimeout = MetadataHelpers.CreateCustomPropertyInCollection(
+            MetadataHelpers.CreateCustomPropertyInCollection(
                 this.ComponentMetaData.CustomPropertyCollection,
                 ExecutionTimeout,
                 "The number of seconds to wait before terminating execution of a rest api call. 0 = no timeout.",
@@ -522,7 +520,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 string.Empty,
                 string.Empty,
                 true);
-            IDTSCustomProperty100 roundTripPause = MetadataHelpers.CreateCustomPropertyInCollection(
+            MetadataHelpers.CreateCustomPropertyInCollection(
                 this.ComponentMetaData.CustomPropertyCollection,
                 RoundTripPause,
                 "The number of seconds to wait between subsequent calls when using paging / cursor",
@@ -536,14 +534,14 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 string.Empty,
                 string.Empty,
                 true);
-            IDTSCustomProperty100 numberOfRetries = MetadataHelpers.CreateCustomPropertyInCollection(
+            MetadataHelpers.CreateCustomPropertyInCollection(
                 this.ComponentMetaData.CustomPropertyCollection,
                 NumberOfRetries,
                 "The number of retries before failing the component.",
                 0,
                 string.Empty,
                 true);
-            IDTSCustomProperty100 cookieStorageVariable = MetadataHelpers.CreateCustomPropertyInCollection(
+            MetadataHelpers.CreateCustomPropertyInCollection(
                 this.ComponentMetaData.CustomPropertyCollection,
                 CookieStorageVariable,
                 "The variable to track the cookies container.",
@@ -552,13 +550,13 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 true);
 
             IDTSOutput100 output;
-            output = this.ComponentMetaData.OutputCollection.New();
+            this.ComponentMetaData.OutputCollection.New();
             // The outputs are addressed by index: 0 is the data output and 1 is the HTTP error
             // output. Validate and PrimeOutput both rely on this order.
             this.ComponentMetaData.OutputCollection[0].Name = "Rest Source Output";
             this.ComponentMetaData.ValidateExternalMetadata = false;
 
-            IDTSOutput100 outputErrors = this.ComponentMetaData.OutputCollection.New();
+            this.ComponentMetaData.OutputCollection.New();
             this.ComponentMetaData.OutputCollection[1].Name = "Http Error Output";
             this.ComponentMetaData.ValidateExternalMetadata = false;
 
@@ -755,14 +753,14 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                         WebRequestMethod.GET,
                         typeof(WebRequestMethod).AssemblyQualifiedName,
                         true);
-                    IDTSCustomProperty100 postData = MetadataHelpers.CreateCustomPropertyInCollection(
+                    MetadataHelpers.CreateCustomPropertyInCollection(
                         this.ComponentMetaData.CustomPropertyCollection,
                         PostData,
                         "The post data to be used when calling the rest endpoint.",
                         string.Empty,
                         string.Empty,
                         true);
-                    IDTSCustomProperty100 contentType = MetadataHelpers.CreateCustomPropertyInCollection(
+                    MetadataHelpers.CreateCustomPropertyInCollection(
                         this.ComponentMetaData.CustomPropertyCollection,
                         ContentType,
                         "The content type of the post data.",
@@ -780,7 +778,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
 
                 if (buildNumberInMetadata < 2)
                 {
-                    IDTSCustomProperty100 headers = MetadataHelpers.CreateCustomPropertyInCollection(
+                    MetadataHelpers.CreateCustomPropertyInCollection(
                         this.ComponentMetaData.CustomPropertyCollection,
                         Headers,
                         "Headers to add to the rest api call",
@@ -791,7 +789,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
 
                 if (buildNumberInMetadata < 3)
                 {
-                    IDTSCustomProperty100 executionTimeout = MetadataHelpers.CreateCustomPropertyInCollection(
+                    MetadataHelpers.CreateCustomPropertyInCollection(
                         this.ComponentMetaData.CustomPropertyCollection,
                         ExecutionTimeout,
                         "The number of seconds to wait before terminating execution of a rest api call. 0 = no timeout.",
@@ -802,7 +800,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
 
                 if (buildNumberInMetadata < 4)
                 {
-                    IDTSCustomProperty100 xmlNamespaces = MetadataHelpers.CreateCustomPropertyInCollection(
+                    MetadataHelpers.CreateCustomPropertyInCollection(
                         this.ComponentMetaData.CustomPropertyCollection,
                         XmlNamespaces,
                         "Xml Namespaces to use to parse column values",
@@ -813,7 +811,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
 
                 if (buildNumberInMetadata < 5)
                 {
-                    IDTSCustomProperty100 roundTripPause = MetadataHelpers.CreateCustomPropertyInCollection(
+                    MetadataHelpers.CreateCustomPropertyInCollection(
                         this.ComponentMetaData.CustomPropertyCollection,
                         RoundTripPause,
                         "The number of seconds to wait between subsequent calls when using paging / cursor",
@@ -826,7 +824,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
                 {
                     // This assumes the metadata has exactly one output beforehand, so the new
                     // error output lands at index 1 as Validate expects.
-                    IDTSOutput100 outputErrors = this.ComponentMetaData.OutputCollection.New();
+                    this.ComponentMetaData.OutputCollection.New();
                     this.ComponentMetaData.OutputCollection[1].Name = "Http Error Output";
                     this.ComponentMetaData.ValidateExternalMetadata = false;
 
@@ -845,7 +843,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
 
                 if (buildNumberInMetadata < 7)
                 {
-                    IDTSCustomProperty100 errorResponseCustomProperty = MetadataHelpers.CreateCustomPropertyInCollection(
+                    MetadataHelpers.CreateCustomPropertyInCollection(
                         this.ComponentMetaData.CustomPropertyCollection,
                         ErrorResponsePath,
                         "Use this to define a path in the scenario where your endpoint sends back a valid response, but sends an error message instead of the proper response",
@@ -856,7 +854,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
 
                 if (buildNumberInMetadata < 8)
                 {
-                    IDTSCustomProperty100 customProp = MetadataHelpers.CreateCustomPropertyInCollection(
+                    MetadataHelpers.CreateCustomPropertyInCollection(
                         this.ComponentMetaData.CustomPropertyCollection,
                         NumberOfRetries,
                         "The number of retries before failing the component.",
@@ -867,7 +865,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Rest
 
                 if (buildNumberInMetadata < 9)
                 {
-                    IDTSCustomProperty100 customProp = MetadataHelpers.CreateCustomPropertyInCollection(
+                    MetadataHelpers.CreateCustomPropertyInCollection(
                         this.ComponentMetaData.CustomPropertyCollection,
                         CookieStorageVariable,
                         "The variable to track the cookies container.",

@@ -426,19 +426,19 @@ namespace GarbeNix.TaskFactory.Components.Sources.Twitter
             MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
                 Constants.SelectedEndPoint, "The end point selected in the UI. This is not used by the twitter source to retrieve data.", string.Empty, string.Empty, true);
 
-            IDTSCustomProperty100 endpointParameters = MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
+            MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection,
                 Constants.EndPointParameters, "Parameters used to build the query string used to retrieve data from the Twitter API", string.Empty, string.Empty, true);
 
-            IDTSCustomProperty100 rootPath = MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection, 
+            MetadataHelpers.CreateCustomPropertyInCollection<string>(ComponentMetaData.CustomPropertyCollection, 
                 Constants.RootTokenPath, "The root json path used as a starting point when outputting data", string.Empty, string.Empty, true);
 
             MetadataHelpers.CreateCustomPropertyInCollection<RootTokenTypeEnum>(ComponentMetaData.CustomPropertyCollection, 
                 Constants.RootTokenType, "The root json data type. Either it's a JSON object or array", RootTokenTypeEnum.Object, typeof(RootTokenTypeEnum).AssemblyQualifiedName, true);
 
-            IDTSCustomProperty100 numOfSecondsBetweenRoundtrips = MetadataHelpers.CreateCustomPropertyInCollection<int>(ComponentMetaData.CustomPropertyCollection,
+            MetadataHelpers.CreateCustomPropertyInCollection<int>(ComponentMetaData.CustomPropertyCollection,
                 Constants.NumberOfSecondsToPauseBetweenRoundTrips, "The number of seconds to wait between returning to the twitter api to retrieve the next queryset.", 0, string.Empty, true);
 
-            IDTSOutput100 output = ComponentMetaData.OutputCollection.New();
+            ComponentMetaData.OutputCollection.New();
             ComponentMetaData.OutputCollection[0].Name = "Twitter Source Output";
 
             // External metadata is not checked, since the columns come from the user's token paths
@@ -680,7 +680,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Twitter
             // default of 0, meaning no wait.
             if (metadataVersion < 1)
             {
-                var numOfSecondsBetweenRoundtrips = MetadataHelpers.CreateCustomPropertyInCollection<int>(ComponentMetaData.CustomPropertyCollection,
+                MetadataHelpers.CreateCustomPropertyInCollection<int>(ComponentMetaData.CustomPropertyCollection,
                                     Constants.NumberOfSecondsToPauseBetweenRoundTrips, "The number of seconds to wait between returning to the twitter api to retrieve the next queryset.", 0, string.Empty, true);
             }
 

@@ -97,9 +97,9 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Hash
             IDTSCustomProperty100 prop;
             // Of these defaults, only the separator has a value, "|". The null placeholder
             // defaults to empty and padding defaults to off.
-            prop = this.CreateCustomProperty<string>("Null Value Character", "Will replace null values with a value so the concatenation of values with a null doesn't result in a null value.", string.Empty, string.Empty, true);
-            prop = this.CreateCustomProperty<string>("Separator Character", "Defines what character will be used to concatenate values together.", "|", string.Empty, true);
-            prop = this.CreateCustomProperty<bool>("Enable Padding", "Will add space padding to DT_STR and DT_WSTR.", false, string.Empty, true);
+            this.CreateCustomProperty<string>("Null Value Character", "Will replace null values with a value so the concatenation of values with a null doesn't result in a null value.", string.Empty, string.Empty, true);
+            this.CreateCustomProperty<string>("Separator Character", "Defines what character will be used to concatenate values together.", "|", string.Empty, true);
+            this.CreateCustomProperty<bool>("Enable Padding", "Will add space padding to DT_STR and DT_WSTR.", false, string.Empty, true);
         }
         private void SetupValueRetriever()
         {

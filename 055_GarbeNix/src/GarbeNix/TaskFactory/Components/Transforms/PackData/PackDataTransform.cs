@@ -420,7 +420,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
                     {
                         // Missing columns are added read-only, so every upstream column ends up
                         // selected.
-                        inputColumn = SetUsageType(input.ID, virtInput, column.LineageID, DTSUsageType.UT_READONLY);
+                        SetUsageType(input.ID, virtInput, column.LineageID, DTSUsageType.UT_READONLY);
                     }
                 }
             }
@@ -618,9 +618,9 @@ namespace GarbeNix.TaskFactory.Components.Transforms.PackData
             output.Name = "Output";
             output.IsErrorOut = false;
 
-            var packTemplate = MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection, PackedDataTemplateProperty,
+            MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection, PackedDataTemplateProperty,
                 "Template used to pack data", string.Empty, string.Empty, true);
-            var packFormat = MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection, PackedDataTemplateFormat,
+            MetadataHelpers.CreateCustomPropertyInCollection(ComponentMetaData.CustomPropertyCollection, PackedDataTemplateFormat,
                 "Format used to generate the pack data and escaping data correctly", TemplateTypeEnum.Delimited,
                 typeof (TemplateTypeEnum).AssemblyQualifiedName, true);
         }

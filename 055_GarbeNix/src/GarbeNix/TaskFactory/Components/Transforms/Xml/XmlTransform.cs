@@ -487,7 +487,7 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Xml
             // to a parent column.
             if (usageType == DTSUsageType.UT_READONLY)
             {
-                var parentColumn = ComponentBase.CreateCustomPropertyInCollection<String>(currentInputColumn.CustomPropertyCollection, "ParentColumn", "The related parent column for this column.", string.Empty, string.Empty, false);
+                ComponentBase.CreateCustomPropertyInCollection<String>(currentInputColumn.CustomPropertyCollection, "ParentColumn", "The related parent column for this column.", string.Empty, string.Empty, false);
             }
         }
 
@@ -577,21 +577,21 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Xml
             output.SetDataTypeProperties(DataType.DT_NTEXT, 0, 0, 0, 0);
             output.Name = "XML";
 
-            var rootElement = CreateCustomProperty("RootElementName", "The name for the root element in the XML document.", string.Empty, string.Empty, true);
+            CreateCustomProperty("RootElementName", "The name for the root element in the XML document.", string.Empty, string.Empty, true);
             var xsd = CreateCustomProperty("XSD", "The XSD to use as a template for the XML document.", string.Empty, string.Empty, true);
             // Marking the XSD as containing IDs lets lineage references inside it be remapped by
             // the runtime.
             xsd.ContainsID = true;
-            var output_encoding = CreateCustomProperty("Output Encoding", "Output encoding format", OutputEncoding.UTF8, typeof(OutputEncoding).AssemblyQualifiedName, true);
-            var useTemporaryFile = CreateCustomProperty("Use Temporary File", "Setting this option to true will buffer the xml data to disk rather than into memory before sending the data to the output. This is useful for large dataset.", false, string.Empty, true);
-            var temporaryFilePath = CreateCustomProperty("Temporary File Location", "Where should the temporary buffer file be placed? If this location is left empty, the temp directory will be used.", string.Empty, string.Empty, true);
-            var useVariableFilePath = CreateCustomProperty("Use Variable For Temporary File Location", "Use a variable to define the path for the temporary file buffer.", false, string.Empty, true);
-            var usePretty = CreateCustomProperty<Boolean>("Use Pretty Formatting", "Use this option to output the xml with linebreaks and indentation", true, string.Empty, true);
-            var checkChars = CreateCustomProperty<Boolean>("Check Characters", @"Gets or sets a value that indicates whether the XML writer should check to ensure that all characters in the document conform to the ""2.2 Characters"" section of the W3C XML 1.0 Recommendation.", true, string.Empty, true);
-            var omitXmlDeclaration = CreateCustomProperty<Boolean>("Omit Xml Declaration", "Indicates whether to omit an XML declaration.", false, String.Empty, true);
+            CreateCustomProperty("Output Encoding", "Output encoding format", OutputEncoding.UTF8, typeof(OutputEncoding).AssemblyQualifiedName, true);
+            CreateCustomProperty("Use Temporary File", "Setting this option to true will buffer the xml data to disk rather than into memory before sending the data to the output. This is useful for large dataset.", false, string.Empty, true);
+            CreateCustomProperty("Temporary File Location", "Where should the temporary buffer file be placed? If this location is left empty, the temp directory will be used.", string.Empty, string.Empty, true);
+            CreateCustomProperty("Use Variable For Temporary File Location", "Use a variable to define the path for the temporary file buffer.", false, string.Empty, true);
+            CreateCustomProperty<Boolean>("Use Pretty Formatting", "Use this option to output the xml with linebreaks and indentation", true, string.Empty, true);
+            CreateCustomProperty<Boolean>("Check Characters", @"Gets or sets a value that indicates whether the XML writer should check to ensure that all characters in the document conform to the ""2.2 Characters"" section of the W3C XML 1.0 Recommendation.", true, string.Empty, true);
+            CreateCustomProperty<Boolean>("Omit Xml Declaration", "Indicates whether to omit an XML declaration.", false, String.Empty, true);
             var charHandling = CreateCustomProperty<XmlNewLineHandling>("New Line Handling", "Set the New Line Handling for the xml writer: https://msdn.microsoft.com/en-us/library/system.xml.xmlwritersettings.newlinehandling(v=vs.110).aspx", XmlNewLineHandling.Replace, string.Empty, true);
             charHandling.TypeConverter = typeof(XmlNewLineHandling).AssemblyQualifiedName;
-            var newlineOnAttributes = CreateCustomProperty<Boolean>("New Line On Attributes", "Indicates whether to add newline to each attribute.", false, String.Empty, true);
+            CreateCustomProperty<Boolean>("New Line On Attributes", "Indicates whether to add newline to each attribute.", false, String.Empty, true);
         }
 
         /// <summary>
@@ -649,30 +649,30 @@ namespace GarbeNix.TaskFactory.Components.Transforms.Xml
 
                 if (ComponentMetaData.Version <= 2)
                 {
-                    var equipTestValue = CreateCustomProperty("Output Encoding", "Output encoding format", OutputEncoding.UTF8, typeof(OutputEncoding).AssemblyQualifiedName, true);
+                    CreateCustomProperty("Output Encoding", "Output encoding format", OutputEncoding.UTF8, typeof(OutputEncoding).AssemblyQualifiedName, true);
                 }
 
                 if (ComponentMetaData.Version <= 3)
                 {
-                    var equipTestValue = CreateCustomProperty<Boolean>("Use Temporary File", "Setting this option to true will buffer the xml data to disk rather than into memory before sending the data to the output. This is useful for large dataset.", false, string.Empty, true);
-                    var temporaryFilePath = CreateCustomProperty("Temporary File Location", "Where should the temporary buffer file be placed? If this location is left empty, the temp directory will be used.", string.Empty, string.Empty, true);
+                    CreateCustomProperty<Boolean>("Use Temporary File", "Setting this option to true will buffer the xml data to disk rather than into memory before sending the data to the output. This is useful for large dataset.", false, string.Empty, true);
+                    CreateCustomProperty("Temporary File Location", "Where should the temporary buffer file be placed? If this location is left empty, the temp directory will be used.", string.Empty, string.Empty, true);
                 }
 
                 if (ComponentMetaData.Version <= 4)
                 {
-                    var useVariableFilePath = CreateCustomProperty("Use Variable For Temporary File Location", "Use a variable to define the path for the temporary file buffer.", false, string.Empty, true);
+                    CreateCustomProperty("Use Variable For Temporary File Location", "Use a variable to define the path for the temporary file buffer.", false, string.Empty, true);
                     // Upgraded components get pretty formatting off, while new components default
                     // to on.
-                    var usePretty = CreateCustomProperty<Boolean>("Use Pretty Formatting", "Use this option to output the xml with linebreaks and indentation", false, string.Empty, true);
+                    CreateCustomProperty<Boolean>("Use Pretty Formatting", "Use this option to output the xml with linebreaks and indentation", false, string.Empty, true);
                 }
 
                 if (ComponentMetaData.Version <= 5)
                 {
-                    var checkChars = CreateCustomProperty<Boolean>("Check Characters", @"Gets or sets a value that indicates whether the XML writer should check to ensure that all characters in the document conform to the ""2.2 Characters"" section of the W3C XML 1.0 Recommendation.", true, string.Empty, true);
-                    var omitXmlDeclaration = CreateCustomProperty<Boolean>("Omit Xml Declaration", "Indicates whether to omit an XML declaration.", false, string.Empty, true);
+                    CreateCustomProperty<Boolean>("Check Characters", @"Gets or sets a value that indicates whether the XML writer should check to ensure that all characters in the document conform to the ""2.2 Characters"" section of the W3C XML 1.0 Recommendation.", true, string.Empty, true);
+                    CreateCustomProperty<Boolean>("Omit Xml Declaration", "Indicates whether to omit an XML declaration.", false, string.Empty, true);
                     var charHandling = CreateCustomProperty<XmlNewLineHandling>("New Line Handling", "Set the New Line Handling for the xml writer: https://msdn.microsoft.com/en-us/library/system.xml.xmlwritersettings.newlinehandling(v=vs.110).aspx", XmlNewLineHandling.Replace, string.Empty, true);
                     charHandling.TypeConverter = typeof(XmlNewLineHandling).AssemblyQualifiedName;
-                    var newlineOnAttributes = CreateCustomProperty<Boolean>("New Line On Attributes", "Indicates whether to add newline to each attribute.", false, string.Empty, true);
+                    CreateCustomProperty<Boolean>("New Line On Attributes", "Indicates whether to add newline to each attribute.", false, string.Empty, true);
                 }
 
                 // The current version is stored only after all upgrade steps have run.

@@ -250,7 +250,7 @@ namespace GarbeNix.TaskFactory.Components.Destinations.FactTable.FactTableContro
                 return;
 
             FireInformation(0, string.Empty, string.Format(CultureInfo.InvariantCulture, "Executing Script '{0}'", script));
-            int rowCount = DbFunctions.GetCommand(Connection, script, CommandTimeout).ExecuteNonQuery();
+            DbFunctions.GetCommand(Connection, script, CommandTimeout).ExecuteNonQuery();
         }
 
         /// <summary>

@@ -136,7 +136,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway.OutputColumnConver
 
             // The index is stored under the same "Index" name that ConvertColumnToDefinition
             // reads, and the final true argument marks it read-only.
-            var index = MetadataHelpers.CreateCustomPropertyInCollection(properties, ColIndex,
+            MetadataHelpers.CreateCustomPropertyInCollection(properties, ColIndex,
               string.Empty, def.Index, string.Empty, true);
 
         }
