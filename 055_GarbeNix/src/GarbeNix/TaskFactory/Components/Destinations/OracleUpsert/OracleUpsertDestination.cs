@@ -503,8 +503,6 @@ namespace GarbeNix.TaskFactory.Components.Destinations.OracleUpsert
 
             var cm = GetConnectionManager("OracleConnection");
 
-            var ds = new DataSet();
-
             var tQuery = $"select * from {tableName} where 1=0";
 
             var cmd = Common.GetCommand(cm, tQuery, OracleConn, 0);
