@@ -953,7 +953,6 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             else
             {
                 dOptionsCombined = new Dictionary<string, int>();
-                dOptionsCombined = new Dictionary<string, int>();
                 if (CRMVersion == VersionEnum.Crm4)
                 {
                     MetadataService.RetrieveAttributeRequest retrieveAttributeRequest = new MetadataService.RetrieveAttributeRequest();
