@@ -379,155 +379,155 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                                 break;
 
                             case AttributeType.Boolean:
-                                CRMService.CrmBooleanProperty prop1 = (CRMService.CrmBooleanProperty)m_property;
+                                CRMService.CrmBooleanProperty booleanProperty = (CRMService.CrmBooleanProperty)m_property;
                                 if (_value != null)
                                 {
                                     // Both null flags are cleared together when a value is present
                                     // and set together when it is absent. The null branch also
                                     // resets the inner value to its default.
-                                    prop1.Value.IsNull = false;
-                                    prop1.Value.IsNullSpecified = false;
+                                    booleanProperty.Value.IsNull = false;
+                                    booleanProperty.Value.IsNullSpecified = false;
                                     // Convert.ToBoolean accepts "true" or "false" text in any
                                     // case, and any nonzero number counts as true. Other text
                                     // throws FormatException.
-                                    prop1.Value.Value = Convert.ToBoolean(_value);
+                                    booleanProperty.Value.Value = Convert.ToBoolean(_value);
                                 }
                                 else
                                 {
-                                    prop1.Value.IsNull = true;
-                                    prop1.Value.IsNullSpecified = true;
-                                    prop1.Value.Value = false;
+                                    booleanProperty.Value.IsNull = true;
+                                    booleanProperty.Value.IsNullSpecified = true;
+                                    booleanProperty.Value.Value = false;
                                 }
                                 break;
 
                             case AttributeType.Customer:
-                                CRMService.CustomerProperty prop2 = (CRMService.CustomerProperty)m_property;
+                                CRMService.CustomerProperty customerProperty = (CRMService.CustomerProperty)m_property;
                                 if (_value != null)
                                 {
-                                    prop2.Value.IsNull = false;
-                                    prop2.Value.IsNullSpecified = false;
+                                    customerProperty.Value.IsNull = false;
+                                    customerProperty.Value.IsNullSpecified = false;
                                     // The value is turned into text and parsed, so both a Guid and
                                     // a Guid string are accepted. Malformed text throws
                                     // FormatException.
-                                    prop2.Value.Value = new Guid(_value.ToString());
+                                    customerProperty.Value.Value = new Guid(_value.ToString());
                                 }
                                 else
                                 {
-                                    prop2.Value.IsNull = true;
-                                    prop2.Value.IsNullSpecified = true;
-                                    prop2.Value.Value = Guid.Empty;
+                                    customerProperty.Value.IsNull = true;
+                                    customerProperty.Value.IsNullSpecified = true;
+                                    customerProperty.Value.Value = Guid.Empty;
                                 }
                                 break;
 
                             case AttributeType.DateTime:
-                                CRMService.CrmDateTimeProperty prop3 = (CRMService.CrmDateTimeProperty)m_property;
+                                CRMService.CrmDateTimeProperty dateTimeProperty = (CRMService.CrmDateTimeProperty)m_property;
                                 if (_value != null)
                                 {
-                                    prop3.Value.IsNull = false;
-                                    prop3.Value.IsNullSpecified = false;
+                                    dateTimeProperty.Value.IsNull = false;
+                                    dateTimeProperty.Value.IsNullSpecified = false;
                                     // Only a DateTime is accepted, and other types throw on the
                                     // cast. "s" writes the sortable form yyyy-MM-ddTHH:mm:ss with
                                     // no offset and no fractional seconds.
-                                    prop3.Value.Value = ((DateTime)_value).ToString("s");
+                                    dateTimeProperty.Value.Value = ((DateTime)_value).ToString("s");
                                 }
                                 else
                                 {
-                                    prop3.Value.IsNull = true;
-                                    prop3.Value.IsNullSpecified = true;
-                                    prop3.Value.Value = null;
+                                    dateTimeProperty.Value.IsNull = true;
+                                    dateTimeProperty.Value.IsNullSpecified = true;
+                                    dateTimeProperty.Value.Value = null;
                                 }
                                 break;
 
                             case AttributeType.Decimal:
-                                CRMService.CrmDecimalProperty prop4 = (CRMService.CrmDecimalProperty)m_property;
+                                CRMService.CrmDecimalProperty decimalProperty = (CRMService.CrmDecimalProperty)m_property;
                                 if (_value != null)
                                 {
-                                    prop4.Value.IsNull = false;
-                                    prop4.Value.IsNullSpecified = false;
-                                    prop4.Value.Value = Convert.ToDecimal(_value);
+                                    decimalProperty.Value.IsNull = false;
+                                    decimalProperty.Value.IsNullSpecified = false;
+                                    decimalProperty.Value.Value = Convert.ToDecimal(_value);
                                 }
                                 else
                                 {
-                                    prop4.Value.IsNull = true;
-                                    prop4.Value.IsNullSpecified = true;
-                                    prop4.Value.Value = Decimal.Zero;
+                                    decimalProperty.Value.IsNull = true;
+                                    decimalProperty.Value.IsNullSpecified = true;
+                                    decimalProperty.Value.Value = Decimal.Zero;
                                 }
                                 break;
 
                             case AttributeType.Float:
-                                CRMService.CrmFloatProperty prop5 = (CRMService.CrmFloatProperty)m_property;
+                                CRMService.CrmFloatProperty floatProperty = (CRMService.CrmFloatProperty)m_property;
                                 if (_value != null)
                                 {
-                                    prop5.Value.IsNull = false;
-                                    prop5.Value.IsNullSpecified = false;
-                                    prop5.Value.Value = Convert.ToDouble(_value);
+                                    floatProperty.Value.IsNull = false;
+                                    floatProperty.Value.IsNullSpecified = false;
+                                    floatProperty.Value.Value = Convert.ToDouble(_value);
                                 }
                                 else
                                 {
-                                    prop5.Value.IsNull = true;
-                                    prop5.Value.IsNullSpecified = true;
-                                    prop5.Value.Value = 0d;
+                                    floatProperty.Value.IsNull = true;
+                                    floatProperty.Value.IsNullSpecified = true;
+                                    floatProperty.Value.Value = 0d;
                                 }
                                 break;
 
                             case AttributeType.Integer:
-                                CRMService.CrmNumberProperty prop6 = (CRMService.CrmNumberProperty)m_property;
+                                CRMService.CrmNumberProperty numberProperty = (CRMService.CrmNumberProperty)m_property;
                                 if (_value != null)
                                 {
-                                    prop6.Value.IsNull = false;
-                                    prop6.Value.IsNullSpecified = false;
+                                    numberProperty.Value.IsNull = false;
+                                    numberProperty.Value.IsNullSpecified = false;
                                     // Convert.ToInt32 rounds to even, so 2.5 becomes 2 and 3.5
                                     // becomes 4. Out-of-range numbers throw OverflowException.
-                                    prop6.Value.Value = Convert.ToInt32(_value);
+                                    numberProperty.Value.Value = Convert.ToInt32(_value);
                                 }
                                 else
                                 {
-                                    prop6.Value.IsNull = true;
-                                    prop6.Value.IsNullSpecified = true;
-                                    prop6.Value.Value = 0;
+                                    numberProperty.Value.IsNull = true;
+                                    numberProperty.Value.IsNullSpecified = true;
+                                    numberProperty.Value.Value = 0;
                                 }
                                 break;
 
                             case AttributeType.Lookup:
-                                CRMService.LookupProperty prop7 = (CRMService.LookupProperty)m_property;
+                                CRMService.LookupProperty lookupProperty = (CRMService.LookupProperty)m_property;
                                 if (_value != null)
                                 {
-                                    prop7.Value.IsNull = false;
-                                    prop7.Value.IsNullSpecified = false;
-                                    prop7.Value.Value = new Guid(_value.ToString());
+                                    lookupProperty.Value.IsNull = false;
+                                    lookupProperty.Value.IsNullSpecified = false;
+                                    lookupProperty.Value.Value = new Guid(_value.ToString());
                                 }
                                 else
                                 {
-                                    prop7.Value.IsNull = true;
-                                    prop7.Value.IsNullSpecified = true;
-                                    prop7.Value.Value = Guid.Empty;
+                                    lookupProperty.Value.IsNull = true;
+                                    lookupProperty.Value.IsNullSpecified = true;
+                                    lookupProperty.Value.Value = Guid.Empty;
                                 }
                                 break;
 
                             case AttributeType.Memo:
-                                CRMService.StringProperty prop8 = (CRMService.StringProperty)m_property;
+                                CRMService.StringProperty stringProperty = (CRMService.StringProperty)m_property;
                                 if (_value == null)
                                 {
                                     // Null is replaced by an empty string, so Value then reads
                                     // back "" instead of null.
                                     _value = string.Empty;
                                 }
-                                prop8.Value = Convert.ToString(_value);
+                                stringProperty.Value = Convert.ToString(_value);
                                 break;
 
                             case AttributeType.Money:
-                                CRMService.CrmMoneyProperty prop9 = (CRMService.CrmMoneyProperty)m_property;
+                                CRMService.CrmMoneyProperty moneyProperty = (CRMService.CrmMoneyProperty)m_property;
                                 if (_value != null)
                                 {
-                                    prop9.Value.IsNull = false;
-                                    prop9.Value.IsNullSpecified = false;
-                                    prop9.Value.Value = Convert.ToDecimal(_value);
+                                    moneyProperty.Value.IsNull = false;
+                                    moneyProperty.Value.IsNullSpecified = false;
+                                    moneyProperty.Value.Value = Convert.ToDecimal(_value);
                                 }
                                 else
                                 {
-                                    prop9.Value.IsNull = true;
-                                    prop9.Value.IsNullSpecified = true;
-                                    prop9.Value.Value = Decimal.Zero;
+                                    moneyProperty.Value.IsNull = true;
+                                    moneyProperty.Value.IsNullSpecified = true;
+                                    moneyProperty.Value.Value = Decimal.Zero;
                                 }
                                 break;
 
