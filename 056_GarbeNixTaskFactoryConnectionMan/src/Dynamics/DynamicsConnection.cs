@@ -1353,7 +1353,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             }
 
             // Allow less work for CRM server.
-            var request2 = new SetStateDynamicEntityRequest
+            var setStateRequest = new SetStateDynamicEntityRequest
             {
                 Entity = new Moniker
                 {
@@ -1364,7 +1364,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                 Status = Convert.ToInt32(status)
             };
 
-            return request2;
+            return setStateRequest;
         }
 
         private Request GetUpdateSalesOrderRequest(Guid id, SalesOrderState state, int status)
@@ -1390,21 +1390,21 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                     };
                     return (request);
                 case SalesOrderState.Canceled:
-                    var request1 = new CancelSalesOrderRequest
+                    var cancelRequest = new CancelSalesOrderRequest
                     {
                         OrderClose = lookup,
                         Status = status
                     };
-                    return (request1);
+                    return (cancelRequest);
                 case SalesOrderState.Fulfilled:
-                    var request2 = new FulfillSalesOrderRequest
+                    var fulfillRequest = new FulfillSalesOrderRequest
                     {
                         OrderClose = lookup,
                         Status = status
                     };
-                    return (request2);
+                    return (fulfillRequest);
                 case SalesOrderState.Invoiced:
-                    var request3 = new ConvertSalesOrderToInvoiceRequest
+                    var invoiceRequest = new ConvertSalesOrderToInvoiceRequest
                     {
                         SalesOrderId = id,
                         ColumnSet = new ColumnSet
@@ -1412,7 +1412,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                             Attributes = new[] { "invoiceid", "totalamount" }
                         }
                     };
-                    return (request3);
+                    return (invoiceRequest);
                 default:
                     return (null);
             }
@@ -1439,19 +1439,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
                     };
                     return (request);
                 case OpportunityState.Won:
-                    var request1 = new WinOpportunityRequest
+                    var winRequest = new WinOpportunityRequest
                     {
                         OpportunityClose = oppClose,
                         Status = status
                     };
-                    return (request1);
+                    return (winRequest);
                 case OpportunityState.Lost:
-                    var request2 = new LoseOpportunityRequest
+                    var loseRequest = new LoseOpportunityRequest
                     {
                         OpportunityClose = oppClose,
                         Status = status
                     };
-                    return (request2);
+                    return (loseRequest);
                 default:
                     throw new System.Exception("Unhandled opportunity state.");
             }
