@@ -1362,7 +1362,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
 
             OrganizationService service = (OrganizationService)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService);
             // The response is not used; a failure surfaces as an exception from Execute.
-            OrganizationResponse response = service.Execute(request);
+            service.Execute(request);
         }
 
         /// <summary>
@@ -1464,7 +1464,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics
             request["EntityId"] = new Guid(propertyValue.ToString());
 
             OrganizationService service = (OrganizationService)this.GetService(DynamicsConnection.ServiceTypeEnum.CrmService);
-            OrganizationResponse response = service.Execute(request);
+            service.Execute(request);
 
         }
 
