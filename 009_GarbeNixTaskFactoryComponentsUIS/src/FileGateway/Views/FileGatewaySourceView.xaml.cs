@@ -49,10 +49,10 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.Views
 
             if (filters != null)
             {
-                // The saved rules are expected to be a CompositeFilterDescriptorCollection; the
-                // cast keeps both the descriptors and their AND/OR operator.
-                this.FilePropertiesValidationRulesFilter.FilterDescriptors.AddRange((IEnumerable<IFilterDescriptor>)filters);
-                this.FilePropertiesValidationRulesFilter.FilterDescriptors.LogicalOperator = ((CompositeFilterDescriptorCollection)filters).LogicalOperator;
+                // The saved rules are a CompositeFilterDescriptorCollection; both its descriptors
+                // and its AND/OR operator are copied.
+                this.FilePropertiesValidationRulesFilter.FilterDescriptors.AddRange(filters);
+                this.FilePropertiesValidationRulesFilter.FilterDescriptors.LogicalOperator = filters.LogicalOperator;
             }
 
             // Set-up the column properties filter's special properties
@@ -65,8 +65,8 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.Views
 
             if (filters != null)
             {
-                this.RowValidationRulesFilter.FilterDescriptors.AddRange((IEnumerable<IFilterDescriptor>)filters);
-                this.RowValidationRulesFilter.FilterDescriptors.LogicalOperator = ((CompositeFilterDescriptorCollection)filters).LogicalOperator;
+                this.RowValidationRulesFilter.FilterDescriptors.AddRange(filters);
+                this.RowValidationRulesFilter.FilterDescriptors.LogicalOperator = filters.LogicalOperator;
             }
             _isLoading = false;
 
