@@ -73,7 +73,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.ViewMod
             IQueryConverter queryConverter,
             ConnectionManagerUIArgs args)
         {
-            if (connectionManager == (ConnectionManager)null)
+            if (connectionManager == null)
                 throw new ArgumentNullException("connectionManager");
 
             if (dialogService == null)
