@@ -105,7 +105,7 @@ namespace GarbeNix.TaskFactory.Tasks.ExcelPowerRefresh
             { 
                 connectionsToRefresh = (from Excel.WorkbookConnection connection in workbook.Connections select connection.Name).ToList();
                 pivotSheetsToRefresh.AddRange(from sheet in workbook.Sheets.OfType<Excel.Worksheet>()
-                                               where ((PivotTables)((Worksheet) sheet).PivotTables()).Count > 0
+                                               where ((PivotTables)sheet.PivotTables()).Count > 0
                                                select sheet.Name);
             }
             // Connections are refreshed before pivot tables, so the pivots are rebuilt from the
@@ -125,7 +125,7 @@ namespace GarbeNix.TaskFactory.Tasks.ExcelPowerRefresh
 
             foreach (var powerPivotTables in from sheet in workbook.Sheets.OfType<Worksheet>()
                                              where pivotSheetsToRefresh.Contains(sheet.Name)
-                                             select (PivotTables)((Worksheet) sheet).PivotTables()
+                                             select (PivotTables)sheet.PivotTables()
                                                  into tables where tables.Count > 0 select tables)
             {
                 OnFireInformation(string.Format("Refreshing Power Pivot Sheet '{0}'", ((Worksheet)powerPivotTables.Parent).Name));
