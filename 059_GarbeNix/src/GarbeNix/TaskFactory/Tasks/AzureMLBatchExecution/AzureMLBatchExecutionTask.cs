@@ -152,7 +152,6 @@ namespace GarbeNix.TaskFactory.Tasks.AzureMLBatchExecution
             mlService.StartJob(jobId);
 
             Stopwatch watch = Stopwatch.StartNew();
-            bool isTimedOut = false;
             bool isRunningDisplayed = false;
 
             // Poll until the job is complete
@@ -171,7 +170,6 @@ namespace GarbeNix.TaskFactory.Tasks.AzureMLBatchExecution
                     (status.StatusCode == BatchScoreStatusCode.NotStarted || status.StatusCode == BatchScoreStatusCode.Running))
                 {
                     finished = true;
-                    isTimedOut = true;
                     WriteDebugInfo(string.Format("Timed out. Deleting job {0} ...", jobId));
                     mlService.DeleteJob(jobId);
                     this.FireError(0, "Azure ML Batch Execution", string.Format("Job {0} timed out.", jobId));
