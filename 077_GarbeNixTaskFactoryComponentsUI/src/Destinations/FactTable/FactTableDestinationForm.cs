@@ -1369,16 +1369,16 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.FactTable
                 {
                     // ToList() copies the matches first, so items can be removed from the menu
                     // while iterating.
-                    foreach (var item in ((DXSubMenuItem)e.Menu).Items.Cast<DXMenuItem>().Where(item => ShouldItemBeExcludedFromClauseMenu(item)).ToList())
+                    foreach (var item in e.Menu.Items.Cast<DXMenuItem>().Where(item => ShouldItemBeExcludedFromClauseMenu(item)).ToList())
                     {
-                        ((DXSubMenuItem)e.Menu).Items.Remove(item);
+                        e.Menu.Items.Remove(item);
                     }
                 }
                 //to remove unwanted menu options
                 if (e.MenuType == FilterControlMenuType.Clause)
                 {
                     var removeList = new List<DXMenuItem>();
-                    foreach (DXMenuItem item in ((DXSubMenuItem)e.Menu).Items)
+                    foreach (DXMenuItem item in e.Menu.Items)
                     {
                         // The menu labels are renamed and given the null clause types, so the
                         // generated criteria test for NULL.
@@ -1402,7 +1402,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.FactTable
 
                     foreach (var item in removeList)
                     {
-                        ((DXSubMenuItem)e.Menu).Items.Remove(item);
+                        e.Menu.Items.Remove(item);
                     }
                 }
             }

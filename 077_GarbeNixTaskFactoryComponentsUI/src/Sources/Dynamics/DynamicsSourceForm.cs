@@ -617,7 +617,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                 {
                     List<DevExpress.Utils.Menu.DXMenuItem> list = new List<DevExpress.Utils.Menu.DXMenuItem>();
 
-                    foreach (DevExpress.Utils.Menu.DXMenuItem menuItem in ((DevExpress.Utils.Menu.DXSubMenuItem)e.Menu).Items)
+                    foreach (DevExpress.Utils.Menu.DXMenuItem menuItem in e.Menu.Items)
                     {
                         if (ShouldItemBeExcludedFromClauseMenu(menuItem))
                         {
@@ -630,7 +630,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                     // while enumerating the menu would change the collection during the loop.
                     foreach (var excludedItem in list)
                     {
-                        ((DevExpress.Utils.Menu.DXSubMenuItem)e.Menu).Items.Remove(excludedItem);
+                        e.Menu.Items.Remove(excludedItem);
                     }
 
                 }
@@ -639,7 +639,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
                 {
                     List<DevExpress.Utils.Menu.DXMenuItem> list = new List<DevExpress.Utils.Menu.DXMenuItem>();
 
-                    foreach (DevExpress.Utils.Menu.DXMenuItem menuItem in ((DevExpress.Utils.Menu.DXSubMenuItem)e.Menu).Items)
+                    foreach (DevExpress.Utils.Menu.DXMenuItem menuItem in e.Menu.Items)
                     {
                         if (menuItem.Caption == "Is blank")
                         {
@@ -661,7 +661,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Sources.Dynamics
 
                     foreach (var excludedItem in list)
                     {
-                        ((DevExpress.Utils.Menu.DXSubMenuItem)e.Menu).Items.Remove(excludedItem);
+                        e.Menu.Items.Remove(excludedItem);
                     }
 
                 }
