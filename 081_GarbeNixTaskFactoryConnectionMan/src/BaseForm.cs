@@ -22,7 +22,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI
         /// </summary>
         protected void LoadEnumIntoLookupEdit(LookUpEdit lookupEdit, Type enumType, string caption)
         {
-            LoadEnumIntoLookupEdit(lookupEdit, enumType, caption, null as int[]);
+            LoadEnumIntoLookupEdit(lookupEdit, enumType, caption, null);
         }
 
         /// <summary>
