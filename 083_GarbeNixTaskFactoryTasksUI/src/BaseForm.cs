@@ -306,7 +306,7 @@ namespace GarbeNix.TaskFactory.Tasks.UI
 
         protected void LoadLookupEditWithEnum(LookUpEdit lookupEdit, Type enumType, string dropDownCaption)
         {
-            this.LoadLookupEditWithEnum(lookupEdit, enumType, dropDownCaption, (Hashtable)null);
+            this.LoadLookupEditWithEnum(lookupEdit, enumType, dropDownCaption, null);
         }
 
         protected void LoadLookupEditWithEnum(LookUpEdit lookupEdit, Type enumType, string dropDownCaption, Hashtable excludeItems)
