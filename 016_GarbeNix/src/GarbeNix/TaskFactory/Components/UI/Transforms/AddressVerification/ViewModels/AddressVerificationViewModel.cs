@@ -652,13 +652,13 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
 
                 // Marking the column read-only adds it to the component's input, so it is
                 // available at run time and later lookups by name can find it.
-                var address1Column = wrapper.SetUsageType(input.ID, virtualInput, AddressSourceColumn.LineageID, DTSUsageType.UT_READONLY);
+                wrapper.SetUsageType(input.ID, virtualInput, AddressSourceColumn.LineageID, DTSUsageType.UT_READONLY);
 
                 if (Address2SourceColumn != null)
                 {
                     metaData.CustomPropertyCollection["Address2 Source Column"].Value = string.Format(CultureInfo.InvariantCulture, "#{0}", Address2SourceColumn.LineageID);
 
-                    var address2Column = wrapper.SetUsageType(input.ID, virtualInput, Address2SourceColumn.LineageID, DTSUsageType.UT_READONLY);
+                    wrapper.SetUsageType(input.ID, virtualInput, Address2SourceColumn.LineageID, DTSUsageType.UT_READONLY);
                 }
                 else
                 {
@@ -670,23 +670,23 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.AddressVerification.View
                 //city
                 metaData.CustomPropertyCollection["City Source Column"].Value = string.Format(CultureInfo.InvariantCulture, "#{0}", CitySourceColumn.LineageID);
 
-                var cityColumn = wrapper.SetUsageType(input.ID, virtualInput, CitySourceColumn.LineageID, DTSUsageType.UT_READONLY);
+                wrapper.SetUsageType(input.ID, virtualInput, CitySourceColumn.LineageID, DTSUsageType.UT_READONLY);
 
                 //state
                 metaData.CustomPropertyCollection["State Source Column"].Value = string.Format(CultureInfo.InvariantCulture, "#{0}", StateSourceColumn.LineageID);
 
-                var stateColumn = wrapper.SetUsageType(input.ID, virtualInput, StateSourceColumn.LineageID, DTSUsageType.UT_READONLY);
+                wrapper.SetUsageType(input.ID, virtualInput, StateSourceColumn.LineageID, DTSUsageType.UT_READONLY);
 
                 //zip
                 metaData.CustomPropertyCollection["Zip Source Column"].Value = string.Format(CultureInfo.InvariantCulture, "#{0}", ZipCodeSourceColumn.LineageID);
 
-                var zipColumn = wrapper.SetUsageType(input.ID, virtualInput, ZipCodeSourceColumn.LineageID, DTSUsageType.UT_READONLY);
+                wrapper.SetUsageType(input.ID, virtualInput, ZipCodeSourceColumn.LineageID, DTSUsageType.UT_READONLY);
 
                 if (FirmNameSourceColumn != null)
                 {
                     metaData.CustomPropertyCollection["Firm Name Source Column"].Value = string.Format(CultureInfo.InvariantCulture, "#{0}", FirmNameSourceColumn.LineageID);
 
-                    var firmColumn = wrapper.SetUsageType(input.ID, virtualInput, FirmNameSourceColumn.LineageID, DTSUsageType.UT_READONLY);
+                    wrapper.SetUsageType(input.ID, virtualInput, FirmNameSourceColumn.LineageID, DTSUsageType.UT_READONLY);
                 }
                 else
                 {
