@@ -90,7 +90,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AzureStorage.ViewModel
             try
             {
                 //list the containers to verify the credentials
-                var x = new AzureStorageConnection(this.AccountName, this.AccountKey)
+                new AzureStorageConnection(this.AccountName, this.AccountKey)
                     .GetContainersList().Any();
 
                 // Any non-null value marks success; the completed handler checks only for null.

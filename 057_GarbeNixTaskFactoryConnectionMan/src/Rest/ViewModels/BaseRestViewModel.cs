@@ -101,7 +101,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.Rest.ViewModels
 
             if (String.IsNullOrEmpty(configFileDirectory))
             {
-                DialogResult errorResult = _dialogService.ShowMessage(Properties.Resources.CacheNotSet, Properties.Resources.SSISCacheNotFound);
+                _dialogService.ShowMessage(Properties.Resources.CacheNotSet, Properties.Resources.SSISCacheNotFound);
                 // Returns an empty list without the placeholder entry when no cache folder is set.
                 return new List<ListItem>();
             }
