@@ -575,8 +575,6 @@ namespace GarbeNix.TaskFactory.Components.UI.Destinations.OracleUpsert
                 DataTable schemaTable = new DataTable();
                 var connectionManager = GetSelectedConnectionManager(connectionManagerName, connections);
 
-                DataSet ds = new DataSet();
-
                 var conn = GetDbConnectionFromConnectionManager(connectionManager);
 
                 var extendedColumnsCopy = new List<TaskFactory.ExternalMetadataColumnCopy>();
