@@ -39,9 +39,7 @@ namespace GarbeNix.TaskFactory.Components.UI.TFClasses
         public static BitmapFrame GetIconFromResources(string path)
         {
             Stream StreamRead = Assembly.GetExecutingAssembly().GetManifestResourceStream(path);
-            BitmapFrame frame = BitmapFrame.Create(StreamRead);
-
-            return frame;
+            return BitmapFrame.Create(StreamRead);
         }
 
         /// <summary>

@@ -642,9 +642,7 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels
 
             // SetUsageType returns the existing input column when the column is already read-only,
             // and creates one when it is not.
-            var inputColumn = _designTimeComponent.SetUsageType(input.ID, virtualInput, virtualInputColumn.LineageID, DTSUsageType.UT_READONLY);
-
-            return inputColumn;
+            return _designTimeComponent.SetUsageType(input.ID, virtualInput, virtualInputColumn.LineageID, DTSUsageType.UT_READONLY);
 
         }
 
