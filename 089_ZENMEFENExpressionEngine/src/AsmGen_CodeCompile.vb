@@ -53,7 +53,7 @@ Partial Public Class AsmGen
         End If
         If (Me.SupportAggregation) Then additional = additional & "_Aggr"
 
-        additional = additional & CStr(AsmGen.DebugAsmCounter)
+        additional = additional & AsmGen.DebugAsmCounter
 
         Dim dllPath As String = Combine(path, "DynamicExpr" & additional & ".dll")
         Dim sourceFilePath As String = Combine(path, "DynamicExpr" & additional & ".vb")

@@ -488,7 +488,7 @@ Friend Class CodeGenerator
             ' Outside test mode the row-level error becomes a COMException with code 999000
             ' whose message starts with the skip-row prefix. In test mode no exception is
             ' thrown and True is returned.
-            sb.AppendLine("            Throw New System.Runtime.InteropServices.COMException(""$$--SKIP-ROW--$$"" & msg," & CStr(999000) & ")")
+            sb.AppendLine("            Throw New System.Runtime.InteropServices.COMException(""$$--SKIP-ROW--$$"" & msg," & 999000 & ")")
             sb.AppendLine("        Return Nothing")
         End If
         sb.AppendLine("            Return True")

@@ -655,10 +655,10 @@ Public Module ParserUtil
     ''' no tab gives an empty component part.
     ''' </summary>
     Public Sub SplitQualifiedColumnName(ByVal fullName As String, ByRef part1CompName As String, ByRef part2ColName As String)
-        If fullName.Contains(CStr(COL_NAME_JOINER_CHAR)) Then
+        If fullName.Contains(COL_NAME_JOINER_CHAR) Then
             Dim nameArr() As String = fullName.Split(COL_NAME_JOINER_CHAR)
-            part1CompName = CStr(nameArr(0))
-            part2ColName = CStr(nameArr(1))
+            part1CompName = nameArr(0)
+            part2ColName = nameArr(1)
             Exit Sub
         End If
         part1CompName = String.Empty
