@@ -411,11 +411,6 @@ Module CharacterFunctions
             newSyntax = caller.GetNewSyntax_Generic(tknFun, tknFun.RawString, convertedArgSyntax, argMissMatch)
         Else
             If caller.TargetLanguage = enumExpressionLanguage.ISExpression Then
-                Dim argMissMatch As Boolean = Nothing
-                If newArgInspectedList.Count <> 1 Then
-                    argMissMatch = True
-                End If
-
                 ' The argument is cast in place in convertedArgSyntax, so the caller's list holds
                 ' the cast text afterwards.
                 convertedArgSyntax(0) = String.Format("(DT_DBTIMESTAMP)({0})", _
