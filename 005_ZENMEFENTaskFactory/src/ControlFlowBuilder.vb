@@ -58,7 +58,7 @@ Friend Class ControlFlowBuilder
 
                 End If
                 mgr = _package.Connections.Add(type)
-                mgr.LoadFromXML(CType(doc, XmlNode), Nothing)
+                mgr.LoadFromXML(doc, Nothing)
             End If
         Catch ex As Exception
             ' A connection that was added but failed to load is removed before rethrowing.

@@ -271,7 +271,7 @@ Public Class PlaceholderSource
                 Exit Select
             Case DataType.DT_I8
                 ' The result is a Double here, not an Int64.
-                result = GetRandom(CDbl(Int64.MinValue), CDbl(Int64.MaxValue))
+                result = GetRandom(Int64.MinValue, Int64.MaxValue)
                 Exit Select
             Case DataType.DT_UI1, DataType.DT_UI2, DataType.DT_UI4, DataType.DT_UI8
                 ' Every unsigned type gets 1 to 254, which fits even a single byte.
@@ -334,9 +334,9 @@ Public Class PlaceholderSource
         If addtimepart Then
             ' Adds 1 up to just under 256 days to the current time, with fractional days shifting
             ' the time of day.
-            Return CDate(Now).AddDays(GetRandom(1, 255))
+            Return Now.AddDays(GetRandom(1, 255))
         Else
-            Return CDate(Today).AddDays(GetRandom(1, 255))
+            Return Today.AddDays(GetRandom(1, 255))
         End If
     End Function
     Private Shared Function GetRandomTimeSpan() As TimeSpan

@@ -420,7 +420,7 @@ Namespace SalesForceSource
         End Function
 
         Private Sub SetBufferValue(ByVal buffer As PipelineBuffer, ByVal column As IDTSOutputColumn100, ByVal columnIndex As Integer, ByVal str As String)
-            OutputDebugInfo("Set Buffer Value for " & column.Name & " with index " & CStr(columnIndex))
+            OutputDebugInfo("Set Buffer Value for " & column.Name & " with index " & columnIndex)
 
             Dim typeCode As DataType = column.DataType
             ' ==================== Set Null Value ======================
