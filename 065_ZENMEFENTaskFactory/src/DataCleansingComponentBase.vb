@@ -1856,7 +1856,7 @@ Public Class DataCleansingComponentBase
                     sPattern += "\n"
                 ElseIf chr = vbTab Then
                     sPattern += "\t"
-                ElseIf sMetaChars.Contains(CStr(chr)) Then
+                ElseIf sMetaChars.Contains(chr) Then
                     ' Regex metacharacters are escaped so they match literally inside the
                     ' character class.
                     sPattern += "\" & chr

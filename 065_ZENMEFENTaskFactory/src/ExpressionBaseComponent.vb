@@ -412,7 +412,7 @@ Partial Public Class ExpressionBaseComponent
                         exprFieldInfo.ErrorRowDisposition = col.ErrorRowDisposition
                     End If
                 Else
-                    exprFieldInfo.ErrorRowDisposition = CInt(Me.m_DefaultErrorOption)
+                    exprFieldInfo.ErrorRowDisposition = Me.m_DefaultErrorOption
                 End If
 
                 If Me.m_DefaultTruncationOption = ErrorAndTruncationOption.Use_TruncationRowDispositionSetting_OnProperty Then
@@ -422,7 +422,7 @@ Partial Public Class ExpressionBaseComponent
                         exprFieldInfo.TruncateRowDisposition = col.TruncationRowDisposition
                     End If
                 Else
-                    exprFieldInfo.TruncateRowDisposition = CInt(Me.m_DefaultTruncationOption)
+                    exprFieldInfo.TruncateRowDisposition = Me.m_DefaultTruncationOption
                 End If
 
                 Dim cur As ExpressionColumn = AddExpressionColumn(exprParser, exprConverter, res, col.CustomPropertyCollection, exprFieldInfo, colIndex, InputPorts, InputVariables, InputConnections)
@@ -1999,7 +1999,7 @@ Partial Public Class ExpressionBaseComponent
     ''' </summary>
     Public Function IsProcessingOptionOn(ByVal flags As ExpressionProcessingFlags, ByVal optionToCheck As ExpressionProcessingFlags) As Boolean
         If optionToCheck = 0 Then Return False
-        Return CBool(flags = (flags Or optionToCheck))
+        Return flags = (flags Or optionToCheck)
     End Function
 
     Friend Function getErrorOptions() As ErrorAndTruncationOption

@@ -913,7 +913,7 @@ Partial Public Class SharedMethods
         Dim errMsg As String = ""
         Dim depth As Integer
         If TypeOf prompt Is Exception Then
-            Dim ex As Exception = DirectCast(prompt, Exception)
+            Dim ex As Exception = prompt
             errMsg = ex.Message
             While ex.InnerException IsNot Nothing
                 depth += 1

@@ -593,7 +593,7 @@ Partial Public Class DataCleansingTransform
                 If Not _dataCleansingInputColumn.Cache.ConvertBlankToUDV_P1_DoCheckAfterTrim.IsValueCached Then
                     _bDoCheckAfterTrim = _pipelineBuffer.GetBoolean(_dataCleansingInputColumn.Cache.ConvertBlankToUDV_P1_DoCheckAfterTrim.BufferColumnIndex)
                 Else
-                    _bDoCheckAfterTrim = CType(_dataCleansingInputColumn.Cache.ConvertBlankToUDV_DoCheckAfterTrim, Boolean)
+                    _bDoCheckAfterTrim = _dataCleansingInputColumn.Cache.ConvertBlankToUDV_DoCheckAfterTrim
                 End If
                 If Not _dataCleansingInputColumn.Cache.ConvertBlankToUDV_P2_ToValue.IsValueCached Then
                     _sToValue = _pipelineBuffer.GetString(_dataCleansingInputColumn.Cache.ConvertBlankToUDV_P2_ToValue.BufferColumnIndex)

@@ -227,9 +227,9 @@ Namespace EmailConnectionManager
         Public Function GetConnection() As BaseMailConnection
 
             Dim connection As BaseMailConnection = Nothing
-            Select Case CInt(MailAccountType)
+            Select Case MailAccountType
 
-                Case CInt(MailAccountTypeEnum.Pop3__For_Reading_Emails)
+                Case MailAccountTypeEnum.Pop3__For_Reading_Emails
 
                     connection = New Pop3ConnectionManager
 
@@ -240,7 +240,7 @@ Namespace EmailConnectionManager
                         .ConnectionRequiresSPA = _connectionRequiresSPA
                     End With
 
-                Case CInt(MailAccountTypeEnum.IMAP__For_Reading_Emails)
+                Case MailAccountTypeEnum.IMAP__For_Reading_Emails
 
                     connection = New IMapConnectionManager
 
@@ -250,7 +250,7 @@ Namespace EmailConnectionManager
                         .RootFolder = _rootFolder
                     End With
 
-                Case CInt(MailAccountTypeEnum.SMTP__For_Sending_Emails)
+                Case MailAccountTypeEnum.SMTP__For_Sending_Emails
 
                     connection = New SMTPConnectionManager
 

@@ -240,7 +240,7 @@ Namespace ExpressionTask
                         ' Unnamed columns get a generated name from SortOrder. For example,
                         ' SortOrder 3 gives "fun3".
                         If String.IsNullOrEmpty(c.Name) Then
-                            c.Name = "fun" & CStr(CInt(c.SortOrder))
+                            c.Name = "fun" & CInt(c.SortOrder)
                         End If
 
                         mvarExpressionTaskColumns.Add(c)
@@ -281,10 +281,10 @@ Namespace ExpressionTask
                     ' characters plus " ... ". The full expression is still executed. Argument {3}
                     ' is SortOrder.
                     If col.Expression.Length > 800 Then
-                        componentEvents.FireInformation(0, "ExpressionTask", String.Format("Executing Action {0} [#{3}]: {1} = {2}", CStr(CType(col.ColumnAction, enumExpressionTaskAction).ToString), _
+                        componentEvents.FireInformation(0, "ExpressionTask", String.Format("Executing Action {0} [#{3}]: {1} = {2}", CType(col.ColumnAction, enumExpressionTaskAction).ToString, _
                                         col.Name, col.Expression.Substring(0, 800) & " ... ", col.SortOrder), String.Empty, 0, False)
                     Else
-                        componentEvents.FireInformation(0, "ExpressionTask", String.Format("Executing Action {0} [#{3}]: {1} = {2}", CStr(CType(col.ColumnAction, enumExpressionTaskAction).ToString), _
+                        componentEvents.FireInformation(0, "ExpressionTask", String.Format("Executing Action {0} [#{3}]: {1} = {2}", CType(col.ColumnAction, enumExpressionTaskAction).ToString, _
                                         col.Name, col.Expression, col.SortOrder), String.Empty, 0, False)
                     End If
 

@@ -632,7 +632,7 @@ Public Class PGPMethods
 
 
             Dim bytes As Byte() = bOut.ToArray()
-            Dim cOut As IO.Stream = pk.Open(outputStream, CLng(bytes.Length))
+            Dim cOut As IO.Stream = pk.Open(outputStream, bytes.Length)
             cOut.Write(bytes, 0, bytes.Length)
             cOut.Close()
 

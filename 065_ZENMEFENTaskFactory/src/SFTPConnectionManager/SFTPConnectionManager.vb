@@ -108,16 +108,16 @@ Namespace SFTPConnectionManager
             ' Empty secrets produce no element, so a later load keeps whatever the connection
             ' string or the field default gave.
             If Not String.IsNullOrEmpty(m_password) Then
-                Dim xPassword As XmlNode = CType(connectionManagerElement.AppendChild(SharedMethods.CreateSensitiveElement(doc, "Password", m_password)), XmlNode)
+                Dim xPassword As XmlNode = connectionManagerElement.AppendChild(SharedMethods.CreateSensitiveElement(doc, "Password", m_password))
             End If
 
             If Not String.IsNullOrEmpty(m_proxyPassword) Then
-                Dim xProxyPassword As XmlNode = CType(connectionManagerElement.AppendChild(SharedMethods.CreateSensitiveElement(doc, "ProxyPassword", m_proxyPassword)), XmlNode)
+                Dim xProxyPassword As XmlNode = connectionManagerElement.AppendChild(SharedMethods.CreateSensitiveElement(doc, "ProxyPassword", m_proxyPassword))
             End If
 
 
             If Not String.IsNullOrEmpty(m_keyFilePassphrase) Then
-                Dim xKeyFilePassPhrase As XmlNode = CType(connectionManagerElement.AppendChild(SharedMethods.CreateSensitiveElement(doc, "KeyFilePassPhrase", m_keyFilePassphrase)), XmlNode)
+                Dim xKeyFilePassPhrase As XmlNode = connectionManagerElement.AppendChild(SharedMethods.CreateSensitiveElement(doc, "KeyFilePassPhrase", m_keyFilePassphrase))
             End If
         End Sub
 
@@ -225,7 +225,7 @@ Namespace SFTPConnectionManager
                 ' Keys up to ProxyUsername are always assigned, and a missing key falls back to
                 ' its default: ConnectionType None, Port 22, ProxyType 0, Timeout 60, UseProxy
                 ' False, blank text otherwise.
-                ConnectionType = CType(PropertyPersister.GetValueFromConnectionString(Of Int32)(connectionString, "ConnectionType", CInt(Enums.ConnectionTypeEnum.None)), Enums.ConnectionTypeEnum)
+                ConnectionType = CType(PropertyPersister.GetValueFromConnectionString(Of Int32)(connectionString, "ConnectionType", Enums.ConnectionTypeEnum.None), Enums.ConnectionTypeEnum)
                 DefaultRemoteDirectory = PropertyPersister.GetValueFromConnectionString(connectionString, "DefaultRemoteDirectory", "")
                 Host = PropertyPersister.GetValueFromConnectionString(connectionString, "Host", "")
                 Port = Convert.ToInt32(PropertyPersister.GetValueFromConnectionString(Of Int32)(connectionString, "Port", 22), CultureInfo.InvariantCulture)

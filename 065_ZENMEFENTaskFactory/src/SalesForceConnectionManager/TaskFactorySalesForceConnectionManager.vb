@@ -75,7 +75,7 @@ Namespace SalesForceConnectionManager
             Dim dataNode As XmlElement = doc.CreateElement([String].Empty, nodeName, [String].Empty)
             ' The element is appended directly to the document, and LoadFromXML expects an element
             ' named after the same runtime type.
-            Dim connectionStringNode As XmlNode = doc.AppendChild(DirectCast(dataNode, XmlNode))
+            Dim connectionStringNode As XmlNode = doc.AppendChild(dataNode)
             Dim connectionStringAttribute As XmlAttribute = doc.CreateAttribute("ConnectionString")
             connectionStringAttribute.Value = Me.ConnectionString
             Dim passwordAttribute As XmlAttribute = dataNode.Attributes.Append(connectionStringAttribute)
