@@ -719,10 +719,10 @@ Partial Public Class ExpressionBaseComponent
                 ' True means the row was skipped on request, so it is neither logged nor
                 ' directed.
                 If FailRowErrorHandle(ex, exprColumn) Then Continue While
-                Dim handled As Boolean = LogRowErrorHandle(ex, buffer, exprColumn) ' log error
+                LogRowErrorHandle(ex, buffer, exprColumn) ' log error
             Catch ex As Exception
                 m_nErrCnt += 1
-                Dim handled As Boolean = LogRowErrorHandle(ex, buffer, exprColumn) ' log error
+                LogRowErrorHandle(ex, buffer, exprColumn) ' log error
             End Try
         End While
     End Sub
@@ -762,7 +762,7 @@ Partial Public Class ExpressionBaseComponent
             Catch ex As COMException
                 m_nErrCnt += 1
                 If FailRowErrorHandle(ex, parsedExpr) Then Continue While
-                Dim handled As Boolean = LogRowErrorHandle(ex, buffer, parsedExpr)
+                LogRowErrorHandle(ex, buffer, parsedExpr)
             Catch ex As Exception
                 m_nErrCnt += 1
                 LogRowErrorHandle(ex, buffer, parsedExpr)
@@ -1224,10 +1224,10 @@ Partial Public Class ExpressionBaseComponent
             Catch ex As COMException
                 m_nErrCnt += 1
                 If FailRowErrorHandle(ex, exprColumn) Then Continue While
-                Dim handled As Boolean = LogRowErrorHandle(ex, inputbuffer, exprColumn)
+                LogRowErrorHandle(ex, inputbuffer, exprColumn)
             Catch ex As Exception
                 m_nErrCnt += 1
-                Dim handled As Boolean = LogRowErrorHandle(ex, inputbuffer, exprColumn)
+                LogRowErrorHandle(ex, inputbuffer, exprColumn)
             End Try
 
             bFirsTRow = False
