@@ -57,8 +57,8 @@ Namespace ExpressionTask.UI
                 Me.taskHost = taskHost
                 Me.connections = connections
                 Me.serviceProvider = serviceProvider
-                Me.connectionService = CType(connectionService, Microsoft.SqlServer.Dts.Runtime.Design.IDtsConnectionService)
-                Me.variableService = CType(variableService, Microsoft.SqlServer.Dts.Runtime.Design.IDtsVariableService)
+                Me.connectionService = connectionService
+                Me.variableService = variableService
                 ' TaskHost derives from DtsContainer; the variables passed to the control are
                 ' those of this task host.
                 Me.variables = CType(taskHost, Microsoft.SqlServer.Dts.Runtime.DtsContainer).Variables
