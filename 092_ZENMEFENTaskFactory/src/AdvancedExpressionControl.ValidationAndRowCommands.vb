@@ -645,7 +645,7 @@ Partial Public Class AdvancedExpressionControl
                 If row.ColumnAction = 4 Then
                     row.Expression = ""
                 ElseIf v.DataType = TypeCode.UInt16 Then
-                    row.Expression = CStr(Convert.ToChar(v.Value))
+                    row.Expression = Convert.ToChar(v.Value)
                 Else
                     row.Expression = (v.Value).ToString
                 End If

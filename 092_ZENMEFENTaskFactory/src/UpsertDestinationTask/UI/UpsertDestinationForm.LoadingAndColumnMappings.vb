@@ -110,7 +110,7 @@ Namespace UpsertDestinationTask.UI
 
             ' This needs a selected access mode. In variable mode the table name comes from the
             ' variable's current value, replacing the one read from DESTINATION_TABLE_NAME.
-            If CInt(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value) = CInt(Enums.UpsertAccessModeEnum.TableFromVariable) Then
+            If CInt(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value) = Enums.UpsertAccessModeEnum.TableFromVariable Then
                 'load the variable and destination table
                 Dim variableProperty As IDTSCustomProperty100 = mMetaData.CustomPropertyCollection("OpenRowsetVariable")
                 If variableProperty IsNot Nothing AndAlso variableProperty.Value IsNot Nothing Then
@@ -329,7 +329,7 @@ Namespace UpsertDestinationTask.UI
             End If
 
             If mPreviousSelectedDestinationTableName IsNot Nothing Then
-                If CInt(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value) = CInt(Enums.UpsertAccessModeEnum.Table) Then
+                If CInt(DirectCast(TableAccessModeCombobox.SelectedItem, ListItem).Value) = Enums.UpsertAccessModeEnum.Table Then
                     If cboDestinationTableName.SelectedItem IsNot Nothing Then
                         If cboDestinationTableName.SelectedItem.ToString <> mPreviousSelectedDestinationTableName Then
                             mColumnMappings = Nothing
