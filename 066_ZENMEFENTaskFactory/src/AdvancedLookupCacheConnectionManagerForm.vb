@@ -255,8 +255,6 @@ Partial Public Class AdvancedLookupCacheConnectionManagerForm
     End Sub
 
     Private Sub LoadFilterControl()
-        Dim dataTypeList As String = String.Empty
-
         ' Rebuilt from scratch so that columns renamed or removed in the grid do not linger as
         ' filter fields.
         FilterControl1.FilterColumns.Clear()

@@ -513,11 +513,11 @@ Public Class AdvancedExecutePackageForm
 
         CatalogEnvironmentCombobox.Properties.Items.Clear()
 
-        Dim index = CatalogEnvironmentCombobox.Properties.Items.Add(SelectEnvironment)
+        CatalogEnvironmentCombobox.Properties.Items.Add(SelectEnvironment)
 
         For Each folder In ssisCatalog.Folders
             For Each envInfo In folder.Environments
-                index = CatalogEnvironmentCombobox.Properties.Items.Add(String.Format("{0}\{1}", folder.Name, envInfo.Name))
+                CatalogEnvironmentCombobox.Properties.Items.Add(String.Format("{0}\{1}", folder.Name, envInfo.Name))
             Next
         Next
 

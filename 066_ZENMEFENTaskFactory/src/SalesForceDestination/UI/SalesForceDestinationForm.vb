@@ -1050,7 +1050,6 @@ Public Class SalesForceDestinationForm
     ''' grid edits are lost. For upsert, the external IDs and reference fields are reloaded too.
     ''' </summary>
     Private Sub RefreshMetadataButton_Click(sender As Object, e As EventArgs) Handles RefreshMetadataButton.Click
-        Dim SFObject As String = String.Empty
         If ObjectComboBox.SelectedItem Is Nothing Then
 
             MessageHandler.ShowMessage("Please choose an object first", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information, Nothing)
@@ -1065,8 +1064,6 @@ Public Class SalesForceDestinationForm
 
         Else
             Try
-                SFObject = ObjectComboBox.SelectedItem.ToString
-
                 _dtsObject.CustomPropertyCollection("DestinationObjectName").Value = ObjectComboBox.SelectedItem.ToString
 
                 _designTimeComponent.AcquireConnections(Nothing)
