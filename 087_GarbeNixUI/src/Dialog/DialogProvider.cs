@@ -45,7 +45,7 @@ namespace GarbeNix.UI.Dialog
             {
                 // Setting the interop owner is what ties the WPF window to the WinForms owner; the
                 // helper itself is not kept, because the owner handle stays set on the window.
-                var helper = new WindowInteropHelper(window) { Owner = owner.Handle };
+                new WindowInteropHelper(window) { Owner = owner.Handle };
             }
 
             // Returns the same window so the call can be chained before ShowDialog; with no owner

@@ -66,12 +66,11 @@ namespace GarbeNix.UI.Helper
             Marshal.Copy(scan, pixels, 0, byteCount);
             for (var i = 0; i < pixels.Length; i += 4)
             {
-                float currentHue;
                 float saturation;
                 float brightness;
                 // The bytes are passed in R, G, B order, which is the reverse of memory order. The
                 // current hue is read but replaced by the hue argument.
-                ColorHelper.RgbToHsb(pixels[i + 2], pixels[i + 1], pixels[i], out currentHue, out saturation, out brightness);
+                ColorHelper.RgbToHsb(pixels[i + 2], pixels[i + 1], pixels[i], out _, out saturation, out brightness);
                 var color = ColorHelper.FromHsb(hue, saturation * saturationScale, brightness * brightnessScale);
                 pixels[i + 2] = color.R;
                 pixels[i + 1] = color.G;
