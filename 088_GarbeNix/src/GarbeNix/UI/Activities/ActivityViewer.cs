@@ -121,7 +121,7 @@ namespace GarbeNix.UI.Activities
 
             // List controls may only be touched on the UI thread, so the rebuild is marshalled
             // there.
-            this.InvokeSafe((Action) SeedList);
+            this.InvokeSafe(SeedList);
         }
 
         private void OpenActivityButtonClick(object sender, EventArgs e)
@@ -168,7 +168,7 @@ namespace GarbeNix.UI.Activities
             // returns.
             if (InvokeRequired)
             {
-                 this.InvokeSafe((Action) (()=>SearcherOnActivityLogFound(sender, activityLogFoundEventArgs)));
+                 this.InvokeSafe(()=>SearcherOnActivityLogFound(sender, activityLogFoundEventArgs));
                 return;
             }
 
@@ -197,7 +197,7 @@ namespace GarbeNix.UI.Activities
         {
             if (InvokeRequired)
             {
-                this.InvokeSafe((Action) (()=>SearcherOnSearchError(sender, errorEventArgs)));
+                this.InvokeSafe(()=>SearcherOnSearchError(sender, errorEventArgs));
                 return;
             }
 
@@ -213,7 +213,7 @@ namespace GarbeNix.UI.Activities
         {
             if (InvokeRequired)
             {
-                this.InvokeSafe((Action) (()=>SearcherOnSearchFailed(sender, errorEventArgs)));
+                this.InvokeSafe(()=>SearcherOnSearchFailed(sender, errorEventArgs));
                 return;
             }
 
@@ -232,7 +232,7 @@ namespace GarbeNix.UI.Activities
         {
             if (InvokeRequired)
             {
-                this.InvokeSafe((Action) (()=>SearcherOnSearchFinished(sender, eventArgs)));
+                this.InvokeSafe(()=>SearcherOnSearchFinished(sender, eventArgs));
                 return;
             }
 
