@@ -1490,8 +1490,7 @@ namespace GarbeNix.UI.Sql.TreeView
 
         private bool GetSelectedRegistrationNodeDetails(out GroupEntry registrationGroupEntry, out string connectionDetails)
         {
-            RegistrationNode ignored;
-            return GetSelectedRegistrationNodeDetails(out registrationGroupEntry, out connectionDetails, out ignored);
+            return GetSelectedRegistrationNodeDetails(out registrationGroupEntry, out connectionDetails, out _);
         }
 
         /// <summary>
@@ -1948,9 +1947,8 @@ namespace GarbeNix.UI.Sql.TreeView
         /// </param>
         private void RegistrationMenuRefreshConnectivityClick(object sender, EventArgs e)
         {
-            GroupEntry ge;
             string connectionDetails;
-            if (GetSelectedRegistrationNodeDetails(out ge, out connectionDetails) && _dtvs != null)
+            if (GetSelectedRegistrationNodeDetails(out _, out connectionDetails) && _dtvs != null)
             {
                 ConnectivityChecker.Instance.ClearConnectivityStatus(connectionDetails);
                 _dtvs.BeginConnectivityChecking(false);
@@ -1984,8 +1982,7 @@ namespace GarbeNix.UI.Sql.TreeView
         {
             GroupEntry ge;
             string connectionDetails;
-            RegistrationNode rn;
-            if (GetSelectedRegistrationNodeDetails(out ge, out connectionDetails, out rn))
+            if (GetSelectedRegistrationNodeDetails(out ge, out connectionDetails, out _))
             {
                 // The default is reported to this tree's listeners, and every tree, this one
                 // included, moves its default image.
@@ -2022,9 +2019,8 @@ namespace GarbeNix.UI.Sql.TreeView
 
         private void RegistrationMenuTakeSnapshotClick(object sender, EventArgs e)
         {
-            GroupEntry ignoredGroupEntry;
             string connectionDetails;
-            if (GetSelectedRegistrationNodeDetails(out ignoredGroupEntry, out connectionDetails))
+            if (GetSelectedRegistrationNodeDetails(out _, out connectionDetails))
             {
                 TakeSnapshot(connectionDetails);
             }
