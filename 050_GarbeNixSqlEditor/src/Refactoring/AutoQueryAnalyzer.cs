@@ -239,8 +239,7 @@ namespace GarbeNix.SqlEditor.Refactoring
             // a column lookup by name attempted; a resolved match marks the token as a column.
             if (!isColumn && !hasColumns && !isTable && !rts.IsNonPureReservedWord)
             {
-                ClrMemberSysEntry foundEntry;
-                DataStoreColumn col = rts.GetColumnForIdentifier(rts.Text, rts.Range, _editor.Broker, out foundEntry);
+                DataStoreColumn col = rts.GetColumnForIdentifier(rts.Text, rts.Range, _editor.Broker, out _);
 
                 if (col != null)
                 {

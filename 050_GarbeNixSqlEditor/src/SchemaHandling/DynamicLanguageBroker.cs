@@ -396,9 +396,7 @@ namespace GarbeNix.SqlEditor.SchemaHandling
 
         public IEnumerable<SysEntry> GetEntryListForIdentifier(string identifier)
         {
-            string a, b;
-            bool c;
-            return GetEntryListForIdentifier(identifier, out a, out b, out c);
+            return GetEntryListForIdentifier(identifier, out _, out _, out _);
         }
 
         /// <summary>

@@ -1696,11 +1696,10 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion {
                     regexValue = regexValue.Substring(0, regexValue.Length - 2);
                 }
 
-                IList<StaticCodeCompletionListEntity> staticMatchingEntities;
                 listTypes = DictionaryStore.Instance.CompletionDictionary.GetMatchFor(
                                         regexValue,
                                         preCursorTokens.ParentType,
-                                        out staticMatchingEntities
+                                        out _
                                     );
             }
 

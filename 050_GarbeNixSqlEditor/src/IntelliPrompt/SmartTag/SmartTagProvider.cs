@@ -688,8 +688,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.SmartTag
                         return true;
                 }
 
-                ClrMemberSysEntry memberEntry;
-                DataStoreColumn column = rts.GetColumnForIdentifier(rts.Text, rts.Range, editor.Broker, out memberEntry);
+                DataStoreColumn column = rts.GetColumnForIdentifier(rts.Text, rts.Range, editor.Broker, out _);
                 if (column != null)
                 {
                     // In a column alias list, a resolved name is treated as an alias to watch, not

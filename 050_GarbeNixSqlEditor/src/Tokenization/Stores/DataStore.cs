@@ -220,17 +220,17 @@ namespace GarbeNix.SqlEditor.Tokenization.Stores
 
         public bool IdentifierApplies(string identifier)
         {
-            string server, database, schema, objectName, column;
-            SplitToColumns(identifier, out server, out database, out schema, out objectName, out column);
+            string server, database, schema, objectName;
+            SplitToColumns(identifier, out server, out database, out schema, out objectName, out _);
 
             return ObjectPartsApply(server, database, schema, objectName);
         }
 
         public bool IdentifierAppliesWithMethod(string identifier)
         {
-            string server, database, schema, objectName, column, method;
-            SplitToColumnsWithMethod(identifier, out server, out database, out schema, out objectName, out column,
-                out method);
+            string server, database, schema, objectName;
+            SplitToColumnsWithMethod(identifier, out server, out database, out schema, out objectName, out _,
+                out _);
 
             return ObjectPartsApply(server, database, schema, objectName);
         }
@@ -241,10 +241,9 @@ namespace GarbeNix.SqlEditor.Tokenization.Stores
         /// </summary>
         public bool GetColumnAndMethodName(string identifier, ISchemaBroker broker, out string columnAndMethodName, bool onlyDelimitWhenNecessary)
         {
-            bool tableQualified;
             ClrMemberSysEntry member;
 
-            var column = GetColumn(identifier, new TextRange(0, 0), out member, out tableQualified, broker);
+            var column = GetColumn(identifier, new TextRange(0, 0), out member, out _, broker);
 
             if (column != null && !column.IsSpeculative)
             {

@@ -773,11 +773,9 @@ namespace GarbeNix.SqlEditor.Tokenization.Stores
 
         public void Resolve()
         {
-            ClrMemberSysEntry member;
-            bool isAmbiguous;
             // Throws when this column was not built by the deferred constructor, because
             // _resolvableStore is then null.
-            DataStoreColumn resolvedCol = _resolvableStore.GetColumn(_resolvableIdentifier, _resolvableTextRange, out member, out isAmbiguous, null);
+            DataStoreColumn resolvedCol = _resolvableStore.GetColumn(_resolvableIdentifier, _resolvableTextRange, out _, out _, null);
             // A failed or still-unresolved lookup leaves this column unresolved, but pending
             // sources are still processed below.
             if (resolvedCol != null && resolvedCol.IsResolved)

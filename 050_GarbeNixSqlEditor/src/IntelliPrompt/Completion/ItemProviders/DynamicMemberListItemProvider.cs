@@ -677,12 +677,9 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
             // Add the Inserted and Deleted to the SELECTABLES for created Triggers/If the database object is a trigger add the virtual table names
             if (batchStartList.Count > 4 && batchStartList[0].Text.Equals("CREATE", StringComparison.OrdinalIgnoreCase) && batchStartList[1].Text.Equals("TRIGGER", StringComparison.OrdinalIgnoreCase) && batchStartList[2].WordType == TokenWordType.Identifier && batchStartList[3].Text.Equals("ON", StringComparison.OrdinalIgnoreCase) && batchStartList[4].WordType == TokenWordType.Identifier)
             {
-                string name;
-                string schema;
-                bool temporaryTable;
                 // When the table cannot be resolved, no pseudo-tables are added, since their
                 // tooltips need the table's entry.
-                SysEntry tableEntry = editor.Broker.GetDataStorageSysEntryForIdentifier(batchStartList[4].Text, out name, out schema, out temporaryTable);
+                SysEntry tableEntry = editor.Broker.GetDataStorageSysEntryForIdentifier(batchStartList[4].Text, out _, out _, out _);
                 if (tableEntry != null)
                 {
                     bool onlyDelimitWhenNecessary = editor.OptionsProvider.CompletionOptions.OnlyDelimitWhenNecessary;
@@ -1381,8 +1378,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
                     }
                     else
                     {
-                        ClrMemberSysEntry udfEntry;
-                        DataStoreColumn column = rts.GetColumnForIdentifier(rts.Text, rts.Range, editor.Broker, out udfEntry);
+                        DataStoreColumn column = rts.GetColumnForIdentifier(rts.Text, rts.Range, editor.Broker, out _);
                         if (column != null && !existingColumnUsages.ContainsKey(column.ColumnName))
                         {
                             // Each used column is recorded once.
@@ -1483,8 +1479,7 @@ namespace GarbeNix.SqlEditor.IntelliPrompt.Completion.ItemProviders
                     }
                     else
                     {
-                        ClrMemberSysEntry udfEntry;
-                        DataStoreColumn column = rtsChild.GetColumnForIdentifier(rtsChild.Text, rtsChild.Range, broker, out udfEntry);
+                        DataStoreColumn column = rtsChild.GetColumnForIdentifier(rtsChild.Text, rtsChild.Range, broker, out _);
                         if (column != null)
                         {
                             // For an UPDATE target, only columns that can be assigned to
