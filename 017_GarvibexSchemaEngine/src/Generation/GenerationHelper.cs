@@ -231,11 +231,10 @@ namespace Garvibex.SchemaEngine.Generation
                 workspace.Append(" ");
 
                 //  Descibe the data type for the column
-                bool unusedValue;
                 // The column type comes from the source side (Entry), but its data is read from
                 // the target column (AssociatedEntry) below.
                 workspace.Append(pe.Entry.DescribeDataType(options, serverVersion, warningList, true, false, true, true,
-                    listItem.GenerationType == ScriptGenerationType.TableStoreForClrTypeAlter, false, out unusedValue));
+                    listItem.GenerationType == ScriptGenerationType.TableStoreForClrTypeAlter, false, out _));
 
                 //  Add a trailing comma if not at the end of the loop
                 if (index < colList.Count - 1)
@@ -444,7 +443,6 @@ namespace Garvibex.SchemaEngine.Generation
             }
 
             //  SET IDENTITY_INSERT ON
-            workspace = new StringBuilder();
             if (requiresIdentityInsert)
             {
                 workspace.Append("SET IDENTITY_INSERT ");
