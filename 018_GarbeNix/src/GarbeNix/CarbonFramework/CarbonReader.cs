@@ -274,7 +274,7 @@ namespace GarbeNix.CarbonFramework
       string name = LookupString(_reader.ReadInt32());
       string type = LookupString(_reader.ReadInt32());
       // Read only to advance past the identifier; its value is not used for browsing.
-      string providerUniqueId = _reader.ReadString();
+      _reader.ReadString();
 
       var browseObject = new CarbonBrowseObject(name, type);
       ReadPastPropertySet();
