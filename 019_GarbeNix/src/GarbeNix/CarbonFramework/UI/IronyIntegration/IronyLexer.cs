@@ -111,7 +111,6 @@ namespace GarbeNix.CarbonFramework.UI.IronyIntegration
         // Stop at the first token that would run past the requested range.
         if (newLastTokenOffset + token.Length > snapshotRange.EndOffset)
         {
-          token = null;
           break;
         }
 
