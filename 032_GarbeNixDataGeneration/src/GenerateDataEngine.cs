@@ -610,7 +610,6 @@ namespace GarbeNix.DataGeneration
                 if ( dbConnection != null )
                 {
                     dbConnection.Dispose();
-                    dbConnection = null;
                 }
             }
         }
