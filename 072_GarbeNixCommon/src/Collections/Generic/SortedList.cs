@@ -146,7 +146,7 @@ namespace GarbeNix.Common.Collections.Generic
         /// <param name="newItem">The item.</param>
         void ICollection<T>.Add(T newItem)
         {
-            var unused = Add(newItem);
+            Add(newItem);
         }
 
         /// <summary>
