@@ -487,7 +487,7 @@ namespace GarbeNix.Common.Rest
 
             // The token is a top-level property name, not a path. Matching uses the current
             // culture, not an ordinal comparison.
-            if (!json.TryGetValue(successfulConnectionToken, StringComparison.CurrentCulture, out Newtonsoft.Json.Linq.JToken value))
+            if (!json.TryGetValue(successfulConnectionToken, StringComparison.CurrentCulture, out _))
             {
                 return false;
             }
