@@ -22,45 +22,43 @@ namespace GarbeNix.Common.Sql
             // A set, so a version probed twice still appears once in the result.
             HashSet<SqlServerVersion> versions = new HashSet<SqlServerVersion>();
 
-            bool isClientToolsInstalled;
             bool isSsisInstalled;
-            bool isSsisDesignerInstalled;
 
             // Each probe requires client tools and DTSRuntimeWrap but skips the designer check; a
             // version counts only when the call succeeds and the script task assembly was found.
-            if (IsSsisInstalled(SqlServerVersion.Sql2005, true, true, false, out isClientToolsInstalled, out isSsisInstalled, out isSsisDesignerInstalled) && isSsisInstalled)
+            if (IsSsisInstalled(SqlServerVersion.Sql2005, true, true, false, out _, out isSsisInstalled, out _) && isSsisInstalled)
             {
                 versions.Add(SqlServerVersion.Sql2005);
             }
 
-            if (IsSsisInstalled(SqlServerVersion.Sql2008, true, true, false, out isClientToolsInstalled, out isSsisInstalled, out isSsisDesignerInstalled) && isSsisInstalled)
+            if (IsSsisInstalled(SqlServerVersion.Sql2008, true, true, false, out _, out isSsisInstalled, out _) && isSsisInstalled)
             {
                 versions.Add(SqlServerVersion.Sql2008);
             }
 
-            if (IsSsisInstalled(SqlServerVersion.Sql2012, true, true, false, out isClientToolsInstalled, out isSsisInstalled, out isSsisDesignerInstalled) && isSsisInstalled)
+            if (IsSsisInstalled(SqlServerVersion.Sql2012, true, true, false, out _, out isSsisInstalled, out _) && isSsisInstalled)
             {
                 versions.Add(SqlServerVersion.Sql2012);
             }
 
-            if (IsSsisInstalled(SqlServerVersion.Sql2014, true, true, false, out isClientToolsInstalled, out isSsisInstalled, out isSsisDesignerInstalled) && isSsisInstalled)
+            if (IsSsisInstalled(SqlServerVersion.Sql2014, true, true, false, out _, out isSsisInstalled, out _) && isSsisInstalled)
             {
                 versions.Add(SqlServerVersion.Sql2014);
             }
             
-            if (IsSsisInstalled(SqlServerVersion.Sql2016, true, true, false, out isClientToolsInstalled, out isSsisInstalled, out isSsisDesignerInstalled) && isSsisInstalled)
+            if (IsSsisInstalled(SqlServerVersion.Sql2016, true, true, false, out _, out isSsisInstalled, out _) && isSsisInstalled)
             {
                 versions.Add(SqlServerVersion.Sql2016);
             }
 
             // Sql2017 is probed twice with identical arguments; the set keeps the result to a
             // single entry.
-            if (IsSsisInstalled(SqlServerVersion.Sql2017, true, true, false, out isClientToolsInstalled, out isSsisInstalled, out isSsisDesignerInstalled) && isSsisInstalled)
+            if (IsSsisInstalled(SqlServerVersion.Sql2017, true, true, false, out _, out isSsisInstalled, out _) && isSsisInstalled)
             {
                 versions.Add(SqlServerVersion.Sql2017);
             }
 
-            if (IsSsisInstalled(SqlServerVersion.Sql2017, true, true, false, out isClientToolsInstalled, out isSsisInstalled, out isSsisDesignerInstalled) && isSsisInstalled)
+            if (IsSsisInstalled(SqlServerVersion.Sql2017, true, true, false, out _, out isSsisInstalled, out _) && isSsisInstalled)
             {
                 versions.Add(SqlServerVersion.Sql2017);
             }

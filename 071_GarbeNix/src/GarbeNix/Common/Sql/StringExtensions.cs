@@ -346,11 +346,7 @@ namespace GarbeNix.Common.Sql
 		/// </summary>
 		public static string[] SplitToSqlIdentifierParts(this string identifier)
 		{
-			#pragma warning disable 168	// dummy variable for output parameter
-			int[]	indexes;
-			#pragma warning restore 168
-
-			return identifier.SplitToSqlIdentifierParts(out indexes);
+			return identifier.SplitToSqlIdentifierParts(out _);
 		}
 
 		/// <summary>

@@ -110,7 +110,7 @@ namespace GarbeNix.Common.Sql.Batching
 
             bool sqlFound = false;
 
-            int parsedRepetitions = 0;
+            int parsedRepetitions;
             foreach (string line in lines)
             {
                 lineCount++;
