@@ -40,8 +40,7 @@ namespace GarbeNix.Common.Helper {
 
 		public static IEnumerable< String > Lines( this String input ) {
 			if( !String.IsNullOrEmpty( input ) ) {
-				IEnumerable< String > lines = input.Split( new Char[] { '\r', '\n' }, StringSplitOptions.RemoveEmptyEntries );
-				return lines;
+				return input.Split( new Char[] { '\r', '\n' }, StringSplitOptions.RemoveEmptyEntries );
 			}
 			return Enumerable.Empty< String >();
 		}
