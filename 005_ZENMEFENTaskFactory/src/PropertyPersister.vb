@@ -154,8 +154,8 @@ Public Class PropertyPersister
     End Function
 
     ''' <summary>
-    ''' Writes each tagged, non-Nothing property as "name=value;". For example, a Timeout of 30 and
-    ''' an enum Mode.Fast whose value is 1 give "Timeout=30;Mode=1;".
+    ''' Writes each tagged, non-Nothing property that is not password-marked as "name=value;". For
+    ''' example, a Timeout of 30 and an enum Mode.Fast whose value is 1 give "Timeout=30;Mode=1;".
     ''' </summary>
     Public Shared Function PersistObjectToConnectionString(ByVal obj As Object) As String
         Try
@@ -173,6 +173,9 @@ Public Class PropertyPersister
                         Exit For
                     End If
                 Next
+                ' A password-marked property stays out of the plain connection string; SaveToXML
+                ' keeps it as a sensitive element instead.
+                If isPassword Then Continue For
 
                 For Each attrObj As Object In attrs
                     Dim attr As TaskPropertyAttribute = TryCast(attrObj, TaskPropertyAttribute)

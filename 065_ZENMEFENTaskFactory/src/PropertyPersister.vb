@@ -191,11 +191,16 @@ Public Class PropertyPersister
             Dim value As Object
             For Each propertyInfo As System.Reflection.PropertyInfo In type.GetProperties
                 Dim attributes() As Object = propertyInfo.GetCustomAttributes(True)
+                Dim attrPass As Boolean = False
                 For i As Integer = 0 To attributes.Length - 1
                     If attributes(i).GetType().ToString().Equals("System.ComponentModel.PasswordPropertyTextAttribute") Then
+                        attrPass = True
                         Exit For
                     End If
                 Next i
+                ' A password-marked property stays out of the plain connection string; SaveToXML
+                ' keeps it as a sensitive element instead.
+                If attrPass Then Continue For
                 For Each item As Object In attributes
                     Dim metaAttribute As TaskPropertyAttribute = TryCast(item, TaskPropertyAttribute)
                     If metaAttribute IsNot Nothing Then
