@@ -172,7 +172,7 @@ Partial Class CreateSecretKeyForm
         Me.LabelControl6.Name = "LabelControl6"
         Me.LabelControl6.Size = New System.Drawing.Size(383, 51)
         Me.LabelControl6.TabIndex = 0
-        Me.LabelControl6.Text = "This key generator creates a simple RSA public and private key rings with 1024 st" & _
+        Me.LabelControl6.Text = "This key generator creates a simple RSA public and private key rings with 2048 st" & _
             "rength. If you need a more advanced key generator please download the freely ava" & _
             "ilable Cryptophane program."
         '

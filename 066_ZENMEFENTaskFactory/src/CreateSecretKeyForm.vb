@@ -82,9 +82,9 @@ Public Class CreateSecretKeyForm
             End If
 
             Dim generator As IAsymmetricCipherKeyPairGenerator = GeneratorUtilities.GetKeyPairGenerator("RSA")
-            ' The 1024-bit size matches the strength promised in the dialog's help text. 65537 is
+            ' The 2048-bit size matches the strength promised in the dialog's help text. 65537 is
             ' the public exponent, and 25 is the certainty used for the prime tests.
-            generator.Init(New Org.BouncyCastle.Crypto.Parameters.RsaKeyGenerationParameters(Org.BouncyCastle.Math.BigInteger.ValueOf(65537), New SecureRandom(), 1024, 25))
+            generator.Init(New Org.BouncyCastle.Crypto.Parameters.RsaKeyGenerationParameters(Org.BouncyCastle.Math.BigInteger.ValueOf(65537), New SecureRandom(), 2048, 25))
             Dim kp As AsymmetricCipherKeyPair = generator.GenerateKeyPair()
             ' The user ID takes the form Name(Comment)<Email>, with no spaces added. For example,
             ' "Ops" with comment "test" gives "Ops(test)" before any email. Whitespace-only
