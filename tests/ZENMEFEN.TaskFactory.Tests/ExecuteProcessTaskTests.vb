@@ -41,8 +41,9 @@ Public Class ExecuteProcessTaskTests
         ' Validate keeps the events after the licence check, which refuses here.
         GetType(AdvancedExecuteProcessTask.AdvancedExecuteProcessTask).GetField("m_Events", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(task, events)
 
-        task.Execute(package.Connections, package.VariableDispenser, events, Nothing, Nothing)
+        Dim result = task.Execute(package.Connections, package.VariableDispenser, events, Nothing, Nothing)
 
+        Assert.Equal(DTSExecResult.Failure, result)
         Assert.Equal("hello" & vbLf, package.Variables("User::Greeting").Value)
         Assert.Equal("Failed on Step 'fail' with exit code '3' with error '' and output of 'broken" & vbLf & "'", events.Errors.Single())
     End Sub

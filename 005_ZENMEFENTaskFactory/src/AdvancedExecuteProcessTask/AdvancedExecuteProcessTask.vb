@@ -94,7 +94,7 @@ Public Class AdvancedExecuteProcessTask
             ' An empty step list runs nothing and still returns Success.
             If String.IsNullOrEmpty(Me.mProcessSteps) = False Then
                 mProcessStepsList = SharedMethods.DeserializeListObject(Of ProcessStep)(Me.mProcessSteps)
-                RunSteps()
+                Return RunSteps()
             End If
 
             Return DTSExecResult.Success

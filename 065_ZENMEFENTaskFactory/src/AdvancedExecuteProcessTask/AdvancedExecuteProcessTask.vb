@@ -96,7 +96,7 @@ Public Class AdvancedExecuteProcessTask
                 ' we got items in the collection
                 _psList = SharedMethods.DeserializeListObject(Of ProcessStep)(Me._processSteps)
                 'RunSteps
-                RunSteps()
+                Return RunSteps()
             End If
             Execute = DTSExecResult.Success
         Catch ex As Exception
