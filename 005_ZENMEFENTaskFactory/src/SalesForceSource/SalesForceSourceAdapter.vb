@@ -545,13 +545,13 @@ Namespace SalesForceSource
                                         Try
                                             OutputDebugInfo("Setting error row")
                                             index = BufferManager.FindColumnByLineageID(errorOutput.Buffer, errorOutput.OutputColumnCollection(sfcol.Name).LineageID)
-                                            Dim ecol As IDTSOutputColumn100 = errorOutput.OutputColumnCollection(index)
+                                            Dim ecol As IDTSOutputColumn100 = errorOutput.OutputColumnCollection(sfcol.Name)
 
-                                            Dim sfcolindex As Integer = BufferManager.FindColumnByLineageID(output.Buffer, output.OutputColumnCollection(sfcol.Name).LineageID)
-                                            ' Values are read again from the record by column name
-                                            ' because the main buffer row is already gone. A
+                                            Dim sfcolindex As Integer = cachedFieldIndexes(output.OutputColumnCollection.GetObjectIndexByID(sfcol.ID))
+                                            ' Values are read again from the record by each column's
+                                            ' field index because the main buffer row is already gone. A
                                             ' failure here leaves only that one error column NULL.
-                                            SetBufferValue(errorBuffer, ecol, index, GetValueFromSalesForceField(current.Any(sfcolindex), col.Name.Split("."c)))
+                                            SetBufferValue(errorBuffer, ecol, index, GetValueFromSalesForceField(current.Any(sfcolindex), sfcol.Name.Split("."c)))
 
                                         Catch inner_ex As Exception
                                             OutputDebugInfo("Setting null value in exception 1")
