@@ -47,4 +47,19 @@ Public Class ExecuteProcessTaskTests
         Assert.Equal("hello" & vbLf, package.Variables("User::Greeting").Value)
         Assert.Equal("Failed on Step 'fail' with exit code '3' with error '' and output of 'broken" & vbLf & "'", events.Errors.Single())
     End Sub
+
+    <Fact>
+    Public Sub StepWithLongOutput_Finishes()
+        ' About 100 KB of output, more than a pipe holds.
+        Dim steps As New List(Of ProcessStep) From {New ProcessStep() With {.StepName = "count", .StepCommand = "seq 20000"}}
+        Dim task As New AdvancedExecuteProcessTask.AdvancedExecuteProcessTask() With {.ProcessSteps = SharedMethods.SerializeListObject(steps)}
+        Dim events As New RecordingEvents()
+        GetType(AdvancedExecuteProcessTask.AdvancedExecuteProcessTask).GetField("m_Events", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(task, events)
+
+        Dim package As New Package()
+        Dim run = Threading.Tasks.Task.Run(Function() task.Execute(package.Connections, package.VariableDispenser, events, Nothing, Nothing))
+
+        Assert.True(run.Wait(30000))
+        Assert.Equal(DTSExecResult.Success, run.Result)
+    End Sub
 End Class

@@ -257,6 +257,9 @@ Public Class AdvancedExecuteProcessTask
                 mEvents.FireInformation(0, "AdvancedExecuteProcess RunStep", "Executing command '" & step_command & "'", String.Empty, 0, False)
 
                 procForBatch.Start()
+                ' The streams are drained while the process runs, so a full pipe cannot stall it.
+                Dim standardOutputRead As System.Threading.Tasks.Task(Of String) = If(procForBatch.StartInfo.RedirectStandardOutput, procForBatch.StandardOutput.ReadToEndAsync(), Nothing)
+                Dim standardErrorRead As System.Threading.Tasks.Task(Of String) = If(procForBatch.StartInfo.RedirectStandardError, procForBatch.StandardError.ReadToEndAsync(), Nothing)
 
                 ' The result is not used. Whether the step finished is read from HasExited below.
                 WaitForProcess(procForBatch, Me.mEvents, step_)
@@ -264,14 +267,13 @@ Public Class AdvancedExecuteProcessTask
                 Dim standardError As String = String.Empty
                 Dim standardOutput As String = String.Empty
 
-                ' Output is read only after the wait. Standard output is read before standard
-                ' error.
+                ' The output read during the run is taken once the wait is over.
                 If procForBatch.StartInfo.RedirectStandardOutput Then
-                    standardOutput = procForBatch.StandardOutput.ReadToEnd()
+                    standardOutput = standardOutputRead.Result
                 End If
 
                 If procForBatch.StartInfo.RedirectStandardError Then
-                    standardError = procForBatch.StandardError.ReadToEnd()
+                    standardError = standardErrorRead.Result
                 End If
 
                 ' False here means the wait ended by timeout or cancel.

@@ -189,6 +189,9 @@ Public Class AdvancedExecuteProcessTask
 
                 m_Events.FireInformation(0, "AdvancedExecuteProcess RunStep", "Executing command '" & PKGLocation & "'", "", 0, False)
                 pprocess.Start()
+                ' The streams are drained while the process runs, so a full pipe cannot stall it.
+                Dim StdOutRead As System.Threading.Tasks.Task(Of String) = If(pprocess.StartInfo.RedirectStandardOutput, pprocess.StandardOutput.ReadToEndAsync(), Nothing)
+                Dim StdErrorRead As System.Threading.Tasks.Task(Of String) = If(pprocess.StartInfo.RedirectStandardError, pprocess.StandardError.ReadToEndAsync(), Nothing)
 
 
                 ' The step's outcome is decided by HasExited below: a process still running after
@@ -199,10 +202,10 @@ Public Class AdvancedExecuteProcessTask
                 Dim StdOut As String = String.Empty
 
                 If pprocess.StartInfo.RedirectStandardOutput Then
-                    StdOut = pprocess.StandardOutput.ReadToEnd()
+                    StdOut = StdOutRead.Result
                 End If
                 If pprocess.StartInfo.RedirectStandardError Then
-                    StdError = pprocess.StandardError.ReadToEnd()
+                    StdError = StdErrorRead.Result
                 End If
 
                 If pprocess.HasExited Then
