@@ -252,9 +252,9 @@ namespace GarbeNix.TaskFactory
                         else { attributeName = info.Name; }
                         propertyValue = info.GetValue(obj, null);
 
-                        // Null properties are left out entirely, so a reader gets its defaultValue
-                        // for them.
-                        if (propertyValue == null) { break; }
+                        // Null and password-marked properties are left out entirely, so a reader
+                        // gets its defaultValue for them.
+                        if (propertyValue == null || sensitive) { break; }
                         if (propertyValue.GetType().IsEnum)
                         {
                             // Enums are written as their integer value. For example, a member with

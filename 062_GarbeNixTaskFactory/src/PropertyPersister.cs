@@ -271,6 +271,7 @@ namespace GarbeNix.TaskFactory
                 {
                     // Get any attributes
                     attributes = propertyInfo.GetCustomAttributes(true);
+                    bool isPassword = attributes.Any(a => a.GetType().ToString().Equals("System.ComponentModel.PasswordPropertyTextAttribute"));
 
                     // Compare the name of the property to the names of the elements
                     foreach (object attribute in attributes)
@@ -287,9 +288,9 @@ namespace GarbeNix.TaskFactory
                                 attributeName = propertyInfo.Name;
                             }
                             currValue = propertyInfo.GetValue(obj, null);
-                            // Null properties are left out entirely, so a later read falls back to
-                            // its default for that key.
-                            if (currValue == null)
+                            // Null and password properties are left out entirely, so a later read
+                            // falls back to its default for that key.
+                            if (currValue == null || isPassword)
                             {
                                 break;
                             }

@@ -37,6 +37,17 @@ namespace GarbeNix.TaskFactory.Tests
         }
 
         [Fact]
+        public void PersistObjectToConnectionString_LeavesOutThePassword()
+        {
+            var settings = new TaskSettings { ServerName = "srv", Password = "secret" };
+
+            var connectionString = (string)PropertyPersister.PersistObjectToConnectionString(settings);
+
+            Assert.Equal("srv", PropertyPersister.GetValueFromConnectionString(connectionString, "Server", string.Empty));
+            Assert.DoesNotContain("secret", connectionString);
+        }
+
+        [Fact]
         public void GetValueFromConnectionString_ReadsTheKeyNotALongerKeyEndingInIt()
         {
             const string connectionString = "ProxyUserName=proxyuser;ProxyPort=8080;UserName=me;Port=443;";
