@@ -293,9 +293,9 @@ namespace GarbeNix.TaskFactory
 
                 idx += parameter.Length;
 
-                // The value must be followed by ';', as PersistObjectToConnectionString always
-                // writes it.
+                // The value ends at the next ';', or at the end of the string when none follows.
                 int end = connectionString.IndexOf(";", idx);
+                if (end == -1) end = connectionString.Length;
                 return connectionString.Substring(idx, end - idx);
             }
 
@@ -313,6 +313,7 @@ namespace GarbeNix.TaskFactory
                 idx += parameter.Length;
 
                 int end = connectionString.IndexOf(";", idx);
+                if (end == -1) end = connectionString.Length;
 
                 // Convert.ChangeType parses with the current culture.
                 return (T)Convert.ChangeType(connectionString.Substring(idx, end - idx), typeof(T));
