@@ -278,8 +278,7 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                             columnName = columnParts[0];
                             // Special Members entries use the same
                             // "name*lineage*existingDimensionLineage" layout as Source System
-                            // entries. They are applied through the same MapSourceSystemColumn
-                            // call.
+                            // entries.
                             InputColumnDefinition sm = _inputColumnDefinitions.GetItemByExistingDimension(Convert.ToInt32(columnParts[2]));
                             if (sm == null)
                             {
@@ -287,8 +286,8 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                             }
                             else
                             {
-                                sm.SourceSystemColumnName = columnName;
-                                sm.MapSourceSystemColumn(columnName, Convert.ToInt32(columnParts[1]));
+                                sm.SpecialMembersColumnName = columnName;
+                                sm.MapSpecialMembersColumn(columnName, Convert.ToInt32(columnParts[1]));
                             }
                         }
                         catch (Exception ex)

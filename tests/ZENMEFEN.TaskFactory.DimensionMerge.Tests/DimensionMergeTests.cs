@@ -237,6 +237,23 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge.Tests
             Assert.Equal(new object[] { 4 }, outputs["Deleted"].Select(r => r["BK"]));
         }
 
+        [Fact]
+        public void UpgradeFromVersion5KeepsTheSpecialMembersMapping()
+        {
+            var members = Source("Members", "MemberKey");
+            _pipe.PathCollection.New().AttachPathAndPropagateNotifications(members, Input(Config.Input_Type.Special_Members));
+            int dimensionBK = _existing.OutputColumnCollection["BK"].LineageID, sourceBK = _source.OutputColumnCollection["BK"].LineageID, memberKey = members.OutputColumnCollection["MemberKey"].LineageID;
+            SSISUtility.CustomProperty.Save(_component, "Existing Dimension Columns", "BK*" + dimensionBK + "*Business Key*DT_I4*0*False");
+            SSISUtility.CustomProperty.Save(_component, "Source System Columns", "BK*" + sourceBK + "*" + dimensionBK);
+            SSISUtility.CustomProperty.Save(_component, "Special Members Columns", "MemberKey*" + memberKey + "*" + dimensionBK);
+            foreach (string output in new[] { "Unchanged", "New", "Updated SCD1", "Expired SCD2", "Invalid Input", "Auditing" })
+                SSISUtility.CustomProperty.Save(_component, output + " Output Columns", "");
+
+            new Config(_component).PerformUpgrade(5, null);
+
+            Assert.Equal(new[] { memberKey }, Input(Config.Input_Type.Special_Members).InputColumnCollection.Cast<IDTSInputColumn100>().Select(c => c.LineageID));
+        }
+
         /// <summary>
         /// Opens the editor from the component's UITypeName class, ticks "Allow Nulls" for City and
         /// presses Finish; the column definitions stored on the component then allow nulls for City.
