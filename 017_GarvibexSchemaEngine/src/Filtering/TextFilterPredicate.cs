@@ -247,8 +247,8 @@ namespace Garvibex.SchemaEngine.Filtering
 
           return false;
         case FilterTextMatchee.ObjectDefinitionOrParentObjectDefinition:
-          // The Create scripts are searched only for definable entries, after their definition
-          // fails; an entry without a definition goes straight to the parent check.
+          // A definable entry is matched on its definition first; the entry's own Create scripts
+          // are then searched for every entry, before the parent check.
           if (entry is IDefinableObject)
           {
             var definable = entry as IDefinableObject;
@@ -256,14 +256,14 @@ namespace Garvibex.SchemaEngine.Filtering
             {
               return true;
             }
+          }
 
-            if (
-              entry.Script(Garvibex.SchemaEngine.Enumerations.ScriptGenerationType.Create, new GenerationOptions())
-                .Scripts
-                .Any(StringMatch))
-            {
-              return true;
-            }
+          if (
+            entry.Script(Garvibex.SchemaEngine.Enumerations.ScriptGenerationType.Create, new GenerationOptions())
+              .Scripts
+              .Any(StringMatch))
+          {
+            return true;
           }
 
           // The parent is reached even when the entry itself does not match, so a match on either
