@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using GarbeNix.CarbonFramework.Providers;
 using GarbeNix.CarbonFramework.UI.ViewModel;
@@ -80,6 +81,17 @@ namespace GarbeNix.CarbonFramework.UI.Tests
             Assert.Equal(FilterState.ExcludedByParent, new FilterPageObjectNodeModel(recent, filterSet, viewsNode).FilterState);
             Assert.Equal(FilterState.Included, new FilterPageObjectNodeModel(orders, filterSet, new FilterPageObjectNodeModel(tables, filterSet, root)).FilterState);
             Assert.All(filterSet.Values, x => Assert.True(x.HasBeenVisited));
+        }
+
+        [Fact]
+        public void IncludedRootTogglesBackToNone()
+        {
+            var root = new FilterPageObjectNodeModel(new CarbonObject("Sales", "Database"), new Dictionary<PathFilterEntry, VisitablePathFilterEntry>());
+            root.FilterState = FilterState.Included;
+
+            root.ChangeFilterStateCommand.Execute(null);
+
+            Assert.Equal(FilterState.None, root.FilterState);
         }
     }
 }

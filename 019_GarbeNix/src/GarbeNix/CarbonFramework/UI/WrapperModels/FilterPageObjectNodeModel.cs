@@ -314,9 +314,7 @@ namespace GarbeNix.CarbonFramework.UI.WrapperModels
                     }
                     else
                     {
-                        // At the root, clearing Included lands on ExcludedByParent, not None, even
-                        // though there is no parent.
-                        FilterState = FilterState.ExcludedByParent;
+                        FilterState = FilterState.None;
                     }
                     break;
             }
