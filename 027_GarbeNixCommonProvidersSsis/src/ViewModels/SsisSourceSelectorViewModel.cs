@@ -1005,8 +1005,8 @@ namespace GarbeNix.Common.Providers.Ssis.ViewModels
 
                 // Keeps the Validate command's enabled state in step with IsValidating, because
                 // the command can only run while no validation is in progress.
-                ValidateCommand.RaiseCanExecuteChanged();
                 _isValidating = value;
+                ValidateCommand.RaiseCanExecuteChanged();
                 RaisePropertyChanged("IsValidating");
             }
         }

@@ -745,8 +745,8 @@ namespace GarbeNix.UI.Sql.ViewModels
                     return;
                 }
 
-                ValidateCommand.RaiseCanExecuteChanged();
                 _isValidating = value;
+                ValidateCommand.RaiseCanExecuteChanged();
                 RaisePropertyChanged("IsValidating");
             }
         }
