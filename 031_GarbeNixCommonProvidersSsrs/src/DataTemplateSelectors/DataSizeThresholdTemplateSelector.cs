@@ -6,7 +6,7 @@ using GarbeNix.Common.Providers.Ssrs.Models;
 namespace GarbeNix.Common.Providers.Ssrs.DataTemplateSelectors
 {
 	/// <summary>
-	/// Picks the yellow row template when a report's NumberOfRows reaches the profile's
+	/// Picks the yellow row template when a report's NumberOfBytes reaches the profile's
 	/// YellowAverageDataSizeThreshold, otherwise the default template.
 	/// </summary>
 	public class DataSizeThresholdTemplateSelector : DataTemplateSelector
@@ -25,7 +25,7 @@ namespace GarbeNix.Common.Providers.Ssrs.DataTemplateSelectors
 				return DefaultTemplate;
 			}
 
-			return reportMetadata.NumberOfRows >= SsrsMonitoringConsoleProfileManager.SsrsMonitoringConsoleProfile.YellowAverageDataSizeThreshold ? YellowTemplate : DefaultTemplate;
+			return reportMetadata.NumberOfBytes >= SsrsMonitoringConsoleProfileManager.SsrsMonitoringConsoleProfile.YellowAverageDataSizeThreshold ? YellowTemplate : DefaultTemplate;
 		}
 	}
 }
