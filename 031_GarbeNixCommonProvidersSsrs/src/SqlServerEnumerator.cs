@@ -22,8 +22,8 @@ namespace GarbeNix.Common.Providers.Ssrs
         /// </summary>
         public SqlServerEnumerator()
         {
-            // The list is shared by the registry walk and the network search, so one instance's
-            // results carry between calls.
+            // The list is shared by the registry walk and the network search; each search starts
+            // it afresh.
             _serverList = new List<DatabaseServer>();
         }
 
@@ -60,6 +60,7 @@ namespace GarbeNix.Common.Providers.Ssrs
             // The network browse runs first and can take several seconds; its result does not
             // depend on the registry walk.
             var dataTable = SqlDataSourceEnumerator.Instance.GetDataSources();
+            _serverList.Clear();
             // A missing key yields null, and then no registered servers are read.
             using (var key = Registry.CurrentUser.OpenSubKey(@"Software\Microsoft\Microsoft SQL Server\80\Tools\SQLEW\Registered Servers X"))
             {
@@ -84,9 +85,9 @@ namespace GarbeNix.Common.Providers.Ssrs
                     source.Add(server, new List<string> { instance });
             }
 
-            // Clearing here discards the registry results gathered above, so only servers found on
-            // the network are returned.
-            _serverList.Clear();
+            // The registered servers found above are returned with the same credentials as the
+            // servers found on the network.
+            _serverList.ForEach(x => { x.UserName = userName; x.Password = password; x.IsWindowsAuthentication = isWindowsAuthentication; });
 
             // add to database server collection
             foreach (var listing in source.Keys)
