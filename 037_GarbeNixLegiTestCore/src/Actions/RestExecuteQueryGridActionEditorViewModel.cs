@@ -634,9 +634,7 @@ namespace GarbeNix.LegiTest.Core.Actions
                 return;
             }
 
-            _action.ConnectionAssetUniqueId = textFileAsset.UniqueId;
-            ConnectionName = asset.Name;
-            _restConnection = GetConnection(textFileAsset);
+            PostData = textFileAsset.FileContent;
             this.CommitRequiredHandler.Raise(this);
         }
 
