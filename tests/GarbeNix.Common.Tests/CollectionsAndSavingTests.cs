@@ -2,6 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Reflection;
+using System.Threading;
 using System.Xml.Linq;
 using GarbeNix.Common.Collections.Generic;
 using GarbeNix.Common.Events;
@@ -63,5 +65,41 @@ namespace GarbeNix.Common.Tests
             Assert.Throws<ArgumentException>(() => notes.SaveContentTo(new MemoryStream(), true));
             Assert.Throws<ArgumentException>(() => notes.SaveContentTo(new MemoryStream(), false));
         }
+
+        [Fact]
+        public void AvlTree_DeleteQueuedBehindAnInsertThatMovesTheRoot_FindsTheInsertedKey()
+        {
+            var hold = false;
+            var entered = new ManualResetEvent(false);
+            var release = new ManualResetEvent(false);
+            var tree = new AvlTree<int, string>(Comparer<int>.Create((a, b) =>
+            {
+                if (hold) { hold = false; entered.Set(); release.WaitOne(); }
+                return a.CompareTo(b);
+            }), 10000);
+            tree.Insert(1, "a");
+            tree.Insert(2, "b");
+
+            // Inserting 3 rotates 2 up to the root; the insert is held inside the write lock
+            // until the delete is queued for the lock.
+            hold = true;
+            var insert = new Thread(() => tree.Insert(3, "c"));
+            insert.Start();
+            entered.WaitOne();
+            var deleted = false;
+            var delete = new Thread(() => deleted = tree.Delete(3));
+            delete.Start();
+            var treeLock = (ReaderWriterLockSlim)typeof(AvlTree<int, string>).GetField("_lock", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(tree);
+            while (treeLock.WaitingWriteCount == 0)
+                Thread.Sleep(1);
+            release.Set();
+            insert.Join();
+            delete.Join();
+
+            Assert.True(deleted);
+            Assert.Null(tree.Find(3));
+            Assert.Equal(new[] { "a", "b" }, tree.ToArray());
+        }
+
     }
 }

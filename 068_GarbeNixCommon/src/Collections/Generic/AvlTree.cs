@@ -50,12 +50,10 @@ namespace GarbeNix.Common.Collections.Generic
 
         public bool Delete(TKey key)
         {
-            // The root is read before the lock is taken; a write that finishes in that gap would
-            // leave this search starting from an old root.
-            Node p = _root;
             if (!_lock.TryEnterWriteLock(_timeout))
                 throw new ApplicationException("Timeout acquiring lock.");
 
+            Node p = _root;
             try
             {
                 while (p != null)
