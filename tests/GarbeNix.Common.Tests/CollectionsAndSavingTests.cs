@@ -101,5 +101,17 @@ namespace GarbeNix.Common.Tests
             Assert.Equal(new[] { "a", "b" }, tree.ToArray());
         }
 
+        [Fact]
+        public void EventableCollection_AfterASilentSwapWithABadIndex_RaisesEventsAgain()
+        {
+            var tabs = new EventableCollection<string> { "Sales", "Stock" };
+            var added = new List<string>();
+            tabs.Added += (sender, e) => added.Add(e.Item);
+
+            Assert.Throws<ArgumentOutOfRangeException>(() => tabs.SilentSwapIndexes(5, 0));
+            tabs.Add("Orders");
+
+            Assert.Equal(new[] { "Orders" }, added);
+        }
     }
 }

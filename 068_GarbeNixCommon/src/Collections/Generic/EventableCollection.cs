@@ -72,26 +72,29 @@ namespace GarbeNix.Common.Collections.Generic
         /// <remarks>In this method, the adding/removing (internal/external) event firing is suppressed until completion.</remarks>
         public void SilentSwapIndexes(int index1, int index2)
         {
-            // The flag is not reset if RemoveAt or Insert throws. An exception here leaves every
-            // later event muted.
             _performingSilentSwap = true;
 
-            var tempItem = this[index1];
-
-            RemoveAt(index1);
-
-            // The index is checked after removal, so any index2 at or past the new Count appends.
-            // Example: with 5 items, index2 4 or more ends up last.
-            if (index2 < Count)
+            try
             {
-                Insert(index2, tempItem);
-            }
-            else
-            {
-                Add(tempItem);
-            }
+                var tempItem = this[index1];
 
-            _performingSilentSwap = false;
+                RemoveAt(index1);
+
+                // The index is checked after removal, so any index2 at or past the new Count appends.
+                // Example: with 5 items, index2 4 or more ends up last.
+                if (index2 < Count)
+                {
+                    Insert(index2, tempItem);
+                }
+                else
+                {
+                    Add(tempItem);
+                }
+            }
+            finally
+            {
+                _performingSilentSwap = false;
+            }
         }
 
         protected override void ClearItems()
