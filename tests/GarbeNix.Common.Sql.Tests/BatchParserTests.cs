@@ -38,5 +38,15 @@ namespace GarbeNix.Common.Sql.Tests
             Assert.Contains("DOCS", names.Keys);
             Assert.DoesNotContain("SELECT", names.Keys);
         }
+
+        [Fact]
+        public void RemoveSqlCommentsKeepsCommentMarksInsideStringLiterals()
+        {
+            var sql = "SELECT 'a--b', '/*c*/' AS x -- note\r\n/* block */SELECT 1";
+
+            var stripped = BatchParser.RemoveSqlComments(sql);
+
+            Assert.Equal("SELECT 'a--b', '/*c*/' AS x " + System.Environment.NewLine + "SELECT 1" + System.Environment.NewLine, stripped);
+        }
     }
 }

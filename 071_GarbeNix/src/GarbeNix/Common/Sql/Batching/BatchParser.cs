@@ -275,6 +275,7 @@ namespace GarbeNix.Common.Sql.Batching
             StringBuilder ret = new StringBuilder(split.Length);
 
             bool inMulti = false; // are we in a multiline comment
+            bool inSingle = false; // ...single quoted string?
 
             foreach (string line in lines)
             {
@@ -284,21 +285,25 @@ namespace GarbeNix.Common.Sql.Batching
                 {
                     char a = line[i];
                     char b = (i < line.Length - 1) ? line[i + 1] : '\0';
-                    if (a == '/' && b == '*' && !inLine)
+                    if (a == '/' && b == '*' && !inLine && !inSingle)
                     {
                         inMulti = true;
                     }
-                    else if (a == '*' && b == '/' && !inLine)
+                    else if (a == '*' && b == '/' && !inLine && !inSingle)
                     {
                         inMulti = false;
                         i++; // ignore two characters
                     }
-                    else if (a == '-' && b == '-' && !inMulti)
+                    else if (a == '-' && b == '-' && !inMulti && !inSingle)
                     {
                         inLine = true;
                     }
                     else if (!inMulti && !inLine)
                     {
+                        if (a == '\'')
+                        {
+                            inSingle = !inSingle;
+                        }
                         ret.Append(a);
                         wroteACharacter = true;
                     }
