@@ -52,8 +52,6 @@ namespace GarbeNix.SqlEditor.Refactoring
             // The layer is cleared first so marks from a previous run do not remain once an error
             // is fixed.
             var manager = editor.AdornmentLayers.GetCleanManager(editor.AdornmentLayers.AutoErrors);
-            // Blue ambiguity marks are drawn only when at least one error exists, so a statement
-            // with ambiguities alone gets no marks.
             if (aq.ErrorTextRanges.Count > 0)
             {
                 // Ranges starting or ending at offset 0 are treated as unset and skipped, and a
@@ -62,13 +60,13 @@ namespace GarbeNix.SqlEditor.Refactoring
                 {
                     manager.Add(AdornmentFactory.Squiggle(Colors.Red), tr);
                 }
+            }
 
-                // Errors are added before information ranges, so where both overlap the red mark
-                // wins.
-                foreach (TextRange tr in aq.InformationTextRanges.Where(tr => tr.StartOffset != 0 && tr.EndOffset != 0 && !manager.OverlapsWith(tr)))
-                {
-                    manager.Add(AdornmentFactory.Squiggle(Colors.Blue), tr);
-                }
+            // Errors are added before information ranges, so where both overlap the red mark
+            // wins.
+            foreach (TextRange tr in aq.InformationTextRanges.Where(tr => tr.StartOffset != 0 && tr.EndOffset != 0 && !manager.OverlapsWith(tr)))
+            {
+                manager.Add(AdornmentFactory.Squiggle(Colors.Blue), tr);
             }
         }
         
