@@ -94,8 +94,9 @@ namespace GarbeNix.SqlEditor.Tokenization
             // them.
             tokenList.Reverse();
             // Stop once a ")" closes one level beyond where the backward walk ended; for example,
-            // a start level of -1 gives -2, so the ")" that closes the cursor's enclosing
-            // parenthesis ends the walk and is included.
+            // a start level of -1 gives -2, so the walk reads past the ")" of the cursor's own
+            // group to the end of the statement begun outside it, and only a ")" that closes the
+            // group around that statement's start ends the walk and is included.
             var endingLevel = currentLevel - 1;
             currentLevel = 0;
 
@@ -105,7 +106,7 @@ namespace GarbeNix.SqlEditor.Tokenization
             string lastText = count > 0 ? tokenList[count-1].Text : string.Empty;
 
             // Reads forward from the caret until the next statement start, a ";" or the closing
-            // paren of the cursor's group.
+            // paren of the group around the statement.
             var itRead = InterestingTokenStream.Read(ts);
             //perform reverse scan
             while (null != itRead)
