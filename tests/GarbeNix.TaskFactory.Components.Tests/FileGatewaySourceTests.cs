@@ -90,6 +90,37 @@ namespace GarbeNix.TaskFactory.Components.Tests
             }
         }
 
+        [Fact]
+        public void UnsignedColumnsTakeValuesAboveTheSignedRange()
+        {
+            var file = Path.GetTempFileName();
+            File.WriteAllText(file, "Amount,Big,Huge\r\n40000,3000000000,18446744073709551615\r\n");
+            try
+            {
+                var h = Source(file);
+                foreach (var output in new[] { 0, 1 })
+                {
+                    AddColumn(h, output, "Amount", DataType.DT_UI2, 0, 0);
+                    AddColumn(h, output, "Big", DataType.DT_UI4, 0, 1);
+                    AddColumn(h, output, "Huge", DataType.DT_UI8, 0, 2);
+                }
+
+                h.Wrapper.PreExecute();
+                var outputs = h.Component.OutputCollection;
+                var buffers = new[] { 0, 1, 2 }.Select(i => h.Pipe.BufferManager.CreateBuffer(outputs[i].Buffer, h.Component)).ToArray();
+                h.Wrapper.PrimeOutput(3, new[] { outputs[0].ID, outputs[1].ID, outputs[2].ID }, buffers);
+
+                Assert.Equal(1, buffers[0].RowCount);
+                Assert.Equal((ushort)40000, buffers[0].GetValue(0, 0));
+                Assert.Equal(3000000000u, buffers[0].GetValue(0, 1));
+                Assert.Equal(ulong.MaxValue, buffers[0].GetValue(0, 2));
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
         /// <summary>An output column with its external column, whose "Index" is the column's position in the file.</summary>
         /// <summary>A File Gateway source reading the CSV file with default settings; rows with Amount above 10 are valid.</summary>
         private static Harness Source(string file)

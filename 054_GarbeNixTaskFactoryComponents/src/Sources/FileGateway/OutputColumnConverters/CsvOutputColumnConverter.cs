@@ -27,22 +27,20 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway.OutputColumnConver
         }
 
         /// <summary>
-        /// Narrow signed and unsigned integers widen to the nearest supported type, but DT_UI4 and
-        /// DT_UI8 map to Int32 and Int64 of the same width. Their upper half of values will not
-        /// fit.
+        /// Narrow signed and unsigned integers widen to the nearest supported type that holds all
+        /// their values; DT_UI8 maps to Decimal.
         /// </summary>
         private ColumnType ConvertSsisTypeToColumnType(Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType dataType) {
             switch (dataType) { 
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_I2:
-                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_UI2:
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_UI1:
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_I1:
                     return ColumnType.Int16;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_I4:
-                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_UI4:
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_UI2:
                     return ColumnType.Int32;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_I8:
-                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_UI8:
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_UI4:
                     return ColumnType.Int64;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_R4:
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_R8:
@@ -53,6 +51,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway.OutputColumnConver
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_CY:
                     return ColumnType.Currency;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_NUMERIC:
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_UI8:
                     return ColumnType.Decimal;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_WSTR: 
                     return ColumnType.String;

@@ -109,13 +109,13 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway.OutputColumnConver
                     return ColumnType.Int16;
 
                 case DataType.DT_UI2:
-                    return ColumnType.Int16;
-
-                case DataType.DT_UI4:
                     return ColumnType.Int32;
 
-                case DataType.DT_UI8:
+                case DataType.DT_UI4:
                     return ColumnType.Int64;
+
+                case DataType.DT_UI8:
+                    return ColumnType.Decimal;
 
                 case DataType.DT_WSTR:
                     return ColumnType.String;
