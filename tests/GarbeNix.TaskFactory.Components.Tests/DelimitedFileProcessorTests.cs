@@ -14,13 +14,14 @@ namespace GarbeNix.TaskFactory.Components.Tests
     /// <summary>The Hadoop source's delimited reader, fed from a file as PrimeOutput feeds it from WebHDFS.</summary>
     public class DelimitedFileProcessorTests
     {
-        private static IDTSBuffer100 Process(string text, params (string Name, DataType Type, int Length)[] columns)
+        /// <summary>Each column carries its field's packed data column index, as HadoopSource builds it.</summary>
+        private static IDTSBuffer100 Process(string text, params (string Name, DataType Type, int Length, int Index)[] columns)
         {
             var h = new Harness(typeof(HadoopSource));
             var infos = columns.Select((c, i) =>
             {
                 var column = h.AddOutputColumn(0, c.Name, c.Type, c.Length);
-                return new ColumnInfo(column.ID, column.Name, i, column.DataType, column.LineageID);
+                return new ColumnInfo(c.Index, column.Name, i, column.DataType, column.LineageID);
             }).ToArray();
             var rows = h.Pipe.BufferManager.CreateBuffer(h.Component.OutputCollection[0].Buffer, h.Component);
             new DelimitedFileProcessor(infos, ',', '\n', '"', true)
@@ -32,16 +33,27 @@ namespace GarbeNix.TaskFactory.Components.Tests
         public void AMalformedLineFailsTheReadInsteadOfDroppingTheRest()
         {
             Assert.Throws<MalformedDelimitedException>(() =>
-                Process("Id,Name\n1,alpha\n2\n3,gamma\n", ("Id", DataType.DT_I4, 0), ("Name", DataType.DT_WSTR, 20)));
+                Process("Id,Name\n1,alpha\n2\n3,gamma\n", ("Id", DataType.DT_I4, 0, 0), ("Name", DataType.DT_WSTR, 20, 1)));
         }
 
         [Fact]
         public void OneInABooleanColumnIsTrue()
         {
-            var rows = Process("Id,Active\n1,1\n2,0\n", ("Id", DataType.DT_I4, 0), ("Active", DataType.DT_BOOL, 0));
+            var rows = Process("Id,Active\n1,1\n2,0\n", ("Id", DataType.DT_I4, 0, 0), ("Active", DataType.DT_BOOL, 0, 1));
             Assert.Equal(2, rows.RowCount);
             Assert.Equal((object)true, rows.GetValue(0, 1));
             Assert.Equal((object)false, rows.GetValue(1, 1));
+        }
+
+        [Fact]
+        public void EachColumnTakesTheFieldAtItsPackedIndex()
+        {
+            var rows = Process("Id,Name,Note\n1,alpha,x\n2,beta,y\n", ("Name", DataType.DT_WSTR, 20, 1), ("Id", DataType.DT_I4, 0, 0));
+            Assert.Equal(2, rows.RowCount);
+            Assert.Equal("alpha", rows.GetValue(0, 0));
+            Assert.Equal(1, rows.GetValue(0, 1));
+            Assert.Equal("beta", rows.GetValue(1, 0));
+            Assert.Equal(2, rows.GetValue(1, 1));
         }
     }
 }

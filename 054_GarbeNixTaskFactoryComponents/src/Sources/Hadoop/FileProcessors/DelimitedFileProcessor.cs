@@ -47,15 +47,12 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
             // stream may be closed with it.
             using (var reader = new DelimitedReader(new StreamReader(file), _ignoreFirstLine, _columnDelimeter, _rowDelimiter, _quotedCharacter))
             {
-                // The field count is read once before the loop, so every line is written using the
-                // column count of the file, not the count of the line itself.
-                var fieldCount = reader.FieldCount;
                 try
                 {
                     // A MalformedDelimitedException ends the whole file, not just that line; rows
                     // already added stay in the buffer.
                     while (reader.ReadNextRecord())
-                        ProcessSingleLine(reader, buffer, fieldCount);
+                        ProcessSingleLine(reader, buffer);
                 }
                 catch (MalformedDelimitedException)
                 {
@@ -65,16 +62,16 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
             }
         }
 
-        private void ProcessSingleLine(DelimitedReader reader, PipelineBuffer buffer, int fieldCount)
+        private void ProcessSingleLine(DelimitedReader reader, PipelineBuffer buffer)
         {
-            //A single line was parsed.  For each field of the line, we need to get the column information
+            //A single line was parsed.  Each column takes the field at its Id, the packed data column index
             try
             {
                 // The row is added before any value is set, so a conversion failure partway leaves
                 // a row with only the earlier columns filled rather than dropping it.
                 buffer.AddRow();
-                for (var i = 0; i < fieldCount; i++)
-                    SetBufferValue(buffer, _columns[i], reader[i]);
+                for (var i = 0; i < _columns.Length; i++)
+                    SetBufferValue(buffer, _columns[i], reader[_columns[i].Id]);
             }
             catch (Exception)
             {

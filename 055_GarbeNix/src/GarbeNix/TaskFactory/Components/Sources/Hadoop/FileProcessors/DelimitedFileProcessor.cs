@@ -8,8 +8,8 @@ using System.Globalization;
 namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
 {
     /// <summary>
-    /// Reads delimited records from a stream and writes one pipeline row per record. Field i goes
-    /// to _columns[i], so the column order must match the file's field order.
+    /// Reads delimited records from a stream and writes one pipeline row per record. Each column
+    /// takes the field at its Id, the packed data column index, whatever the column order.
     /// </summary>
     public class DelimitedFileProcessor
     {
@@ -52,17 +52,13 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
             using (var reader = new DelimitedReader(new StreamReader(file), _hasHeaders, _columnDelimeter, _rowDelimiter,
                                                                                                            _quotedCharacter))
             {
-                // The field count is read once from the reader, and every record is assumed to
-                // have that many fields. The _columns array must be at least this long.
-                var fieldCount = reader.FieldCount;
-
                 try
                 {
                     // A MalformedDelimitedException ends the whole loop and is passed to the
                     // caller. Rows before the bad record are kept.
                     while (reader.ReadNextRecord())
                     {
-                        ProcessRow(reader, buffer, fieldCount);
+                        ProcessRow(reader, buffer);
                         
                     }
                 }
@@ -73,7 +69,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
             }
         }
 
-        private void ProcessRow(DelimitedReader reader, PipelineBuffer buffer, int fieldCount)
+        private void ProcessRow(DelimitedReader reader, PipelineBuffer buffer)
         {
             try
             {
@@ -81,9 +77,9 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop.FileProcessors
                 // through, the error is passed to the caller.
                 buffer.AddRow();
 
-                for (var i = 0; i < fieldCount; i++)
+                for (var i = 0; i < _columns.Length; i++)
                 {
-                    PlaceValueInBuffer(buffer, _columns[i], reader[i]);
+                    PlaceValueInBuffer(buffer, _columns[i], reader[_columns[i].Id]);
                 }
             }
             catch (Exception)
