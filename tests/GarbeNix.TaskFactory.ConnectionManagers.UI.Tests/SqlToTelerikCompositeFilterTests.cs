@@ -40,5 +40,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.Tests
                 .Select(c => string.Join("-", c.FilterDescriptors.Cast<FilterDescriptor>().Select(f => f.Value))).ToArray();
             Assert.Equal(new[] { "1-5", "10-20" }, bounds);
         }
+
+        [Fact]
+        public void InAndNotInListsBecomeContainedInChecksOnTheWholeList()
+        {
+            var filters = SqlToTelerikCompositeFilter.ConvertSqlToFilter("SELECT * FROM Lookup WHERE Name IN ('a','b') AND City NOT IN ('x')");
+
+            var conditions = filters.Cast<FilterDescriptor>().Select(f => f.Member + " " + f.Operator + " " + f.Value).ToArray();
+            Assert.Equal(new[] { "Name IsContainedIn 'a','b'", "City IsNotContainedIn 'x'" }, conditions);
+        }
     }
 }

@@ -243,9 +243,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.QueryCo
                     else if (state == TokenIn)
                     {
                         if (filterTokenHit == TokenNot)
-                            filterOperator = FilterOperator.IsNotNull;
+                            filterOperator = FilterOperator.IsNotContainedIn;
                         else
-                            filterOperator = FilterOperator.IsNull;
+                            filterOperator = FilterOperator.IsContainedIn;
                         filterValue = string.Empty;
                     }
                     else if (state == '=')
@@ -347,7 +347,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.QueryCo
                                 word = word.Replace("'%", "'").Replace("%'", "'");
                                 containsLike = false;
                             }
-                            filterValue = word;
+                            // The literals of an IN list are joined, so the value holds the whole list.
+                            filterValue = (filterOperator == FilterOperator.IsContainedIn || filterOperator == FilterOperator.IsNotContainedIn) && !string.IsNullOrEmpty(filterValue) ? filterValue + "," + word : word;
                         }
                     }
                 }
