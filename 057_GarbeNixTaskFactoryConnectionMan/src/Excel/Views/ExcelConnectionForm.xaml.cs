@@ -53,8 +53,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.Excel.Views
 		}
 
 		/// <summary>
-		/// Sets DialogResult to true for every close the view model asks for, Cancel included, so
-		/// callers always get true.
+		/// Sets DialogResult to true for the close the view model asks for after a save. Cancel
+		/// closes through IsCancel instead, so callers get false.
 		/// </summary>
 		public new void Close()
 		{
