@@ -318,8 +318,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.Marketo.ViewModel
         }
 
         /// <summary>
-        /// Cancel also goes through RequestClose, so the form handles it exactly as it handles a
-        /// successful Save.
+        /// Raises RequestClose, which the form handles exactly as it handles a successful Save; the
+        /// form's Cancel button closes through IsCancel instead.
         /// </summary>
         public virtual void Close()
         {

@@ -14,8 +14,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.Marketo.Views
 			var connectionManagerWrapper = new ConnectionManagerWrapper(connectionManager);
             var viewModel = new MarketoConnectionViewModel(connectionManagerWrapper, new DialogService());
             DataContext = viewModel;
-            // Every close requested by the view model, from Save or Cancel, runs this Close and so
-            // sets DialogResult to true.
+            // A close requested by the view model after Save runs this Close and so sets
+            // DialogResult to true; Cancel closes through IsCancel with false.
             viewModel.RequestClose += Close;
             // The icon is optional. Any failure loading it is swallowed, and the window keeps its
             // default icon.
