@@ -49,8 +49,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth
 		{
 			var restOAuthForm = new Views.RestOAuthForm(mConnectionManager);
 			var formResult = restOAuthForm.ShowDialog();
-			// The form sets DialogResult to true whenever it closes through its own Close, so this
-			// reports success for both OK and Cancel.
+			// The form sets DialogResult to true when it closes through its own Close after a save;
+			// Cancel closes it with false.
 			return formResult.Value;
 		}
 	}

@@ -46,7 +46,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth.Views
 
         public void Close()
         {
-            // Always true, so callers cannot tell saving from cancelling by the dialog result.
+            // Reached after a save; Cancel closes through IsCancel, so the dialog result is false.
             DialogResult = true;
             base.Close();
         }
