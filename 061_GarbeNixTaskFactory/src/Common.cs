@@ -357,9 +357,8 @@ namespace GarbeNix.TaskFactory
                 if (type.Equals(arr[x]))
                     return x;
             }
-            // Throws a plain Exception, not UnsupportedDataRecordTypeException, so the NTEXT
-            // fallback in GetDtsTypeFromDataRecord does not catch it.
-            throw new Exception("Unexpected column type: " + type.ToString());
+            // The NTEXT fallback in GetDtsTypeFromDataRecord catches this exception.
+            throw new UnsupportedDataRecordTypeException(type.ToString());
         }
 
         public static Type BufferTypeToDataRecordType(DataType type)

@@ -557,7 +557,7 @@ namespace GarbeNix.TaskFactory
                 }
             }
 
-            throw new UnexpectedColumnTypeException("Unexpected column type: " + type);
+            throw new Microsoft.SqlServer.Dts.Pipeline.UnsupportedDataRecordTypeException(type.ToString());
         }
 
         public static Type BufferTypeToDataRecordType(Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType type)
