@@ -13,5 +13,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.Tests
 
             Assert.Equal("(Name  LIKE 'ab%') AND (City  LIKE '%yz')", sql);
         }
+
+        [Fact]
+        public void AContainedInCheckReadFromAnInListIsSavedAsThatList()
+        {
+            var sql = new TelerikToSqlQueryConverter().ConvertToSqlQuery("(Name IsContainedIn 'a','b') AND (City IsNotContainedIn 'x')");
+
+            Assert.Equal("(Name  IN ('a','b')) AND (City  NOT IN ('x'))", sql);
+        }
     }
 }

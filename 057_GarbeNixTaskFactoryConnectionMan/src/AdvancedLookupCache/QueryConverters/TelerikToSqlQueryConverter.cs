@@ -87,6 +87,18 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.QueryCo
                 data = Regex.Replace(data, reg, " Is Not Null");
             }
 
+            if (data.Contains("IsNotContainedIn"))
+            {
+                var reg = string.Format(pattern, "IsNotContainedIn");
+                data = Regex.Replace(data, reg, m => " NOT IN (" + m.Groups[1].Value + ")");
+            }
+
+            if (data.Contains("IsContainedIn"))
+            {
+                var reg = string.Format(pattern, "IsContainedIn");
+                data = Regex.Replace(data, reg, m => " IN (" + m.Groups[1].Value + ")");
+            }
+
             return data;
         }
 
