@@ -128,6 +128,27 @@ Public Class PlaceholderXmlSftpEditorTests
     End Sub
 
     <Fact>
+    Public Sub SftpConnectionEditorOffersNoKeyFileForASavedFtpConnection()
+        Dim package As New Package()
+        Dim manager = package.Connections.Add(GetType(ZENMEFEN.TaskFactory.SFTPConnectionManager.SFTPConnectionManager).AssemblyQualifiedName)
+        manager.Properties("ConnectionType").SetValue(manager, ZENMEFEN.TaskFactory.Enums.ConnectionTypeEnum.FTP)
+        manager.Properties("Host").SetValue(manager, "files.example.org")
+        Dim editor As New ZENMEFEN.TaskFactory.SFTPConnectionManager.UI.SFTPConnectionManagerUI()
+        editor.Initialize(manager, New EditorTests.Services(package))
+        Dim keyFileEnabled As Boolean = True
+        Dim messages As String = Nothing
+
+        EditorTests.Run(Function() editor.Edit(Nothing, package.Connections, Nothing),
+            Sub(form)
+                keyFileEnabled = EditorTests.Find(Of DevExpress.XtraEditors.RadioGroup)(form, "AuthenticationModeRadio").Properties.Items(1).Enabled
+                EditorTests.Find(Of Button)(form, "btnCancelButton").PerformClick()
+            End Sub, messages, GetType(ZENMEFEN.TaskFactory.SFTPConnectionManager.UI.SFTPConnectionManagerForm))
+
+        ' Plain FTP has no key file: the saved type sets the radio up as choosing it by hand does.
+        Assert.False(keyFileEnabled, messages)
+    End Sub
+
+    <Fact>
     Public Sub SftpTaskEditorRefusesTheFileListWithMetadataWithoutAResultVariable()
         Dim package As New Package()
         Dim manager = package.Connections.Add(GetType(ZENMEFEN.TaskFactory.SFTPConnectionManager.SFTPConnectionManager).AssemblyQualifiedName)

@@ -211,10 +211,10 @@ TryAgain:
             LoadSSLVersionsComboBox(SSLVersionLookupEdit)
             LoadSSLVersionsComboBox(MaxSSLVersionLookupEdit)
 
-            LoadSavedDataIntoForm()
             ' Item order defines the indexes used elsewhere: index 0 is Password and index 1 is
             ' Key_File.
             PopulateAuthenticationModeRadio()
+            LoadSavedDataIntoForm()
 
         Catch ex As Exception
             MessageHandler.ShowErrorMessage(ex.Message, "Error", Nothing, False)
