@@ -57,8 +57,9 @@ namespace GarbeNix.LegiTest.Core.Helper.DataDrivenTesting
             // Write the values back to source
             Target.Action = Data.ExecuteAction;
             Target.Query = Data.Query;
-            // Assumes a connection is set; a null Data.Connection throws here.
-            Target.GridDataProviderId = Data.Connection.DataProvider.UniqueId;
+            // With no connection, e.g. a saved provider id that matched none, the id stays as saved.
+            if (Data.Connection != null)
+                Target.GridDataProviderId = Data.Connection.DataProvider.UniqueId;
 
             if (complete)
             {
