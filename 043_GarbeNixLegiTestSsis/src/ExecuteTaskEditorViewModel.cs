@@ -58,6 +58,10 @@ namespace GarbeNix.LegiTest.Ssis
           return;
         }
 
+        // The slow metadata reload stays on this worker thread; only what the view binds is
+        // dispatched.
+        this._element.RefreshMetadata();
+
         // All collection and selection changes run through Dispatch because the bound
         // ObservableCollections and properties must change on the dispatcher thread, not the
         // worker thread that runs this method.
@@ -70,7 +74,6 @@ namespace GarbeNix.LegiTest.Ssis
           var selectedTreeItemPath = this.SelectedTreeItem != null ? this.SelectedTreeItem.Path : string.Empty;
 
           this.SelectablePackages.Clear();
-          this._element.RefreshMetadata();
 
           this._element.GetAvailableTestResources()
             .Where(x => x.TypeName == typeof(PackageHolder).FullName)

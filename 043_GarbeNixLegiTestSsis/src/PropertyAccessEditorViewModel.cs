@@ -451,10 +451,12 @@ namespace GarbeNix.LegiTest.Ssis
                     return;
                 }
 
+                // The slow metadata reload stays on this background thread.
+                _element.RefreshMetadata();
+
                 // Background thread needs to run UI stuff on the dispatcher thread.
                 Dispatch(() =>
                          {
-                             _element.RefreshMetadata();
                              SelectablePackages.Clear();
                              // The lists are cleared before reloading because
                              // LoadPackagesAccessItemsAndStructure only appends to packages and
