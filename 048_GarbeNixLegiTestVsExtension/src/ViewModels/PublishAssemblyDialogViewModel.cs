@@ -226,10 +226,7 @@ namespace GarbeNix.LegiTest.VsExtension.ViewModels
 					// writing the old path back into it.
 					_targetPath = fileTarget.TargetPath;
 					RaisePropertyChanged("TargetPath");
-				}
-				else
-				{
-					// Running tests after publish applies only to server targets. Leaving the
+					// Running tests after publish applies only to server targets. Choosing the
 					// folder target clears the option, and CanRunTestsAfterPublish enables it only
 					// for servers.
 					RunTestsAfterPublish = false;
