@@ -384,10 +384,10 @@ namespace GarbeNix.LegiTest.VsExtension
                     {
                         continue;
                     }
-                    // Only lines that start with "namespace" are rewritten, and every occurrence
-                    // of the old suite name in them is replaced. A suite renamed from "A" to "B"
-                    // therefore turns "namespace AppA" into "namespace BppB" as well.
-                    lines[i] = line.Replace(oldName, newName);
+                    // Only lines that start with "namespace" are rewritten, and only the folder's
+                    // own part after a dot is replaced. A suite renamed from "A" to "B" turns
+                    // "namespace AppA.A_Output" into "namespace AppA.B_Output".
+                    lines[i] = line.Replace("." + oldFolder, "." + newFolder);
                     changed = true;
                 }
                 // Files without a namespace line are not rewritten, so their timestamps and
