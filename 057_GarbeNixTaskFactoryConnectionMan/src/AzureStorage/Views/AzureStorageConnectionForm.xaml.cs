@@ -17,7 +17,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AzureStorage.Views
 
 			AzureStorageConnectionViewModel vm = new AzureStorageConnectionViewModel(connectionManager, new DialogService());
 			this.DataContext = vm;
-			// Both Save and Cancel in the view model end up in the Close override below.
+			// A save in the view model ends up in the Close override below; Cancel closes through IsCancel.
 			vm.RequestClose += this.Close;
 			
 			try
@@ -52,7 +52,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AzureStorage.Views
 		}
 
 		/// <summary>
-		/// Sets DialogResult to true on every close, so cancelling also reports true to the caller.
+		/// Sets DialogResult to true for the close the view model asks for after a save. Cancel
+		/// closes through IsCancel instead, so callers get false.
 		/// </summary>
 		public new void Close()
 		{
