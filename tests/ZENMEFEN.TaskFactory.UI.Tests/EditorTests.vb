@@ -375,4 +375,44 @@ Public Class EditorTests
         Assert.Empty(ZENMEFEN.TaskFactory.SharedMethods.DeserializeListObject(Of ZENMEFEN.TaskFactory.AdvancedExecuteProcessTask.ProcessStep)(CStr(host.Properties("ProcessSteps").GetValue(host))))
     End Sub
 
+    <Fact>
+    Public Sub UpdateBatchEditorKeepsTheSavedMappingWhenARejectedOkIsCancelled()
+        Dim componentType = GetType(ZENMEFEN.TaskFactory.UpdateBatchTransform.UpdateBatchTransform)
+        Dim package As New Package()
+        package.Connections.Add("ADO.NET:SQL").Name = "Target"
+        Dim pipe As New MainPipeClass()
+        Dim upstream = pipe.ComponentMetaDataCollection.New().OutputCollection.New()
+        upstream.OutputColumnCollection.New().Name = "Id"
+        Dim component = AddComponent(componentType, pipe)
+        Dim input = component.InputCollection(0)
+        pipe.PathCollection.New().AttachPathAndPropagateNotifications(upstream, input)
+        component.RuntimeConnectionCollection("DestinationConnection").ConnectionManagerID = package.Connections("Target").ID
+        component.CustomPropertyCollection("DESTINATION_TABLE_NAME").Value = "dbo.Target"
+        Dim destination = input.ExternalMetadataColumnCollection.New()
+        destination.Name = "Id"
+        Dim vInput = input.GetVirtualInput()
+        Dim mapped = component.Instantiate().SetUsageType(input.ID, vInput, vInput.VirtualInputColumnCollection(0).LineageID, DTSUsageType.UT_READONLY)
+        mapped.ExternalMetadataColumnID = destination.ID
+        For Each setting In {({"DestinationColumn", "Id"}), ({"IsKeyColumn", True})}
+            Dim saved = mapped.CustomPropertyCollection.New()
+            saved.Name = CStr(setting(0))
+            saved.Value = setting(1)
+        Next
+        Dim editor = EditorFor(componentType)
+        editor.Initialize(component, Nothing)
+        Dim messages As String = Nothing
+
+        Run(Function() editor.Edit(Nothing, package.Variables, package.Connections),
+            Sub(form)
+                ' The user clears the only key, clicks OK (refused: no key), then cancels.
+                DirectCast(Find(Of DevExpress.XtraGrid.GridControl)(form, "GridControl1").DataSource, List(Of ZENMEFEN.TaskFactory.ColumnMapping)).Single().IsKey = False
+                Find(Of DevExpress.XtraEditors.SimpleButton)(form, "btnSave").PerformClick()
+                Find(Of DevExpress.XtraEditors.SimpleButton)(form, "btnCancelNew").PerformClick()
+            End Sub, messages)
+
+        Assert.Contains("Information:", messages)
+        Assert.Equal(destination.ID, input.InputColumnCollection(0).ExternalMetadataColumnID)
+        Assert.Equal(True, input.InputColumnCollection(0).CustomPropertyCollection("IsKeyColumn").Value)
+    End Sub
+
 End Class

@@ -230,9 +230,26 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
     ''' <summary>
     ''' Rewrites the input columns and external metadata from the grid. Throws when an input column
     ''' is mapped twice, when a key has no input column, when no key is set, when nothing is mapped,
-    ''' or when there are no mappings. Changes made before a throw are not undone.
+    ''' or when there are no mappings. The first three are checked before anything is written, so
+    ''' a refused OK followed by Cancel keeps the saved mappings.
     ''' </summary>
     Private Function GetMappings(ByVal componentMetaData As IDTSComponentMetaData100, ByVal columnMappings As List(Of ColumnMapping), ByVal destinationExternalColumns As List(Of ExternalMetadataColumnCopy)) As List(Of ColumnMapping)
+
+        If Not columnMappings Is Nothing Then
+            Dim checkedIDs As New List(Of String)
+            For Each mapping As ColumnMapping In columnMappings.Where(Function(m) destinationExternalColumns.Any(Function(x) x.Name = m.DestinationColumn))
+                If String.IsNullOrEmpty(mapping.InputColumnID) Then
+                    If mapping.IsKey Then Throw New Exception("The selected key column '" & mapping.DestinationColumn & "' cannot have its destination set to <ignore>")
+                ElseIf checkedIDs.Contains(mapping.InputColumnID) Then
+                    Throw New Exception("The input column '" & mapping.InputColumn & "' is mapped to more than one destination column.")
+                Else
+                    checkedIDs.Add(mapping.InputColumnID)
+                End If
+            Next
+            If Not columnMappings.Any(Function(m) m.IsKey AndAlso Not String.IsNullOrEmpty(m.InputColumnID) AndAlso destinationExternalColumns.Any(Function(x) x.Name = m.DestinationColumn)) Then
+                Throw New Exception("The mappings do not have a key selected for the destination table. A key must be selected.")
+            End If
+        End If
 
         ' Every input column loses its external link first, so a column that is no longer mapped
         ' does not keep pointing at its old destination.
@@ -332,8 +349,7 @@ Partial Public Class UpdateBatchForm : Inherits MappedColumnsBaseForm
             'Remove any external metadata columns that are no longer in the destination.
             Delete_old_InputExternalMetaDatacolumns()
 
-            ' The key check comes after all the metadata changes above, so the input has already
-            ' been rewritten when this throws.
+            ' The same key check as at the start, which has already refused a grid without a key.
             If hasKey = False Then
                 Throw New Exception("The mappings do not have a key selected for the destination table. A key must be selected.")
             End If

@@ -268,6 +268,24 @@ Public Class UpdateBatchForm
     'Saves the column mappings if ok
     Private Function SaveColumnMappings(ByVal metaData As IDTSComponentMetaData100, ByVal currentMappings As List(Of ColumnMapping), ByVal destinationMetaDataTAble As List(Of ExternalMetadataColumnCopy)) As List(Of ColumnMapping)
 
+        ' A repeated input column, an ignored key or no key is refused before anything is written,
+        ' so a refused OK followed by Cancel keeps the saved mappings.
+        If Not currentMappings Is Nothing Then
+            Dim checkedIDs As New List(Of String)
+            For Each mapping In currentMappings.Where(Function(m) destinationMetaDataTAble.Any(Function(a) a.Name = m.DestinationColumn))
+                If String.IsNullOrEmpty(mapping.InputColumnID) Then
+                    If mapping.IsKey Then Throw New Exception("The selected key column '" & mapping.DestinationColumn & "' cannot have its destination set to <ignore>")
+                ElseIf checkedIDs.Contains(mapping.InputColumnID) Then
+                    Throw New Exception("The input column '" & mapping.InputColumn & "' is mapped to more than one destination column.")
+                Else
+                    checkedIDs.Add(mapping.InputColumnID)
+                End If
+            Next
+            If Not currentMappings.Any(Function(m) m.IsKey AndAlso Not String.IsNullOrEmpty(m.InputColumnID) AndAlso destinationMetaDataTAble.Any(Function(a) a.Name = m.DestinationColumn)) Then
+                Throw New Exception("The mappings do not have a key selected for the destination table. A key must be selected.")
+            End If
+        End If
+
         ' Reset the input external metadata column ID
         For Each existingInputColumn As IDTSInputColumn100 In mMetaData.InputCollection(0).InputColumnCollection
             ' Every input column is unlinked first. A column that ends up unmapped keeps ID 0
@@ -323,9 +341,8 @@ Public Class UpdateBatchForm
                     End Try
 
                     If Not String.IsNullOrEmpty(mapping.InputColumnID) Then
-                        ' An input column may feed only one destination column. A repeat reaches
-                        ' the Throw below, and columns processed before it keep their new
-                        ' settings.
+                        ' An input column may feed only one destination column. A repeat is
+                        ' refused at the start, before any column is changed.
                         If Not mappedInputColumnList.Contains(mapping.InputColumnID) Then
                             ' Save the input column properties
                             Dim virtualInputColumn As IDTSVirtualInputColumn100 = vInput.VirtualInputColumnCollection.GetVirtualInputColumnByLineageID(Convert.ToInt32(mapping.InputColumnID))
