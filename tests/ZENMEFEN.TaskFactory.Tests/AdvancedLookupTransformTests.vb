@@ -74,6 +74,20 @@ Public Class AdvancedLookupTransformTests
     End Sub
 
     <Fact>
+    Public Sub ReportsAnErrorWhenTwoRowsMatchUnderTheReportErrorPolicy()
+        Dim edited As New AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager()
+        edited.Columns = New List(Of AdvancedLookupColumn) From {
+            New AdvancedLookupColumn With {.Name = "Code", .DataType = ZENMEFEN.TaskFactory.Enums.DataTypeEnum.DT_WSTR, .Length = 100, .UseAsInput = True},
+            New AdvancedLookupColumn With {.Name = "Country", .DataType = ZENMEFEN.TaskFactory.Enums.DataTypeEnum.DT_WSTR, .Length = 100, .UseAsOutput = True}}
+        edited.InputParameters = New List(Of InputParameter) From {New InputParameter With {.ParameterName = "Code"}}
+        edited.FilterCriteria = "[Code] = '@Code'"
+        edited.MultipleMatchPolicy = ZENMEFEN.TaskFactory.Enums.LookupCacheMultipleMatchPolicy.Report_Error
+        Dim cache = FillCache(edited, Function(name) name, New Object() {"SE", "Sweden"}, New Object() {"SE", "Svealand"})
+
+        Assert.Throws(Of Exception)(Function() cache.ExecuteSearch("SE"))
+    End Sub
+
+    <Fact>
     Public Sub LooksUpARowByADateTimeOffsetKey()
         Dim edited As New AdvancedLookupCacheConnectionManager.AdvancedLookupCacheConnectionManager()
         edited.Columns = New List(Of AdvancedLookupColumn) From {
