@@ -22,6 +22,14 @@ Public Class SalesForceBulkJobTests
         Assert.Equal({"POST http://bulk.invalid.salesforce.com/services/async/36.0/job", "POST http://bulk.invalid.salesforce.com/services/async/36.0/job/750A"}, requests)
     End Sub
 
+    <Fact>
+    Public Sub InitalizeBulkJob_ThrowsWhenTheAnswerIsNoHttpResponse()
+        Dim job As New SalesForceBulkJob("session", "http://bulk.invalid", New WebProxy("127.0.0.1", Answer(New List(Of String), {Nothing})))
+
+        Assert.Throws(Of WebException)(Sub() job.InitalizeBulkJob(Enums.SalesForceActionTypesEnum.Insert, "Account", {"Name"}, Nothing))
+        Assert.False(job.IsOpen())
+    End Sub
+
     ''' <summary>Listens on a free port and answers one request per body with 200 and that body, or with no HTTP at all where the body is Nothing.</summary>
     Private Shared Function Answer(ByVal requests As List(Of String), ByVal ParamArray bodies As String()) As Integer
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
