@@ -62,4 +62,17 @@ Public Class ExecuteProcessTaskTests
         Assert.True(run.Wait(30000))
         Assert.Equal(DTSExecResult.Success, run.Result)
     End Sub
+
+    <Fact>
+    Public Sub StepPastItsTimeout_IsStopped()
+        Dim steps As New List(Of ProcessStep) From {New ProcessStep() With {.StepName = "wait", .StepCommand = "sleep 20", .CommandTimeout = 1}}
+        Dim task As New AdvancedExecuteProcessTask.AdvancedExecuteProcessTask() With {.ProcessSteps = SharedMethods.SerializeListObject(steps)}
+        Dim events As New RecordingEvents()
+        GetType(AdvancedExecuteProcessTask.AdvancedExecuteProcessTask).GetField("m_Events", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(task, events)
+
+        Dim package As New Package()
+        Dim run = Threading.Tasks.Task.Run(Function() task.Execute(package.Connections, package.VariableDispenser, events, Nothing, Nothing))
+
+        Assert.True(run.Wait(10000))
+    End Sub
 End Class

@@ -261,18 +261,21 @@ Public Class AdvancedExecuteProcessTask
                 Dim standardOutputRead As System.Threading.Tasks.Task(Of String) = If(procForBatch.StartInfo.RedirectStandardOutput, procForBatch.StandardOutput.ReadToEndAsync(), Nothing)
                 Dim standardErrorRead As System.Threading.Tasks.Task(Of String) = If(procForBatch.StartInfo.RedirectStandardError, procForBatch.StandardError.ReadToEndAsync(), Nothing)
 
-                ' The result is not used. Whether the step finished is read from HasExited below.
-                WaitForProcess(procForBatch, Me.mEvents, step_)
+                ' Completion means the step ended. Whether it ended is read again from HasExited
+                ' below.
+                Dim waitResult As DTSExecResult = WaitForProcess(procForBatch, Me.mEvents, step_)
 
                 Dim standardError As String = String.Empty
                 Dim standardOutput As String = String.Empty
 
-                ' The output read during the run is taken once the wait is over.
-                If procForBatch.StartInfo.RedirectStandardOutput Then
+                ' The output read during the run is taken once the step has ended. A step still
+                ' running after a timeout or cancel keeps its pipes open, so its output is not
+                ' waited for and it is killed below.
+                If procForBatch.StartInfo.RedirectStandardOutput AndAlso waitResult = DTSExecResult.Completion Then
                     standardOutput = standardOutputRead.Result
                 End If
 
-                If procForBatch.StartInfo.RedirectStandardError Then
+                If procForBatch.StartInfo.RedirectStandardError AndAlso waitResult = DTSExecResult.Completion Then
                     standardError = standardErrorRead.Result
                 End If
 
@@ -298,9 +301,9 @@ Public Class AdvancedExecuteProcessTask
                     mEvents.FireInformation(0, "AdvancedExecuteProcess Run Steps", "Command '" & step_.StepName & "' was killed because of a timeout", "", 0, False)
                 End If
 
-                ' Also reached after a timeout, and after an exit-code mismatch when
-                ' FailTaskIfStepUnsuccessful is False. A failure to set the variable is ignored
-                ' and does not fail the step.
+                ' Also reached after a timeout, with empty output, and after an exit-code mismatch
+                ' when FailTaskIfStepUnsuccessful is False. A failure to set the variable is
+                ' ignored and does not fail the step.
                 If step_.StandardOutputVariable.Length > 0 Then
                     Try
                         SharedMethods.SetVariable(mVariables, step_.StandardOutputVariable, standardOutput)

@@ -201,10 +201,12 @@ Public Class AdvancedExecuteProcessTask
                 Dim StdError As String = String.Empty
                 Dim StdOut As String = String.Empty
 
-                If pprocess.StartInfo.RedirectStandardOutput Then
+                ' The output is taken only from a step that ended: one still running after a
+                ' timeout or cancel keeps its pipes open, so its output is not waited for.
+                If pprocess.StartInfo.RedirectStandardOutput AndAlso executeResult = DTSExecResult.Completion Then
                     StdOut = StdOutRead.Result
                 End If
-                If pprocess.StartInfo.RedirectStandardError Then
+                If pprocess.StartInfo.RedirectStandardError AndAlso executeResult = DTSExecResult.Completion Then
                     StdError = StdErrorRead.Result
                 End If
 
@@ -230,8 +232,9 @@ Public Class AdvancedExecuteProcessTask
                     m_Events.FireInformation(0, "AdvancedExecuteProcess Run Steps", "Command '" + p.StepName + "' was killed because of a timeout", "", 0, False)
                 End If
 
-                ' Output is stored even after a tolerated failure or a timeout. Errors while
-                ' setting the variable are ignored, so a bad variable name does not fail the step.
+                ' Output is stored even after a tolerated failure, and is empty after a timeout.
+                ' Errors while setting the variable are ignored, so a bad variable name does not
+                ' fail the step.
                 If p.StandardOutputVariable.Length > 0 Then
                     Try
                         SharedMethods.SetVariable(m_variableDispenser, p.StandardOutputVariable, StdOut)
