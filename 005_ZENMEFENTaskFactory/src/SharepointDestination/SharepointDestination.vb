@@ -17,7 +17,7 @@ Namespace SharepointDestination
    Description:="The Sharepoint Destination will insert, update or delete data into the selected Sharepoint list", _
    UITypeName:="ZENMEFEN.TaskFactory.SharepointDestination.UI.SharepointDestinationUI,ZENMEFEN.TaskFactory100.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39", _
    IconResource:="ZENMEFEN.TaskFactory.sharepoint_destination.ico", _
-   CurrentVersion:=1, _
+   CurrentVersion:=2, _
    ComponentType:=ComponentType.DestinationAdapter)> _
        Partial Public Class SharepointDestination
     Inherits BasePipelineComponent

@@ -13,7 +13,7 @@ Namespace SharepointDestination
 ''' </summary>
 <EditorBrowsable(EditorBrowsableState.Never)> _
 <DtsPipelineComponent(UITypeName:="ZENMEFEN.TaskFactory.SharepointDestination.UI.SharepointDestinationUI,ZENMEFEN.TaskFactory140.UI,Version=1.0.0.0,Culture=neutral,PublicKeyToken=47acf905d0337c39", _
-   CurrentVersion:=1, DisplayName:="TF Sharepoint Destination", _
+   CurrentVersion:=2, DisplayName:="TF Sharepoint Destination", _
    Description:="The Sharepoint Destination will insert, update or delete data into the selected Sharepoint list", _
    ComponentType:=ComponentType.DestinationAdapter, _
    IconResource:="ZENMEFEN.TaskFactory.sharepoint_destination.ico")> _
