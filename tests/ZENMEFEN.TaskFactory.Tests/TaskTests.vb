@@ -107,6 +107,25 @@ Public Class TaskTests
     End Sub
 
     <Fact>
+    Public Sub Timer_ReadsAnExactTimeSetUnderAnotherCulture()
+        ' The task is made by a designer set to Thai and runs on a server set to British English.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("th-TH")
+        Dim task As New TimerTask.TimerTask() With {.TimerOption = TimerType.ExactDateTime}
+        Threading.Thread.CurrentThread.CurrentCulture = culture
+        Dim package As New Package()
+        Dim events As New RecordingEvents()
+
+        Dim run = Threading.Tasks.Task.Run(Function()
+                                               Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+                                               Return task.Execute(package.Connections, package.VariableDispenser, events, Nothing, Nothing)
+                                           End Function)
+
+        Assert.True(run.Wait(10000))
+        Assert.Equal(DTSExecResult.Success, run.Result)
+    End Sub
+
+    <Fact>
     Public Sub Timer_LoadsAStoredTaskThatHasNoTimerFrom()
         Dim doc As New Xml.XmlDocument()
         Call New TimerTask.TimerTask() With {.TimerSeconds = 5}.SaveToXML(doc, Nothing)

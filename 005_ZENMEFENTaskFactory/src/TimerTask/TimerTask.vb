@@ -40,11 +40,11 @@ Namespace TimerTask
     Public Property TimerSeconds As Int16 = 0
 
     ''' <summary>
-    ''' Defaults to the current time as text in the current culture. Execute parses it back with
-    ''' Convert.ToDateTime, so the culture at run time must read the same format.
+    ''' Defaults to the current time as sortable text ("s"), which Execute reads the same under
+    ''' every culture.
     ''' </summary>
     <TaskProperty()> _
-    Public Property TimerDateTime As String = Now.ToString
+    Public Property TimerDateTime As String = Now.ToString("s")
 
     <TaskProperty()> _
     Public Property TimerVariable As String = String.Empty
@@ -106,8 +106,9 @@ Namespace TimerTask
 
                 Case TimerType.ExactDateTime
 
-                    ' Parsed with the culture in effect at run time.
-                    endTime = Convert.ToDateTime(TimerDateTime)
+                    ' Sortable text ("s") reads the same under every culture. Older text is parsed
+                    ' with the culture in effect at run time.
+                    If Not DateTime.TryParseExact(TimerDateTime, "s", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, endTime) Then endTime = Convert.ToDateTime(TimerDateTime)
 
                 Case TimerType.DateTimeVariable
 

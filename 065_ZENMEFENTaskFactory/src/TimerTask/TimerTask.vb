@@ -88,11 +88,10 @@ Public Class TimerTask
     End Property
 
     ''' <summary>
-    ''' The default is when this object was created, written as text in the current culture. Execute
-    ''' parses it back with Convert.ToDateTime, so the text must be readable under the culture in
-    ''' use at run time.
+    ''' The default is when this object was created, written as sortable text ("s"), which Execute
+    ''' reads the same under every culture.
     ''' </summary>
-    Private _Timer_Date_Time As String = DateTime.Now.ToString()
+    Private _Timer_Date_Time As String = DateTime.Now.ToString("s")
     <TaskProperty()> _
     Public Property TimerDateTime() As String
         Get
@@ -188,9 +187,10 @@ Public Class TimerTask
 
 
                 Case Enums.TimerType.ExactDateTime
-                    ' Parsing uses the current culture. Text that cannot be parsed throws, which
-                    ' the Catch turns into Failure.
-                    fromDateTime = Convert.ToDateTime(TimerDateTime)
+                    ' Sortable text ("s") reads the same under every culture. Older text is parsed
+                    ' with the current culture; text that cannot be parsed throws, which the Catch
+                    ' turns into Failure.
+                    If Not DateTime.TryParseExact(TimerDateTime, "s", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, fromDateTime) Then fromDateTime = Convert.ToDateTime(TimerDateTime)
 
                 Case Enums.TimerType.DateTimeVariable
                     ' The variable's value must convert to a DateTime, or the Catch reports

@@ -191,7 +191,8 @@ Public Class TimerTaskForm
             SharedMethods.SetValue(_taskHost, "TimerOption", Op.PauseFor)
 
         ElseIf ExactDateRB.Checked Then
-            Dim dateAndTime As String = Me.ExactDateEdit.DateTime.Date.ToShortDateString & " " & ExactTimeEdit.Time.ToLongTimeString
+            ' Sortable text ("s"), so a server with another culture reads the same date and time.
+            Dim dateAndTime As String = Me.ExactDateEdit.DateTime.Date.Add(ExactTimeEdit.Time.TimeOfDay).ToString("s")
             SharedMethods.SetValue(_taskHost, "TimerDateTime", dateAndTime)
             SharedMethods.SetValue(_taskHost, "TimerOption", Op.ExactDateTime)
 

@@ -214,13 +214,11 @@ Public Class TimerTaskForm
             SharedMethods.SetValue(mTaskHost, "TimerOption", timerOption)
         ElseIf Me.ExactDateRB.Checked Then
             'Combine the date and time into a string
-            Dim dateTime As String = Me.ExactDateEdit.DateTime.Date.ToShortDateString & " " & Me.ExactTimeEdit.Time.ToLongTimeString
+            Dim dateTime As String = Me.ExactDateEdit.DateTime.Date.Add(Me.ExactTimeEdit.Time.TimeOfDay).ToString("s")
             Dim timerOption As Enums.TimerType = Enums.TimerType.Pause_Until_Exact_Date_Time
-            ' Stored as text in the current culture's short date and long time format.
-            ' LoadPackageProperties parses it back with Convert.ToDateTime under the current
-            ' culture, so the round trip relies on the same culture. The date comes from
-            ' ExactDateEdit and the time of day from ExactTimeEdit; the time editor's own date
-            ' part is dropped.
+            ' Stored as sortable text ("s"), so a server with another culture reads the same
+            ' date and time. The date comes from ExactDateEdit and the time of day from
+            ' ExactTimeEdit; the time editor's own date part is dropped.
             SharedMethods.SetValue(mTaskHost, "TimerDateTime", dateTime)
             SharedMethods.SetValue(mTaskHost, "TimerOption", timerOption)
         ElseIf Me.VariableRB.Checked Then
