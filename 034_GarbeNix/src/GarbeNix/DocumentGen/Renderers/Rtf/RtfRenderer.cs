@@ -426,9 +426,10 @@ namespace GarbeNix.DocumentGen.Renderers.Rtf
                 cellColor = 2;
             }
 
+            // The cells share out evenly the 8640-twip text width of RTF's default page (12240 wide, 1800 margins).
             for (int i = 1; i <= tableRowObject.Count; i++)
             {
-                RenderState.CurrentDocumentWriter.WriteLine(@"\clbrdrt\clbrdrl\clbrdrb\clbrdrr\clcbpat" + cellColor.ToString(CultureInfo.InvariantCulture) + @"\cellx" + i.ToString(CultureInfo.InvariantCulture));
+                RenderState.CurrentDocumentWriter.WriteLine(@"\clbrdrt\clbrdrl\clbrdrb\clbrdrr\clcbpat" + cellColor.ToString(CultureInfo.InvariantCulture) + @"\cellx" + (i * 8640 / tableRowObject.Count).ToString(CultureInfo.InvariantCulture));
             }
         }
 
