@@ -137,5 +137,17 @@ namespace GarbeNix.DataGeneration.Tests
 
             Assert.Equal(new IDataGenerationTable[] { employees }, ordered.Select(x => x.Key));
         }
+
+        [Fact]
+        public void CharSettingsHoldingCodeZeroAreWrittenAsXmlAndReadBack()
+        {
+            var ascii = new AsciiCharSettings();
+            ascii.FromXElement(XElement.Parse(new AsciiCharSettings { MinValue = (char)0 }.ToXElement().ToString()));
+            var chars = new CharSettings { MinValue = 'A' };
+            chars.FromXElement(XElement.Parse(new CharSettings().ToXElement().ToString()));
+
+            Assert.Equal((char)0, ascii.MinValue);
+            Assert.Equal((char)0, chars.MinValue);
+        }
     }
 }

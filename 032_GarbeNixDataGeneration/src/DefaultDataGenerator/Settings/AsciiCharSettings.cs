@@ -3,6 +3,7 @@ using System.ComponentModel;
 using System.ComponentModel.DataAnnotations;
 using System.ComponentModel.Composition;
 using System.Globalization;
+using System.Xml;
 using System.Xml.Linq;
 using GarbeNix.Common.Helper;
 using GarbeNix.DataGeneration.Contracts;
@@ -182,7 +183,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 			if (explicitValue != null && !String.IsNullOrEmpty(explicitValue.Value))
 			{
 				// Char.Parse throws when the text is longer than one character.
-				ExplicitValue = new AsciiChar { Value = Char.Parse(explicitValue.Value) };
+				ExplicitValue = new AsciiChar { Value = Char.Parse(XmlConvert.DecodeName(explicitValue.Value)) };
 			}
 			else
 			{
@@ -192,7 +193,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 			// A missing, empty or unparsable MaxValue keeps the current value.
 			XElement elementMaxValue = element.Element("MaxValue");
 			char maxValue = MaxValue;
-			if ((elementMaxValue != null) && (!string.IsNullOrEmpty(elementMaxValue.Value)) && (char.TryParse(elementMaxValue.Value, out maxValue)))
+			if ((elementMaxValue != null) && (!string.IsNullOrEmpty(elementMaxValue.Value)) && (char.TryParse(XmlConvert.DecodeName(elementMaxValue.Value), out maxValue)))
 			{
 				// MaxValue is set before MinValue, so each setter validates against the other
 				// bound's current value, which may not yet be the loaded one.
@@ -201,7 +202,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 
 			XElement elementMinValue = element.Element("MinValue");
 			char minValue = MinValue;
-			if ((elementMinValue != null) && (!string.IsNullOrEmpty(elementMinValue.Value)) && (char.TryParse(elementMinValue.Value, out minValue)))
+			if ((elementMinValue != null) && (!string.IsNullOrEmpty(elementMinValue.Value)) && (char.TryParse(XmlConvert.DecodeName(elementMinValue.Value), out minValue)))
 			{
 				MinValue = minValue;
 			}
@@ -249,8 +250,10 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 		public override XElement ToXElement()
 		{
 			// Each value is stored as the character itself, not its numeric code, which matches
-			// the Char parsing in FromXElement.
-			return new XElement("AsciiCharSettings", new object[] { Id.ToXAttribute("Id"), IsIncludeNonPrintableCharacters.ToXAttribute("IsIncludeNonPrintableCharacters"), IsIncludeNullValues.ToXAttribute("IsIncludeNullValues"), IsNullable.ToXAttribute("IsNullable"), IsUseExplicitValue.ToXAttribute("IsUseExplicitValue"), new XElement("ExplicitValue") { Value = ((ExplicitValue != null) && (ExplicitValue.Value != null)) ? ExplicitValue.Value.ToString() : string.Empty }, new XElement("MaxValue") { Value = MaxValue.ToString() }, new XElement("MinValue") { Value = MinValue.ToString() } });
+			// the Char parsing in FromXElement. XmlConvert.EncodeName writes a character not allowed
+			// in an XML name as _xHHHH_, among them code 0 and the space, which XML text cannot hold
+			// or keep; DecodeName reads it back.
+			return new XElement("AsciiCharSettings", new object[] { Id.ToXAttribute("Id"), IsIncludeNonPrintableCharacters.ToXAttribute("IsIncludeNonPrintableCharacters"), IsIncludeNullValues.ToXAttribute("IsIncludeNullValues"), IsNullable.ToXAttribute("IsNullable"), IsUseExplicitValue.ToXAttribute("IsUseExplicitValue"), new XElement("ExplicitValue") { Value = ((ExplicitValue != null) && (ExplicitValue.Value != null)) ? XmlConvert.EncodeName(ExplicitValue.Value.ToString()) : string.Empty }, new XElement("MaxValue") { Value = XmlConvert.EncodeName(MaxValue.ToString()) }, new XElement("MinValue") { Value = XmlConvert.EncodeName(MinValue.ToString()) } });
 		}
 
 		private bool HasPrintableCharacterInRange()

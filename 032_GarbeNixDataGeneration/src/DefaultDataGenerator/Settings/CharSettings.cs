@@ -6,6 +6,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
     using System.ComponentModel.Composition;
     using System.ComponentModel.DataAnnotations;
     using System.Globalization;
+    using System.Xml;
     using System.Xml.Linq;
     using Contracts;
     using Helpers;
@@ -181,7 +182,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 
             char explicitResult;
             if ( explicitValue != null && !string.IsNullOrWhiteSpace( explicitValue.Value ) &&
-                 char.TryParse( explicitValue.Value, out explicitResult ) )
+                 char.TryParse( XmlConvert.DecodeName( explicitValue.Value ), out explicitResult ) )
             {
                 ExplicitValue = explicitResult;
             }
@@ -189,7 +190,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
             var maxValue = element.Element( "MaxValue" );
 
             var maxResult = MaxValue;
-            if ( maxValue != null && !string.IsNullOrWhiteSpace( maxValue.Value ) && char.TryParse( maxValue.Value, out maxResult ) )
+            if ( maxValue != null && !string.IsNullOrWhiteSpace( maxValue.Value ) && char.TryParse( XmlConvert.DecodeName( maxValue.Value ), out maxResult ) )
             {
                 MaxValue = maxResult;
             }
@@ -197,7 +198,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
             var minValue = element.Element( "MinValue" );
 
             var minResult = MinValue;
-            if ( minValue != null && !string.IsNullOrWhiteSpace( minValue.Value ) && char.TryParse( minValue.Value, out minResult ) )
+            if ( minValue != null && !string.IsNullOrWhiteSpace( minValue.Value ) && char.TryParse( XmlConvert.DecodeName( minValue.Value ), out minResult ) )
             {
                 MinValue = minResult;
             }
@@ -283,11 +284,12 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
         public override XElement ToXElement()
         {
             // Characters are written as their literal text, which is what char.TryParse reads
-            // back.
+            // back; XmlConvert.EncodeName writes one not allowed in an XML name as _xHHHH_, among
+            // them code 0 and 65535, which XML text cannot hold, and DecodeName reads it back.
             return new XElement( "CharSettings", Id.ToXAttribute( "Id" ), IsUseExplicitValue.ToXAttribute( "IsUseExplicitValue" ),
-                new XElement( "ExplicitValue" ) {Value = ExplicitValue.ToString( CultureInfo.InvariantCulture )},
-                new XElement( "MaxValue" ) { Value = char.ToString( MaxValue ) },
-                new XElement( "MinValue" ) { Value = char.ToString( MinValue ) } );
+                new XElement( "ExplicitValue" ) {Value = XmlConvert.EncodeName( ExplicitValue.ToString( CultureInfo.InvariantCulture ) )},
+                new XElement( "MaxValue" ) { Value = XmlConvert.EncodeName( char.ToString( MaxValue ) ) },
+                new XElement( "MinValue" ) { Value = XmlConvert.EncodeName( char.ToString( MinValue ) ) } );
         }
     }
 }

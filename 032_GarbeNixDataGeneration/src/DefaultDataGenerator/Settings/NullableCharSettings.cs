@@ -3,6 +3,7 @@ using System.ComponentModel;
 using System.ComponentModel.Composition;
 using System.ComponentModel.DataAnnotations;
 using System.Globalization;
+using System.Xml;
 using System.Xml.Linq;
 using GarbeNix.Common.Helper;
 using GarbeNix.DataGeneration.Contracts;
@@ -187,7 +188,7 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
             var explicitValueTemp = char.MinValue;
             // char.TryParse accepts only a single-character string; longer text leaves
             // ExplicitValue unchanged.
-            if ((explicitValue != null) && !string.IsNullOrWhiteSpace(explicitValue.Value) && char.TryParse(explicitValue.Value, out explicitValueTemp))
+            if ((explicitValue != null) && !string.IsNullOrWhiteSpace(explicitValue.Value) && char.TryParse(XmlConvert.DecodeName(explicitValue.Value), out explicitValueTemp))
             {
                 ExplicitValue = explicitValueTemp;
             }
@@ -196,16 +197,16 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
             // An empty MaxValue element, written for a null bound, is skipped, so the current
             // value stays.
             var maxValueTemp = MaxValue ?? char.MaxValue;
-            if ((maxValue != null) && !string.IsNullOrWhiteSpace(maxValue.Value) && char.TryParse(maxValue.Value, out maxValueTemp))
+            if ((maxValue != null) && !string.IsNullOrWhiteSpace(maxValue.Value) && char.TryParse(XmlConvert.DecodeName(maxValue.Value), out maxValueTemp))
             {
                 MaxValue = maxValueTemp;
             }
 
             var minValue = element.Element("MinValue");
             var minValueTemp = MinValue ?? char.MinValue;
-            // Whitespace-only text is skipped by the IsNullOrWhiteSpace check, so a bound that is
-            // a space is saved but never restored.
-            if ((minValue != null) && !string.IsNullOrWhiteSpace(minValue.Value) && char.TryParse(minValue.Value, out minValueTemp))
+            // A bound that is a space is saved encoded as _x0020_, so the IsNullOrWhiteSpace
+            // check skips only an empty element.
+            if ((minValue != null) && !string.IsNullOrWhiteSpace(minValue.Value) && char.TryParse(XmlConvert.DecodeName(minValue.Value), out minValueTemp))
             {
                 MinValue = minValueTemp;
             }
@@ -327,9 +328,9 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
                 Id.ToXAttribute("Id"),
                 IsIncludeNullValues.ToXAttribute("IsIncludeNullValues"),
                 IsUseExplicitValue.ToXAttribute("IsUseExplicitValue"),
-                new XElement("ExplicitValue", ExplicitValue.HasValue ? ExplicitValue.Value.ToString(CultureInfo.InvariantCulture) : string.Empty),
-                new XElement("MaxValue", MaxValue.HasValue ? char.ToString(MaxValue.Value) : string.Empty),
-                new XElement("MinValue", MinValue.HasValue ? char.ToString(MinValue.Value) : string.Empty)
+                new XElement("ExplicitValue", ExplicitValue.HasValue ? XmlConvert.EncodeName(ExplicitValue.Value.ToString(CultureInfo.InvariantCulture)) : string.Empty),
+                new XElement("MaxValue", MaxValue.HasValue ? XmlConvert.EncodeName(char.ToString(MaxValue.Value)) : string.Empty),
+                new XElement("MinValue", MinValue.HasValue ? XmlConvert.EncodeName(char.ToString(MinValue.Value)) : string.Empty)
                 );
         }
     }
