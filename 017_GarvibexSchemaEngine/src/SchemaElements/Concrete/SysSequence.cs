@@ -31,7 +31,7 @@ namespace Garvibex.SchemaEngine.SchemaElements.Concrete
 		/// </summary>
 		/// <param name="differenceFields">An IList of SchemaDifferenceField objects describing the target edge's database.</param>
 		/// <param name="direction">Controls the direction the synchronization connects between the source and target database.</param>
-		/// <param name="alternateScriptGenerationType">If Alter is not supported, returns a suggested alternatively function</param>
+		/// <param name="alternateScriptGenerationType">The generation type to use when ALTER is supported; when it is not, the caller drops and re-creates the sequence.</param>
 		/// <returns>Returns a system-supplied value that indicates whether the edge can generate an ALTER statement.</returns>
 		/// <remarks>
 		/// Differences in the start value or the user type cannot be applied with an alter
