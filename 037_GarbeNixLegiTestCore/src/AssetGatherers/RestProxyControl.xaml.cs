@@ -25,7 +25,6 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
         /// Gets the REST connection asset updated with the entered proxy settings,
         /// or sets the asset whose proxy settings are shown. A null value is ignored.
         /// </summary>
-        [SuppressMessage("Microsoft.Globalization", "CA1305:SpecifyIFormatProvider", MessageId = "System.Convert.ToInt32(System.String)")]
         public RestConnectionAsset Asset
         {
             get
@@ -35,10 +34,10 @@ namespace GarbeNix.LegiTest.Core.AssetGatherers
                 _asset.ProxyDomain = ProxyDomainTextBox.Text;
                 _asset.ProxyUserName = ProxyUserNameTextBox.Text;
                 _asset.ProxyPassword = ProxyPasswordTextBox.Password;
-                // The port text is parsed with Convert.ToInt32; non-numeric text throws
-                // FormatException and a value outside the Int32 range throws OverflowException.
-                // "8080" becomes 8080.
-                _asset.ProxyPort = Convert.ToInt32(ProxyPortTextBox.Text);
+                // The port text is parsed with the invariant culture; empty or non-numeric text,
+                // or a value outside the Int32 range, gives port 0. "8080" becomes 8080.
+                int port;
+                _asset.ProxyPort = int.TryParse(ProxyPortTextBox.Text, NumberStyles.Integer, CultureInfo.InvariantCulture, out port) ? port : 0;
                 _asset.ProxyHost = ProxyHostTextBox.Text;
                 return _asset;
             }
