@@ -26,7 +26,7 @@ namespace GarbeNix.LegiTest.Core.Options
         /// <summary>
         /// Sets the associated test element.
         /// </summary>
-        /// <param name="element">The associated test element; or <c>null</c>, if the test element hasn't been set.</param>
+        /// <param name="element">The associated test element. This can't be null: the editor rejects it.</param>
         public void SetAssociatedTestElement(ITestElement element)
         {
             // If the editor is not an ITestElementOptionEditor, the call is silently ignored.
