@@ -121,6 +121,30 @@ namespace GarbeNix.TaskFactory.Components.Tests
             }
         }
 
+        [Fact]
+        public void DecimalColumnsKeepEveryDigit()
+        {
+            var file = Path.GetTempFileName();
+            File.WriteAllText(file, "Amount\r\n1234567890.123456789\r\n");
+            try
+            {
+                var h = Source(file);
+                foreach (var output in new[] { 0, 1 })
+                    AddColumn(h, output, "Amount", DataType.DT_DECIMAL, 0, 0);
+
+                h.Wrapper.PreExecute();
+                var outputs = h.Component.OutputCollection;
+                var buffers = new[] { 0, 1, 2 }.Select(i => h.Pipe.BufferManager.CreateBuffer(outputs[i].Buffer, h.Component)).ToArray();
+                h.Wrapper.PrimeOutput(3, new[] { outputs[0].ID, outputs[1].ID, outputs[2].ID }, buffers);
+
+                Assert.Equal(1234567890.123456789m, buffers[0].GetValue(0, 0));
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
         /// <summary>An output column with its external column, whose "Index" is the column's position in the file.</summary>
         /// <summary>A File Gateway source reading the CSV file with default settings; rows with Amount above 10 are valid.</summary>
         private static Harness Source(string file)

@@ -44,12 +44,10 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway.OutputColumnConver
                     return ColumnType.Int64;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_R4:
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_R8:
-                // DT_DECIMAL is read as Double, not Decimal, so it can lose precision. DT_NUMERIC
-                // alone maps to Decimal.
-                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_DECIMAL:
                     return ColumnType.Double;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_CY:
                     return ColumnType.Currency;
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_DECIMAL:
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_NUMERIC:
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_UI8:
                     return ColumnType.Decimal;

@@ -64,10 +64,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway.OutputColumnConver
                 case DataType.DT_DBTIMESTAMPOFFSET:
                     return ColumnType.DateTime;
 
-                // DT_DECIMAL maps to Double while DT_NUMERIC maps to Decimal, so the two
-                // decimal-like pipeline types produce different column types.
                 case DataType.DT_DECIMAL:
-                    return ColumnType.Double;
+                    return ColumnType.Decimal;
 
                 case DataType.DT_GUID:
                     return ColumnType.String;
