@@ -55,5 +55,35 @@ namespace GarbeNix.TaskFactory.Components.Tests
             Assert.Equal("beta", rows.GetValue(1, 0));
             Assert.Equal(2, rows.GetValue(1, 1));
         }
+
+        [Fact]
+        public void TheSourceParsesNumbersWithTheComponentLocale()
+        {
+            using (var server = new GarbeNix.TaskFactory.ConnectionManagers.Tests.LocalHttpServer((request, response) =>
+                request.QueryString["op"] == "GETHOMEDIRECTORY" ? "{\"Path\":\"/user/hdfs\"}" : "Amount\n1,5\n"))
+            {
+                var h = new Harness(typeof(HadoopSource));
+                h.Component.LocaleID = 1031; // German, where "1,5" is one and a half
+                var cm = new Microsoft.SqlServer.Dts.Runtime.Package().Connections.Add(
+                    typeof(GarbeNix.TaskFactory.ConnectionManagers.Hadoop.HadoopConnectionManager).AssemblyQualifiedName);
+                cm.ConnectionString = "ServerHost=" + server.BaseUrl + ";UserName=hdfs";
+                h.Component.RuntimeConnectionCollection["HADOOPCONNECTION"].ConnectionManager = cm;
+                h.SetProperty("File Name", "/data/a.csv");
+                var output = h.Component.OutputCollection[0];
+                foreach (var (name, value) in new[] { ("Column Delimiter", (object)";"), ("Row Delimiter", "\\n"), ("Quoted Text Character", "\""), ("Does Data Contain Headers", true) })
+                {
+                    var property = output.CustomPropertyCollection.New();
+                    property.Name = name;
+                    property.Value = value;
+                }
+                h.AddOutputColumn(0, "Amount", DataType.DT_R8, 0, "Packed Data Column Index", 0);
+
+                h.Wrapper.AcquireConnections(null);
+                h.Wrapper.PreExecute();
+                var rows = h.Prime(0);
+
+                Assert.Equal(1.5, rows.GetValue(0, 0));
+            }
+        }
     }
 }

@@ -294,7 +294,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop
 
             // The processor reads the whole stream into the one buffer, and end-of-rowset is
             // signalled only after it returns.
-            var processor = new DelimitedFileProcessor(_columns, _columnDelimiter, _rowDelimiter, _textQualifier, _dataContainsHeaders);
+            var processor = new DelimitedFileProcessor(_columns, _columnDelimiter, _rowDelimiter, _textQualifier, _dataContainsHeaders) { Culture = _mCultureInfo };
             processor.ProcessFile(_fileStream, buffer);
             
             buffer.SetEndOfRowset();

@@ -195,8 +195,7 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop
 
             _fileName = GetCustomPropertyValueInCollection(this.ComponentMetaData.CustomPropertyCollection, "File Name", string.Empty);
             _columns = GetColumnInfoArray();
-            // The culture is taken from the component locale, but it is not passed to the file
-            // processor. That processor parses with its own Culture value.
+            // The culture is taken from the component locale and passed to the file processor.
             _cultureInfo = CultureInfo.GetCultureInfo(this.ComponentMetaData.LocaleID);
 
             // The stream is opened here and consumed in PrimeOutput. SetupForExecute therefore has
@@ -389,9 +388,8 @@ namespace GarbeNix.TaskFactory.Components.Sources.Hadoop
                 return;
             }
 
-            // A new processor is built on each call. Its culture is the processor default, not
-            // _cultureInfo.
-            var lineProcessor = new DelimitedFileProcessor(_columns, _columnDelimiter, _rowDelimiter, _quotedCharacter, _containsHeaders);
+            // A new processor is built on each call, parsing with the component locale's culture.
+            var lineProcessor = new DelimitedFileProcessor(_columns, _columnDelimiter, _rowDelimiter, _quotedCharacter, _containsHeaders) { Culture = _cultureInfo };
 
             // Malformed input or a value that does not convert stops reading with an error.
             lineProcessor.ProcessFile(fileStream, buffer);
