@@ -36,6 +36,24 @@ namespace GarbeNix.TaskFactory.Components.Tests
         }
 
         [Fact]
+        public void AnsiTextAndBinaryColumnsGetTheirOwnBytes()
+        {
+            var h = new Harness(typeof(FileGatewaySource));
+            var notes = h.AddOutputColumn(0, "Notes", DataType.DT_TEXT, 0);
+            notes.SetDataTypeProperties(DataType.DT_TEXT, 0, 0, 0, 1252);
+            var image = h.AddOutputColumn(0, "Image", DataType.DT_IMAGE, 0);
+            var rows = h.Pipe.BufferManager.CreateBuffer(h.Component.OutputCollection[0].Buffer, h.Component);
+            var receiver = new BufferOutputReceiver(new PipelineBufferWrapper(new PipelineBuffer(rows, PipelineBufferMode.Output)), null, null, -1,
+                0, DTSRowDisposition.RD_FailComponent, DTSRowDisposition.RD_FailComponent,
+                new[] { new ColumnInfo(notes.ID, notes.Name, 0, notes.DataType, notes.LineageID), new ColumnInfo(image.ID, image.Name, 1, image.DataType, image.LineageID) });
+
+            receiver.ReceiveValidRow(new List<KeyValuePair<string, object>> { new KeyValuePair<string, object>("Notes", "caf\u00e9"), new KeyValuePair<string, object>("Image", "AQI=") });
+
+            Assert.Equal(System.Text.Encoding.GetEncoding(1252).GetBytes("caf\u00e9"), (byte[])rows.GetValue(0, 0));
+            Assert.Equal(new byte[] { 1, 2 }, (byte[])rows.GetValue(0, 1));
+        }
+
+        [Fact]
         public void AnInvalidRowFailsTheComponentWhenItsDispositionSaysSo()
         {
             var (receiver, rows) = Receiver(DTSRowDisposition.RD_FailComponent);

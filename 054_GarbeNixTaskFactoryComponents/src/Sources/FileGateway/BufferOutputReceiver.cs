@@ -203,12 +203,18 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
 				    buffer[bufferIndex] = Convert.ToUInt64(value);
 				    break;
 			    case DataType.DT_BYTES:
+				    // Binary columns hold base64 text in the file.
+				    buffer[bufferIndex] = Convert.FromBase64String(value);
+				    break;
 			    case DataType.DT_IMAGE:
+				    buffer.AddBlobData(bufferIndex, Convert.FromBase64String(value));
+				    break;
 			    case DataType.DT_NTEXT:
-			    case DataType.DT_TEXT:
-				    // Blob columns, including binary ones, get the text as UTF-16 bytes, so "AB"
-				    // is stored as 4 bytes.
 				    buffer.AddBlobData(bufferIndex, Encoding.Unicode.GetBytes(value));
+				    break;
+			    case DataType.DT_TEXT:
+				    // ANSI text is stored in the column's code page.
+				    buffer.AddBlobData(bufferIndex, Encoding.GetEncoding(buffer.GetColumnInfo(bufferIndex).CodePage).GetBytes(value));
 				    break;
 			    case DataType.DT_DBDATE:
 			    case DataType.DT_DBTIMESTAMP:

@@ -184,12 +184,18 @@ namespace GarbeNix.TaskFactory.Components.Sources.FileGateway
             {
                 // Blob Types
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_TEXT:
+                    // ANSI text is stored in the column's code page.
+                    buffer.AddBlobData(bufferIndex, Encoding.GetEncoding(buffer.GetColumnInfo(bufferIndex).CodePage).GetBytes(value));
+                    break;
                 case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_NTEXT:
-                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_IMAGE:
-                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_BYTES:
-                    // Text is stored as UTF-16 bytes for all four blob types, binary ones
-                    // included. For example, "AB" becomes 4 bytes.
                     buffer.AddBlobData(bufferIndex, Encoding.Unicode.GetBytes(value));
+                    break;
+                // Binary columns hold base64 text in the file.
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_IMAGE:
+                    buffer.AddBlobData(bufferIndex, Convert.FromBase64String(value));
+                    break;
+                case Microsoft.SqlServer.Dts.Runtime.Wrapper.DataType.DT_BYTES:
+                    buffer[bufferIndex] = Convert.FromBase64String(value);
                     break;
 
                 // Boolean
