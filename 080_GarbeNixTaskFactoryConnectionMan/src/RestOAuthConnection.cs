@@ -31,11 +31,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
               // or date values may render differently between machines.
               if ( url.Contains(string.Format("{{{0}}}", parameter.Name)) )
               {
-                url = url.Replace(string.Format("{{{0}}}", parameter.Name),parameter.Value.ToString());
+                url = url.Replace(string.Format("{{{0}}}", parameter.Name), Uri.EscapeDataString(parameter.Value.ToString()));
               }
               else
               {
-                queryString.Add(string.Format("{0}={1}", parameter.Name, parameter.Value));
+                queryString.Add(string.Format("{0}={1}", parameter.Name, Uri.EscapeDataString(Convert.ToString(parameter.Value))));
               }
             }
 

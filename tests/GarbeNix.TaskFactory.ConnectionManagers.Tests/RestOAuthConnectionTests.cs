@@ -27,6 +27,22 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Tests
         }
 
         [Fact]
+        public void RestOAuthConnection_ParameterValueWithSpaceAndAmpersand_ReachesTheServerWhole()
+        {
+            string query = null;
+            using (var server = new LocalHttpServer((request, response) => { query = request.QueryString["q"]; return "{}"; }))
+            {
+                var manager = new RestOAuthConnectionManagerClass { ApiKey = "key", ApiSecret = "secret", Token = "tok", TokenSecret = "toksecret" };
+                var connection = (RestOAuthConnection)manager.AcquireConnection(null);
+
+                connection.GetStringFromEndPoint(server.BaseUrl + "search",
+                    new List<EndpointParameterWithValue> { new EndpointParameterWithValue("q", "salt & pepper") });
+
+                Assert.Equal("salt & pepper", query);
+            }
+        }
+
+        [Fact]
         public void RestOAuth2Connection_ParameterAfterTwoQueryPairs_IsJoinedWithAnAmpersand()
         {
             using (var server = new LocalHttpServer((request, response) => "[]"))

@@ -11,7 +11,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
     {
         /// <summary>
         /// Same rules as the OAuth 2 connection: {Name} placeholders are filled in place, other
-        /// parameters become Name=Value pairs, and a "?" is always added when missing.
+        /// parameters become Name=Value pairs, and a "?" is always added when missing. Values are
+        /// URL-escaped in both places.
         /// </summary>
         private static string BuildUrlWithParameterQueryString(string url, IList<EndpointParameterWithValue> parameters)
         {
@@ -25,11 +26,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             {
                 if (url.Contains(string.Format("{{{0}}}", parameter.Name)))
                 {
-                    url = url.Replace(string.Format("{{{0}}}", parameter.Name), parameter.Value.ToString());
+                    url = url.Replace(string.Format("{{{0}}}", parameter.Name), Uri.EscapeDataString(parameter.Value.ToString()));
                 }
                 else
                 {
-                    queryPieces.Add(string.Format("{0}={1}", parameter.Name, parameter.Value));
+                    queryPieces.Add(string.Format("{0}={1}", parameter.Name, Uri.EscapeDataString(Convert.ToString(parameter.Value))));
                 }
             }
 
