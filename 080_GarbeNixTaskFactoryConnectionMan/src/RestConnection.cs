@@ -100,14 +100,14 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
                 if (url.Contains(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", parameter.Name)))
                 {
                     url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", parameter.Name),
-                                      parameter.Value.ToString());
+                                      Uri.EscapeDataString(parameter.Value.ToString()));
                 }
                 else
                 {
-                    // Names and values are not URL-encoded, so they must already be safe to place
-                    // in a query string.
+                    // Values are URL-escaped; names must already be safe to place in a query
+                    // string.
                     queryString.Add(string.Format(CultureInfo.InvariantCulture, "{0}={1}", parameter.Name,
-                                                  parameter.Value));
+                                                  Uri.EscapeDataString(Convert.ToString(parameter.Value, CultureInfo.InvariantCulture))));
                 }
             }
 

@@ -23,6 +23,22 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Tests
     public class ConnectionManagerTests
     {
         [Fact]
+        public void RestConnection_ParameterValueWithSpaceAndAmpersand_ReachesTheServerWhole()
+        {
+            string query = null;
+            using (var server = new LocalHttpServer((request, response) => { query = request.QueryString["q"]; return "{}"; }))
+            {
+                var manager = new RestConnectionManagerClass { ConnectionString = "ProxyPort=0" };
+                var connection = (IRestConnection)manager.AcquireConnection(null);
+
+                connection.GetStringFromEndPoint(server.BaseUrl + "search",
+                    new List<EndpointParameterWithValue> { new EndpointParameterWithValue("q", "salt & pepper") });
+
+                Assert.Equal("salt & pepper", query);
+            }
+        }
+
+        [Fact]
         public void RestConnectionManager_SendsHeadersAndBasicAuthorization_AndReadsReply()
         {
             using (var server = new LocalHttpServer((request, response) => "{\"items\":[1,2]}"))

@@ -36,11 +36,11 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
                 {
                     // A null Value throws here, while the query string branch writes an empty
                     // value.
-                    url = url.Replace($"{{{parameter.Name}}}", parameter.Value.ToString());
+                    url = url.Replace($"{{{parameter.Name}}}", Uri.EscapeDataString(parameter.Value.ToString()));
                 }
                 else
                 {
-                    queryStringParamsList.Add(string.Format(CultureInfo.InvariantCulture, "{0}={1}", parameter.Name, parameter.Value));
+                    queryStringParamsList.Add(string.Format(CultureInfo.InvariantCulture, "{0}={1}", parameter.Name, Uri.EscapeDataString(Convert.ToString(parameter.Value, CultureInfo.InvariantCulture))));
                 }
             }
 

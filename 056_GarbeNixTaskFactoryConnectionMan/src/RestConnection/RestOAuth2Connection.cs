@@ -13,7 +13,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
         /// <summary>
         /// Parameters named as {Name} in the URL are replaced in place; all others become
         /// Name=Value pairs. Example: "api/{id}/items" with id=5, page=2 gives
-        /// "api/5/items?page=2". Values go in as given, without encoding.
+        /// "api/5/items?page=2". Values are URL-escaped.
         /// </summary>
         private static string BuildUrlWithParameterQueryString(string url, IList<EndpointParameterWithValue> parameters)
         {
@@ -30,12 +30,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
                 if (url.Contains(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", parameter.Name)))
                 {
                     url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", parameter.Name),
-                        parameter.Value.ToString());
+                        Uri.EscapeDataString(parameter.Value.ToString()));
                 }
                 else
                 {
                     queryPieces.Add(string.Format(CultureInfo.InvariantCulture, "{0}={1}", parameter.Name,
-                        parameter.Value));
+                        Uri.EscapeDataString(Convert.ToString(parameter.Value, CultureInfo.InvariantCulture))));
                 }
             }
 

@@ -96,13 +96,13 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
                 if (url.Contains(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", p.Name)))
                 {
                     // Value must not be null here, or ToString throws.
-                    url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", p.Name), p.Value.ToString());
+                    url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", p.Name), Uri.EscapeDataString(p.Value.ToString()));
 
                 }
                 else
                 {
                     queryStringParameters.Add(
-                        string.Format(CultureInfo.InvariantCulture, "{0}={1}", p.Name, p.Value));
+                        string.Format(CultureInfo.InvariantCulture, "{0}={1}", p.Name, Uri.EscapeDataString(Convert.ToString(p.Value, CultureInfo.InvariantCulture))));
                 }
             }
             // A "?" is added even when there are no leftover pairs, so a URL whose parameters were

@@ -32,12 +32,12 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             {
                 if (url.Contains(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", p.Name)))
                 {
-                    url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", p.Name), p.Value.ToString());
+                    url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", p.Name), Uri.EscapeDataString(p.Value.ToString()));
 
                 }
                 else
                 {
-                    queryStringParameters.Add(string.Format(CultureInfo.InvariantCulture, "{0}={1}", p.Name, p.Value));
+                    queryStringParameters.Add(string.Format(CultureInfo.InvariantCulture, "{0}={1}", p.Name, Uri.EscapeDataString(Convert.ToString(p.Value, CultureInfo.InvariantCulture))));
                 }
             }
             if (!url.Contains("?"))
