@@ -250,10 +250,10 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
 		public override XElement ToXElement()
 		{
 			// Each value is stored as the character itself, not its numeric code, which matches
-			// the Char parsing in FromXElement. XmlConvert.EncodeName writes a character not allowed
-			// in an XML name as _xHHHH_, among them code 0 and the space, which XML text cannot hold
+			// the Char parsing in FromXElement. XmlConvert.EncodeNmToken writes a character not allowed
+			// in an XML name token as _xHHHH_, among them code 0 and the space, which XML text cannot hold
 			// or keep; DecodeName reads it back.
-			return new XElement("AsciiCharSettings", new object[] { Id.ToXAttribute("Id"), IsIncludeNonPrintableCharacters.ToXAttribute("IsIncludeNonPrintableCharacters"), IsIncludeNullValues.ToXAttribute("IsIncludeNullValues"), IsNullable.ToXAttribute("IsNullable"), IsUseExplicitValue.ToXAttribute("IsUseExplicitValue"), new XElement("ExplicitValue") { Value = ((ExplicitValue != null) && (ExplicitValue.Value != null)) ? XmlConvert.EncodeName(ExplicitValue.Value.ToString()) : string.Empty }, new XElement("MaxValue") { Value = XmlConvert.EncodeName(MaxValue.ToString()) }, new XElement("MinValue") { Value = XmlConvert.EncodeName(MinValue.ToString()) } });
+			return new XElement("AsciiCharSettings", new object[] { Id.ToXAttribute("Id"), IsIncludeNonPrintableCharacters.ToXAttribute("IsIncludeNonPrintableCharacters"), IsIncludeNullValues.ToXAttribute("IsIncludeNullValues"), IsNullable.ToXAttribute("IsNullable"), IsUseExplicitValue.ToXAttribute("IsUseExplicitValue"), new XElement("ExplicitValue") { Value = ((ExplicitValue != null) && (ExplicitValue.Value != null)) ? XmlConvert.EncodeNmToken(ExplicitValue.Value.ToString()) : string.Empty }, new XElement("MaxValue") { Value = XmlConvert.EncodeNmToken(MaxValue.ToString()) }, new XElement("MinValue") { Value = XmlConvert.EncodeNmToken(MinValue.ToString()) } });
 		}
 
 		private bool HasPrintableCharacterInRange()

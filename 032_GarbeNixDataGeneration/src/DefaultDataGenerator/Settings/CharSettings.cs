@@ -284,12 +284,12 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
         public override XElement ToXElement()
         {
             // Characters are written as their literal text, which is what char.TryParse reads
-            // back; XmlConvert.EncodeName writes one not allowed in an XML name as _xHHHH_, among
+            // back; XmlConvert.EncodeNmToken writes one not allowed in an XML name token as _xHHHH_, among
             // them code 0 and 65535, which XML text cannot hold, and DecodeName reads it back.
             return new XElement( "CharSettings", Id.ToXAttribute( "Id" ), IsUseExplicitValue.ToXAttribute( "IsUseExplicitValue" ),
-                new XElement( "ExplicitValue" ) {Value = XmlConvert.EncodeName( ExplicitValue.ToString( CultureInfo.InvariantCulture ) )},
-                new XElement( "MaxValue" ) { Value = XmlConvert.EncodeName( char.ToString( MaxValue ) ) },
-                new XElement( "MinValue" ) { Value = XmlConvert.EncodeName( char.ToString( MinValue ) ) } );
+                new XElement( "ExplicitValue" ) {Value = XmlConvert.EncodeNmToken( ExplicitValue.ToString( CultureInfo.InvariantCulture ) )},
+                new XElement( "MaxValue" ) { Value = XmlConvert.EncodeNmToken( char.ToString( MaxValue ) ) },
+                new XElement( "MinValue" ) { Value = XmlConvert.EncodeNmToken( char.ToString( MinValue ) ) } );
         }
     }
 }

@@ -328,9 +328,9 @@ namespace GarbeNix.DataGeneration.DefaultDataGenerator.Settings
                 Id.ToXAttribute("Id"),
                 IsIncludeNullValues.ToXAttribute("IsIncludeNullValues"),
                 IsUseExplicitValue.ToXAttribute("IsUseExplicitValue"),
-                new XElement("ExplicitValue", ExplicitValue.HasValue ? XmlConvert.EncodeName(ExplicitValue.Value.ToString(CultureInfo.InvariantCulture)) : string.Empty),
-                new XElement("MaxValue", MaxValue.HasValue ? XmlConvert.EncodeName(char.ToString(MaxValue.Value)) : string.Empty),
-                new XElement("MinValue", MinValue.HasValue ? XmlConvert.EncodeName(char.ToString(MinValue.Value)) : string.Empty)
+                new XElement("ExplicitValue", ExplicitValue.HasValue ? XmlConvert.EncodeNmToken(ExplicitValue.Value.ToString(CultureInfo.InvariantCulture)) : string.Empty),
+                new XElement("MaxValue", MaxValue.HasValue ? XmlConvert.EncodeNmToken(char.ToString(MaxValue.Value)) : string.Empty),
+                new XElement("MinValue", MinValue.HasValue ? XmlConvert.EncodeNmToken(char.ToString(MinValue.Value)) : string.Empty)
                 );
         }
     }
