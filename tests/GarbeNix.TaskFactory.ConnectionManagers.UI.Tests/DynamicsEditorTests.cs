@@ -65,5 +65,43 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.Tests
             Assert.Equal(90, manager.ServerTimeout);
             Assert.Equal("127.0.0.1", manager.ServerHost);
         }
+
+        [Fact]
+        public void TestConnectionWithNoServerTypeOrVersionChosenShowsTheErrorInABox()
+        {
+            // Opened without a connection manager, the form leaves both lookups empty.
+            var shown = new List<string>();
+            bool clicked = false;
+            int ticks = 0;
+            using (var form = new DynamicsConnectionForm())
+            using (var timer = new Timer { Interval = 100 })
+            {
+                form.Initialize(null, null, null);
+                timer.Tick += (s, e) =>
+                {
+                    var forms = Application.OpenForms.Cast<Form>().ToList();
+                    foreach (var box in forms.Where(f => f != form && f.Visible))
+                    {
+                        shown.Add((string)box.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)?.GetValue(box) ?? box.GetType().Name);
+                        box.Close();
+                    }
+                    if (form.Visible && !clicked)
+                    {
+                        clicked = true;
+                        form.BeginInvoke(new MethodInvoker(() =>
+                        {
+                            ((IButtonControl)form.Controls.Find("TestConnection", true).Single()).PerformClick();
+                            form.Close();
+                        }));
+                    }
+                    else if (++ticks > 100) forms.ForEach(f => f.Close());
+                };
+                timer.Start();
+                form.ShowDialog();
+            }
+
+            // The unboxing error of the empty lookup is shown as the message, not thrown from the handler.
+            Assert.StartsWith("Object reference not set to an instance of an object", Assert.Single(shown.Distinct()));
+        }
     }
 }

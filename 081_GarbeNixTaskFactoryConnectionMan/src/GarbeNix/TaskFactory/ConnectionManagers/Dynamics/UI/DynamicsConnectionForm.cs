@@ -150,7 +150,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics.UI
 		private void VersionLookupEdit_EditValueChanged(object sender, EventArgs e)
 		{
 			DynamicsConnection.VersionEnum version = (DynamicsConnection.VersionEnum)VersionLookupEdit.EditValue;
-			DynamicsConnection.ServerTypeEnum serverType = (DynamicsConnection.ServerTypeEnum)ServerTypeLookupEdit.EditValue;
+			DynamicsConnection.ServerTypeEnum? serverType = (DynamicsConnection.ServerTypeEnum?)ServerTypeLookupEdit.EditValue;
 			switch (version)
 			{
 				case DynamicsConnection.VersionEnum.Crm4:
@@ -330,7 +330,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics.UI
 			// "dev.crm.dynamics.com" and Office365 gets "disco.crm.dynamics.com". Other
 			// server types leave the URL as typed.
 			DynamicsConnection.ServerTypeEnum serverType = (DynamicsConnection.ServerTypeEnum)ServerTypeLookupEdit.EditValue;
-			DynamicsConnection.VersionEnum version = (DynamicsConnection.VersionEnum)VersionLookupEdit.EditValue;
+			DynamicsConnection.VersionEnum? version = (DynamicsConnection.VersionEnum?)VersionLookupEdit.EditValue;
 			switch (version)
 			{
                 case DynamicsConnection.VersionEnum.Crm2013:
@@ -380,8 +380,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Dynamics.UI
 		private void HandleConnectionException(Exception exception)
 		{
 			string errorMessage = string.Empty;
-			DynamicsConnection.ServerTypeEnum serverType = (DynamicsConnection.ServerTypeEnum)ServerTypeLookupEdit.EditValue;
-			switch ((DynamicsConnection.VersionEnum)VersionLookupEdit.EditValue)
+			DynamicsConnection.ServerTypeEnum? serverType = (DynamicsConnection.ServerTypeEnum?)ServerTypeLookupEdit.EditValue;
+			switch ((DynamicsConnection.VersionEnum?)VersionLookupEdit.EditValue)
 			{
 				case DynamicsConnection.VersionEnum.Crm4:
 					{
