@@ -8,6 +8,7 @@ using GarbeNix.TaskFactory.Components.Transforms.UnpackData;
 using GarbeNix.TaskFactory.Components.UI;
 using GarbeNix.TaskFactory.Components.UI.Sources.FileGateway.ViewModels;
 using GarbeNix.TaskFactory.Components.UI.Sources.Rest.ViewModels;
+using GarbeNix.TaskFactory.Components.UI.Transforms.PackData.ViewModels;
 using GarbeNix.TaskFactory.Components.UI.Transforms.UnpackData.ViewModels;
 using GarbeNix.TaskFactory.ConnectionManagers.RestConnectionManager;
 using GarbeNix.TaskFactory.Models;
@@ -227,6 +228,32 @@ namespace GarbeNix.TaskFactory.Components.UI.Tests
             settings.Save();
 
             Assert.Equal("|", unpacked.CustomPropertyCollection.Cast<IDTSCustomProperty100>().Single(p => p.Name == "Column Delimiter").Value);
+        }
+
+        [Fact]
+        public void PickingAMappingAgainShowsItsLinksOnceOnTheSurface()
+        {
+            var pipe = new MainPipeClass();
+            var component = pipe.ComponentMetaDataCollection.New();
+            foreach (var name in new[] { "Parent", "Child" })
+            {
+                var upstream = pipe.ComponentMetaDataCollection.New().OutputCollection.New();
+                var column = upstream.OutputColumnCollection.New();
+                column.Name = name + "Id";
+                column.SetDataTypeProperties(DataType.DT_I4, 0, 0, 0, 0);
+                var input = component.InputCollection.New();
+                input.Name = name;
+                pipe.PathCollection.New().AttachPathAndPropagateNotifications(upstream, input);
+            }
+            var mapping = new InputMapping(new Input { Name = "Parent" }, new Input { Name = "Child" },
+                new System.Collections.ObjectModel.ObservableCollection<InputColumnMapping> { new InputColumnMapping(new InputColumn { Name = "ParentId" }, new InputColumn { Name = "ChildId" }) });
+            var surface = new Microsoft.DataTransformationServices.Design.DtsMappingSurfaceControl();
+            var viewModel = new DtsSurfaceMappingControlViewModel(surface, new ToolTip(), component);
+
+            viewModel.RefreshMappingSurface(mapping);
+            viewModel.RefreshMappingSurface(mapping);
+
+            Assert.Single(surface.Connections);
         }
     }
 }

@@ -69,9 +69,6 @@ namespace GarbeNix.TaskFactory.Components.UI.Transforms.PackData.ViewModels
 			var firstInput = GetInputByName(mapping.Parent);
 			var secondInput = GetInputByName(mapping.Child);
 			var connections = ConvertInputColumnsToMappingList(mapping.MappingsList);
-			// Dropping the reference here skips the teardown in InitializeView, so the old
-			// wrapper's links and handlers are not removed first.
-			_dtsSurfaceControlWrapper = null;
 			InitializeView(firstInput.Name, new ColumnInformationList(firstInput.GetVirtualInput().VirtualInputColumnCollection),
 				secondInput.Name, new ColumnInformationList(secondInput.GetVirtualInput().VirtualInputColumnCollection), connections);
 		}
