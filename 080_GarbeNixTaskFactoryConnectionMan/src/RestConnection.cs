@@ -100,7 +100,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
                 if (url.Contains(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", parameter.Name)))
                 {
                     url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", parameter.Name),
-                                      Uri.EscapeDataString(parameter.Value.ToString()));
+                                      parameter.Value.ToString());
                 }
                 else
                 {

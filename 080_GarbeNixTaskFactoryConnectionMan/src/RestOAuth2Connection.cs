@@ -34,7 +34,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
                 {
                     // Every occurrence of the {Name} placeholder is replaced, and that parameter
                     // is left out of the query string.
-                    url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", parameter.Name), Uri.EscapeDataString(parameter.Value.ToString()));
+                    url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", parameter.Name), parameter.Value.ToString());
                 }
                 else
                 {

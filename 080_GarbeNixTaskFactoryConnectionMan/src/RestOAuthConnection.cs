@@ -31,7 +31,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
               // or date values may render differently between machines.
               if ( url.Contains(string.Format("{{{0}}}", parameter.Name)) )
               {
-                url = url.Replace(string.Format("{{{0}}}", parameter.Name), Uri.EscapeDataString(parameter.Value.ToString()));
+                url = url.Replace(string.Format("{{{0}}}", parameter.Name), parameter.Value.ToString());
               }
               else
               {

@@ -36,7 +36,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
                 {
                     // A null Value throws here, while the query string branch writes an empty
                     // value.
-                    url = url.Replace($"{{{parameter.Name}}}", Uri.EscapeDataString(parameter.Value.ToString()));
+                    url = url.Replace($"{{{parameter.Name}}}", parameter.Value.ToString());
                 }
                 else
                 {

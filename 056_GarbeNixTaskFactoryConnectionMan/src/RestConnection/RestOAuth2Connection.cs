@@ -13,7 +13,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
         /// <summary>
         /// Parameters named as {Name} in the URL are replaced in place; all others become
         /// Name=Value pairs. Example: "api/{id}/items" with id=5, page=2 gives
-        /// "api/5/items?page=2". Values are URL-escaped.
+        /// "api/5/items?page=2". Pair values are URL-escaped; placeholders take the value as given.
         /// </summary>
         private static string BuildUrlWithParameterQueryString(string url, IList<EndpointParameterWithValue> parameters)
         {
@@ -30,7 +30,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
                 if (url.Contains(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", parameter.Name)))
                 {
                     url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", parameter.Name),
-                        Uri.EscapeDataString(parameter.Value.ToString()));
+                        parameter.Value.ToString());
                 }
                 else
                 {

@@ -11,8 +11,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
     {
         /// <summary>
         /// Same rules as the OAuth 2 connection: {Name} placeholders are filled in place, other
-        /// parameters become Name=Value pairs, and a "?" is always added when missing. Values are
-        /// URL-escaped in both places.
+        /// parameters become Name=Value pairs, and a "?" is always added when missing. Pair values are
+        /// URL-escaped; placeholders take the value as given.
         /// </summary>
         private static string BuildUrlWithParameterQueryString(string url, IList<EndpointParameterWithValue> parameters)
         {
@@ -26,7 +26,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             {
                 if (url.Contains(string.Format("{{{0}}}", parameter.Name)))
                 {
-                    url = url.Replace(string.Format("{{{0}}}", parameter.Name), Uri.EscapeDataString(parameter.Value.ToString()));
+                    url = url.Replace(string.Format("{{{0}}}", parameter.Name), parameter.Value.ToString());
                 }
                 else
                 {

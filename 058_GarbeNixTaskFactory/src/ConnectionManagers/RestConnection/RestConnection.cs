@@ -96,7 +96,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
                 if (url.Contains(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", p.Name)))
                 {
                     // Value must not be null here, or ToString throws.
-                    url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", p.Name), Uri.EscapeDataString(p.Value.ToString()));
+                    url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", p.Name), p.Value.ToString());
 
                 }
                 else

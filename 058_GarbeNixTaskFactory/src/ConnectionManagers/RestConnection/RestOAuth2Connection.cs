@@ -32,7 +32,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
             {
                 if (url.Contains(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", p.Name)))
                 {
-                    url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", p.Name), Uri.EscapeDataString(p.Value.ToString()));
+                    url = url.Replace(string.Format(CultureInfo.InvariantCulture, "{{{0}}}", p.Name), p.Value.ToString());
 
                 }
                 else

@@ -17,7 +17,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
         /// <summary>
         /// Builds the request URL. A parameter whose name appears as "{Name}" in the url fills that
         /// placeholder in place. Every other parameter is appended as Name=Value, and the pairs are
-        /// joined with "&amp;". Values are URL-escaped in both places.
+        /// joined with "&amp;". Pair values are URL-escaped;
+        /// placeholders take the value as given.
         /// </summary>
         private static string GetParameterString(string url, IList<EndpointParameterWithValue> parameters)
         {
@@ -33,7 +34,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
                 // Placeholder matching is case-sensitive. The value is inserted through
                 // Value.ToString(), so a null Value throws here.
                 if (url.Contains(string.Format("{{{0}}}", parameter.Name)))
-                    url = url.Replace(string.Format("{{{0}}}", parameter.Name), Uri.EscapeDataString(parameter.Value.ToString()));
+                    url = url.Replace(string.Format("{{{0}}}", parameter.Name), parameter.Value.ToString());
                 else
                     parametersList.Add(string.Format("{0}={1}", parameter.Name, Uri.EscapeDataString(Convert.ToString(parameter.Value))));
             }
