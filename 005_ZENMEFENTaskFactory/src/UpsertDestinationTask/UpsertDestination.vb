@@ -1646,8 +1646,8 @@ Namespace UpsertDestinationTask
 
             End If
 
-            _beforeScript = ComponentMetaData.CustomPropertyCollection("Before Script").Value.ToString()
-            _afterScript = ComponentMetaData.CustomPropertyCollection("After Script").Value.ToString()
+            _beforeScript = Convert.ToString(ComponentMetaData.CustomPropertyCollection("Before Script").Value, CultureInfo.InvariantCulture)
+            _afterScript = Convert.ToString(ComponentMetaData.CustomPropertyCollection("After Script").Value, CultureInfo.InvariantCulture)
             _failIfBeforeScriptFails = Convert.ToBoolean(ComponentMetaData.CustomPropertyCollection("Fail Component If Before Script Throws Exception").Value, CultureInfo.InvariantCulture)
             _failIfAfterScriptFails = Convert.ToBoolean(ComponentMetaData.CustomPropertyCollection("Fail Component If After Script Throws Exception").Value, CultureInfo.InvariantCulture)
         End Sub

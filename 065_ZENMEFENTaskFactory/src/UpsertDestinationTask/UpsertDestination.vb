@@ -1933,8 +1933,8 @@ Namespace UpsertDestinationTask
         Me.m_DestinationTableName = GetVariableValue(prop.Value.ToString()).ToString()
       End If
 
-      Me.m_BeforeScriptText = Me.ComponentMetaData.CustomPropertyCollection("Before Script").Value.ToString()
-      Me.m_AfterScriptText = Me.ComponentMetaData.CustomPropertyCollection("After Script").Value.ToString()
+      Me.m_BeforeScriptText = Convert.ToString(Me.ComponentMetaData.CustomPropertyCollection("Before Script").Value, CultureInfo.InvariantCulture)
+      Me.m_AfterScriptText = Convert.ToString(Me.ComponentMetaData.CustomPropertyCollection("After Script").Value, CultureInfo.InvariantCulture)
       Me.m_FailComponentIfBeforeScriptThrowsException = Convert.ToBoolean(Me.ComponentMetaData.CustomPropertyCollection("Fail Component If Before Script Throws Exception").Value, CultureInfo.InvariantCulture)
       Me.m_FailComponentIfAfterScriptThrowsException = Convert.ToBoolean(Me.ComponentMetaData.CustomPropertyCollection("Fail Component If After Script Throws Exception").Value, CultureInfo.InvariantCulture)
 
