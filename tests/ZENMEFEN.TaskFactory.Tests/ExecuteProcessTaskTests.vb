@@ -75,4 +75,22 @@ Public Class ExecuteProcessTaskTests
 
         Assert.True(run.Wait(10000))
     End Sub
+
+    <Fact>
+    Public Sub CanceledStep_EndsTheRunAsCanceled()
+        Dim package As New Package()
+        package.Variables.Add("Later", False, "User", "")
+        Dim steps As New List(Of ProcessStep) From {
+            New ProcessStep() With {.StepName = "wait", .StepOrder = 1, .StepCommand = "sleep 20"},
+            New ProcessStep() With {.StepName = "later", .StepOrder = 2, .StepCommand = "echo ran", .StandardOutputVariable = "User::Later"}}
+        Dim task As New AdvancedExecuteProcessTask.AdvancedExecuteProcessTask() With {.ProcessSteps = SharedMethods.SerializeListObject(steps)}
+        Dim events As New RecordingEvents() With {.CancelRequested = True}
+        GetType(AdvancedExecuteProcessTask.AdvancedExecuteProcessTask).GetField("m_Events", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(task, events)
+
+        Dim run = Threading.Tasks.Task.Run(Function() task.Execute(package.Connections, package.VariableDispenser, events, Nothing, Nothing))
+
+        Assert.True(run.Wait(10000))
+        Assert.Equal(DTSExecResult.Canceled, run.Result)
+        Assert.Equal("", package.Variables("User::Later").Value)
+    End Sub
 End Class

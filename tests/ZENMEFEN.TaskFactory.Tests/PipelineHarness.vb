@@ -92,6 +92,8 @@ Friend Class RecordingEvents
 
     Public ReadOnly Errors As New List(Of String)
     Public ReadOnly Warnings As New List(Of String)
+    ''' <summary>What FireQueryCancel answers: True when the user cancels the run.</summary>
+    Public CancelRequested As Boolean
 
     Public Function FireError(errorCode As Integer, subComponent As String, description As String, helpFile As String, helpContext As Integer) As Boolean Implements IDTSInfoEvents.FireError
         Errors.Add(description)
@@ -112,7 +114,7 @@ Friend Class RecordingEvents
     End Sub
 
     Public Function FireQueryCancel() As Boolean Implements IDTSComponentEvents.FireQueryCancel
-        Return False
+        Return CancelRequested
     End Function
 
     Public Sub FireBreakpointHit(breakpointTarget As BreakpointTarget) Implements IDTSComponentEvents.FireBreakpointHit

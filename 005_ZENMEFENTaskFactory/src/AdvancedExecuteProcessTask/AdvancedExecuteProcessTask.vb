@@ -82,7 +82,7 @@ Public Class AdvancedExecuteProcessTask
     ''' <summary>
     ''' Run all the process steps
     ''' </summary>
-    ''' <returns>Success or Failure</returns>
+    ''' <returns>Success, Failure or Canceled</returns>
     ''' 
     Public Overrides Function Execute(ByVal connections As Connections, ByVal variableDispenser As VariableDispenser, ByVal componentEvents As IDTSComponentEvents, ByVal log As IDTSLogging, ByVal transaction As Object) As DTSExecResult
 
@@ -181,7 +181,7 @@ Public Class AdvancedExecuteProcessTask
     ''' <summary>
     ''' Runs the steps one at a time in StepOrder. The first step that throws, or that returns an
     ''' unexpected exit code while FailTaskIfStepUnsuccessful is set, returns Failure and the
-    ''' remaining steps are skipped.
+    ''' remaining steps are skipped. A step canceled by the user returns Canceled in the same way.
     ''' </summary>
     Private Function RunSteps() As DTSExecResult
 
@@ -295,9 +295,11 @@ Public Class AdvancedExecuteProcessTask
                     End If
 
                 Else
-                    ' A timeout is reported as information only. The run continues with the next
-                    ' step whatever FailTaskIfStepUnsuccessful says.
+                    ' A cancel ends the run as Canceled, and later steps do not run. A timeout is
+                    ' reported as information only, and the run continues with the next step
+                    ' whatever FailTaskIfStepUnsuccessful says.
                     procForBatch.Kill()
+                    If waitResult = DTSExecResult.Canceled Then Return DTSExecResult.Canceled
                     mEvents.FireInformation(0, "AdvancedExecuteProcess Run Steps", "Command '" & step_.StepName & "' was killed because of a timeout", "", 0, False)
                 End If
 

@@ -113,6 +113,7 @@ Public Class AdvancedExecuteProcessTask
     ''' <list type="bullet">
     ''' <item>Failure - Failure to execute the command line steps</item>
     ''' <item>Success - Successfully executed the command line steps</item>
+    ''' <item>Canceled - Client cancelled the execution during a step</item>
     ''' </list> 
     ''' </returns>
     Private Function RunSteps() As DTSExecResult
@@ -227,8 +228,10 @@ Public Class AdvancedExecuteProcessTask
                     End If
 
                 Else
-                    ' ensure the process isn't running
+                    ' ensure the process isn't running. A cancel ends the run, and later steps do
+                    ' not run; after a timeout the next step runs.
                     pprocess.Kill()
+                    If executeResult = DTSExecResult.Canceled Then Return DTSExecResult.Canceled
                     m_Events.FireInformation(0, "AdvancedExecuteProcess Run Steps", "Command '" + p.StepName + "' was killed because of a timeout", "", 0, False)
                 End If
 
