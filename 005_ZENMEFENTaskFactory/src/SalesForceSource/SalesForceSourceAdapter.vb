@@ -533,7 +533,9 @@ Namespace SalesForceSource
                                     Throw New PipelineComponentHResultException(-1071607767)
                                 End If
 
-                                If errorBuffer IsNot Nothing Then
+                                ' An ignored failure keeps errorCode at -1, and the row stays in
+                                ' the main output with the failed column left NULL.
+                                If errorBuffer IsNot Nothing AndAlso errorCode <> -1 Then
                                     ' The partly filled row is removed from the main buffer before
                                     ' the copy, so the record appears in only one output.
                                     sfBuffer.RemoveRow()
