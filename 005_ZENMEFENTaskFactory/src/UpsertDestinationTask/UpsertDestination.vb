@@ -1035,6 +1035,7 @@ Namespace UpsertDestinationTask
                             Throw
                         ElseIf thisInput.ErrorRowDisposition = Wrapper.DTSRowDisposition.RD_IgnoreFailure Then
                             PostWarning(String.Format(CultureInfo.InvariantCulture, "An error occurred but IgnoreFailure is turned on. Error was {0}. Stack trace was {1}.", exp.Message, exp.StackTrace))
+                            _mBulkCopySuccessful = True
                             Return
                         End If
                     End Try
@@ -1061,6 +1062,7 @@ Namespace UpsertDestinationTask
                             Throw New PipelineComponentHResultException(-1071636281)
                         ElseIf thisInput.ErrorRowDisposition = Wrapper.DTSRowDisposition.RD_IgnoreFailure Then
                             PostWarning(String.Format(CultureInfo.InvariantCulture, "An error occurred but IgnoreFailure is turned on. Error was {0}. Stack trace was {1}.", exp.Message, exp.StackTrace))
+                            _mBulkCopySuccessful = True
                             Return
                         End If
                     End Try
@@ -1515,7 +1517,8 @@ Namespace UpsertDestinationTask
 
         Public Overrides Sub PostExecute()
             ' Commits only a transaction the component began, and only when the last buffer
-            ' succeeded. A failed send has already rolled back its buffer in SendDataToDestination.
+            ' succeeded or its failure was ignored. A failed send has already rolled back its buffer
+            ' in SendDataToDestination.
             If Not _mIsPackageUsingTransaction AndAlso Not _mTurnOffInternalTransaction AndAlso _mBulkCopySuccessful Then
                 ComponentFireInformation(0, ComponentMetaData.Name, "Committing Transaction", "", 0, False)
                 _mTrans.Commit()

@@ -43,7 +43,8 @@ Namespace UpsertDestinationTask
     Private m_RowByRowWriter As New RowByRowWriter()
     Private m_componentFireDebugStatements As Boolean = False 'This can be used for fire information statements during postexecute
     ''' <summary>
-    ''' Reflects only the most recent data buffer. PostExecute reads it to decide whether to commit.
+    ''' Reflects only the most recent data buffer: False while it runs and when it fails the
+    ''' component. PostExecute reads it to decide whether to commit.
     ''' </summary>
     Private m_AllBufferProcessedSuccessfully As Boolean = False
     Private m_RowsInsertedCount As Long = 0
@@ -1171,8 +1172,9 @@ Namespace UpsertDestinationTask
     ''' </summary>
     Public Overrides Sub ProcessInput(ByVal inputID As Int32, ByVal buffer As PipelineBuffer)
       ' Only data buffers are processed; the end-of-rowset call does no work here. The success
-      ' flag is cleared before any work and set only after the after script, so PostExecute
-      ' commits only when the last data buffer got all the way through.
+      ' flag is cleared before any work and set after the after script, or when IgnoreFailure
+      ' passes over a failure, so PostExecute commits unless the last data buffer failed the
+      ' component.
       If Not buffer.EndOfRowset Then
 
         Me.m_AllBufferProcessedSuccessfully = False
@@ -1215,10 +1217,11 @@ Namespace UpsertDestinationTask
             End If
 
             ' Under IgnoreFailure the method returns before the statements and the after script
-            ' run, and the success flag stays False until a later buffer completes.
+            ' run, and the earlier buffers are still committed.
             If input.ErrorRowDisposition = DTSRowDisposition.RD_IgnoreFailure Then
 
               PostWarning(String.Format(CultureInfo.InvariantCulture, "An error occurred but IgnoreFailure is turned on. Error was {0}. Stack trace was {1}.", ex.Message, ex.StackTrace))
+              Me.m_AllBufferProcessedSuccessfully = True
               Return
 
             End If
@@ -1258,6 +1261,7 @@ Namespace UpsertDestinationTask
 
             If input.ErrorRowDisposition = DTSRowDisposition.RD_IgnoreFailure Then
               PostWarning(String.Format(CultureInfo.InvariantCulture, "An error occurred but IgnoreFailure is turned on. Error was {0}. Stack trace was {1}.", ex.Message, ex.StackTrace))
+              Me.m_AllBufferProcessedSuccessfully = True
               Return
             End If
 
@@ -1750,7 +1754,8 @@ Namespace UpsertDestinationTask
         Me.ComponentFireInformation(0, "PostExecute", "The post execute in Upsert is starting.", String.Empty, 0, False)
       End If
 
-      'only commit the internal transaction if the buffer processed successfully
+      'only commit the internal transaction if the last buffer processed successfully or its
+      'failure was ignored
       If Not Me.m_UsingExternalTransaction AndAlso Not Me.m_TurnOffInternalTransaction AndAlso Me.m_AllBufferProcessedSuccessfully Then
         Me.ComponentFireInformation(0, Me.ComponentMetaData.Name, "Committing Transaction", "", 0, False)
 
