@@ -30,9 +30,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.AdvancedLookupCache.Views
                 return base.SelectTemplate(item, container);
             }
 
-            // The first rule's template is returned whatever the item is; later rules are never
-            // consulted.
-            return EditorTemplateRules.FirstOrDefault().DataTemplate;
+            // The first rule for the item's property name gives the template; with none, the base
+            // selection applies.
+            EditorTemplateRule rule = EditorTemplateRules.FirstOrDefault(r => r.PropertyName == ((ItemPropertyDefinition)item).PropertyName);
+            return rule != null ? rule.DataTemplate : base.SelectTemplate(item, container);
         }
     }
 }
