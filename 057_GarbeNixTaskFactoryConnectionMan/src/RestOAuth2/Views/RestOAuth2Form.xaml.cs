@@ -117,8 +117,10 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
 
         private void OnGetParameterValuesMessage(GetParameterValuesMessage obj)
         {
-            var tokenGetter = new OAuth2TokenGetterFormBrowser(obj.Configuration as RestOAuth2ConnectionConfiguration);
-            tokenGetter.Show();
+            // The editor's OK sends RestApiParametersSetMessage, which fills in the values and opens
+            // the browser.
+            var parametersEditor = new RestApiParametersEditor(obj.Configuration);
+            parametersEditor.Show();
         }
 
         private void OnGetTokenDialogMessage(GetTokenDialogMessage obj)

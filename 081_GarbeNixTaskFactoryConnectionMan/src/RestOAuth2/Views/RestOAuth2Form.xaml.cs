@@ -102,7 +102,9 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.RestOAuth2.Views
 
         private void OnGetParameterValuesMessage(GetParameterValuesMessage obj)
         {
-            var dialog = new OAuth2TokenGetterFormBrowser((RestOAuth2ConnectionConfiguration)obj.Configuration);
+            // The editor's OK sends RestApiParametersSetMessage, which fills in the values and opens
+            // the browser.
+            var dialog = new RestApiParametersEditor(obj.Configuration);
             dialog.Show();
         }
 
