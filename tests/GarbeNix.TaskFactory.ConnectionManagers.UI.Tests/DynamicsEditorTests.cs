@@ -103,5 +103,19 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.UI.Tests
             // The unboxing error of the empty lookup is shown as the message, not thrown from the handler.
             Assert.StartsWith("Object reference not set to an instance of an object", Assert.Single(shown.Distinct()));
         }
+
+        [Fact]
+        public void PickingAVersionOrServerTypeWhileTheOtherLookupIsEmptyDoesNotThrow()
+        {
+            // Opened without a connection manager, both lookups start empty.
+            using (var versionFirst = new DynamicsConnectionForm())
+            using (var serverTypeFirst = new DynamicsConnectionForm())
+            {
+                ((DevExpress.XtraEditors.LookUpEdit)versionFirst.Controls.Find("VersionLookupEdit", true).Single()).EditValue = Dynamics.DynamicsConnection.VersionEnum.Crm2016;
+                ((DevExpress.XtraEditors.LookUpEdit)serverTypeFirst.Controls.Find("ServerTypeLookupEdit", true).Single()).EditValue = Dynamics.DynamicsConnection.ServerTypeEnum.Live;
+
+                Assert.Equal("", serverTypeFirst.Controls.Find("ServerURLTextbox", true).Single().Text);
+            }
+        }
     }
 }
