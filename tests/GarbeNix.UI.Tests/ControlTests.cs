@@ -52,6 +52,18 @@ namespace GarbeNix.UI.Tests
         }
 
         [Fact]
+        public void NumberAboveTheMinimumCanBeTypedDigitByDigit()
+        {
+            using (var box = new Input.NumericTextBox { MinValue = 10 })
+            {
+                box.AppendText("1");
+                box.AppendText("2");
+
+                Assert.Equal("12", box.Text);
+            }
+        }
+
+        [Fact]
         public void ProcessThatThrowsEndsTheWaitWithAFailedResponse()
         {
             var response = WaitableProcessHandler<string, string>.HandleWaitableProcess(new FailingProcess(), "orders", null);

@@ -112,14 +112,15 @@ namespace GarbeNix.UI.Input
                 }
 
                 // Values out of range are replaced by the nearest limit and the caret moves to the
-                // end.
+                // end. A value below the minimum is kept while it is shorter than the minimum, so
+                // that further digits can still bring it into range.
                 if (currentValue > this._maxValue)
                 {
                     this.Text = this._maxValue.ToString(CultureInfo.CurrentCulture);
                     this.SelectionStart = this.Text.Length;
                 }
 
-                if (currentValue < this._minValue)
+                if (currentValue < this._minValue && this.Text.Length >= this._minValue.ToString(CultureInfo.CurrentCulture).Length)
                 {
                     this.Text = this._minValue.ToString(CultureInfo.CurrentCulture);
                     this.SelectionStart = this.Text.Length;
