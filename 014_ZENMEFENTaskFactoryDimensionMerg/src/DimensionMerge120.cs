@@ -599,10 +599,9 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge
                                 }
                             }
 
-                            // Keeps the range length at least one, so a window holding no keys
-                            // still yields the single key at fromEntryIndex when that index is
-                            // valid.
-                            toEntryIndex = Math.Max(toEntryIndex, fromEntryIndex);
+                            // Keeps the range length at least zero, so a window holding no keys
+                            // yields no keys.
+                            toEntryIndex = Math.Max(toEntryIndex, fromEntryIndex - 1);
                         }
                         catch (Exception ex)
                         {

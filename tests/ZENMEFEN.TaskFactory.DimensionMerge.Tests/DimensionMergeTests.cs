@@ -292,6 +292,18 @@ namespace ZENMEFEN.TaskFactory.DimensionMerge.Tests
             Assert.False(config.InputColumnDefinitions.GetItemByExistingDimension("Name").AllowNulls);
         }
 
+        /// <summary>Arrival orders 1, 5 and 10 are held; the window 6 to 8 holds none of them.</summary>
+        [Fact]
+        public void KeysOfAnArrivalOrderWindowHoldingNoKeyAreNone()
+        {
+            var list = new OrderedHashList<string, int>();
+            list.Add("a", 0, 1);
+            list.Add("b", 0, 5);
+            list.Add("c", 0, 10);
+
+            Assert.Empty(list.GetKeys(6, 8));
+        }
+
         private static object Field(object owner, string name) =>
             owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner);
     }
