@@ -1,4 +1,8 @@
 using System.IO;
+using System.Linq;
+using DocumentFormat.OpenXml;
+using DocumentFormat.OpenXml.Packaging;
+using DocumentFormat.OpenXml.Spreadsheet;
 using GarbeNix.TaskFactory.Components.Destinations.Excel;
 using GarbeNix.TaskFactory.Components.Sources.Excel;
 using Microsoft.SqlServer.Dts.Pipeline.Wrapper;
@@ -44,6 +48,41 @@ namespace GarbeNix.TaskFactory.Components.Tests
                 Assert.Equal(2, rows.GetValue(1, 0));
                 Assert.Equal("beta", rows.GetValue(1, 1));
                 Assert.Equal(0, errors.RowCount);
+            }
+            finally
+            {
+                File.Delete(path);
+            }
+        }
+
+        /// <summary>The header row holds A1 and C1 only; column B is blank and not stored, and the range ends at column 2.</summary>
+        [Fact]
+        public void AnUnstoredBlankHeaderCellCountsTowardsTheColumnEnd()
+        {
+            var path = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".xlsx");
+            try
+            {
+                using (var document = SpreadsheetDocument.Create(path, SpreadsheetDocumentType.Workbook))
+                {
+                    var workbook = document.AddWorkbookPart();
+                    workbook.Workbook = new Workbook();
+                    var worksheet = workbook.AddNewPart<WorksheetPart>();
+                    worksheet.Worksheet = new Worksheet(new SheetData(new Row(
+                        new Cell { CellReference = "A1", DataType = CellValues.String, CellValue = new CellValue("Id") },
+                        new Cell { CellReference = "C1", DataType = CellValues.String, CellValue = new CellValue("City") }) { RowIndex = 1 }));
+                    workbook.Workbook.AppendChild(new Sheets(new Sheet { Id = workbook.GetIdOfPart(worksheet), SheetId = 1, Name = "Data" }));
+                }
+
+                var reader = new ExcelMetadataReader(path);
+                try
+                {
+                    var headers = reader.GetHeaders("Data", new ExcelRangeSettings { RowStart = 1, ColumnStart = 1, ColumnEnd = 2 }, true);
+                    Assert.Equal(new[] { "Id" }, headers.Select(h => h.Name));
+                }
+                finally
+                {
+                    reader.Close();
+                }
             }
             finally
             {

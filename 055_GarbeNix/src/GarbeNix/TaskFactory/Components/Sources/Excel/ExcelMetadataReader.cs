@@ -267,10 +267,10 @@ namespace GarbeNix.TaskFactory.Components.Sources.Excel
 					}
 
 					headers.Add(header);
-
-					// colIndex advances only when a header was produced.
-					colIndex += 1;
 				}
+
+				// colIndex advances for every cell, padding included, so positions stay aligned.
+				colIndex += 1;
 			}
 
 			return headers;
