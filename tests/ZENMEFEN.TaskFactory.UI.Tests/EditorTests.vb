@@ -239,6 +239,23 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub CompressionEditorCreatesTheNewSourceVariableInTheTask()
+        Dim package As New Package()
+        Dim host = DirectCast(package.Executables.Add(GetType(ZENMEFEN.TaskFactory.CompressionTask.CompressionTask).AssemblyQualifiedName), TaskHost)
+        Dim editor As New ZENMEFEN.TaskFactory.CompressionTask.UI.CompressionTaskUI()
+        editor.Initialize(host, New Services(package))
+        Dim messages As String = Nothing
+
+        RunForm(DirectCast(editor.GetView(), Form),
+            Sub(form)
+                Find(Of DevExpress.XtraEditors.ComboBoxEdit)(form, "SourceVariablesComboBox").SelectedItem = "<Create New Variable...>"
+                form.Close()
+            End Sub, messages)
+
+        Assert.True(host.Variables.Contains("User::Variable"), messages)
+    End Sub
+
+    <Fact>
     Public Sub PgpEditorSavesTheVerifyActionAndItsFilesIntoTheTask()
         Dim package As New Package()
         For Each name In {"data.txt", "data.sig", "pubring.gpg"}
