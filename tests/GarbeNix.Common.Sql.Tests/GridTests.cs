@@ -1,9 +1,11 @@
 using System;
 using System.Data;
+using System.Data.SqlTypes;
 using System.IO;
 using System.Linq;
 using GarbeNix.Common.Sql.DataGrid.Formatting;
 using GarbeNix.Common.Sql.RowStoreGrid;
+using Microsoft.SqlServer.Types;
 using Xunit;
 
 namespace GarbeNix.Common.Sql.Tests
@@ -88,6 +90,27 @@ namespace GarbeNix.Common.Sql.Tests
                 Assert.Throws<InvalidOperationException>(() => memory.Sort(new[] { new GridSortKey(5, false) }));
                 Assert.Throws<InvalidOperationException>(() => disk.Sort(new[] { new GridSortKey(0, false) }));
                 Assert.Equal(3, disk.RowCount);
+            }
+        }
+
+        [Fact]
+        public void SpatialValuesKeepTheirSpatialReferenceIdThroughAByteArray()
+        {
+            var table = new DataTable();
+            table.Columns.Add("Shape", typeof(SqlGeometry));
+            table.Columns.Add("Place", typeof(SqlGeography));
+            table.Rows.Add(SqlGeometry.STGeomFromText(new SqlChars("POINT (1 2)"), 4326), SqlGeography.STGeomFromText(new SqlChars("POINT (1 2)"), 4269));
+            byte[] bytes;
+            using (var grids = new GridCollection(table.CreateDataReader(), false))
+            {
+                bytes = grids.WriteToByteArray();
+            }
+
+            using (var read = GridCollection.ReadFromByteArray(bytes, false))
+            {
+                var row = read[0].Single().ToArray();
+                Assert.Equal(4326, ((SqlGeometry)row[0]).STSrid.Value);
+                Assert.Equal(4269, ((SqlGeography)row[1]).STSrid.Value);
             }
         }
 

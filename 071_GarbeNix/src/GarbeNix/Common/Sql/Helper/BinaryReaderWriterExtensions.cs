@@ -55,9 +55,13 @@ namespace GarbeNix.Common.Sql.Helper
             }
 
             // Geography travels as a length-prefixed string produced by Write(SqlGeography), which
-            // stores value.ToString(). Reader and writer must keep the same text form or existing
-            // streams stop parsing.
-            return SqlGeography.Parse(reader.ReadString());
+            // stores value.ToString() behind "SRID=n;", as the text alone holds no spatial
+            // reference id. Text without that prefix, as older streams hold, parses as before.
+            // Reader and writer must keep the same text form or existing streams stop parsing.
+            string text = reader.ReadString();
+            int separator = text.StartsWith("SRID=", StringComparison.Ordinal) ? text.IndexOf(';') : -1;
+            return separator < 0 ? SqlGeography.Parse(text) : SqlGeography.STGeomFromText(new SqlChars(text.Substring(separator + 1)),
+                int.Parse(text.Substring(5, separator - 5), System.Globalization.CultureInfo.InvariantCulture));
         }
 
         /// <summary>
@@ -78,9 +82,13 @@ namespace GarbeNix.Common.Sql.Helper
                 throw new ArgumentNullException("reader");
             }
 
-            // Mirrors Write(SqlGeometry): the value is stored as its ToString() text with a length
-            // prefix, so any change to one side must be made to the other.
-            return SqlGeometry.Parse(reader.ReadString());
+            // Mirrors Write(SqlGeometry): the value is stored as its ToString() text behind
+            // "SRID=n;" with a length prefix, so any change to one side must be made to the other.
+            // Text without that prefix, as older streams hold, parses as before.
+            string text = reader.ReadString();
+            int separator = text.StartsWith("SRID=", StringComparison.Ordinal) ? text.IndexOf(';') : -1;
+            return separator < 0 ? SqlGeometry.Parse(text) : SqlGeometry.STGeomFromText(new SqlChars(text.Substring(separator + 1)),
+                int.Parse(text.Substring(5, separator - 5), System.Globalization.CultureInfo.InvariantCulture));
         }
 
         /// <summary>
@@ -156,8 +164,9 @@ namespace GarbeNix.Common.Sql.Helper
                 throw new ArgumentNullException("value");
             }
 
-            // This is the text form ReadSqlGeography parses back.
-            writer.Write(value.ToString());
+            // This is the text form ReadSqlGeography parses back; a SQL-null value has no
+            // spatial reference id and is written as its text alone.
+            writer.Write(value.IsNull ? value.ToString() : "SRID=" + value.STSrid.Value.ToString(System.Globalization.CultureInfo.InvariantCulture) + ";" + value);
         }
 
         /// <summary>
@@ -230,8 +239,9 @@ namespace GarbeNix.Common.Sql.Helper
                 throw new ArgumentNullException("value");
             }
 
-            // This is the text form ReadSqlGeometry parses back.
-            writer.Write(value.ToString());
+            // This is the text form ReadSqlGeometry parses back; a SQL-null value has no spatial
+            // reference id and is written as its text alone.
+            writer.Write(value.IsNull ? value.ToString() : "SRID=" + value.STSrid.Value.ToString(System.Globalization.CultureInfo.InvariantCulture) + ";" + value);
         }
 
         /// <summary>
