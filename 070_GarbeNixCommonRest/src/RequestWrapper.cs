@@ -35,6 +35,7 @@ namespace GarbeNix.Common.Rest
         /// another spelling is not seen by the property getters.
         /// </summary>
         private const string TransferEncodingHeader = "Transfer-encoding";
+        private const string RangeHeader = "Range";
 
         /// <summary>
         /// Creates a new instance of the RequestWrapper type.
@@ -227,6 +228,53 @@ namespace GarbeNix.Common.Rest
                 else
                 {
                     _webRequest.Accept = value;
+                }
+            }
+        }
+
+        /// <summary>
+        /// Gets/Sets the range header, in the form unit=from-to with ranges separated by commas.
+        /// </summary>
+        public string Range
+        {
+            get { return _tlsRequest != null ? 
+                _tlsRequest.Headers.AllKeys.Contains(RangeHeader) ?
+                _tlsRequest.Headers[RangeHeader] : string.Empty : _webRequest.Headers[RangeHeader]; }
+            set
+            {
+                if (_tlsRequest != null)
+                {
+                    if (!_tlsRequest.Headers.AllKeys.Contains(RangeHeader))
+                    {
+                        _tlsRequest.Headers.Add(RangeHeader, value);
+                    }
+                    else
+                    {
+                        _tlsRequest.Headers[RangeHeader] = value;
+                    }
+                }
+                else
+                {
+                    // HttpWebRequest keeps Range as a restricted header, so each range is added
+                    // through AddRange; a range with no start is a suffix of that many units.
+                    string[] unitAndRanges = value.Split('=');
+                    foreach (string range in unitAndRanges[1].Split(','))
+                    {
+                        string[] bounds = range.Trim().Split('-');
+                        if (bounds[0].Length == 0)
+                        {
+                            _webRequest.AddRange(unitAndRanges[0].Trim(), -Convert.ToInt64(bounds[1], System.Globalization.CultureInfo.InvariantCulture));
+                        }
+                        else if (bounds[1].Length == 0)
+                        {
+                            _webRequest.AddRange(unitAndRanges[0].Trim(), Convert.ToInt64(bounds[0], System.Globalization.CultureInfo.InvariantCulture));
+                        }
+                        else
+                        {
+                            _webRequest.AddRange(unitAndRanges[0].Trim(), Convert.ToInt64(bounds[0], System.Globalization.CultureInfo.InvariantCulture),
+                                Convert.ToInt64(bounds[1], System.Globalization.CultureInfo.InvariantCulture));
+                        }
+                    }
                 }
             }
         }

@@ -370,8 +370,7 @@ namespace GarbeNix.Common.Rest
                     webRequest.ContentType = header.Value;
                     return true;
                 case "RANGE":
-                    // Range is claimed as handled yet never applied, so a Range header is silently
-                    // dropped.
+                    webRequest.Range = header.Value;
                     return true;
                 case "USER-AGENT":
                     webRequest.UserAgent = header.Value;

@@ -253,9 +253,20 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.RestConnection
           case "If-Modified-Since":
             webRequest.IfModifiedSince = Convert.ToDateTime(header.Value);
             break;
-          // Range is recognised but its value is discarded, and because true is still returned,
-          // the header is never sent.
+          // HttpWebRequest takes a range only through AddRange, one call for each range of
+          // unit=from-to; a range with no start is a suffix of that many units.
           case "Range":
+            var unitAndRanges = header.Value.Split('=');
+            foreach (var range in unitAndRanges[1].Split(','))
+            {
+              var bounds = range.Trim().Split('-');
+              if (bounds[0].Length == 0)
+                webRequest.AddRange(unitAndRanges[0].Trim(), -Convert.ToInt64(bounds[1]));
+              else if (bounds[1].Length == 0)
+                webRequest.AddRange(unitAndRanges[0].Trim(), Convert.ToInt64(bounds[0]));
+              else
+                webRequest.AddRange(unitAndRanges[0].Trim(), Convert.ToInt64(bounds[0]), Convert.ToInt64(bounds[1]));
+            }
             break;
           case "Referer":
             webRequest.Referer = header.Value;

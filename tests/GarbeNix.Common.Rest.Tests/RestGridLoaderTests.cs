@@ -95,6 +95,10 @@ namespace GarbeNix.Common.Rest.Tests
                         ? "{\"items\":[{\"id\":2,\"name\":\"b\"}],\"next\":\"p2\"}"
                         : "{\"items\":[{\"id\":1,\"name\":\"a\"}],\"next\":\"p2\"}";
                 }
+                else if (path == "/range")
+                {
+                    body = context.Request.Headers["Range"] ?? "";
+                }
                 else
                 {
                     body = "<root><item id=\"1\"><name>a</name></item><item id=\"2\"><name>b</name></item></root>";
@@ -147,6 +151,14 @@ namespace GarbeNix.Common.Rest.Tests
             {
                 Assert.Equal(new object[] { 1, 2 }, grid.Select(r => r[0]).ToArray());
             }
+        }
+
+        [Fact]
+        public void ARangeHeaderIsSentWithTheRequest()
+        {
+            var headers = new[] { new RestRequestHeader("Range", "bytes=0-99") };
+
+            Assert.Equal("bytes=0-99", new BasicRestConnection().GetApiWebRequestString(WebRequestMethod.Get, _baseUrl + "range", null, null, headers));
         }
 
         [Fact]
