@@ -198,7 +198,9 @@ Public Class PropertyPersister
                                 propertyValue = Convert.ToInt32(propertyValue).ToString
                             End If
 
-                            ret &= propertyName & "=" & propertyValue.ToString & ";"
+                            ' A "%" or ";" inside a value is written as %25 or %3B, so the ";"
+                            ' that ends each pair stays the only one; the readers turn them back.
+                            ret &= propertyName & "=" & propertyValue.ToString.Replace("%", "%25").Replace(";", "%3B") & ";"
                         End If
                         Exit For
                     End If
@@ -214,8 +216,9 @@ Public Class PropertyPersister
     End Function
 
     ''' <summary>
-    ''' Returns the text between the first "parameter=" and the next ';', converted to T. For
-    ''' example, "Timeout=30;" with "Timeout" gives 30. The value must end with ';', which
+    ''' Returns the text between the first "parameter=" and the next ';', with %3B and %25 turned
+    ''' back into ';' and '%', converted to T. For example, "Timeout=30;" with "Timeout" gives
+    ''' 30. The value must end with ';', which
     ''' PersistObjectToConnectionString always writes. The match is case-sensitive.
     ''' </summary>
     Public Shared Function GetValueFromConnectionString(Of T)(ByVal connectionString As String, ByVal parameter As String, ByVal defaultValue As T) As T
@@ -226,7 +229,7 @@ Public Class PropertyPersister
             start += parameter.Length
             Dim [end] As Integer = connectionString.IndexOf(";", start)
 
-            Dim value As String = connectionString.Substring(start, [end] - start)
+            Dim value As String = connectionString.Substring(start, [end] - start).Replace("%3B", ";").Replace("%25", "%")
             Return DirectCast(Convert.ChangeType(value, GetType(T)), T)
         Else
             Return defaultValue
@@ -245,7 +248,7 @@ Public Class PropertyPersister
             start += parameter.Length
             Dim [end] As Integer = connectionString.IndexOf(";", start)
 
-            Return connectionString.Substring(start, [end] - start)
+            Return connectionString.Substring(start, [end] - start).Replace("%3B", ";").Replace("%25", "%")
         Else
             Return defaultValue
         End If

@@ -263,8 +263,9 @@ namespace GarbeNix.TaskFactory
                             propertyValue = Convert.ToInt32(propertyValue).ToString();
                         }
                         // Every pair ends with ';', which the readers use to find where a value
-                        // stops.
-                        connectionString = connectionString + attributeName + "=" + propertyValue.ToString() + ";";
+                        // stops, so a '%' or ';' inside a value is written as %25 or %3B and
+                        // turned back by the readers.
+                        connectionString = connectionString + attributeName + "=" + propertyValue.ToString().Replace("%", "%25").Replace(";", "%3B") + ";";
 
                         break;
                     }
@@ -296,7 +297,7 @@ namespace GarbeNix.TaskFactory
                 // The value ends at the next ';', or at the end of the string when none follows.
                 int end = connectionString.IndexOf(";", idx);
                 if (end == -1) end = connectionString.Length;
-                return connectionString.Substring(idx, end - idx);
+                return connectionString.Substring(idx, end - idx).Replace("%3B", ";").Replace("%25", "%");
             }
 
             return defaultValue;
@@ -316,7 +317,7 @@ namespace GarbeNix.TaskFactory
                 if (end == -1) end = connectionString.Length;
 
                 // Convert.ChangeType parses with the current culture.
-                return (T)Convert.ChangeType(connectionString.Substring(idx, end - idx), typeof(T));
+                return (T)Convert.ChangeType(connectionString.Substring(idx, end - idx).Replace("%3B", ";").Replace("%25", "%"), typeof(T));
             }
 
             return defaultValue;

@@ -301,7 +301,10 @@ namespace GarbeNix.TaskFactory
                                 // them back through Enum.Parse, which accepts the numeric form.
                                 currValue = Convert.ToInt32(currValue).ToString();
                             }
-                            connectionString += attributeName + "=" + currValue.ToString() + ";";
+                            // A '%' or ';' inside a value is written as %25 or %3B, so the
+                            // ';' that ends each pair stays the only one; the readers turn
+                            // them back.
+                            connectionString += attributeName + "=" + currValue.ToString().Replace("%", "%25").Replace(";", "%3B") + ";";
                             break;
                         }
                     }
@@ -339,7 +342,7 @@ namespace GarbeNix.TaskFactory
                 {
                     endParameter = connectionString.Length;
                 }
-                return connectionString.Substring(startOfParameter, (endParameter - startOfParameter));
+                return connectionString.Substring(startOfParameter, (endParameter - startOfParameter)).Replace("%3B", ";").Replace("%25", "%");
             }
             else
             {
@@ -364,7 +367,7 @@ namespace GarbeNix.TaskFactory
                 }
                 // Convert.ChangeType throws when the text does not fit T. defaultValue is used
                 // only when the parameter is absent.
-                return (T)Convert.ChangeType(connectionString.Substring(startOfParameter, (endParameter - startOfParameter)), typeof(T));
+                return (T)Convert.ChangeType(connectionString.Substring(startOfParameter, (endParameter - startOfParameter)).Replace("%3B", ";").Replace("%25", "%"), typeof(T));
             }
             else
             {

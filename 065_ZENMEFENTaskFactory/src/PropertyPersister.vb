@@ -225,7 +225,9 @@ Public Class PropertyPersister
                             End If
 
                         End If
-                        ConnectionString &= propertyName & "=" & value.ToString & ";"
+                        ' A "%" or ";" inside a value is written as %25 or %3B, so the ";" that
+                        ' ends each pair stays the only one; the readers turn them back.
+                        ConnectionString &= propertyName & "=" & value.ToString.Replace("%", "%25").Replace(";", "%3B") & ";"
 
                         Exit For
                     End If
@@ -255,7 +257,7 @@ Public Class PropertyPersister
             ' it endIdx is -1 and Substring throws. Example: "Port=80;" for "Port" gives idx 5,
             ' endIdx 7, value "80".
             Dim endIdx As Integer = connectionString.IndexOf(";", idx)
-            Return CType(Convert.ChangeType(connectionString.Substring(idx, endIdx - idx), GetType(T)), T)
+            Return CType(Convert.ChangeType(connectionString.Substring(idx, endIdx - idx).Replace("%3B", ";").Replace("%25", "%"), GetType(T)), T)
         End If
         Return defaultValue
     End Function
@@ -273,7 +275,7 @@ Public Class PropertyPersister
         If idx <> -1 Then
             idx += parameter.Length
             Dim endIdx As Integer = connectionString.IndexOf(";", idx)
-            Return connectionString.Substring(idx, endIdx - idx)
+            Return connectionString.Substring(idx, endIdx - idx).Replace("%3B", ";").Replace("%25", "%")
         End If
         Return defaultValue
     End Function

@@ -48,6 +48,16 @@ namespace GarbeNix.TaskFactory.Tests
         }
 
         [Fact]
+        public void PersistObjectToConnectionString_KeepsASemicolonInAValue()
+        {
+            var settings = new TaskSettings { ServerName = "srv;Mode=2" };
+
+            var connectionString = (string)PropertyPersister.PersistObjectToConnectionString(settings);
+
+            Assert.Equal("srv;Mode=2", PropertyPersister.GetValueFromConnectionString(connectionString, "Server", string.Empty));
+        }
+
+        [Fact]
         public void GetValueFromConnectionString_ReadsTheKeyNotALongerKeyEndingInIt()
         {
             const string connectionString = "ProxyUserName=proxyuser;ProxyPort=8080;UserName=me;Port=443;";
