@@ -250,7 +250,7 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.Tests
                     TokenSecret = "ats"
                 };
 
-                Assert.Null(manager.AcquireConnection(null));
+                Assert.ThrowsAny<Exception>(() => manager.AcquireConnection(null));
                 var connection = manager.AcquireConnection(null);
 
                 Assert.NotNull(connection);

@@ -31,8 +31,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth
         /// </summary>
         private ISocialConnection _Connection = null;
         /// <summary>
-        /// Set only by LoadFromXML; until then connection and parsing errors are swallowed without
-        /// any event being fired.
+        /// Set only by LoadFromXML; until then parsing errors are swallowed and connection errors
+        /// are only rethrown, without any event being fired.
         /// </summary>
         private IDTSInfoEvents _infoEvents = null;
         private int _ProxyPort = 0;
@@ -254,8 +254,8 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth
         }
 
         /// <summary>
-        /// Returns null instead of throwing when creation or authentication fails; callers must
-        /// check for null.
+        /// Rethrows when creation or authentication fails, after clearing the cached connection,
+        /// so the caller sees the error.
         /// </summary>
         public override Object AcquireConnection(Object txn)
         {
@@ -289,16 +289,17 @@ namespace GarbeNix.TaskFactory.ConnectionManagers.SocialOAuth
             catch (Exception connectionException)
             {
                 _Connection = null;
-                // Before LoadFromXML has run there is no event sink, so the failure is silent.
+                // Before LoadFromXML has run there is no event sink, so the failure is only
+                // rethrown.
                 if (_infoEvents == null)
                 {
-                    return null;
+                    throw;
                 }
 
                 bool cancel = false;
                 _infoEvents.FireInformation(0, Properties.Resources.LmCsConnectionTitle, connectionException.ToString(), String.Empty, 0, ref cancel);
+                throw;
             }
-            return null;
         }
 
         /// <summary>
